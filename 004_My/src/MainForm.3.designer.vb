@@ -1,0 +1,4 @@
+Partial Public NotInheritable Class MainForm
+    Inherits System.Windows.Forms.Form
+
+End Class
