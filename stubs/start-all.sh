@@ -2,7 +2,9 @@
 # Builds the native Windows-DLL stand-in and starts every local stand-in server (stubs/*/start.sh).
 set -e
 cd "$(dirname "$0")"
-if ls native/*.c >/dev/null 2>&1; then bash native/build.sh; fi
+shopt -s nullglob
+native=(native/*.c)
+if [ ${#native[@]} -gt 0 ]; then bash native/build.sh; fi
 for s in */start.sh; do
   echo "== starting ${s%/start.sh}"
   bash "$s"
