@@ -109,7 +109,7 @@ namespace AgentWeb
 
 			AuthUser user = new AuthUser() {
 				domain = uparts[0],
-				username = uparts[1],
+				username = uparts.Length > 1 ? uparts[1] : uparts[0],
 				authType = identity.AuthenticationType.ToString()
 			};
 

@@ -34,7 +34,7 @@ namespace AgentWeb {
                 var filename = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Path.GetFileName(hpf.FileName));
                 Write("<p>Received file: " + HttpUtility.HtmlEncode(hpf.FileName) + " size: " + hpf.ContentLength);
 
-                string dstFn = @"d:\tmp\upload\" + Path.GetFileName(hpf.FileName);
+                string dstFn = filename;
                 hpf.SaveAs(dstFn);
                 Write("<p>saved to: " + HttpUtility.HtmlEncode(dstFn));
                 return true;

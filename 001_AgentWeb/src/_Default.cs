@@ -90,7 +90,7 @@ namespace AgentWeb
 				Write("<table><tr><td>Printer:</td><td><select name=address data-inline='true'>");
 				string addr;
 				foreach (string item in addresses) {
-					addr = item;
+					addr = item.Split(',')[0];
 					Write("<option value=" + addr + ">" + item + "</option>");
 				}
 				Write("</select></td><td>");

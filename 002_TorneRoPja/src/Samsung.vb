@@ -168,7 +168,7 @@ Public Class Samsung
             xmlAddPrinter.Close()
 
             Try
-                Cripto.EncryptFile(My.Application.Info.DirectoryPath & "\PJA\Samsung Direct Accounting\Jobs\" & FileName + ".pja", My.Application.Info.DirectoryPath & "\PJA\Samsung Direct Accounting\Jobs\" & FileName + ".cpja", "<ENCRYPTION_PASSWORD>")
+                Printers.FileCrypto.EncryptFile(My.Application.Info.DirectoryPath & "\PJA\Samsung Direct Accounting\Jobs\" & FileName + ".pja", My.Application.Info.DirectoryPath & "\PJA\Samsung Direct Accounting\Jobs\" & FileName + ".cpja", "PjaCrypt")
                 IO.File.Delete(My.Application.Info.DirectoryPath & "\PJA\Samsung Direct Accounting\Jobs\" & FileName + ".pja")
             Catch ex As Exception
 

@@ -57,6 +57,7 @@ Public Class SystemVars
     ''' stays empty until CanonWeb is called.
     ''' </summary>
     Public ModelosCanonWeb As New ArrayList
+    Public Not_Installed As String = "Not_Installed"
 
     ''' <summary>
     ''' Loads every name once from ResourceStrings by numeric id. Nothing here reloads them, so each

@@ -54,6 +54,10 @@ Public Class Debug
         End If
     End Sub
 
+    Sub TraceLogExt(ByVal ServiceName As String, ByVal TraceInfo As String)  'Trace
+        TraceLog(ServiceName, TraceInfo)
+    End Sub
+
     ''' <summary>
     ''' Unlike the other two methods, this does not check LogConfig.ini, so errors are logged
     ''' whenever it is called. There is one file per serial, e.g. serial X writes ERR_SPL_X.log.

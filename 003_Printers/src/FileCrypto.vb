@@ -6,7 +6,7 @@ Imports System.Text
 ''' <summary>
 ''' keyText must encode to exactly 8 ASCII bytes, because it sets both the DES Key and the IV.
 ''' </summary>
-Module FileCrypto
+Public Module FileCrypto
     <DllImport("kernel32.dll", EntryPoint:="RtlZeroMemory")> _
     Public Sub ZeroMemory(ByVal Destination As IntPtr, ByVal Length As Integer)
     End Sub

@@ -47,7 +47,7 @@ Partial Public Class GetData
 					snmpPacket = New SnmpV3Packet
 			End Select
 
-			Dim oIPAddress As IpAddress = New IpAddress(ip)
+			Dim oIPAddress As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(ip)
 			' Uses SNMP port 161 with a 2000 ms timeout and one retry.
 			Dim oTarget As UdpTarget = New UdpTarget(oIPAddress, 161, 2000, 1)
 
@@ -260,7 +260,7 @@ Partial Public Class GetData
 						CInt(mLevel / mTones * 100) & "§" & _
 						_dh.Color_Black)
 
-				Grava_Tabela_Print(_deviceName, _
+				SaveSupplyLevel(_deviceName, _
 				   _deviceSerial, _
 					oid_ref, _
 					PDUResponse, _
@@ -286,7 +286,7 @@ Partial Public Class GetData
 
 			Try
 				WriteXMLData(ip, community, SNMP_version, strResulHex, PDUResponse, controller, aDateTime)
-				Atualiza_PrtDadosTable(_deviceName, _
+				SaveInventoryReport(_deviceName, _
 										_deviceSerial, _
 										aDateTime, _
 										strResulHex, _

@@ -243,7 +243,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & name & ResourceStrings.GetString(82438990) & CStr(clicks) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & emptyField & ResourceStrings.GetString(82437433) & CStr(CInt(tonerLevel / tonerMax * 100)) & ResourceStrings.GetString(82436911))
                 ' The percentage passed here is computed the same way as in the detail line, so
                 ' both always agree.
-                dl(_deviceName, _deviceSerial, dateStamp, firstValue, namePrinter, name, _dh.Toner, _dh.Color_Black, supplyName, clicks, supplyModel,
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, firstValue, namePrinter, name, _dh.Toner, _dh.Color_Black, supplyName, clicks, supplyModel,
                    CInt(tonerLevel / tonerMax * 100))
                 fuserName = ResourceStrings.GetString(82397809)
                 fuserMax = CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get),
@@ -255,7 +255,7 @@ Partial Public Class GetData
                 ' The fuser percentage uses the same rounding and zero-max behaviour as the toner
                 ' percentage.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & name & ResourceStrings.GetString(82438990) & CStr(clicks) & ResourceStrings.GetString(82438990) & fuserName & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82406857) & CStr(CInt(fuserLevel / fuserMax * 100)) & ResourceStrings.GetString(82438990))
-                dl(_deviceName, _deviceSerial, dateStamp, firstValue, namePrinter, name, _dh.Fuser, _dh.Color_Na, fuserName, clicks, String.Empty,
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, firstValue, namePrinter, name, _dh.Fuser, _dh.Color_Na, fuserName, clicks, String.Empty,
                    CInt(fuserLevel / fuserMax * 100))
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82406824), ResourceStrings.GetString(82407278) & ex.Message)
@@ -272,7 +272,7 @@ Partial Public Class GetData
             ' Either failure is only logged.
             Try
                 WriteXMLData(ipAddress, community, version, namePrinter, firstValue, name, timeStamp)
-                dm(_deviceName, _deviceSerial, timeStamp, namePrinter, firstValue, name, secondValue, printerStatus, colorMode, secondAlert, alert, ipAddress,
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, namePrinter, firstValue, name, secondValue, printerStatus, colorMode, secondAlert, alert, ipAddress,
                    serial,
                    connectionLabel, deviceLabel)
             Catch ex As Exception

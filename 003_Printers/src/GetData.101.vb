@@ -205,7 +205,7 @@ Partial Public Class GetData
 
                 'Linha de suprimentos
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readingDate & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & descricao & ResourceStrings.GetString(82438990) & QtaPag & ResourceStrings.GetString(82437433) & CInt((capacidadeAtual / capacidadeMaxima * 100)) & ResourceStrings.GetString(82436911))
-                SaveToSQL(_deviceName, _deviceSerial, readingTime, model, observation, deviceInfo, _dh.Toner, _dh.Color_Black, Suprimento, totalPages, descricao, CInt((capacidadeAtual / capacidadeMaxima * 100)))
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, model, observation, deviceInfo, _dh.Toner, _dh.Color_Black, Suprimento, totalPages, descricao, CInt((capacidadeAtual / capacidadeMaxima * 100)))
 
                 supplyParts = packetOutput.Pdu.VbList(9).Value.ToString().Replace(ResourceStrings.GetString(82402819), ResourceStrings.GetString(82403324)).Split("@"c)
 
@@ -220,7 +220,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readingDate & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & descricao & ResourceStrings.GetString(82438990) & QtaPag & ResourceStrings.GetString(82437431) & CInt((capacidadeAtual / capacidadeMaxima * 100)) & ResourceStrings.GetString(82436911))
                 ' A failure in any supply leaves earlier detail lines and SQL rows in place
                 ' and skips the later ones.
-                SaveToSQL(_deviceName, _deviceSerial, readingTime, model, observation, deviceInfo, _dh.Drum_Photoconductor, _dh.Color_Black, Suprimento, totalPages, descricao, CInt((capacidadeAtual / capacidadeMaxima * 100)))
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, model, observation, deviceInfo, _dh.Drum_Photoconductor, _dh.Color_Black, Suprimento, totalPages, descricao, CInt((capacidadeAtual / capacidadeMaxima * 100)))
 
                 ' The third level reads bindings 13 and 14 and is saved under _dh.Fuser with
                 ' _dh.Color_Na and an empty description.
@@ -230,7 +230,7 @@ Partial Public Class GetData
 
                 'Linha de suprimentos
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readingDate & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82406857) & CInt((capacidadeAtual / capacidadeMaxima * 100)) & ResourceStrings.GetString(82438990))
-                SaveToSQL(_deviceName, _deviceSerial, readingTime, model, observation, deviceInfo, _dh.Fuser, _dh.Color_Na, Toner, totalPages, String.Empty, CInt((capacidadeAtual / capacidadeMaxima * 100)))
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, model, observation, deviceInfo, _dh.Fuser, _dh.Color_Na, Toner, totalPages, String.Empty, CInt((capacidadeAtual / capacidadeMaxima * 100)))
 
             Catch ex As Exception
 
@@ -253,7 +253,7 @@ Partial Public Class GetData
                 ' XML is written before the insert, so if WriteXMLData throws, INSERTdb does
                 ' not run for this reading.
                 WriteXMLData(ip, community, versionName, observation, model, deviceInfo, readingDate)
-                INSERTdb(_deviceName, _deviceSerial, readingDate, observation, model, deviceInfo, serialNumber, estado, statusText, contactName, localizacao, ip, nomePersonalizado, extraInfo1, extraInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readingDate, observation, model, deviceInfo, serialNumber, estado, statusText, contactName, localizacao, ip, nomePersonalizado, extraInfo1, extraInfo2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -355,7 +355,7 @@ Partial Public Class GetData
 
                     ' The category color passed here is always Color_Black. The color read
                     ' from the printer goes in separately, as toner_color.
-                    insert_default(_deviceName, _deviceSerial, date_step, model, status, serial, _dh.Toner, _dh.Color_Black, toner, total_usage, toner_color, taxa_toner)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, date_step, model, status, serial, _dh.Toner, _dh.Color_Black, toner, total_usage, toner_color, taxa_toner)
 
                 Catch ex3 As Exception
                     _logger.TraceLog(printer_ip, ResourceStrings.GetString(82404488) + model)
@@ -391,7 +391,7 @@ Partial Public Class GetData
 
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & created_at & ResourceStrings.GetString(82438990) & serial & ResourceStrings.GetString(82438990) & total_usage & ResourceStrings.GetString(82438990) & cartv & ResourceStrings.GetString(82438990) & cartc & ResourceStrings.GetString(82438990) & toner_color_usage_remain & ResourceStrings.GetString(82437431) & taxa_drum & ResourceStrings.GetString(82436911))
-                    insert_default(_deviceName, _deviceSerial, date_step, model, status, serial, _dh.Drum_Photoconductor, _dh.Color_Black, cartv, total_usage, cartc, taxa_drum)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, date_step, model, status, serial, _dh.Drum_Photoconductor, _dh.Color_Black, cartv, total_usage, cartc, taxa_drum)
 
                 Catch ex4 As Exception
                     _logger.TraceLog(printer_ip, ResourceStrings.GetString(82404471) + model)
@@ -418,7 +418,7 @@ Partial Public Class GetData
                     ' insert_default.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & created_at & ResourceStrings.GetString(82438990) & serial & ResourceStrings.GetString(82438990) & total_usage & ResourceStrings.GetString(82438990) & toner_color_usage_remain_fuser & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82406857) & taxa_fuser & ResourceStrings.GetString(82438990))
 
-                    insert_default(_deviceName, _deviceSerial, date_step, model, status, serial, _dh.Fuser, _dh.Color_Na, toner_color_usage_remain_fuser, total_usage, String.Empty, taxa_fuser)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, date_step, model, status, serial, _dh.Fuser, _dh.Color_Na, toner_color_usage_remain_fuser, total_usage, String.Empty, taxa_fuser)
 
                 Catch ex6 As Exception
                     _logger.TraceLog(printer_ip, ResourceStrings.GetString(82404435) + model)
@@ -444,7 +444,7 @@ Partial Public Class GetData
                 WriteXMLData(printer_ip, community, type, status, model, serial, created_at)
                 ' t2 is passed before t1, the reverse of index order: t1 is index 15 and t2 is
                 ' index 16.
-                UpdatePrinterAndStep(_deviceName, _deviceSerial, created_at, status, model, serial, printer_name, printer_status, status_update, t2, t1, printer_ip, spool, sql_str, sql_str_u)
+                SaveInventoryReport(_deviceName, _deviceSerial, created_at, status, model, serial, printer_name, printer_status, status_update, t2, t1, printer_ip, spool, sql_str, sql_str_u)
 
             Catch ex As Exception
 

@@ -209,7 +209,7 @@ Partial Public Class GetData
                 ' and every later one. A zero or negative result raises no event but still writes
                 ' a detail line.
                 If CInt(Nivel_Actual / Number_Printing_Units * 100) > 0 Then
-                    Add_To_Events_Logs(_deviceName, _deviceSerial, Hora_Leitura, Printing_Descriptor, Firmware_Version, Printing_Serial_Number, _dh.Toner, _dh.Color_Black, Unit_Description, Total_Printed, Capacidade, CInt(Nivel_Actual / Number_Printing_Units * 100))
+                    SaveSupplyLevel(_deviceName, _deviceSerial, Hora_Leitura, Printing_Descriptor, Firmware_Version, Printing_Serial_Number, _dh.Toner, _dh.Color_Black, Unit_Description, Total_Printed, Capacidade, CInt(Nivel_Actual / Number_Printing_Units * 100))
                 End If
                 ' Only this first unit ends its line with a fixed suffix. The others end with ";".
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & Data_Leitura & ";" & Printing_Serial_Number & ";" & CStr(Total_Printed) & ";" & Unit_Description & ";" & Capacidade & ";" & Additional_OIDS_Result & ";" & _dh.Toner & ";" & CStr(CInt(Nivel_Actual / Number_Printing_Units * 100)) & ResourceStrings.GetString(82436911))
@@ -223,7 +223,7 @@ Partial Public Class GetData
                 Number_Printing_Units = CInt(CallByName(CallByName(CallByName(data, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 10), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 Nivel_Actual = CInt(CallByName(CallByName(CallByName(data, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 If CInt(Nivel_Actual / Number_Printing_Units * 100) > 0 Then
-                    Add_To_Events_Logs(_deviceName, _deviceSerial, Hora_Leitura, Printing_Descriptor, Firmware_Version, Printing_Serial_Number, _dh.Transfer_Roller, _dh.Color_Na, Unit_Description, Total_Printed, Capacidade, CInt(Nivel_Actual / Number_Printing_Units * 100))
+                    SaveSupplyLevel(_deviceName, _deviceSerial, Hora_Leitura, Printing_Descriptor, Firmware_Version, Printing_Serial_Number, _dh.Transfer_Roller, _dh.Color_Na, Unit_Description, Total_Printed, Capacidade, CInt(Nivel_Actual / Number_Printing_Units * 100))
                 End If
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & Data_Leitura & ";" & Printing_Serial_Number & ";" & CStr(Total_Printed) & ";" & Unit_Description & ";" & Capacidade & ";" & Additional_OIDS_Result & ";" & _dh.Transfer_Roller & ";" & CStr(CInt(Nivel_Actual / Number_Printing_Units * 100)) & ";")
 
@@ -232,7 +232,7 @@ Partial Public Class GetData
                 Number_Printing_Units = CInt(CallByName(CallByName(CallByName(data, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 Nivel_Actual = CInt(CallByName(CallByName(CallByName(data, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 If CInt(Nivel_Actual / Number_Printing_Units * 100) > 0 Then
-                    Add_To_Events_Logs(_deviceName, _deviceSerial, Hora_Leitura, Printing_Descriptor, Firmware_Version, Printing_Serial_Number, _dh.Fuser, _dh.Color_Na, Unit_Description, Total_Printed, Capacidade, CInt(Nivel_Actual / Number_Printing_Units * 100))
+                    SaveSupplyLevel(_deviceName, _deviceSerial, Hora_Leitura, Printing_Descriptor, Firmware_Version, Printing_Serial_Number, _dh.Fuser, _dh.Color_Na, Unit_Description, Total_Printed, Capacidade, CInt(Nivel_Actual / Number_Printing_Units * 100))
                 End If
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & Data_Leitura & ";" & Printing_Serial_Number & ";" & CStr(Total_Printed) & ";" & Unit_Description & ";" & Capacidade & ";" & Additional_OIDS_Result & ";" & _dh.Fuser & ";" & CStr(CInt(Nivel_Actual / Number_Printing_Units * 100)) & ";")
 
@@ -241,7 +241,7 @@ Partial Public Class GetData
                 Number_Printing_Units = CInt(CallByName(CallByName(CallByName(data, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 Nivel_Actual = CInt(CallByName(CallByName(CallByName(data, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 If CInt(Nivel_Actual / Number_Printing_Units * 100) > 0 Then
-                    Add_To_Events_Logs(_deviceName, _deviceSerial, Hora_Leitura, Printing_Descriptor, Firmware_Version, Printing_Serial_Number, ResourceStrings.GetString(82404770), _dh.Color_Na, Unit_Description, Total_Printed, Capacidade, CInt(Nivel_Actual / Number_Printing_Units * 100))
+                    SaveSupplyLevel(_deviceName, _deviceSerial, Hora_Leitura, Printing_Descriptor, Firmware_Version, Printing_Serial_Number, ResourceStrings.GetString(82404770), _dh.Color_Na, Unit_Description, Total_Printed, Capacidade, CInt(Nivel_Actual / Number_Printing_Units * 100))
                 End If
                 ' The unit type and the separator before the percentage come from one fixed string
                 ' rather than a _dh field.
@@ -252,7 +252,7 @@ Partial Public Class GetData
                 Number_Printing_Units = CInt(CallByName(CallByName(CallByName(data, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 Nivel_Actual = CInt(CallByName(CallByName(CallByName(data, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 If CInt(Nivel_Actual / Number_Printing_Units * 100) > 0 Then
-                    Add_To_Events_Logs(_deviceName, _deviceSerial, Hora_Leitura, Printing_Descriptor, Firmware_Version, Printing_Serial_Number, ResourceStrings.GetString(82404770), _dh.Color_Na, Unit_Description, Total_Printed, Capacidade, CInt(Nivel_Actual / Number_Printing_Units * 100))
+                    SaveSupplyLevel(_deviceName, _deviceSerial, Hora_Leitura, Printing_Descriptor, Firmware_Version, Printing_Serial_Number, ResourceStrings.GetString(82404770), _dh.Color_Na, Unit_Description, Total_Printed, Capacidade, CInt(Nivel_Actual / Number_Printing_Units * 100))
                 End If
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & Data_Leitura & ";" & Printing_Serial_Number & ";" & CStr(Total_Printed) & ";" & Unit_Description & ";" & Capacidade & ";" & Additional_OIDS_Result & ResourceStrings.GetString(82404766) & CStr(CInt(Nivel_Actual / Number_Printing_Units * 100)) & ";")
             Catch ex As Exception
@@ -277,7 +277,7 @@ Partial Public Class GetData
                 WriteXMLData(IP, Community, SNMP_Version, Firmware_Version, Printing_Descriptor, Printing_Serial_Number, Data_Leitura)
 
                 'ADICIONADO A TABELA DE MONITORIZAÇÂO DO WEB SERICE 
-                Write_WebService_Monitoring(_deviceName, _deviceSerial, Data_Leitura, Firmware_Version, Printing_Descriptor, Printing_Serial_Number, Local_group, Printing_Unit_Status, TTotal_Printed, String.Empty, String.Empty, IP, Status_Unidade, DeviceObjectID, OutputID)
+                SaveInventoryReport(_deviceName, _deviceSerial, Data_Leitura, Firmware_Version, Printing_Descriptor, Printing_Serial_Number, Local_group, Printing_Unit_Status, TTotal_Printed, String.Empty, String.Empty, IP, Status_Unidade, DeviceObjectID, OutputID)
 
             Catch ex As Exception
 

@@ -260,7 +260,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data_Hora_Atual & ResourceStrings.GetString(82438990) & Imp_Tipo_Dispositivo & ResourceStrings.GetString(82438990) & Imp_Contador & ResourceStrings.GetString(82438990) & Toner_Name_Array & ResourceStrings.GetString(82438990) & arrayCapacidades & ResourceStrings.GetString(82438990) & Toner_tipo & ResourceStrings.GetString(82438990) & Toner_Descricao & ResourceStrings.GetString(82438990) & CInt(Toner_Atual / Toner_Capacidade * 100) & ResourceStrings.GetString(82438990) & Toner_Cor)
                 ' The same percentage is computed again here, so the detail line and the
                 ' database row always agree.
-                Escreve_Db_toner(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
 
                 'Toner Magenta----------------------------------------------------------------------
                 Name_Printer_Array = SnmpPacket.Pdu.VbList(9).Value.ToString().Replace(ResourceStrings.GetString(82402819), ResourceStrings.GetString(82403324)).Split("@"c)
@@ -273,7 +273,7 @@ Partial Public Class GetData
                 Toner_Descricao = _dh.Toner
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data_Hora_Atual & ResourceStrings.GetString(82438990) & Imp_Tipo_Dispositivo & ResourceStrings.GetString(82438990) & Imp_Contador & ResourceStrings.GetString(82438990) & Toner_Name_Array & ResourceStrings.GetString(82438990) & arrayCapacidades & ResourceStrings.GetString(82438990) & Toner_tipo & ResourceStrings.GetString(82438990) & Toner_Descricao & ResourceStrings.GetString(82438990) & CInt(Toner_Atual / Toner_Capacidade * 100) & ResourceStrings.GetString(82438990) & Toner_Cor)
-                Escreve_Db_toner(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
 
                 'Toner Yellow-----------------------------------------------------------------------
                 Name_Printer_Array = SnmpPacket.Pdu.VbList(12).Value.ToString().Replace(ResourceStrings.GetString(82402819), ResourceStrings.GetString(82403324)).Split("@"c)
@@ -286,7 +286,7 @@ Partial Public Class GetData
                 Toner_Descricao = _dh.Toner
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data_Hora_Atual & ResourceStrings.GetString(82438990) & Imp_Tipo_Dispositivo & ResourceStrings.GetString(82438990) & Imp_Contador & ResourceStrings.GetString(82438990) & Toner_Name_Array & ResourceStrings.GetString(82438990) & arrayCapacidades & ResourceStrings.GetString(82438990) & Toner_tipo & ResourceStrings.GetString(82438990) & Toner_Descricao & ResourceStrings.GetString(82438990) & CInt(Toner_Atual / Toner_Capacidade * 100) & ResourceStrings.GetString(82438990) & Toner_Cor)
-                Escreve_Db_toner(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
 
                 'Toner Black------------------------------------------------------------------------
                 Name_Printer_Array = SnmpPacket.Pdu.VbList(15).Value.ToString().Replace(ResourceStrings.GetString(82402819), ResourceStrings.GetString(82403324)).Split("@"c)
@@ -302,7 +302,7 @@ Partial Public Class GetData
                 ' Black toner and black drum are written with the lifetime counter copied into
                 ' My_Count, while the colour parts use Contador_Color from the web page. Keep
                 ' this pairing if the counters are reorganised.
-                Escreve_Db_toner(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, My_Count, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, My_Count, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
 
                 '----------------------------------------------------------------------------------------------------------------------
                 'Rotina que Busca o status dos Tambores da Impressora
@@ -318,7 +318,7 @@ Partial Public Class GetData
                 Toner_Descricao = _dh.Drum_Photoconductor
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data_Hora_Atual & ResourceStrings.GetString(82438990) & Imp_Tipo_Dispositivo & ResourceStrings.GetString(82438990) & Imp_Contador & ResourceStrings.GetString(82438990) & Toner_Name_Array & ResourceStrings.GetString(82438990) & arrayCapacidades & ResourceStrings.GetString(82438990) & Toner_tipo & ResourceStrings.GetString(82438990) & Toner_Descricao & ResourceStrings.GetString(82438990) & CInt(Toner_Atual / Toner_Capacidade * 100) & ResourceStrings.GetString(82438990) & Toner_Cor)
-                Escreve_Db_toner(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
 
                 'Tambor Magenta---------------------------------------------------------------------
                 Name_Printer_Array = SnmpPacket.Pdu.VbList(21).Value.ToString().Replace(ResourceStrings.GetString(82402819), ResourceStrings.GetString(82403324)).Split("@"c)
@@ -331,7 +331,7 @@ Partial Public Class GetData
                 Toner_Descricao = _dh.Drum_Photoconductor
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data_Hora_Atual & ResourceStrings.GetString(82438990) & Imp_Tipo_Dispositivo & ResourceStrings.GetString(82438990) & Imp_Contador & ResourceStrings.GetString(82438990) & Toner_Name_Array & ResourceStrings.GetString(82438990) & arrayCapacidades & ResourceStrings.GetString(82438990) & Toner_tipo & ResourceStrings.GetString(82438990) & Toner_Descricao & ResourceStrings.GetString(82438990) & CInt(Toner_Atual / Toner_Capacidade * 100) & ResourceStrings.GetString(82438990) & Toner_Cor)
-                Escreve_Db_toner(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
 
                 'Tambor Yellow----------------------------------------------------------------------
                 Name_Printer_Array = SnmpPacket.Pdu.VbList(24).Value.ToString().Replace(ResourceStrings.GetString(82402819), ResourceStrings.GetString(82403324)).Split("@"c)
@@ -344,7 +344,7 @@ Partial Public Class GetData
                 Toner_Descricao = _dh.Drum_Photoconductor
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data_Hora_Atual & ResourceStrings.GetString(82438990) & Imp_Tipo_Dispositivo & ResourceStrings.GetString(82438990) & Imp_Contador & ResourceStrings.GetString(82438990) & Toner_Name_Array & ResourceStrings.GetString(82438990) & arrayCapacidades & ResourceStrings.GetString(82438990) & Toner_tipo & ResourceStrings.GetString(82438990) & Toner_Descricao & ResourceStrings.GetString(82438990) & CInt(Toner_Atual / Toner_Capacidade * 100) & ResourceStrings.GetString(82438990) & Toner_Cor)
-                Escreve_Db_toner(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Contador_Color, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
 
                 'Tambor Black-----------------------------------------------------------------------
                 Name_Printer_Array = SnmpPacket.Pdu.VbList(27).Value.ToString().Replace(ResourceStrings.GetString(82402819), ResourceStrings.GetString(82403324)).Split("@"c)
@@ -357,7 +357,7 @@ Partial Public Class GetData
                 Toner_Descricao = _dh.Drum_Photoconductor
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data_Hora_Atual & ResourceStrings.GetString(82438990) & Imp_Tipo_Dispositivo & ResourceStrings.GetString(82438990) & Imp_Contador & ResourceStrings.GetString(82438990) & Toner_Name_Array & ResourceStrings.GetString(82438990) & arrayCapacidades & ResourceStrings.GetString(82438990) & Toner_tipo & ResourceStrings.GetString(82438990) & Toner_Descricao & ResourceStrings.GetString(82438990) & CInt(Toner_Atual / Toner_Capacidade * 100) & ResourceStrings.GetString(82438990) & Toner_Cor)
-                Escreve_Db_toner(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, My_Count, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, My_Count, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
 
                 '-----------------------------------------------------------------------------------------------------------
                 'Rotina para Buscar Status Fusor
@@ -373,7 +373,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data_Hora_Atual & ResourceStrings.GetString(82438990) & Imp_Tipo_Dispositivo & ResourceStrings.GetString(82438990) & Imp_Contador & ResourceStrings.GetString(82438990) & Toner_Name_Array & ResourceStrings.GetString(82438990) & arrayCapacidades & ResourceStrings.GetString(82438990) & Toner_tipo & ResourceStrings.GetString(82438990) & Toner_Descricao & ResourceStrings.GetString(82438990) & CInt(Toner_Atual / Toner_Capacidade * 100) & ResourceStrings.GetString(82438990) & Toner_Cor)
                 ' The fuser is written with Imp_Contador, the same lifetime value as My_Count.
-                Escreve_Db_toner(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Imp_Contador, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Hora_Coleta, Impressora_Modelo, Impressora_Fabricante, Imp_Tipo_Dispositivo, Toner_Descricao, Toner_Cor, Toner_Name_Array, Imp_Contador, arrayCapacidades, CInt(Toner_Atual / Toner_Capacidade * 100))
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -418,7 +418,7 @@ Partial Public Class GetData
                              Data_Hora_Atual)
 
                 'MONTA LISTA DE IMPRESSORAS---------------------------------------------------------------------------------
-                Escreve_Db_printer(_deviceName,
+                SaveInventoryReport(_deviceName,
                                    _deviceSerial,
                                    Data_Hora_Atual,
                                    Impressora_Fabricante,

@@ -264,7 +264,7 @@ Partial Public Class GetData
                 WriteXMLData(Identifica, Community, SNMPType, ind, Descricao, Serial_NO, stamp)
                 ' Info_3, from VbList(3), is passed ahead of Info_2, from VbList(2), unlike
                 ' their order in the reply.
-                SaveDeviceStatus(Me._deviceName, Me._deviceSerial, stamp, ind, Descricao, Serial_NO, Info_1, Info_3, Tipo_Status, String.Empty, String.Empty, Identifica, Info_2, Parametro1, Parametro2)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, stamp, ind, Descricao, Serial_NO, Info_1, Info_3, Tipo_Status, String.Empty, String.Empty, Identifica, Info_2, Parametro1, Parametro2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

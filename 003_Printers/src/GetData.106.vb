@@ -203,7 +203,7 @@ Partial Public Class GetData
             ' logging branch. If a failure happens after the sum was computed, the sum is kept and
             ' the counters are still recorded.
             If ScanPrtCopi_10 > 0 Then
-                RecordScanCopyCounters(ip, community, versao, ScanPrtCopi_10, nbkTotalPrinted_Na, Name, StatusAtual)
+                WriteXMLData(ip, community, versao, ScanPrtCopi_10, nbkTotalPrinted_Na, Name, StatusAtual)
             Else
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82409640) & Name)
@@ -246,7 +246,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DeviceTime & ResourceStrings.GetString(82438990) & StatusAtual & ResourceStrings.GetString(82438990) & nbkTotalPrinted_Na & ResourceStrings.GetString(82438990) & Spl_Serial_Doc & ResourceStrings.GetString(82438990) & CPC_Serial_Na_10 & ResourceStrings.GetString(82438990) & Tones_Na_Per_10 & ResourceStrings.GetString(82438990) & Belt_Na_10 & ResourceStrings.GetString(82438990) & porc_Na_10 & ResourceStrings.GetString(82438990) & ColorNa_10)
                 ' Each toner is saved right after its detail line. If a later toner fails, the
                 ' earlier ones stay saved.
-                SaveSupplyReading(_deviceName, _deviceSerial, DeviceTime, Name, Device_Xml, StatusAtual, Belt_Na_10, ColorNa_10, Spl_Serial_Doc, Counter_Na_10, Level_Toner_Na_10, CPC_Serial_Na_10, porc_Na_10)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DeviceTime, Name, Device_Xml, StatusAtual, Belt_Na_10, ColorNa_10, Spl_Serial_Doc, Counter_Na_10, Level_Toner_Na_10, CPC_Serial_Na_10, porc_Na_10)
 
                 '///********************Get Toner 02 ************************************///
                 CPC_Serial_Na_10 = CStr(_dh.Spl_Serial_Doc)
@@ -267,7 +267,7 @@ Partial Public Class GetData
                 ColorNa_10 = _dh.Color_Na
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DeviceTime & ResourceStrings.GetString(82438990) & StatusAtual & ResourceStrings.GetString(82438990) & nbkTotalPrinted_Na & ResourceStrings.GetString(82438990) & Spl_Serial_Doc & ResourceStrings.GetString(82438990) & CPC_Serial_Na_10 & ResourceStrings.GetString(82438990) & Tones_Na_Per_10 & ResourceStrings.GetString(82438990) & Belt_Na_10 & ResourceStrings.GetString(82438990) & porc_Na_10 & ResourceStrings.GetString(82438990) & ColorNa_10)
-                SaveSupplyReading(_deviceName, _deviceSerial, DeviceTime, Name, Device_Xml, StatusAtual, Belt_Na_10, ColorNa_10, Spl_Serial_Doc, Counter_Na_10, Level_Toner_Na_10, CPC_Serial_Na_10, porc_Na_10)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DeviceTime, Name, Device_Xml, StatusAtual, Belt_Na_10, ColorNa_10, Spl_Serial_Doc, Counter_Na_10, Level_Toner_Na_10, CPC_Serial_Na_10, porc_Na_10)
 
                 '///********************Get Toner 03 ************************************///
                 CPC_Serial_Na_10 = CStr(_dh.Spl_Serial_Doc)
@@ -286,7 +286,7 @@ Partial Public Class GetData
                 ColorNa_10 = _dh.Color_Na
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DeviceTime & ResourceStrings.GetString(82438990) & StatusAtual & ResourceStrings.GetString(82438990) & nbkTotalPrinted_Na & ResourceStrings.GetString(82438990) & Spl_Serial_Doc & ResourceStrings.GetString(82438990) & CPC_Serial_Na_10 & ResourceStrings.GetString(82438990) & Tones_Na_Per_10 & ResourceStrings.GetString(82438990) & Belt_Na_10 & ResourceStrings.GetString(82438990) & porc_Na_10 & ResourceStrings.GetString(82438990) & ColorNa_10)
-                SaveSupplyReading(_deviceName, _deviceSerial, DeviceTime, Name, Device_Xml, StatusAtual, Belt_Na_10, ColorNa_10, Spl_Serial_Doc, Counter_Na_10, Level_Toner_Na_10, CPC_Serial_Na_10, porc_Na_10)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DeviceTime, Name, Device_Xml, StatusAtual, Belt_Na_10, ColorNa_10, Spl_Serial_Doc, Counter_Na_10, Level_Toner_Na_10, CPC_Serial_Na_10, porc_Na_10)
 
                 '///********************Get Toner 04 ************************************///
                 CPC_Serial_Na_10 = CStr(_dh.Spl_Serial_Doc)
@@ -305,7 +305,7 @@ Partial Public Class GetData
                 ColorNa_10 = _dh.Color_Na
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DeviceTime & ResourceStrings.GetString(82438990) & StatusAtual & ResourceStrings.GetString(82438990) & nbkTotalPrinted_Na & ResourceStrings.GetString(82438990) & Spl_Serial_Doc & ResourceStrings.GetString(82438990) & CPC_Serial_Na_10 & ResourceStrings.GetString(82438990) & Tones_Na_Per_10 & ResourceStrings.GetString(82438990) & Belt_Na_10 & ResourceStrings.GetString(82438990) & porc_Na_10 & ResourceStrings.GetString(82438990) & ColorNa_10)
-                SaveSupplyReading(_deviceName, _deviceSerial, DeviceTime, Name, Device_Xml, StatusAtual, Belt_Na_10, ColorNa_10, Spl_Serial_Doc, Counter_Na_10, Level_Toner_Na_10, CPC_Serial_Na_10, porc_Na_10)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DeviceTime, Name, Device_Xml, StatusAtual, Belt_Na_10, ColorNa_10, Spl_Serial_Doc, Counter_Na_10, Level_Toner_Na_10, CPC_Serial_Na_10, porc_Na_10)
 
             Catch ex As Exception
                 _logger.SPL_Error(StatusAtual, ResourceStrings.GetString(82409526) & ex.Message)
@@ -320,7 +320,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs first. If it throws, Write_DataFirebird is skipped for this
                 ' poll.
                 WriteXMLData(ip, community, versao, Device_Xml, Name, StatusAtual, DeviceDate)
-                Write_DataFirebird(_deviceName, _deviceSerial, DeviceDate, Device_Xml, Name, StatusAtual, Desc, Serial, DeviceHostip_Na, DeviceHostname_Na, DeviceModel_Na, ip, DeviceLabel, Printer_Model_Old, Printer_Model_New)
+                SaveInventoryReport(_deviceName, _deviceSerial, DeviceDate, Device_Xml, Name, StatusAtual, Desc, Serial, DeviceHostip_Na, DeviceHostname_Na, DeviceModel_Na, ip, DeviceLabel, Printer_Model_Old, Printer_Model_New)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82409494) & Name)

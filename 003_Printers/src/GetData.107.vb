@@ -12,10 +12,6 @@ Imports System.Management
 Partial Public Class GetData
 
 
-    Private _reportLines,
-    _detailLines As ArrayList
-    Private _deviceName,
-    _deviceSerial As String
 
 #Region " PUBLIC VARIABLES "
 
@@ -252,7 +248,7 @@ Partial Public Class GetData
                 ' Both run in one Try, so a failure in WriteXMLData also skips dm.
                 WriteXMLData(address, community, version, name, Endereco_MAC, contadorTotalPB, timestamp)
 
-                dm(_deviceName, _deviceSerial, timestamp, name, Endereco_MAC, contadorTotalPB, addressInfo, snmpValue3, tpmKit, decodedValue7, decodedValue6, address, contadorTotalColor, reportField1, reportField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, name, Endereco_MAC, contadorTotalPB, addressInfo, snmpValue3, tpmKit, decodedValue7, decodedValue6, address, contadorTotalColor, reportField1, reportField2)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))

@@ -190,7 +190,7 @@ Partial Public Class GetData
             ' Totals are recorded only for a positive web total. Zero means the web read failed or
             ' the page reported nothing, and only a trace is written.
             If webTotal > 0 Then
-                RecordCounterTotals(address, community, version, webTotal, totalCounter, deviceModel, deviceId)
+                WriteXMLData(address, community, version, webTotal, totalCounter, deviceModel, deviceId)
             Else
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82409640) & deviceModel)
@@ -243,7 +243,7 @@ Partial Public Class GetData
 
                 ' Each supply is written right after its detail line, so a failure on the fuser
                 ' leaves the belt already stored.
-                WriteSplData(_deviceName, _deviceSerial, splDate, deviceModel, reportType, deviceId, supplyName, supplyColor, partNumber, supplyCounter, remaining, partSerial, percentLeft)
+                SaveSupplyLevel(_deviceName, _deviceSerial, splDate, deviceModel, reportType, deviceId, supplyName, supplyColor, partNumber, supplyCounter, remaining, partSerial, percentLeft)
 
                 ' From here the fuser lines carry this value as the serial, not the one split from
                 ' the SNMP string.
@@ -277,7 +277,7 @@ Partial Public Class GetData
                         percentLeft & ResourceStrings.GetString(82438990) & _
                         supplyColor)
 
-                WriteSplData(_deviceName, _deviceSerial, splDate, deviceModel, reportType, deviceId, supplyName, supplyColor, partNumber, supplyCounter, remaining, partSerial, percentLeft)
+                SaveSupplyLevel(_deviceName, _deviceSerial, splDate, deviceModel, reportType, deviceId, supplyName, supplyColor, partNumber, supplyCounter, remaining, partSerial, percentLeft)
 
             Catch ex As Exception
                 _logger.SPL_Error(deviceId, ResourceStrings.GetString(82409526) & ex.Message)
@@ -291,7 +291,7 @@ Partial Public Class GetData
             ' for this poll.
             Try
                 WriteXMLData(address, community, version, reportType, deviceModel, deviceId, readDate)
-                SaveDeviceInfo(_deviceName, _deviceSerial, readDate, reportType, deviceModel, deviceId, deviceDetails, sysField3, statusText, hexText7, hexText6, address, sysField2, extraValue1, extraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, reportType, deviceModel, deviceId, deviceDetails, sysField3, statusText, hexText7, hexText6, address, sysField2, extraValue1, extraValue2)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82409494) & deviceModel)

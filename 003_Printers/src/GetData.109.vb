@@ -296,7 +296,7 @@ Partial Public Class GetData
 
         ' Both writes share one Try, so a failure in WriteXMLData skips WriteTonersXml.
         WriteXMLData(ipAddress, community, versionText, profileName, printerName, description, timeStamp)
-        WriteTonersXml(_deviceName, _deviceSerial, timeStamp, profileName, printerName, description, printerSerial, deviceNumber, deviceType, hexInfo2, hexInfo1, ipAddress, serialNumber, extraValue1, extraValue2)
+        SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, profileName, printerName, description, printerSerial, deviceNumber, deviceType, hexInfo2, hexInfo1, ipAddress, serialNumber, extraValue1, extraValue2)
 
       Catch ex As Exception
 

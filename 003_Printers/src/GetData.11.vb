@@ -130,7 +130,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + ldt_date_update_with_time + ResourceStrings.GetString(82438990) + ls_device_model + ResourceStrings.GetString(82438990) + CStr(ll_paginas_total) + ResourceStrings.GetString(82438990) + ls_supply_description + ResourceStrings.GetString(82438990) + ls_supply_part_number + ResourceStrings.GetString(82438990) + ls_supply_level + ResourceStrings.GetString(82438990) + ls_supply_type + ResourceStrings.GetString(82438990) + CStr(ll_percent_black) + ResourceStrings.GetString(82438990) + _dh.Color_Cyan)
                 ' The black toner row is tied to the total page count; the three color toners
                 ' below use the color page count instead.
-                RecordSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_total, ls_supply_part_number, ll_percent_black)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_total, ls_supply_part_number, ll_percent_black)
             Catch ex As Exception
                 ' The trace entry carries the IP, the supply type and color of the failing block,
                 ' and the exception message; nothing is added to _detailLines for that supply.
@@ -155,7 +155,7 @@ Partial Public Class GetData
                 ll_percent_cyan = CInt(ll_uso_atual / ll_uso_maximo * 100)
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + ldt_date_update_with_time + ResourceStrings.GetString(82438990) + ls_device_model + ResourceStrings.GetString(82438990) + CStr(ll_paginas_coloridas) + ResourceStrings.GetString(82438990) + ls_supply_description + ResourceStrings.GetString(82438990) + ls_supply_part_number + ResourceStrings.GetString(82438990) + ls_supply_level + ResourceStrings.GetString(82438990) + ls_supply_type + ResourceStrings.GetString(82438990) + CStr(ll_percent_cyan) + ResourceStrings.GetString(82438990) + _dh.Color_Cyan)
                 ' Cyan, magenta and yellow pass ll_paginas_coloridas as their page count.
-                RecordSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_coloridas, ls_supply_part_number, ll_percent_cyan)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_coloridas, ls_supply_part_number, ll_percent_cyan)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) + as_ip, ResourceStrings.GetString(82381838) + ls_supply_type + ResourceStrings.GetString(82412121) + ls_object_color + ResourceStrings.GetString(82415561) + ex.Message)
             End Try
@@ -177,7 +177,7 @@ Partial Public Class GetData
                 ll_uso_atual = CInt(QueryValueText(as_ip, as_community, as_version, ResourceStrings.GetString(82440863)))
                 ll_percent_magenta = CInt(ll_uso_atual / ll_uso_maximo * 100)
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + ldt_date_update_with_time + ResourceStrings.GetString(82438990) + ls_device_model + ResourceStrings.GetString(82438990) + CStr(ll_paginas_coloridas) + ResourceStrings.GetString(82438990) + ls_supply_description + ResourceStrings.GetString(82438990) + ls_supply_part_number + ResourceStrings.GetString(82438990) + ls_supply_level + ResourceStrings.GetString(82438990) + ls_supply_type + ResourceStrings.GetString(82438990) + CStr(ll_percent_magenta) + ResourceStrings.GetString(82438990) + _dh.Color_Cyan)
-                RecordSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_coloridas, ls_supply_part_number, ll_percent_magenta)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_coloridas, ls_supply_part_number, ll_percent_magenta)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) + as_ip, ResourceStrings.GetString(82381838) + ls_supply_type + ResourceStrings.GetString(82412121) + ls_object_color + ResourceStrings.GetString(82415561) + ex.Message)
             End Try
@@ -199,7 +199,7 @@ Partial Public Class GetData
                 ll_uso_atual = CInt(QueryValueText(as_ip, as_community, as_version, ResourceStrings.GetString(82441421)))
                 ll_percent_yellow = CInt(ll_uso_atual / ll_uso_maximo * 100)
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + ldt_date_update_with_time + ResourceStrings.GetString(82438990) + ls_device_model + ResourceStrings.GetString(82438990) + CStr(ll_paginas_coloridas) + ResourceStrings.GetString(82438990) + ls_supply_description + ResourceStrings.GetString(82438990) + ls_supply_part_number + ResourceStrings.GetString(82438990) + ls_supply_level + ResourceStrings.GetString(82438990) + ls_supply_type + ResourceStrings.GetString(82438990) + CStr(ll_percent_yellow) + ResourceStrings.GetString(82438990) + _dh.Color_Cyan)
-                RecordSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_coloridas, ls_supply_part_number, ll_percent_yellow)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_coloridas, ls_supply_part_number, ll_percent_yellow)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) + as_ip, ResourceStrings.GetString(82381838) + ls_supply_type + ResourceStrings.GetString(82412121) + ls_object_color + ResourceStrings.GetString(82415561) + ex.Message)
             End Try
@@ -223,7 +223,7 @@ Partial Public Class GetData
                 ll_uso_atual = CInt(QueryValueText(as_ip, as_community, as_version, ResourceStrings.GetString(82436704)))
                 ll_percent_transfer = CInt(ll_uso_atual / ll_uso_maximo * 100)
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + ldt_date_update_with_time + ResourceStrings.GetString(82438990) + ls_device_model + ResourceStrings.GetString(82438990) + CStr(ll_paginas_total) + ResourceStrings.GetString(82438990) + ls_supply_description + ResourceStrings.GetString(82438990) + ls_supply_part_number + ResourceStrings.GetString(82438990) + ls_supply_level + ResourceStrings.GetString(82438990) + ls_supply_type + ResourceStrings.GetString(82438990) + CStr(ll_percent_transfer) + ResourceStrings.GetString(82438990) + _dh.Color_Cyan)
-                RecordSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_total, ls_supply_part_number, ll_percent_transfer)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_total, ls_supply_part_number, ll_percent_transfer)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) + as_ip, ResourceStrings.GetString(82381838) + ls_supply_type + ResourceStrings.GetString(82412121) + ls_object_color + ResourceStrings.GetString(82415561) + ex.Message)
             End Try
@@ -245,7 +245,7 @@ Partial Public Class GetData
                 ll_uso_atual = CInt(QueryValueText(as_ip, as_community, as_version, ResourceStrings.GetString(82437066)))
                 ll_percent_imaging = CInt(ll_uso_atual / ll_uso_maximo * 100)
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + ldt_date_update_with_time + ResourceStrings.GetString(82438990) + ls_device_model + ResourceStrings.GetString(82438990) + CStr(ll_paginas_total) + ResourceStrings.GetString(82438990) + ls_supply_description + ResourceStrings.GetString(82438990) + ls_supply_part_number + ResourceStrings.GetString(82438990) + ls_supply_level + ResourceStrings.GetString(82438990) + ls_supply_type + ResourceStrings.GetString(82438990) + CStr(ll_percent_imaging) + ResourceStrings.GetString(82438990) + _dh.Color_Cyan)
-                RecordSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_total, ls_supply_part_number, ll_percent_imaging)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_total, ls_supply_part_number, ll_percent_imaging)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) + as_ip, ResourceStrings.GetString(82381838) + ls_supply_type + ResourceStrings.GetString(82412121) + ls_object_color + ResourceStrings.GetString(82415561) + ex.Message)
             End Try
@@ -267,7 +267,7 @@ Partial Public Class GetData
                 ll_uso_atual = CInt(QueryValueText(as_ip, as_community, as_version, ResourceStrings.GetString(82441209)))
                 ll_percent_maintenance = CInt(ll_uso_atual / ll_uso_maximo * 100)
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + ldt_date_update_with_time + ResourceStrings.GetString(82438990) + ls_device_model + ResourceStrings.GetString(82438990) + CStr(ll_paginas_total) + ResourceStrings.GetString(82438990) + ls_supply_description + ResourceStrings.GetString(82438990) + ls_supply_part_number + ResourceStrings.GetString(82438990) + ls_supply_level + ResourceStrings.GetString(82438990) + ls_supply_type + ResourceStrings.GetString(82438990) + CStr(ll_percent_maintenance) + ResourceStrings.GetString(82438990) + _dh.Color_Cyan)
-                RecordSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_total, ls_supply_part_number, ll_percent_maintenance)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_total, ls_supply_part_number, ll_percent_maintenance)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) + as_ip, ResourceStrings.GetString(82381838) + ls_supply_type + ResourceStrings.GetString(82412121) + ls_object_color + ResourceStrings.GetString(82415561) + ex.Message)
             End Try
@@ -289,7 +289,7 @@ Partial Public Class GetData
                 ll_uso_atual = CInt(QueryValueText(as_ip, as_community, as_version, ResourceStrings.GetString(82441059)))
                 ll_percent_waste = CInt(ll_uso_atual / ll_uso_maximo * 100)
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + ldt_date_update_with_time + ResourceStrings.GetString(82438990) + ls_device_model + ResourceStrings.GetString(82438990) + CStr(ll_paginas_total) + ResourceStrings.GetString(82438990) + ls_supply_description + ResourceStrings.GetString(82438990) + ls_supply_part_number + ResourceStrings.GetString(82438990) + ls_supply_level + ResourceStrings.GetString(82438990) + ls_supply_type + ResourceStrings.GetString(82438990) + CStr(ll_percent_waste) + ResourceStrings.GetString(82438990) + _dh.Color_Cyan)
-                RecordSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_total, ls_supply_part_number, ll_percent_waste)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ldt_date_update_with_time, ls_device_alerts, ls_device_alerts_column, ls_device_model, ls_supply_type, ls_object_color, ls_supply_description, ll_paginas_total, ls_supply_part_number, ll_percent_waste)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) + as_ip, ResourceStrings.GetString(82381838) + ls_supply_type + ResourceStrings.GetString(82412121) + ls_object_color + ResourceStrings.GetString(82415561) + ex.Message)
             End Try
@@ -298,7 +298,7 @@ Partial Public Class GetData
             ' reached for this device.
             Try
                 WriteXMLData(as_ip, as_community, as_version, ls_device_alerts_column, ls_device_alerts, ls_device_model, ldt_date_update)
-                RecordDeviceStatus(_deviceName, _deviceSerial, ldt_date_update, ls_device_alerts_column, ls_device_alerts, ls_device_model, ls_device_errors, ls_error_message, ls_status_traduzido, ls_color_alert, ls_kit_status, as_ip, ls_mac_address, ls_device_code, ls_device_reference)
+                SaveInventoryReport(_deviceName, _deviceSerial, ldt_date_update, ls_device_alerts_column, ls_device_alerts, ls_device_model, ls_device_errors, ls_error_message, ls_status_traduzido, ls_color_alert, ls_kit_status, as_ip, ls_mac_address, ls_device_code, ls_device_reference)
             Catch ex As Exception
                 ' The error block is a separator line, timestamped lines, then a closing
                 ' separator, handed to GravaLogError as one unit.
@@ -384,7 +384,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(as_ip, as_community, as_version, ls_device_alerts_column, ls_device_alerts, ls_device_model, ldt_date_update)
-                RecordDeviceStatus(_deviceName, _deviceSerial, ldt_date_update, ls_device_alerts_column, ls_device_alerts, ls_device_model, ls_device_errors, ls_error_message, ls_status, ls_color_alert, ls_kit_status, as_ip, ls_mac_address, ls_device_code, ls_device_reference)
+                SaveInventoryReport(_deviceName, _deviceSerial, ldt_date_update, ls_device_alerts_column, ls_device_alerts, ls_device_model, ls_device_errors, ls_error_message, ls_status, ls_color_alert, ls_kit_status, as_ip, ls_mac_address, ls_device_code, ls_device_reference)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -168,7 +168,7 @@ Partial Public Class GetData
                     _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & SI_Data & ResourceStrings.GetString(82438990) & swing & ResourceStrings.GetString(82443833) & total_Paginas)
 
                     'Call info de página
-                    GetInfoCountPaper(ip, community, versao, Contador_Paginas, Contador_Paginas2, modelo, swing)
+                    WriteXMLData(ip, community, versao, Contador_Paginas, Contador_Paginas2, modelo, swing)
 
                     ' Sensors are read only after GetInfoCountPaper returns; an exception there
                     ' skips them and the toner total.
@@ -221,7 +221,7 @@ Partial Public Class GetData
                 WriteXMLData(ip, community, versao, retoqSW, modelo, swing, SI_Data)
 
                 'CriaPastasEmissor
-                CriaPastasAT(_deviceName, _deviceSerial, SI_Data, retoqSW, modelo, swing, Tamanho2, serial, Descricao_Mac, sysdescr, mac_tmp, ip, scan, ModeloSW, SerialNumber)
+                SaveInventoryReport(_deviceName, _deviceSerial, SI_Data, retoqSW, modelo, swing, Tamanho2, serial, Descricao_Mac, sysdescr, mac_tmp, ip, scan, ModeloSW, SerialNumber)
             Catch ex As Exception
                 ' Each log block has five entries: separator, timestamped message, IP, exception
                 ' text and separator. GravaLogError is called right after each block.

@@ -193,7 +193,7 @@ Partial Public Class GetData
             ' Zero colour, from a failed web block or from counters that read zero, skips
             ' ProcessWebCounters and only logs.
             If colorCounter > 0 Then
-                ProcessWebCounters(hostAddress, community, versionCode, colorCounter, totalCounter, description, serial)
+                WriteXMLData(hostAddress, community, versionCode, colorCounter, totalCounter, description, serial)
             Else
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82409640) + description)
@@ -227,7 +227,7 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Na
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + dateText + ResourceStrings.GetString(82438990) + serial + ResourceStrings.GetString(82438990) + CStr(totalCounter) + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + capacityText + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(levelPercent) + ResourceStrings.GetString(82438990) + supplyColor)
-                Graph_SaveTone(_deviceName, _deviceSerial, dateText, description, deviceModel, serial, supplyType, supplyColor, supplyName, pageCount, remaining, supplySerial, levelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, description, deviceModel, serial, supplyType, supplyColor, supplyName, pageCount, remaining, supplySerial, levelPercent)
 
                 ' The fuser serial comes from _dh.Spl_Serial_Doc, not from the device reply.
                 supplySerial = CStr(_dh.Spl_Serial_Doc)
@@ -245,7 +245,7 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Na
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + dateText + ResourceStrings.GetString(82438990) + serial + ResourceStrings.GetString(82438990) + CStr(totalCounter) + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + capacityText + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(levelPercent) + ResourceStrings.GetString(82438990) + supplyColor)
-                Graph_SaveTone(_deviceName, _deviceSerial, dateText, description, deviceModel, serial, supplyType, supplyColor, supplyName, pageCount, remaining, supplySerial, levelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, description, deviceModel, serial, supplyType, supplyColor, supplyName, pageCount, remaining, supplySerial, levelPercent)
 
             Catch ex As Exception
                 ' A belt line already added stays in _detailLines when the fuser part fails.
@@ -261,7 +261,7 @@ Partial Public Class GetData
 
                 WriteXMLData(hostAddress, community, versionCode, deviceModel, description, serial, timeStamp)
 
-                Graph_Save(_deviceName, _deviceSerial, timeStamp, deviceModel, description, serial, descriptionDetail, valueAt3, statusText, decodedText7, decodedText6, hostAddress, valueAt2, defaultValue1, defaultValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, deviceModel, description, serial, descriptionDetail, valueAt3, statusText, decodedText7, decodedText6, hostAddress, valueAt2, defaultValue1, defaultValue2)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))

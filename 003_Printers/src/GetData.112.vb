@@ -164,7 +164,7 @@ Partial Public Class GetData
                        ResourceStrings.GetString(82438990) & vlBlack &
                        ResourceStrings.GetString(82438990) & vl6)
                 ' Save is called once per consumable, each time with the same device fields.
-                Save(_deviceName, _deviceSerial, vlFim, SerialNumber, InfoDevice, Model, vl5, vl6, level, pagecounter, vlcapacity, vl2, vlBlack)
+                SaveSupplyLevel(_deviceName, _deviceSerial, vlFim, SerialNumber, InfoDevice, Model, vl5, vl6, level, pagecounter, vlcapacity, vl2, vlBlack)
 
                 ' The drum repeats the toner steps using indexes 9, 10 and 11.
                 level = CallByName(CallByName(CallByName(opaqueobj, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -195,7 +195,7 @@ Partial Public Class GetData
                        ResourceStrings.GetString(82438990) & vl5 &
                        ResourceStrings.GetString(82438990) & vlBlack &
                        ResourceStrings.GetString(82438990) & vl6)
-                Save(_deviceName, _deviceSerial, vlFim, SerialNumber, InfoDevice, Model, vl5, vl6, level, pagecounter, vlcapacity, vl2, vlBlack)
+                SaveSupplyLevel(_deviceName, _deviceSerial, vlFim, SerialNumber, InfoDevice, Model, vl5, vl6, level, pagecounter, vlcapacity, vl2, vlBlack)
 
                 ' The fuser uses indexes 12, 13 and 14 and is tagged with Color_Na instead of a
                 ' colour.
@@ -227,7 +227,7 @@ Partial Public Class GetData
                        ResourceStrings.GetString(82438990) & vl5 &
                        ResourceStrings.GetString(82438990) & vlBlack &
                        ResourceStrings.GetString(82438990) & vl6)
-                Save(_deviceName, _deviceSerial, vlFim, SerialNumber, InfoDevice, Model, vl5, vl6, level, pagecounter, vlcapacity, vl2, vlBlack)
+                SaveSupplyLevel(_deviceName, _deviceSerial, vlFim, SerialNumber, InfoDevice, Model, vl5, vl6, level, pagecounter, vlcapacity, vl2, vlBlack)
 #End Region
 
             Catch ex As Exception
@@ -243,7 +243,7 @@ Partial Public Class GetData
             ' GravaLogError without rethrowing.
             Try
                 WriteXMLData(poAddress, poCommunityR, poModelo, InfoDevice, SerialNumber, Model, vlInicio)
-                SaveDevice(_deviceName, _deviceSerial, vlInicio, InfoDevice, SerialNumber, Model, mac, GeneralPrinterModel, Cabin, String.Empty, String.Empty, poAddress, ModeloImpressora, opaqueObjCom, lbVal)
+                SaveInventoryReport(_deviceName, _deviceSerial, vlInicio, InfoDevice, SerialNumber, Model, mac, GeneralPrinterModel, Cabin, String.Empty, String.Empty, poAddress, ModeloImpressora, opaqueObjCom, lbVal)
             Catch lvex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

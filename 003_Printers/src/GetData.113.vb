@@ -163,7 +163,7 @@ Partial Public Class GetData
             End Try
 
             If Qtd_Imp_Color > 0 Then
-                RegisterPageCounts(IP, community, version, Qtd_Imp_Color, Pagecountimpressa, Nome_Equipamento, model)
+                WriteXMLData(IP, community, version, Qtd_Imp_Color, Pagecountimpressa, Nome_Equipamento, model)
             Else
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82409640) + Nome_Equipamento)
@@ -202,7 +202,7 @@ Partial Public Class GetData
                     ' RegisterSupplyLevel below: name, serial, time, model, pages, description,
                     ' extra, type, name, level, color.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateHourCollect & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & Pagecountimpressa & ResourceStrings.GetString(82438990) & Supply_Description & ResourceStrings.GetString(82438990) & Supply_Extra & ResourceStrings.GetString(82438990) & Supply_Type & ResourceStrings.GetString(82438990) & Supply_Name & ResourceStrings.GetString(82438990) & Supply_Level & ResourceStrings.GetString(82438990) & Supply_Color)
-                    RegisterSupplyLevel(_deviceName, _deviceSerial, DateHourCollect, Nome_Equipamento, NameConsumer, model, Supply_Name, Supply_Color, Supply_Description, Pagecountimpressa, Supply_Counter, Supply_Extra, Supply_Level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, DateHourCollect, Nome_Equipamento, NameConsumer, model, Supply_Name, Supply_Color, Supply_Description, Pagecountimpressa, Supply_Counter, Supply_Extra, Supply_Level)
 
                 Catch Err As Exception
 
@@ -221,7 +221,7 @@ Partial Public Class GetData
                     Supply_Color = _dh.Color_Na
                     Supply_Name = _dh.Fuser
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateHourCollect & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & Pagecountimpressa & ResourceStrings.GetString(82438990) & Supply_Description & ResourceStrings.GetString(82438990) & Supply_Extra & ResourceStrings.GetString(82438990) & Supply_Type & ResourceStrings.GetString(82438990) & Supply_Name & ResourceStrings.GetString(82438990) & Supply_Level & ResourceStrings.GetString(82438990) & Supply_Color)
-                    RegisterSupplyLevel(_deviceName, _deviceSerial, DateHourCollect, Nome_Equipamento, NameConsumer, model, Supply_Name, Supply_Color, Supply_Description, Pagecountimpressa, Supply_Counter, Supply_Extra, Supply_Level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, DateHourCollect, Nome_Equipamento, NameConsumer, model, Supply_Name, Supply_Color, Supply_Description, Pagecountimpressa, Supply_Counter, Supply_Extra, Supply_Level)
 
                 Catch Err As Exception
 
@@ -240,7 +240,7 @@ Partial Public Class GetData
                     Supply_Color = _dh.Color_Na
                     Supply_Name = CStr(_dh.Samsung_T2_Roller)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateHourCollect & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & Pagecountimpressa & ResourceStrings.GetString(82438990) & Supply_Description & ResourceStrings.GetString(82438990) & Supply_Extra & ResourceStrings.GetString(82438990) & Supply_Type & ResourceStrings.GetString(82438990) & Supply_Name & ResourceStrings.GetString(82438990) & Supply_Level & ResourceStrings.GetString(82438990) & Supply_Color)
-                    RegisterSupplyLevel(_deviceName, _deviceSerial, DateHourCollect, Nome_Equipamento, NameConsumer, model, Supply_Name, Supply_Color, Supply_Description, Pagecountimpressa, Supply_Counter, Supply_Extra, Supply_Level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, DateHourCollect, Nome_Equipamento, NameConsumer, model, Supply_Name, Supply_Color, Supply_Description, Pagecountimpressa, Supply_Counter, Supply_Extra, Supply_Level)
 
                 Catch Err As Exception
 
@@ -259,7 +259,7 @@ Partial Public Class GetData
                     Supply_Color = _dh.Color_Na
                     Supply_Name = _dh.Waste_Toner
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateHourCollect & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & Pagecountimpressa & ResourceStrings.GetString(82438990) & Supply_Description & ResourceStrings.GetString(82438990) & Supply_Extra & ResourceStrings.GetString(82438990) & Supply_Type & ResourceStrings.GetString(82438990) & Supply_Name & ResourceStrings.GetString(82438990) & Supply_Level & ResourceStrings.GetString(82438990) & Supply_Color)
-                    RegisterSupplyLevel(_deviceName, _deviceSerial, DateHourCollect, Nome_Equipamento, NameConsumer, model, Supply_Name, Supply_Color, Supply_Description, Pagecountimpressa, Supply_Counter, Supply_Extra, Supply_Level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, DateHourCollect, Nome_Equipamento, NameConsumer, model, Supply_Name, Supply_Color, Supply_Description, Pagecountimpressa, Supply_Counter, Supply_Extra, Supply_Level)
 
                 Catch Err As Exception
 
@@ -279,7 +279,7 @@ Partial Public Class GetData
                     Supply_Color = _dh.Color_Na
                     Supply_Name = CStr(_dh.Samsung_Tray_1_Retard_Roller)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateHourCollect & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & Pagecountimpressa & ResourceStrings.GetString(82438990) & Supply_Description & ResourceStrings.GetString(82438990) & Supply_Extra & ResourceStrings.GetString(82438990) & Supply_Type & ResourceStrings.GetString(82438990) & Supply_Name & ResourceStrings.GetString(82438990) & Supply_Level & ResourceStrings.GetString(82438990) & Supply_Color)
-                    RegisterSupplyLevel(_deviceName, _deviceSerial, DateHourCollect, Nome_Equipamento, NameConsumer, model, Supply_Name, Supply_Color, Supply_Description, Pagecountimpressa, Supply_Counter, Supply_Extra, Supply_Level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, DateHourCollect, Nome_Equipamento, NameConsumer, model, Supply_Name, Supply_Color, Supply_Description, Pagecountimpressa, Supply_Counter, Supply_Extra, Supply_Level)
 
                 Catch Err As Exception
 
@@ -307,7 +307,7 @@ Partial Public Class GetData
                 WriteXMLData(IP, community, version, NameConsumer, Nome_Equipamento, model, DateCollect)
 
                 ' Complement1 and Complement2 are passed through unchanged.
-                Call UpdateDeviceInventory(_deviceName, _deviceSerial, DateCollect, NameConsumer, Nome_Equipamento, model, MacAddress, Vendor, Count_Cyan, FirmwareDeviceInstalled, OutputCategory, IP, Info_Equipamento, Complement1, Complement2)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, DateCollect, NameConsumer, Nome_Equipamento, model, MacAddress, Vendor, Count_Cyan, FirmwareDeviceInstalled, OutputCategory, IP, Info_Equipamento, Complement1, Complement2)
 
             Catch Err As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))

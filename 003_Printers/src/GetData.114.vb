@@ -226,7 +226,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CurrentDate & ResourceStrings.GetString(82438990) & DeviceTag & ResourceStrings.GetString(82438990) & CStr(Code) & ResourceStrings.GetString(82438990) & SupplyName & ResourceStrings.GetString(82438990) & SupplySerial & ResourceStrings.GetString(82438990) & SupplyNote & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & CStr(Percent) & ResourceStrings.GetString(82438990) & _dh.Color_Black)
                 ' Each supply is both added to _detailLines and saved through SaveSupplyData, with
                 ' the supply type and colour taken from _dh.
-                SaveSupplyData(_deviceName, _deviceSerial, HermesDate, FwLine1, DeviceDescription, DeviceTag, _dh.Toner, _dh.Color_Black, SupplyName, Code, SupplySerial, Percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, HermesDate, FwLine1, DeviceDescription, DeviceTag, _dh.Toner, _dh.Color_Black, SupplyName, Code, SupplySerial, Percent)
 
                 Try
                     SupplyParts = Result.Pdu.VbList(9).Value.ToString().Replace(ResourceStrings.GetString(82402819), ResourceStrings.GetString(82403324)).Split("@"c)
@@ -249,7 +249,7 @@ Partial Public Class GetData
                 End Try
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CurrentDate & ResourceStrings.GetString(82438990) & DeviceTag & ResourceStrings.GetString(82438990) & CStr(Code) & ResourceStrings.GetString(82438990) & SupplyName & ResourceStrings.GetString(82438990) & SupplySerial & ResourceStrings.GetString(82438990) & SupplyNote & ResourceStrings.GetString(82438990) & _dh.Drum_Photoconductor & ResourceStrings.GetString(82438990) & CStr(Percent) & ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                SaveSupplyData(_deviceName, _deviceSerial, HermesDate, FwLine1, DeviceDescription, DeviceTag, _dh.Drum_Photoconductor, _dh.Color_Black, SupplyName, Code, SupplySerial, Percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, HermesDate, FwLine1, DeviceDescription, DeviceTag, _dh.Drum_Photoconductor, _dh.Color_Black, SupplyName, Code, SupplySerial, Percent)
             Catch ex As System.Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82396814))
@@ -282,7 +282,7 @@ Partial Public Class GetData
                 '           INCREMENTO HERMES
                 '+---------------------------------------+
 
-                Hermes_Data(_deviceName, _deviceSerial, CurrentDate, DeviceDescription, FwLine1, DeviceTag, VdLine1, VdLine2, StatusText, SerialHex, MacAdress, pIpNode, CounterB, DtInicPrinter, TicketHistory)
+                SaveInventoryReport(_deviceName, _deviceSerial, CurrentDate, DeviceDescription, FwLine1, DeviceTag, VdLine1, VdLine2, StatusText, SerialHex, MacAdress, pIpNode, CounterB, DtInicPrinter, TicketHistory)
 
             Catch ex As System.Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -115,7 +115,7 @@ Partial Public Class GetData
             ' monochrome path, which only writes trace messages.
             Dim hasColor As Boolean = colorCount > 0
             If hasColor Then
-                ProcessColorCounters(ipAddress, community, version, colorCount, totalCount, model, hostName)
+                WriteXMLData(ipAddress, community, version, colorCount, totalCount, model, hostName)
             Else
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82409640) & model)
@@ -145,7 +145,7 @@ Partial Public Class GetData
                     ' The detail line is added before the reading is saved, so a failure in
                     ' SaveSupplyReading still leaves this supply's line in the list.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(supplyPercent) & ResourceStrings.GetString(82438990) & supplyColor)
-                    SaveSupplyReading(_deviceName, _deviceSerial, readTime, model, deviceType, hostName, supplyName, supplyColor, supplyDescription, totalCount, supplyCounter, supplyCode, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, readTime, model, deviceType, hostName, supplyName, supplyColor, supplyDescription, totalCount, supplyCounter, supplyCode, supplyPercent)
                 Catch ex As Exception : _logger.SPL_Error(hostName, ResourceStrings.GetString(82411351) & ex.Message) : End Try
                 Try
                     supplyCode = String.Empty
@@ -156,7 +156,7 @@ Partial Public Class GetData
                     supplyColor = _dh.Color_Na
                     supplyName = _dh.Fuser
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(supplyPercent) & ResourceStrings.GetString(82438990) & supplyColor)
-                    SaveSupplyReading(_deviceName, _deviceSerial, readTime, model, deviceType, hostName, supplyName, supplyColor, supplyDescription, totalCount, supplyCounter, supplyCode, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, readTime, model, deviceType, hostName, supplyName, supplyColor, supplyDescription, totalCount, supplyCounter, supplyCode, supplyPercent)
                 Catch ex As Exception : _logger.SPL_Error(hostName, ResourceStrings.GetString(82411321) & ex.Message) : End Try
                 Try
                     supplyCode = String.Empty
@@ -167,7 +167,7 @@ Partial Public Class GetData
                     supplyColor = _dh.Color_Na
                     supplyName = CStr(_dh.Samsung_T2_Roller)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(supplyPercent) & ResourceStrings.GetString(82438990) & supplyColor)
-                    SaveSupplyReading(_deviceName, _deviceSerial, readTime, model, deviceType, hostName, supplyName, supplyColor, supplyDescription, totalCount, supplyCounter, supplyCode, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, readTime, model, deviceType, hostName, supplyName, supplyColor, supplyDescription, totalCount, supplyCounter, supplyCode, supplyPercent)
                 Catch ex As Exception : _logger.SPL_Error(hostName, ResourceStrings.GetString(82411306) & ex.Message) : End Try
                 Try
                     supplyCode = String.Empty
@@ -178,7 +178,7 @@ Partial Public Class GetData
                     supplyColor = _dh.Color_Na
                     supplyName = _dh.Waste_Toner
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(supplyPercent) & ResourceStrings.GetString(82438990) & supplyColor)
-                    SaveSupplyReading(_deviceName, _deviceSerial, readTime, model, deviceType, hostName, supplyName, supplyColor, supplyDescription, totalCount, supplyCounter, supplyCode, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, readTime, model, deviceType, hostName, supplyName, supplyColor, supplyDescription, totalCount, supplyCounter, supplyCode, supplyPercent)
                 Catch ex As Exception : _logger.SPL_Error(hostName, ResourceStrings.GetString(82411283) & ex.Message) : End Try
                 Try
                     supplyCode = String.Empty
@@ -189,7 +189,7 @@ Partial Public Class GetData
                     supplyColor = _dh.Color_Na
                     supplyName = CStr(_dh.Samsung_Tray_1_Retard_Roller)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(supplyPercent) & ResourceStrings.GetString(82438990) & supplyColor)
-                    SaveSupplyReading(_deviceName, _deviceSerial, readTime, model, deviceType, hostName, supplyName, supplyColor, supplyDescription, totalCount, supplyCounter, supplyCode, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, readTime, model, deviceType, hostName, supplyName, supplyColor, supplyDescription, totalCount, supplyCounter, supplyCode, supplyPercent)
                 Catch ex As Exception : _logger.SPL_Error(hostName, ResourceStrings.GetString(82407674) & ex.Message) : End Try
             Catch ex As Exception
                 _logger.SPL_Error(hostName, ResourceStrings.GetString(82409526) & ex.Message)
@@ -202,7 +202,7 @@ Partial Public Class GetData
                 ' XML output is written before the inventory is saved within the same Try
                 ' block, so an exception in WriteXMLData means the inventory is not saved.
                 ' That failure goes only to the trace log, not to _errorLog.
-                WriteXMLData(ipAddress, community, version, deviceType, model, hostName, readDate) : SaveDeviceInventory(_deviceName, _deviceSerial, readDate, deviceType, model, hostName, descriptionDetail, deviceInfo3, statusText, decodedText2, decodedText1, ipAddress, deviceInfo2, extraInfo1, extraInfo2)
+                WriteXMLData(ipAddress, community, version, deviceType, model, hostName, readDate) : SaveInventoryReport(_deviceName, _deviceSerial, readDate, deviceType, model, hostName, descriptionDetail, deviceInfo3, statusText, decodedText2, decodedText1, ipAddress, deviceInfo2, extraInfo1, extraInfo2)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82409494) & model)

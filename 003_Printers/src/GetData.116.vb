@@ -96,7 +96,7 @@ Partial Public Class GetData
             ' capacity, 7 description, then fuser 8-10, belt 11-13, belt cleaner 14-16, waste
             ' toner 17-19 (description, maximum, current). Inserting or moving an entry shifts
             ' every later read.
-            request = New Pdu(PduType.GetRequest)
+            request = New Pdu(PduType.Get)
             request.VbList.Add(ResourceStrings.GetString(82401073))
             request.VbList.Add(ResourceStrings.GetString(82392063))
             request.VbList.Add(ResourceStrings.GetString(82391976))
@@ -185,9 +185,9 @@ Partial Public Class GetData
             ' colorCounter comes from web field 20. A failed or zero read skips supplies, alerts
             ' and the maintenance kit, and only writes a trace block instead.
             If colorCounter > 0 Then
-                PrinterKyocera_SupplysLevels(hostAddress, community, version, colorCounter, pageCounter, serialNumber, deviceInfo)
-                PrinterKyocera_AlertsCheck(hostAddress, community, version, colorCounter, pageCounter, serialNumber, deviceInfo)
-                PrinterKyocera_MaintenanceKit(hostAddress, community, version, colorCounter, pageCounter, serialNumber, deviceInfo)
+                WriteXMLData(hostAddress, community, version, colorCounter, pageCounter, serialNumber, deviceInfo)
+                WriteXMLData(hostAddress, community, version, colorCounter, pageCounter, serialNumber, deviceInfo)
+                WriteXMLData(hostAddress, community, version, colorCounter, pageCounter, serialNumber, deviceInfo)
             Else
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82409640) & serialNumber)
@@ -224,7 +224,7 @@ Partial Public Class GetData
                     ' The detail line is added before the history call. If history throws, the
                     ' line stays and the error is still logged.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & pageCounter & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyUnit & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & supplyColor)
-                    PrinterKyocera_SupplysHistory(_deviceName, _deviceSerial, timeStamp, serialNumber, vendorName, deviceInfo, supplyName, supplyColor, supplyDescription, pageCounter, supplyCounter, supplyCode, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, serialNumber, vendorName, deviceInfo, supplyName, supplyColor, supplyDescription, pageCounter, supplyCounter, supplyCode, supplyPercent)
                 Catch ex As Exception
                     _logger.SPL_Error(deviceInfo, ResourceStrings.GetString(82411351) & ex.Message)
                 End Try
@@ -246,7 +246,7 @@ Partial Public Class GetData
                     supplyName = _dh.Belt
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & pageCounter & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyUnit & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & supplyColor)
-                    PrinterKyocera_SupplysHistory(_deviceName, _deviceSerial, timeStamp, serialNumber, vendorName, deviceInfo, supplyName, supplyColor, supplyDescription, pageCounter, supplyCounter, supplyCode, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, serialNumber, vendorName, deviceInfo, supplyName, supplyColor, supplyDescription, pageCounter, supplyCounter, supplyCode, supplyPercent)
                 Catch ex As Exception
                     _logger.SPL_Error(deviceInfo, ResourceStrings.GetString(82411351) & ex.Message)
                 End Try
@@ -268,7 +268,7 @@ Partial Public Class GetData
                     supplyName = _dh.Belt_Cleaner
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & pageCounter & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyUnit & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & supplyColor)
-                    PrinterKyocera_SupplysHistory(_deviceName, _deviceSerial, timeStamp, serialNumber, vendorName, deviceInfo, supplyName, supplyColor, supplyDescription, pageCounter, supplyCounter, supplyCode, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, serialNumber, vendorName, deviceInfo, supplyName, supplyColor, supplyDescription, pageCounter, supplyCounter, supplyCode, supplyPercent)
                 Catch ex As Exception
                     _logger.SPL_Error(deviceInfo, ResourceStrings.GetString(82411351) & ex.Message)
                 End Try
@@ -290,7 +290,7 @@ Partial Public Class GetData
                     supplyName = _dh.Waste_Toner
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & pageCounter & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyUnit & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & supplyColor)
-                    PrinterKyocera_SupplysHistory(_deviceName, _deviceSerial, timeStamp, serialNumber, vendorName, deviceInfo, supplyName, supplyColor, supplyDescription, pageCounter, supplyCounter, supplyCode, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, serialNumber, vendorName, deviceInfo, supplyName, supplyColor, supplyDescription, pageCounter, supplyCounter, supplyCode, supplyPercent)
                 Catch ex As Exception
                     _logger.SPL_Error(deviceInfo, ResourceStrings.GetString(82411351) & ex.Message)
                 End Try
@@ -306,7 +306,7 @@ Partial Public Class GetData
                 ' The insert runs only if the XML write succeeds. Either failure ends in the same
                 ' trace block.
                 WriteXMLData(hostAddress, community, version, vendorName, serialNumber, deviceInfo, dateStamp)
-                PrinterKyocera_Insert(_deviceName, _deviceSerial, dateStamp, vendorName, serialNumber, deviceInfo, idSuffix, typeText, statusText, descriptionText, capacityText, hostAddress, modelText, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateStamp, vendorName, serialNumber, deviceInfo, idSuffix, typeText, statusText, descriptionText, capacityText, hostAddress, modelText, extraField1, extraField2)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82409494) & serialNumber)

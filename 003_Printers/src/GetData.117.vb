@@ -187,7 +187,7 @@ Partial Public Class GetData
                 ' not saved.
                 WriteXMLData(CONFIG0, CONFIG1, CONFIG2, a_teste, cSource, cDeviceInfo, cDatetoday)
 
-                SaveDeviceStatus(_deviceName, _deviceSerial, cDatetoday, a_teste, cSource, cDeviceInfo, cModel, cQueue, _
+                SaveInventoryReport(_deviceName, _deviceSerial, cDatetoday, a_teste, cSource, cDeviceInfo, cModel, cQueue, _
                 cSTATUSTXT, String.Empty, String.Empty, CONFIG0, cTONERStatus, cOIDQueue, cOIDSerial)
 
             Catch ex As Exception

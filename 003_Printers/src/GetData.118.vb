@@ -81,7 +81,7 @@ Partial Public Class GetData
 
             End Select
 
-            Dim targetAddress As New IpAddress(ipAddress)
+            Dim targetAddress As New SnmpSharpNet.IpAddress(ipAddress)
             ' Port 161, a 2000 ms timeout and one retry per request.
             Dim target As New UdpTarget(targetAddress, 161, 2000, 1)
             request = New Pdu(PduType.Get)
@@ -260,7 +260,7 @@ Partial Public Class GetData
                 ' name, part number, description, supply type, percent, color.
                 _detailLines.Add(CStr(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82438990) & CStr(pageCount) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & CStr(levelPercent) & ResourceStrings.GetString(82438990) & _dh.Color_Black))
 
-                WriteSuppliesTable(_deviceName, _deviceSerial, readDate, productName, brandName, deviceModel, _dh.Toner, _dh.Color_Black, supplyName, pageCount, supplyQuantity, partNumber, levelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, productName, brandName, deviceModel, _dh.Toner, _dh.Color_Black, supplyName, pageCount, supplyQuantity, partNumber, levelPercent)
 
             Catch ex As Exception
                 _logger.SPL_Error(deviceModel, ResourceStrings.GetString(82407615) & ex.Message)
@@ -292,7 +292,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(CStr(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82438990) & CStr(pageCount) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & _dh.Drum_Photoconductor & ResourceStrings.GetString(82438990) & CStr(levelPercent) & ResourceStrings.GetString(82438990) & _dh.Color_Black))
 
-                WriteSuppliesTable(_deviceName, _deviceSerial, readDate, productName, brandName, deviceModel, _dh.Drum_Photoconductor, _dh.Color_Black, supplyName, pageCount, supplyQuantity, partNumber, levelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, productName, brandName, deviceModel, _dh.Drum_Photoconductor, _dh.Color_Black, supplyName, pageCount, supplyQuantity, partNumber, levelPercent)
 
             Catch ex As Exception
                 _logger.SPL_Error(deviceModel, ResourceStrings.GetString(82407615) & ex.Message)
@@ -309,7 +309,7 @@ Partial Public Class GetData
                 ' skipped.
                 WriteXMLData(ipAddress, community, version, brandName, productName, deviceModel, readTime)
 
-                WriteDeviceData(_deviceName, _deviceSerial, readTime, brandName, productName, deviceModel, firmwareInfo, responseValue3, statusText, String.Empty, String.Empty, ipAddress, responseValue2, extraValue1, extraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, brandName, productName, deviceModel, firmwareInfo, responseValue3, statusText, String.Empty, String.Empty, ipAddress, responseValue2, extraValue1, extraValue2)
 
             Catch ex As Exception
 

@@ -164,7 +164,7 @@ Partial Public Class GetData
                 WriteXMLData(address, community, version, source, deviceId, model, dateText)
                 ' Commas in the two decoded values and textValue1 become '#' so no comma reaches
                 ' the summary record. An empty string is passed for the ninth argument.
-                SaveDeviceSummary(_deviceName, _deviceSerial, dateText, source, deviceId, model, textValue3, textValue2, String.Empty, hexValue1.Replace(","c, "#"c), hexValue2.Replace(","c, "#"c), address, textValue1.Replace(","c, "#"c), notAvailable1, notAvailable2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, source, deviceId, model, textValue3, textValue2, String.Empty, hexValue1.Replace(","c, "#"c), hexValue2.Replace(","c, "#"c), address, textValue1.Replace(","c, "#"c), notAvailable1, notAvailable2)
             Catch ex As Exception
                 ' The entry is framed by the same delimiter line before and after, with two
                 ' timestamped lines between. GravaLogError is called after all four are added.

@@ -103,7 +103,7 @@ Partial Public Class GetData
                 WriteXMLData(ip, device_id, customer_id, device_type, manufacturer, sn, dt_now)
                 ' Commas in site, floor and product name are changed to '#' before saving.
                 ' nome_cliente and software_version are passed exactly as read.
-                SaveSNMPDevice(_deviceName, _deviceSerial, dt_now, device_type, manufacturer, sn, software_version, nome_cliente, String.Empty, nome_site.Replace(","c, "#"c), nome_andar.Replace(","c, "#"c), ip, product_name.Replace(","c, "#"c), device_timezone, device_flag)
+                SaveInventoryReport(_deviceName, _deviceSerial, dt_now, device_type, manufacturer, sn, software_version, nome_cliente, String.Empty, nome_site.Replace(","c, "#"c), nome_andar.Replace(","c, "#"c), ip, product_name.Replace(","c, "#"c), device_timezone, device_flag)
 
             Catch ex As Exception
                 ' Four entries go into the error log: separator, time plus message, time plus
@@ -207,7 +207,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ip, device_id, customer_id, device_type, manufacturer, sn, dt_now)
-                SaveSNMPDevice(_deviceName, _deviceSerial, dt_now, device_type, manufacturer, sn, software_version, nome_cliente, String.Empty, nome_site.Replace(","c, "#"c), nome_andar.Replace(","c, "#"c), ip, product_name.Replace(","c, "#"c), device_timezone, device_flag)
+                SaveInventoryReport(_deviceName, _deviceSerial, dt_now, device_type, manufacturer, sn, software_version, nome_cliente, String.Empty, nome_site.Replace(","c, "#"c), nome_andar.Replace(","c, "#"c), ip, product_name.Replace(","c, "#"c), device_timezone, device_flag)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

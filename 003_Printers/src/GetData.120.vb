@@ -204,7 +204,7 @@ Partial Public Class GetData
                 WriteXMLData(hostAddress, community, snmpVersion, manufacturer, serialNumber, model, timeStamp)
 
 
-                SaveDeviceRecord(_deviceName, _deviceSerial, timeStamp, manufacturer, serialNumber, model, description, location, profileName, decodedInfo, decodedName, hostAddress, extraInfo, origin, defaultValue)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, manufacturer, serialNumber, model, description, location, profileName, decodedInfo, decodedName, hostAddress, extraInfo, origin, defaultValue)
 
                 Alertas = GetDeviceAlerts(hostAddress, community, snmpVersion)
                 Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, snmpVersion, model, _deviceName, _deviceSerial, deviceCounter)
@@ -398,7 +398,7 @@ Partial Public Class GetData
 
                     ' Page counts are recorded before the remaining counters are parsed. A later
                     ' failure in this block does not undo them.
-                    RecordPageCounts(hostAddress, community, snmpVersion, blackCount, colorCount, serialNumber, model)
+                    WriteXMLData(hostAddress, community, snmpVersion, blackCount, colorCount, serialNumber, model)
 
                     Dim totalPrints As Integer = totalLines(1).Trim
 
@@ -456,7 +456,7 @@ Partial Public Class GetData
 
                 WriteXMLData(hostAddress, community, snmpVersion, manufacturer, serialNumber, model, timeStamp)
 
-                SaveDeviceRecord(_deviceName, _deviceSerial, timeStamp, manufacturer, serialNumber, model, description, location, profileName, decodedInfo, decodedName, hostAddress, extraInfo, origin, defaultValue)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, manufacturer, serialNumber, model, description, location, profileName, decodedInfo, decodedName, hostAddress, extraInfo, origin, defaultValue)
 
             Catch ex As Exception
 

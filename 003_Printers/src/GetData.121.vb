@@ -259,7 +259,7 @@ Partial Public Class GetData
                 percentLevel = CInt((QueryValueInt(address, community, version, ResourceStrings.GetString(82442309)) / QueryValueInt(address, community, version, ResourceStrings.GetString(82442339))) * 100)
 
                 _detailLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + dateTimeText + ResourceStrings.GetString(82438990) + deviceModel + ResourceStrings.GetString(82438990) & CStr(totalCounter) + ResourceStrings.GetString(82438990) & supplyDescription + ResourceStrings.GetString(82438990) & supplyClass + ResourceStrings.GetString(82438990) & maxCapacityText + ResourceStrings.GetString(82438990) & _dh.Toner + ResourceStrings.GetString(82438990) & CStr(percentLevel) + ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                RecordSupplyLevel(Me._deviceName, Me._deviceSerial, dateText, firstValue, xmlTag, deviceModel, _dh.Toner, _dh.Color_Black, supplyDescription, totalCounter, capacity, supplyClass, percentLevel)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, dateText, firstValue, xmlTag, deviceModel, _dh.Toner, _dh.Color_Black, supplyDescription, totalCounter, capacity, supplyClass, percentLevel)
 
             Catch ex As Exception
 
@@ -302,7 +302,7 @@ Partial Public Class GetData
                 percentLevel = CInt((QueryValueInt(address, community, version, ResourceStrings.GetString(82442715)) / QueryValueInt(address, community, version, ResourceStrings.GetString(82442745))) * 100)
 
                 _detailLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + dateTimeText + ResourceStrings.GetString(82438990) + deviceModel + ResourceStrings.GetString(82438990) & CStr(totalCounter) + ResourceStrings.GetString(82438990) & supplyDescription + ResourceStrings.GetString(82438990) & supplyClass + ResourceStrings.GetString(82438990) & maxCapacityText + ResourceStrings.GetString(82438990) & _dh.Drum_Photoconductor + ResourceStrings.GetString(82438990) & CStr(percentLevel) + ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                RecordSupplyLevel(Me._deviceName, Me._deviceSerial, dateText, firstValue, xmlTag, deviceModel, _dh.Drum_Photoconductor, _dh.Color_Black, supplyDescription, totalCounter, capacity, supplyClass, percentLevel)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, dateText, firstValue, xmlTag, deviceModel, _dh.Drum_Photoconductor, _dh.Color_Black, supplyDescription, totalCounter, capacity, supplyClass, percentLevel)
 
             Catch ex As Exception
 
@@ -326,7 +326,7 @@ Partial Public Class GetData
                 WriteXMLData(address, community, version, xmlTag, firstValue, deviceModel, dateTimeText)
                 ' secondValue is the second ';' part of position 0, serial is position 3, and
                 ' uptime is position 2 of the first response.
-                InsertCustomerDevice(Me._deviceName, Me._deviceSerial, dateTimeText, xmlTag, firstValue, deviceModel, secondValue, serial, statusText, String.Empty, String.Empty, address, uptime, tagText, groupText)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, dateTimeText, xmlTag, firstValue, deviceModel, secondValue, serial, statusText, String.Empty, String.Empty, address, uptime, tagText, groupText)
 
             Catch ex As Exception
 

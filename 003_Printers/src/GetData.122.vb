@@ -152,7 +152,7 @@ Partial Public Class GetData
             ' time-stamped and the block is framed by separator lines.
             Try
                 WriteXMLData(ip, pcommunity, snmpversion, zPrintName, zDevInfo1, zPrintId, dDtHr)
-                SM_WriteXMLDevicesFull(_deviceName, _deviceSerial, dDtHr, zPrintName, zDevInfo1, zPrintId, zDevInfo2, zDevInfo3, zPrtStatusStr, String.Empty, String.Empty, ip, zErrorState, zDefaultLevel, zDefaultCapacity)
+                SaveInventoryReport(_deviceName, _deviceSerial, dDtHr, zPrintName, zDevInfo1, zPrintId, zDevInfo2, zDevInfo3, zPrtStatusStr, String.Empty, String.Empty, ip, zErrorState, zDefaultLevel, zDefaultCapacity)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -251,7 +251,7 @@ Partial Public Class GetData
                 End If
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & pLocation & ResourceStrings.GetString(82438990) & zDateTime & ResourceStrings.GetString(82438990) & pDeviceName & ResourceStrings.GetString(82438990) & zPrintId & ResourceStrings.GetString(82438990) & zTonerStr & ResourceStrings.GetString(82438990) & zCapacity & ResourceStrings.GetString(82438990) & zLevelStr & ResourceStrings.GetString(82438990) & zSupplyDesc & ResourceStrings.GetString(82438990) & zTonerPercent & ResourceStrings.GetString(82438990) & zColorDesc)
-                SaveTonerLevel(_deviceName, pLocation, zDateTime, pBrand, pModel, pDeviceName, zSupplyDesc, zColorDesc, zTonerStr, zPrintId, zCapacity, zTonerPercent)
+                SaveSupplyLevel(_deviceName, pLocation, zDateTime, pBrand, pModel, pDeviceName, zSupplyDesc, zColorDesc, zTonerStr, zPrintId, zCapacity, zTonerPercent)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & pBrand & ResourceStrings.GetString(82413855) & pDeviceName, ResourceStrings.GetString(82438937) & zTonerStr & ResourceStrings.GetString(82414465) & pColorDesc)

@@ -2,16 +2,6 @@ Imports SnmpSharpNet
 
 Partial Public Class [GetData]
 
-    ''' <summary>
-    ''' The query methods share this state. Each successful reading appends one line to
-    ''' _detailLines, and SNMP failures in QueryPrinterSupplies append to _errorLog.
-    ''' </summary>
-    Dim _errorLog As ArrayList
-    Dim _detailLines As ArrayList
-    Dim _deviceName As String
-    Dim _deviceSerial As String
-    Dim _dh As SystemVars
-    Dim _logger As Debug
 
 #Region " Suplies_Numbers "
 

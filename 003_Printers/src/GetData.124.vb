@@ -98,7 +98,7 @@ Partial Public Class GetData
 
                 ' Runs only when the percentage was computed. Any failure above skips the save and
                 ' only writes the trace log.
-                SaveSupplyReading(_deviceName, DeviceAddress, Modelo, HostName, Brand, DeviceOid, Serial, cor, ConsumieTelho, colInt, Contador_A3, PercCons)
+                SaveSupplyLevel(_deviceName, DeviceAddress, Modelo, HostName, Brand, DeviceOid, Serial, cor, ConsumieTelho, colInt, Contador_A3, PercCons)
             Catch ex As Exception
                 _logger.TraceLog(Res.GetString(82438982) & HostName & Res.GetString(82413855) & DeviceOid, Res.GetString(82438937) & ConsumieTelho & Res.GetString(82414465) & Color)
                 _logger.TraceLog(Res.GetString(82438982) & HostName & Res.GetString(82413855) & DeviceOid, Res.GetString(82439418) & HostName & Res.GetString(82414465) & DeviceOid)
@@ -165,7 +165,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & Res.GetString(82438990) & DeviceAddress & Res.GetString(82438990) & Modelo & Res.GetString(82438990) & DeviceOid & Res.GetString(82438990) & colInt & Res.GetString(82438990) & ConsumieTelho & Res.GetString(82438990) & Contador_A3 & Res.GetString(82438990) & OIDl & Res.GetString(82438990) & Serial & Res.GetString(82438990) & PercCons & Res.GetString(82438990) & cor)
 
-                SaveSupplyReading(_deviceName, DeviceAddress, Modelo, HostName, Brand, DeviceOid, Serial, cor, ConsumieTelho, colInt, Contador_A3, PercCons)
+                SaveSupplyLevel(_deviceName, DeviceAddress, Modelo, HostName, Brand, DeviceOid, Serial, cor, ConsumieTelho, colInt, Contador_A3, PercCons)
             Catch ex As Exception
                 _logger.TraceLog(Res.GetString(82438982) & HostName & Res.GetString(82413855) & DeviceOid, Res.GetString(82438937) & ConsumieTelho & Res.GetString(82414465) & Color)
                 _logger.TraceLog(Res.GetString(82438982) & HostName & Res.GetString(82413855) & DeviceOid, Res.GetString(82439418) & HostName & Res.GetString(82414465) & DeviceOid)
@@ -284,7 +284,7 @@ Partial Public Class GetData
                 ' Try.
                 WriteXMLData(DeviceIP, community, version, DeviceSeria, DeviceMod, cor, timeStamp)
 
-                SaveDeviceSnapshot(_deviceName, _deviceSerial, timeStamp, DeviceSeria, DeviceMod, cor, emptyText, reading3, statusText, decoded7, decoded6, DeviceIP, reading2, extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, DeviceSeria, DeviceMod, cor, emptyText, reading3, statusText, decoded7, decoded6, DeviceIP, reading2, extraText1, extraText2)
             Catch ex As Exception
                 _errorLog.Add(Res.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, Res.GetString(82439080)) & Res.GetString(82439651))

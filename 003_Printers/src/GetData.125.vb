@@ -107,7 +107,7 @@ Partial Public Class GetData
             Try
                 'grava XML
                 WriteXMLData(IP, COMUNIDADE, VERSAO_SNMP, MANUFACTURER, SystemDescr, TAG_ASSET, DateTimeLastRead)
-                SaveDeviceInfo(_deviceName, _deviceSerial, DateTimeLastRead, MANUFACTURER, SystemDescr, TAG_ASSET, MODELO, SERIAL, StatusEquipamento, PrinterLocation, PrinterContact, IP, SystemName, ExtraInfo1, ExtraInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeLastRead, MANUFACTURER, SystemDescr, TAG_ASSET, MODELO, SERIAL, StatusEquipamento, PrinterLocation, PrinterContact, IP, SystemName, ExtraInfo1, ExtraInfo2)
             Catch ex As Exception
                 ' Each log block is framed by the same marker line at top and bottom and
                 ' flushed with GravaLogError right away. Unlike the other blocks, this one
@@ -312,7 +312,7 @@ Partial Public Class GetData
             Try
                 'grava XML
                 WriteXMLData(IP, COMUNIDADE, VERSAO_SNMP, MANUFACTURER, SystemDescr, TAG_ASSET, DateTimeLastRead)
-                SaveDeviceInfo(_deviceName, _deviceSerial, DateTimeLastRead, MANUFACTURER, SystemDescr, TAG_ASSET, MODELO, SERIAL, StatusEquipamento, PrinterLocation, PrinterContact, IP, SystemName, ExtraInfo1, ExtraInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeLastRead, MANUFACTURER, SystemDescr, TAG_ASSET, MODELO, SERIAL, StatusEquipamento, PrinterLocation, PrinterContact, IP, SystemName, ExtraInfo1, ExtraInfo2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -204,7 +204,7 @@ Partial Public Class GetData
                 ' SaveDeviceReading takes its arguments by position, with hexValue7 ahead of
                 ' hexValue6 and emptyText as a blank field. oidFirst and oidSecond are passed
                 ' through without being queried.
-                SaveDeviceReading(_deviceName, _deviceSerial, timeStamp, deviceType, deviceModel, deviceId, emptyText, value3, statusText, hexValue7, hexValue6, host, value2, oidFirst, oidSecond)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, deviceType, deviceModel, deviceId, emptyText, value3, statusText, hexValue7, hexValue6, host, value2, oidFirst, oidSecond)
 
             Catch ex As Exception
                 ' Each log entry is framed by the same delimiter line and records the cause, the

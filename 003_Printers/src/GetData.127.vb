@@ -71,7 +71,7 @@ Partial Public Class GetData
             End Select
 
 
-            Dim agentAddress As New IpAddress(ipAddress)
+            Dim agentAddress As New SnmpSharpNet.IpAddress(ipAddress)
             ' Port 161 is the standard SNMP agent port. The 2000 ms timeout with 1 retry means an
             ' unreachable device can block for roughly 4 seconds before SnmpException is thrown.
             Dim target As New UdpTarget(agentAddress, 161, 2000, 1)
@@ -266,7 +266,7 @@ Partial Public Class GetData
                              timeStamp)
 
                 ' grava os dados no banco de dados
-                SaveDeviceRecord(_deviceName, _deviceSerial, timeStamp, manufacturer, description, serialNumber, emptyValue, responseValue3, statusText, decodedValue7, decodedValue6, ipAddress, responseValue2,
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, manufacturer, description, serialNumber, emptyValue, responseValue3, statusText, decodedValue7, decodedValue6, ipAddress, responseValue2,
                    fixedValue1, fixedValue2)
             Catch ex As Exception
 

@@ -194,7 +194,7 @@ Partial Public Class GetData
             ' IP and message, and the poll ends normally.
             Try
                 WriteXMLData(ip, co, ver, model, outp, statd, date_time)
-                db_log(_deviceName, _deviceSerial, date_time, model, outp, statd, serie, modl, interval, alert, dbase, ip, idd, No_value, No_potential_value)
+                SaveInventoryReport(_deviceName, _deviceSerial, date_time, model, outp, statd, serie, modl, interval, alert, dbase, ip, idd, No_value, No_potential_value)
 
             Catch ex As Exception
                 ' Each error block is framed by separator lines. Every line inside starts with a

@@ -166,7 +166,7 @@ Partial Public Class GetData
             ' and its failure is logged under its own tag.
             Try
                 WriteXMLData(hostAddress, community, version, statusDescription, statusValue, currentFunction, logDate)
-                dm(_deviceName, _deviceSerial, logDate, statusDescription, statusValue, currentFunction, hexStatus, hexDetail1, lastStatus, warningStatus, statusText, hostAddress, hexDetail2, firstOid, secondOid)
+                SaveInventoryReport(_deviceName, _deviceSerial, logDate, statusDescription, statusValue, currentFunction, hexStatus, hexDetail1, lastStatus, warningStatus, statusText, hostAddress, hexDetail2, firstOid, secondOid)
             Catch ex As Exception
                 'Gravando LOG
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -147,7 +147,7 @@ Partial Public Class GetData
 
                 ' Black toner is recorded against the total page counter, while the three
                 ' colour toners use the colour counter.
-                WriteTonerValueProduto(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, black_percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, black_percent)
 
             Catch vvv As Exception
 
@@ -184,7 +184,7 @@ Partial Public Class GetData
 
                 ' Cyan, magenta and yellow are stored with counter_total_color, not the total
                 ' counter.
-                WriteTonerValueProduto(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_color, supply_part_number, cyan_percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_color, supply_part_number, cyan_percent)
 
             Catch vvv As Exception
 
@@ -218,7 +218,7 @@ Partial Public Class GetData
                 ' The write happens only after the detail line has been added. If the write
                 ' throws, the detail line stays in the list even though the Catch logs a
                 ' failure.
-                WriteTonerValueProduto(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_color, supply_part_number, magenta_percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_color, supply_part_number, magenta_percent)
 
             Catch ddd As Exception
 
@@ -249,7 +249,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_color & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & yellow_percent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
 
-                WriteTonerValueProduto(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_color, supply_part_number, yellow_percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_color, supply_part_number, yellow_percent)
 
             Catch xxx As Exception
 
@@ -285,7 +285,7 @@ Partial Public Class GetData
 
                 ' Transfer unit, image transfer kit, maintenance kit and waste toner all use
                 ' the total page counter.
-                WriteTonerValueProduto(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, transfer_percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, transfer_percent)
 
             Catch tcr As Exception
 
@@ -315,7 +315,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & image_transfer_kit_percent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
 
-                WriteTonerValueProduto(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, image_transfer_kit_percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, image_transfer_kit_percent)
 
             Catch vvv As Exception
 
@@ -347,7 +347,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & maintenance_kit_percent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
 
-                WriteTonerValueProduto(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, maintenance_kit_percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, maintenance_kit_percent)
 
             Catch zzx As Exception
 
@@ -379,7 +379,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & waste_toner_percent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
 
-                WriteTonerValueProduto(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, waste_toner_percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, waste_toner_percent)
 
             Catch zzx As Exception
 
@@ -395,7 +395,7 @@ Partial Public Class GetData
 
                 ' The status text, alerts and fixed resource values gathered above are passed
                 ' here in a fixed positional order.
-                WrTotalMpsPr(_deviceName, _deviceSerial, data_cadastro, device_manufactor, device_model, device_identifier, device_alert, maintenance_alert, printer_status, ip_ping_status, device_sms, ipAddress, printer_program, ip_wins, as_net)
+                SaveInventoryReport(_deviceName, _deviceSerial, data_cadastro, device_manufactor, device_model, device_identifier, device_alert, maintenance_alert, printer_status, ip_ping_status, device_sms, ipAddress, printer_program, ip_wins, as_net)
 
             Catch esse As Exception
 

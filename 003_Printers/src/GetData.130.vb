@@ -71,7 +71,7 @@ Partial Public Class GetData
 
             End Select
 
-            Dim agent As IpAddress = New IpAddress(ip)
+            Dim agent As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(ip)
 
             ' SNMP port 161, a 2000 ms timeout and one retry per request.
             Dim target As UdpTarget = New UdpTarget(agent, 161, 2000, 1)
@@ -230,7 +230,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, cl, ver, org, Item0, Item1, [date])
 
-                SaveDeviceData(_deviceName, _deviceSerial, [date], org, Item0, Item1, sz, Item3, cart, Item7, Item6, ip, Item2, serial, model)
+                SaveInventoryReport(_deviceName, _deviceSerial, [date], org, Item0, Item1, sz, Item3, cart, Item7, Item6, ip, Item2, serial, model)
 
             Catch ex As Exception
 

@@ -72,7 +72,7 @@ Partial Public Class GetData
             End Select
 
             '* Create a Target
-            Dim agentAddress As New IpAddress(hostAddress)
+            Dim agentAddress As New SnmpSharpNet.IpAddress(hostAddress)
             ' Agent port 161, 2000 ms timeout, 1 retry. A device that never answers makes Request
             ' raise SnmpException, which is handled at the end.
             Dim target As New UdpTarget(agentAddress, 161, 2000, 1)
@@ -213,7 +213,7 @@ Partial Public Class GetData
             ' SNMP handler. If WriteXMLData throws, SaveDeviceInfo is skipped for this device.
             Try
                 WriteXMLData(hostAddress, community, version, mName, mSerie, mAdmin, DateTimeNow)
-                SaveDeviceInfo(_deviceName, _deviceSerial, DateTimeNow, mName, mSerie, mAdmin, mModel, mVersion, mStatusID, mInstaller, mDescription, hostAddress, mName2, sysName, sysDescription)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeNow, mName, mSerie, mAdmin, mModel, mVersion, mStatusID, mInstaller, mDescription, hostAddress, mName2, sysName, sysDescription)
 
 
 
@@ -285,7 +285,7 @@ Partial Public Class GetData
             End Select
 
             '* Create a Target
-            Dim agentAddress As New IpAddress(hostAddress)
+            Dim agentAddress As New SnmpSharpNet.IpAddress(hostAddress)
             Dim target As New UdpTarget(agentAddress, 161, 2000, 1)
 
             '* Create a SNMP PDU
@@ -360,7 +360,7 @@ Partial Public Class GetData
                 ' As in PollDeviceSupplies2, a failure here is logged and the method returns
                 ' normally.
                 WriteXMLData(hostAddress, community, version, mName, mSerie, mAdmin, DateTimeNow)
-                SaveDeviceInfo(_deviceName, _deviceSerial, DateTimeNow, mName, mSerie, mAdmin, mModel, mVersion, mStatusID, mInstaller, mDescription, hostAddress, mName2, sysName, sysDescription)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeNow, mName, mSerie, mAdmin, mModel, mVersion, mStatusID, mInstaller, mDescription, hostAddress, mName2, sysName, sysDescription)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

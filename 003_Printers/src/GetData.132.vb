@@ -145,7 +145,7 @@ Partial Public Class GetData
                 ' Three separators in a row leave two empty fields between the toner serial and
                 ' _dh.Toner.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Hora & ResourceStrings.GetString(82438990) & SysLocation & ResourceStrings.GetString(82438990) & Proto & ResourceStrings.GetString(82438990) & SerialNumber & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
-                Update_Toner(_deviceName, _deviceSerial, Hora, Uptime, DeviceKind, SysLocation, _dh.Toner, _dh.Color_Cyan, SerialNumber, Column, String.Empty, ID)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Hora, Uptime, DeviceKind, SysLocation, _dh.Toner, _dh.Color_Cyan, SerialNumber, Column, String.Empty, ID)
 
                 SerialNumber = String.Empty
                 ID = 0
@@ -153,7 +153,7 @@ Partial Public Class GetData
                 SerialNumber = QueryValueText(IP, Community, Version, ResourceStrings.GetString(82442279))
                 ID = QueryValueInt(IP, Community, Version, ResourceStrings.GetString(82443088))
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Hora & ResourceStrings.GetString(82438990) & SysLocation & ResourceStrings.GetString(82438990) & Proto & ResourceStrings.GetString(82438990) & SerialNumber & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & _dh.Color_Magenta)
-                Update_Toner(_deviceName, _deviceSerial, Hora, Uptime, DeviceKind, SysLocation, _dh.Toner, _dh.Color_Magenta, SerialNumber, Column, String.Empty, ID)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Hora, Uptime, DeviceKind, SysLocation, _dh.Toner, _dh.Color_Magenta, SerialNumber, Column, String.Empty, ID)
 
                 SerialNumber = String.Empty
                 ID = 0
@@ -161,7 +161,7 @@ Partial Public Class GetData
                 SerialNumber = QueryValueText(IP, Community, Version, ResourceStrings.GetString(82437954))
                 ID = QueryValueInt(IP, Community, Version, ResourceStrings.GetString(82443468))
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Hora & ResourceStrings.GetString(82438990) & SysLocation & ResourceStrings.GetString(82438990) & Proto & ResourceStrings.GetString(82438990) & SerialNumber & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & _dh.Color_Yellow)
-                Update_Toner(_deviceName, _deviceSerial, Hora, Uptime, DeviceKind, SysLocation, _dh.Toner, _dh.Color_Yellow, SerialNumber, Column, String.Empty, ID)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Hora, Uptime, DeviceKind, SysLocation, _dh.Toner, _dh.Color_Yellow, SerialNumber, Column, String.Empty, ID)
 
                 SerialNumber = String.Empty
                 ID = 0
@@ -171,7 +171,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Hora & ResourceStrings.GetString(82438990) & SysLocation & ResourceStrings.GetString(82438990) & Proto & ResourceStrings.GetString(82438990) & SerialNumber & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & _dh.Color_Black)
                 ' Black is recorded against Proto, while the three colours are recorded against
                 ' Column.
-                Update_Toner(_deviceName, _deviceSerial, Hora, Uptime, DeviceKind, SysLocation, _dh.Toner, _dh.Color_Black, SerialNumber, Proto, String.Empty, ID)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Hora, Uptime, DeviceKind, SysLocation, _dh.Toner, _dh.Color_Black, SerialNumber, Proto, String.Empty, ID)
 
             Catch ex As Exception
 
@@ -186,7 +186,7 @@ Partial Public Class GetData
             ' normally, so the caller cannot tell from the return that storage failed.
             Try
                 WriteXMLData(IP, Community, Version, DeviceKind, Uptime, SysLocation, Data)
-                Database(_deviceName, _deviceSerial, Data, DeviceKind, Uptime, SysLocation, _
+                SaveInventoryReport(_deviceName, _deviceSerial, Data, DeviceKind, Uptime, SysLocation, _
                          SysDescr, SysName, Online, PrintStatus, PrintError_, IP, SysContact, Status_Ok, Status_Error)
             Catch ex As Exception
                 ' The log block is framed by the same separator line before and after, and

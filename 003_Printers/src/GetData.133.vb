@@ -185,7 +185,7 @@ Partial Public Class GetData
             ' handler. The report lines and consumable queries above have already run by then.
             Try
                 WriteXMLData(Ip, Community, Version, dDeviceName, dModelName, dNumeroSerie, dData)
-                dm(_deviceName, _deviceSerial, dData, dDeviceName, dModelName, dNumeroSerie, dInstallDate, dFirmware, dStatusPrinter, dUnidadeMedida, dPaperSize, Ip, dSerialNumber, dNumeroSerieOID, dDispositivo)
+                SaveInventoryReport(_deviceName, _deviceSerial, dData, dDeviceName, dModelName, dNumeroSerie, dInstallDate, dFirmware, dStatusPrinter, dUnidadeMedida, dPaperSize, Ip, dSerialNumber, dNumeroSerieOID, dDispositivo)
             Catch ex As Exception
                 ' Each log block is framed by the separator line, and its entries are timestamped.
                 ' The log is written right after each block.

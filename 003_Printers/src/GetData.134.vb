@@ -197,7 +197,7 @@ Partial Public Class GetData
             ' is skipped.
             Try
                 WriteXMLData(strIp, strCommunity, strVersion, strSysName, strSysDescr, strSerial, strTrunk)
-                WriteLogData(_deviceName, _deviceSerial, strTrunk, strSysName, strSysDescr, strSerial, strpDev, strCopyResult, strStatusText, strDeviceInfo, portaTCP, strIp, strCopyBWResult, strSysnameOID, strSysLocationOID)
+                SaveInventoryReport(_deviceName, _deviceSerial, strTrunk, strSysName, strSysDescr, strSerial, strpDev, strCopyResult, strStatusText, strDeviceInfo, portaTCP, strIp, strCopyBWResult, strSysnameOID, strSysLocationOID)
             Catch ex As Exception
                 ' Each error block is framed by the same separator line first and last. The
                 ' lines between carry the strTrunk timestamp format, then the message, the
@@ -356,7 +356,7 @@ Partial Public Class GetData
             ' WriteXMLData skips WriteLogData.
             Try
                 WriteXMLData(strIp, strCommunity, strVersion, strSysName, strSysDescr, strSerial, strTrunk)
-                WriteLogData(_deviceName, _deviceSerial, strTrunk, strSysName, strSysDescr, strSerial, strpDev, strCopyResult, strStatusText, strDeviceInfo, portaTCP, strIp, strCopyBWResult, strSysnameOID, strSysLocationOID)
+                SaveInventoryReport(_deviceName, _deviceSerial, strTrunk, strSysName, strSysDescr, strSerial, strpDev, strCopyResult, strStatusText, strDeviceInfo, portaTCP, strIp, strCopyBWResult, strSysnameOID, strSysLocationOID)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -202,7 +202,7 @@ Partial Public Class GetData
 
                 ' toner is still empty at this point; oidBlack and oidOther are used only by this
                 ' call.
-                SaveDBData(_deviceName, _deviceSerial, pathStarData, snDevice, oidDevice, groupOid, toner, tonerLevelCurrent, deviceName, drumSerial, tonerSerial, ipAddress, tonerLevelMax, oidBlack, oidOther)
+                SaveInventoryReport(_deviceName, _deviceSerial, pathStarData, snDevice, oidDevice, groupOid, toner, tonerLevelCurrent, deviceName, drumSerial, tonerSerial, ipAddress, tonerLevelMax, oidBlack, oidOther)
 
             Catch ex As Exception
 

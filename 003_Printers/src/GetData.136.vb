@@ -78,7 +78,7 @@ Partial Public Class GetData
                     resultado = New SnmpV3Packet()
             End Select
 
-            Dim targ As New IpAddress(endereco)
+            Dim targ As New SnmpSharpNet.IpAddress(endereco)
             ' Standard SNMP agent port 161, a 2000 ms timeout and one retry per request.
             Dim target1 As New UdpTarget(targ, 161, 2000, 1)
 

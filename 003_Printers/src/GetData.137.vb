@@ -240,7 +240,7 @@ Partial Public Class GetData
 
                 ' The order of these arguments must match the parameter order of InsertDeviceData.
                 ' Several are plain strings, so a swap still compiles.
-                InsertDeviceData(_deviceName, _deviceSerial, dataHora, strLinhaDetail, sysDescr, nameSpac _
+                SaveInventoryReport(_deviceName, _deviceSerial, dataHora, strLinhaDetail, sysDescr, nameSpac _
                     , sysLocal, pduPageCountMono, pduPaperJam, itensQtyDrumPhotoNewYellow, itensQtyDrumPhotoNewCyan _
                     , ipAddress, pduPageCountColor, oidx, oidReason)
 

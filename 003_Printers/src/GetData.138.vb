@@ -155,7 +155,7 @@ Partial Public Class GetData
             ' SaveDeviceRecord.
             Try
                 WriteXMLData(host, community, snmpVersion, manufacturer, description, model, readTime)
-                SaveDeviceRecord(_deviceName, _deviceSerial, readTime, manufacturer, description, model, emptyValue, value3, statusText, hexValue7, hexValue6, host, value2, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, manufacturer, description, model, emptyValue, value3, statusText, hexValue7, hexValue6, host, value2, fixedValue1, fixedValue2)
             Catch ex As Exception
                 ' The same framing line opens and closes each entry, which keeps multi-line
                 ' entries apart in the log.
@@ -291,7 +291,7 @@ Partial Public Class GetData
             ' failure skips SaveDeviceRecord.
             Try
                 WriteXMLData(host, community, snmpVersion, manufacturer, description, model, readTime)
-                SaveDeviceRecord(_deviceName, _deviceSerial, readTime, manufacturer, description, model, emptyValue, value3, statusText, hexValue7, hexValue6, host, value2, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, manufacturer, description, model, emptyValue, value3, statusText, hexValue7, hexValue6, host, value2, fixedValue1, fixedValue2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

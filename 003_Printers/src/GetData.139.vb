@@ -266,7 +266,7 @@ Partial Public Class GetData
                 ' DateTimeVrb, DateTimeVrboid and FIdV. ReadBasicSnmpStatus passes
                 ' DateTimeVrbe, uptime, status and DateTimeUP in those slots. ipAddress is
                 ' always empty.
-                dm(_deviceName, _deviceSerial, DataHoraData, Icao1, IcaoV, Local, ipAddress, FStateV, locationX, DateTimeVrb, DateTimeVrboid, Address, FIdV, NButtonNew, NEnviados)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHoraData, Icao1, IcaoV, Local, ipAddress, FStateV, locationX, DateTimeVrb, DateTimeVrboid, Address, FIdV, NButtonNew, NEnviados)
 
             Catch dx As Exception
 
@@ -429,7 +429,7 @@ Partial Public Class GetData
 
                 WriteXMLData(Address, communitystring, commversion, Icao1, IcaoV, Local, DataHoraData)
 
-                dm(_deviceName, _deviceSerial, DataHoraData, Icao1, IcaoV, Local, ipAddress, DateTimeVrbe, locationX, uptime, status, Address, DateTimeUP, NButtonNew, NEnviados)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHoraData, Icao1, IcaoV, Local, ipAddress, DateTimeVrbe, locationX, uptime, status, Address, DateTimeUP, NButtonNew, NEnviados)
 
             Catch dx As Exception
 

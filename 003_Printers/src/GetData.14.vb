@@ -3,22 +3,7 @@ Imports System.Management
 Imports System.ServiceProcess
 
 Partial Public Class GetData
-    ''' <summary>
-    ''' _reportLines and _detailLines are rebuilt on every call. _errorLog is only ever appended to
-    ''' here.
-    ''' </summary>
-    Private _errorLog, _reportLines, _detailLines As ArrayList,
-        _deviceName, _deviceSerial As String,
-        _dh As SystemVars,
-        _logger As Debug,
-        _deviceEvents As Events
 
-    ''' <summary>
-    ''' These are set by CollectPrinterData. Alertas and Eventos change only when a reading gets as
-    ''' far as the alert queries.
-    ''' </summary>
-    Public Alertas As String, Eventos As DataTable,
-            DeviceHomolog As String
 
     ''' <summary>
     ''' Reads one printer over SNMP. It fills _reportLines with counter summaries and _detailLines
@@ -144,7 +129,7 @@ Partial Public Class GetData
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & fileStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & life & ResourceStrings.GetString(82438990) & lifeRemain & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & imageUnitPercent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
                 ' The detail line is added before the reading is saved. If SaveSupplyReading
                 ' throws, the detail line is kept even though the save failed.
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, imageUnitPercent)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, imageUnitPercent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) & ipAddress, ResourceStrings.GetString(82381838) & supplyType & ResourceStrings.GetString(82412121) & supplyColor & ResourceStrings.GetString(82415561) & ex.Message)
             End Try
@@ -159,7 +144,7 @@ Partial Public Class GetData
                 remaining = CInt(QueryValueText(ipAddress, community, model, ResourceStrings.GetString(82436358)))
                 blackTonerPercent = CInt(remaining / totalCapacity * 100)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & fileStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & life & ResourceStrings.GetString(82438990) & lifeRemain & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & blackTonerPercent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, blackTonerPercent)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, blackTonerPercent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) & ipAddress, ResourceStrings.GetString(82381838) & supplyType & ResourceStrings.GetString(82412121) & supplyColor & ResourceStrings.GetString(82415561) & ex.Message)
             End Try
@@ -174,7 +159,7 @@ Partial Public Class GetData
                 remaining = CInt(QueryValueText(ipAddress, community, model, ResourceStrings.GetString(82436704)))
                 imagingKitPercent = CInt(remaining / totalCapacity * 100)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & fileStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & life & ResourceStrings.GetString(82438990) & lifeRemain & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & imagingKitPercent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, imagingKitPercent)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, imagingKitPercent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) & ipAddress, ResourceStrings.GetString(82381838) & supplyType & ResourceStrings.GetString(82412121) & supplyColor & ResourceStrings.GetString(82415561) & ex.Message)
             End Try
@@ -189,7 +174,7 @@ Partial Public Class GetData
                 remaining = CInt(QueryValueText(ipAddress, community, model, ResourceStrings.GetString(82437066)))
                 cyanTonerPercent = CInt(remaining / totalCapacity * 100)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & fileStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & life & ResourceStrings.GetString(82438990) & lifeRemain & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & cyanTonerPercent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, cyanTonerPercent)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, cyanTonerPercent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) & ipAddress, ResourceStrings.GetString(82381838) & supplyType & ResourceStrings.GetString(82412121) & supplyColor & ResourceStrings.GetString(82415561) & ex.Message)
             End Try
@@ -204,7 +189,7 @@ Partial Public Class GetData
                 remaining = CInt(QueryValueText(ipAddress, community, model, ResourceStrings.GetString(82440863)))
                 fuserPercent = CInt(remaining / totalCapacity * 100)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & fileStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & life & ResourceStrings.GetString(82438990) & lifeRemain & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & fuserPercent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, fuserPercent)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, fuserPercent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) & ipAddress, ResourceStrings.GetString(82381838) & supplyType & ResourceStrings.GetString(82412121) & supplyColor & ResourceStrings.GetString(82415561) & ex.Message)
             End Try
@@ -219,7 +204,7 @@ Partial Public Class GetData
                 remaining = CInt(QueryValueText(ipAddress, community, model, ResourceStrings.GetString(82441209)))
                 transferPercent = CInt(remaining / totalCapacity * 100)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & fileStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & life & ResourceStrings.GetString(82438990) & lifeRemain & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & transferPercent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, transferPercent)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, transferPercent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) & ipAddress, ResourceStrings.GetString(82381838) & supplyType & ResourceStrings.GetString(82412121) & supplyColor & ResourceStrings.GetString(82415561) & ex.Message)
             End Try
@@ -234,7 +219,7 @@ Partial Public Class GetData
                 remaining = CInt(QueryValueText(ipAddress, community, model, ResourceStrings.GetString(82441059)))
                 magentaTonerPercent = CInt(remaining / totalCapacity * 100)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & fileStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & life & ResourceStrings.GetString(82438990) & lifeRemain & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & magentaTonerPercent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, magentaTonerPercent)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, magentaTonerPercent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) & ipAddress, ResourceStrings.GetString(82381838) & supplyType & ResourceStrings.GetString(82412121) & supplyColor & ResourceStrings.GetString(82415561) & ex.Message)
             End Try
@@ -249,7 +234,7 @@ Partial Public Class GetData
                 remaining = CInt(QueryValueText(ipAddress, community, model, ResourceStrings.GetString(82441421)))
                 wasteTonerPercent = CInt(remaining / totalCapacity * 100)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & fileStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & life & ResourceStrings.GetString(82438990) & lifeRemain & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & wasteTonerPercent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, wasteTonerPercent)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, wasteTonerPercent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) & ipAddress, ResourceStrings.GetString(82381838) & supplyType & ResourceStrings.GetString(82412121) & supplyColor & ResourceStrings.GetString(82415561) & ex.Message)
             End Try
@@ -264,7 +249,7 @@ Partial Public Class GetData
                 remaining = CInt(QueryValueText(ipAddress, community, model, ResourceStrings.GetString(82441271)))
                 yellowTonerPercent = CInt(remaining / totalCapacity * 100)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & fileStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & life & ResourceStrings.GetString(82438990) & lifeRemain & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & yellowTonerPercent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, yellowTonerPercent)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, yellowTonerPercent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82381862) & ipAddress, ResourceStrings.GetString(82381838) & supplyType & ResourceStrings.GetString(82412121) & supplyColor & ResourceStrings.GetString(82415561) & ex.Message)
             End Try
@@ -273,7 +258,7 @@ Partial Public Class GetData
             ' SaveDeviceReport is skipped, but the alerts and events below are still read.
             Try
                 WriteXMLData(ipAddress, community, model, firmware, serialNumber, location, readDate)
-                SaveDeviceReport(Me._deviceName, Me._deviceSerial, readDate, firmware, serialNumber, location, duplex, interfaceName, fuserType, printerStatus, printerState, ipAddress, deviceName, unknownValue, modelLabel)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, readDate, firmware, serialNumber, location, duplex, interfaceName, fuserType, printerStatus, printerState, ipAddress, deviceName, unknownValue, modelLabel)
             Catch ex As Exception
                 ' Each failure is written to _errorLog framed by separator lines, with a timestamp
                 ' on each message line. GravaLogError then writes it out.

@@ -185,7 +185,7 @@ Partial Public Class GetData
                 'Grava Arquivo XML Simples
                 WriteXMLData(host, community, version, resultStatus, model, serialNumber, timestamp)
                 ' Runs only when WriteXMLData returns without throwing.
-                dm(_deviceName, _deviceSerial, timestamp, resultStatus, model, serialNumber, extraInfo, macAddress, statusText, machineSerial, configSerial, host, altSerial, descriptionOid, levelOid)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, resultStatus, model, serialNumber, extraInfo, macAddress, statusText, machineSerial, configSerial, host, altSerial, descriptionOid, levelOid)
             Catch ex As Exception
                 ' Each log entry is a group framed by the same marker line on both sides. Every
                 ' inner line gets its own fresh timestamp, and GravaLogError is called once the
@@ -320,7 +320,7 @@ Partial Public Class GetData
             Try
                 'Grava Arquivo XML Simples
                 WriteXMLData(host, community, version, resultStatus, model, serialNumber, timestamp)
-                dm(_deviceName, _deviceSerial, timestamp, resultStatus, model, serialNumber, extraInfo3, altVersionInfo, statusText, extraInfo1, extraInfo2, host, versionInfo, descriptionOid, levelOid)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, resultStatus, model, serialNumber, extraInfo3, altVersionInfo, statusText, extraInfo1, extraInfo2, host, versionInfo, descriptionOid, levelOid)
             Catch ex As Exception
                 ' Unlike the other three handlers, this block logs no host line, only the
                 ' exception message.

@@ -70,7 +70,7 @@ Partial Public Class GetData
             End Select
 
             ' Throws an exception if this isn't an IP address
-            Dim Ip As IpAddress = New IpAddress(ipAddr)
+            Dim Ip As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(ipAddr)
             ' Standard SNMP agent port 161, a 2000 ms timeout and one retry.
             Dim PrinterTarget As UdpTarget = New UdpTarget(Ip, 161, 2000, 1)
             Dim SnmpPacket As Pdu = New Pdu(PduType.Get)
@@ -187,7 +187,7 @@ Partial Public Class GetData
             ' manipulação.
             Try
                 WriteXMLData(ipAddr, comm, ver, Mrc, Mdl, indice1, Disp)
-                RecordDeviceHistory(_deviceName, _deviceSerial, Disp, Mrc, Mdl, indice1, Notes, Sn, Device_Status, Hp_Printer_Status_2, Hp_Printer_Status_1, ipAddr, Des, Aux1, Aux2)
+                SaveInventoryReport(_deviceName, _deviceSerial, Disp, Mrc, Mdl, indice1, Notes, Sn, Device_Status, Hp_Printer_Status_2, Hp_Printer_Status_1, ipAddr, Des, Aux1, Aux2)
 
             Catch exC As Exception
                 ' Registra os erros para tratamento posterior
@@ -256,7 +256,7 @@ Partial Public Class GetData
             End Select
 
             ' Throws an exception if this isn't an IP address
-            Dim Ip As IpAddress = New IpAddress(ipAddr)
+            Dim Ip As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(ipAddr)
             Dim PrinterTarget As UdpTarget = New UdpTarget(Ip, 161, 2000, 1)
             Dim SnmpPacket As Pdu = New Pdu(PduType.Get)
 
@@ -340,7 +340,7 @@ Partial Public Class GetData
             ' As in the Bizhub poll, a save failure is logged and the method returns normally.
             Try
                 WriteXMLData(ipAddr, comm, ver, Mrc, Mdl, indice1, Disp)
-                RecordDeviceHistory(_deviceName, _deviceSerial, Disp, Mrc, Mdl, indice1, Notes, Sn, Device_Status, Hp_Printer_Status_2, Hp_Printer_Status_1, ipAddr, Des, Aux1, Aux2)
+                SaveInventoryReport(_deviceName, _deviceSerial, Disp, Mrc, Mdl, indice1, Notes, Sn, Device_Status, Hp_Printer_Status_2, Hp_Printer_Status_1, ipAddr, Des, Aux1, Aux2)
 
             Catch exC As Exception
                 ' Registra os erros para tratamento posterior

@@ -216,7 +216,7 @@ Partial Public Class GetData
             ' WriteXMLData completed.
             Try
                 WriteXMLData(GivenAddress, GivenCommunity, GivenVersion, deviceLabel, deviceDescription, printerState, dateText)
-                WriteRotinaXMLEmpty(_deviceName, _deviceSerial, dateText, deviceLabel, deviceDescription, printerState, extraInfo, serialNumber, statusText, modelText, firmwareText, GivenAddress, doorState, NetworkName, DescriptionName)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, deviceLabel, deviceDescription, printerState, extraInfo, serialNumber, statusText, modelText, firmwareText, GivenAddress, doorState, NetworkName, DescriptionName)
             Catch ex As Exception
                 ' Each log block is a separator line, a timestamped header, the address, the
                 ' exception message and another separator. The timestamps are taken fresh, not
@@ -386,7 +386,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(GivenAddress, GivenCommunity, GivenVersion, deviceLabel, deviceDescription, printerState, dateText)
-                WriteRotinaXMLEmpty(_deviceName, _deviceSerial, dateText, deviceLabel, deviceDescription, printerState, extraInfo, serialNumber, statusText, modelText, firmwareText, GivenAddress, doorState, NetworkName, DescriptionName)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, deviceLabel, deviceDescription, printerState, extraInfo, serialNumber, statusText, modelText, firmwareText, GivenAddress, doorState, NetworkName, DescriptionName)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

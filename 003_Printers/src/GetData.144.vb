@@ -112,7 +112,7 @@ Partial Public Class GetData
                 WriteXMLData(_Name, _Community, _Version, _Hora, _Descr_Printer, _Modelo, _Data_Modulo)
 
                 'Escreve dados SQL
-                WriteSQLData(_deviceName, _deviceSerial, _Data_Modulo, _Hora, _Descr_Printer, _Modelo, _finder, _Sys_Name, String.Empty, _Serial.Replace(","c, "#"c), _Name_Printer.Replace(","c, "#"c), _Name, _Sys_UpTime.Replace(","c, "#"c), _Database, _Instance)
+                SaveInventoryReport(_deviceName, _deviceSerial, _Data_Modulo, _Hora, _Descr_Printer, _Modelo, _finder, _Sys_Name, String.Empty, _Serial.Replace(","c, "#"c), _Name_Printer.Replace(","c, "#"c), _Name, _Sys_UpTime.Replace(","c, "#"c), _Database, _Instance)
 
             Catch ex As Exception
 
@@ -377,7 +377,7 @@ Partial Public Class GetData
                 WriteXMLData(_Name, _Community, _Version, _Hora, _Descr_Printer, _Modelo, _Data_Modulo)
 
                 'Escreve dados SQL
-                WriteSQLData(_deviceName, _deviceSerial, _Data_Modulo, _Hora, _Descr_Printer, _Modelo, _finder, _Sys_Name, _Estado_Impressora, _Serial, _Name_Printer, _Name, _Sys_UpTime, _Database, _Instance)
+                SaveInventoryReport(_deviceName, _deviceSerial, _Data_Modulo, _Hora, _Descr_Printer, _Modelo, _finder, _Sys_Name, _Estado_Impressora, _Serial, _Name_Printer, _Name, _Sys_UpTime, _Database, _Instance)
 
             Catch ex As Exception
 

@@ -204,7 +204,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ipadress, community, versionSNMP, strCommandMIB, deviceName, deviceModel, strAtualDataAux)
 
-                WriteData_Save(_deviceName, _deviceSerial, strAtualDataAux, strCommandMIB, deviceName, deviceModel, statusDetail, printerErrors, printerStatusString,
+                SaveInventoryReport(_deviceName, _deviceSerial, strAtualDataAux, strCommandMIB, deviceName, deviceModel, statusDetail, printerErrors, printerStatusString,
                                hexInfo1, hexInfo2, ipadress, serialNumber, device_Object_ID, device_Serial_Number)
 
             Catch exc As Exception
@@ -330,7 +330,7 @@ Partial Public Class GetData
 
                 ' Commas in hexInfo1, hexInfo2 and serialNumber become '#', so the saved values
                 ' carry no commas. The status text is passed empty in this path.
-                WriteData_Save(_deviceName, _deviceSerial, strAtualDataAux, strCommandMIB, deviceName, deviceModel, statusDetail, printerErrors, String.Empty,
+                SaveInventoryReport(_deviceName, _deviceSerial, strAtualDataAux, strCommandMIB, deviceName, deviceModel, statusDetail, printerErrors, String.Empty,
                                hexInfo1.Replace(","c, "#"c), hexInfo2.Replace(","c, "#"c), ipadress, serialNumber.Replace(","c, "#"c), device_Object_ID, device_Serial_Number)
 
 
@@ -441,7 +441,7 @@ Partial Public Class GetData
 
                 ' Commas in hexInfo1, hexInfo2 and serialNumber become '#' before saving, as in
                 ' ImportDeviceRecords.
-                WriteData_Save(_deviceName, _deviceSerial, strAtualDataAux, strCommandMIB, deviceName, deviceModel, statusDetail, printerErrors, String.Empty,
+                SaveInventoryReport(_deviceName, _deviceSerial, strAtualDataAux, strCommandMIB, deviceName, deviceModel, statusDetail, printerErrors, String.Empty,
                                hexInfo1.Replace(","c, "#"c), hexInfo2.Replace(","c, "#"c), ipadress, serialNumber.Replace(","c, "#"c), device_Object_ID, device_Serial_Number)
 
 

@@ -170,7 +170,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(host, community, version, modelName, deviceName, pagina, data)
 
-                WriteDatatoDB(_deviceName, _deviceSerial, data, modelName, deviceName, pagina, serial, deviceLocation,
+                SaveInventoryReport(_deviceName, _deviceSerial, data, modelName, deviceName, pagina, serial, deviceLocation,
                               status, statustext, notes, host, hostName, totalcol, totalpret)
 
             Catch ex0 As Exception
@@ -376,7 +376,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(host, community, version, modelName, deviceName, pagina, data)
 
-                WriteDatatoDB(_deviceName, _deviceSerial, data, modelName, deviceName, pagina, serial, deviceLocation,
+                SaveInventoryReport(_deviceName, _deviceSerial, data, modelName, deviceName, pagina, serial, deviceLocation,
                               status, statustext, notes, host, hostName, totalcol, totalpret)
 
             Catch ex0 As Exception

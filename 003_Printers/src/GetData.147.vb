@@ -119,7 +119,7 @@ Partial Public Class GetData
          ' reading and only the error log records it.
          Try
             WriteXMLData(ipAddress, community, type, jobPages, sysUptimeSamsungV1, eventoClass, sysUptimeStr)
-            insereBanco(_deviceName, _deviceSerial, sysUptimeStr, jobPages, sysUptimeSamsungV1, eventoClass, statusFTP, samsungCounterV1, jobJobType, prtJobOriginatingUserName, prtJobDocumentName, ipAddress, samsungCounterV1Toner, statusCode, statusDescription)
+            SaveInventoryReport(_deviceName, _deviceSerial, sysUptimeStr, jobPages, sysUptimeSamsungV1, eventoClass, statusFTP, samsungCounterV1, jobJobType, prtJobOriginatingUserName, prtJobDocumentName, ipAddress, samsungCounterV1Toner, statusCode, statusDescription)
          Catch ex As Exception
             ' The block is framed by the same marker line at start and end, and GravaLogError is
             ' called after each block.
@@ -261,7 +261,7 @@ Partial Public Class GetData
             ' jobQueued takes the slot that sysUptimeSamsungV1 fills in CollectPrinterData9, so
             ' both writers get the same argument positions.
             WriteXMLData(ipAddress, community, type, jobPages, jobQueued, eventoClass, sysUptimeStr)
-            insereBanco(_deviceName, _deviceSerial, sysUptimeStr, jobPages, jobQueued, eventoClass, statusFTP, samsungCounterV1, jobJobType, prtJobOriginatingUserName, prtJobDocumentName, ipAddress, samsungCounterV1Toner, statusCode, statusDescription)
+            SaveInventoryReport(_deviceName, _deviceSerial, sysUptimeStr, jobPages, jobQueued, eventoClass, statusFTP, samsungCounterV1, jobJobType, prtJobOriginatingUserName, prtJobDocumentName, ipAddress, samsungCounterV1Toner, statusCode, statusDescription)
          Catch ex As Exception
             _errorLog.Add(ResourceStrings.GetString(82438662))
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

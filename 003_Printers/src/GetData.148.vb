@@ -235,7 +235,7 @@ Partial Public Class GetData
                 ' failure is logged and the method returns, but the report lines, Alertas and
                 ' Eventos set above stay as they are.
                 WriteXMLData(host, community, version, deviceType, modelName, deviceId, readDate)
-                WriteParticulares(_deviceName, _deviceSerial, readDate, deviceType, modelName, deviceId, emptyText, codeText, statusText, descriptionText, messageText, host, serialText, softwareKey, codeKey)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, deviceType, modelName, deviceId, emptyText, codeText, statusText, descriptionText, messageText, host, serialText, softwareKey, codeKey)
 
             Catch ex As Exception
                 ' Each error block is framed by the same delimiter line above and below, and
@@ -379,7 +379,7 @@ Partial Public Class GetData
                 ' Commas in message, description and serial are replaced with '#' here, and the
                 ' status argument is always empty. The other two methods pass these values
                 ' unchanged.
-                WriteParticulares(_deviceName, _deviceSerial, readDate, deviceType, modelName, deviceId, emptyText, codeText, String.Empty, messageText.Replace(","c, "#"c), descriptionText.Replace(","c, "#"c), host, serialText.Replace(","c, "#"c), softwareKey, codeKey)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, deviceType, modelName, deviceId, emptyText, codeText, String.Empty, messageText.Replace(","c, "#"c), descriptionText.Replace(","c, "#"c), host, serialText.Replace(","c, "#"c), softwareKey, codeKey)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -553,7 +553,7 @@ Partial Public Class GetData
             '-----------------------------------------------------------------
             Try
                 WriteXMLData(host, community, version, deviceType, modelName, deviceId, readDate)
-                WriteParticulares(_deviceName, _deviceSerial, readDate, deviceType, modelName, deviceId, emptyText, codeText, statusText,
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, deviceType, modelName, deviceId, emptyText, codeText, statusText,
                                   messageText, descriptionText, host,
                                   serialText, softwareKey,
                                   codeKey)

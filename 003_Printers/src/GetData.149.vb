@@ -202,7 +202,7 @@ Partial Public Class GetData
                 'Grava Arquivo de Texto
                 WriteXMLData(ip, read, version, serialNumber, informationPrinter, modelo, data)
                 'Grava Informaçoes Basicas
-                SaveInfov1v2v3(_deviceName, _deviceSerial, data, serialNumber, informationPrinter, modelo, melhor_modelo, marca, tipo_impressora, id_cartucho_developer, id_cartucho, ip, modelo_down, hostid, hostkey)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, serialNumber, informationPrinter, modelo, melhor_modelo, marca, tipo_impressora, id_cartucho_developer, id_cartucho, ip, modelo_down, hostid, hostkey)
             Catch ex As Exception
                 ' Each failure is logged as a block of five entries: a separator, a
                 ' timestamped message, the ip, the exception message and a closing separator.
@@ -389,7 +389,7 @@ Partial Public Class GetData
                 'Grava Arquivo de Texto
                 WriteXMLData(ip, read, version, serie, info2, modelo, data_this)
                 'Grava Informaçoes Basicas
-                SaveInfov1v2v3(_deviceName, _deviceSerial, data_this, serie, info2, modelo, melhor_modelo, marca, tipo_impressora, id_cartucho_developer, id_cartucho, ip, modelo_down, hostid, hostkey)
+                SaveInventoryReport(_deviceName, _deviceSerial, data_this, serie, info2, modelo, melhor_modelo, marca, tipo_impressora, id_cartucho_developer, id_cartucho, ip, modelo_down, hostid, hostkey)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

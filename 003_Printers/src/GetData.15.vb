@@ -223,7 +223,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(PrintAddr, PrintOID, PrintOIDValue, ReportStatus, SerialNumber, HostName, CollectDate)
 
-                InsertDataSql(_deviceName, _deviceSerial, CollectDate, ReportStatus, SerialNumber, HostName,
+                SaveInventoryReport(_deviceName, _deviceSerial, CollectDate, ReportStatus, SerialNumber, HostName,
                           CounterPageToner, CounterPageReportPrint,
                           TonerType, TonerNearEndColor,
                           TonerNearEndMono, PrintAddr,
@@ -384,7 +384,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(PrintAddr, PrintOID, PrintOIDValue, ReportStatus, SerialNumber, HostName, CollectDate)
 
-                InsertDataSql(_deviceName, _deviceSerial, CollectDate, ReportStatus, SerialNumber, HostName,
+                SaveInventoryReport(_deviceName, _deviceSerial, CollectDate, ReportStatus, SerialNumber, HostName,
                           CounterPageToner, CounterPageReportPrint,
                           TonerType, TonerNearEndColor,
                           TonerNearEndMono, PrintAddr,
@@ -477,7 +477,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(PrintAddr, PrintOID, PrintOIDValue, ReportStatus, SerialNumber, HostName, CollectDate)
 
-                InsertDataSql(_deviceName, _deviceSerial, CollectDate, ReportStatus, SerialNumber, HostName,
+                SaveInventoryReport(_deviceName, _deviceSerial, CollectDate, ReportStatus, SerialNumber, HostName,
                           CounterPageToner, CounterPageReportPrint,
                           TonerType, TonerNearEndColor,
                           TonerNearEndMono, PrintAddr,

@@ -239,7 +239,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
                 ' GetInfoLog gets the date string skDataL, while the detail line uses the time
                 ' string skHora.
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 skRestante = result.Pdu.VbList(16).Value.ToString().Trim
                 skTNTierst1 = String.Empty
@@ -249,7 +249,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(CInt(result.Pdu.VbList(18).Value.ToString()) / CInt(result.Pdu.VbList(17).Value.ToString()) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 skRestante = result.Pdu.VbList(19).Value.ToString().Trim
                 skTNTierst1 = String.Empty
@@ -259,7 +259,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(CInt(result.Pdu.VbList(21).Value.ToString()) / CInt(result.Pdu.VbList(20).Value.ToString()) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 skRestante = result.Pdu.VbList(22).Value.ToString().Trim
                 skTNTierst1 = String.Empty
@@ -271,7 +271,7 @@ Partial Public Class GetData
                 intlvl = skTotal
                 calc_lvl = CInt(CInt(result.Pdu.VbList(24).Value.ToString()) / CInt(result.Pdu.VbList(23).Value.ToString()) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
 
                 'Drum_Photoconductor_Cyan
@@ -286,7 +286,7 @@ Partial Public Class GetData
                 ' zero-divisor behaviour.
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443236)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82442754)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 'Developer_Cyan
                 skRestante = QueryValueText(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443206))
@@ -297,7 +297,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443088)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443134)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 'Drum_Photoconductor_Magenta
                 skRestante = QueryValueText(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443058))
@@ -308,7 +308,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443468)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443498)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 'Developer_Magenta
                 skRestante = QueryValueText(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443438))
@@ -319,7 +319,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443320)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443366)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
 
                 'Drum_Photoconductor_Yellow
@@ -331,7 +331,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443700)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443730)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 'Developer_Yellow
                 skRestante = QueryValueText(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443670))
@@ -342,7 +342,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443557)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443584)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 'Drum_Photoconductor_Black
                 skRestante = QueryValueText(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443526))
@@ -353,7 +353,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443925)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82443952)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 'Developer_Black
                 skRestante = QueryValueText(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82400819))
@@ -364,7 +364,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82401257)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82400788)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 'Waste_Toner
                 skRestante = QueryValueText(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410169))
@@ -377,7 +377,7 @@ Partial Public Class GetData
                 ' capacity, so it has no division step.
                 calc_lvl = QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410111))
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 'Fuser
                 skRestante = QueryValueText(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410064))
@@ -388,7 +388,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410006)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410037)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 'Konica_Imaging_Unit
                 skRestante = QueryValueText(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410475))
@@ -399,7 +399,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410401)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410444)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 'Transfer_Roller
                 skRestante = QueryValueText(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410370))
@@ -410,7 +410,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410296)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410343)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
                 'Konica_Ozone_filter
                 skRestante = QueryValueText(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410269))
@@ -421,7 +421,7 @@ Partial Public Class GetData
                 intlvl = o_skTPM
                 calc_lvl = CInt(QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410707)) / QueryValueInt(strip, strcomunitySNMP, strversao, ResourceStrings.GetString(82410750)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                GetInfoLog(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
+                SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 
             Catch ex As System.Exception
 
@@ -443,7 +443,7 @@ Partial Public Class GetData
                 ' Inventory data and the device log are in their own Try. A failure in either is
                 ' written to the error log and does not reach the outer handler.
                 WriteXMLData(strip, strcomunitySNMP, strversao, skFabricante, skModelo, skNumeroSerie, skHora)
-                GravaLogKonica(_deviceName, _deviceSerial, skHora, skFabricante, skModelo, skNumeroSerie, skVendor, skfwVersion, skstatusDesc, skdev_Dstriptor, skdev_name, strip, skNomeNode, skOIDAdicional, skSerialNumber)
+                SaveInventoryReport(_deviceName, _deviceSerial, skHora, skFabricante, skModelo, skNumeroSerie, skVendor, skfwVersion, skstatusDesc, skdev_Dstriptor, skdev_name, strip, skNomeNode, skOIDAdicional, skSerialNumber)
 
             Catch ex As System.Exception
 

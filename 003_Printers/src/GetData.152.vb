@@ -119,7 +119,7 @@ Partial Public Class GetData
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
             ' The history row is written before the next supply is queried, so rows for earlier
             ' supplies remain if a later query throws.
-            Grava_Historico(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
 
             suprimento_desc = QueryValueText(ip, community, modelo, ResourceStrings.GetString(82442279))
             info_suprimento = String.Empty
@@ -128,7 +128,7 @@ Partial Public Class GetData
             cor = _dh.Color_Magenta
             nivel_pc = CInt(QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442715)) / QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442745)) * 100)
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
-            Grava_Historico(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
 
             suprimento_desc = QueryValueText(ip, community, modelo, ResourceStrings.GetString(82437954))
             info_suprimento = String.Empty
@@ -137,7 +137,7 @@ Partial Public Class GetData
             cor = _dh.Color_Yellow
             nivel_pc = CInt(QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82437894)) / QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82437924)) * 100)
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
-            Grava_Historico(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
 
             suprimento_desc = QueryValueText(ip, community, modelo, ResourceStrings.GetString(82442932))
             info_suprimento = String.Empty
@@ -146,7 +146,7 @@ Partial Public Class GetData
             cor = _dh.Color_Black
             nivel_pc = CInt(QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442856)) / QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442902)) * 100)
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
-            Grava_Historico(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
 
             suprimento_desc = QueryValueText(ip, community, modelo, ResourceStrings.GetString(82410169))
             info_suprimento = String.Empty
@@ -157,7 +157,7 @@ Partial Public Class GetData
             ' four toner colours.
             nivel_pc = QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82410111))
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
-            Grava_Historico(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
 
             ' Two separate alert reads: a string from this class, and a table from _deviceEvents
             ' that also receives the device identity and toner_total.
@@ -171,7 +171,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, community, modelo, nome, host_name, device_type, ultima_coleta)
 
-                GravarDadosImpressoraSql(_deviceName, _deviceSerial, ultima_coleta, nome, host_name, device_type, serie, modelo_, estado, dado_extra1, dado_extra2, ip, marca, desc, contato)
+                SaveInventoryReport(_deviceName, _deviceSerial, ultima_coleta, nome, host_name, device_type, serie, modelo_, estado, dado_extra1, dado_extra2, ip, marca, desc, contato)
 
             Catch ex As Exception
 

@@ -185,7 +185,7 @@ Partial Public Class GetData
                 ' Detail fields are joined with the same separator as the report lines, and
                 ' the part and model fields are empty.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & CStr(totalPages) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, readingDate, deviceInfo, sourceName, serialNumber, supplyType, supplyColor, supplyDescription, supplyPages, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceInfo, sourceName, serialNumber, supplyType, supplyColor, supplyDescription, supplyPages, supplyPart, supplyLevel)
 
                 supplyDescription = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString().Trim()
                 supplyPart = String.Empty
@@ -195,7 +195,7 @@ Partial Public Class GetData
                 supplyPages = colorPages
                 supplyLevel = CInt(CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & CStr(totalPages) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, readingDate, deviceInfo, sourceName, serialNumber, supplyType, supplyColor, supplyDescription, supplyPages, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceInfo, sourceName, serialNumber, supplyType, supplyColor, supplyDescription, supplyPages, supplyPart, supplyLevel)
 
                 supplyDescription = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString().Trim()
                 supplyPart = String.Empty
@@ -205,7 +205,7 @@ Partial Public Class GetData
                 supplyPages = colorPages
                 supplyLevel = CInt(CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & CStr(totalPages) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, readingDate, deviceInfo, sourceName, serialNumber, supplyType, supplyColor, supplyDescription, supplyPages, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceInfo, sourceName, serialNumber, supplyType, supplyColor, supplyDescription, supplyPages, supplyPart, supplyLevel)
 
                 supplyDescription = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString().Trim()
                 supplyPart = String.Empty
@@ -215,7 +215,7 @@ Partial Public Class GetData
                 supplyPages = totalPages
                 supplyLevel = CInt(CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 24), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 23), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & CStr(totalPages) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, readingDate, deviceInfo, sourceName, serialNumber, supplyType, supplyColor, supplyDescription, supplyPages, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceInfo, sourceName, serialNumber, supplyType, supplyColor, supplyDescription, supplyPages, supplyPart, supplyLevel)
 
                 ' Waste toner is not part of the bulk reply. Its description, current value
                 ' and maximum each come from a separate request.
@@ -229,7 +229,7 @@ Partial Public Class GetData
                 ' divisor. For example, 45/60 gives 75.
                 supplyLevel = CInt(QueryValueInt(hostAddress, community, versionName, ResourceStrings.GetString(82410111)) / QueryValueInt(hostAddress, community, versionName, ResourceStrings.GetString(82410138)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & CStr(totalPages) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, readingDate, deviceInfo, sourceName, serialNumber, supplyType, supplyColor, supplyDescription, supplyPages, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceInfo, sourceName, serialNumber, supplyType, supplyColor, supplyDescription, supplyPages, supplyPart, supplyLevel)
             Catch ex As Exception
             End Try
 
@@ -247,7 +247,7 @@ Partial Public Class GetData
                 ' entry is written for the pair.
                 WriteXMLData(hostAddress, community, versionName, sourceName, deviceInfo, serialNumber, timeStamp)
                 ' emptyText fills a field that this method always leaves empty.
-                SaveDeviceReport(_deviceName, _deviceSerial, timeStamp, sourceName, deviceInfo, serialNumber, emptyText, deviceModel, deviceStatus, decodedDescription, decodedName, hostAddress, deviceVersion, extraValue1, extraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, sourceName, deviceInfo, serialNumber, emptyText, deviceModel, deviceStatus, decodedDescription, decodedName, hostAddress, deviceVersion, extraValue1, extraValue2)
             Catch ex As Exception
                 ' Each error entry is five lines: a separator, a timestamped message, the
                 ' host, the exception text, and a closing separator.

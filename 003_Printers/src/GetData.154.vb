@@ -184,7 +184,7 @@ Partial Public Class GetData
 
 
                 WriteXMLData(DeviceIP, Comunnity, SNMPVersion, strModel, strStatus, InstanceStr, strDateTime)
-                WriteDBData(_deviceName, _deviceSerial, strDateTime, strModel, strStatus, InstanceStr, strLowPaperWarning, strNoPaperWarning, StrPaperErrors, strDescription, strPrinterName, DeviceIP, strDoorOpenWarning, strPublicSupplyContainer, strPrintSupplyMarkerClass)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDateTime, strModel, strStatus, InstanceStr, strLowPaperWarning, strNoPaperWarning, StrPaperErrors, strDescription, strPrinterName, DeviceIP, strDoorOpenWarning, strPublicSupplyContainer, strPrintSupplyMarkerClass)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -346,7 +346,7 @@ Partial Public Class GetData
 
 
                 WriteXMLData(DeviceIP, Comunnity, SNMPVersion, strModel, strStatus, InstanceStr, strDateTime)
-                WriteDBData(_deviceName, _deviceSerial, strDateTime, strModel, strStatus, InstanceStr, strLowPaperWarning, strNoPaperWarning, StrPaperErrors, strDescription, strPrinterName, DeviceIP, strDoorOpenWarning, strPublicSupplyContainer, strPrintSupplyMarkerClass)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDateTime, strModel, strStatus, InstanceStr, strLowPaperWarning, strNoPaperWarning, StrPaperErrors, strDescription, strPrinterName, DeviceIP, strDoorOpenWarning, strPublicSupplyContainer, strPrintSupplyMarkerClass)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

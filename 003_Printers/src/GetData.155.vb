@@ -171,7 +171,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, comunity, version, tipoEquipamento, modeloEquipamento, versao_equipamento, DateAtual)
                 ''Gravando os XML's.
-                WriteXML(_deviceName, _deviceSerial, DateAtual, tipoEquipamento, modeloEquipamento, versao_equipamento,
+                SaveInventoryReport(_deviceName, _deviceSerial, DateAtual, tipoEquipamento, modeloEquipamento, versao_equipamento,
                          alertaEquipamento, eventoEquipamento, statusImpressora, StatusEquipamento, Device_id_, ip, contador_atual, OkID, Error_Print)
 
             Catch ex As Exception
@@ -349,7 +349,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, comunity, version, tipoEquipamento, modeloEquipamento, versao_equipamento, DateAtual)
                 ''Gravando os XML's.
-                WriteXML(_deviceName, _deviceSerial, DateAtual, tipoEquipamento, modeloEquipamento, versao_equipamento,
+                SaveInventoryReport(_deviceName, _deviceSerial, DateAtual, tipoEquipamento, modeloEquipamento, versao_equipamento,
                          alertaEquipamento, eventoEquipamento, statusImpressora, StatusEquipamento, Device_id_, ip, contador_atual, OkID, Error_Print)
 
             Catch ex As Exception

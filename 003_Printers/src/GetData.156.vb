@@ -78,7 +78,7 @@ Partial Public Class GetData
             ' collection that follows.
             Try
                 WriteXMLData(host, community, snmpVersion, manufacturer, model, deviceId, timestamp)
-                StoreDeviceInfo(_deviceName, _deviceSerial, timestamp, manufacturer, model, deviceId, detailText5, detailText2, statusText, detailText3, detailText4, host, detailText1, infoLabel1, infoLabel2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, model, deviceId, detailText5, detailText2, statusText, detailText3, detailText4, host, detailText1, infoLabel1, infoLabel2)
 
             Catch ex_ As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -287,7 +287,7 @@ Partial Public Class GetData
             ' failure in WriteXMLData also skips StoreDeviceInfo.
             Try
                 WriteXMLData(host, community, snmpVersion, manufacturer, model, deviceId, timestamp)
-                StoreDeviceInfo(_deviceName, _deviceSerial, timestamp, manufacturer, model, deviceId, detailText5, detailText2, statusText, detailText3, detailText4, host, detailText1, infoLabel1, infoLabel2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, model, deviceId, detailText5, detailText2, statusText, detailText3, detailText4, host, detailText1, infoLabel1, infoLabel2)
             Catch ex_ As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

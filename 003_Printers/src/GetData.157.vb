@@ -158,7 +158,7 @@ Partial Public Class GetData
 			Try
 				WriteXMLData(ip, comunidadename, versao, FABRICANTE, MODELOBJETO, STATUS, DATACONTADOR)
 
-				CriaLog(_deviceName, _deviceSerial, DATACONTADOR, FABRICANTE, MODELOBJETO, STATUS, SERIALDEVICE, IPDEVICE, VersaoModelo, DESC, ALERT, ip, CONTACTDEVICE, linguagemUS, linguagemBR)
+				SaveInventoryReport(_deviceName, _deviceSerial, DATACONTADOR, FABRICANTE, MODELOBJETO, STATUS, SERIALDEVICE, IPDEVICE, VersaoModelo, DESC, ALERT, ip, CONTACTDEVICE, linguagemUS, linguagemBR)
 			Catch ex4 As Exception
 				' Each error entry is framed by separator lines, and the inner lines are stamped
 				' with the same format as DATACONTADOR.

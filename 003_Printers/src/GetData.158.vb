@@ -189,7 +189,7 @@ Partial Public Class GetData
                 WriteXMLData(ipAddress, community, version, sourceTag, firstValue, deviceId, logTime)
 
                 'Chamada para a procedure que insere dados nas tabelas do banco de dados 
-                InsertPrinterData(_deviceName, _deviceSerial, logTime, sourceTag, firstValue, deviceId, emptyValue, fourthValue, statusText, secondHexText, firstHexText, ipAddress, thirdValue, firstOid, secondOid)
+                SaveInventoryReport(_deviceName, _deviceSerial, logTime, sourceTag, firstValue, deviceId, emptyValue, fourthValue, statusText, secondHexText, firstHexText, ipAddress, thirdValue, firstOid, secondOid)
 
             Catch writeEx As Exception
                 ' A failure here is logged without losing the SNMP results already gathered. If

@@ -157,7 +157,7 @@ Partial Public Class GetData
             ' events gathered above are kept.
             Try
                 WriteXMLData(IP, Comm, Version, DeviceClass, DeviceId, ModelName, DateString)
-                InsertDashBoardAlert(_deviceName, _deviceSerial, DateString, DeviceClass, DeviceId, ModelName, EmptyValue, Field3, LookinForColor, OIDAtPrinter, EletronicModel, IP, Field2, InfoA, InfoB)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateString, DeviceClass, DeviceId, ModelName, EmptyValue, Field3, LookinForColor, OIDAtPrinter, EletronicModel, IP, Field2, InfoA, InfoB)
 
             Catch ex As Exception
                 ' Each entry is framed by the same separator line before and after, then flushed

@@ -464,7 +464,7 @@ Partial Public Class GetData
                 ' Inside the inner Try, so a failure in either write is logged here and the outer
                 ' handler is not reached. Alertas and Eventos are already set by this point. An
                 ' SnmpException from the alert reads above skips both writes.
-                RecordDeviceInfo(_deviceName, _deviceSerial, timestamp, deviceCategory, deviceId, model,
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, deviceCategory, deviceId, model,
                    serialText, sysDescription, statusText, assetInfo, serialNumber, hostAddress, sysName, extraValue1, extraValue2)
             Catch ex As Exception
 
@@ -675,7 +675,7 @@ Partial Public Class GetData
 
                 ' Written before the alerts are read, unlike CollectSnmpReport. An SnmpException
                 ' from the alert reads below therefore leaves XML and device info already written.
-                RecordDeviceInfo(_deviceName, _deviceSerial, timestamp, deviceCategory,
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, deviceCategory,
                    deviceId, model, serialText, sysDescription, statusText, serialNumber, assetInfo, hostAddress, sysName, extraValue1, extraValue2)
 
             Catch ex As Exception

@@ -245,7 +245,7 @@ Partial Public Class GetData
             ' If WriteXMLData throws, SaveDeviceReport is skipped for this device.
             Try
                 WriteXMLData(host, community, snmpVersion, reportType, deviceId, serialNumber, timeStamp)
-                SaveDeviceReport(_deviceName, _deviceSerial, timeStamp, reportType, deviceId, serialNumber, emptyInfo, modelText, statusText, hexDescription, hexName, host, locationText, reportTag, reportSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, reportType, deviceId, serialNumber, emptyInfo, modelText, statusText, hexDescription, hexName, host, locationText, reportTag, reportSource)
             Catch ex As Exception
 
                 ' Each error entry is framed by the same separator line at the start and the end.

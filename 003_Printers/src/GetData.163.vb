@@ -96,7 +96,7 @@ Partial Public Class GetData
 
                 ' Commas in location, contact and version are replaced with '#' so the saved
                 ' values carry no commas. extraInfo is always empty and status is passed empty.
-                SaveDeviceInfo(_deviceName, _deviceSerial, updateDate, manufacturer, model, deviceSerial, extraInfo, description, String.Empty, location.Replace(","c, "#"c), contact.Replace(","c, "#"c), ipaddress, version.Replace(","c, "#"c), defaultInfo, defaultState)
+                SaveInventoryReport(_deviceName, _deviceSerial, updateDate, manufacturer, model, deviceSerial, extraInfo, description, String.Empty, location.Replace(","c, "#"c), contact.Replace(","c, "#"c), ipaddress, version.Replace(","c, "#"c), defaultInfo, defaultState)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -268,7 +268,7 @@ Partial Public Class GetData
                 ' total counter, toner id, info OID, toner model, supply type, level, color. The
                 ' info OID and the toner model are always empty here.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & updateDate & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & CStr(totalCounter) & ResourceStrings.GetString(82438990) & tonerID & ResourceStrings.GetString(82438990) & infoOid & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(tonerLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, updateTime, model, manufacturer, deviceSerial, supplyType, supplyColor, tonerID, supplyCounter, infoOid, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, updateTime, model, manufacturer, deviceSerial, supplyType, supplyColor, tonerID, supplyCounter, infoOid, tonerLevel)
 
                 '-- Toner Magenta
                 tonerID = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString().Trim()
@@ -279,7 +279,7 @@ Partial Public Class GetData
                 supplyCounter = colorCounter
                 tonerLevel = CInt(CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & updateDate & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & CStr(totalCounter) & ResourceStrings.GetString(82438990) & tonerID & ResourceStrings.GetString(82438990) & infoOid & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(tonerLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, updateTime, model, manufacturer, deviceSerial, supplyType, supplyColor, tonerID, supplyCounter, infoOid, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, updateTime, model, manufacturer, deviceSerial, supplyType, supplyColor, tonerID, supplyCounter, infoOid, tonerLevel)
 
                 '-- Toner Yellow
                 tonerID = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString().Trim()
@@ -290,7 +290,7 @@ Partial Public Class GetData
                 supplyCounter = colorCounter
                 tonerLevel = CInt(CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & updateDate & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & CStr(totalCounter) & ResourceStrings.GetString(82438990) & tonerID & ResourceStrings.GetString(82438990) & infoOid & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(tonerLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, updateTime, model, manufacturer, deviceSerial, supplyType, supplyColor, tonerID, supplyCounter, infoOid, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, updateTime, model, manufacturer, deviceSerial, supplyType, supplyColor, tonerID, supplyCounter, infoOid, tonerLevel)
 
                 '-- Toner Black
                 tonerID = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString().Trim()
@@ -301,7 +301,7 @@ Partial Public Class GetData
                 supplyCounter = totalCounter
                 tonerLevel = CInt(CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 24), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 23), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & updateDate & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & CStr(totalCounter) & ResourceStrings.GetString(82438990) & tonerID & ResourceStrings.GetString(82438990) & infoOid & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(tonerLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, updateTime, model, manufacturer, deviceSerial, supplyType, supplyColor, tonerID, supplyCounter, infoOid, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, updateTime, model, manufacturer, deviceSerial, supplyType, supplyColor, tonerID, supplyCounter, infoOid, tonerLevel)
 
                 '-- Toner Waste
                 tonerID = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82400819))
@@ -314,7 +314,7 @@ Partial Public Class GetData
                 ' and zero-divisor behavior as the toner levels.
                 tonerLevel = CInt(QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82401257)) / QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82400788)) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & updateDate & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & CStr(totalCounter) & ResourceStrings.GetString(82438990) & tonerID & ResourceStrings.GetString(82438990) & infoOid & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(tonerLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, updateTime, model, manufacturer, deviceSerial, supplyType, supplyColor, tonerID, supplyCounter, infoOid, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, updateTime, model, manufacturer, deviceSerial, supplyType, supplyColor, tonerID, supplyCounter, infoOid, tonerLevel)
 
             Catch ex As Exception
             End Try
@@ -328,7 +328,7 @@ Partial Public Class GetData
 
                 ' Location, contact and version are passed here without the comma replacement used
                 ' in CollectPrinterCounters.
-                SaveDeviceInfo(_deviceName, _deviceSerial, updateDate, manufacturer, model, deviceSerial, extraInfo, description, status, location, contact, ipaddress, version, defaultInfo, defaultState)
+                SaveInventoryReport(_deviceName, _deviceSerial, updateDate, manufacturer, model, deviceSerial, extraInfo, description, status, location, contact, ipaddress, version, defaultInfo, defaultState)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -96,7 +96,7 @@ Partial Public Class GetData
 
                 ' Commas in fonts, network tag and location become '#'. Version-int and error text
                 ' are stored empty for toner readers.
-                InsertDeviceStatus(_deviceName, _deviceSerial, TimeStamp, Device_CurrentWorkingMode, Device_Version, Device_SerialNumber, Device_VersionInt, Device_Model, String.Empty, Device_Fonts.Replace(","c, "#"c), Device_NetworkTag.Replace(","c, "#"c), IP_ADDRESS, Device_Location.Replace(","c, "#"c), Device_Type, Device_Family)
+                SaveInventoryReport(_deviceName, _deviceSerial, TimeStamp, Device_CurrentWorkingMode, Device_Version, Device_SerialNumber, Device_VersionInt, Device_Model, String.Empty, Device_Fonts.Replace(","c, "#"c), Device_NetworkTag.Replace(","c, "#"c), IP_ADDRESS, Device_Location.Replace(","c, "#"c), Device_Type, Device_Family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -187,7 +187,7 @@ Partial Public Class GetData
                 ' valid.
                 WriteXMLData(IP_ADDRESS, PName, Community, Device_CurrentWorkingMode, Device_Version, Device_SerialNumber, TimeStamp)
 
-                InsertDeviceStatus(_deviceName, _deviceSerial, TimeStamp, Device_CurrentWorkingMode, Device_Version, Device_SerialNumber, Device_VersionInt, Device_Model, String.Empty, Device_Fonts.Replace(","c, "#"c), Device_NetworkTag.Replace(","c, "#"c), IP_ADDRESS, Device_Location.Replace(","c, "#"c), Device_Type, Device_Family)
+                SaveInventoryReport(_deviceName, _deviceSerial, TimeStamp, Device_CurrentWorkingMode, Device_Version, Device_SerialNumber, Device_VersionInt, Device_Model, String.Empty, Device_Fonts.Replace(","c, "#"c), Device_NetworkTag.Replace(","c, "#"c), IP_ADDRESS, Device_Location.Replace(","c, "#"c), Device_Type, Device_Family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -294,7 +294,7 @@ Partial Public Class GetData
 
                 ' Fonts, network tag and location are stored as queried, without the comma-to-'#'
                 ' replacement the toner readers apply.
-                InsertDeviceStatus(_deviceName, _deviceSerial, TimeStamp, Device_CurrentWorkingMode, Device_Version, Device_SerialNumber, Device_VersionInt, Device_Model, Device_ErrorText, Device_NetworkTag, Device_Fonts, IP_ADDRESS, Device_Location, Device_Type, Device_Family)
+                SaveInventoryReport(_deviceName, _deviceSerial, TimeStamp, Device_CurrentWorkingMode, Device_Version, Device_SerialNumber, Device_VersionInt, Device_Model, Device_ErrorText, Device_NetworkTag, Device_Fonts, IP_ADDRESS, Device_Location, Device_Type, Device_Family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

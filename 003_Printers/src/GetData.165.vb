@@ -177,7 +177,7 @@ Partial Public Class GetData
             ' data already gathered stays in _reportLines.
             Try
                 WriteXMLData(hostAddress, community, versionName, seriesCode, modelName, oid1Value, timestamp)
-                LogPrintersToFile(_deviceName, _deviceSerial, timestamp, seriesCode, modelName, oid1Value, emptyValue, oid3Value, statusText, decodedValue7, decodedValue6, hostAddress, oid2Value, extraInfo1, extraInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, seriesCode, modelName, oid1Value, emptyValue, oid3Value, statusText, decodedValue7, decodedValue6, hostAddress, oid2Value, extraInfo1, extraInfo2)
             Catch ex As Exception
                 ' Each error entry is framed by the same separator line before and after, and
                 ' written out by GravaLogError.

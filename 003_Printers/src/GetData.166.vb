@@ -62,7 +62,7 @@ Partial Public Class GetData
 
             ' The target is port 161, the standard SNMP agent port, with a 2000 ms timeout and one
             ' retry.
-            Dim peer As New UdpTarget(CType(New IpAddress(deviceAddress), System.Net.IPAddress), 161, 2000, 1)
+            Dim peer As New UdpTarget(CType(New SnmpSharpNet.IpAddress(deviceAddress), System.Net.IPAddress), 161, 2000, 1)
             Dim pdu As New Pdu(PduType.Get)
 
 
@@ -221,7 +221,7 @@ Partial Public Class GetData
             ' keep their values and the SnmpException handler below is not reached.
             Try
                 WriteXMLData(deviceAddress, communityName, versionText, vDataAGet, vTesteNivelSuprimento, notifytype, vTesteSNMP)
-                StoreDeviceData(_deviceName, _deviceSerial, vTesteSNMP, vDataAGet, vTesteNivelSuprimento, notifytype, vNomePDLlx, vModeloImpressora, vTipoImpressora, vrestante2, vrestante, deviceAddress, vData, vVersaoIdDescModeloImp, vVersaoIdDesc)
+                SaveInventoryReport(_deviceName, _deviceSerial, vTesteSNMP, vDataAGet, vTesteNivelSuprimento, notifytype, vNomePDLlx, vModeloImpressora, vTipoImpressora, vrestante2, vrestante, deviceAddress, vData, vVersaoIdDescModeloImp, vVersaoIdDesc)
 
             Catch ex As Exception
                 ' The entry is framed by the same separator line before and after, then

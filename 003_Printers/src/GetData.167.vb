@@ -296,7 +296,7 @@ Partial Public Class GetData
 
             'Write to .xml files
             WriteXMLData(ipAddress, community, snmpVersion, infoType, identity, deviceInfo, timeStamp)
-            UpdateDb(_deviceName, _deviceSerial, timeStamp, infoType, identity, deviceInfo, extraInfo, location, interfaceType, interfaceIndex, interfaceName, ipAddress, systemDescription, idTypeSn, idTypeHost)
+            SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, infoType, identity, deviceInfo, extraInfo, location, interfaceType, interfaceIndex, interfaceName, ipAddress, systemDescription, idTypeSn, idTypeHost)
          Catch ex As Exception
 
 
@@ -422,7 +422,7 @@ Partial Public Class GetData
             ' type position and warrantyInfo takes the system description position. Commas in the
             ' index, name and warranty values become '#', so these stored values never contain a
             ' comma.
-            UpdateDb(_deviceName, _deviceSerial, timeStamp, infoType, identity, deviceInfo, extraInfo, modelInfo, String.Empty, interfaceIndex.Replace(","c, "#"c), interfaceName.Replace(","c, "#"c), ipAddress, warrantyInfo.Replace(","c, "#"c), idTypeSn, idTypeHost)
+            SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, infoType, identity, deviceInfo, extraInfo, modelInfo, String.Empty, interfaceIndex.Replace(","c, "#"c), interfaceName.Replace(","c, "#"c), ipAddress, warrantyInfo.Replace(","c, "#"c), idTypeSn, idTypeHost)
          Catch ex As Exception
 
             ' Unlike QueryDeviceSnmp10, this error entry does not record the IP address.

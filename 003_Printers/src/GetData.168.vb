@@ -143,7 +143,7 @@ Partial Public Class GetData
             ' already built.
             Try
                 WriteXMLData(lp_printIP, lp_Comunity, lp_Version, ls_Version, desc, ls_ReadStatus, ls_HdrDevHours)
-                SaveDeviceData(_deviceName, _deviceSerial, ls_HdrDevHours, ls_Version, desc, ls_ReadStatus, printModelStatusTxt, nameLocation, printStatusTxt, copyStatusTxt, coverTrayStatusTxt, lp_printIP, nameModel, ls_PrinterName, ls_Printermodel)
+                SaveInventoryReport(_deviceName, _deviceSerial, ls_HdrDevHours, ls_Version, desc, ls_ReadStatus, printModelStatusTxt, nameLocation, printStatusTxt, copyStatusTxt, coverTrayStatusTxt, lp_printIP, nameModel, ls_PrinterName, ls_Printermodel)
             Catch ex As Exception
                 ' Each error entry is framed by the same delimiter line before and after, and
                 ' GravaLogError is called once the block is complete.
@@ -272,7 +272,7 @@ Partial Public Class GetData
                 WriteXMLData(lp_printIP, lp_Comunity, lp_Version, ls_Version, ls_Printermodel, ls_PrinterName, ls_HdrDevDate)
                 ' Commas in the device-supplied homologation, detail and model texts are replaced
                 ' by '#', so the saved values contain no commas.
-                SaveDeviceData(_deviceName, _deviceSerial, ls_HdrDevDate, ls_Version, ls_Printermodel, ls_PrinterName, ls_SectorPrinter, nameLocation, String.Empty, ls_deviceHomolog.Replace(","c, "#"c), ls_deviceDetail.Replace(","c, "#"c), lp_printIP, nameModel.Replace(","c, "#"c), ls_DefaultName, ls_DefaultModel)
+                SaveInventoryReport(_deviceName, _deviceSerial, ls_HdrDevDate, ls_Version, ls_Printermodel, ls_PrinterName, ls_SectorPrinter, nameLocation, String.Empty, ls_deviceHomolog.Replace(","c, "#"c), ls_deviceDetail.Replace(","c, "#"c), lp_printIP, nameModel.Replace(","c, "#"c), ls_DefaultName, ls_DefaultModel)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -198,7 +198,7 @@ Partial Public Class GetData
                 WriteXMLData(sPrinterIP, scontrol, sVersion, deviceType, deviceDescription, deviceModel, readDate)
                 ' supplyAlert is never changed after its declaration in this method, so it is
                 ' always saved empty.
-                SaveReadingData(_deviceName, _deviceSerial, readDate, deviceType, deviceDescription, deviceModel, supplyAlert, printerSerial, stateResult, ConvTrueGhost, ConvTrueGhostScript, sPrinterIP, sysName, fieldExtra1, fieldExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, deviceType, deviceDescription, deviceModel, supplyAlert, printerSerial, stateResult, ConvTrueGhost, ConvTrueGhostScript, sPrinterIP, sysName, fieldExtra1, fieldExtra2)
             Catch ex As Exception
                 ' Each failure is written as a block framed by the same separator line, with every
                 ' inner line prefixed by the current time.
@@ -306,7 +306,7 @@ Partial Public Class GetData
                 WriteXMLData(DeviceIP, scontrol, sVersion, deviceType, deviceDescription, deviceModel, readDate)
                 ' Commas in these device-supplied texts become "#" before saving. The status
                 ' argument is passed empty here, unlike in PollPrinterSnmp4.
-                SaveReadingData(_deviceName, _deviceSerial, readDate, deviceType, deviceDescription, deviceModel, supplyAlert, printerSerial, String.Empty, ConvTrueGhost.Replace(","c, "#"c), ConvTrueGhostScript.Replace(","c, "#"c), DeviceIP, sysName.Replace(","c, "#"c), fieldExtra1, fieldExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, deviceType, deviceDescription, deviceModel, supplyAlert, printerSerial, String.Empty, ConvTrueGhost.Replace(","c, "#"c), ConvTrueGhostScript.Replace(","c, "#"c), DeviceIP, sysName.Replace(","c, "#"c), fieldExtra1, fieldExtra2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

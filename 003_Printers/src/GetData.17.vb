@@ -133,7 +133,7 @@ Partial Public Class GetData
             ' alerts below are still collected.
             Try
                 WriteXMLData(ip, community, snmpver, ColorMode, deviceId, printerUpTime, CurrentTime)
-                GravaBd(_deviceName, _deviceSerial, CurrentTime, ColorMode, deviceId, printerUpTime, serialNumber, printerModel, Color_adf_add, drumLife, counterLife, ip, contractNumber, errorText, Temp)
+                SaveInventoryReport(_deviceName, _deviceSerial, CurrentTime, ColorMode, deviceId, printerUpTime, serialNumber, printerModel, Color_adf_add, drumLife, counterLife, ip, contractNumber, errorText, Temp)
             Catch x As Exception
                 ' Each log entry is framed by the same separator line at the top and bottom. Each
                 ' inner line is prefixed with the current time.
@@ -281,7 +281,7 @@ Partial Public Class GetData
             ' afterwards.
             Try
                 WriteXMLData(ip, community, snmpver, ColorMode, deviceId, printerUpTime, CurrentTime)
-                GravaBd(_deviceName, _deviceSerial, CurrentTime, ColorMode, deviceId, printerUpTime, serialNumber, printerModel, Color_adf_add, drumLife, counterLife, ip, contractNumber, errorText, Temp)
+                SaveInventoryReport(_deviceName, _deviceSerial, CurrentTime, ColorMode, deviceId, printerUpTime, serialNumber, printerModel, Color_adf_add, drumLife, counterLife, ip, contractNumber, errorText, Temp)
             Catch x As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -228,7 +228,7 @@ Partial Public Class GetData
                 ' poll; a failure in either is logged under the same WriteXMLData heading.
                 WriteXMLData(hostAddress, community, versionText, oidAddress, totalCounter, descriptor, timeStamp)
 
-                dm(_deviceName, _deviceSerial, timeStamp, oidAddress, totalCounter, descriptor, location, model, statusText, message1, message2, hostAddress, serialNumber, sourceSystem, sourceModule)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, oidAddress, totalCounter, descriptor, location, model, statusText, message1, message2, hostAddress, serialNumber, sourceSystem, sourceModule)
 
             Catch ex As System.Exception
                 ' Same framed block as the SNMP error below, with a different heading;
@@ -344,7 +344,7 @@ Partial Public Class GetData
                 ' Grava os dados em um XML antes de preencher o banco de dados
                 WriteXMLData(hostAddress, community, versionText, oidAddress, counterValue, descriptor, timeStamp)
                 ' Grava no Banco de Dados
-                dm(_deviceName, _deviceSerial, timeStamp, oidAddress, counterValue, descriptor, location, model, String.Empty, message1.Replace(","c, "#"c), message2.Replace(","c, "#"c), hostAddress, serialNumber.Replace(","c, "#"c), sourceSystem, sourceModule)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, oidAddress, counterValue, descriptor, location, model, String.Empty, message1.Replace(","c, "#"c), message2.Replace(","c, "#"c), hostAddress, serialNumber.Replace(","c, "#"c), sourceSystem, sourceModule)
             Catch ex As System.Exception
                 _errorLog.Add("∙∙━══════════************[◉_◉]************══════════━∙∙")
                 _errorLog.Add(Format(DateTime.Now, "yyyy/MM/dd HH:mm:ss") + " - Error Add of WriteXMLData")

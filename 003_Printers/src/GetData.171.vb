@@ -132,7 +132,7 @@ Partial Public Class GetData
             ' skipped.
             Try
                 WriteXMLData(Printer_Address, Printer_ReadCommunity, Printer_SNMPVersion, PrinterModel, SerialNumber, AddressDev, Printer_LastRead)
-                SavePrinters(_deviceName, _deviceSerial, Printer_LastRead, PrinterModel, SerialNumber, AddressDev, AssetInfo, PrinterName, Device_Status, HexInfo1, HexInfo2, Printer_Address, PrinterDescription, DeviceGroup, DeviceKind)
+                SaveInventoryReport(_deviceName, _deviceSerial, Printer_LastRead, PrinterModel, SerialNumber, AddressDev, AssetInfo, PrinterName, Device_Status, HexInfo1, HexInfo2, Printer_Address, PrinterDescription, DeviceGroup, DeviceKind)
             Catch ex As Exception
                 ' Each error entry is framed by the same separator line at its start and end, then
                 ' flushed with GravaLogError.
@@ -309,7 +309,7 @@ Partial Public Class GetData
             ' printer address and do not reach the SNMP handler.
             Try
                 WriteXMLData(Printer_Address, Printer_ReadCommunity, Printer_SNMPVersion, PrinterModel, SerialNumber, AddressDev, Printer_LastRead)
-                SavePrinters(_deviceName, _deviceSerial, Printer_LastRead, PrinterModel, SerialNumber, AddressDev, AssetInfo, PrinterName, Device_Status, HexInfo1, HexInfo2, Printer_Address, PrinterDescription, DeviceGroup, DeviceKind)
+                SaveInventoryReport(_deviceName, _deviceSerial, Printer_LastRead, PrinterModel, SerialNumber, AddressDev, AssetInfo, PrinterName, Device_Status, HexInfo1, HexInfo2, Printer_Address, PrinterDescription, DeviceGroup, DeviceKind)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -119,7 +119,7 @@ Partial Public Class GetData
             ' XML or saving status still leaves them in place.
             Try
                 WriteXMLData(address, community, version, brand, description, model, dateNow)
-                SaveStatusReport(_deviceName, _deviceSerial, dateNow, brand, description, model, emptyValue3, secondValue, statusText, emptyValue1, emptyValue2, address, firstValue, extraValue1, extraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateNow, brand, description, model, emptyValue3, secondValue, statusText, emptyValue1, emptyValue2, address, firstValue, extraValue1, extraValue2)
             Catch ex As Exception
                 ' Each error entry is framed by the same separator line before and after.
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -234,7 +234,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & serial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & CStr(counter) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & emptyValue & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & reportedType & ResourceStrings.GetString(82438990) & CStr(level) & ResourceStrings.GetString(82438990) & reportedColor)
 
-                SaveSupplyReport(_deviceName, serial, readDate, description, brand, model, reportedType, reportedColor, supplyDescription, counter, emptyValue, level)
+                SaveSupplyLevel(_deviceName, serial, readDate, description, brand, model, reportedType, reportedColor, supplyDescription, counter, emptyValue, level)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & description & ResourceStrings.GetString(82413855) & model, ResourceStrings.GetString(82438937) & supplyDescription & ResourceStrings.GetString(82414465) & color)
@@ -387,7 +387,7 @@ Partial Public Class GetData
                 WriteXMLData(address, community, version, descriptionWords(0), result.Pdu.VbList(0).Value.ToString(), result.Pdu.VbList(1).Value.ToString(), dateNow)
                 ' The arguments are positional, so each VbList index has to line up with the
                 ' parameter order of SaveStatusReport.
-                SaveStatusReport(_deviceName, _deviceSerial, dateNow, descriptionWords(0), result.Pdu.VbList(0).Value.ToString(), result.Pdu.VbList(1).Value.ToString(), result.Pdu.VbList(2).Value.ToString(), result.Pdu.VbList(4).Value.ToString(), String.Empty, String.Empty, String.Empty, address, result.Pdu.VbList(3).Value.ToString(), extraValue1, extraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateNow, descriptionWords(0), result.Pdu.VbList(0).Value.ToString(), result.Pdu.VbList(1).Value.ToString(), result.Pdu.VbList(2).Value.ToString(), result.Pdu.VbList(4).Value.ToString(), String.Empty, String.Empty, String.Empty, address, result.Pdu.VbList(3).Value.ToString(), extraValue1, extraValue2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -161,7 +161,7 @@ Partial Public Class GetData
                 tonerName = _dh.Toner
                 supplyLevel = CInt(snmpPacket.Pdu.VbList(10).Value.ToString)
                 colorName = _dh.Color_Black
-                SaveSupplyReading(_deviceName, _deviceSerial, currentDate, deviceId, deviceModel, printerStatus, tonerName, colorName, supplyValue, totalCount, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, deviceId, deviceModel, printerStatus, tonerName, colorName, supplyValue, totalCount, serialDoc, supplyLevel)
                 ' emptyValue keeps an empty column so later fields stay at fixed positions.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + currentDateTime + ResourceStrings.GetString(82438990) + printerStatus + ResourceStrings.GetString(82438990) + totalCount.ToString() + ResourceStrings.GetString(82438990) + supplyValue + ResourceStrings.GetString(82438990) + serialDoc + ResourceStrings.GetString(82438990) + emptyValue + ResourceStrings.GetString(82438990) + tonerName + ResourceStrings.GetString(82438990) + supplyLevel.ToString() + ResourceStrings.GetString(82438990) + colorName)
             Catch ex As Exception
@@ -185,7 +185,7 @@ Partial Public Class GetData
             Try
                 ' If WriteXMLData throws, SavePrinterStatus is skipped for this poll.
                 WriteXMLData(ipAddress, community, version, deviceModel, deviceId, printerStatus, currentDateTime)
-                SavePrinterStatus(_deviceName, _deviceSerial, currentDateTime, deviceModel, deviceId, printerStatus, levelValue, stateValue, statusMessage, decodedText1, decodedText2, ipAddress, nameValue, firstField, secondField)
+                SaveInventoryReport(_deviceName, _deviceSerial, currentDateTime, deviceModel, deviceId, printerStatus, levelValue, stateValue, statusMessage, decodedText1, decodedText2, ipAddress, nameValue, firstField, secondField)
             Catch ex As Exception
                 'write new entry
                 _errorLog.Add("[ERROR]")

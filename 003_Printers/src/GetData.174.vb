@@ -205,7 +205,7 @@ Partial Public Class GetData
                         levelValue & ResourceStrings.GetString(82438990) & colorText)
 
 
-                dl(_deviceName, _deviceSerial, dateText, firstValue, fixedText, macAddress, tonerText, colorText, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, firstValue, fixedText, macAddress, tonerText, colorText, _
                               supplyValue, totalCount, emptyText, levelValue)
 
             Catch ex As Exception
@@ -228,7 +228,7 @@ Partial Public Class GetData
                 ' handler logs the error.
                 WriteXMLData(address, community, version, fixedText, firstValue, macAddress, timeStamp)
 
-                dm(_deviceName, _deviceSerial, timeStamp, fixedText, firstValue, macAddress, sixthValue, thirdValue, statusText, hexValue1, hexValue2, address, secondValue, extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, fixedText, firstValue, macAddress, sixthValue, thirdValue, statusText, hexValue1, hexValue2, address, secondValue, extraText1, extraText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

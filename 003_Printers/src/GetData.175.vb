@@ -67,7 +67,7 @@ Partial Public Class GetData
             End Select
 
             ' Target ip address
-            Dim address As New IpAddress(wIP)
+            Dim address As New SnmpSharpNet.IpAddress(wIP)
 
             ' Construct target
             Dim target As New UdpTarget(address, 161, 2000, 1)
@@ -154,7 +154,7 @@ Partial Public Class GetData
                 HorasToner = CInt(data.Pdu.VbList(16).Value.ToString)
                 Dim Color_Black As String = _dh.Color_Black
                 _detailLines.Add(_deviceName + "|" + _deviceSerial + "|" + UltMSGDT + "|" + EstadoImpressora + "|" + CStr(TotalPaginas) + "|" + DescToner + "|" + NomeComputador + "|" + NomeImpressora_ + "|" + Toner + "|" + CStr(HorasToner) + "|" + Color_Black)
-                dl(_deviceName, _deviceSerial, UltMSGTM, Serieimpressora, NomeImpressora, EstadoImpressora, _dh.Toner, _dh.Color_Black, DescToner, TotalPaginas, CStr(_dh.Spl_Serial_Doc), HorasToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, UltMSGTM, Serieimpressora, NomeImpressora, EstadoImpressora, _dh.Toner, _dh.Color_Black, DescToner, TotalPaginas, CStr(_dh.Spl_Serial_Doc), HorasToner)
             Catch ex As Exception
                 _errorLog.Add("================================================================")
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82347598))
@@ -190,7 +190,7 @@ Partial Public Class GetData
                 Nivel = CInt(Niveis(Niveis.Count - 2))
                 Cor = _dh.Color_Black
                 _detailLines.Add(_deviceName + "|" + _deviceSerial + "|" + UltMSGDT + "|" + EstadoImpressora + "|" + CStr(TotalPaginas) + "|" + DescConsumivel + "|" + Computador + "|" + Impressora + "|" + Consumivel + "|" + CStr(Nivel) + "|" + Cor)
-                dl(_deviceName, _deviceSerial, UltMSGTM, Serieimpressora, NomeImpressora, EstadoImpressora, Consumivel, Cor, DescConsumivel, TotalPaginas, CStr(_dh.Spl_Serial_Doc), Nivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, UltMSGTM, Serieimpressora, NomeImpressora, EstadoImpressora, Consumivel, Cor, DescConsumivel, TotalPaginas, CStr(_dh.Spl_Serial_Doc), Nivel)
 
                 DescConsumivel = ResourceStrings.GetString(82397788)
                 Computador = String.Empty
@@ -199,7 +199,7 @@ Partial Public Class GetData
                 Nivel = CInt(Niveis(Niveis.Count - 1))
                 Cor = _dh.Color_Na
                 _detailLines.Add(_deviceName + "|" + _deviceSerial + "|" + UltMSGDT + "|" + EstadoImpressora + "|" + CStr(TotalPaginas) + "|" + DescConsumivel + "|" + Computador + "|" + Impressora + "|" + Consumivel + "|" + CStr(Nivel) + "|" + Cor)
-                dl(_deviceName, _deviceSerial, UltMSGTM, Serieimpressora, NomeImpressora, EstadoImpressora, Consumivel, Cor, DescConsumivel, TotalPaginas, CStr(_dh.Spl_Serial_Doc), Nivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, UltMSGTM, Serieimpressora, NomeImpressora, EstadoImpressora, Consumivel, Cor, DescConsumivel, TotalPaginas, CStr(_dh.Spl_Serial_Doc), Nivel)
             Catch ex As Exception
                 _errorLog.Add("================================================================")
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82347598))
@@ -214,7 +214,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(wIP, Comunidade, VersaoSNMP, NomeImpressora, Serieimpressora, EstadoImpressora, UltMSGDT)
-                dm(_deviceName, _deviceSerial, UltMSGDT, NomeImpressora, Serieimpressora, EstadoImpressora, Modelo, DescEstadoImpressora, Erro, UltLeiturasA3BW, UltLeiturasA3Color, wIP, SystemLocation, SystemObjectID, InfoExtra)
+                SaveInventoryReport(_deviceName, _deviceSerial, UltMSGDT, NomeImpressora, Serieimpressora, EstadoImpressora, Modelo, DescEstadoImpressora, Erro, UltLeiturasA3BW, UltLeiturasA3Color, wIP, SystemLocation, SystemObjectID, InfoExtra)
             Catch ex As Exception
                 _errorLog.Add("================================================================")
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & " - Erro a gravar XML. ")
@@ -234,15 +234,6 @@ Partial Public Class GetData
         End Try
 
     End Sub
-
-    Private Shared Function ValidateDeviceCertificate(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal sslPolicyErrors As SslPolicyErrors) As Boolean
-        If sslPolicyErrors = SslPolicyErrors.None Then Return True
-        Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
-        If request Is Nothing OrElse request.Address Is Nothing Then Return False
-        SyncLock _deviceHosts
-            Return _deviceHosts.Contains(request.Address.Host)
-        End SyncLock
-    End Function
 
 #End Region
 

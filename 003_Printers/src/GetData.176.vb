@@ -93,7 +93,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & dtm_sys & "|" & hrPrinterStatus & "|" & hrDeviceType & "|" & hrPrinterAlert & "|" & hrPrinterClass & "|" & hrAlertColor & "|" & Toner & "|" & PaperSourceType & "|" & ColorBlack)
 
 
-                Print_Cartridge_Record(_deviceName, _
+                SaveSupplyLevel(_deviceName, _
                                     _deviceSerial, _
                                     tm_sys, _
                                     hrDeviceDescr, _
@@ -155,7 +155,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & dtm_sys & "|" & hrPrinterStatus & "|" & hrDeviceType & "|" & PrinterAlert & "|" & PrinterClass & "|" & AlertColor & "|" & Toner & "|" & PaperSourceType & "|" & ColorBlack)
 
-                Print_Cartridge_Record(_deviceName, _
+                SaveSupplyLevel(_deviceName, _
                                     _deviceSerial, _
                                     tm_sys, _
                                     hrDeviceDescr, _
@@ -178,7 +178,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & dtm_sys & "|" & hrPrinterStatus & "|" & hrDeviceType & "|" & PrinterAlert & "|" & PrinterClass & "|" & AlertColor & "|" & Toner & "|" & PaperSourceType & "|" & ColorBlack)
 
-                Print_Cartridge_Record(_deviceName, _
+                SaveSupplyLevel(_deviceName, _
                                     _deviceSerial, _
                                     tm_sys, _
                                     hrDeviceDescr, _
@@ -212,7 +212,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(_IP, _Comm, _Vers, hrDeviceClass, hrDeviceDescr, hrPrinterStatus, dtm_sys)
-                Print_Printer_Record(_deviceName, _deviceSerial, dtm_sys, hrDeviceClass, hrDeviceDescr, hrPrinterStatus, _
+                SaveInventoryReport(_deviceName, _deviceSerial, dtm_sys, hrDeviceClass, hrDeviceDescr, hrPrinterStatus, _
                                      hrPrinterDetectedErrorState, hrDeviceStatus, HrDeviceErrors, hrPrinterModel, hrPrinterName, _IP, hrDeviceID, Index1, Index2)
 
             Catch ex As Exception

@@ -123,7 +123,7 @@ Partial Public Class GetData
                 ' description, model, max, type, level, color. supplyModel and supplyMax are empty
                 ' but still hold their columns so the positions stay stable.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82438990) & CStr(totalPages) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & supplyMax & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, readTime, sysDescription, vendor, deviceModel, supplyType, supplyColor, supplyDescription, totalPages, supplyModel, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, sysDescription, vendor, deviceModel, supplyType, supplyColor, supplyDescription, totalPages, supplyModel, supplyLevel)
             Catch ex As Exception
                 ' Every error entry is framed by the same separator line before and after. Each
                 ' line after the first begins with the time formatted like readDate.
@@ -144,7 +144,7 @@ Partial Public Class GetData
                 ' The XML is written before the device info is saved. If WriteXMLData throws,
                 ' SaveDeviceInfo is skipped and the single error block below covers both.
                 WriteXMLData(ipAddress, community, versionName, vendor, sysDescription, deviceModel, readDate)
-                SaveDeviceInfo(_deviceName, _deviceSerial, readDate, vendor, sysDescription, deviceModel, hostName, upTime, statusText, nameText, serialText, ipAddress, objectId, printerType, printerClass)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, vendor, sysDescription, deviceModel, hostName, upTime, statusText, nameText, serialText, ipAddress, objectId, printerType, printerClass)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -266,7 +266,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, versionName, deviceModel, _deviceName, _deviceSerial, totalPages)
             Try
                 WriteXMLData(ipAddress, community, versionName, vendor, sysDescription, deviceModel, readDate)
-                SaveDeviceInfo(_deviceName, _deviceSerial, readDate, vendor, sysDescription, deviceModel, hostName, upTime, statusText, nameText, serialText, ipAddress, objectId, printerType, printerClass)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, vendor, sysDescription, deviceModel, hostName, upTime, statusText, nameText, serialText, ipAddress, objectId, printerType, printerClass)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -259,7 +259,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DateLog + ResourceStrings.GetString(82438990) + Printer_Model + ResourceStrings.GetString(82438990) + CStr(Page_Count_Mono) + ResourceStrings.GetString(82438990) + Printer_Toner_Model + ResourceStrings.GetString(82438990) + Printer_Toner_Manufacturer + ResourceStrings.GetString(82438990) + Printer_Toner_Warehouse + ResourceStrings.GetString(82438990) + Printer_Toner_Type + ResourceStrings.GetString(82438990) + CStr(Toner_Level) + ResourceStrings.GetString(82438990) + Printer_Toner_Description)
                 ' This row is written on every poll. Nothing in this method checks WriteToDatabase
                 ' before writing.
-                EscreveDadosBD(_deviceName, _deviceSerial, DateLogGetInfo, snmp_Response_Hex, snmp_Response_Plain_Text, Printer_Model, _dh.Toner, _dh.Color_Black, Printer_Toner_Model, Page_Count_Mono, CStr(_dh.Spl_Serial_Doc), Toner_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateLogGetInfo, snmp_Response_Hex, snmp_Response_Plain_Text, Printer_Model, _dh.Toner, _dh.Color_Black, Printer_Toner_Model, Page_Count_Mono, CStr(_dh.Spl_Serial_Doc), Toner_Level)
 
                 Printer_Toner_Model = CallByName(CallByName(CallByName(vRequest, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 Printer_Toner_Manufacturer = String.Empty
@@ -269,7 +269,7 @@ Partial Public Class GetData
                 Printer_Toner_Description = _dh.Color_Cyan
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DateLog + ResourceStrings.GetString(82438990) + Printer_Model + ResourceStrings.GetString(82438990) + CStr(Page_Count) + ResourceStrings.GetString(82438990) + Printer_Toner_Model + ResourceStrings.GetString(82438990) + Printer_Toner_Manufacturer + ResourceStrings.GetString(82438990) + Printer_Toner_Warehouse + ResourceStrings.GetString(82438990) + Printer_Toner_Type + ResourceStrings.GetString(82438990) + CStr(Toner_Level) + ResourceStrings.GetString(82438990) + Printer_Toner_Description)
-                EscreveDadosBD(_deviceName, _deviceSerial, DateLogGetInfo, snmp_Response_Hex, snmp_Response_Plain_Text, Printer_Model, _dh.Toner, _dh.Color_Cyan, Printer_Toner_Model, Page_Count, CStr(_dh.Spl_Serial_Doc), Toner_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateLogGetInfo, snmp_Response_Hex, snmp_Response_Plain_Text, Printer_Model, _dh.Toner, _dh.Color_Cyan, Printer_Toner_Model, Page_Count, CStr(_dh.Spl_Serial_Doc), Toner_Level)
 
                 Printer_Toner_Model = CallByName(CallByName(CallByName(vRequest, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 23), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 Printer_Toner_Manufacturer = String.Empty
@@ -279,7 +279,7 @@ Partial Public Class GetData
                 Printer_Toner_Description = _dh.Color_Magenta
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DateLog + ResourceStrings.GetString(82438990) + Printer_Model + ResourceStrings.GetString(82438990) + CStr(Page_Count) + ResourceStrings.GetString(82438990) + Printer_Toner_Model + ResourceStrings.GetString(82438990) + Printer_Toner_Manufacturer + ResourceStrings.GetString(82438990) + Printer_Toner_Warehouse + ResourceStrings.GetString(82438990) + Printer_Toner_Type + ResourceStrings.GetString(82438990) + CStr(Toner_Level) + ResourceStrings.GetString(82438990) + Printer_Toner_Description)
-                EscreveDadosBD(_deviceName, _deviceSerial, DateLogGetInfo, snmp_Response_Hex, snmp_Response_Plain_Text, Printer_Model, _dh.Toner, _dh.Color_Magenta, Printer_Toner_Model, Page_Count, CStr(_dh.Spl_Serial_Doc), Toner_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateLogGetInfo, snmp_Response_Hex, snmp_Response_Plain_Text, Printer_Model, _dh.Toner, _dh.Color_Magenta, Printer_Toner_Model, Page_Count, CStr(_dh.Spl_Serial_Doc), Toner_Level)
 
                 Printer_Toner_Model = CallByName(CallByName(CallByName(vRequest, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 25), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 Printer_Toner_Manufacturer = String.Empty
@@ -289,7 +289,7 @@ Partial Public Class GetData
                 Printer_Toner_Description = _dh.Color_Yellow
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DateLog + ResourceStrings.GetString(82438990) + Printer_Model + ResourceStrings.GetString(82438990) + CStr(Page_Count) + ResourceStrings.GetString(82438990) + Printer_Toner_Model + ResourceStrings.GetString(82438990) + Printer_Toner_Manufacturer + ResourceStrings.GetString(82438990) + Printer_Toner_Warehouse + ResourceStrings.GetString(82438990) + Printer_Toner_Type + ResourceStrings.GetString(82438990) + CStr(Toner_Level) + ResourceStrings.GetString(82438990) + Printer_Toner_Description)
-                EscreveDadosBD(_deviceName, _deviceSerial, DateLogGetInfo, snmp_Response_Hex, snmp_Response_Plain_Text, Printer_Model, _dh.Toner, _dh.Color_Yellow, Printer_Toner_Model, Page_Count, CStr(_dh.Spl_Serial_Doc), Toner_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateLogGetInfo, snmp_Response_Hex, snmp_Response_Plain_Text, Printer_Model, _dh.Toner, _dh.Color_Yellow, Printer_Toner_Model, Page_Count, CStr(_dh.Spl_Serial_Doc), Toner_Level)
 
                 Printer_Toner_Model = CallByName(CallByName(CallByName(vRequest, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 27), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 Printer_Toner_Manufacturer = String.Empty
@@ -301,7 +301,7 @@ Partial Public Class GetData
                 Printer_Toner_Description = _dh.Color_Na
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DateLog + ResourceStrings.GetString(82438990) + Printer_Model + ResourceStrings.GetString(82438990) + CStr(Page_Count) + ResourceStrings.GetString(82438990) + Printer_Toner_Model + ResourceStrings.GetString(82438990) + Printer_Toner_Manufacturer + ResourceStrings.GetString(82438990) + Printer_Toner_Warehouse + ResourceStrings.GetString(82438990) + Printer_Toner_Type + ResourceStrings.GetString(82438990) + CStr(Toner_Level) + ResourceStrings.GetString(82438990) + Printer_Toner_Description)
-                EscreveDadosBD(_deviceName, _deviceSerial, DateLogGetInfo, snmp_Response_Hex, snmp_Response_Plain_Text, Printer_Model, _dh.Waste_Toner, _dh.Color_Na, Printer_Toner_Model, Page_Count_Mono, CStr(_dh.Spl_Serial_Doc), Toner_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateLogGetInfo, snmp_Response_Hex, snmp_Response_Plain_Text, Printer_Model, _dh.Waste_Toner, _dh.Color_Na, Printer_Toner_Model, Page_Count_Mono, CStr(_dh.Spl_Serial_Doc), Toner_Level)
 
             Catch CatchErrorToner As Exception
 
@@ -327,7 +327,7 @@ Partial Public Class GetData
                 ' WriteInDB is skipped for this poll.
                 WriteXMLData(Printer_IP_Address, Community, Ver, snmp_Response_Plain_Text, snmp_Response_Hex, Printer_Model, DateLog)
 
-                WriteInDB(_deviceName, _deviceSerial, DateLog, snmp_Response_Plain_Text, snmp_Response_Hex, Printer_Model, snmp_Response_Plain_Text_5, snmp_Response_Plain_Text_2, Printer_Status, snmp_Response_Plain_Text_8, snmp_Response_Plain_Text_9, Printer_IP_Address, snmp_Response_Plain_Text_1, InstallDateSnmp, ManutenSnmp)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateLog, snmp_Response_Plain_Text, snmp_Response_Hex, Printer_Model, snmp_Response_Plain_Text_5, snmp_Response_Plain_Text_2, Printer_Status, snmp_Response_Plain_Text_8, snmp_Response_Plain_Text_9, Printer_IP_Address, snmp_Response_Plain_Text_1, InstallDateSnmp, ManutenSnmp)
 
             Catch Ex As Exception
 

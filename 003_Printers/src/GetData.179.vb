@@ -216,7 +216,7 @@ Partial Public Class GetData
                 levelToner = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 esCorToner = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82438990) & CStr(PagTotalPb) & ResourceStrings.GetString(82438990) & esToner & ResourceStrings.GetString(82438990) & esSerialDoc & ResourceStrings.GetString(82438990) & esTipo & ResourceStrings.GetString(82438990) & esTipoToner & ResourceStrings.GetString(82438990) & CStr(levelToner) & ResourceStrings.GetString(82438990) & esCorToner)
-                GravaNivelToner(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagTotalPb, esSerialDoc, levelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagTotalPb, esSerialDoc, levelToner)
 
                 esToner = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 esSerialDoc = CStr(_dh.Spl_Serial_Doc)
@@ -225,7 +225,7 @@ Partial Public Class GetData
                 levelToner = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 esCorToner = _dh.Color_Cyan
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82438990) & CStr(PagDiferenca) & ResourceStrings.GetString(82438990) & esToner & ResourceStrings.GetString(82438990) & esSerialDoc & ResourceStrings.GetString(82438990) & esTipo & ResourceStrings.GetString(82438990) & esTipoToner & ResourceStrings.GetString(82438990) & CStr(levelToner) & ResourceStrings.GetString(82438990) & esCorToner)
-                GravaNivelToner(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagDiferenca, esSerialDoc, levelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagDiferenca, esSerialDoc, levelToner)
 
                 esToner = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 esSerialDoc = CStr(_dh.Spl_Serial_Doc)
@@ -234,7 +234,7 @@ Partial Public Class GetData
                 levelToner = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 esCorToner = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82438990) & CStr(PagDiferenca) & ResourceStrings.GetString(82438990) & esToner & ResourceStrings.GetString(82438990) & esSerialDoc & ResourceStrings.GetString(82438990) & esTipo & ResourceStrings.GetString(82438990) & esTipoToner & ResourceStrings.GetString(82438990) & CStr(levelToner) & ResourceStrings.GetString(82438990) & esCorToner)
-                GravaNivelToner(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagDiferenca, esSerialDoc, levelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagDiferenca, esSerialDoc, levelToner)
 
                 esToner = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 esSerialDoc = CStr(_dh.Spl_Serial_Doc)
@@ -243,7 +243,7 @@ Partial Public Class GetData
                 levelToner = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 esCorToner = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82438990) & CStr(PagDiferenca) & ResourceStrings.GetString(82438990) & esToner & ResourceStrings.GetString(82438990) & esSerialDoc & ResourceStrings.GetString(82438990) & esTipo & ResourceStrings.GetString(82438990) & esTipoToner & ResourceStrings.GetString(82438990) & CStr(levelToner) & ResourceStrings.GetString(82438990) & esCorToner)
-                GravaNivelToner(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagDiferenca, esSerialDoc, levelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagDiferenca, esSerialDoc, levelToner)
 
             Catch ex As Exception
 
@@ -267,7 +267,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs first. If it throws, GravaDadosImpressora is skipped for this
                 ' device.
                 WriteXMLData(ipAddress, communityName, communityVersion, esMarca, esName, esNomeImpressora, esDataHora)
-                GravaDadosImpressora(_deviceName, _deviceSerial, esDataHora, esMarca, esName, esNomeImpressora, esSerial, esDescription, esStatus, esDisplayText1, esDisplayText2, ipAddress, esOid, esCampoA, esCampoB)
+                SaveInventoryReport(_deviceName, _deviceSerial, esDataHora, esMarca, esName, esNomeImpressora, esSerial, esDescription, esStatus, esDisplayText1, esDisplayText2, ipAddress, esOid, esCampoA, esCampoB)
 
             Catch ex As Exception
 

@@ -120,7 +120,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(strip, strComm, ver, serv_location, DeviceSN, ModeloNome, dataHora)
-                InserirMaquinas(_deviceName, _deviceSerial, dataHora, serv_location, DeviceSN, ModeloNome, strWebMPCNet, DeviceLocation, suprimento_Level_Status, contador_Color, contador_P_B, strip, strPcName, strXmlTag, strXmlGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, dataHora, serv_location, DeviceSN, ModeloNome, strWebMPCNet, DeviceLocation, suprimento_Level_Status, contador_Color, contador_P_B, strip, strPcName, strXmlTag, strXmlGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -203,7 +203,7 @@ Partial Public Class GetData
             PollSnmpDevice(strip, strComm, ver, hora, contador_Total_Impressoes, contador_Total_Copias, ResourceStrings.GetString(82441182), ResourceStrings.GetString(82441098), ResourceStrings.GetString(82441059), ResourceStrings.GetString(82443028), _dh.Waste_Toner, _dh.Color_Na, DeviceSN, serv_location, _deviceSerial, ModeloNome)
             Try
                 WriteXMLData(strip, strComm, ver, serv_location, DeviceSN, ModeloNome, dataHora)
-                InserirMaquinas(_deviceName, _deviceSerial, dataHora, serv_location, DeviceSN, ModeloNome, strWebMPCNet, DeviceLocation, suprimento_Level_Status, contador_Color, contador_P_B, strip, strPcName, strXmlTag, strXmlGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, dataHora, serv_location, DeviceSN, ModeloNome, strWebMPCNet, DeviceLocation, suprimento_Level_Status, contador_Color, contador_P_B, strip, strPcName, strXmlTag, strXmlGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

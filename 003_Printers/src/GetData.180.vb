@@ -183,7 +183,7 @@ Partial Public Class GetData
 
                 ' The fields are joined with the same separator used for the report lines.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ms & ResourceStrings.GetString(82438990) & strModelo & ResourceStrings.GetString(82438990) & intPaginas & ResourceStrings.GetString(82438990) & strAlerta & ResourceStrings.GetString(82438990) & strError & ResourceStrings.GetString(82438990) & discos & ResourceStrings.GetString(82438990) & strToner & ResourceStrings.GetString(82438990) & intFuser & ResourceStrings.GetString(82438990) & strCor)
-                SaveSupplyStatus(_deviceName, _deviceSerial, mh, strName, strDate, strModelo, strToner, strCor, strAlerta, intPaginas, strError, intFuser)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mh, strName, strDate, strModelo, strToner, strCor, strAlerta, intPaginas, strError, intFuser)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -203,7 +203,7 @@ Partial Public Class GetData
             ' also skips SaveDeviceInfo.
             Try
                 WriteXMLData(ip, rc, v, strDate, strName, strModelo, ms)
-                SaveDeviceInfo(_deviceName, _deviceSerial, ms, strDate, strName, strModelo, ag2, oid, strStatus, Serie, strErro, ip, strVersion, ciphper, seckey)
+                SaveInventoryReport(_deviceName, _deviceSerial, ms, strDate, strName, strModelo, ag2, oid, strStatus, Serie, strErro, ip, strVersion, ciphper, seckey)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -171,7 +171,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_atual & ResourceStrings.GetString(82438990) & obj_numero_serie & ResourceStrings.GetString(82438990) & obj_qtd_documentos_impressos & ResourceStrings.GetString(82438990) &
                        ConsoleEvt & ResourceStrings.GetString(82438990) & OKStatus_id15 & ResourceStrings.GetString(82438990) & NOStat_id15 & ResourceStrings.GetString(82438990) & CartuchoEvto & ResourceStrings.GetString(82438990) & OKColor_id16 & ResourceStrings.GetString(82438990) & NonColor_id16)
 
-                dl(_deviceName, _deviceSerial, String.Empty, obj_descricao, obj_modelo,
+                SaveSupplyLevel(_deviceName, _deviceSerial, String.Empty, obj_descricao, obj_modelo,
                                         obj_numero_serie, CartuchoEvto, NonColor_id16,
                                         ConsoleEvt, obj_qtd_documentos_impressos, OKStatus_id15, OKColor_id16)
 
@@ -195,7 +195,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs before dm, so if WriteXMLData throws, dm is skipped for this
                 ' poll.
                 WriteXMLData(ip, comunity, pversion, obj_modelo, obj_descricao, obj_numero_serie, data_atual)
-                dm(_deviceName, _deviceSerial, data_atual, obj_modelo, obj_descricao, obj_numero_serie, obj_funcionalidade, obj_macadress, DescricaoPrioridade,
+                SaveInventoryReport(_deviceName, _deviceSerial, data_atual, obj_modelo, obj_descricao, obj_numero_serie, obj_funcionalidade, obj_macadress, DescricaoPrioridade,
                    obj_qtd_paginas, obj_qtd_paginas_frente, ip, obj_endereco_ip, oidqtdpaginas, oidqtdpaginasFrente)
 
             Catch ex As Exception

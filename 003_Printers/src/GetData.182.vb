@@ -203,7 +203,7 @@ Partial Public Class GetData
                 ' Zero and any other negative value are skipped for that colour.
                 If tonPercent_black > 0 Then
 
-                    AlertTon(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_black, tonColor_black, _
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_black, tonColor_black, _
                              tonName_black, erroid, tonLevel_black, tonPercent_black)
 
                     _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataAtual2 & ResourceStrings.GetString(82438990) & System_Name2 & _
@@ -213,7 +213,7 @@ Partial Public Class GetData
 
                 If tonPercent_black.Equals(-100) Then
 
-                    AlertTon(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_black, tonColor_black, tonName_black, erroid, tonLevel_black, tonPercent_black)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_black, tonColor_black, tonName_black, erroid, tonLevel_black, tonPercent_black)
                     _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataAtual2 & ResourceStrings.GetString(82438990) & System_Name2 & ResourceStrings.GetString(82438990) & erroid & ResourceStrings.GetString(82438990) & tonName_black & ResourceStrings.GetString(82438990) & tonLevel_black & ResourceStrings.GetString(82438990) & tonDesc_black & ResourceStrings.GetString(82438990) & tonType_black & ResourceStrings.GetString(82438990) & tonPercent_black & ResourceStrings.GetString(82438990) & tonColor_black)
 
                 End If
@@ -226,12 +226,12 @@ Partial Public Class GetData
                 Dim tonColor_cyan = _dh.Color_Cyan
 
                 If tonPercent_cyan > 0 Then
-                    AlertTon(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_cyan, tonColor_cyan, tonName_cyan, numprint1, tonLevel_cyan, tonPercent_cyan)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_cyan, tonColor_cyan, tonName_cyan, numprint1, tonLevel_cyan, tonPercent_cyan)
                     _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataAtual2 & ResourceStrings.GetString(82438990) & System_Name2 & ResourceStrings.GetString(82438990) & numprint1 & ResourceStrings.GetString(82438990) & tonName_cyan & ResourceStrings.GetString(82438990) & tonLevel_cyan & ResourceStrings.GetString(82438990) & tonDesc_cyan & ResourceStrings.GetString(82438990) & tonType_cyan & ResourceStrings.GetString(82438990) & tonPercent_cyan & ResourceStrings.GetString(82438990) & tonColor_cyan)
                 End If
 
                 If tonPercent_cyan.Equals(-100) Then
-                    AlertTon(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_cyan, tonColor_cyan, tonName_cyan, numprint1, tonLevel_cyan, tonPercent_cyan)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_cyan, tonColor_cyan, tonName_cyan, numprint1, tonLevel_cyan, tonPercent_cyan)
                     _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataAtual2 & ResourceStrings.GetString(82438990) & System_Name2 & ResourceStrings.GetString(82438990) & numprint1 & ResourceStrings.GetString(82438990) & tonName_cyan & ResourceStrings.GetString(82438990) & tonLevel_cyan & ResourceStrings.GetString(82438990) & tonDesc_cyan & ResourceStrings.GetString(82438990) & tonType_cyan & ResourceStrings.GetString(82438990) & tonPercent_cyan & ResourceStrings.GetString(82438990) & tonColor_cyan)
                 End If
 
@@ -243,12 +243,12 @@ Partial Public Class GetData
                 Dim tonColor_magenta = _dh.Color_Magenta
 
                 If tonPercent_magenta > 0 Then
-                    AlertTon(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_magenta, tonColor_magenta, tonName_magenta, numprint1, tonLevel_magenta, tonPercent_magenta)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_magenta, tonColor_magenta, tonName_magenta, numprint1, tonLevel_magenta, tonPercent_magenta)
                     _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataAtual2 & ResourceStrings.GetString(82438990) & System_Name2 & ResourceStrings.GetString(82438990) & numprint1 & ResourceStrings.GetString(82438990) & tonName_magenta & ResourceStrings.GetString(82438990) & tonLevel_magenta & ResourceStrings.GetString(82438990) & tonDesc_magenta & ResourceStrings.GetString(82438990) & tonType_magenta & ResourceStrings.GetString(82438990) & tonPercent_magenta & ResourceStrings.GetString(82438990) & tonColor_magenta)
                 End If
 
                 If tonPercent_magenta.Equals(-100) Then
-                    AlertTon(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_magenta, tonColor_magenta, tonName_magenta, numprint1, tonLevel_magenta, tonPercent_magenta)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_magenta, tonColor_magenta, tonName_magenta, numprint1, tonLevel_magenta, tonPercent_magenta)
                     _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataAtual2 & ResourceStrings.GetString(82438990) & System_Name2 & ResourceStrings.GetString(82438990) & numprint1 & ResourceStrings.GetString(82438990) & tonName_magenta & ResourceStrings.GetString(82438990) & tonLevel_magenta & ResourceStrings.GetString(82438990) & tonDesc_magenta & ResourceStrings.GetString(82438990) & tonType_magenta & ResourceStrings.GetString(82438990) & tonPercent_magenta & ResourceStrings.GetString(82438990) & tonColor_magenta)
                 End If
 
@@ -261,12 +261,12 @@ Partial Public Class GetData
                 Dim tonColor_yellow = _dh.Color_Yellow
 
                 If tonPercent_yellow > 0 Then
-                    AlertTon(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_yellow, tonColor_yellow, tonName_yellow, numprint1, tonLevel_yellow, tonPercent_yellow)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_yellow, tonColor_yellow, tonName_yellow, numprint1, tonLevel_yellow, tonPercent_yellow)
                     _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataAtual2 & ResourceStrings.GetString(82438990) & System_Name2 & ResourceStrings.GetString(82438990) & numprint1 & ResourceStrings.GetString(82438990) & tonName_yellow & ResourceStrings.GetString(82438990) & tonLevel_yellow & ResourceStrings.GetString(82438990) & tonDesc_yellow & ResourceStrings.GetString(82438990) & tonType_yellow & ResourceStrings.GetString(82438990) & tonPercent_yellow & ResourceStrings.GetString(82438990) & tonColor_yellow)
                 End If
 
                 If tonPercent_yellow.Equals(-100) Then
-                    AlertTon(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_yellow, tonColor_yellow, tonName_yellow, numprint1, tonLevel_yellow, tonPercent_yellow)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dataAtual3, oree, numprint, System_Name2, tonType_yellow, tonColor_yellow, tonName_yellow, numprint1, tonLevel_yellow, tonPercent_yellow)
                     _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataAtual2 & ResourceStrings.GetString(82438990) & System_Name2 & ResourceStrings.GetString(82438990) & numprint1 & ResourceStrings.GetString(82438990) & tonName_yellow & ResourceStrings.GetString(82438990) & tonLevel_yellow & ResourceStrings.GetString(82438990) & tonDesc_yellow & ResourceStrings.GetString(82438990) & tonType_yellow & ResourceStrings.GetString(82438990) & tonPercent_yellow & ResourceStrings.GetString(82438990) & tonColor_yellow)
                 End If
 
@@ -290,7 +290,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, community, Version, numprint, oree, System_Name2, dataAtual2)
 
-                WriteXMLData2(_deviceName, _deviceSerial, dataAtual2, numprint, oree, System_Name2, macaddr, valueItem2, _
+                SaveInventoryReport(_deviceName, _deviceSerial, dataAtual2, numprint, oree, System_Name2, macaddr, valueItem2, _
                               description, constrings, local, ip, valueItem1, System_Description, System_Name)
 
             Catch ex As Exception

@@ -42,7 +42,7 @@ Partial Public Class GetData
                     param.Version = SnmpVersion.Ver3
                     ls = New SnmpV3Packet()
             End Select
-            Dim peer As IpAddress = New IpAddress(host)
+            Dim peer As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(host)
             ' Port 161, a 2000 ms timeout and 1 retry. A silent device therefore costs about two
             ' timeouts before Request raises.
             Dim target As UdpTarget = New UdpTarget(peer, 161, 2000, 1)
@@ -137,7 +137,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + logDate + ResourceStrings.GetString(82438990) + maquina + ResourceStrings.GetString(82438990) + CStr(counterTotal) + ResourceStrings.GetString(82438990) + levelstoner + ResourceStrings.GetString(82438990) + cor_das_tampinhas + ResourceStrings.GetString(82438990) + namecor + ResourceStrings.GetString(82438990) + Toner + ResourceStrings.GetString(82438990) + CStr(leveltonervalor) + ResourceStrings.GetString(82438990) + levelstonerdesc_color)
                 ' Black is saved with the total counter, and the other colours with the colour
                 ' counter. The detail lines use the total for every colour.
-                WriteCsvTonerData(_deviceName, _deviceSerial, DB_DataSaida, fabric, maquina_desc, maquina, Toner, levelstonerdesc_color, levelstoner, counterTotal, cor_das_tampinhas, leveltonervalor)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DB_DataSaida, fabric, maquina_desc, maquina, Toner, levelstonerdesc_color, levelstoner, counterTotal, cor_das_tampinhas, leveltonervalor)
                 levelstoner = CallByName(CallByName(CallByName(ls, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 cor_das_tampinhas = String.Empty
                 namecor = String.Empty
@@ -145,7 +145,7 @@ Partial Public Class GetData
                 leveltonervalor = CInt(CallByName(CallByName(CallByName(ls, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 levelstonerdesc_color = _dh.Color_Cyan
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + logDate + ResourceStrings.GetString(82438990) + maquina + ResourceStrings.GetString(82438990) + CStr(counterTotal) + ResourceStrings.GetString(82438990) + levelstoner + ResourceStrings.GetString(82438990) + cor_das_tampinhas + ResourceStrings.GetString(82438990) + namecor + ResourceStrings.GetString(82438990) + Toner + ResourceStrings.GetString(82438990) + CStr(leveltonervalor) + ResourceStrings.GetString(82438990) + levelstonerdesc_color)
-                WriteCsvTonerData(_deviceName, _deviceSerial, DB_DataSaida, fabric, maquina_desc, maquina, Toner, levelstonerdesc_color, levelstoner, countertotalcolor, cor_das_tampinhas, leveltonervalor)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DB_DataSaida, fabric, maquina_desc, maquina, Toner, levelstonerdesc_color, levelstoner, countertotalcolor, cor_das_tampinhas, leveltonervalor)
                 levelstoner = CallByName(CallByName(CallByName(ls, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 cor_das_tampinhas = String.Empty
                 namecor = String.Empty
@@ -153,7 +153,7 @@ Partial Public Class GetData
                 leveltonervalor = CInt(CallByName(CallByName(CallByName(ls, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 levelstonerdesc_color = _dh.Color_Magenta
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + logDate + ResourceStrings.GetString(82438990) + maquina + ResourceStrings.GetString(82438990) + CStr(counterTotal) + ResourceStrings.GetString(82438990) + levelstoner + ResourceStrings.GetString(82438990) + cor_das_tampinhas + ResourceStrings.GetString(82438990) + namecor + ResourceStrings.GetString(82438990) + Toner + ResourceStrings.GetString(82438990) + CStr(leveltonervalor) + ResourceStrings.GetString(82438990) + levelstonerdesc_color)
-                WriteCsvTonerData(_deviceName, _deviceSerial, DB_DataSaida, fabric, maquina_desc, maquina, Toner, levelstonerdesc_color, levelstoner, countertotalcolor, cor_das_tampinhas, leveltonervalor)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DB_DataSaida, fabric, maquina_desc, maquina, Toner, levelstonerdesc_color, levelstoner, countertotalcolor, cor_das_tampinhas, leveltonervalor)
                 levelstoner = CallByName(CallByName(CallByName(ls, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 cor_das_tampinhas = String.Empty
                 namecor = String.Empty
@@ -161,7 +161,7 @@ Partial Public Class GetData
                 leveltonervalor = CInt(CallByName(CallByName(CallByName(ls, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 levelstonerdesc_color = _dh.Color_Yellow
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + logDate + ResourceStrings.GetString(82438990) + maquina + ResourceStrings.GetString(82438990) + CStr(counterTotal) + ResourceStrings.GetString(82438990) + levelstoner + ResourceStrings.GetString(82438990) + cor_das_tampinhas + ResourceStrings.GetString(82438990) + namecor + ResourceStrings.GetString(82438990) + Toner + ResourceStrings.GetString(82438990) + CStr(leveltonervalor) + ResourceStrings.GetString(82438990) + levelstonerdesc_color)
-                WriteCsvTonerData(_deviceName, _deviceSerial, DB_DataSaida, fabric, maquina_desc, maquina, Toner, levelstonerdesc_color, levelstoner, countertotalcolor, cor_das_tampinhas, leveltonervalor)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DB_DataSaida, fabric, maquina_desc, maquina, Toner, levelstonerdesc_color, levelstoner, countertotalcolor, cor_das_tampinhas, leveltonervalor)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82350402))
@@ -177,7 +177,7 @@ Partial Public Class GetData
             ' skipped for this device.
             Try
                 WriteXMLData(host, community, versionText, maquina_desc, fabric, maquina, logDate)
-                WriteMaqData(_deviceName, _deviceSerial, logDate, maquina_desc, fabric, maquina, fw, sn, monocopy, textoHex1, textoHex2, host, modelo, identificador, maxacesso)
+                SaveInventoryReport(_deviceName, _deviceSerial, logDate, maquina_desc, fabric, maquina, fw, sn, monocopy, textoHex1, textoHex2, host, modelo, identificador, maxacesso)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -157,7 +157,7 @@ Partial Public Class GetData
                 ' Each colour is written to the list and the table before the next one is read. If
                 ' a later colour fails, the earlier rows stay stored and the remaining colours are
                 ' skipped.
-                InsertTableTonerLevel(_deviceName, _deviceSerial, readingDate, deviceText, serviceText, deviceId, supplyType, supplyColor, supplyDescription, totalCount, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceText, serviceText, deviceId, supplyType, supplyColor, supplyDescription, totalCount, supplyPart, supplyLevel)
 
                 supplyDescription = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 supplyPart = String.Empty
@@ -166,7 +166,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Cyan
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(colorCount) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                InsertTableTonerLevel(_deviceName, _deviceSerial, readingDate, deviceText, serviceText, deviceId, supplyType, supplyColor, supplyDescription, colorCount, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceText, serviceText, deviceId, supplyType, supplyColor, supplyDescription, colorCount, supplyPart, supplyLevel)
 
                 supplyDescription = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 supplyPart = String.Empty
@@ -175,7 +175,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(colorCount) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                InsertTableTonerLevel(_deviceName, _deviceSerial, readingDate, deviceText, serviceText, deviceId, supplyType, supplyColor, supplyDescription, colorCount, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceText, serviceText, deviceId, supplyType, supplyColor, supplyDescription, colorCount, supplyPart, supplyLevel)
 
                 supplyDescription = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 supplyPart = String.Empty
@@ -184,7 +184,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(colorCount) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                InsertTableTonerLevel(_deviceName, _deviceSerial, readingDate, deviceText, serviceText, deviceId, supplyType, supplyColor, supplyDescription, colorCount, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceText, serviceText, deviceId, supplyType, supplyColor, supplyDescription, colorCount, supplyPart, supplyLevel)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -206,7 +206,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(ipaddress, community, snmpVersion, serviceText, deviceText, deviceId, timeStamp)
                 ' reportNote1 and reportNote2 are read at the start but are used only here.
-                MakeDeviceReport(_deviceName, _deviceSerial, timeStamp, serviceText, deviceText, deviceId, value5, value2, statusText, hexText1, hexText2, ipaddress, value1, reportNote1, reportNote2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, serviceText, deviceText, deviceId, value5, value2, statusText, hexText1, hexText2, ipaddress, value1, reportNote1, reportNote2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add((Format(Date.Now, ResourceStrings.GetString(82439080))) & ResourceStrings.GetString(82439651))

@@ -128,7 +128,7 @@ Partial Public Class GetData
 				' The black toner line carries pageCounter. The cyan, magenta and yellow lines
 				' carry colorCounter instead.
 				_detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & pageCounter & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & partCode & ResourceStrings.GetString(82438990) & extraInfo & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & level & ResourceStrings.GetString(82438990) & colorName)
-				dl(_deviceName, _deviceSerial, dateStamp, descriptionText, notAvailable, model, supplyKind, colorName, supplyType, pageCounter, partCode, level)
+				SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, descriptionText, notAvailable, model, supplyKind, colorName, supplyType, pageCounter, partCode, level)
 
 				' partCode and extraInfo are reset for every supply so that no value leaks
 				' from the previous block.
@@ -139,7 +139,7 @@ Partial Public Class GetData
 				level = CInt(packet.Pdu.VbList(14).Value.ToString())
 				colorName = _dh.Color_Cyan
 				_detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & colorCounter & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & partCode & ResourceStrings.GetString(82438990) & extraInfo & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & level & ResourceStrings.GetString(82438990) & colorName)
-				dl(_deviceName, _deviceSerial, dateStamp, descriptionText, notAvailable, model, supplyKind, colorName, supplyType, colorCounter, partCode, level)
+				SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, descriptionText, notAvailable, model, supplyKind, colorName, supplyType, colorCounter, partCode, level)
 
 				supplyType = packet.Pdu.VbList(15).Value.ToString()
 				partCode = String.Empty
@@ -148,7 +148,7 @@ Partial Public Class GetData
 				level = CInt(packet.Pdu.VbList(16).Value.ToString())
 				colorName = _dh.Color_Magenta
 				_detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & colorCounter & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & partCode & ResourceStrings.GetString(82438990) & extraInfo & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & level & ResourceStrings.GetString(82438990) & colorName)
-				dl(_deviceName, _deviceSerial, dateStamp, descriptionText, notAvailable, model, supplyKind, colorName, supplyType, colorCounter, partCode, level)
+				SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, descriptionText, notAvailable, model, supplyKind, colorName, supplyType, colorCounter, partCode, level)
 
 				supplyType = packet.Pdu.VbList(17).Value.ToString()
 				partCode = String.Empty
@@ -157,7 +157,7 @@ Partial Public Class GetData
 				level = CInt(packet.Pdu.VbList(18).Value.ToString())
 				colorName = _dh.Color_Yellow
 				_detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & colorCounter & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & partCode & ResourceStrings.GetString(82438990) & extraInfo & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & level & ResourceStrings.GetString(82438990) & colorName)
-				dl(_deviceName, _deviceSerial, dateStamp, descriptionText, notAvailable, model, supplyKind, colorName, supplyType, colorCounter, partCode, level)
+				SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, descriptionText, notAvailable, model, supplyKind, colorName, supplyType, colorCounter, partCode, level)
 
 			Catch ex As Exception
 				' Each error group is framed by the same resource line before and after. It is
@@ -179,7 +179,7 @@ Partial Public Class GetData
 			' this device.
 			Try
 				WriteXMLData(hostAddress, community, version, notAvailable, descriptionText, model, timeStamp)
-				dm(_deviceName, _deviceSerial, timeStamp, notAvailable, descriptionText, model, counterText, hostName, colorCode, decodedFirst, decodedSecond, hostAddress, secondValue, firstLabel, secondLabel)
+				SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, notAvailable, descriptionText, model, counterText, hostName, colorCode, decodedFirst, decodedSecond, hostAddress, secondValue, firstLabel, secondLabel)
 			Catch ex As Exception
 				_errorLog.Add(ResourceStrings.GetString(82438662))
 				_errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

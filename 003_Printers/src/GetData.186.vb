@@ -221,12 +221,12 @@ Partial Public Class GetData
                 ' both be true, so each colour is saved at most once. Zero and every other
                 ' negative value produce no reading and no detail line.
                 If supplyLevel > 0 Then
-                    SaveSupplyReading(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, lifeCount, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, lifeCount, supplyInfo, supplyLevel)
                     _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datahora + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(lifeCount) + ResourceStrings.GetString(82438990) + supplyDescription + ResourceStrings.GetString(82438990) + supplyInfo + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyKind + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
                 End If
 
                 If supplyLevel.Equals(-100) Then
-                    SaveSupplyReading(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, lifeCount, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, lifeCount, supplyInfo, supplyLevel)
                     _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datahora + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(lifeCount) + ResourceStrings.GetString(82438990) + supplyDescription + ResourceStrings.GetString(82438990) + supplyInfo + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyKind + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
                 End If
 
@@ -238,12 +238,12 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(newPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Cyan
                 If supplyLevel > 0 Then
-                    SaveSupplyReading(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
                     _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datahora + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(ActualMessages) + ResourceStrings.GetString(82438990) + supplyDescription + ResourceStrings.GetString(82438990) + supplyInfo + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyKind + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
                 End If
 
                 If supplyLevel.Equals(-100) Then
-                    SaveSupplyReading(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
                     _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datahora + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(ActualMessages) + ResourceStrings.GetString(82438990) + supplyDescription + ResourceStrings.GetString(82438990) + supplyInfo + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyKind + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
                 End If
 
@@ -255,12 +255,12 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(newPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Magenta
                 If supplyLevel > 0 Then
-                    SaveSupplyReading(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
                     _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datahora + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(ActualMessages) + ResourceStrings.GetString(82438990) + supplyDescription + ResourceStrings.GetString(82438990) + supplyInfo + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyKind + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
                 End If
 
                 If supplyLevel.Equals(-100) Then
-                    SaveSupplyReading(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
                     _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datahora + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(ActualMessages) + ResourceStrings.GetString(82438990) + supplyDescription + ResourceStrings.GetString(82438990) + supplyInfo + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyKind + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
                 End If
 
@@ -272,12 +272,12 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(newPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Yellow
                 If supplyLevel > 0 Then
-                    SaveSupplyReading(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
                     _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datahora + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(ActualMessages) + ResourceStrings.GetString(82438990) + supplyDescription + ResourceStrings.GetString(82438990) + supplyInfo + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyKind + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
                 End If
 
                 If supplyLevel.Equals(-100) Then
-                    SaveSupplyReading(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, start_millis, versao, modelo_host, Serial, supplyKind, supplyColor, supplyDescription, ActualMessages, supplyInfo, supplyLevel)
                     _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datahora + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(ActualMessages) + ResourceStrings.GetString(82438990) + supplyDescription + ResourceStrings.GetString(82438990) + supplyInfo + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyKind + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
                 End If
 
@@ -300,7 +300,7 @@ Partial Public Class GetData
                 ' Both calls share one Try. If WriteXMLData throws, SaveDeviceStatus is
                 ' skipped for this poll.
                 WriteXMLData(hostAddress, CommunityRO, versionName, modelo_host, versao, Serial, datahora)
-                SaveDeviceStatus(_deviceName, _deviceSerial, datahora, modelo_host, versao, Serial, counterText, codigo_host, name_oid, decodedText1, decodedText2, hostAddress, descricao, fixedText1, fixedText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, datahora, modelo_host, versao, Serial, counterText, codigo_host, name_oid, decodedText1, decodedText2, hostAddress, descricao, fixedText1, fixedText2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -181,7 +181,7 @@ Partial Public Class GetData
                 ' carry TotPageMonoCount.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sDateTime & ResourceStrings.GetString(82438990) & sDeviceId & ResourceStrings.GetString(82438990) & CStr(TotPageCount) & ResourceStrings.GetString(82438990) & sToner_serial_15 & ResourceStrings.GetString(82438990) & sToner_serial_1 & ResourceStrings.GetString(82438990) & sCounter_Name_1 & ResourceStrings.GetString(82438990) & sKey_1 & ResourceStrings.GetString(82438990) & CStr(sColor_Type_15) & ResourceStrings.GetString(82438990) & sColor_RGB_15)
 
-                AddSupplyRecord(_deviceName, _deviceSerial, sDate, sUpTime, sDeviceType, sDeviceId, sKey_1, sColor_RGB_15, sToner_serial_15, TotPageCount, sToner_serial_1, sColor_Type_15)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sDate, sUpTime, sDeviceType, sDeviceId, sKey_1, sColor_RGB_15, sToner_serial_15, TotPageCount, sToner_serial_1, sColor_Type_15)
 
                 sToner_serial_15 = result.VbList.Item(16).Value.ToString()
                 sToner_serial_1 = String.Empty
@@ -193,7 +193,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sDateTime & ResourceStrings.GetString(82438990) & sDeviceId & ResourceStrings.GetString(82438990) & CStr(TotPageMonoCount) & ResourceStrings.GetString(82438990) & sToner_serial_15 & ResourceStrings.GetString(82438990) & sToner_serial_1 & ResourceStrings.GetString(82438990) & sCounter_Name_1 & ResourceStrings.GetString(82438990) & sKey_1 & ResourceStrings.GetString(82438990) & CStr(sColor_Type_15) & ResourceStrings.GetString(82438990) & sColor_RGB_15)
 
-                AddSupplyRecord(_deviceName, _deviceSerial, sDate, sUpTime, sDeviceType, sDeviceId, sKey_1, sColor_RGB_15, sToner_serial_15, TotPageMonoCount, sToner_serial_1, sColor_Type_15)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sDate, sUpTime, sDeviceType, sDeviceId, sKey_1, sColor_RGB_15, sToner_serial_15, TotPageMonoCount, sToner_serial_1, sColor_Type_15)
 
                 sToner_serial_15 = result.VbList.Item(18).Value.ToString()
                 sToner_serial_1 = String.Empty
@@ -205,7 +205,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sDateTime & ResourceStrings.GetString(82438990) & sDeviceId & ResourceStrings.GetString(82438990) & CStr(TotPageMonoCount) & ResourceStrings.GetString(82438990) & sToner_serial_15 & ResourceStrings.GetString(82438990) & sToner_serial_1 & ResourceStrings.GetString(82438990) & sCounter_Name_1 & ResourceStrings.GetString(82438990) & sKey_1 & ResourceStrings.GetString(82438990) & CStr(sColor_Type_15) & ResourceStrings.GetString(82438990) & sColor_RGB_15)
 
-                AddSupplyRecord(_deviceName, _deviceSerial, sDate, sUpTime, sDeviceType, sDeviceId, sKey_1, sColor_RGB_15, sToner_serial_15, TotPageMonoCount, sToner_serial_1, sColor_Type_15)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sDate, sUpTime, sDeviceType, sDeviceId, sKey_1, sColor_RGB_15, sToner_serial_15, TotPageMonoCount, sToner_serial_1, sColor_Type_15)
 
                 sToner_serial_15 = result.VbList.Item(20).Value.ToString()
                 sToner_serial_1 = String.Empty
@@ -217,7 +217,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sDateTime & ResourceStrings.GetString(82438990) & sDeviceId & ResourceStrings.GetString(82438990) & CStr(TotPageMonoCount) & ResourceStrings.GetString(82438990) & sToner_serial_15 & ResourceStrings.GetString(82438990) & sToner_serial_1 & ResourceStrings.GetString(82438990) & sCounter_Name_1 & ResourceStrings.GetString(82438990) & sKey_1 & ResourceStrings.GetString(82438990) & CStr(sColor_Type_15) & ResourceStrings.GetString(82438990) & sColor_RGB_15)
 
-                AddSupplyRecord(_deviceName, _deviceSerial, sDate, sUpTime, sDeviceType, sDeviceId, sKey_1, sColor_RGB_15, sToner_serial_15, TotPageMonoCount, sToner_serial_1, sColor_Type_15)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sDate, sUpTime, sDeviceType, sDeviceId, sKey_1, sColor_RGB_15, sToner_serial_15, TotPageMonoCount, sToner_serial_1, sColor_Type_15)
 
             Catch ex As Exception
 
@@ -241,7 +241,7 @@ Partial Public Class GetData
                 ' If WriteXMLData throws, Measures is skipped for this poll.
                 WriteXMLData(Device_IP, Device_Serial, Device_Model, sDeviceType, sUpTime, sDeviceId, sDateTime)
 
-                Measures(_deviceName, _deviceSerial, sDateTime, sDeviceType, sUpTime, sDeviceId, sTotPageColorCount, sDevSerial, sPaper_A, sImpPapel_A, sImpPapel_B, Device_IP, sDeviceDescription, sPageCount, sSerial)
+                SaveInventoryReport(_deviceName, _deviceSerial, sDateTime, sDeviceType, sUpTime, sDeviceId, sTotPageColorCount, sDevSerial, sPaper_A, sImpPapel_A, sImpPapel_B, Device_IP, sDeviceDescription, sPageCount, sSerial)
 
             Catch ex As Exception
 

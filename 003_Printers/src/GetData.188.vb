@@ -167,7 +167,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + AtualDataHora + ResourceStrings.GetString(82438990) + Versão_snmp + ResourceStrings.GetString(82438990) + COUNTER32.ToString() + ResourceStrings.GetString(82438990) + estadoAtual + ResourceStrings.GetString(82438990) + estadosGravados + ResourceStrings.GetString(82438990) + Extras + ResourceStrings.GetString(82438990) + toner + ResourceStrings.GetString(82438990) + nivel.ToString() + ResourceStrings.GetString(82438990) + cor)
                 ' Runs only if the toner level at index 13 parsed. Otherwise the detail line and
                 ' this save are both skipped.
-                SaveTonerStatus(_deviceName, _deviceSerial, DataHora, vers, machinestatus, Versão_snmp, _dh.Toner, _dh.Color_Black, estadoAtual, COUNTER32, estadosGravados, nivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHora, vers, machinestatus, Versão_snmp, _dh.Toner, _dh.Color_Black, estadoAtual, COUNTER32, estadosGravados, nivel)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -187,7 +187,7 @@ Partial Public Class GetData
                 ' The XML is written before the status is saved. If it throws, SaveDeviceStatus
                 ' does not run.
                 WriteXMLData(GetDeviceData, Comunidade, Versao, machinestatus, vers, Versão_snmp, AtualDataHora)
-                SaveDeviceStatus(_deviceName, _deviceSerial, AtualDataHora, machinestatus, vers, Versão_snmp, alertdescription, alertdatetime, alertDate, machinestatusDate, machinestatusDetail, GetDeviceData, printerName, driver, servidorImpressao)
+                SaveInventoryReport(_deviceName, _deviceSerial, AtualDataHora, machinestatus, vers, Versão_snmp, alertdescription, alertdatetime, alertDate, machinestatusDate, machinestatusDetail, GetDeviceData, printerName, driver, servidorImpressao)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

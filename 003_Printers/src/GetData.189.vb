@@ -156,7 +156,7 @@ Partial Public Class GetData
 
                     ' Toner, black color and SPL serial come from _dh, not from the values
                     ' just read.
-                    WriteAlertData(_deviceName, _deviceSerial, vDataHoraAlertas, vFabricanteImpressora, vModelo, vSerie, _dh.Toner, _dh.Color_Black, vCodigoAlerta, vPaginas, CStr(_dh.Spl_Serial_Doc), vErrorStatusID)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, vDataHoraAlertas, vFabricanteImpressora, vModelo, vSerie, _dh.Toner, _dh.Color_Black, vCodigoAlerta, vPaginas, CStr(_dh.Spl_Serial_Doc), vErrorStatusID)
                 End If
             Catch ex As Exception
 
@@ -181,7 +181,7 @@ Partial Public Class GetData
             Try
                 ' If the XML write throws, WritePrinterData is skipped for this poll.
                 WriteXMLData(RedeData, RedeNome, RedeVersao, vModelo, vFabricanteImpressora, vSerie, vDataHora)
-                WritePrinterData(_deviceName, _deviceSerial, vDataHora, vModelo, vFabricanteImpressora, vSerie, vColorBlack, vSerieDispositivo, vStatusImpressora, vSPLSerialDoc, vLeitoraSerial, RedeData, vModeloDispositivo, vSNMP_Auth_Protocol, vSNMP_Privacy_Protocol)
+                SaveInventoryReport(_deviceName, _deviceSerial, vDataHora, vModelo, vFabricanteImpressora, vSerie, vColorBlack, vSerieDispositivo, vStatusImpressora, vSPLSerialDoc, vLeitoraSerial, RedeData, vModeloDispositivo, vSNMP_Auth_Protocol, vSNMP_Privacy_Protocol)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -257,7 +257,7 @@ Partial Public Class GetData
                 Dim ModImpressoraType As Integer = CInt(CInt(CallByName(CallByName(CallByName(resVb, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(resVb, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
 
                 _detailLines.Add(_deviceName + "|" + label1 + "|" + ModelPrinterTemp + "|" + TcpIpTemp + "|" + CStr(BLACK) + "|" + strOut + "|" + MODELOD5 + "|" + serialOID4 + "|" + clrModo + "|" + CStr(ModImpressoraType) + "|" + clrColor)
-                SaveSnmpReading(_deviceName, label1, ModelPrinterTemp, Cliente, Cidade, TcpIpTemp, clrModo, clrColor, strOut, BLACK, MODELOD5, ModImpressoraType)
+                SaveSupplyLevel(_deviceName, label1, ModelPrinterTemp, Cliente, Cidade, TcpIpTemp, clrModo, clrColor, strOut, BLACK, MODELOD5, ModImpressoraType)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) + Cliente + ResourceStrings.GetString(82413855) + TcpIpTemp, "GET SNMP -> " + strOut + " -> " + clrColor)

@@ -207,7 +207,7 @@ Partial Public Class GetData
 
                 ' One record is saved for each supply reading, so a repeated poll saves the
                 ' readings again.
-                SaveSupplyCounter(_deviceName, _deviceSerial, readDate, deviceDescription, dataSource, deviceModel, supplyType, supplyColor, supplyLevel, totalPages, supplySerial, supplyMaximum)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, dataSource, deviceModel, supplyType, supplyColor, supplyLevel, totalPages, supplySerial, supplyMaximum)
 
                 'cyan doc
                 supplyLevel = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -219,7 +219,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82438990) & colorPages & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyUnit & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyMaximum & ResourceStrings.GetString(82438990) & supplyColor)
 
-                SaveSupplyCounter(_deviceName, _deviceSerial, readDate, deviceDescription, dataSource, deviceModel, supplyType, supplyColor, supplyLevel, colorPages, supplySerial, supplyMaximum)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, dataSource, deviceModel, supplyType, supplyColor, supplyLevel, colorPages, supplySerial, supplyMaximum)
 
                 ' Magenta Doc
                 supplyLevel = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -231,7 +231,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82438990) & colorPages & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyUnit & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyMaximum & ResourceStrings.GetString(82438990) & supplyColor)
 
-                SaveSupplyCounter(_deviceName, _deviceSerial, readDate, deviceDescription, dataSource, deviceModel, supplyType, supplyColor, supplyLevel, colorPages, supplySerial, supplyMaximum)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, dataSource, deviceModel, supplyType, supplyColor, supplyLevel, colorPages, supplySerial, supplyMaximum)
 
                 ' Yellow Doc
                 supplyLevel = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -243,7 +243,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82438990) & colorPages & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyUnit & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyMaximum & ResourceStrings.GetString(82438990) & supplyColor)
 
-                SaveSupplyCounter(_deviceName, _deviceSerial, readDate, deviceDescription, dataSource, deviceModel, supplyType, supplyColor, supplyLevel, colorPages, supplySerial, supplyMaximum)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, dataSource, deviceModel, supplyType, supplyColor, supplyLevel, colorPages, supplySerial, supplyMaximum)
 
             Catch ex As Exception
 
@@ -271,7 +271,7 @@ Partial Public Class GetData
                 ' poll.
                 WriteXMLData(address, community, version, dataSource, deviceDescription, deviceModel, readTime)
 
-                SaveDeviceStatus(_deviceName, _deviceSerial, readTime, dataSource, deviceDescription, deviceModel, deviceLocation, systemName, statusText, decodedText1, decodedText2, address, deviceUpTime, fixedText1, fixedText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, dataSource, deviceDescription, deviceModel, deviceLocation, systemName, statusText, decodedText1, decodedText2, address, deviceUpTime, fixedText1, fixedText2)
 
             Catch ex As Exception
 

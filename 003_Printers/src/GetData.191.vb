@@ -140,7 +140,7 @@ Partial Public Class GetData
             Try
                 ' The XML write comes first, so if it throws, the status is not saved.
                 WriteXMLData(host, community, version, initialCount, deviceDescription, deviceStatus, readTime)
-                SaveDeviceStatus(_deviceName, _deviceSerial, readTime, initialCount, deviceDescription, deviceStatus, errorState, printerName, statusText, decodedText1, decodedText2, host, systemDescription, extra1, extra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, initialCount, deviceDescription, deviceStatus, errorState, printerName, statusText, decodedText1, decodedText2, host, systemDescription, extra1, extra2)
             Catch ex As Exception
                 _errorLog.Add(vbCrLf)
                 _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm") & ": Options")

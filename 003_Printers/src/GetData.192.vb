@@ -172,7 +172,7 @@ Partial Public Class GetData
                 Dim Color_Preto As String = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dt & ResourceStrings.GetString(82438990) & serial_doc & ResourceStrings.GetString(82438990) & CStr(life_count) & ResourceStrings.GetString(82438990) & oid_get_tamanho_fonte_preta & ResourceStrings.GetString(82438990) & serial_Doc_Printer & ResourceStrings.GetString(82438990) & OID_SUMMARY_TONER & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & CStr(Tamanho_Fonte_Preta) & ResourceStrings.GetString(82438990) & Color_Preto)
                 ' This history record uses the dt_brasil timestamp, while the report lines use dt.
-                SetSnmpDataHistory(_deviceName, _deviceSerial, dt_brasil, sysdescr, oid_sys_serial, serial_doc, _dh.Toner, _dh.Color_Black, oid_get_tamanho_fonte_preta, life_count, CStr(_dh.Spl_Serial_Status_Ok), Tamanho_Fonte_Preta)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dt_brasil, sysdescr, oid_sys_serial, serial_doc, _dh.Toner, _dh.Color_Black, oid_get_tamanho_fonte_preta, life_count, CStr(_dh.Spl_Serial_Status_Ok), Tamanho_Fonte_Preta)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82347598))
@@ -194,7 +194,7 @@ Partial Public Class GetData
                 ' is logged.
                 WriteXMLData(ip, com, ver, oid_sys_serial, sysdescr, serial_doc, dt)
 
-                SetSnmpDataToHistory(_deviceName, _deviceSerial, dt, oid_sys_serial, sysdescr, serial_doc, device_status, sys_name, status_text, error_state, front_panel_state, ip, sys_contact, spl_serial_bind, oid_sys_contact)
+                SaveInventoryReport(_deviceName, _deviceSerial, dt, oid_sys_serial, sysdescr, serial_doc, device_status, sys_name, status_text, error_state, front_panel_state, ip, sys_contact, spl_serial_bind, oid_sys_contact)
 
             Catch ex As Exception
 

@@ -174,7 +174,7 @@ Partial Public Class GetData
                 If Toner_Cyan_.Equals(0) Then
                     Toner_Cyan_ = 1
                 End If
-                RecordSupplyStatus(Me._deviceName, Me._deviceSerial, My_Now, Printer_Status, Printer_Firmware_Ver, Retencao_String, _dh.Toner, _dh.Color_Black, Printer_Heartbeat, Port_IN, CStr(_dh.Spl_Serial_Doc), Toner_Cyan_)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, My_Now, Printer_Status, Printer_Firmware_Ver, Retencao_String, _dh.Toner, _dh.Color_Black, Printer_Heartbeat, Port_IN, CStr(_dh.Spl_Serial_Doc), Toner_Cyan_)
                 Me._detailLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + Last_Check + ResourceStrings.GetString(82438990) + Retencao_String + ResourceStrings.GetString(82438990) + CStr(Port_IN) + ResourceStrings.GetString(82438990) + Printer_Heartbeat + ResourceStrings.GetString(82438990) + Printer_Serial_ + ResourceStrings.GetString(82438990) + Toner_Level_S_true + ResourceStrings.GetString(82438990) + Printer_Toner_ + ResourceStrings.GetString(82438990) + CStr(Toner_Cyan_) + ResourceStrings.GetString(82438990) + Toner_Cyan_S)
             Catch ex As Exception
                 _logger.TraceLog(Parameter_Printer_IP, ResourceStrings.GetString(82357125))
@@ -187,7 +187,7 @@ Partial Public Class GetData
             ' WriteXMLData runs first. If it throws, SaveStatusRecord is skipped for this poll.
             Try
                 WriteXMLData(Parameter_Printer_IP, Parameter_SNMP_Community, Parameter_SNMP_Version, Printer_Firmware_Ver, Printer_Status, Retencao_String, Last_Check)
-                SaveStatusRecord(Me._deviceName, Me._deviceSerial, Last_Check, Printer_Firmware_Ver, Printer_Status, Retencao_String, System_Uptime, Printer_Model, Printer_State_Text, Printer_Error_Code, Printer_SubError_Code, Parameter_Printer_IP, Printer_Reasons, Printer_Heartbeat_Start, Printer_Uptime_Start)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, Last_Check, Printer_Firmware_Ver, Printer_Status, Retencao_String, System_Uptime, Printer_Model, Printer_State_Text, Printer_Error_Code, Printer_SubError_Code, Parameter_Printer_IP, Printer_Reasons, Printer_Heartbeat_Start, Printer_Uptime_Start)
             Catch ex As Exception
                 _logger.TraceLog(Parameter_Printer_IP, ResourceStrings.GetString(82357094))
                 _logger.TraceLog(Parameter_Printer_IP, ex.Message)
@@ -259,7 +259,7 @@ Partial Public Class GetData
                 WriteXMLData(Parameter_Printer_IP, Parameter_SNMP_Community, Parameter_SNMP_Version, Printer_Firmware(0), SNMP_Version.Pdu.VbList(0).Value.ToString, SNMP_Version.Pdu.VbList(1).Value.ToString, Last_Check)
                 ' The error code and subcode fields are passed empty. VbList(3) fills the reasons
                 ' argument.
-                SaveStatusRecord(Me._deviceName, Me._deviceSerial, Last_Check, Printer_Firmware(0), SNMP_Version.Pdu.VbList(0).Value.ToString, SNMP_Version.Pdu.VbList(1).Value.ToString, SNMP_Version.Pdu.VbList(2).Value.ToString, SNMP_Version.Pdu.VbList(4).Value.ToString, String.Empty, String.Empty, String.Empty, Parameter_Printer_IP, SNMP_Version.Pdu.VbList(3).Value.ToString, Printer_Heartbeat_Start, Printer_Uptime_Start)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, Last_Check, Printer_Firmware(0), SNMP_Version.Pdu.VbList(0).Value.ToString, SNMP_Version.Pdu.VbList(1).Value.ToString, SNMP_Version.Pdu.VbList(2).Value.ToString, SNMP_Version.Pdu.VbList(4).Value.ToString, String.Empty, String.Empty, String.Empty, Parameter_Printer_IP, SNMP_Version.Pdu.VbList(3).Value.ToString, Printer_Heartbeat_Start, Printer_Uptime_Start)
             Catch ex As Exception
                 ' Each failure adds a block that starts and ends with the same resource line.
                 ' Timestamps use the Last_Check format.

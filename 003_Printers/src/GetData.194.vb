@@ -197,7 +197,7 @@ ByVal flag As Boolean)
 
                 ' The event is sent before the detail line is built. If the event fails, no detail
                 ' line is added for this poll.
-                EnviarEvento(_deviceName, _deviceSerial, fechalocal, oid, contadorBN, modelo, _dh.Toner, _dh.Color_Black, deviceCounter,
+                SaveSupplyLevel(_deviceName, _deviceSerial, fechalocal, oid, contadorBN, modelo, _dh.Toner, _dh.Color_Black, deviceCounter,
                  statusWord, CStr(_dh.Spl_Serial_Doc), nModelC)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & fecharemota & ResourceStrings.GetString(82438990) _
@@ -217,7 +217,7 @@ ByVal flag As Boolean)
             Try
                 ' If WriteXMLData throws, ContadorPaginasPrint is skipped for this poll.
                 WriteXMLData(hostAddress, communityName, snmpVersion, contadorBN, oid, modelo, fecharemota)
-                ContadorPaginasPrint(_deviceName, _deviceSerial, fecharemota, contadorBN, oid, modelo, serialNumber, tonerCyanC, _
+                SaveInventoryReport(_deviceName, _deviceSerial, fecharemota, contadorBN, oid, modelo, serialNumber, tonerCyanC, _
                alertaBlack, firmware, nombreEquipoPCL, hostAddress, tonerBlackC, hw, fw)
 
             Catch ex As Exception

@@ -209,7 +209,7 @@ Partial Public Class GetData
                 ' Only a positive level or exactly -100 produces output. A level of 0 or any
                 ' other negative writes nothing for that colour.
                 If level > 0 Then
-                    CriarResumoImpressoraPagina(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
 
                     ' Detail line, 11 fields joined by "$$$": name, serial, timestamp, model,
                     ' counter, description, part, extra, kind, level, colour. Part and extra
@@ -221,7 +221,7 @@ Partial Public Class GetData
                 ' This cannot match when the check above did, so each colour yields at most
                 ' one summary and one detail line.
                 If level.Equals(-100) Then
-                    CriarResumoImpressoraPagina(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
 
                     _detailLines.Add(_deviceName & "$$$" & _deviceSerial & "$$$" & timeStamp & "$$$" & model & "$$$" & counterValue & "$$$" & supplyDescription & "$$$" & supplyPart & "$$$" & supplyExtra & "$$$" & supplyKind & "$$$" & level & "$$$" & supplyColor)
                 End If
@@ -236,13 +236,13 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Magenta
 
                 If level > 0 Then
-                    CriarResumoImpressoraPagina(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
 
                     _detailLines.Add(_deviceName & "$$$" & _deviceSerial & "$$$" & timeStamp & "$$$" & model & "$$$" & counterValue & "$$$" & supplyDescription & "$$$" & supplyPart & "$$$" & supplyExtra & "$$$" & supplyKind & "$$$" & level & "$$$" & supplyColor)
                 End If
 
                 If level.Equals(-100) Then
-                    CriarResumoImpressoraPagina(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
 
                     _detailLines.Add(_deviceName & "$$$" & _deviceSerial & "$$$" & timeStamp & "$$$" & model & "$$$" & counterValue & "$$$" & supplyDescription & "$$$" & supplyPart & "$$$" & supplyExtra & "$$$" & supplyKind & "$$$" & level & "$$$" & supplyColor)
                 End If
@@ -258,13 +258,13 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Yellow
 
                 If level > 0 Then
-                    CriarResumoImpressoraPagina(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
 
                     _detailLines.Add(_deviceName & "$$$" & _deviceSerial & "$$$" & timeStamp & "$$$" & model & "$$$" & counterValue & "$$$" & supplyDescription & "$$$" & supplyPart & "$$$" & supplyExtra & "$$$" & supplyKind & "$$$" & level & "$$$" & supplyColor)
                 End If
 
                 If level.Equals(-100) Then
-                    CriarResumoImpressoraPagina(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, counterValue, supplyPart, level)
 
                     _detailLines.Add(_deviceName & "$$$" & _deviceSerial & "$$$" & timeStamp & "$$$" & model & "$$$" & counterValue & "$$$" & supplyDescription & "$$$" & supplyPart & "$$$" & supplyExtra & "$$$" & supplyKind & "$$$" & level & "$$$" & supplyColor)
                 End If
@@ -281,13 +281,13 @@ Partial Public Class GetData
                 If level > 0 Then
                     ' Black passes pageCount where the other colours pass counterValue. Both
                     ' are 0 here, so the output is the same.
-                    CriarResumoImpressoraPagina(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, pageCount, supplyPart, level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, pageCount, supplyPart, level)
 
                     _detailLines.Add(_deviceName & "$$$" & _deviceSerial & "$$$" & timeStamp & "$$$" & model & "$$$" & pageCount & "$$$" & supplyDescription & "$$$" & supplyPart & "$$$" & supplyExtra & "$$$" & supplyKind & "$$$" & level & "$$$" & supplyColor)
                 End If
 
                 If level.Equals(-100) Then
-                    CriarResumoImpressoraPagina(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, pageCount, supplyPart, level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dateText, protocolText, interfaceType, model, supplyKind, supplyColor, supplyDescription, pageCount, supplyPart, level)
 
                     _detailLines.Add(_deviceName & "$$$" & _deviceSerial & "$$$" & timeStamp & "$$$" & model & "$$$" & pageCount & "$$$" & supplyDescription & "$$$" & supplyPart & "$$$" & supplyExtra & "$$$" & supplyKind & "$$$" & level & "$$$" & supplyColor)
                 End If
@@ -317,7 +317,7 @@ Partial Public Class GetData
                 WriteXMLData(hostAddress, community, versionText, interfaceType, protocolText, model, timeStamp)
 
                 'Escrever dados HTML
-                CreateHTMLData(_deviceName, _deviceSerial, timeStamp, interfaceType, protocolText, model, deviceDetails, deviceInfo, printMode, hexValue1, hexValue2, hostAddress, ethernetProtocol, usbProtocolOid, ethernetProtocolOid)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, interfaceType, protocolText, model, deviceDetails, deviceInfo, printMode, hexValue1, hexValue2, hostAddress, ethernetProtocol, usbProtocolOid, ethernetProtocolOid)
             Catch ex As Exception
                 _errorLog.Add("")
                 _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:hh:mm:ss") + " -  Error WriteXMLData ")

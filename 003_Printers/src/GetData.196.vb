@@ -186,7 +186,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & cur_date & ResourceStrings.GetString(82438990) & capacity_black & ResourceStrings.GetString(82438990) & Actual_Printer_Black & ResourceStrings.GetString(82438990) & Model & ResourceStrings.GetString(82438990) & serial_number & ResourceStrings.GetString(82438990) &
                 manufacturer & ResourceStrings.GetString(82438990) & color & ResourceStrings.GetString(82438990) & Min_Printer & ResourceStrings.GetString(82438990) & color_oid)
 
-                LogColorBlack(_deviceName, _deviceSerial, cur_hour,
+                SaveSupplyLevel(_deviceName, _deviceSerial, cur_hour,
                 Status, Status_Text, capacity_black, color, color_oid, Model, Actual_Printer_Black,
                 serial_number, Min_Printer)
             Catch ex As Exception
@@ -211,7 +211,7 @@ Partial Public Class GetData
 
                 Me.WriteXMLData(device, community, version, Status_Text, Status, capacity_black, cur_date)
 
-                Me.LogColorSearch(_deviceName, _deviceSerial, cur_date, Status_Text, Status, capacity_black, toner_black,
+                Me.SaveInventoryReport(_deviceName, _deviceSerial, cur_date, Status_Text, Status, capacity_black, toner_black,
                 Status_Printer, Million, toner_color, status_toner, device,
                 Status_MibII, Data, TypeData)
             Catch ex As Exception

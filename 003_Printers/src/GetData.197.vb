@@ -160,7 +160,7 @@ Partial Public Class GetData
                 ' Each detail line carries Level1 whatever the colour, followed by the supply's
                 ' own description and level.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateString & ResourceStrings.GetString(82438990) & Status & ResourceStrings.GetString(82438990) & CStr(Level1) & ResourceStrings.GetString(82438990) & Description & ResourceStrings.GetString(82438990) & TonerUnit & ResourceStrings.GetString(82438990) & TonerCapacity & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & CStr(ColorLevel) & ResourceStrings.GetString(82438990) & Color)
-                RecordSupplyLevel([IP], _deviceSerial, DurationString, ErrorIndex, ErrorStatus, Status, Toner, Color, Description, Level1, TonerUnit, ColorLevel)
+                SaveSupplyLevel([IP], _deviceSerial, DurationString, ErrorIndex, ErrorStatus, Status, Toner, Color, Description, Level1, TonerUnit, ColorLevel)
 
                 Description = CallByName(CallByName(CallByName([result], ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 TonerUnit = String.Empty
@@ -169,7 +169,7 @@ Partial Public Class GetData
                 ColorLevel = CInt(CallByName(CallByName(CallByName([result], ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 Color = _dh.Color_Cyan
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateString & ResourceStrings.GetString(82438990) & Status & ResourceStrings.GetString(82438990) & CStr(Level1) & ResourceStrings.GetString(82438990) & Description & ResourceStrings.GetString(82438990) & TonerUnit & ResourceStrings.GetString(82438990) & TonerCapacity & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & CStr(ColorLevel) & ResourceStrings.GetString(82438990) & Color)
-                RecordSupplyLevel([IP], _deviceSerial, DurationString, ErrorIndex, ErrorStatus, Status, Toner, Color, Description, Level3, TonerUnit, ColorLevel)
+                SaveSupplyLevel([IP], _deviceSerial, DurationString, ErrorIndex, ErrorStatus, Status, Toner, Color, Description, Level3, TonerUnit, ColorLevel)
 
                 Description = CallByName(CallByName(CallByName([result], ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 TonerUnit = String.Empty
@@ -178,7 +178,7 @@ Partial Public Class GetData
                 ColorLevel = CInt(CallByName(CallByName(CallByName([result], ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 Color = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateString & ResourceStrings.GetString(82438990) & Status & ResourceStrings.GetString(82438990) & CStr(Level1) & ResourceStrings.GetString(82438990) & Description & ResourceStrings.GetString(82438990) & TonerUnit & ResourceStrings.GetString(82438990) & TonerCapacity & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & CStr(ColorLevel) & ResourceStrings.GetString(82438990) & Color)
-                RecordSupplyLevel([IP], _deviceSerial, DurationString, ErrorIndex, ErrorStatus, Status, Toner, Color, Description, Level3, TonerUnit, ColorLevel)
+                SaveSupplyLevel([IP], _deviceSerial, DurationString, ErrorIndex, ErrorStatus, Status, Toner, Color, Description, Level3, TonerUnit, ColorLevel)
 
                 Description = CallByName(CallByName(CallByName([result], ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 TonerUnit = String.Empty
@@ -187,7 +187,7 @@ Partial Public Class GetData
                 ColorLevel = CInt(CallByName(CallByName(CallByName([result], ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 Color = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateString & ResourceStrings.GetString(82438990) & Status & ResourceStrings.GetString(82438990) & CStr(Level1) & ResourceStrings.GetString(82438990) & Description & ResourceStrings.GetString(82438990) & TonerUnit & ResourceStrings.GetString(82438990) & TonerCapacity & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & CStr(ColorLevel) & ResourceStrings.GetString(82438990) & Color)
-                RecordSupplyLevel([IP], _deviceSerial, DurationString, ErrorIndex, ErrorStatus, Status, Toner, Color, Description, Level3, TonerUnit, ColorLevel)
+                SaveSupplyLevel([IP], _deviceSerial, DurationString, ErrorIndex, ErrorStatus, Status, Toner, Color, Description, Level3, TonerUnit, ColorLevel)
             Catch ex As Exception
                 ' Each error entry is framed by a delimiter line and carries timestamped context,
                 ' then GravaLogError is called. This catch does not rethrow, so alerts, events and
@@ -210,7 +210,7 @@ Partial Public Class GetData
                 WriteXMLData([IP], [Community], [Version], ErrorStatus, ErrorIndex, Status, DateString)
                 ' sysName and sysLocation are the resource strings set at the start; sysContact
                 ' comes from position 1 of the response.
-                GravaPrinter(_deviceName, _deviceSerial, DateString, ErrorStatus, ErrorIndex, Status, Modell_no, Printer_Firmware_String, PrinterObjectID, PrinterManufacturer, PrinterModule, [IP], sysContact, sysName, sysLocation)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateString, ErrorStatus, ErrorIndex, Status, Modell_no, Printer_Firmware_String, PrinterObjectID, PrinterManufacturer, PrinterModule, [IP], sysContact, sysName, sysLocation)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

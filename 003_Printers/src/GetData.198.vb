@@ -87,7 +87,7 @@ Partial Public Class GetData
             End Select
 
             Dim Target As UdpTarget
-            Dim Target_IPAddres As New IpAddress(Ip_Disp)
+            Dim Target_IPAddres As New SnmpSharpNet.IpAddress(Ip_Disp)
             Target = New UdpTarget(Target_IPAddres, 161, 2000, 1)
 
 
@@ -196,7 +196,7 @@ Partial Public Class GetData
                 Dim Cor_Toner_Print As String = _dh.Color_Black
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Mes_Registro & ResourceStrings.GetString(82438990) & Ip_Modem_OID & ResourceStrings.GetString(82438990) & Tipo_Modem_OID & ResourceStrings.GetString(82438990) & Serie_Produto_OID & ResourceStrings.GetString(82438990) & Codigo_Produto_Print & ResourceStrings.GetString(82438990) & Familia_Produto_Print & ResourceStrings.GetString(82438990) & Versao_Produto_Print & ResourceStrings.GetString(82438990) & Nivel_Toner_Black & ResourceStrings.GetString(82438990) & Cor_Toner_Print)
-                GravaConsumivel(_deviceName, _deviceSerial, Ano_Registro, Codigo_Produto_OID, SPMV, Ip_Modem_OID, _dh.Toner, _dh.Color_Black, Serie_Produto_OID, Tipo_Modem_OID, CStr(_dh.Spl_Serial_Doc), Nivel_Toner_Black)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Ano_Registro, Codigo_Produto_OID, SPMV, Ip_Modem_OID, _dh.Toner, _dh.Color_Black, Serie_Produto_OID, Tipo_Modem_OID, CStr(_dh.Spl_Serial_Doc), Nivel_Toner_Black)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -235,7 +235,7 @@ Partial Public Class GetData
                 Percentual_Consumivel = CInt(consumablesHighDutyPercent(consumablesHighDutyPercent.Count - 2))
                 Cor_Consumivel = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Mes_Registro & ResourceStrings.GetString(82438990) & Ip_Modem_OID & ResourceStrings.GetString(82438990) & Tipo_Modem_OID & ResourceStrings.GetString(82438990) & Serie_Consumivel & ResourceStrings.GetString(82438990) & Codigo_Consumivel & ResourceStrings.GetString(82438990) & Familia_Consumivel & ResourceStrings.GetString(82438990) & Nome_Consumivel & ResourceStrings.GetString(82438990) & Percentual_Consumivel & ResourceStrings.GetString(82438990) & Cor_Consumivel)
-                GravaConsumivel(_deviceName, _deviceSerial, Ano_Registro, Codigo_Produto_OID, SPMV, Ip_Modem_OID, Nome_Consumivel, Cor_Consumivel, Serie_Consumivel, Tipo_Modem_OID, CStr(_dh.Spl_Serial_Doc), Percentual_Consumivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Ano_Registro, Codigo_Produto_OID, SPMV, Ip_Modem_OID, Nome_Consumivel, Cor_Consumivel, Serie_Consumivel, Tipo_Modem_OID, CStr(_dh.Spl_Serial_Doc), Percentual_Consumivel)
 
                 Serie_Consumivel = ResourceStrings.GetString(82397788)
                 Codigo_Consumivel = String.Empty
@@ -244,7 +244,7 @@ Partial Public Class GetData
                 Percentual_Consumivel = CInt(consumablesHighDutyPercent(consumablesHighDutyPercent.Count - 1))
                 Cor_Consumivel = _dh.Color_Na
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Mes_Registro & ResourceStrings.GetString(82438990) & Ip_Modem_OID & ResourceStrings.GetString(82438990) & Tipo_Modem_OID & ResourceStrings.GetString(82438990) & Serie_Consumivel & ResourceStrings.GetString(82438990) & Codigo_Consumivel & ResourceStrings.GetString(82438990) & Familia_Consumivel & ResourceStrings.GetString(82438990) & Nome_Consumivel & ResourceStrings.GetString(82438990) & Percentual_Consumivel & ResourceStrings.GetString(82438990) & Cor_Consumivel)
-                GravaConsumivel(_deviceName, _deviceSerial, Ano_Registro, Codigo_Produto_OID, SPMV, Ip_Modem_OID, Nome_Consumivel, Cor_Consumivel, Serie_Consumivel, Tipo_Modem_OID, CStr(_dh.Spl_Serial_Doc), Percentual_Consumivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Ano_Registro, Codigo_Produto_OID, SPMV, Ip_Modem_OID, Nome_Consumivel, Cor_Consumivel, Serie_Consumivel, Tipo_Modem_OID, CStr(_dh.Spl_Serial_Doc), Percentual_Consumivel)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -260,7 +260,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(Ip_Disp, Sys_Comm, Versao_Comunicacao, SPMV, Codigo_Produto_OID, Ip_Modem_OID, Mes_Registro)
-                GravaProduto(_deviceName, _deviceSerial, Mes_Registro, SPMV, Codigo_Produto_OID, Ip_Modem_OID, Hexa_Modem_OID, Versao_Produto_OID, Data_Status_Device, Sys_Name, Sys_Descricao, Ip_Disp, Familia_Produto_OID, VersaoSnmp, NivelSeguranca)
+                SaveInventoryReport(_deviceName, _deviceSerial, Mes_Registro, SPMV, Codigo_Produto_OID, Ip_Modem_OID, Hexa_Modem_OID, Versao_Produto_OID, Data_Status_Device, Sys_Name, Sys_Descricao, Ip_Disp, Familia_Produto_OID, VersaoSnmp, NivelSeguranca)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -177,7 +177,7 @@ Partial Public Class GetData
                 ' The black row carries Paginas_Total, while the other three colours carry
                 ' Paginas_PB.
                 _detailLines.Add(_deviceName & "," & _deviceSerial & "," & Hora_PC_Imp & "," & Serial & "," & Paginas_Total & "," & nome_toner & "," & Serial_Doc & "," & Tipo_Item & "," & Cod_Toner & "," & Toner_Level & "," & Toner_Color)
-                RecordTonerLevel(_deviceName, _deviceSerial, Hora_PC, Est_Disp, model, Serial, Cod_Toner, Toner_Color, nome_toner, Paginas_Total, Serial_Doc, Toner_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Hora_PC, Est_Disp, model, Serial, Cod_Toner, Toner_Color, nome_toner, Paginas_Total, Serial_Doc, Toner_Level)
 
                 nome_toner = Result.Pdu.VbList(17).Value.ToString
                 Serial_Doc = _dh.Spl_Serial_Doc
@@ -186,7 +186,7 @@ Partial Public Class GetData
                 Toner_Level = Result.Pdu.VbList(18).Value.ToString
                 Toner_Color = _dh.Color_Cyan
                 _detailLines.Add(_deviceName & "," & _deviceSerial & "," & Hora_PC_Imp & "," & Serial & "," & Paginas_PB & "," & nome_toner & "," & Serial_Doc & "," & Tipo_Item & "," & Cod_Toner & "," & Toner_Level & "," & Toner_Color)
-                RecordTonerLevel(_deviceName, _deviceSerial, Hora_PC, Est_Disp, model, Serial, Cod_Toner, Toner_Color, nome_toner, Paginas_PB, Serial_Doc, Toner_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Hora_PC, Est_Disp, model, Serial, Cod_Toner, Toner_Color, nome_toner, Paginas_PB, Serial_Doc, Toner_Level)
 
                 nome_toner = Result.Pdu.VbList(19).Value.ToString
                 Serial_Doc = _dh.Spl_Serial_Doc
@@ -195,7 +195,7 @@ Partial Public Class GetData
                 Toner_Level = Result.Pdu.VbList(20).Value.ToString
                 Toner_Color = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & "," & _deviceSerial & "," & Hora_PC_Imp & "," & Serial & "," & Paginas_PB & "," & nome_toner & "," & Serial_Doc & "," & Tipo_Item & "," & Cod_Toner & "," & Toner_Level & "," & Toner_Color)
-                RecordTonerLevel(_deviceName, _deviceSerial, Hora_PC, Est_Disp, model, Serial, Cod_Toner, Toner_Color, nome_toner, Paginas_PB, Serial_Doc, Toner_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Hora_PC, Est_Disp, model, Serial, Cod_Toner, Toner_Color, nome_toner, Paginas_PB, Serial_Doc, Toner_Level)
 
                 nome_toner = Result.Pdu.VbList(21).Value.ToString
                 Serial_Doc = _dh.Spl_Serial_Doc
@@ -204,7 +204,7 @@ Partial Public Class GetData
                 Toner_Level = Result.Pdu.VbList(22).Value.ToString
                 Toner_Color = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & "," & _deviceSerial & "," & Hora_PC_Imp & "," & Serial & "," & Paginas_PB & "," & nome_toner & "," & Serial_Doc & "," & Tipo_Item & "," & Cod_Toner & "," & Toner_Level & "," & Toner_Color)
-                RecordTonerLevel(_deviceName, _deviceSerial, Hora_PC, Est_Disp, model, Serial, Cod_Toner, Toner_Color, nome_toner, Paginas_PB, Serial_Doc, Toner_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Hora_PC, Est_Disp, model, Serial, Cod_Toner, Toner_Color, nome_toner, Paginas_PB, Serial_Doc, Toner_Level)
 
             Catch ex As Exception
                 _errorLog.Add("---")
@@ -226,7 +226,7 @@ Partial Public Class GetData
                 ' If WriteXMLData throws, SaveDeviceStatus is skipped for this poll.
                 WriteXMLData(ip, Community, SnmpVersion, model, Est_Disp, Serial, Hora_PC_Imp)
 
-                SaveDeviceStatus(_deviceName, _deviceSerial, Hora_PC_Imp, model, Est_Disp, Serial, Info_Log, Descricao, Status_Desc, OID_Status_1_Text, OID_Status_2_Text, ip, Status_Online, Texto_Padrao_1, Texto_Padrao_2)
+                SaveInventoryReport(_deviceName, _deviceSerial, Hora_PC_Imp, model, Est_Disp, Serial, Info_Log, Descricao, Status_Desc, OID_Status_1_Text, OID_Status_2_Text, ip, Status_Online, Texto_Padrao_1, Texto_Padrao_2)
             Catch ex As Exception
 
                 _errorLog.Add("---")

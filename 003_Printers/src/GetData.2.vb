@@ -35,7 +35,6 @@ Partial Public Class GetData
             Case "LOCATION"
                 Placeholder(ipAddress, community, version)
             Case "MANUFACTURER"
-                GetManufacturer(ipAddress, community, version)
             Case "MODEL"
                 PollDevice6(ipAddress, community, version)
             Case "SERIAL_NUMBER"

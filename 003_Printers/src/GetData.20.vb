@@ -139,7 +139,7 @@ Partial Public Class GetData
             Try
                 Me.WriteXMLData(Ip, Community, Versao, strSnoticeLevel, strImpressorSerial, strImpressorIP, strDate)
 
-                Me.WriteCrystalXML(_deviceName, _deviceSerial, strDate, strSnoticeLevel, strImpressorSerial, strImpressorIP, strImpressorNome, strNumLeituraOriginal, strTonerLevel, str, strSnoticeState, Ip, strImpressorMAC, strCaption, strAlertTonerLevel)
+                Me.SaveInventoryReport(_deviceName, _deviceSerial, strDate, strSnoticeLevel, strImpressorSerial, strImpressorIP, strImpressorNome, strNumLeituraOriginal, strTonerLevel, str, strSnoticeState, Ip, strImpressorMAC, strCaption, strAlertTonerLevel)
             Catch ex As Exception
 
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))

@@ -115,7 +115,7 @@ Partial Public Class GetData
 
                 ' The database insert runs before the detail line is added, so a failed insert
                 ' leaves no detail line.
-                Call InsertDevicePrintedPages(Me._deviceName, Me._deviceSerial, fecha_m, serial_number, pdr, assetName, Me._dh.Toner, Me._dh.Color_Black, toner_label, case_length, toner_name, temp_int)
+                Call SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fecha_m, serial_number, pdr, assetName, Me._dh.Toner, Me._dh.Color_Black, toner_label, case_length, toner_name, temp_int)
 
                 Me._detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & fecha & ResourceStrings.GetString(82438990) & assetName & ResourceStrings.GetString(82438990) & case_length & ResourceStrings.GetString(82438990) & toner_label & ResourceStrings.GetString(82438990) & toner_name & ResourceStrings.GetString(82438990) & PrintLifeKey & ResourceStrings.GetString(82438990) & temp_str & ResourceStrings.GetString(82438990) & temp_int & ResourceStrings.GetString(82438990) & toner_color)
 
@@ -138,7 +138,7 @@ Partial Public Class GetData
                 Call WriteXMLData(ipPrinter, snmpCommunity, snmpVersion, pdr, serial_number, assetName, fecha)
 
                 'Se insertan los datos recolectados en la base de datos
-                Call InsertDataDevice(Me._deviceName, Me._deviceSerial, fecha, pdr, serial_number, assetName, system_name, pdr_value, printer_life_, part_serial, part_PDR, ipPrinter, serial_value, extra_value_1, extra_value_2)
+                Call SaveInventoryReport(Me._deviceName, Me._deviceSerial, fecha, pdr, serial_number, assetName, system_name, pdr_value, printer_life_, part_serial, part_PDR, ipPrinter, serial_value, extra_value_1, extra_value_2)
             Catch ex2 As Exception
                 Call Me._logger.TraceLog(ipPrinter, ResourceStrings.GetString(82357094))
                 Call Me._logger.TraceLog(ipPrinter, ex2.Message)

@@ -249,7 +249,7 @@ Partial Public Class GetData
 
                 ' Each colour is exported as soon as its line is built. If a later colour fails,
                 ' the colours before it are already written.
-                WriteXML(_deviceName, _deviceSerial, rstr_dt_xml, sSerial_Numb, sModel, cnt_prn, sToner, sClr, sSerial_Numb_Pdu, sNumb_Black, sSpl_Serial, srNumb_Toner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, rstr_dt_xml, sSerial_Numb, sModel, cnt_prn, sToner, sClr, sSerial_Numb_Pdu, sNumb_Black, sSpl_Serial, srNumb_Toner)
 
                 '* Serial Number Toner Cyan
                 sSerial_Numb_Pdu = result.Pdu.VbList(17).Value.ToString()
@@ -270,7 +270,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + rstr_dt + ResourceStrings.GetString(82438990) + cnt_prn + ResourceStrings.GetString(82438990) + CStr(index_temp) + ResourceStrings.GetString(82438990) + sSerial_Numb_Pdu + ResourceStrings.GetString(82438990) + sSpl_Serial + ResourceStrings.GetString(82438990) + sToner_Kind + ResourceStrings.GetString(82438990) + sToner + ResourceStrings.GetString(82438990) + CStr(srNumb_Toner) + ResourceStrings.GetString(82438990) + sClr)
 
-                WriteXML(_deviceName, _deviceSerial, rstr_dt_xml, sSerial_Numb, sModel, cnt_prn, sToner, sClr, sSerial_Numb_Pdu, index_temp, sSpl_Serial, srNumb_Toner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, rstr_dt_xml, sSerial_Numb, sModel, cnt_prn, sToner, sClr, sSerial_Numb_Pdu, index_temp, sSpl_Serial, srNumb_Toner)
 
                 '* Serial Number Toner Magenta
                 sSerial_Numb_Pdu = result.Pdu.VbList(19).Value.ToString()
@@ -289,7 +289,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + rstr_dt + ResourceStrings.GetString(82438990) + cnt_prn + ResourceStrings.GetString(82438990) + CStr(index_temp) + ResourceStrings.GetString(82438990) + sSerial_Numb_Pdu + ResourceStrings.GetString(82438990) + sSpl_Serial + ResourceStrings.GetString(82438990) + sToner_Kind + ResourceStrings.GetString(82438990) + sToner + ResourceStrings.GetString(82438990) + CStr(srNumb_Toner) + ResourceStrings.GetString(82438990) + sClr)
 
-                WriteXML(_deviceName, _deviceSerial, rstr_dt_xml, sSerial_Numb, sModel, cnt_prn, sToner, sClr, sSerial_Numb_Pdu, index_temp, sSpl_Serial, srNumb_Toner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, rstr_dt_xml, sSerial_Numb, sModel, cnt_prn, sToner, sClr, sSerial_Numb_Pdu, index_temp, sSpl_Serial, srNumb_Toner)
 
                 '* Serial Number Toner Yellow
                 sSerial_Numb_Pdu = result.Pdu.VbList(21).Value.ToString()
@@ -308,7 +308,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + rstr_dt + ResourceStrings.GetString(82438990) + cnt_prn + ResourceStrings.GetString(82438990) + CStr(index_temp) + ResourceStrings.GetString(82438990) + sSerial_Numb_Pdu + ResourceStrings.GetString(82438990) + sSpl_Serial + ResourceStrings.GetString(82438990) + sToner_Kind + ResourceStrings.GetString(82438990) + sToner + ResourceStrings.GetString(82438990) + CStr(srNumb_Toner) + ResourceStrings.GetString(82438990) + sClr)
 
-                WriteXML(_deviceName, _deviceSerial, rstr_dt_xml, sSerial_Numb, sModel, cnt_prn, sToner, sClr, sSerial_Numb_Pdu, index_temp, sSpl_Serial, srNumb_Toner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, rstr_dt_xml, sSerial_Numb, sModel, cnt_prn, sToner, sClr, sSerial_Numb_Pdu, index_temp, sSpl_Serial, srNumb_Toner)
 
             Catch ex As Exception
 
@@ -336,7 +336,7 @@ Partial Public Class GetData
                 ' Both exports share one Try. If WriteXMLData throws, WriteCounterLog is skipped
                 ' for this poll.
                 WriteXMLData(prn, cmmt, ver, sModel, sSerial_Numb, cnt_prn, rstr_dt)
-                WriteCounterLog(_deviceName, _deviceSerial, rstr_dt, sModel, sSerial_Numb, cnt_prn, cnt_prn_dpx, dt_rd, errDesc, cnt_prn_col, cnt_prn_bw, prn, mdl_prn, sPathSN, sPathLogPrn)
+                SaveInventoryReport(_deviceName, _deviceSerial, rstr_dt, sModel, sSerial_Numb, cnt_prn, cnt_prn_dpx, dt_rd, errDesc, cnt_prn_col, cnt_prn_bw, prn, mdl_prn, sPathSN, sPathLogPrn)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

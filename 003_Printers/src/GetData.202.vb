@@ -192,7 +192,7 @@ Partial Public Class GetData
                         & maxCapacity & ResourceStrings.GetString(82438990) _
                         & colorName)
 
-                SaveTonerLevels(_deviceName, _
+                SaveSupplyLevel(_deviceName, _
                     _deviceSerial, _
                     requestTime, _
                     sysDescription, _
@@ -230,7 +230,7 @@ Partial Public Class GetData
                                 errorState, _
                                 timeStamp)
 
-                SaveDeviceDetails(_deviceName, _deviceSerial, timeStamp, writeCommunity, sysDescription, errorState, serialNumber, vendorStatus, statusText, printerName, supplyName, hostName, supplyDescription, upTimeOid, statusOid)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, writeCommunity, sysDescription, errorState, serialNumber, vendorStatus, statusText, printerName, supplyName, hostName, supplyDescription, upTimeOid, statusOid)
             Catch ex As Exception
                 _errorLog.Add("******************************")
                 ' Unlike the other blocks, this entry does not record the host name.

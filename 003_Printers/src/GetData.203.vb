@@ -199,7 +199,7 @@ Partial Public Class GetData
 
                 ' Both the detail line and ADC_Filial use the same field values. A failure in
                 ' either one is logged under one message.
-                ADC_Filial(_deviceName, _deviceSerial, Data_Hora_Hex, SNMPv, SysDateTime, Modelo, Toner, Toner_Color, Printer_Alias, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Hora_Hex, SNMPv, SysDateTime, Modelo, Toner, Toner_Color, Printer_Alias, _
                  Paginas_Impressas, Printer_Trade_Mark, Toner_Percent)
             Catch ex As Exception
                 _errorLog.Add("")
@@ -225,7 +225,7 @@ Partial Public Class GetData
 
                 WriteXMLData(IP, PortaIP, VersionSNMP, SysDateTime, SNMPv, Modelo, Data_Hora)
 
-                Write_Data_Millennium_2(_deviceName, _deviceSerial, Data_Hora, SysDateTime, SNMPv, Modelo, Nro_Serie, _
+                SaveInventoryReport(_deviceName, _deviceSerial, Data_Hora, SysDateTime, SNMPv, Modelo, Nro_Serie, _
                 Group_Name, Printer_Empresa, Paginas_Impressas_Total, Paginas_Impresas_PB, IP, Info_Sistema, _
                 Info_Fixa_1, Info_Fixa_2)
 

@@ -138,7 +138,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectDate & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82438990) & maxCapacity & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & supplyExtra1 & ResourceStrings.GetString(82438990) & supplyExtra2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
                 ' Black passes maxCapacity in this argument, while cyan, magenta and yellow pass
                 ' remaining.
-                AddSupplyDetail(_deviceName, _deviceSerial, detectDate, deviceDescription, fixedValue, deviceModel, supplyType, supplyColor, supplyValue, maxCapacity, supplyExtra1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detectDate, deviceDescription, fixedValue, deviceModel, supplyType, supplyColor, supplyValue, maxCapacity, supplyExtra1, supplyLevel)
                 'CYAN
                 supplyValue = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString '13
                 supplyExtra1 = String.Empty
@@ -149,7 +149,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectDate & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82438990) & maxCapacity & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & supplyExtra1 & ResourceStrings.GetString(82438990) & supplyExtra2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
                 ' Each colour reads its value at an odd position and its level at the next even
                 ' one (13/14, 15/16, 17/18). Position 10 is never read.
-                AddSupplyDetail(_deviceName, _deviceSerial, detectDate, deviceDescription, fixedValue, deviceModel, supplyType, supplyColor, supplyValue, remaining, supplyExtra1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detectDate, deviceDescription, fixedValue, deviceModel, supplyType, supplyColor, supplyValue, remaining, supplyExtra1, supplyLevel)
                 'MAGENTA
                 supplyValue = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString '15
                 supplyExtra1 = String.Empty
@@ -158,7 +158,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString) '16
                 supplyColor = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectDate & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82438990) & maxCapacity & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & supplyExtra1 & ResourceStrings.GetString(82438990) & supplyExtra2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                AddSupplyDetail(_deviceName, _deviceSerial, detectDate, deviceDescription, fixedValue, deviceModel, supplyType, supplyColor, supplyValue, remaining, supplyExtra1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detectDate, deviceDescription, fixedValue, deviceModel, supplyType, supplyColor, supplyValue, remaining, supplyExtra1, supplyLevel)
                 'YELLOW
                 supplyValue = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString '17
                 supplyExtra1 = String.Empty
@@ -167,7 +167,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString) '18
                 supplyColor = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectDate & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82438990) & maxCapacity & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & supplyExtra1 & ResourceStrings.GetString(82438990) & supplyExtra2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                AddSupplyDetail(_deviceName, _deviceSerial, detectDate, deviceDescription, fixedValue, deviceModel, supplyType, supplyColor, supplyValue, remaining, supplyExtra1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detectDate, deviceDescription, fixedValue, deviceModel, supplyType, supplyColor, supplyValue, remaining, supplyExtra1, supplyLevel)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format$(System.DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82350402))
@@ -184,7 +184,7 @@ Partial Public Class GetData
             Try
                 ' If WriteXMLData fails, SaveStatusReport is skipped, because both share this Try.
                 WriteXMLData(host, community, versionName, fixedValue, deviceDescription, deviceModel, collectDate)
-                SaveStatusReport(_deviceName, _deviceSerial, collectDate, fixedValue, deviceDescription, deviceModel, value5, value2, statusText, hexDescription, hexInfo, host, value1, reportKey1, reportKey2)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectDate, fixedValue, deviceDescription, deviceModel, value5, value2, statusText, hexDescription, hexInfo, host, value1, reportKey1, reportKey2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format$(System.DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

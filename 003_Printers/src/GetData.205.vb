@@ -191,7 +191,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & lastscanned & ";" & deviceNumber & ";" & totalCounter & ";" & desco15 & ";" & desco16_colorall & ";" & desco17 & ";" & supplyType & ";" & supplyLevel & ";" & supplyColor)
                 ' Black is stored against totalCounter, while the three colours below are stored
                 ' against remainingCounter.
-                InsertPrinterData(_deviceName, _deviceSerial, lastUpdate, modelo, serialnumber, deviceNumber, supplyType, supplyColor, desco15, totalCounter, desco16_colorall, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, lastUpdate, modelo, serialnumber, deviceNumber, supplyType, supplyColor, desco15, totalCounter, desco16_colorall, supplyLevel)
 
                 ' Cyan
                 desco15 = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -203,7 +203,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & lastscanned & ";" & deviceNumber & ";" & totalCounter & ";" & desco15 & ";" & desco16_colorall & ";" & desco17 & ";" & supplyType & ";" & supplyLevel & ";" & supplyColor)
 
-                InsertPrinterData(_deviceName, _deviceSerial, lastUpdate, modelo, serialnumber, deviceNumber, supplyType, supplyColor, desco15, remainingCounter, desco16_colorall, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, lastUpdate, modelo, serialnumber, deviceNumber, supplyType, supplyColor, desco15, remainingCounter, desco16_colorall, supplyLevel)
 
                 ' Magenta
                 desco15 = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -215,7 +215,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & lastscanned & ";" & deviceNumber & ";" & totalCounter & ";" & desco15 & ";" & desco16_colorall & ";" & desco17 & ";" & supplyType & ";" & supplyLevel & ";" & supplyColor)
 
-                InsertPrinterData(_deviceName, _deviceSerial, lastUpdate, modelo, serialnumber, deviceNumber, supplyType, supplyColor, desco15, remainingCounter, desco16_colorall, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, lastUpdate, modelo, serialnumber, deviceNumber, supplyType, supplyColor, desco15, remainingCounter, desco16_colorall, supplyLevel)
 
                 ' Yellow
                 desco15 = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -227,7 +227,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & lastscanned & ";" & deviceNumber & ";" & totalCounter & ";" & desco15 & ";" & desco16_colorall & ";" & desco17 & ";" & supplyType & ";" & supplyLevel & ";" & supplyColor)
 
-                InsertPrinterData(_deviceName, _deviceSerial, lastUpdate, modelo, serialnumber, deviceNumber, supplyType, supplyColor, desco15, remainingCounter, desco16_colorall, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, lastUpdate, modelo, serialnumber, deviceNumber, supplyType, supplyColor, desco15, remainingCounter, desco16_colorall, supplyLevel)
 
             Catch ex As Exception
                 _errorLog.Add("Error")
@@ -246,7 +246,7 @@ Partial Public Class GetData
             Try
                 ' If the XML write throws, the device file below is not written for this poll.
                 WriteXMLData(ip, readcommunity, snmpversion, serialnumber, modelo, deviceNumber, lastscanned)
-                GravaFicheiroDispositivos(_deviceName, _deviceSerial, lastscanned, serialnumber, modelo, deviceNumber, infoValue3, infoValue2, statusText, hexValue1, hexValue2, ip, infoValue1, hrefWebPage, ipLocation)
+                SaveInventoryReport(_deviceName, _deviceSerial, lastscanned, serialnumber, modelo, deviceNumber, infoValue3, infoValue2, statusText, hexValue1, hexValue2, ip, infoValue1, hrefWebPage, ipLocation)
 
             Catch ex As Exception
                 _errorLog.Add("Error")

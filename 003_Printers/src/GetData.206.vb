@@ -66,7 +66,7 @@ Partial Public Class GetData
             End Select
 
             ' Objeto que contem o IP da impressora
-            Dim targetIp As New IpAddress(printerIp)
+            Dim targetIp As New SnmpSharpNet.IpAddress(printerIp)
 
             ' Objeto que contem o Target
             Dim target As New UdpTarget(targetIp, 161, 2000, 1)
@@ -190,7 +190,7 @@ Partial Public Class GetData
                 colorBlack = _dh.Color_Black
 
                 ' Grava Saidas
-                Call GravaSaidas(_deviceName, _deviceSerial, timeStamp, interfaceName, collectType, description, toner, colorBlack, item9Value, pageCount, serialDoc, minToner)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, interfaceName, collectType, description, toner, colorBlack, item9Value, pageCount, serialDoc, minToner)
 
                 ' emptyField keeps an empty eighth column so later columns stay aligned.
                 _detailLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & currentDate & vbTab & description & vbTab & CStr(pageCount) & vbTab & item9Value & vbTab & serialDoc & vbTab & emptyField & vbTab & toner & vbTab & CStr(minToner) & vbTab & colorBlack)
@@ -215,7 +215,7 @@ Partial Public Class GetData
                 ' WriteSNMPWalk runs only if WriteXMLData returns without throwing.
                 WriteXMLData(printerIp, community, snmpVer, collectType, interfaceName, description, currentDate)
                 ' Chamada do procedimento para gravação do arquivo walk
-                Call WriteSNMPWalk(_deviceName, _deviceSerial, currentDate, collectType, interfaceName, description, item5Value, statusText, securityLevel, hexValue6, hexValue7, printerIp, fallbackDescription, freePagesA, freePagesB)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, currentDate, collectType, interfaceName, description, item5Value, statusText, securityLevel, hexValue6, hexValue7, printerIp, fallbackDescription, freePagesA, freePagesB)
 
             Catch ex1 As Exception
                 _errorLog.Add(vbCrLf)

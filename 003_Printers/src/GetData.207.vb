@@ -128,7 +128,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + now_ + ResourceStrings.GetString(82438990) + serial + ResourceStrings.GetString(82438990) + CStr(pageCount) + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82438990) + supplyModel + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
                 ' The supply record takes dateText, not now_, so its timestamp is in a different
                 ' format from the detail row.
-                AddSupplyLevel(_deviceName, _deviceSerial, dateText, model, brand, serial, supplyType, supplyColor, supplyName, monoCount, supplyModel, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, model, brand, serial, supplyType, supplyColor, supplyName, monoCount, supplyModel, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82351777))
                 supplyModel = String.Empty
@@ -137,7 +137,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82353042)))
                 supplyColor = _dh.Color_Magenta
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + now_ + ResourceStrings.GetString(82438990) + serial + ResourceStrings.GetString(82438990) + CStr(pageCount) + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82438990) + supplyModel + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
-                AddSupplyLevel(_deviceName, _deviceSerial, dateText, model, brand, serial, supplyType, supplyColor, supplyName, monoCount, supplyModel, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, model, brand, serial, supplyType, supplyColor, supplyName, monoCount, supplyModel, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82351736))
                 supplyModel = String.Empty
@@ -146,7 +146,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82353005)))
                 supplyColor = _dh.Color_Yellow
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + now_ + ResourceStrings.GetString(82438990) + serial + ResourceStrings.GetString(82438990) + CStr(pageCount) + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82438990) + supplyModel + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
-                AddSupplyLevel(_deviceName, _deviceSerial, dateText, model, brand, serial, supplyType, supplyColor, supplyName, monoCount, supplyModel, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, model, brand, serial, supplyType, supplyColor, supplyName, monoCount, supplyModel, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82351699))
                 supplyModel = String.Empty
@@ -155,7 +155,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82352964)))
                 supplyColor = _dh.Color_Black
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + now_ + ResourceStrings.GetString(82438990) + serial + ResourceStrings.GetString(82438990) + CStr(pageCount) + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82438990) + supplyModel + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
-                AddSupplyLevel(_deviceName, _deviceSerial, dateText, model, brand, serial, supplyType, supplyColor, supplyName, pageCount, supplyModel, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, model, brand, serial, supplyType, supplyColor, supplyName, pageCount, supplyModel, supplyLevel)
 
             Catch ex As Exception
 
@@ -181,7 +181,7 @@ Partial Public Class GetData
                 ' The XML is written before the device data. If WriteXMLData throws,
                 ' WriteDeviceData does not run.
                 WriteXMLData(ipAddress, community, version, brand, model, serial, now_)
-                WriteDeviceData(_deviceName, _deviceSerial, now_, brand, model, serial, contact, location, printerStatus, memory, firmware, ipAddress, hostname, reportField1, reportField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, now_, brand, model, serial, contact, location, printerStatus, memory, firmware, ipAddress, hostname, reportField1, reportField2)
 
             Catch ex As Exception
 

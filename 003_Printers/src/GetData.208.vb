@@ -193,7 +193,7 @@ Partial Public Class GetData
 
                 ' The supply row is written only if the toner reads above succeeded. A conversion
                 ' failure on the maximum skips both the detail line and this write.
-                GravaSuprimentos(_deviceName, _deviceSerial, String.Empty, manufacturer, model, printerInfo, tonerName, colorName, tonerLevel, jobCount, tonerText, maxLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, String.Empty, manufacturer, model, printerInfo, tonerName, colorName, tonerLevel, jobCount, tonerText, maxLevel)
 
             Catch ex As Exception
 
@@ -218,7 +218,7 @@ Partial Public Class GetData
                 WriteXMLData(_Printer, _Community, _Version, model, manufacturer, printerInfo, dateText)
 
                 ' Grava as informações de impressora no SGBD
-                GravaDadosImpressora(_deviceName, _deviceSerial, dateText, model, manufacturer, printerInfo, deviceIdentifier, _
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, model, manufacturer, printerInfo, deviceIdentifier, _
                         serialNumber, statusText, displayText1, displayText2, _
                         _Printer, printerModel, oidList, oidList2)
 

@@ -146,7 +146,7 @@ Partial Public Class GetData
                 Dim colorBlack As String = Me._dh.Color_Black
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readTime + ResourceStrings.GetString(82438990) + result + ResourceStrings.GetString(82438990) + CStr(total) + ResourceStrings.GetString(82438990) + detail + ResourceStrings.GetString(82438990) + toner + ResourceStrings.GetString(82438990) + color + ResourceStrings.GetString(82438990) + tonerLevel + ResourceStrings.GetString(82438990) + CStr(statuspc) + ResourceStrings.GetString(82438990) + colorBlack)
 
-                InserirDadosTBiWPAndroid3(_deviceName, _deviceSerial, readDate, ips, aly, result, Me._dh.Toner, Me._dh.Color_Black, detail, total, CStr(Me._dh.Spl_Serial_Doc), statuspc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, ips, aly, result, Me._dh.Toner, Me._dh.Color_Black, detail, total, CStr(Me._dh.Spl_Serial_Doc), statuspc)
             Catch ex1 As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82347598))
@@ -159,7 +159,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(address, communityName, versionText, result, _deviceName, _deviceSerial, total)
             Try
                 WriteXMLData(address, communityName, versionText, aly, ips, result, readTime)
-                InserirDadosTBObjetosLidosPorSnmp(_deviceName, _deviceSerial, readTime, aly, ips, result, result5, result2, result3, hexText1, hexText2, address, result1, datidc, computer)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, aly, ips, result, result5, result2, result3, hexText1, hexText2, address, result1, datidc, computer)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

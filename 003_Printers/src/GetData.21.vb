@@ -132,7 +132,7 @@ Partial Public Class GetData
                 WriteXMLData(mib, target, community, modo_impressao2, Date_Time_Record, group, Hor_Now)
 
 
-                dm(_deviceName, _deviceSerial, Hor_Now, modo_impressao2, Date_Time_Record, group, Printer_location, short_date_time_record, strColorDuplex2, ModeloImpressora, NumeroSerie, mib, Printer_name, Status_Bladerunner, Status_bandejas)
+                SaveInventoryReport(_deviceName, _deviceSerial, Hor_Now, modo_impressao2, Date_Time_Record, group, Printer_location, short_date_time_record, strColorDuplex2, ModeloImpressora, NumeroSerie, mib, Printer_name, Status_Bladerunner, Status_bandejas)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

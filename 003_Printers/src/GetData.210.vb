@@ -175,7 +175,7 @@ Partial Public Class GetData
                 _detailLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + readDate + ResourceStrings.GetString(82438990) + serialNumber + ResourceStrings.GetString(82438990) + CStr(blackCounter) + ResourceStrings.GetString(82438990) + supplyValue + ResourceStrings.GetString(82438990) + extraText1 + ResourceStrings.GetString(82438990) + extraText2 + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
                 ' Each colour is saved immediately after its detail line is built, so a later
                 ' failure does not undo earlier saves.
-                SaveSupplyReading(_deviceName, _deviceSerial, readTime, value0, fixedText, serialNumber, _dh.Toner, _dh.Color_Black, supplyValue, blackCounter, CStr(_dh.Spl_Serial_Doc), supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, value0, fixedText, serialNumber, _dh.Toner, _dh.Color_Black, supplyValue, blackCounter, CStr(_dh.Spl_Serial_Doc), supplyLevel)
 
                 'Cyan
                 supplyValue = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -187,7 +187,7 @@ Partial Public Class GetData
                 ' Cyan, magenta, yellow and waste toner are all paired with the colour counter.
                 ' Only black is paired with the black counter.
                 _detailLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + readDate + ResourceStrings.GetString(82438990) + serialNumber + ResourceStrings.GetString(82438990) + CStr(colorCounter) + ResourceStrings.GetString(82438990) + supplyValue + ResourceStrings.GetString(82438990) + extraText1 + ResourceStrings.GetString(82438990) + extraText2 + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, readTime, value0, fixedText, serialNumber, _dh.Toner, _dh.Color_Cyan, supplyValue, colorCounter, CStr(_dh.Spl_Serial_Doc), supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, value0, fixedText, serialNumber, _dh.Toner, _dh.Color_Cyan, supplyValue, colorCounter, CStr(_dh.Spl_Serial_Doc), supplyLevel)
 
                 'Magenta
                 supplyValue = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -197,7 +197,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Magenta
                 _detailLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + readDate + ResourceStrings.GetString(82438990) + serialNumber + ResourceStrings.GetString(82438990) + CStr(colorCounter) + ResourceStrings.GetString(82438990) + supplyValue + ResourceStrings.GetString(82438990) + extraText1 + ResourceStrings.GetString(82438990) + extraText2 + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, readTime, value0, fixedText, serialNumber, _dh.Toner, _dh.Color_Magenta, supplyValue, colorCounter, CStr(_dh.Spl_Serial_Doc), supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, value0, fixedText, serialNumber, _dh.Toner, _dh.Color_Magenta, supplyValue, colorCounter, CStr(_dh.Spl_Serial_Doc), supplyLevel)
 
                 'Yellow
                 supplyValue = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -207,7 +207,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Yellow
                 _detailLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + readDate + ResourceStrings.GetString(82438990) + serialNumber + ResourceStrings.GetString(82438990) + CStr(colorCounter) + ResourceStrings.GetString(82438990) + supplyValue + ResourceStrings.GetString(82438990) + extraText1 + ResourceStrings.GetString(82438990) + extraText2 + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, readTime, value0, fixedText, serialNumber, _dh.Toner, _dh.Color_Yellow, supplyValue, colorCounter, CStr(_dh.Spl_Serial_Doc), supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, value0, fixedText, serialNumber, _dh.Toner, _dh.Color_Yellow, supplyValue, colorCounter, CStr(_dh.Spl_Serial_Doc), supplyLevel)
 
                 'Waste Toner
                 supplyValue = QueryValueText(hostAddress, community, version, ResourceStrings.GetString(82442279))
@@ -220,7 +220,7 @@ Partial Public Class GetData
                 ' The type and colour variables passed here hold the waste-toner type and the
                 ' Color_Na value set just above, matching the fields the colour blocks pass
                 ' directly.
-                SaveSupplyReading(_deviceName, _deviceSerial, readTime, value0, fixedText, serialNumber, supplyType, supplyColor, supplyValue, colorCounter, CStr(_dh.Spl_Serial_Doc), supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, value0, fixedText, serialNumber, supplyType, supplyColor, supplyValue, colorCounter, CStr(_dh.Spl_Serial_Doc), supplyLevel)
 
             Catch ex As Exception
                 ' Each failure entry is framed by the same separator line before and after, and
@@ -245,7 +245,7 @@ Partial Public Class GetData
                 WriteXMLData(hostAddress, community, version, fixedText, value0, serialNumber, readDate)
                 ' The two tag texts read at the start are passed only here, together with the
                 ' status text mapped from position 3.
-                SaveDeviceReport(_deviceName, _deviceSerial, readDate, fixedText, value0, serialNumber, value5, value2, statusText, hexText6, hexText7, hostAddress, value1, tagText1, tagText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, fixedText, value0, serialNumber, value5, value2, statusText, hexText6, hexText7, hostAddress, value1, tagText1, tagText2)
             Catch ex As Exception
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))
                 Me._errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -157,7 +157,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpDataHora & ResourceStrings.GetString(82438990) & tmpDeviceDescription & ResourceStrings.GetString(82438990) & tmpPrinterPageCount & ResourceStrings.GetString(82438990) & tmpConsumableName & ResourceStrings.GetString(82438990) & tmpConsumpStatus & ResourceStrings.GetString(82438990) & tmpTrayStatus & ResourceStrings.GetString(82438990) & tmpConsumableType & ResourceStrings.GetString(82438990) & tmpConsumableStock & ResourceStrings.GetString(82438990) & tmpConsumableColor)
                 ' The reading is saved with tmpDate, the date-only stamp, while the detail line
                 ' above carries tmpDataHora.
-                SaveConsumableReading(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
+                SaveSupplyLevel(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
 
                 'Magenta
                 tmpConsumableName = QueryValueText(IP, Comunidade, snmpversion, ResourceStrings.GetString(82351777))
@@ -169,7 +169,7 @@ Partial Public Class GetData
 
                 'REGISTRA
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpDataHora & ResourceStrings.GetString(82438990) & tmpDeviceDescription & ResourceStrings.GetString(82438990) & tmpPrinterPageCount & ResourceStrings.GetString(82438990) & tmpConsumableName & ResourceStrings.GetString(82438990) & tmpConsumpStatus & ResourceStrings.GetString(82438990) & tmpTrayStatus & ResourceStrings.GetString(82438990) & tmpConsumableType & ResourceStrings.GetString(82438990) & tmpConsumableStock & ResourceStrings.GetString(82438990) & tmpConsumableColor)
-                SaveConsumableReading(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
+                SaveSupplyLevel(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
 
                 'Yellow
                 tmpConsumableName = QueryValueText(IP, Comunidade, snmpversion, ResourceStrings.GetString(82351736))
@@ -181,7 +181,7 @@ Partial Public Class GetData
 
                 'REGISTRA
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpDataHora & ResourceStrings.GetString(82438990) & tmpDeviceDescription & ResourceStrings.GetString(82438990) & tmpPrinterPageCount & ResourceStrings.GetString(82438990) & tmpConsumableName & ResourceStrings.GetString(82438990) & tmpConsumpStatus & ResourceStrings.GetString(82438990) & tmpTrayStatus & ResourceStrings.GetString(82438990) & tmpConsumableType & ResourceStrings.GetString(82438990) & tmpConsumableStock & ResourceStrings.GetString(82438990) & tmpConsumableColor)
-                SaveConsumableReading(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
+                SaveSupplyLevel(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
 
                 'Black
                 tmpConsumableName = QueryValueText(IP, Comunidade, snmpversion, ResourceStrings.GetString(82351699))
@@ -193,7 +193,7 @@ Partial Public Class GetData
 
                 'REGISTRA
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpDataHora & ResourceStrings.GetString(82438990) & tmpDeviceDescription & ResourceStrings.GetString(82438990) & tmpPrinterPageCount & ResourceStrings.GetString(82438990) & tmpConsumableName & ResourceStrings.GetString(82438990) & tmpConsumpStatus & ResourceStrings.GetString(82438990) & tmpTrayStatus & ResourceStrings.GetString(82438990) & tmpConsumableType & ResourceStrings.GetString(82438990) & tmpConsumableStock & ResourceStrings.GetString(82438990) & tmpConsumableColor)
-                SaveConsumableReading(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterPageCount, tmpConsumpStatus, tmpConsumableStock)
+                SaveSupplyLevel(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterPageCount, tmpConsumpStatus, tmpConsumableStock)
 
             Catch ex As Exception
                 ' Each error entry is framed by the same separator line before and after it.
@@ -220,7 +220,7 @@ Partial Public Class GetData
                 ' reading. A failure in either one logs the same message, and unlike the other
                 ' handlers this entry carries no IP.
                 WriteXMLData(IP, Comunidade, snmpversion, tmpPrinterOID, tmpDeviceListDescription, tmpDeviceDescription, tmpDataHora)
-                ADDPrinter(_deviceName, _deviceSerial, tmpDataHora, tmpPrinterOID, tmpDeviceListDescription, tmpDeviceDescription, tmpPrinterModel, tmpPrinterSerial, tmpPrinterStatus, tmpPrinterAssetTag, tmpPrinterSectorTag, IP, tmpPrinterModelOID, tmpPrinterColor, tmpPrinterBW)
+                SaveInventoryReport(_deviceName, _deviceSerial, tmpDataHora, tmpPrinterOID, tmpDeviceListDescription, tmpDeviceDescription, tmpPrinterModel, tmpPrinterSerial, tmpPrinterStatus, tmpPrinterAssetTag, tmpPrinterSectorTag, IP, tmpPrinterModelOID, tmpPrinterColor, tmpPrinterBW)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -370,7 +370,7 @@ Partial Public Class GetData
 
                 'REGISTRA
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpDataHora & ResourceStrings.GetString(82438990) & tmpDeviceDescription & ResourceStrings.GetString(82438990) & tmpPrinterPageCount & ResourceStrings.GetString(82438990) & tmpConsumableName & ResourceStrings.GetString(82438990) & tmpConsumpStatus & ResourceStrings.GetString(82438990) & tmpTrayStatus & ResourceStrings.GetString(82438990) & tmpConsumableType & ResourceStrings.GetString(82438990) & tmpConsumableStock & ResourceStrings.GetString(82438990) & tmpConsumableColor)
-                SaveConsumableReading(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
+                SaveSupplyLevel(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
 
                 'Magenta
                 tmpConsumableName = QueryValueText(IP, Comunidade, snmpversion, ResourceStrings.GetString(82351777))
@@ -382,7 +382,7 @@ Partial Public Class GetData
 
                 'REGISTRA
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpDataHora & ResourceStrings.GetString(82438990) & tmpDeviceDescription & ResourceStrings.GetString(82438990) & tmpPrinterPageCount & ResourceStrings.GetString(82438990) & tmpConsumableName & ResourceStrings.GetString(82438990) & tmpConsumpStatus & ResourceStrings.GetString(82438990) & tmpTrayStatus & ResourceStrings.GetString(82438990) & tmpConsumableType & ResourceStrings.GetString(82438990) & tmpConsumableStock & ResourceStrings.GetString(82438990) & tmpConsumableColor)
-                SaveConsumableReading(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
+                SaveSupplyLevel(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
 
                 'Yellow
                 tmpConsumableName = QueryValueText(IP, Comunidade, snmpversion, ResourceStrings.GetString(82351736))
@@ -394,7 +394,7 @@ Partial Public Class GetData
 
                 'REGISTRA
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpDataHora & ResourceStrings.GetString(82438990) & tmpDeviceDescription & ResourceStrings.GetString(82438990) & tmpPrinterPageCount & ResourceStrings.GetString(82438990) & tmpConsumableName & ResourceStrings.GetString(82438990) & tmpConsumpStatus & ResourceStrings.GetString(82438990) & tmpTrayStatus & ResourceStrings.GetString(82438990) & tmpConsumableType & ResourceStrings.GetString(82438990) & tmpConsumableStock & ResourceStrings.GetString(82438990) & tmpConsumableColor)
-                SaveConsumableReading(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
+                SaveSupplyLevel(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterColorCount, tmpConsumpStatus, tmpConsumableStock)
 
                 'Black
                 tmpConsumableName = QueryValueText(IP, Comunidade, snmpversion, ResourceStrings.GetString(82351699))
@@ -406,7 +406,7 @@ Partial Public Class GetData
 
                 'REGISTRA
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpDataHora & ResourceStrings.GetString(82438990) & tmpDeviceDescription & ResourceStrings.GetString(82438990) & tmpPrinterPageCount & ResourceStrings.GetString(82438990) & tmpConsumableName & ResourceStrings.GetString(82438990) & tmpConsumpStatus & ResourceStrings.GetString(82438990) & tmpTrayStatus & ResourceStrings.GetString(82438990) & tmpConsumableType & ResourceStrings.GetString(82438990) & tmpConsumableStock & ResourceStrings.GetString(82438990) & tmpConsumableColor)
-                SaveConsumableReading(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterPageCount, tmpConsumpStatus, tmpConsumableStock)
+                SaveSupplyLevel(_deviceName, _deviceSerial, tmpDate, tmpDeviceListDescription, tmpPrinterOID, tmpDeviceDescription, tmpConsumableType, tmpConsumableColor, tmpConsumableName, tmpPrinterPageCount, tmpConsumpStatus, tmpConsumableStock)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -430,7 +430,7 @@ Partial Public Class GetData
                 ' As above, a failure in WriteXMLData means ADDPrinter is skipped, and the entry
                 ' is logged without the IP.
                 WriteXMLData(IP, Comunidade, snmpversion, tmpPrinterOID, tmpDeviceListDescription, tmpDeviceDescription, tmpDataHora)
-                ADDPrinter(_deviceName, _deviceSerial, tmpDataHora, tmpPrinterOID, tmpDeviceListDescription, tmpDeviceDescription, tmpPrinterModel, tmpPrinterSerial, tmpPrinterStatus, tmpPrinterAssetTag, tmpPrinterSectorTag, IP, tmpPrinterModelOID, tmpPrinterColor, tmpPrinterBW)
+                SaveInventoryReport(_deviceName, _deviceSerial, tmpDataHora, tmpPrinterOID, tmpDeviceListDescription, tmpDeviceDescription, tmpPrinterModel, tmpPrinterSerial, tmpPrinterStatus, tmpPrinterAssetTag, tmpPrinterSectorTag, IP, tmpPrinterModelOID, tmpPrinterColor, tmpPrinterBW)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -124,7 +124,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(result.Pdu.VbList(12).Value.ToString())
                 Dim supplyColor As String = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & emptyField1 & ResourceStrings.GetString(82438990) & emptyField2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, modelName, manufacturer, deviceId, _dh.Toner, _dh.Color_Black, supplyDescription, pageCount, _dh.Spl_Serial_Doc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, modelName, manufacturer, deviceId, _dh.Toner, _dh.Color_Black, supplyDescription, pageCount, _dh.Spl_Serial_Doc, supplyLevel)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82347598))
@@ -137,7 +137,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(address, community, version, deviceId, _deviceName, _deviceSerial, pageCount)
             Try
                 WriteXMLData(address, community, version, manufacturer, modelName, deviceId, timestamp)
-                SaveDeviceInfo(_deviceName, _deviceSerial, timestamp, manufacturer, modelName, deviceId, oidValue5, oidValue2, statusText, decodedValue6, decodedValue7, address, oidValue1, reservedValue1, reservedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, modelName, deviceId, oidValue5, oidValue2, statusText, decodedValue6, decodedValue7, address, oidValue1, reservedValue1, reservedValue2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -113,7 +113,7 @@ Partial Public Class GetData
                 ' positions.
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & timeStamp & ";" & tonerMax & ";" & pageCount & ";" & alertValue & ";" & blank1 & ";" & blank2 & ";" & toner & ";" & serialValue & ";" & colorBlack)
 
-                WriteData(_deviceName, _deviceSerial, dateText, description, printerName, tonerMax, _dh.Toner, _dh.Color_Black, alertValue, pageCount, _dh.Spl_Serial_Doc, serialValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, description, printerName, tonerMax, _dh.Toner, _dh.Color_Black, alertValue, pageCount, _dh.Spl_Serial_Doc, serialValue)
             Catch ex As Exception
                 _errorLog.Add(barra_log)
                 _errorLog.Add(Format(System.DateTime.Now, "yyyy-MM-dd HH:mm:ss") & " Erro ao adicionar informações dos cartuchos na DLL")
@@ -131,7 +131,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(address, community, versionText, printerName, description, tonerMax, timeStamp)
-                WriteDataAX(_deviceName, _deviceSerial, timeStamp, printerName, description, tonerMax, cylinderMax, tonerDescription, portType, tonerLevel, cylinderLevel, address, nameValue, descrOid, nameOid)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, printerName, description, tonerMax, cylinderMax, tonerDescription, portType, tonerLevel, cylinderLevel, address, nameValue, descrOid, nameOid)
             Catch ex As Exception
                 _errorLog.Add(barra_log)
                 _errorLog.Add(Format(System.DateTime.Now, "yyyy-MM-dd HH:mm:ss") & " Erro ao adicionar informações das tabelas")

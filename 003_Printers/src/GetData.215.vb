@@ -99,7 +99,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(supplyLevels(supplyLevels.Count - 2))
                 colorName = _dh.Color_Black
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + reportDate + ResourceStrings.GetString(82438990) + location + ResourceStrings.GetString(82438990) + CStr(totalCount) + ResourceStrings.GetString(82438990) + supplyColor + ResourceStrings.GetString(82438990) + partNumber + ResourceStrings.GetString(82438990) + description + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + colorName)
-                GravaDadosSuprimentoBanco(_deviceName, _deviceSerial, dateKey, modelCode, reportCode, location, supplyType, colorName, supplyColor, totalCount, CStr(_dh.Spl_Serial_Doc), supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateKey, modelCode, reportCode, location, supplyType, colorName, supplyColor, totalCount, CStr(_dh.Spl_Serial_Doc), supplyLevel)
                 supplyColor = ResourceStrings.GetString(82397809)
                 partNumber = String.Empty
                 description = String.Empty
@@ -107,7 +107,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(supplyLevels(supplyLevels.Count - 1))
                 colorName = _dh.Color_Na
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + reportDate + ResourceStrings.GetString(82438990) + location + ResourceStrings.GetString(82438990) + CStr(totalCount) + ResourceStrings.GetString(82438990) + supplyColor + ResourceStrings.GetString(82438990) + partNumber + ResourceStrings.GetString(82438990) + description + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + colorName)
-                GravaDadosSuprimentoBanco(_deviceName, _deviceSerial, dateKey, modelCode, reportCode, location, supplyType, colorName, supplyColor, totalCount, CStr(_dh.Spl_Serial_Doc), supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateKey, modelCode, reportCode, location, supplyType, colorName, supplyColor, totalCount, CStr(_dh.Spl_Serial_Doc), supplyLevel)
             Catch readEx As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82426475), ResourceStrings.GetString(82355215))
                 _logger.TraceLog(ResourceStrings.GetString(82426475), readEx.Message)
@@ -116,7 +116,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(deviceAddress, community, version, location, _deviceName, _deviceSerial, totalCount)
             Try
                 WriteXMLData(deviceAddress, community, version, reportCode, modelCode, location, reportDate)
-                GravaDadosDeviceBanco(_deviceName, _deviceSerial, reportDate, reportCode, modelCode, location, macAddress, lifeCount, statusText, supplyName2, supplyName3, deviceAddress, serialNumber, printMode, homologText)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, reportCode, modelCode, location, macAddress, lifeCount, statusText, supplyName2, supplyName3, deviceAddress, serialNumber, printMode, homologText)
             Catch saveEx As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -183,7 +183,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(deviceAddress, community, version, location, _deviceName, _deviceSerial, totalCount)
             Try
                 WriteXMLData(deviceAddress, community, version, reportCode, modelCode, location, reportDate)
-                GravaDadosDeviceBanco(_deviceName, _deviceSerial, reportDate, reportCode, modelCode, location, macAddress, lifeCount, statusText, supplyName2, supplyName3, deviceAddress, serialNumber, printMode, homologText)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, reportCode, modelCode, location, macAddress, lifeCount, statusText, supplyName2, supplyName3, deviceAddress, serialNumber, printMode, homologText)
             Catch saveEx As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -218,7 +218,7 @@ Partial Public Class GetData
             ' The XML is written first, so if that fails the device data is not saved.
             Try
                 Me.WriteXMLData(host, community, versionName, sourceText, deviceInfo, deviceId, readDate)
-                Me.SaveDeviceData(_deviceName, _deviceSerial, readDate, sourceText, deviceInfo, deviceId, deviceField5, deviceField2, statusText, decodedField6, decodedField7, host, deviceField1, extraText1, extraText2)
+                Me.SaveInventoryReport(_deviceName, _deviceSerial, readDate, sourceText, deviceInfo, deviceId, deviceField5, deviceField2, statusText, decodedField6, decodedField7, host, deviceField1, extraText1, extraText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

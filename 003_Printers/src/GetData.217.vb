@@ -181,7 +181,7 @@ Partial Public Class GetData
             Try
                 Me.WriteXMLData(address, community, protocolVersion, referenceText, value0, value4, timestamp)
 
-                Me.SaveDeviceStatus(_deviceName, _deviceSerial, timestamp, referenceText, value0, value4, value5, value2, statusText, hexValue6, hexValue7, address, value1, extraText1, extraText2)
+                Me.SaveInventoryReport(_deviceName, _deviceSerial, timestamp, referenceText, value0, value4, value5, value2, statusText, hexValue6, hexValue7, address, value1, extraText1, extraText2)
 
             Catch ex As Exception
                 Me._errorLog.Add("---------------------------------------")

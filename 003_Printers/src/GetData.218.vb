@@ -149,7 +149,7 @@ Partial Public Class GetData
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & epoch & ResourceStrings.GetString(82438990) & device_model & ResourceStrings.GetString(82438990) & total_pages & ResourceStrings.GetString(82438990) & toner_description & ResourceStrings.GetString(82438990) & toner_serial & ResourceStrings.GetString(82438990) & toner_part_number & ResourceStrings.GetString(82438990) & toner_unit & ResourceStrings.GetString(82438990) & toner_level & ResourceStrings.GetString(82438990) & toner_status)
                     ' Toner status is saved only when check_toner holds and both toner values were
                     ' read.
-                    SaveTonerStatus(_deviceName, _deviceSerial, timestamp, device_description, manufacturer, device_model, _dh.Toner, _dh.Color_Black, toner_description, total_pages, CStr(_dh.Spl_Serial_Status_Ok), toner_level)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, timestamp, device_description, manufacturer, device_model, _dh.Toner, _dh.Color_Black, toner_description, total_pages, CStr(_dh.Spl_Serial_Status_Ok), toner_level)
                 End If
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -167,7 +167,7 @@ Partial Public Class GetData
             Try
                 ' A failure in WriteXMLData skips SaveDeviceInformation. Both share one handler.
                 WriteXMLData(ip_address, community, version, manufacturer, device_description, device_model, epoch)
-                SaveDeviceInformation(_deviceName, _deviceSerial, epoch, manufacturer, device_description, device_model, value_5, value_2, device_status, model_from_hex, status_from_hex, ip_address, value_1, snmp_device_udp_port, snmp_device_date_time)
+                SaveInventoryReport(_deviceName, _deviceSerial, epoch, manufacturer, device_description, device_model, value_5, value_2, device_status, model_from_hex, status_from_hex, ip_address, value_1, snmp_device_udp_port, snmp_device_date_time)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

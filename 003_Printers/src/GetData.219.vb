@@ -203,7 +203,7 @@ Partial Public Class GetData
                 ' detailA and detailB are always empty here. They keep the column count of the
                 ' detail line.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectedAt & ResourceStrings.GetString(82438990) & alertRef & ResourceStrings.GetString(82438990) & printerStatus & ResourceStrings.GetString(82438990) & lastCalibrationStatus & ResourceStrings.GetString(82438990) & detailA & ResourceStrings.GetString(82438990) & detailB & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & lastCalibrationDate & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveTonerReading(_deviceName, _deviceSerial, readingDate, serialNumber, modelName, alertRef, _dh.Toner, _dh.Color_Black, lastCalibrationStatus, printerStatus, CStr(_dh.Spl_Serial_Doc), lastCalibrationDate)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, serialNumber, modelName, alertRef, _dh.Toner, _dh.Color_Black, lastCalibrationStatus, printerStatus, CStr(_dh.Spl_Serial_Doc), lastCalibrationDate)
             Catch ex As Exception
                 ' Each error is written as a separator, timestamped lines, and a separator, and is
                 ' then flushed by GravaLogError.
@@ -226,7 +226,7 @@ Partial Public Class GetData
             ' Both writes share one Try. If WriteXMLData throws, SaveDeviceStatus is skipped.
             Try
                 WriteXMLData(ip, community, versionName, modelName, serialNumber, alertRef, collectedAt)
-                SaveDeviceStatus(_deviceName, _deviceSerial, collectedAt, modelName, serialNumber, alertRef, alertDescription, tonerLevel, supplyStatusText, tonerColor, tonerSupplyStatus, ip, printerName, auxValue1, auxValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectedAt, modelName, serialNumber, alertRef, alertDescription, tonerLevel, supplyStatusText, tonerColor, tonerSupplyStatus, ip, printerName, auxValue1, auxValue2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -181,7 +181,7 @@ Partial Public Class GetData
                 ' lines carry colorCount. Each supply record is tied to the counter it is used
                 ' against.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & extra1 & ResourceStrings.GetString(82438990) & extra2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyValue) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateTimeText, descText, kindText, deviceKey, _dh.Toner, _dh.Color_Black, supplyText, totalCount, CStr(_dh.Spl_Serial_Doc), supplyValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, descText, kindText, deviceKey, _dh.Toner, _dh.Color_Black, supplyText, totalCount, CStr(_dh.Spl_Serial_Doc), supplyValue)
 
                 supplyText = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 extra1 = String.Empty
@@ -190,7 +190,7 @@ Partial Public Class GetData
                 supplyValue = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 supplyColor = _dh.Color_Cyan
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & CStr(colorCount) & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & extra1 & ResourceStrings.GetString(82438990) & extra2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyValue) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateTimeText, descText, kindText, deviceKey, _dh.Toner, _dh.Color_Cyan, supplyText, colorCount, CStr(_dh.Spl_Serial_Doc), supplyValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, descText, kindText, deviceKey, _dh.Toner, _dh.Color_Cyan, supplyText, colorCount, CStr(_dh.Spl_Serial_Doc), supplyValue)
 
                 supplyText = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 extra1 = String.Empty
@@ -199,7 +199,7 @@ Partial Public Class GetData
                 supplyValue = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 supplyColor = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & CStr(colorCount) & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & extra1 & ResourceStrings.GetString(82438990) & extra2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyValue) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateTimeText, descText, kindText, deviceKey, _dh.Toner, _dh.Color_Magenta, supplyText, colorCount, CStr(_dh.Spl_Serial_Doc), supplyValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, descText, kindText, deviceKey, _dh.Toner, _dh.Color_Magenta, supplyText, colorCount, CStr(_dh.Spl_Serial_Doc), supplyValue)
 
                 supplyText = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 extra1 = String.Empty
@@ -208,7 +208,7 @@ Partial Public Class GetData
                 supplyValue = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 supplyColor = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & CStr(colorCount) & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & extra1 & ResourceStrings.GetString(82438990) & extra2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyValue) & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateTimeText, descText, kindText, deviceKey, _dh.Toner, _dh.Color_Yellow, supplyText, colorCount, CStr(_dh.Spl_Serial_Doc), supplyValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, descText, kindText, deviceKey, _dh.Toner, _dh.Color_Yellow, supplyText, colorCount, CStr(_dh.Spl_Serial_Doc), supplyValue)
             Catch ex As Exception
                 ' Each failure writes a block of five entries: a separator line, three timestamped
                 ' lines and another separator. The entries are added before GravaLogError is
@@ -230,7 +230,7 @@ Partial Public Class GetData
             ' and only the error is logged.
             Try
                 WriteXMLData(ipAddress, community, snmpVersion, kindText, descText, deviceKey, dateText)
-                SaveDeviceDetails(_deviceName, _deviceSerial, dateText, kindText, descText, deviceKey, field5Text, field2Text, statusText, decodedText1, decodedText2, ipAddress, field1Text, infoText1, infoText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, kindText, descText, deviceKey, field5Text, field2Text, statusText, decodedText1, decodedText2, ipAddress, field1Text, infoText1, infoText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -140,7 +140,7 @@ Partial Public Class GetData
                 Dim black As String = _dh.Color_Black
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & r & ResourceStrings.GetString(82438990) & alertscatch & ResourceStrings.GetString(82438990) & firmwarea & ResourceStrings.GetString(82438990) & scanner & ResourceStrings.GetString(82438990) & fax & ResourceStrings.GetString(82438990) & extra & ResourceStrings.GetString(82438990) & toner & ResourceStrings.GetString(82438990) & ppage & ResourceStrings.GetString(82438990) & black)
-                INSERTTONER(_deviceName, _deviceSerial, rd, Dadostipo, model, alertscatch, _dh.Toner, _dh.Color_Black, scanner, firmwarea, _dh.Spl_Serial_Doc, ppage)
+                SaveSupplyLevel(_deviceName, _deviceSerial, rd, Dadostipo, model, alertscatch, _dh.Toner, _dh.Color_Black, scanner, firmwarea, _dh.Spl_Serial_Doc, ppage)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -157,7 +157,7 @@ Partial Public Class GetData
             ' The XML is written first, so if it throws, INSERTFULL is skipped for this poll.
             Try
                 WriteXMLData(strHost, strCommunity, nversao, model, Dadostipo, alertscatch, r)
-                INSERTFULL(_deviceName, _deviceSerial, r, model, Dadostipo, alertscatch, status, serial_number, pages, alerts, EID, strHost, fw_version, rede, redeAux)
+                SaveInventoryReport(_deviceName, _deviceSerial, r, model, Dadostipo, alertscatch, status, serial_number, pages, alerts, EID, strHost, fw_version, rede, redeAux)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

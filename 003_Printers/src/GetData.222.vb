@@ -176,7 +176,7 @@ Partial Public Class GetData
                 ' Black uses bperline as its line value, while cyan, magenta and yellow use
                 ' bcolorline.
                 _detailLines.Add(_deviceName & "$" & _deviceSerial & "$" & bDtColeta & "$" & bdeviceid & "$" & bperline & "$" & bname & "$" & bdescription & "$" & bdescription2 & "$" & bdescriptionref & "$" & bpercent & "$" & bcode)
-                SaveSupplyRecord(_deviceName, _deviceSerial, bNow, bb, bc, bdeviceid, _dh.Toner, _dh.Color_Black, bname, bperline, CStr(_dh.Spl_Serial_Doc), bpercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, bNow, bb, bc, bdeviceid, _dh.Toner, _dh.Color_Black, bname, bperline, CStr(_dh.Spl_Serial_Doc), bpercent)
                 '------------------------------------------------------
                 'Grava registros para os Suprimentos C
                 '------------------------------------------------------
@@ -189,7 +189,7 @@ Partial Public Class GetData
                 ' Detail lines have eleven "$"-separated fields, and the two description fields
                 ' are always empty.
                 _detailLines.Add(_deviceName & "$" & _deviceSerial & "$" & bDtColeta & "$" & bdeviceid & "$" & bcolorline & "$" & bname & "$" & bdescription & "$" & bdescription2 & "$" & bdescriptionref & "$" & bpercent & "$" & bcode)
-                SaveSupplyRecord(_deviceName, _deviceSerial, bNow, bb, bc, bdeviceid, _dh.Toner, _dh.Color_Cyan, bname, bcolorline, CStr(_dh.Spl_Serial_Doc), bpercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, bNow, bb, bc, bdeviceid, _dh.Toner, _dh.Color_Cyan, bname, bcolorline, CStr(_dh.Spl_Serial_Doc), bpercent)
                 '------------------------------------------------------
                 'Grava registros para os Suprimentos M
                 '------------------------------------------------------
@@ -200,7 +200,7 @@ Partial Public Class GetData
                 bpercent = CInt(result.Pdu.VbList(20).Value.ToString())
                 bcode = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & "$" & _deviceSerial & "$" & bDtColeta & "$" & bdeviceid & "$" & bcolorline & "$" & bname & "$" & bdescription & "$" & bdescription2 & "$" & bdescriptionref & "$" & bpercent & "$" & bcode)
-                SaveSupplyRecord(_deviceName, _deviceSerial, bNow, bb, bc, bdeviceid, _dh.Toner, _dh.Color_Magenta, bname, bcolorline, CStr(_dh.Spl_Serial_Doc), bpercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, bNow, bb, bc, bdeviceid, _dh.Toner, _dh.Color_Magenta, bname, bcolorline, CStr(_dh.Spl_Serial_Doc), bpercent)
                 '------------------------------------------------------
                 'Grava registros para os Suprimentos Y
                 '------------------------------------------------------
@@ -211,7 +211,7 @@ Partial Public Class GetData
                 bpercent = CInt(result.Pdu.VbList(22).Value.ToString())
                 bcode = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & "$" & _deviceSerial & "$" & bDtColeta & "$" & bdeviceid & "$" & bcolorline & "$" & bname & "$" & bdescription & "$" & bdescription2 & "$" & bdescriptionref & "$" & bpercent & "$" & bcode)
-                SaveSupplyRecord(_deviceName, _deviceSerial, bNow, bb, bc, bdeviceid, _dh.Toner, _dh.Color_Yellow, bname, bcolorline, CStr(_dh.Spl_Serial_Doc), bpercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, bNow, bb, bc, bdeviceid, _dh.Toner, _dh.Color_Yellow, bname, bcolorline, CStr(_dh.Spl_Serial_Doc), bpercent)
 
             Catch ex As Exception
                 _errorLog.Add("")
@@ -236,7 +236,7 @@ Partial Public Class GetData
             ' alerts already taken.
             Try
                 WriteXMLData(host, community, version, bc, bb, bdeviceid, bDtColeta)
-                SaveDeviceInventory(_deviceName, _deviceSerial, bDtColeta, bc, bb, bdeviceid, bdescr, bf, bprintertypename, bipaddress, bipaddress2, host, be, sData, sLimite)
+                SaveInventoryReport(_deviceName, _deviceSerial, bDtColeta, bc, bb, bdeviceid, bdescr, bf, bprintertypename, bipaddress, bipaddress2, host, be, sData, sLimite)
             Catch ex As Exception
                 _errorLog.Add("")
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ": Erro ao registrar o inventário")

@@ -49,7 +49,7 @@ Partial Public Class GetData
                     obj = New SnmpV3Packet
             End Select
 
-            Dim ipadr As IpAddress = New IpAddress(_ip)
+            Dim ipadr As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(_ip)
             Dim target As New UdpTarget(ipadr, 161, 2000, 1)
             rep = New Pdu(PduType.[Get])
             rep.VbList.Add(ResourceStrings.GetString(82412720))
@@ -205,7 +205,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(_ip, _community, _versao, message, status, model, datemeter)
-                GravaNoBanco(_deviceName, _deviceSerial, datemeter, message, status, model, deviceInfo, label, errorLine, infoText1, infoText2, _ip, nameprinter, defaultText1, defaultText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, datemeter, message, status, model, deviceInfo, label, errorLine, infoText1, infoText2, _ip, nameprinter, defaultText1, defaultText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -139,7 +139,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & SuperSocketUmaString & ResourceStrings.GetString(82438990) & SNMP_Version & ResourceStrings.GetString(82438990) & JammingLastPage & ResourceStrings.GetString(82438990) & ServiceTime & ResourceStrings.GetString(82438990) & Toner_Density_Cyan & ResourceStrings.GetString(82438990) & Toner_Density_Magenta & ResourceStrings.GetString(82438990) & Toner_Density_Yellow & ResourceStrings.GetString(82438990) & Toner_Density_Black & ResourceStrings.GetString(82438990) & okidata_Event_Code)
 
-                    Populate_HuUpCounterData(_deviceName,
+                    SaveSupplyLevel(_deviceName,
                                              _deviceSerial,
                                              SuperSocketDuasStrings,
                                              ErrorCode,
@@ -175,7 +175,7 @@ Partial Public Class GetData
 
                 ' If WriteXMLData throws, Pop_EventoData is skipped for this poll.
                 WriteXMLData(IP, Community, Version, Device_Model, ErrorCode, SNMP_Version, SuperSocketUmaString)
-                Pop_EventoData(_deviceName, _deviceSerial, SuperSocketUmaString, Device_Model, ErrorCode, SNMP_Version, CoverDoor, ControlPanelSerial, Msg, Cover2, Cover3, IP, SO_Version, ExtraField1, ExtraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, SuperSocketUmaString, Device_Model, ErrorCode, SNMP_Version, CoverDoor, ControlPanelSerial, Msg, Cover2, Cover3, IP, SO_Version, ExtraField1, ExtraField2)
 
             Catch ex As Exception
 

@@ -176,7 +176,7 @@ Partial Public Class GetData
             Try
                 ' If WriteXMLData fails, SaveDeviceData is skipped, because both share one Try.
                 WriteXMLData(deviceIp, communityName, versionText, fixedText, value0, value4, formattedNow)
-                SaveDeviceData(_deviceName, _deviceSerial, formattedNow, fixedText, value0, value4, value5, value2, mappedValue3, hexValue6, hexValue7, deviceIp, value1, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, formattedNow, fixedText, value0, value4, value5, value2, mappedValue3, hexValue6, hexValue7, deviceIp, value1, extraField1, extraField2)
             Catch ex_web As Exception
                 _logger.TraceLog(deviceIp, ResourceStrings.GetString(82357094))
                 _logger.TraceLog(deviceIp, ex_web.Message)
@@ -307,7 +307,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(deviceIp, communityName, versionText, value4, _deviceName, _deviceSerial, counter8)
             Try
                 WriteXMLData(deviceIp, communityName, versionText, fixedText, value0, value4, formattedNow)
-                SaveDeviceData(_deviceName, _deviceSerial, formattedNow, fixedText, value0, value4, value5, value2, mappedValue3, value6, value7, deviceIp, value1, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, formattedNow, fixedText, value0, value4, value5, value2, mappedValue3, value6, value7, deviceIp, value1, extraField1, extraField2)
             Catch ex_web As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -259,7 +259,7 @@ Partial Public Class GetData
                 Me.WriteXMLData(devip, comunidade, versao, modelo, ver, nserie, data)
                 ' p3 and p4 are fixed resource values read at the start and passed through
                 ' unchanged.
-                SaveDeviceInfo(_deviceName, _deviceSerial, data, modelo, ver, nserie, loc, id_equip, status, resHex, resAscii, devip, nome, p3, p4)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, modelo, ver, nserie, loc, id_equip, status, resHex, resAscii, devip, nome, p3, p4)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -98,7 +98,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(hostAddress, community, versionName, deviceKind, serialNumber, modelName, readTime)
-                Grava03(_deviceName, _deviceSerial, readTime, deviceKind, serialNumber, modelName, deviceInfo, deviceLocation, String.Empty, String.Empty, String.Empty, hostAddress, descriptionText, captureMethod, captureProtocol)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, deviceKind, serialNumber, modelName, deviceInfo, deviceLocation, String.Empty, String.Empty, String.Empty, hostAddress, descriptionText, captureMethod, captureProtocol)
             Catch
             End Try
 
@@ -238,7 +238,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, versionName, model, _deviceName, _deviceSerial, totalPages)
             Try
                 WriteXMLData(hostAddress, community, versionName, deviceKind, serialNumber, model, readTime)
-                Grava03(_deviceName, _deviceSerial, readTime, deviceKind, serialNumber, model, deviceInfo, deviceLocation, statusText, decodedField1, decodedField2, hostAddress, systemName, captureMethod, captureProtocol)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, deviceKind, serialNumber, model, deviceInfo, deviceLocation, statusText, decodedField1, decodedField2, hostAddress, systemName, captureMethod, captureProtocol)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

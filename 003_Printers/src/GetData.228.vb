@@ -130,7 +130,7 @@ Partial Public Class GetData
             ' and the exception is swallowed with no log entry.
             Try
                 WriteXMLData(ipAddress, community, port, brandName, deviceInfo, modelName, readDate)
-                SaveDeviceSummary(_deviceName, _deviceSerial, readDate, brandName, deviceInfo, modelName, descriptionText, locationText, String.Empty, String.Empty, String.Empty, ipAddress, contactText, categoryCode, profileCode)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, brandName, deviceInfo, modelName, descriptionText, locationText, String.Empty, String.Empty, String.Empty, ipAddress, contactText, categoryCode, profileCode)
             Catch
             End Try
 
@@ -217,7 +217,7 @@ Partial Public Class GetData
             ' If WriteXMLData throws, the summary is skipped and nothing is logged.
             Try
                 WriteXMLData(ipAddress, community, port, brandName, deviceInfo, modelName, readDate)
-                SaveDeviceSummary(_deviceName, _deviceSerial, readDate, brandName, deviceInfo, modelName, descriptionText, locationText, String.Empty, String.Empty, String.Empty, ipAddress, contactText, categoryCode, profileCode)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, brandName, deviceInfo, modelName, descriptionText, locationText, String.Empty, String.Empty, String.Empty, ipAddress, contactText, categoryCode, profileCode)
             Catch
             End Try
 
@@ -304,7 +304,7 @@ Partial Public Class GetData
             ' If WriteXMLData throws, the summary is skipped and nothing is logged.
             Try
                 WriteXMLData(ipAddress, community, port, brandName, deviceInfo, modelName, readDate)
-                SaveDeviceSummary(_deviceName, _deviceSerial, readDate, brandName, deviceInfo, modelName, descriptionText, locationText, String.Empty, String.Empty, String.Empty, ipAddress, contactText, categoryCode, profileCode)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, brandName, deviceInfo, modelName, descriptionText, locationText, String.Empty, String.Empty, String.Empty, ipAddress, contactText, categoryCode, profileCode)
             Catch
             End Try
 
@@ -413,7 +413,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ipAddress, community, port, brandName, deviceInfo, modelName, readDate)
-                SaveDeviceSummary(_deviceName, _deviceSerial, readDate, brandName, deviceInfo, modelName, descriptionText, locationText, statusText, decodedInfo1, decodedInfo2, ipAddress, contactText, categoryCode, profileCode)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, brandName, deviceInfo, modelName, descriptionText, locationText, statusText, decodedInfo1, decodedInfo2, ipAddress, contactText, categoryCode, profileCode)
             Catch ex As Exception
                 ' Error entry is written as separator, timestamped context line, timestamped
                 ' exception message, separator, then GravaLogError. The timestamps use the

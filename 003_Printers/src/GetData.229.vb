@@ -154,7 +154,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(Ip, community, oid, DataVerify, TypeData, Ip_Range, time_getdata)
-                SaveTodb(_deviceName, _deviceSerial, time_getdata, DataVerify, TypeData, Ip_Range, Descricao, Tipo, TonerStatus, Versao, Firmware, Ip, Model, unknown, fab)
+                SaveInventoryReport(_deviceName, _deviceSerial, time_getdata, DataVerify, TypeData, Ip_Range, Descricao, Tipo, TonerStatus, Versao, Firmware, Ip, Model, unknown, fab)
             Catch ex As Exception
                 ' The error entry is framed by the same marker line above and below. Its
                 ' timestamps are the time of failure, not time_getdata.
@@ -296,7 +296,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(Ip, community, oid, DataVerify, TypeData, IP_Printer, time_getdata)
-                SaveTodb(_deviceName, _deviceSerial, time_getdata, DataVerify, TypeData, IP_Printer, Descricao, Tipo, TonerStatus, Versao, Firmware, Ip, Model, unknown, fab)
+                SaveInventoryReport(_deviceName, _deviceSerial, time_getdata, DataVerify, TypeData, IP_Printer, Descricao, Tipo, TonerStatus, Versao, Firmware, Ip, Model, unknown, fab)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -68,7 +68,7 @@ Partial Public Class GetData
                 Dim ResultTotalCount2 As Integer = CInt(vpdu.Pdu.VbList(2).Value.ToString) / CInt(vpdu.Pdu.VbList(1).Value.ToString) * 100
 
                 _detailLines.Add(_deviceName & ";" & SerialNumber & ";" & CounterAddress_Local & ";" & PrinterPackID & ";" & PrintCounter & ";" & ResultString & ";" & PrintSize & ";" & final & ";" & PrintSize_On & ";" & ResultTotalCount2 & ";" & PrintSize_String)
-                CheckCopyCounter(_deviceName, SerialNumber, CounterAddress_Local, PrinterType, IP, PrinterPackID, PrintSize_On, PrintSize_String, ResultString, PrintCounter, PrintSize, ResultTotalCount2)
+                SaveSupplyLevel(_deviceName, SerialNumber, CounterAddress_Local, PrinterType, IP, PrinterPackID, PrintSize_On, PrintSize_String, ResultString, PrintCounter, PrintSize, ResultTotalCount2)
             Catch ex As Exception
                 _logger.TraceLog("Canon - " & PrinterType & " - " & PrinterPackID, "Caractere: " & ResultString & " - " & PrinterName)
 
@@ -131,7 +131,7 @@ Partial Public Class GetData
                 Dim ResultTotalCount2 As Integer = vpdu.Pdu.VbList(2).Value.ToString
 
                 _detailLines.Add(_deviceName & ";" & SerialNumber & ";" & CounterAddress_Local & ";" & PrinterPackID & ";" & PrintCounter & ";" & ResultString & ";" & PrintSize & ";" & final & ";" & PrintSize_On & ";" & ResultTotalCount2 & ";" & PrintSize_String)
-                CheckCopyCounter(_deviceName, SerialNumber, CounterAddress_Local, PrinterType, IP, PrinterPackID, PrintSize_On, PrintSize_String, ResultString, PrintCounter, PrintSize, ResultTotalCount2)
+                SaveSupplyLevel(_deviceName, SerialNumber, CounterAddress_Local, PrinterType, IP, PrinterPackID, PrintSize_On, PrintSize_String, ResultString, PrintCounter, PrintSize, ResultTotalCount2)
             Catch ex As Exception
                 _logger.TraceLog("Canon - " & PrinterType & " - " & PrinterPackID, "Caractere: " & ResultString & " - " & PrinterName)
 
@@ -392,7 +392,7 @@ Partial Public Class GetData
                 Dim ResultTotalCount2 As Integer = CInt(vpdu.Pdu.VbList(2).Value.ToString) / CInt(vpdu.Pdu.VbList(1).Value.ToString) * 100
 
                 _detailLines.Add(_deviceName & ";" & SerialNumber & ";" & CounterAddress_Local & ";" & PrinterPackID & ";" & PrintCounter & ";" & ResultString & ";" & PrintSize & ";" & final & ";" & PrintSize_On & ";" & ResultTotalCount2 & ";" & PrintSize_String)
-                CheckCopyCounter(_deviceName, SerialNumber, CounterAddress_Local, PrinterType, IP, PrinterPackID, PrintSize_On, PrintSize_String, ResultString, PrintCounter, PrintSize, ResultTotalCount2)
+                SaveSupplyLevel(_deviceName, SerialNumber, CounterAddress_Local, PrinterType, IP, PrinterPackID, PrintSize_On, PrintSize_String, ResultString, PrintCounter, PrintSize, ResultTotalCount2)
             Catch ex As Exception
                 _logger.TraceLog("Canon - " & PrinterType & " - " & PrinterPackID, "Caractere: " & ResultString & " - " & PrinterName)
 

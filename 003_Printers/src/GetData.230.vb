@@ -139,7 +139,7 @@ Partial Public Class GetData
 
                 ' GravaToner gets the same page count and level that were written to the detail
                 ' line just above.
-                GravaToner(_deviceName, _deviceSerial, NumSerie_XML, Model, Marca, Identificacao, _dh.Toner, _dh.Color_Black, DescricaoToner, Num_Paginas_impressas, CStr(_dh.Spl_Serial_Doc), NivelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, NumSerie_XML, Model, Marca, Identificacao, _dh.Toner, _dh.Color_Black, DescricaoToner, Num_Paginas_impressas, CStr(_dh.Spl_Serial_Doc), NivelToner)
 
             Catch ex As Exception
                 ' Each error entry is a block framed by the 82438662 line at start and end. Every
@@ -165,7 +165,7 @@ Partial Public Class GetData
                 WriteXMLData(Endereco_IP, Comunidade, Versao_Snmp, Marca, Model, Identificacao, DateNow)
 
                 'Valida Histórico
-                ValidaHistorico(_deviceName, _deviceSerial, DateNow, Marca, Model, Identificacao, Localizacao, NomeSistema, StatusTexto, Contato, Descricao, Endereco_IP, InfoDispositivo, Info_Extra1, Info_Extra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateNow, Marca, Model, Identificacao, Localizacao, NomeSistema, StatusTexto, Contato, Descricao, Endereco_IP, InfoDispositivo, Info_Extra1, Info_Extra2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -274,7 +274,7 @@ Partial Public Class GetData
                 WriteXMLData(Endereco_IP, Comunidade, Versao_Snmp, Marca, Model, Identificacao, DateNow)
 
                 'Valida Histórico
-                ValidaHistorico(_deviceName, _deviceSerial, DateNow, Marca, Model, Identificacao, Localizacao, NomeSistema, StatusTexto, Contato, Descricao, Endereco_IP, InfoDispositivo, Info_Extra1, Info_Extra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateNow, Marca, Model, Identificacao, Localizacao, NomeSistema, StatusTexto, Contato, Descricao, Endereco_IP, InfoDispositivo, Info_Extra1, Info_Extra2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -388,7 +388,7 @@ Partial Public Class GetData
                 WriteXMLData(Endereco_IP, Comunidade, Versao_Snmp, Marca, Model, Identificacao, DateNow)
 
                 'Valida Histórico
-                ValidaHistorico(_deviceName, _deviceSerial, DateNow, Marca, Model, Identificacao, Localizacao, NomeSistema, StatusTexto, Contato, Descricao, Endereco_IP, InfoDispositivo, Info_Extra1, Info_Extra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateNow, Marca, Model, Identificacao, Localizacao, NomeSistema, StatusTexto, Contato, Descricao, Endereco_IP, InfoDispositivo, Info_Extra1, Info_Extra2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

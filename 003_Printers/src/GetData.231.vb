@@ -234,7 +234,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ipAddress, QueueName, community, vendorName, modelName, serialNumber, readDate)
 
-                WritePLSData(_deviceName, _deviceSerial, readDate, vendorName, modelName, serialNumber, macAddress, firmwareVersion, statusText, locationText, contactText, ipAddress, hostName, reportType, reportSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, vendorName, modelName, serialNumber, macAddress, firmwareVersion, statusText, locationText, contactText, ipAddress, hostName, reportType, reportSource)
 
             Catch ex As Exception
 
@@ -418,7 +418,7 @@ Partial Public Class GetData
 
                 ' Status, location and contact are not read in this method and are passed as empty
                 ' strings.
-                WritePLSData(_deviceName, _deviceSerial, readDate, vendorName, modelName, serialNumber, macAddress, firmwareVersion, String.Empty, String.Empty, String.Empty, ipAddress, hostName, reportType, reportSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, vendorName, modelName, serialNumber, macAddress, firmwareVersion, String.Empty, String.Empty, String.Empty, ipAddress, hostName, reportType, reportSource)
 
             Catch
 

@@ -208,7 +208,7 @@ Partial Public Class GetData
                 corSuprimento = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & time_msg & ResourceStrings.GetString(82438990) & modelImp & ResourceStrings.GetString(82438990) & desg_toner_black & ResourceStrings.GetString(82438990) & newCor & ResourceStrings.GetString(82438990) & newSupplies & ResourceStrings.GetString(82438990) & ch & ResourceStrings.GetString(82438990) & packt & ResourceStrings.GetString(82438990) & capacityDoc & ResourceStrings.GetString(82438990) & corSuprimento)
 
-                WriteDataCSV(_deviceName, _deviceSerial, data_hora, disp_name, timeDispo, modelImp, _dh.Toner, _dh.Color_Black, newCor, desg_toner_black, _dh.Spl_Serial_Doc, capacityDoc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_hora, disp_name, timeDispo, modelImp, _dh.Toner, _dh.Color_Black, newCor, desg_toner_black, _dh.Spl_Serial_Doc, capacityDoc)
 
                 newCor = result.Pdu.VbList(17).Value.ToString()
                 newSupplies = String.Empty
@@ -220,7 +220,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & time_msg & ResourceStrings.GetString(82438990) & modelImp & ResourceStrings.GetString(82438990) & desg_toner_cyan & ResourceStrings.GetString(82438990) & newCor & ResourceStrings.GetString(82438990) & newSupplies & ResourceStrings.GetString(82438990) & ch & ResourceStrings.GetString(82438990) & packt & ResourceStrings.GetString(82438990) & capacityDoc & ResourceStrings.GetString(82438990) & corSuprimento)
 
-                WriteDataCSV(_deviceName, _deviceSerial, data_hora, disp_name, timeDispo, modelImp, _dh.Toner, _dh.Color_Cyan, newCor, desg_toner_cyan, _dh.Spl_Serial_Doc, capacityDoc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_hora, disp_name, timeDispo, modelImp, _dh.Toner, _dh.Color_Cyan, newCor, desg_toner_cyan, _dh.Spl_Serial_Doc, capacityDoc)
 
                 newCor = result.Pdu.VbList(19).Value.ToString()
                 newSupplies = String.Empty
@@ -231,7 +231,7 @@ Partial Public Class GetData
                 corSuprimento = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & time_msg & ResourceStrings.GetString(82438990) & modelImp & ResourceStrings.GetString(82438990) & desg_toner_cyan & ResourceStrings.GetString(82438990) & newCor & ResourceStrings.GetString(82438990) & newSupplies & ResourceStrings.GetString(82438990) & ch & ResourceStrings.GetString(82438990) & packt & ResourceStrings.GetString(82438990) & capacityDoc & ResourceStrings.GetString(82438990) & corSuprimento)
 
-                WriteDataCSV(_deviceName, _deviceSerial, data_hora, disp_name, timeDispo, modelImp, _dh.Toner, _dh.Color_Magenta, newCor, desg_toner_cyan, _dh.Spl_Serial_Doc, capacityDoc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_hora, disp_name, timeDispo, modelImp, _dh.Toner, _dh.Color_Magenta, newCor, desg_toner_cyan, _dh.Spl_Serial_Doc, capacityDoc)
 
                 newCor = result.Pdu.VbList(21).Value.ToString()
                 newSupplies = String.Empty
@@ -242,7 +242,7 @@ Partial Public Class GetData
                 corSuprimento = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & time_msg & ResourceStrings.GetString(82438990) & modelImp & ResourceStrings.GetString(82438990) & desg_toner_cyan & ResourceStrings.GetString(82438990) & newCor & ResourceStrings.GetString(82438990) & newSupplies & ResourceStrings.GetString(82438990) & ch & ResourceStrings.GetString(82438990) & packt & ResourceStrings.GetString(82438990) & capacityDoc & ResourceStrings.GetString(82438990) & corSuprimento)
 
-                WriteDataCSV(_deviceName, _deviceSerial, data_hora, disp_name, timeDispo, modelImp, _dh.Toner, _dh.Color_Yellow, newCor, desg_toner_cyan, _dh.Spl_Serial_Doc, capacityDoc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_hora, disp_name, timeDispo, modelImp, _dh.Toner, _dh.Color_Yellow, newCor, desg_toner_cyan, _dh.Spl_Serial_Doc, capacityDoc)
 
                 ' The waste supply is not in the batch. Both its value and its capacity are
                 ' separate queries, and its type and colour come from _dh instead of a toner
@@ -255,7 +255,7 @@ Partial Public Class GetData
                 corSuprimento = _dh.Color_Na
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & time_msg & ResourceStrings.GetString(82438990) & modelImp & ResourceStrings.GetString(82438990) & desg_toner_cyan & ResourceStrings.GetString(82438990) & newCor & ResourceStrings.GetString(82438990) & newSupplies & ResourceStrings.GetString(82438990) & ch & ResourceStrings.GetString(82438990) & packt & ResourceStrings.GetString(82438990) & capacityDoc & ResourceStrings.GetString(82438990) & corSuprimento)
 
-                WriteDataCSV(_deviceName, _deviceSerial, data_hora, disp_name, timeDispo, modelImp, packt, corSuprimento, newCor, desg_toner_cyan, _dh.Spl_Serial_Doc, capacityDoc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_hora, disp_name, timeDispo, modelImp, packt, corSuprimento, newCor, desg_toner_cyan, _dh.Spl_Serial_Doc, capacityDoc)
 
             Catch ex As Exception
 
@@ -281,7 +281,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(ip, PublicIn, Pversao, timeDispo, disp_name, modelImp, time_msg)
-                WriteUpdateCSV(_deviceName, _deviceSerial, time_msg, timeDispo, disp_name, modelImp, modeloImpressora, nivelToner, unidade_medida, serial_doc, modeloDoc, ip, serialImp, tmdl, tdisp)
+                SaveInventoryReport(_deviceName, _deviceSerial, time_msg, timeDispo, disp_name, modelImp, modeloImpressora, nivelToner, unidade_medida, serial_doc, modeloDoc, ip, serialImp, tmdl, tdisp)
 
             Catch ex As Exception
 

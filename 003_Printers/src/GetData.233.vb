@@ -151,7 +151,7 @@ Partial Public Class GetData
                 ' The supply reading is stored with collectTime, while the detail line uses
                 ' collectDate. Both come from separate DateTime.Now calls made at the start of the
                 ' method.
-                RecordSupplyReading(_deviceName, _deviceSerial, collectTime, deviceModel, HomologacaoPath, ipaddress, _dh.Toner, _dh.Color_Black, Ink_Type, Black, CStr(_dh.Spl_Serial_Doc), qtd_inst)
+                SaveSupplyLevel(_deviceName, _deviceSerial, collectTime, deviceModel, HomologacaoPath, ipaddress, _dh.Toner, _dh.Color_Black, Ink_Type, Black, CStr(_dh.Spl_Serial_Doc), qtd_inst)
 
                 '------------------------------------------------------------------------
                 'Cyan 
@@ -168,7 +168,7 @@ Partial Public Class GetData
 
                 color = _dh.Color_Cyan
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + collectDate + ResourceStrings.GetString(82438990) + ipaddress + ResourceStrings.GetString(82438990) + CType(Magenta, String) + ResourceStrings.GetString(82438990) + Ink_Type + ResourceStrings.GetString(82438990) + lang + ResourceStrings.GetString(82438990) + SysDescrOID_Serial_Support + ResourceStrings.GetString(82438990) + Infinity + ResourceStrings.GetString(82438990) + CType(qtd_inst, String) + ResourceStrings.GetString(82438990) + color)
-                RecordSupplyReading(_deviceName, _deviceSerial, collectTime, deviceModel, HomologacaoPath, ipaddress, _dh.Toner, _dh.Color_Cyan, Ink_Type, Magenta, CStr(_dh.Spl_Serial_Doc), qtd_inst)
+                SaveSupplyLevel(_deviceName, _deviceSerial, collectTime, deviceModel, HomologacaoPath, ipaddress, _dh.Toner, _dh.Color_Cyan, Ink_Type, Magenta, CStr(_dh.Spl_Serial_Doc), qtd_inst)
 
                 '------------------------------------------------------------------------
                 'Magenta 
@@ -185,7 +185,7 @@ Partial Public Class GetData
 
                 color = _dh.Color_Magenta
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + collectDate + ResourceStrings.GetString(82438990) + ipaddress + ResourceStrings.GetString(82438990) + CType(Magenta, String) + ResourceStrings.GetString(82438990) + Ink_Type + ResourceStrings.GetString(82438990) + lang + ResourceStrings.GetString(82438990) + SysDescrOID_Serial_Support + ResourceStrings.GetString(82438990) + Infinity + ResourceStrings.GetString(82438990) + CType(qtd_inst, String) + ResourceStrings.GetString(82438990) + color)
-                RecordSupplyReading(_deviceName, _deviceSerial, collectTime, deviceModel, HomologacaoPath, ipaddress, _dh.Toner, _dh.Color_Magenta, Ink_Type, Magenta, CStr(_dh.Spl_Serial_Doc), qtd_inst)
+                SaveSupplyLevel(_deviceName, _deviceSerial, collectTime, deviceModel, HomologacaoPath, ipaddress, _dh.Toner, _dh.Color_Magenta, Ink_Type, Magenta, CStr(_dh.Spl_Serial_Doc), qtd_inst)
 
                 '------------------------------------------------------------------------
                 'Yellow 
@@ -202,7 +202,7 @@ Partial Public Class GetData
 
                 color = _dh.Color_Yellow
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + collectDate + ResourceStrings.GetString(82438990) + ipaddress + ResourceStrings.GetString(82438990) + CType(Magenta, String) + ResourceStrings.GetString(82438990) + Ink_Type + ResourceStrings.GetString(82438990) + lang + ResourceStrings.GetString(82438990) + SysDescrOID_Serial_Support + ResourceStrings.GetString(82438990) + Infinity + ResourceStrings.GetString(82438990) + CType(qtd_inst, String) + ResourceStrings.GetString(82438990) + color)
-                RecordSupplyReading(_deviceName, _deviceSerial, collectTime, deviceModel, HomologacaoPath, ipaddress, _dh.Toner, _dh.Color_Yellow, Ink_Type, Magenta, CStr(_dh.Spl_Serial_Doc), qtd_inst)
+                SaveSupplyLevel(_deviceName, _deviceSerial, collectTime, deviceModel, HomologacaoPath, ipaddress, _dh.Toner, _dh.Color_Yellow, Ink_Type, Magenta, CStr(_dh.Spl_Serial_Doc), qtd_inst)
 
                 '----------------------------------------------
                 'WasteToner
@@ -221,7 +221,7 @@ Partial Public Class GetData
 
                 color = _dh.Color_Na
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + collectDate + ResourceStrings.GetString(82438990) + ipaddress + ResourceStrings.GetString(82438990) + CType(Magenta, String) + ResourceStrings.GetString(82438990) + Ink_Type + ResourceStrings.GetString(82438990) + lang + ResourceStrings.GetString(82438990) + SysDescrOID_Serial_Support + ResourceStrings.GetString(82438990) + Infinity + ResourceStrings.GetString(82438990) + CType(qtd_inst, String) + ResourceStrings.GetString(82438990) + color)
-                RecordSupplyReading(_deviceName, _deviceSerial, collectTime, deviceModel, HomologacaoPath, ipaddress, _dh.Waste_Toner, _dh.Color_Na, Ink_Type, Magenta, CStr(_dh.Spl_Serial_Doc), qtd_inst)
+                SaveSupplyLevel(_deviceName, _deviceSerial, collectTime, deviceModel, HomologacaoPath, ipaddress, _dh.Waste_Toner, _dh.Color_Na, Ink_Type, Magenta, CStr(_dh.Spl_Serial_Doc), qtd_inst)
 
                 '----------------------------------------------
 
@@ -256,7 +256,7 @@ Partial Public Class GetData
                 ' the device record is not updated for this run.
                 WriteXMLData(printerHost, community, snmpVersion, HomologacaoPath, deviceModel, ipaddress, collectDate)
 
-                UpdateDeviceRecord(_deviceName, _deviceSerial, collectDate, HomologacaoPath, deviceModel, ipaddress, HomologacaoModelo, SysDescr_Nome_Host, mText, SysDescr_PrinterStatusOpr, SysDescr_PrinterstatusSupply, printerHost, SysDescr, reportField1, reportField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectDate, HomologacaoPath, deviceModel, ipaddress, HomologacaoModelo, SysDescr_Nome_Host, mText, SysDescr_PrinterStatusOpr, SysDescr_PrinterstatusSupply, printerHost, SysDescr, reportField1, reportField2)
 
             Catch ex As Exception
 
@@ -430,7 +430,7 @@ Partial Public Class GetData
                 '------------------------------------------------------------------------
                 'Atualiza o data coleta, o ip e home e grava no xml (nome host)
                 '------------------------------------------------------------------------
-                UpdateDeviceRecord(_deviceName, _deviceSerial, collectDate, GetDataBasic_LibraryPath, SysDescr_Informations1, ipaddress, HomologacaoModelo, SysDescr_Nome_Host, mText, SysDescr_PrinterStatusOpr, SysDescr_PrinterstatusSupply, printerHost, SysDescr_Serial_No, reportField1, reportField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectDate, GetDataBasic_LibraryPath, SysDescr_Informations1, ipaddress, HomologacaoModelo, SysDescr_Nome_Host, mText, SysDescr_PrinterStatusOpr, SysDescr_PrinterstatusSupply, printerHost, SysDescr_Serial_No, reportField1, reportField2)
                 '------------------------------------------------------------------------
 
             Catch ex As Exception

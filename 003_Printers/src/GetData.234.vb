@@ -146,7 +146,7 @@ Partial Public Class GetData
                 ' The argument order here must match InsertLogLine's signature: stored name and
                 ' serial, day, cost, type, queried serial, supply type, colour, supply serial,
                 ' counter, Spl_Serial_Doc as text, then level.
-                InsertLogLine(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Black, log_param_serial, log1_pag_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Black, log_param_serial, log1_pag_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
 
                 log_param_serial = QueryValueText(ipaddress, comunnity, deviceVersion, ResourceStrings.GetString(82351621))
                 log_param_bin = String.Empty
@@ -156,7 +156,7 @@ Partial Public Class GetData
                 log_param_color = _dh.Color_Cyan
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpNow & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & log1_utl_mono & ResourceStrings.GetString(82438990) & log_param_serial & ResourceStrings.GetString(82438990) & log_param_bin & ResourceStrings.GetString(82438990) & log_param_name & ResourceStrings.GetString(82438990) & log_param_type & ResourceStrings.GetString(82438990) & log_param_level & ResourceStrings.GetString(82438990) & log_param_color)
-                InsertLogLine(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Cyan, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Cyan, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
 
                 log_param_serial = QueryValueText(ipaddress, comunnity, deviceVersion, ResourceStrings.GetString(82352092))
                 log_param_bin = String.Empty
@@ -166,7 +166,7 @@ Partial Public Class GetData
                 log_param_color = _dh.Color_Magenta
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpNow & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & log1_utl_mono & ResourceStrings.GetString(82438990) & log_param_serial & ResourceStrings.GetString(82438990) & log_param_bin & ResourceStrings.GetString(82438990) & log_param_name & ResourceStrings.GetString(82438990) & log_param_type & ResourceStrings.GetString(82438990) & log_param_level & ResourceStrings.GetString(82438990) & log_param_color)
-                InsertLogLine(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Magenta, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Magenta, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
 
                 log_param_serial = QueryValueText(ipaddress, comunnity, deviceVersion, ResourceStrings.GetString(82352055))
                 log_param_bin = String.Empty
@@ -176,7 +176,7 @@ Partial Public Class GetData
                 log_param_color = _dh.Color_Yellow
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpNow & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & log1_utl_mono & ResourceStrings.GetString(82438990) & log_param_serial & ResourceStrings.GetString(82438990) & log_param_bin & ResourceStrings.GetString(82438990) & log_param_name & ResourceStrings.GetString(82438990) & log_param_type & ResourceStrings.GetString(82438990) & log_param_level & ResourceStrings.GetString(82438990) & log_param_color)
-                InsertLogLine(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Yellow, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Yellow, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
 
                 log_param_serial = QueryValueText(ipaddress, comunnity, deviceVersion, ResourceStrings.GetString(82442279))
                 log_param_bin = String.Empty
@@ -188,7 +188,7 @@ Partial Public Class GetData
                 log_param_color = _dh.Color_Na
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpNow & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & log1_utl_mono & ResourceStrings.GetString(82438990) & log_param_serial & ResourceStrings.GetString(82438990) & log_param_bin & ResourceStrings.GetString(82438990) & log_param_name & ResourceStrings.GetString(82438990) & log_param_type & ResourceStrings.GetString(82438990) & log_param_level & ResourceStrings.GetString(82438990) & log_param_color)
-                InsertLogLine(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Waste_Toner, _dh.Color_Na, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Waste_Toner, _dh.Color_Na, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
 
             Catch exp As Exception
 
@@ -217,7 +217,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs first. If it throws, HPWriteXML is skipped and only one error
                 ' entry is logged for the pair.
                 WriteXMLData(ipaddress, comunnity, deviceVersion, deviceType, deviceCostPrinter, deviceSerial, tmpNow)
-                HPWriteXML(_deviceName, _deviceSerial, tmpNow, deviceType, deviceCostPrinter, deviceSerial, deviceName, deviceChainName, deviceStatusPrinter, deviceLocal, deviceModel, ipaddress, deviceFirmaware, deviceCost, deviceExtra)
+                SaveInventoryReport(_deviceName, _deviceSerial, tmpNow, deviceType, deviceCostPrinter, deviceSerial, deviceName, deviceChainName, deviceStatusPrinter, deviceLocal, deviceModel, ipaddress, deviceFirmaware, deviceCost, deviceExtra)
             Catch eGrvXml As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -361,7 +361,7 @@ Partial Public Class GetData
                 ' As in the primary path, the black row carries log1_pag_mono and the remaining
                 ' rows carry log1_utl_mono.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpNow & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & log1_pag_mono & ResourceStrings.GetString(82438990) & log_param_serial & ResourceStrings.GetString(82438990) & log_param_bin & ResourceStrings.GetString(82438990) & log_param_name & ResourceStrings.GetString(82438990) & log_param_type & ResourceStrings.GetString(82438990) & log_param_level & ResourceStrings.GetString(82438990) & log_param_color)
-                InsertLogLine(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Black, log_param_serial, log1_pag_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Black, log_param_serial, log1_pag_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
 
                 log_param_serial = QueryValueText(ipaddress, comunnity, deviceVersion, ResourceStrings.GetString(82351621))
                 log_param_bin = String.Empty
@@ -371,7 +371,7 @@ Partial Public Class GetData
                 log_param_color = _dh.Color_Cyan
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpNow & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & log1_utl_mono & ResourceStrings.GetString(82438990) & log_param_serial & ResourceStrings.GetString(82438990) & log_param_bin & ResourceStrings.GetString(82438990) & log_param_name & ResourceStrings.GetString(82438990) & log_param_type & ResourceStrings.GetString(82438990) & log_param_level & ResourceStrings.GetString(82438990) & log_param_color)
-                InsertLogLine(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Cyan, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Cyan, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
 
                 log_param_serial = QueryValueText(ipaddress, comunnity, deviceVersion, ResourceStrings.GetString(82352092))
                 log_param_bin = String.Empty
@@ -381,7 +381,7 @@ Partial Public Class GetData
                 log_param_color = _dh.Color_Magenta
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpNow & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & log1_utl_mono & ResourceStrings.GetString(82438990) & log_param_serial & ResourceStrings.GetString(82438990) & log_param_bin & ResourceStrings.GetString(82438990) & log_param_name & ResourceStrings.GetString(82438990) & log_param_type & ResourceStrings.GetString(82438990) & log_param_level & ResourceStrings.GetString(82438990) & log_param_color)
-                InsertLogLine(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Magenta, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Magenta, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
 
                 log_param_serial = QueryValueText(ipaddress, comunnity, deviceVersion, ResourceStrings.GetString(82352055))
                 log_param_bin = String.Empty
@@ -391,7 +391,7 @@ Partial Public Class GetData
                 log_param_color = _dh.Color_Yellow
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpNow & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & log1_utl_mono & ResourceStrings.GetString(82438990) & log_param_serial & ResourceStrings.GetString(82438990) & log_param_bin & ResourceStrings.GetString(82438990) & log_param_name & ResourceStrings.GetString(82438990) & log_param_type & ResourceStrings.GetString(82438990) & log_param_level & ResourceStrings.GetString(82438990) & log_param_color)
-                InsertLogLine(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Yellow, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Yellow, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
 
                 log_param_serial = QueryValueText(ipaddress, comunnity, deviceVersion, ResourceStrings.GetString(82442279))
                 log_param_bin = String.Empty
@@ -401,7 +401,7 @@ Partial Public Class GetData
                 log_param_color = _dh.Color_Na
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpNow & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & log1_utl_mono & ResourceStrings.GetString(82438990) & log_param_serial & ResourceStrings.GetString(82438990) & log_param_bin & ResourceStrings.GetString(82438990) & log_param_name & ResourceStrings.GetString(82438990) & log_param_type & ResourceStrings.GetString(82438990) & log_param_level & ResourceStrings.GetString(82438990) & log_param_color)
-                InsertLogLine(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Waste_Toner, _dh.Color_Na, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Waste_Toner, _dh.Color_Na, log_param_serial, log1_utl_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)
 
             Catch exp As Exception
 
@@ -426,7 +426,7 @@ Partial Public Class GetData
             Try
                 ' If WriteXMLData throws, HPWriteXML does not run.
                 WriteXMLData(ipaddress, comunnity, deviceVersion, deviceType, deviceCostPrinter, deviceSerial, tmpNow)
-                HPWriteXML(_deviceName, _deviceSerial, tmpNow, deviceType, deviceCostPrinter, deviceSerial, deviceName, deviceChainName, deviceStatusPrinter, deviceLocal, deviceModel, ipaddress, deviceFirmaware, deviceCost, deviceExtra)
+                SaveInventoryReport(_deviceName, _deviceSerial, tmpNow, deviceType, deviceCostPrinter, deviceSerial, deviceName, deviceChainName, deviceStatusPrinter, deviceLocal, deviceModel, ipaddress, deviceFirmaware, deviceCost, deviceExtra)
             Catch eGrvXml As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -121,7 +121,7 @@ Partial Public Class GetData
                        Dye_Color)
                 ' Each supply is recorded twice: once as a detail line and once as an event. Both
                 ' must be given the same name, counter and level to stay consistent.
-                AddSupplyEvent(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
                      _dh.Toner, _dh.Color_Black, Colname, TotalCounter, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
                 ' Cyan
                 Colname = QueryValueText(host, community, port, ResourceStrings.GetString(82351621))
@@ -139,7 +139,7 @@ Partial Public Class GetData
                        ColCal_Remain & ResourceStrings.GetString(82438990) & ColCord_Remain & ResourceStrings.GetString(82438990) &
                        Toner_Tank_Name & ResourceStrings.GetString(82438990) & SupplyLevel & ResourceStrings.GetString(82438990) &
                        Dye_Color)
-                AddSupplyEvent(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
                      _dh.Toner, _dh.Color_Cyan, Colname, ColorCounter, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
                 ' Magenta
                 Colname = QueryValueText(host, community, port, ResourceStrings.GetString(82352092))
@@ -154,7 +154,7 @@ Partial Public Class GetData
                        ColCal_Remain & ResourceStrings.GetString(82438990) & ColCord_Remain & ResourceStrings.GetString(82438990) &
                        Toner_Tank_Name & ResourceStrings.GetString(82438990) & SupplyLevel & ResourceStrings.GetString(82438990) &
                        Dye_Color)
-                AddSupplyEvent(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
                      _dh.Toner, _dh.Color_Magenta, Colname, ColorCounter, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
                 ' Yellow
                 Colname = QueryValueText(host, community, port, ResourceStrings.GetString(82352055))
@@ -169,7 +169,7 @@ Partial Public Class GetData
                        ColCal_Remain & ResourceStrings.GetString(82438990) & ColCord_Remain & ResourceStrings.GetString(82438990) &
                        Toner_Tank_Name & ResourceStrings.GetString(82438990) & SupplyLevel & ResourceStrings.GetString(82438990) &
                        Dye_Color)
-                AddSupplyEvent(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
                      _dh.Toner, _dh.Color_Yellow, Colname, ColorCounter, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
                 ' Waste Toner
                 Colname = QueryValueText(host, community, port, ResourceStrings.GetString(82442279))
@@ -184,7 +184,7 @@ Partial Public Class GetData
                        ColCal_Remain & ResourceStrings.GetString(82438990) & ColCord_Remain & ResourceStrings.GetString(82438990) &
                        Toner_Tank_Name & ResourceStrings.GetString(82438990) & SupplyLevel & ResourceStrings.GetString(82438990) &
                        Dye_Color)
-                AddSupplyEvent(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
                      _dh.Waste_Toner, _dh.Color_Na, Colname, ColorCounter, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
 
             Catch clex As Exception
@@ -208,7 +208,7 @@ Partial Public Class GetData
             ' SaveDeviceData is skipped for this run and only the error block is logged.
             Try
                 WriteXMLData(host, community, port, PrinterType, DeviceDescr, NumManufacture, DataHora)
-                SaveDeviceData(_deviceName, _deviceSerial, DataHora, PrinterType, DeviceDescr, NumManufacture, ModeloPrt, DeviceBrand, PrinterColor, ProductCode, ProductInfo, host, PrinterMac, NomeUsuario, NomeEstacao)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHora, PrinterType, DeviceDescr, NumManufacture, ModeloPrt, DeviceBrand, PrinterColor, ProductCode, ProductInfo, host, PrinterMac, NomeUsuario, NomeEstacao)
 
             Catch clex As Exception
                 ' This block has no host line, unlike the SNMP and supply blocks.
@@ -311,7 +311,7 @@ Partial Public Class GetData
                        ColCal_Remain & ResourceStrings.GetString(82438990) & ColCord_Remain & ResourceStrings.GetString(82438990) &
                        Toner_Tank_Name & ResourceStrings.GetString(82438990) & SupplyLevel & ResourceStrings.GetString(82438990) &
                        Dye_Color)
-                AddSupplyEvent(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
                      _dh.Toner, _dh.Color_Black, Colname, TotalCounter, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
                 ' Cyan
                 Colname = QueryValueText(host, community, port, ResourceStrings.GetString(82351621))
@@ -328,7 +328,7 @@ Partial Public Class GetData
                        ColCal_Remain & ResourceStrings.GetString(82438990) & ColCord_Remain & ResourceStrings.GetString(82438990) &
                        Toner_Tank_Name & ResourceStrings.GetString(82438990) & SupplyLevel & ResourceStrings.GetString(82438990) &
                        Dye_Color)
-                AddSupplyEvent(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraEvento, DeviceDescr, PrinterType, NumManufacture,
                      _dh.Toner, _dh.Color_Cyan, Colname, TotalCounter, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
 
             Catch clex As Exception
@@ -345,7 +345,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, community, port, PrinterType, DeviceDescr, NumManufacture, DataHora)
-                SaveDeviceData(_deviceName, _deviceSerial, DataHora, PrinterType, DeviceDescr, NumManufacture, ModeloPrt, DeviceBrand, PrinterColor, ProductCode, ProductInfo, host, PrinterMac, NomeUsuario, NomeEstacao)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHora, PrinterType, DeviceDescr, NumManufacture, ModeloPrt, DeviceBrand, PrinterColor, ProductCode, ProductInfo, host, PrinterMac, NomeUsuario, NomeEstacao)
 
             Catch clex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -488,7 +488,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, community, port, PrinterType, DeviceDescr, NumManufacture, DataHora)
-                SaveDeviceData(_deviceName, _deviceSerial, DataHora, PrinterType, DeviceDescr, NumManufacture, ModeloPrt, DeviceBrand, PrinterColor, ProductCode, ProductInfo, host, PrinterMac, NomeUsuario, NomeEstacao)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHora, PrinterType, DeviceDescr, NumManufacture, ModeloPrt, DeviceBrand, PrinterColor, ProductCode, ProductInfo, host, PrinterMac, NomeUsuario, NomeEstacao)
 
             Catch clex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -187,7 +187,7 @@ Partial Public Class GetData
 
                 ' Supply records get q_CounterDate_string, while report lines and the device
                 ' record get q_CounterDate.
-                SaveSupplyRecord(_deviceName, _deviceSerial, q_CounterDate_string, is_OSDesc, is_OSName, ip_CounterPrinterDate, _dh.Toner, _dh.Color_Black, is_TonerSerial, ik_TotalPagesMono, CStr(_dh.Spl_Serial_Doc), il_TonerPercentage)
+                SaveSupplyLevel(_deviceName, _deviceSerial, q_CounterDate_string, is_OSDesc, is_OSName, ip_CounterPrinterDate, _dh.Toner, _dh.Color_Black, is_TonerSerial, ik_TotalPagesMono, CStr(_dh.Spl_Serial_Doc), il_TonerPercentage)
 
 
                 is_TonerSerial = CallByName(CallByName(CallByName(io_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -198,7 +198,7 @@ Partial Public Class GetData
                 is_TonerColor = _dh.Color_Cyan
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + q_CounterDate + ResourceStrings.GetString(82438990) + ip_CounterPrinterDate + ResourceStrings.GetString(82438990) + CStr(ik_TotalPagesColor1) + ResourceStrings.GetString(82438990) + is_TonerSerial + ResourceStrings.GetString(82438990) + tm_TonerManufacturer + ResourceStrings.GetString(82438990) + tm_TonerModelo + ResourceStrings.GetString(82438990) + is_TonerType + ResourceStrings.GetString(82438990) + CStr(il_TonerPercentage) + ResourceStrings.GetString(82438990) + is_TonerColor)
-                SaveSupplyRecord(_deviceName, _deviceSerial, q_CounterDate_string, is_OSDesc, is_OSName, ip_CounterPrinterDate, _dh.Toner, _dh.Color_Cyan, is_TonerSerial, ik_TotalPagesColor1, CStr(_dh.Spl_Serial_Doc), il_TonerPercentage)
+                SaveSupplyLevel(_deviceName, _deviceSerial, q_CounterDate_string, is_OSDesc, is_OSName, ip_CounterPrinterDate, _dh.Toner, _dh.Color_Cyan, is_TonerSerial, ik_TotalPagesColor1, CStr(_dh.Spl_Serial_Doc), il_TonerPercentage)
 
                 is_TonerSerial = CallByName(CallByName(CallByName(io_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 tm_TonerManufacturer = String.Empty
@@ -208,7 +208,7 @@ Partial Public Class GetData
                 is_TonerColor = _dh.Color_Magenta
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + q_CounterDate + ResourceStrings.GetString(82438990) + ip_CounterPrinterDate + ResourceStrings.GetString(82438990) + CStr(ik_TotalPagesColor1) + ResourceStrings.GetString(82438990) + is_TonerSerial + ResourceStrings.GetString(82438990) + tm_TonerManufacturer + ResourceStrings.GetString(82438990) + tm_TonerModelo + ResourceStrings.GetString(82438990) + is_TonerType + ResourceStrings.GetString(82438990) + CStr(il_TonerPercentage) + ResourceStrings.GetString(82438990) + is_TonerColor)
-                SaveSupplyRecord(_deviceName, _deviceSerial, q_CounterDate_string, is_OSDesc, is_OSName, ip_CounterPrinterDate, _dh.Toner, _dh.Color_Magenta, is_TonerSerial, ik_TotalPagesColor1, CStr(_dh.Spl_Serial_Doc), il_TonerPercentage)
+                SaveSupplyLevel(_deviceName, _deviceSerial, q_CounterDate_string, is_OSDesc, is_OSName, ip_CounterPrinterDate, _dh.Toner, _dh.Color_Magenta, is_TonerSerial, ik_TotalPagesColor1, CStr(_dh.Spl_Serial_Doc), il_TonerPercentage)
 
                 is_TonerSerial = CallByName(CallByName(CallByName(io_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 tm_TonerManufacturer = String.Empty
@@ -219,7 +219,7 @@ Partial Public Class GetData
 
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + q_CounterDate + ResourceStrings.GetString(82438990) + ip_CounterPrinterDate + ResourceStrings.GetString(82438990) + CStr(ik_TotalPagesColor1) + ResourceStrings.GetString(82438990) + is_TonerSerial + ResourceStrings.GetString(82438990) + tm_TonerManufacturer + ResourceStrings.GetString(82438990) + tm_TonerModelo + ResourceStrings.GetString(82438990) + is_TonerType + ResourceStrings.GetString(82438990) + CStr(il_TonerPercentage) + ResourceStrings.GetString(82438990) + is_TonerColor)
-                SaveSupplyRecord(_deviceName, _deviceSerial, q_CounterDate_string, is_OSDesc, is_OSName, ip_CounterPrinterDate, _dh.Toner, _dh.Color_Yellow, is_TonerSerial, ik_TotalPagesColor1, CStr(_dh.Spl_Serial_Doc), il_TonerPercentage)
+                SaveSupplyLevel(_deviceName, _deviceSerial, q_CounterDate_string, is_OSDesc, is_OSName, ip_CounterPrinterDate, _dh.Toner, _dh.Color_Yellow, is_TonerSerial, ik_TotalPagesColor1, CStr(_dh.Spl_Serial_Doc), il_TonerPercentage)
 
                 ' Waste toner serial and level come from separate single-value queries, not from
                 ' the batched Get, so each one is its own round trip to the device.
@@ -235,7 +235,7 @@ Partial Public Class GetData
                 ' The waste line passes the Waste_Toner type and Color_Na colour through the local
                 ' variables.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + q_CounterDate + ResourceStrings.GetString(82438990) + ip_CounterPrinterDate + ResourceStrings.GetString(82438990) + CStr(ik_TotalPagesColor1) + ResourceStrings.GetString(82438990) + is_TonerSerial + ResourceStrings.GetString(82438990) + tm_TonerManufacturer + ResourceStrings.GetString(82438990) + tm_TonerModelo + ResourceStrings.GetString(82438990) + is_TonerType + ResourceStrings.GetString(82438990) + CStr(il_TonerPercentage) + ResourceStrings.GetString(82438990) + is_TonerColor)
-                SaveSupplyRecord(_deviceName, _deviceSerial, q_CounterDate_string, is_OSDesc, is_OSName, ip_CounterPrinterDate, is_TonerType, is_TonerColor, is_TonerSerial, ik_TotalPagesColor1, CStr(_dh.Spl_Serial_Doc), il_TonerPercentage)
+                SaveSupplyLevel(_deviceName, _deviceSerial, q_CounterDate_string, is_OSDesc, is_OSName, ip_CounterPrinterDate, is_TonerType, is_TonerColor, is_TonerSerial, ik_TotalPagesColor1, CStr(_dh.Spl_Serial_Doc), il_TonerPercentage)
 
 
             Catch ex As Exception
@@ -268,7 +268,7 @@ Partial Public Class GetData
 
                 WriteXMLData(as_Ip, by_Community, do_Version, is_OSName, is_OSDesc, ip_CounterPrinterDate, q_CounterDate)
 
-                SaveDeviceRecord(_deviceName, _deviceSerial, q_CounterDate, is_OSName, is_OSDesc, ip_CounterPrinterDate, l_OID_SysLocation, l_OID_SysName, tr_Device_Status, is_OID_SysObjectId, is_OID_SysContact, as_Ip, il_Sys, is_TopNumberOf_PageFiltered, is_PrinterName)
+                SaveInventoryReport(_deviceName, _deviceSerial, q_CounterDate, is_OSName, is_OSDesc, ip_CounterPrinterDate, l_OID_SysLocation, l_OID_SysName, tr_Device_Status, is_OID_SysObjectId, is_OID_SysContact, as_Ip, il_Sys, is_TopNumberOf_PageFiltered, is_PrinterName)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

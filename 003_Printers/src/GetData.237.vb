@@ -164,7 +164,7 @@ Partial Public Class GetData
                 ' The black entry records NegTotalPages. The colour and waste entries record
                 ' NegCopy.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & Hw & ResourceStrings.GetString(82438990) & NegTotalPages & ResourceStrings.GetString(82438990) & Supply & ResourceStrings.GetString(82438990) & PartNumber & ResourceStrings.GetString(82438990) & SupplySerial & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & Level & ResourceStrings.GetString(82438990) & Color)
-                GravarStatus(_deviceName, _deviceSerial, HoraCaptura, DeviceId, Name, Hw, _dh.Toner, _dh.Color_Black, Supply, NegTotalPages, CStr(_dh.Spl_Serial_Doc), Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, HoraCaptura, DeviceId, Name, Hw, _dh.Toner, _dh.Color_Black, Supply, NegTotalPages, CStr(_dh.Spl_Serial_Doc), Level)
 
                 Supply = pkt.Pdu.VbList(17).Value.ToString
                 PartNumber = String.Empty
@@ -173,7 +173,7 @@ Partial Public Class GetData
                 Level = CInt(pkt.Pdu.VbList(18).Value.ToString)
                 Color = _dh.Color_Cyan
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & Hw & ResourceStrings.GetString(82438990) & NegCopy & ResourceStrings.GetString(82438990) & Supply & ResourceStrings.GetString(82438990) & PartNumber & ResourceStrings.GetString(82438990) & SupplySerial & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & Level & ResourceStrings.GetString(82438990) & Color)
-                GravarStatus(_deviceName, _deviceSerial, HoraCaptura, DeviceId, Name, Hw, _dh.Toner, _dh.Color_Cyan, Supply, NegCopy, CStr(_dh.Spl_Serial_Doc), Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, HoraCaptura, DeviceId, Name, Hw, _dh.Toner, _dh.Color_Cyan, Supply, NegCopy, CStr(_dh.Spl_Serial_Doc), Level)
 
                 Supply = pkt.Pdu.VbList(19).Value.ToString
                 PartNumber = String.Empty
@@ -182,7 +182,7 @@ Partial Public Class GetData
                 Level = CInt(pkt.Pdu.VbList(20).Value.ToString)
                 Color = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & Hw & ResourceStrings.GetString(82438990) & NegCopy & ResourceStrings.GetString(82438990) & Supply & ResourceStrings.GetString(82438990) & PartNumber & ResourceStrings.GetString(82438990) & SupplySerial & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & Level & ResourceStrings.GetString(82438990) & Color)
-                GravarStatus(_deviceName, _deviceSerial, HoraCaptura, DeviceId, Name, Hw, _dh.Toner, _dh.Color_Magenta, Supply, NegCopy, CStr(_dh.Spl_Serial_Doc), Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, HoraCaptura, DeviceId, Name, Hw, _dh.Toner, _dh.Color_Magenta, Supply, NegCopy, CStr(_dh.Spl_Serial_Doc), Level)
 
                 Supply = pkt.Pdu.VbList(21).Value.ToString
                 PartNumber = String.Empty
@@ -191,7 +191,7 @@ Partial Public Class GetData
                 Level = CInt(pkt.Pdu.VbList(22).Value.ToString)
                 Color = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & Hw & ResourceStrings.GetString(82438990) & NegCopy & ResourceStrings.GetString(82438990) & Supply & ResourceStrings.GetString(82438990) & PartNumber & ResourceStrings.GetString(82438990) & SupplySerial & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & Level & ResourceStrings.GetString(82438990) & Color)
-                GravarStatus(_deviceName, _deviceSerial, HoraCaptura, DeviceId, Name, Hw, _dh.Toner, _dh.Color_Yellow, Supply, NegCopy, CStr(_dh.Spl_Serial_Doc), Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, HoraCaptura, DeviceId, Name, Hw, _dh.Toner, _dh.Color_Yellow, Supply, NegCopy, CStr(_dh.Spl_Serial_Doc), Level)
 
                 ' The waste supply is not in the batch. Its name and level each cost a separate
                 ' request.
@@ -204,7 +204,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & Hw & ResourceStrings.GetString(82438990) & NegCopy & ResourceStrings.GetString(82438990) & Supply & ResourceStrings.GetString(82438990) & PartNumber & ResourceStrings.GetString(82438990) & SupplySerial & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & Level & ResourceStrings.GetString(82438990) & Color)
                 ' Passes the local Toner and Color, which here hold _dh.Waste_Toner and
                 ' _dh.Color_Na.
-                GravarStatus(_deviceName, _deviceSerial, HoraCaptura, DeviceId, Name, Hw, Toner, Color, Supply, NegCopy, CStr(_dh.Spl_Serial_Doc), Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, HoraCaptura, DeviceId, Name, Hw, Toner, Color, Supply, NegCopy, CStr(_dh.Spl_Serial_Doc), Level)
             Catch ex As Exception
                 ' Each log entry is framed by separator lines and written out at once by
                 ' GravaLogError.
@@ -225,7 +225,7 @@ Partial Public Class GetData
             ' affecting the data already saved.
             Try
                 WriteXMLData(ip, comm, ver, Name, DeviceId, Hw, Data)
-                GravarContador(_deviceName, _deviceSerial, Data, Name, DeviceId, Hw, Sc, Fx, Status, Pt, Tp, ip, DeviceInfo, serial_num, page_count)
+                SaveInventoryReport(_deviceName, _deviceSerial, Data, Name, DeviceId, Hw, Sc, Fx, Status, Pt, Tp, ip, DeviceInfo, serial_num, page_count)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

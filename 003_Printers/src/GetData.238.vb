@@ -184,7 +184,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CoverDateTime & ResourceStrings.GetString(82438990) & Snmp_Community & ResourceStrings.GetString(82438990) & CStr(Paginas_Totais) & ResourceStrings.GetString(82438990) & Serial_Number & ResourceStrings.GetString(82438990) & Start_Serial_Doc & ResourceStrings.GetString(82438990) & Filtro_T_C & ResourceStrings.GetString(82438990) & Toner_Number & ResourceStrings.GetString(82438990) & CStr(Toner_Replace) & ResourceStrings.GetString(82438990) & Toner_Color)
 
-                Call WriteDevicePrint(_deviceName, _deviceSerial, EventDateTime, IPAddressList, Device_Type, Snmp_Community, _dh.Toner, _dh.Color_Black, Serial_Number, Paginas_Totais, CStr(_dh.Spl_Serial_Doc), Toner_Replace)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, EventDateTime, IPAddressList, Device_Type, Snmp_Community, _dh.Toner, _dh.Color_Black, Serial_Number, Paginas_Totais, CStr(_dh.Spl_Serial_Doc), Toner_Replace)
 
             Catch ex As Exception
 
@@ -210,7 +210,7 @@ Partial Public Class GetData
 
                 ' chama sub-rotina para gravação dos valores obtidos nos arquivos correspondentes
                 Call WriteXMLData(IP_Address, Community, Snmp_Version, Device_Type, IPAddressList, Snmp_Community, CoverDateTime)
-                Call WriteCVSprinters(_deviceName, _deviceSerial, CoverDateTime, Device_Type, IPAddressList, Snmp_Community, Device_Info, ModelList, PrinterStatus, Hex_Info1, Hex_Info2, IP_Address, DescriptionList, strOID1, strOID2)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, CoverDateTime, Device_Type, IPAddressList, Snmp_Community, Device_Info, ModelList, PrinterStatus, Hex_Info1, Hex_Info2, IP_Address, DescriptionList, strOID1, strOID2)
 
             Catch ex As Exception
 

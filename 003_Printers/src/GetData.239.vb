@@ -210,7 +210,7 @@ Partial Public Class GetData
                 ' outputs.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataHoraFormatada & ResourceStrings.GetString(82438990) & DevName & ResourceStrings.GetString(82438990) & CStr(TotalAlertsNum) & ResourceStrings.GetString(82438990) & AplicadoPor & ResourceStrings.GetString(82438990) & TipoMaquina & ResourceStrings.GetString(82438990) & TonerSupplyColorModel & ResourceStrings.GetString(82438990) & TonerEsgotado & ResourceStrings.GetString(82438990) & CStr(TonerSizeBlack) & ResourceStrings.GetString(82438990) & TonerColorBlack)
 
-                WriteXMLDataToner(_deviceName, _deviceSerial, DataHoraFormatadaOID, roModelo, ModeloEqu, DevName, TonerEsgotado, TonerColorBlack, AplicadoPor, TotalAlertsNum, TipoMaquina, TonerSizeBlack)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraFormatadaOID, roModelo, ModeloEqu, DevName, TonerEsgotado, TonerColorBlack, AplicadoPor, TotalAlertsNum, TipoMaquina, TonerSizeBlack)
 
                 ' The same variables are reused for each colour. Every field is reassigned
                 ' before each record, so no value leaks from the previous colour.
@@ -223,7 +223,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataHoraFormatada & ResourceStrings.GetString(82438990) & DevName & ResourceStrings.GetString(82438990) & CStr(CounterNum) & ResourceStrings.GetString(82438990) & AplicadoPor & ResourceStrings.GetString(82438990) & TipoMaquina & ResourceStrings.GetString(82438990) & TonerSupplyColorModel & ResourceStrings.GetString(82438990) & TonerEsgotado & ResourceStrings.GetString(82438990) & CStr(TonerSizeCyan) & ResourceStrings.GetString(82438990) & TonerColorCyan)
 
-                WriteXMLDataToner(_deviceName, _deviceSerial, DataHoraFormatadaOID, roModelo, ModeloEqu, DevName, TonerEsgotado, TonerColorCyan, AplicadoPor, CounterNum, TipoMaquina, TonerSizeCyan)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraFormatadaOID, roModelo, ModeloEqu, DevName, TonerEsgotado, TonerColorCyan, AplicadoPor, CounterNum, TipoMaquina, TonerSizeCyan)
 
                 AplicadoPor = CallByName(CallByName(CallByName(InputPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 TipoMaquina = CStr(_dh.Spl_Serial_Doc)
@@ -234,7 +234,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataHoraFormatada & ResourceStrings.GetString(82438990) & DevName & ResourceStrings.GetString(82438990) & CStr(CounterNum) & ResourceStrings.GetString(82438990) & AplicadoPor & ResourceStrings.GetString(82438990) & TipoMaquina & ResourceStrings.GetString(82438990) & TonerSupplyColorModel & ResourceStrings.GetString(82438990) & TonerEsgotado & ResourceStrings.GetString(82438990) & CStr(TonerSizeMagenta) & ResourceStrings.GetString(82438990) & TonerColorMagenta)
 
-                WriteXMLDataToner(_deviceName, _deviceSerial, DataHoraFormatadaOID, roModelo, ModeloEqu, DevName, TonerEsgotado, TonerColorMagenta, AplicadoPor, CounterNum, TipoMaquina, TonerSizeMagenta)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraFormatadaOID, roModelo, ModeloEqu, DevName, TonerEsgotado, TonerColorMagenta, AplicadoPor, CounterNum, TipoMaquina, TonerSizeMagenta)
 
                 AplicadoPor = CallByName(CallByName(CallByName(InputPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 TipoMaquina = CStr(_dh.Spl_Serial_Doc)
@@ -245,7 +245,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataHoraFormatada & ResourceStrings.GetString(82438990) & DevName & ResourceStrings.GetString(82438990) & CStr(CounterNum) & ResourceStrings.GetString(82438990) & AplicadoPor & ResourceStrings.GetString(82438990) & TipoMaquina & ResourceStrings.GetString(82438990) & TonerSupplyColorModel & ResourceStrings.GetString(82438990) & TonerEsgotado & ResourceStrings.GetString(82438990) & CStr(TonerSizeYellow) & ResourceStrings.GetString(82438990) & TonerColorYellow)
 
-                WriteXMLDataToner(_deviceName, _deviceSerial, DataHoraFormatadaOID, roModelo, ModeloEqu, DevName, TonerEsgotado, TonerColorYellow, AplicadoPor, CounterNum, TipoMaquina, TonerSizeYellow)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraFormatadaOID, roModelo, ModeloEqu, DevName, TonerEsgotado, TonerColorYellow, AplicadoPor, CounterNum, TipoMaquina, TonerSizeYellow)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -272,7 +272,7 @@ Partial Public Class GetData
                 'XML
                 WriteXMLData(anIpPrinter, aCommunity, aVersion, ModeloEqu, roModelo, DevName, DataHoraFormatada)
 
-                WriteCSVDataInv(_deviceName, _deviceSerial, DataHoraFormatada, ModeloEqu, roModelo, DevName, DevDescr, Status, StatusExpand, DevType, SerialNumber, anIpPrinter, NumeroDeSerie, OIDnumerostring, OIDstatusstring)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHoraFormatada, ModeloEqu, roModelo, DevName, DevDescr, Status, StatusExpand, DevType, SerialNumber, anIpPrinter, NumeroDeSerie, OIDnumerostring, OIDstatusstring)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

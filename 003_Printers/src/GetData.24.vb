@@ -95,7 +95,7 @@ Partial Public Class GetData
 
                 WriteXMLData(deviceIp, community, version, deviceAlert, deviceCommon, devicenetwork, devicetime)
 
-                RecordDeviceProfile(_deviceName, _deviceSerial, devicetime, deviceAlert, deviceCommon, devicenetwork, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, deviceIp, String.Empty, defaultIp, defaultTime)
+                SaveInventoryReport(_deviceName, _deviceSerial, devicetime, deviceAlert, deviceCommon, devicenetwork, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, deviceIp, String.Empty, defaultIp, defaultTime)
 
             Catch ex As Exception
 
@@ -340,7 +340,7 @@ Partial Public Class GetData
                 ' ReadInkLevels would skip both.
                 ReadInkLevels(deviceIp, community, version, devicecommon, devicenetwork, devicestatus, deviceeject)
 
-                RecordDeviceProfile(_deviceName, _deviceSerial, devicetime, devicealert, devicecommon, devicenetwork, deviceInfo1, deviceInfo3, String.Empty, String.Empty, String.Empty, deviceIp, deviceInfo2, defaultIp, defaultTime)
+                SaveInventoryReport(_deviceName, _deviceSerial, devicetime, devicealert, devicecommon, devicenetwork, deviceInfo1, deviceInfo3, String.Empty, String.Empty, String.Empty, deviceIp, deviceInfo2, defaultIp, defaultTime)
 
                 ' Saving to .xml extended
                 WriteXMLData(deviceIp, community, version, devicealert, devicecommon, devicenetwork, devicetime)
@@ -458,7 +458,7 @@ Partial Public Class GetData
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & devicetime & ResourceStrings.GetString(82438990) & deviceNetwork & ResourceStrings.GetString(82438990) & deviceStatus & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
             ' A supply is saved before the next one is read. An exception partway through keeps
             ' the earlier colors and drops the rest.
-            SaveSupplyReading(_deviceName, _deviceSerial, devicetime, deviceCommon, ResourceStrings.GetString(82390056), deviceNetwork, supplyType, supplyColor, supplyValue, deviceStatus, supplyDescription, supplyLevel)
+            SaveSupplyLevel(_deviceName, _deviceSerial, devicetime, deviceCommon, ResourceStrings.GetString(82390056), deviceNetwork, supplyType, supplyColor, supplyValue, deviceStatus, supplyDescription, supplyLevel)
             supplyValue = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
             supplyDescription = String.Empty
             supplyColor = _dh.Color_Cyan
@@ -468,7 +468,7 @@ Partial Public Class GetData
             ' Unlike the black entry, the status field here and in SaveSupplyReading takes
             ' deviceEject. The magenta and yellow entries do the same.
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & devicetime & ResourceStrings.GetString(82438990) & deviceNetwork & ResourceStrings.GetString(82438990) & deviceEject & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-            SaveSupplyReading(_deviceName, _deviceSerial, devicetime, deviceCommon, ResourceStrings.GetString(82390056), deviceNetwork, supplyType, supplyColor, supplyValue, deviceEject, supplyDescription, supplyLevel)
+            SaveSupplyLevel(_deviceName, _deviceSerial, devicetime, deviceCommon, ResourceStrings.GetString(82390056), deviceNetwork, supplyType, supplyColor, supplyValue, deviceEject, supplyDescription, supplyLevel)
             supplyValue = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString
             supplyDescription = String.Empty
             supplyColor = _dh.Color_Magenta
@@ -476,7 +476,7 @@ Partial Public Class GetData
             supplyPart = String.Empty
             supplyLevel = CInt(CDbl(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & devicetime & ResourceStrings.GetString(82438990) & deviceNetwork & ResourceStrings.GetString(82438990) & deviceEject & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-            SaveSupplyReading(_deviceName, _deviceSerial, devicetime, deviceCommon, ResourceStrings.GetString(82390056), deviceNetwork, supplyType, supplyColor, supplyValue, deviceEject, supplyDescription, supplyLevel)
+            SaveSupplyLevel(_deviceName, _deviceSerial, devicetime, deviceCommon, ResourceStrings.GetString(82390056), deviceNetwork, supplyType, supplyColor, supplyValue, deviceEject, supplyDescription, supplyLevel)
             supplyValue = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString
             supplyDescription = String.Empty
             supplyColor = _dh.Color_Yellow
@@ -484,7 +484,7 @@ Partial Public Class GetData
             supplyPart = String.Empty
             supplyLevel = CInt(CDbl(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 10), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & devicetime & ResourceStrings.GetString(82438990) & deviceNetwork & ResourceStrings.GetString(82438990) & deviceEject & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-            SaveSupplyReading(_deviceName, _deviceSerial, devicetime, deviceCommon, ResourceStrings.GetString(82390056), deviceNetwork, supplyType, supplyColor, supplyValue, deviceEject, supplyDescription, supplyLevel)
+            SaveSupplyLevel(_deviceName, _deviceSerial, devicetime, deviceCommon, ResourceStrings.GetString(82390056), deviceNetwork, supplyType, supplyColor, supplyValue, deviceEject, supplyDescription, supplyLevel)
 
         Catch ex As Exception
 

@@ -1,15 +1,4 @@
 Partial Public Class [GetData]
-    ''' <summary>
-    ''' _errorLog collects text entries for GravaLogError. _reportLines and _detailLines hold the
-    ''' delimited lines for the device currently being polled.
-    ''' </summary>
-    Dim _reportLines As ArrayList
-    ''' <summary>
-    ''' Alertas and Eventos are overwritten on each poll that reaches the alert step.
-    ''' </summary>
-    Public Alertas As String
-    Public Eventos As DataTable
-    Dim _deviceEvents As Events
 #Region "SNMP V1, V2c e V3"
     ''' <summary>
     ''' Polls one printer with a single SNMP Get, then reads the reply by position. Each stage has
@@ -207,7 +196,7 @@ Partial Public Class [GetData]
             ' If WriteXMLData throws, SaveDeviceStatus is skipped for this poll.
             Try
                 WriteXMLData(hostAddress, community, versionName, deviceType, serialNumber, mappedStatus, reportDate)
-                SaveDeviceStatus(_deviceName, _deviceSerial, reportDate, deviceType, serialNumber, mappedStatus, deviceInfo, counterValue, statusText, tonerName, printerName, hostAddress, statusValue, serialNumberOid, statusOid)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceType, serialNumber, mappedStatus, deviceInfo, counterValue, statusText, tonerName, printerName, hostAddress, statusValue, serialNumberOid, statusOid)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 ' This entry omits the host address, unlike the other error entries.

@@ -188,7 +188,7 @@ Partial Public Class GetData
                 'Write XML File
                 WriteXMLData(address, community, version, deviceStatus, serialNumber, deviceModel, reportTime)
 
-                WritePrinterCustomData(_deviceName, _deviceSerial, reportTime, deviceStatus, serialNumber, deviceModel, deviceDescription, deviceInfo, statusText, hostName, deviceLocation, address, deviceAddress, vendorText, modelText)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportTime, deviceStatus, serialNumber, deviceModel, deviceDescription, deviceInfo, statusText, hostName, deviceLocation, address, deviceAddress, vendorText, modelText)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -77,7 +77,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, snmpVersion, xDevice_SN, _deviceName, _deviceSerial, xDev_Total)
             Try
                 WriteXMLData(host, community, snmpVersion, xModo, xDevice_Model, xDevice_SN, xDate_Format1)
-                MySqlQuery_Update_Prt_Data(_deviceName, _deviceSerial, xDate_Format1, xModo, xDevice_Model, xDevice_SN, xFwRev, Supp_Udi_Tr, xParam, xOID_Oject_Desc_Trig, xOID_Oject_Desc_Trig_Value, host, Supp_Udi, xID_Alerta, xError_Msg)
+                SaveInventoryReport(_deviceName, _deviceSerial, xDate_Format1, xModo, xDevice_Model, xDevice_SN, xFwRev, Supp_Udi_Tr, xParam, xOID_Oject_Desc_Trig, xOID_Oject_Desc_Trig_Value, host, Supp_Udi, xID_Alerta, xError_Msg)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format$(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -180,7 +180,7 @@ Partial Public Class GetData
                 Supp_Level_Perc = CInt(varBIN_Levels(varBIN_Levels.Count - 2))
                 Supp_Color = _dh.Color_Black
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + xDate_Format1 + ResourceStrings.GetString(82438990) + xDevice_SN + ResourceStrings.GetString(82438990) + CStr(xDev_Total) + ResourceStrings.GetString(82438990) + Supp_Name + ResourceStrings.GetString(82438990) + Supp_Stts_Desc + ResourceStrings.GetString(82438990) + Supp_Stts_Code + ResourceStrings.GetString(82438990) + Supp_Type + ResourceStrings.GetString(82438990) + CStr(Supp_Level_Perc) + ResourceStrings.GetString(82438990) + Supp_Color)
-                Verify_Imaging(_deviceName, _deviceSerial, xDate_Format2, xDevice_Model, xModo, xDevice_SN, Supp_Type, Supp_Color, Supp_Name, xDev_Total, CStr(_dh.Spl_Serial_Doc), Supp_Level_Perc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, xDate_Format2, xDevice_Model, xModo, xDevice_SN, Supp_Type, Supp_Color, Supp_Name, xDev_Total, CStr(_dh.Spl_Serial_Doc), Supp_Level_Perc)
                 Supp_Name = ResourceStrings.GetString(82397809)
                 Supp_Stts_Desc = String.Empty
                 Supp_Stts_Code = String.Empty
@@ -188,7 +188,7 @@ Partial Public Class GetData
                 Supp_Level_Perc = CInt(varBIN_Levels(varBIN_Levels.Count - 1))
                 Supp_Color = _dh.Color_Na
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + xDate_Format1 + ResourceStrings.GetString(82438990) + xDevice_SN + ResourceStrings.GetString(82438990) + CStr(xDev_Total) + ResourceStrings.GetString(82438990) + Supp_Name + ResourceStrings.GetString(82438990) + Supp_Stts_Desc + ResourceStrings.GetString(82438990) + Supp_Stts_Code + ResourceStrings.GetString(82438990) + Supp_Type + ResourceStrings.GetString(82438990) + CStr(Supp_Level_Perc) + ResourceStrings.GetString(82438990) + Supp_Color)
-                Verify_Imaging(_deviceName, _deviceSerial, xDate_Format2, xDevice_Model, xModo, xDevice_SN, Supp_Type, Supp_Color, Supp_Name, xDev_Total, CStr(_dh.Spl_Serial_Doc), Supp_Level_Perc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, xDate_Format2, xDevice_Model, xModo, xDevice_SN, Supp_Type, Supp_Color, Supp_Name, xDev_Total, CStr(_dh.Spl_Serial_Doc), Supp_Level_Perc)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82426475), ResourceStrings.GetString(82355215))
                 _logger.TraceLog(ResourceStrings.GetString(82426475), ex.Message)
@@ -197,7 +197,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, snmpVersion, xDevice_SN, _deviceName, _deviceSerial, xDev_Total)
             Try
                 WriteXMLData(host, community, snmpVersion, xModo, xDevice_Model, xDevice_SN, xDate_Format1)
-                MySqlQuery_Update_Prt_Data(_deviceName, _deviceSerial, xDate_Format1, xModo, xDevice_Model, xDevice_SN, xFwRev, Supp_Udi_Tr, xParam, xOID_Oject_Desc_Trig, xOID_Oject_Desc_Trig_Value, host, Supp_Udi, xID_Alerta, xError_Msg)
+                SaveInventoryReport(_deviceName, _deviceSerial, xDate_Format1, xModo, xDevice_Model, xDevice_SN, xFwRev, Supp_Udi_Tr, xParam, xOID_Oject_Desc_Trig, xOID_Oject_Desc_Trig_Value, host, Supp_Udi, xID_Alerta, xError_Msg)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format$(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -153,7 +153,7 @@ Partial Public Class GetData
 
                 ' GravaExpedicao runs before the detail line is built. If it throws, no detail
                 ' line is added for this device.
-                Call GravaExpedicao(_deviceName, _deviceSerial, os_data_aux, os_modelo, os_fabricante, os_serial, _dh.Toner, _dh.Color_Black, os_Tipo_Tinta, os_Cnt_Tot_Pages, CStr(_dh.Spl_Serial_Doc), so_nivel)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, os_data_aux, os_modelo, os_fabricante, os_serial, _dh.Toner, _dh.Color_Black, os_Tipo_Tinta, os_Cnt_Tot_Pages, CStr(_dh.Spl_Serial_Doc), so_nivel)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & os_data & ResourceStrings.GetString(82438990) & os_serial & ResourceStrings.GetString(82438990) & os_Cnt_Tot_Pages & ResourceStrings.GetString(82438990) & os_Tipo_Tinta & ResourceStrings.GetString(82438990) & so_barramento & ResourceStrings.GetString(82438990) & so_deflexao & ResourceStrings.GetString(82438990) & so_escala & ResourceStrings.GetString(82438990) & so_nivel & ResourceStrings.GetString(82438990) & so_status)
             Catch ex As Exception
@@ -168,7 +168,7 @@ Partial Public Class GetData
             ' WriteXMLData runs first. If it throws, GravaGeral is skipped for this poll.
             Try
                 Call WriteXMLData(as_host, by_Community, do_versao_agente, os_fabricante, os_modelo, os_serial, os_data)
-                Call GravaGeral(_deviceName, _deviceSerial, os_data, os_fabricante, os_modelo, os_serial, os_info, os_localizacao, os_status, os_info_hex1, os_info_hex2, as_host, os_identificacao, os_complemento, os_observacao)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, os_data, os_fabricante, os_modelo, os_serial, os_info, os_localizacao, os_status, os_info_hex1, os_info_hex2, as_host, os_identificacao, os_complemento, os_observacao)
             Catch ex As Exception
                 _logger.TraceLog(as_host, ResourceStrings.GetString(82357094))
                 _logger.TraceLog(as_host, ex.Message)
@@ -281,7 +281,7 @@ Partial Public Class GetData
 
             Try
                 Call WriteXMLData(as_host, by_Community, do_versao_agente, os_Fabricante, os_Modelo, os_Num_Serie, os_Data)
-                Call GravaGeral(_deviceName, _deviceSerial, os_Data, os_Fabricante, os_Modelo, os_Num_Serie, os_Info, os_Localizacao, os_Status, os_Info_Hex1, os_Info_Hex2, as_host, os_Identificacao, os_Complemento, os_Observacao)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, os_Data, os_Fabricante, os_Modelo, os_Num_Serie, os_Info, os_Localizacao, os_Status, os_Info_Hex1, os_Info_Hex2, as_host, os_Identificacao, os_Complemento, os_Observacao)
             Catch ex As Exception
                 ' The same banner line is written before and after the two timestamped lines so
                 ' each failure is bracketed in the log. GravaLogError then persists _errorLog.

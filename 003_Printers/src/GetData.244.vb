@@ -124,7 +124,7 @@ Partial Public Class GetData
             ' handler. If WriteXMLData throws, CreateDeviceStatusFile is skipped for this poll.
             Try
                 WriteXMLData(sIP, SNMPVersion, SNMPCommunity, x_macaddr, x_backup, sDeviceId, x_localdate)
-                CreateDeviceStatusFile(_deviceName, _deviceSerial, x_localdate, x_macaddr, x_backup, sDeviceId, bkLocation, bkHostName, sAux1, bkModel, bkMMName, sIP, bkSerialNumber, x_classdevicemodel, x_extdevicemodel)
+                SaveInventoryReport(_deviceName, _deviceSerial, x_localdate, x_macaddr, x_backup, sDeviceId, bkLocation, bkHostName, sAux1, bkModel, bkMMName, sIP, bkSerialNumber, x_classdevicemodel, x_extdevicemodel)
 
             Catch ex As Exception
                 ' The error block is framed by the same separator line before and after. Its

@@ -242,7 +242,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82438990) & CStr(pageCount) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyNote & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
 
                 ' Called once per supply with the same values that went into the detail line.
-                Me.dl(_deviceName, _deviceSerial, fileTimestamp, systemDescription, defaultText, modelName, supplyType, supplyColor, supplyDescription, pageCount, supplySerial, supplyLevel)
+                Me.SaveSupplyLevel(_deviceName, _deviceSerial, fileTimestamp, systemDescription, defaultText, modelName, supplyType, supplyColor, supplyDescription, pageCount, supplySerial, supplyLevel)
 
                 supplyDescription = result.Pdu.VbList(17).Value.ToString
                 supplySerial = _dh.Spl_Serial_Doc
@@ -253,7 +253,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82438990) & CStr(counter2) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyNote & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
 
-                Me.dl(_deviceName, _deviceSerial, fileTimestamp, systemDescription, defaultText, modelName, supplyType, supplyColor, supplyDescription, counter2, supplySerial, supplyLevel)
+                Me.SaveSupplyLevel(_deviceName, _deviceSerial, fileTimestamp, systemDescription, defaultText, modelName, supplyType, supplyColor, supplyDescription, counter2, supplySerial, supplyLevel)
 
                 supplyDescription = result.Pdu.VbList(19).Value.ToString
                 supplySerial = _dh.Spl_Serial_Doc
@@ -264,7 +264,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82438990) & CStr(counter2) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyNote & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
 
-                Me.dl(_deviceName, _deviceSerial, fileTimestamp, systemDescription, defaultText, modelName, supplyType, supplyColor, supplyDescription, counter2, supplySerial, supplyLevel)
+                Me.SaveSupplyLevel(_deviceName, _deviceSerial, fileTimestamp, systemDescription, defaultText, modelName, supplyType, supplyColor, supplyDescription, counter2, supplySerial, supplyLevel)
 
                 supplyDescription = result.Pdu.VbList(21).Value.ToString
                 supplySerial = _dh.Spl_Serial_Doc
@@ -275,7 +275,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82438990) & CStr(counter2) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyNote & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
 
-                Me.dl(_deviceName, _deviceSerial, fileTimestamp, systemDescription, defaultText, modelName, supplyType, supplyColor, supplyDescription, counter2, supplySerial, supplyLevel)
+                Me.SaveSupplyLevel(_deviceName, _deviceSerial, fileTimestamp, systemDescription, defaultText, modelName, supplyType, supplyColor, supplyDescription, counter2, supplySerial, supplyLevel)
 
 
             Catch ex As Exception
@@ -300,7 +300,7 @@ Partial Public Class GetData
 
                 Me.WriteXMLData(deviceIp, community, versionText, defaultText, systemDescription, modelName, timestamp)
 
-                Me.dm(_deviceName, _deviceSerial, timestamp, defaultText, systemDescription, modelName, fifthValue, thirdValue, typeText, hexText1, hexText2, deviceIp, secondValue, extraText1, extraText2)
+                Me.SaveInventoryReport(_deviceName, _deviceSerial, timestamp, defaultText, systemDescription, modelName, fifthValue, thirdValue, typeText, hexText1, hexText2, deviceIp, secondValue, extraText1, extraText2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

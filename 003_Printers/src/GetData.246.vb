@@ -254,7 +254,7 @@ Partial Public Class GetData
 
                 WriteXMLData(host, community, version, manufacturer, serialNumber, deviceModel, timestamp)
 
-                SaveDeviceReport(_deviceName, _deviceSerial, timestamp, manufacturer, serialNumber, deviceModel, firmware, contact, modelCode, emptyField1, emptyField2, host, location, reportField1, reportField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, serialNumber, deviceModel, firmware, contact, modelCode, emptyField1, emptyField2, host, location, reportField1, reportField2)
 
             Catch ex As Exception
 

@@ -200,7 +200,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDate & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & valueBW & ResourceStrings.GetString(82438990) & strSupplyId & ResourceStrings.GetString(82438990) & strSerialDoc & ResourceStrings.GetString(82438990) & strSupplyType & ResourceStrings.GetString(82438990) & strToner & ResourceStrings.GetString(82438990) & valueLevel & ResourceStrings.GetString(82438990) & strColor)
 
-                GetToner(_deviceName, _deviceSerial, strText, strVendor, strModel, strSerial, strToner, strColor, strSupplyId, valueBW, strSerialDoc, valueLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strText, strVendor, strModel, strSerial, strToner, strColor, strSupplyId, valueBW, strSerialDoc, valueLevel)
 
                 'Cyan Count
                 strSupplyId = response.VbList.Item(17).Value.ToString
@@ -214,7 +214,7 @@ Partial Public Class GetData
                 ' Only black uses valueBW.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDate & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & valueColor & ResourceStrings.GetString(82438990) & strSupplyId & ResourceStrings.GetString(82438990) & strSerialDoc & ResourceStrings.GetString(82438990) & strSupplyType & ResourceStrings.GetString(82438990) & strToner & ResourceStrings.GetString(82438990) & valueLevel & ResourceStrings.GetString(82438990) & strColor)
 
-                GetToner(_deviceName, _deviceSerial, strText, strVendor, strModel, strSerial, strToner, strColor, strSupplyId, valueColor, strSerialDoc, valueLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strText, strVendor, strModel, strSerial, strToner, strColor, strSupplyId, valueColor, strSerialDoc, valueLevel)
 
                 'Magenta Count
                 strSupplyId = response.VbList.Item(19).Value.ToString
@@ -226,7 +226,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDate & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & valueColor & ResourceStrings.GetString(82438990) & strSupplyId & ResourceStrings.GetString(82438990) & strSerialDoc & ResourceStrings.GetString(82438990) & strSupplyType & ResourceStrings.GetString(82438990) & strToner & ResourceStrings.GetString(82438990) & valueLevel & ResourceStrings.GetString(82438990) & strColor)
 
-                GetToner(_deviceName, _deviceSerial, strText, strVendor, strModel, strSerial, strToner, strColor, strSupplyId, valueColor, strSerialDoc, valueLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strText, strVendor, strModel, strSerial, strToner, strColor, strSupplyId, valueColor, strSerialDoc, valueLevel)
 
                 'Yellow Count
                 strSupplyId = response.VbList.Item(21).Value.ToString
@@ -238,7 +238,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDate & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & valueColor & ResourceStrings.GetString(82438990) & strSupplyId & ResourceStrings.GetString(82438990) & strSerialDoc & ResourceStrings.GetString(82438990) & strSupplyType & ResourceStrings.GetString(82438990) & strToner & ResourceStrings.GetString(82438990) & valueLevel & ResourceStrings.GetString(82438990) & strColor)
 
-                GetToner(_deviceName, _deviceSerial, strText, strVendor, strModel, strSerial, strToner, strColor, strSupplyId, valueColor, strSerialDoc, valueLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strText, strVendor, strModel, strSerial, strToner, strColor, strSupplyId, valueColor, strSerialDoc, valueLevel)
 
             Catch er As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -261,7 +261,7 @@ Partial Public Class GetData
                 WriteXMLData(deviceIp, community, protocolVersion, strModel, strVendor, strSerial, strDate)
                 ' The arguments are positional strings, so their order must match the
                 ' SaveDeviceInfo parameter list exactly.
-                SaveDeviceInfo(_deviceName, _deviceSerial, strDate, strModel, strVendor, strSerial, strField5, strField2, strStatus, strExtra1, strExtra2, deviceIp, strField1, strReportTag1, strReportTag2)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDate, strModel, strVendor, strSerial, strField5, strField2, strStatus, strExtra1, strExtra2, deviceIp, strField1, strReportTag1, strReportTag2)
 
             Catch er As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -173,7 +173,7 @@ Partial Public Class GetData
                 ' If WriteXMLData throws, WriteTXTData is not called, and both cases are logged
                 ' under the same write-error entry. Supply readings saved above are kept.
                 WriteXMLData(strIP, strCommunity, strPrinterMib, strModel, strBrand, strSerial_no, strDate)
-                WriteTXTData(_deviceName, _deviceSerial, strDate, strModel, strBrand, strSerial_no, strDescription, strFirmware, strDeviceType, strLocation, strContact, strIP, strPart_no, strVersion, strPlatform)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDate, strModel, strBrand, strSerial_no, strDescription, strFirmware, strDeviceType, strLocation, strContact, strIP, strPart_no, strVersion, strPlatform)
             Catch Ex As Exception
                 'Error writing the XML
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -334,7 +334,7 @@ Partial Public Class GetData
             ' WriteXMLData also skips WriteTXTData.
             Try
                 WriteXMLData(strIP, strCommunity, strPrinterMib, strModel, strBrand, strSerial_no, strDate)
-                WriteTXTData(_deviceName, _deviceSerial, strDate, strModel, strBrand, strSerial_no, strDescription, strFirmware, strDeviceType, strLocation, strContact, strIP, strPart_no, strVersion, strPlatform)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDate, strModel, strBrand, strSerial_no, strDescription, strFirmware, strDeviceType, strLocation, strContact, strIP, strPart_no, strVersion, strPlatform)
             Catch Ex As Exception
                 'Error writing the XML
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -38,7 +38,7 @@ Partial Public Class GetData
             Dim agentAddress As New IpAddress(ipaddress)
             ' This uses the SNMP agent port 161, a 2000 ms timeout and one retry.
             Dim target As New UdpTarget(agentAddress, 161, 2000, 1)
-            Dim request As New Pdu(PduType.GetRequest)
+            Dim request As New Pdu(PduType.Get)
             ' The order of addition fixes the reply indices: 0 is the status, 1 the divisor and 2
             ' the dividend of the percentage.
             request.VbList.Add(onoff)
@@ -59,7 +59,7 @@ Partial Public Class GetData
             ' There are eleven fields, all joined by the same separator: name, serial, time,
             ' printer serial, user id, status, two empty fields, user, percentage and state.
             _detailLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + timestamp + ResourceStrings.GetString(82438990) + serialprinter + ResourceStrings.GetString(82438990) + CStr(idusuario) + ResourceStrings.GetString(82438990) + statusText + ResourceStrings.GetString(82438990) + detailText + ResourceStrings.GetString(82438990) + noteText + ResourceStrings.GetString(82438990) + userText + ResourceStrings.GetString(82438990) + CStr(percentage) + ResourceStrings.GetString(82438990) + stateText)
-            Me.ModifyMainTable(Me._deviceName, Me._deviceSerial, timestamp, TCP, ResourceStrings.GetString(82390056), serialprinter, userText, stateText, statusText, idusuario, detailText, percentage)
+            Me.SaveSupplyLevel(Me._deviceName, Me._deviceSerial, timestamp, TCP, ResourceStrings.GetString(82390056), serialprinter, userText, stateText, statusText, idusuario, detailText, percentage)
 
         Catch ex As Exception
 
@@ -94,7 +94,7 @@ Partial Public Class GetData
             End Select
             Dim agentAddress As New IpAddress(ipaddress)
             Dim target As New UdpTarget(agentAddress, 161, 2000, 1)
-            Dim request As New Pdu(PduType.GetRequest)
+            Dim request As New Pdu(PduType.Get)
             request.VbList.Add(ResourceStrings.GetString(82442369))
             request.VbList.Add(ResourceStrings.GetString(82442339))
             request.VbList.Add(ResourceStrings.GetString(82442309))
@@ -109,7 +109,7 @@ Partial Public Class GetData
             ' This has the same eleven-field layout, with supply and colour where
             ' QueryPrinterCounters puts user and state.
             _detailLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + timestamp + ResourceStrings.GetString(82438990) + serialprinter + ResourceStrings.GetString(82438990) + CStr(idusuario) + ResourceStrings.GetString(82438990) + statusText + ResourceStrings.GetString(82438990) + detailText + ResourceStrings.GetString(82438990) + noteText + ResourceStrings.GetString(82438990) + supplyText + ResourceStrings.GetString(82438990) + CStr(percentage) + ResourceStrings.GetString(82438990) + colorText)
-            Me.ModifyMainTable(Me._deviceName, Me._deviceSerial, timestamp, TCP, ResourceStrings.GetString(82390056), serialprinter, supplyText, colorText, statusText, idusuario, detailText, percentage)
+            Me.SaveSupplyLevel(Me._deviceName, Me._deviceSerial, timestamp, TCP, ResourceStrings.GetString(82390056), serialprinter, supplyText, colorText, statusText, idusuario, detailText, percentage)
 
         Catch ex As Exception
 
@@ -139,7 +139,7 @@ Partial Public Class GetData
                 End Select
                 Dim fallbackAddress As New IpAddress(ipaddress)
                 Dim fallbackTarget As New UdpTarget(fallbackAddress, 161, 2000, 1)
-                Dim fallbackRequest As New Pdu(PduType.GetRequest)
+                Dim fallbackRequest As New Pdu(PduType.Get)
                 fallbackRequest.VbList.Add(ResourceStrings.GetString(82442369))
                 fallbackRequest.VbList.Add(ResourceStrings.GetString(82442309))
                 fallbackResponse = fallbackTarget.Request(fallbackRequest, fallbackParams)
@@ -152,7 +152,7 @@ Partial Public Class GetData
                 Dim fallbackLevel As Integer = CInt(fallbackResponse.Pdu.VbList(1).Value.ToString)
 
                 _detailLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + fallbackTimestamp + ResourceStrings.GetString(82438990) + serialprinter + ResourceStrings.GetString(82438990) + CStr(idusuario) + ResourceStrings.GetString(82438990) + fallbackStatus + ResourceStrings.GetString(82438990) + fallbackDetail + ResourceStrings.GetString(82438990) + fallbackNote + ResourceStrings.GetString(82438990) + fallbackSupply + ResourceStrings.GetString(82438990) + CStr(fallbackLevel) + ResourceStrings.GetString(82438990) + fallbackColor)
-                Me.ModifyMainTable(Me._deviceName, Me._deviceSerial, fallbackTimestamp, TCP, ResourceStrings.GetString(82390056), serialprinter, fallbackSupply, fallbackColor, fallbackStatus, idusuario, fallbackDetail, fallbackLevel)
+                Me.SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fallbackTimestamp, TCP, ResourceStrings.GetString(82390056), serialprinter, fallbackSupply, fallbackColor, fallbackStatus, idusuario, fallbackDetail, fallbackLevel)
             Catch fallbackEx As Exception
 
             End Try
@@ -202,7 +202,7 @@ Partial Public Class GetData
 
             Dim agentAddress As New IpAddress(ipaddress)
             Dim target As New UdpTarget(agentAddress, 161, 2000, 1)
-            Dim request As New Pdu(PduType.GetRequest)
+            Dim request As New Pdu(PduType.Get)
             request.VbList.Add(ResourceStrings.GetString(82386131))
             request.VbList.Add(ResourceStrings.GetString(82390088))
             request.VbList.Add(ResourceStrings.GetString(82390956))
@@ -232,13 +232,13 @@ Partial Public Class GetData
 
             ' This call is outside the inner Try. If it throws, status saving, alerts and events
             ' are all skipped.
-            Me.RecordCounters(ipaddress, community, version, description, model, totalCount, copyCount)
+            Me.WriteXMLData(ipaddress, community, version, description, model, totalCount, copyCount)
 
             ' A failure here is logged, but alert and event collection still run. If WriteXMLData
             ' throws, SaveStatusRecord is skipped.
             Try
                 Me.WriteXMLData(ipaddress, community, version, statusCode, description, model, timestamp)
-                Me.SaveStatusRecord(Me._deviceName, Me._deviceSerial, timestamp, statusCode, description, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipaddress, String.Empty, reportKey, reportGroup)
+                Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, timestamp, statusCode, description, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipaddress, String.Empty, reportKey, reportGroup)
 
             Catch xmlEx As Exception
 

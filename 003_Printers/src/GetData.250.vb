@@ -175,7 +175,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(IP, strCommu, Ver, documentTag, serialNumber, statusId, currentDate)
-                WriteXMLDocInfo20180719(_deviceName, _deviceSerial, currentDate, documentTag, serialNumber, statusId, statusText, printerName, functionName, markerText, markerColorant, IP, modelName, oidStorageUnits, oidStorageSize)
+                SaveInventoryReport(_deviceName, _deviceSerial, currentDate, documentTag, serialNumber, statusId, statusText, printerName, functionName, markerText, markerColorant, IP, modelName, oidStorageUnits, oidStorageSize)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

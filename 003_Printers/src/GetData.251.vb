@@ -166,7 +166,7 @@ Partial Public Class GetData
 
                 Dim vCorToner As String = _dh.Color_Black
 
-                GravaDadosToner(_deviceName, _deviceSerial, vDataStr, vModelo, vFabricante, xdonosHex, _dh.Toner, _dh.Color_Black, vCartucho, vNumPag, CStr(_dh.Spl_Serial_Doc), vTotalNivelPreto)
+                SaveSupplyLevel(_deviceName, _deviceSerial, vDataStr, vModelo, vFabricante, xdonosHex, _dh.Toner, _dh.Color_Black, vCartucho, vNumPag, CStr(_dh.Spl_Serial_Doc), vTotalNivelPreto)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & vDataelog & ResourceStrings.GetString(82438990) & xdonosHex & ResourceStrings.GetString(82438990) & vNumPag & ResourceStrings.GetString(82438990) & vCartucho & ResourceStrings.GetString(82438990) & vSaida1 & ResourceStrings.GetString(82438990) & vSaida2 & ResourceStrings.GetString(82438990) & vFonte & ResourceStrings.GetString(82438990) & vTotalNivelPreto & ResourceStrings.GetString(82438990) & vCorToner)
             Catch ex As Exception
@@ -181,7 +181,7 @@ Partial Public Class GetData
             ' GravaDadosImpressoras.
             Try
                 WriteXMLData(ip, strcommunity, versaoSnmp, vFabricante, vModelo, xdonosHex, vDataelog)
-                GravaDadosImpressoras(_deviceName, _deviceSerial, vDataelog, vFabricante, vModelo, xdonosHex, vSerial, vDescricao, vDescStatus, vHexPrinter, vIPimpressora, ip, vNomeImpressora, vCampoExtra1, vCampoExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, vDataelog, vFabricante, vModelo, xdonosHex, vSerial, vDescricao, vDescStatus, vHexPrinter, vIPimpressora, ip, vNomeImpressora, vCampoExtra1, vCampoExtra2)
             Catch ex As Exception
                 _logger.TraceLog(ip, ResourceStrings.GetString(82357094))
                 _logger.TraceLog(ip, ex.Message)
@@ -294,7 +294,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ip, strcommunity, versaoSnmp, vFabricante, vModelo, vDonosHex, vDataelog)
-                GravaDadosImpressoras(_deviceName, _deviceSerial, vDataelog, vFabricante, vModelo, vDonosHex, vSerial, vDescricao, vDescStatus, vHexPrinter, vIPimpressora, ip, vNomeImpressora, vCampoExtra1, vCampoExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, vDataelog, vFabricante, vModelo, vDonosHex, vSerial, vDescricao, vDescStatus, vHexPrinter, vIPimpressora, ip, vNomeImpressora, vCampoExtra1, vCampoExtra2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

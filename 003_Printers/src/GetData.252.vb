@@ -248,7 +248,6 @@ Partial Public Class GetData
           CollectExtendedData(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82360286)
-          QueryModelData(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82360255)
           QueryDevice17(ip, [community], version, False)
@@ -263,7 +262,6 @@ Partial Public Class GetData
           PollDeviceSimple(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82360175)
-          PollModelData(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82360369)
           QueryDevice18(ip, [community], version, False)
@@ -284,7 +282,6 @@ Partial Public Class GetData
           ReportColorDevice(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82360725)
-          CollectModelData(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82360701)
           QueryDevice19(ip, [community], version, False)
@@ -488,13 +485,10 @@ Partial Public Class GetData
           ProcessCounterOnlyPrinter(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82358358)
-          CollectDeviceReport6(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82358329)
-          CollectDeviceReportAlt(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82358304)
-          CollectBasicReport2(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82358284)
           ReadPrinterWithFuser(ip, [community], version, False)
@@ -557,7 +551,6 @@ Partial Public Class GetData
           ExportDeviceRecords2(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82359249)
-          PollPrinter55(ip, [community], version, False)
 
         Case ResourceStrings.GetString(82359232)
           CollectStandardReport(ip, [community], version, False)

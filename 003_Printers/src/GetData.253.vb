@@ -107,7 +107,7 @@ Partial Public Class GetData
 
                 ' This runs after the row has been added. If saving fails, the row stays in
                 ' _detailLines without a database entry.
-                SaveToDB(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
                     seriesdesc, pagecount, colorbk, colorperc)
 
             Catch ex As Exception
@@ -139,7 +139,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ctrtime & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & pagecount & ResourceStrings.GetString(82438990) & seriesdesc & ResourceStrings.GetString(82438990) & colorbk _
                     & ResourceStrings.GetString(82438990) & colorcy & ResourceStrings.GetString(82438990) & colorinktype & ResourceStrings.GetString(82438990) & colorperc & ResourceStrings.GetString(82438990) & colorname)
 
-                SaveToDB(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
                     seriesdesc, pagecount, colorbk, colorperc)
 
             Catch ex As Exception
@@ -167,7 +167,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ctrtime & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & pagecount & ResourceStrings.GetString(82438990) & seriesdesc & ResourceStrings.GetString(82438990) & colorbk _
                     & ResourceStrings.GetString(82438990) & colorcy & ResourceStrings.GetString(82438990) & colorinktype & ResourceStrings.GetString(82438990) & colorperc & ResourceStrings.GetString(82438990) & colorname)
 
-                SaveToDB(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
                     seriesdesc, pagecount, colorbk, colorperc)
 
             Catch ex As Exception
@@ -196,7 +196,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ctrtime & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & pagecount & ResourceStrings.GetString(82438990) & seriesdesc & ResourceStrings.GetString(82438990) & colorbk _
                     & ResourceStrings.GetString(82438990) & colorcy & ResourceStrings.GetString(82438990) & colorinktype & ResourceStrings.GetString(82438990) & colorperc & ResourceStrings.GetString(82438990) & colorname)
 
-                SaveToDB(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
                     seriesdesc, pagecount, colorbk, colorperc)
 
             Catch ex As Exception
@@ -227,7 +227,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ctrtime & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & pagecount & ResourceStrings.GetString(82438990) & seriesdesc & ResourceStrings.GetString(82438990) & colorbk _
                     & ResourceStrings.GetString(82438990) & colorcy & ResourceStrings.GetString(82438990) & colorinktype & ResourceStrings.GetString(82438990) & colorperc & ResourceStrings.GetString(82438990) & colorname)
 
-                SaveToDB(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
                     seriesdesc, pagecount, colorbk, colorperc)
 
             Catch ex As Exception
@@ -257,7 +257,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ctrtime & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & pagecount & ResourceStrings.GetString(82438990) & seriesdesc & ResourceStrings.GetString(82438990) & colorbk _
                     & ResourceStrings.GetString(82438990) & colorcy & ResourceStrings.GetString(82438990) & colorinktype & ResourceStrings.GetString(82438990) & colorperc & ResourceStrings.GetString(82438990) & colorname)
 
-                SaveToDB(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, ctrtime, snmpv, suppliestype, model, colorinktype, colorname, _
                     seriesdesc, pagecount, colorbk, colorperc)
 
             Catch ex As Exception

@@ -86,7 +86,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & CStr(pageCount) & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & remarks & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(level) & ResourceStrings.GetString(82438990) & colorName)
                 ' The line is added before the save. If SaveSupplyReading throws, the line stays
                 ' in _detailLines even though the reading was not stored.
-                SaveSupplyReading(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
             Catch se As Exception
                 ' This can happen while reading this information
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
@@ -108,7 +108,7 @@ Partial Public Class GetData
                 Dim colorName As String = _dh.Color_Cyan
                 Dim level As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & CStr(pageCount) & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & remarks & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(level) & ResourceStrings.GetString(82438990) & colorName)
-                SaveSupplyReading(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
             Catch se As Exception
                 ' This can happen while reading this information
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
@@ -127,7 +127,7 @@ Partial Public Class GetData
                 Dim colorName As String = _dh.Color_Magenta
                 Dim level As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & CStr(pageCount) & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & remarks & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(level) & ResourceStrings.GetString(82438990) & colorName)
-                SaveSupplyReading(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
             Catch se As Exception
                 ' This can happen while reading this information
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
@@ -146,7 +146,7 @@ Partial Public Class GetData
                 Dim colorName As String = _dh.Color_Yellow
                 Dim level As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & CStr(pageCount) & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & remarks & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(level) & ResourceStrings.GetString(82438990) & colorName)
-                SaveSupplyReading(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
             Catch se As Exception
                 ' This can happen while reading this information
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
@@ -168,7 +168,7 @@ Partial Public Class GetData
                 Dim colorName As String = _dh.Color_Na
                 Dim level As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & CStr(pageCount) & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & remarks & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(level) & ResourceStrings.GetString(82438990) & colorName)
-                SaveSupplyReading(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
             Catch se As Exception
                 ' This can happen while reading this information
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
@@ -187,7 +187,7 @@ Partial Public Class GetData
                 Dim colorName As String = _dh.Color_Na
                 Dim level As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & CStr(pageCount) & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & remarks & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(level) & ResourceStrings.GetString(82438990) & colorName)
-                SaveSupplyReading(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
             Catch se As Exception
                 ' This can happen while reading this information
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))

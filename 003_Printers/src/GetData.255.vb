@@ -115,7 +115,7 @@ Partial Public Class GetData
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
                     ' The detail line is added first. If RaportXML throws, the line stays in
                     ' _detailLines while the Catch still logs the reading as not supported.
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     ' Each failed reading writes three trace lines under the same SNMP name and id
@@ -135,7 +135,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -153,7 +153,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -171,7 +171,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -191,7 +191,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -209,7 +209,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -227,7 +227,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -245,7 +245,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -266,7 +266,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -283,7 +283,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -300,7 +300,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -317,7 +317,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    RaportXML(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)

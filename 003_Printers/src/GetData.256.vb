@@ -284,7 +284,7 @@ Partial Public Class GetData
             ' this reading.
             Try
                 WriteXMLData(tcp_Address, tcp_Comunity, tcp_Versao, manufacturer, modelParts(0).Trim(), resultText, collectDate)
-                SaveRoutineData(_deviceName, _deviceSerial, collectDate, manufacturer, modelParts(0).Trim(), resultText, String.Empty, fourthValue, String.Empty, fifthValue, sixthValue, tcp_Address, thirdValue, firstExtra, secondExtra)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectDate, manufacturer, modelParts(0).Trim(), resultText, String.Empty, fourthValue, String.Empty, fifthValue, sixthValue, tcp_Address, thirdValue, firstExtra, secondExtra)
             Catch exc As Exception
                 ' Each error block is framed by the same separator line before and after, then
                 ' written by GravaLogError.

@@ -74,7 +74,7 @@ Partial Public Class GetData
             End Select
 
 
-            Dim ipadd As New IpAddress(IP)
+            Dim ipadd As New SnmpSharpNet.IpAddress(IP)
             ' Port 161 is the standard SNMP agent port. 2000 is the timeout in milliseconds and 1
             ' the retry count, and together they bound how long a silent device holds this poll.
             Dim target As New UdpTarget(ipadd, 161, 2000, 1)
@@ -226,7 +226,7 @@ Partial Public Class GetData
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & DeviceSN & ResourceStrings.GetString(82438990) & DataColeta & ResourceStrings.GetString(82438990) & report_model & ResourceStrings.GetString(82438990) & countcolor & ResourceStrings.GetString(82438990) & report_oid_description & ResourceStrings.GetString(82438990) & report_supply_capacity & ResourceStrings.GetString(82438990) & report_supply_model & ResourceStrings.GetString(82438990) & report_supply_type & ResourceStrings.GetString(82438990) & report_supply_percent & ResourceStrings.GetString(82438990) & report_supply_color)
                     ' The detail line is added before the save. A failing save therefore still
                     ' leaves the line in _detailLines while the catch logs the error.
-                    SaveSupplyReading(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countcolor, report_supply_capacity, report_supply_percent)
+                    SaveSupplyLevel(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countcolor, report_supply_capacity, report_supply_percent)
                 Catch ex As Exception
                     ' All three entries share a title built from the source and model. The first
                     ' two name the supply and the device, and the third carries the exception
@@ -245,7 +245,7 @@ Partial Public Class GetData
                     report_supply_color = _dh.Color_Yellow
                     report_supply_percent = CInt(CInt(Agent.Pdu.VbList(24).Value.ToString) / CInt(Agent.Pdu.VbList(23).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & DeviceSN & ResourceStrings.GetString(82438990) & DataColeta & ResourceStrings.GetString(82438990) & report_model & ResourceStrings.GetString(82438990) & countduplex & ResourceStrings.GetString(82438990) & report_oid_description & ResourceStrings.GetString(82438990) & report_supply_capacity & ResourceStrings.GetString(82438990) & report_supply_model & ResourceStrings.GetString(82438990) & report_supply_type & ResourceStrings.GetString(82438990) & report_supply_percent & ResourceStrings.GetString(82438990) & report_supply_color)
-                    SaveSupplyReading(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
+                    SaveSupplyLevel(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82438937) & report_oid_description & ResourceStrings.GetString(82414465) & report_supply_color)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82439418) & ReportSource & ResourceStrings.GetString(82414465) & report_model)
@@ -261,7 +261,7 @@ Partial Public Class GetData
                     report_supply_color = _dh.Color_Magenta
                     report_supply_percent = CInt(CInt(Agent.Pdu.VbList(27).Value.ToString) / CInt(Agent.Pdu.VbList(26).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & DeviceSN & ResourceStrings.GetString(82438990) & DataColeta & ResourceStrings.GetString(82438990) & report_model & ResourceStrings.GetString(82438990) & countduplex & ResourceStrings.GetString(82438990) & report_oid_description & ResourceStrings.GetString(82438990) & report_supply_capacity & ResourceStrings.GetString(82438990) & report_supply_model & ResourceStrings.GetString(82438990) & report_supply_type & ResourceStrings.GetString(82438990) & report_supply_percent & ResourceStrings.GetString(82438990) & report_supply_color)
-                    SaveSupplyReading(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
+                    SaveSupplyLevel(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82438937) & report_oid_description & ResourceStrings.GetString(82414465) & report_supply_color)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82439418) & ReportSource & ResourceStrings.GetString(82414465) & report_model)
@@ -277,7 +277,7 @@ Partial Public Class GetData
                     report_supply_color = _dh.Color_Cyan
                     report_supply_percent = CInt(CInt(Agent.Pdu.VbList(30).Value.ToString) / CInt(Agent.Pdu.VbList(29).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & DeviceSN & ResourceStrings.GetString(82438990) & DataColeta & ResourceStrings.GetString(82438990) & report_model & ResourceStrings.GetString(82438990) & countduplex & ResourceStrings.GetString(82438990) & report_oid_description & ResourceStrings.GetString(82438990) & report_supply_capacity & ResourceStrings.GetString(82438990) & report_supply_model & ResourceStrings.GetString(82438990) & report_supply_type & ResourceStrings.GetString(82438990) & report_supply_percent & ResourceStrings.GetString(82438990) & report_supply_color)
-                    SaveSupplyReading(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
+                    SaveSupplyLevel(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82438937) & report_oid_description & ResourceStrings.GetString(82414465) & report_supply_color)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82439418) & ReportSource & ResourceStrings.GetString(82414465) & report_model)
@@ -294,7 +294,7 @@ Partial Public Class GetData
                     report_supply_color = _dh.Color_Black
                     report_supply_percent = CInt(CInt(Agent.Pdu.VbList(33).Value.ToString) / CInt(Agent.Pdu.VbList(32).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & DeviceSN & ResourceStrings.GetString(82438990) & DataColeta & ResourceStrings.GetString(82438990) & report_model & ResourceStrings.GetString(82438990) & countcolor & ResourceStrings.GetString(82438990) & report_oid_description & ResourceStrings.GetString(82438990) & report_supply_capacity & ResourceStrings.GetString(82438990) & report_supply_model & ResourceStrings.GetString(82438990) & report_supply_type & ResourceStrings.GetString(82438990) & report_supply_percent & ResourceStrings.GetString(82438990) & report_supply_color)
-                    SaveSupplyReading(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countcolor, report_supply_capacity, report_supply_percent)
+                    SaveSupplyLevel(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countcolor, report_supply_capacity, report_supply_percent)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82438937) & report_oid_description & ResourceStrings.GetString(82414465) & report_supply_color)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82439418) & ReportSource & ResourceStrings.GetString(82414465) & report_model)
@@ -309,7 +309,7 @@ Partial Public Class GetData
                     report_supply_color = _dh.Color_Yellow
                     report_supply_percent = CInt(CInt(Agent.Pdu.VbList(36).Value.ToString) / CInt(Agent.Pdu.VbList(35).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & DeviceSN & ResourceStrings.GetString(82438990) & DataColeta & ResourceStrings.GetString(82438990) & report_model & ResourceStrings.GetString(82438990) & countduplex & ResourceStrings.GetString(82438990) & report_oid_description & ResourceStrings.GetString(82438990) & report_supply_capacity & ResourceStrings.GetString(82438990) & report_supply_model & ResourceStrings.GetString(82438990) & report_supply_type & ResourceStrings.GetString(82438990) & report_supply_percent & ResourceStrings.GetString(82438990) & report_supply_color)
-                    SaveSupplyReading(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
+                    SaveSupplyLevel(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82438937) & report_oid_description & ResourceStrings.GetString(82414465) & report_supply_color)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82439418) & ReportSource & ResourceStrings.GetString(82414465) & report_model)
@@ -324,7 +324,7 @@ Partial Public Class GetData
                     report_supply_color = _dh.Color_Magenta
                     report_supply_percent = CInt(CInt(Agent.Pdu.VbList(39).Value.ToString) / CInt(Agent.Pdu.VbList(38).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & DeviceSN & ResourceStrings.GetString(82438990) & DataColeta & ResourceStrings.GetString(82438990) & report_model & ResourceStrings.GetString(82438990) & countduplex & ResourceStrings.GetString(82438990) & report_oid_description & ResourceStrings.GetString(82438990) & report_supply_capacity & ResourceStrings.GetString(82438990) & report_supply_model & ResourceStrings.GetString(82438990) & report_supply_type & ResourceStrings.GetString(82438990) & report_supply_percent & ResourceStrings.GetString(82438990) & report_supply_color)
-                    SaveSupplyReading(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
+                    SaveSupplyLevel(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82438937) & report_oid_description & ResourceStrings.GetString(82414465) & report_supply_color)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82439418) & ReportSource & ResourceStrings.GetString(82414465) & report_model)
@@ -339,7 +339,7 @@ Partial Public Class GetData
                     report_supply_color = _dh.Color_Cyan
                     report_supply_percent = CInt(CInt(Agent.Pdu.VbList(42).Value.ToString) / CInt(Agent.Pdu.VbList(41).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & DeviceSN & ResourceStrings.GetString(82438990) & DataColeta & ResourceStrings.GetString(82438990) & report_model & ResourceStrings.GetString(82438990) & countduplex & ResourceStrings.GetString(82438990) & report_oid_description & ResourceStrings.GetString(82438990) & report_supply_capacity & ResourceStrings.GetString(82438990) & report_supply_model & ResourceStrings.GetString(82438990) & report_supply_type & ResourceStrings.GetString(82438990) & report_supply_percent & ResourceStrings.GetString(82438990) & report_supply_color)
-                    SaveSupplyReading(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
+                    SaveSupplyLevel(_deviceName, DeviceSN, DataColeta, ReportSource, SupplyGroup, report_model, report_supply_type, report_supply_color, report_oid_description, countduplex, report_supply_capacity, report_supply_percent)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82438937) & report_oid_description & ResourceStrings.GetString(82414465) & report_supply_color)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & ReportSource & ResourceStrings.GetString(82413855) & report_model, ResourceStrings.GetString(82439418) & ReportSource & ResourceStrings.GetString(82414465) & report_model)
@@ -360,7 +360,7 @@ Partial Public Class GetData
                 ' failure goes to the error log.
                 WriteXMLData(IP, CommunityString, versao, ReportGroup, ReportSource, ColorCode, DataHoraColeta)
                 ' countINT(0), taken from index 8, is the counter saved for the device.
-                SaveDeviceReading(_deviceName, _deviceSerial, DataHoraColeta, ReportGroup, ReportSource, ColorCode, countINT(0), DeviceAvailable, String.Empty, DeviceAlerts, DeviceStatus, IP, Deviceversion, geral, impressora)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHoraColeta, ReportGroup, ReportSource, ColorCode, countINT(0), DeviceAvailable, String.Empty, DeviceAlerts, DeviceStatus, IP, Deviceversion, geral, impressora)
             Catch ex As Exception
                 ' Four entries are added, framed by the separator line, before GravaLogError is
                 ' called.

@@ -260,7 +260,7 @@ Partial Public Class GetData
                     ' Receives the same values as the detail line above but in its own parameter
                     ' order, with the counter as the tenth argument, so a field change has to be
                     ' made in both places.
-                    AddExtendedSnmpProperty(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tBateria, TonerPartNumber, TonerLevel)
+                    SaveSupplyLevel(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tBateria, TonerPartNumber, TonerLevel)
 
                 Catch ex As Exception
                     ' If the failure came before TonerDescription and TonerType were reassigned,
@@ -306,7 +306,7 @@ Partial Public Class GetData
                             CStr(TonerLevel) + ResourceStrings.GetString(82438990) + _
                             TonerType)
 
-                    AddExtendedSnmpProperty(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
+                    SaveSupplyLevel(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
 
 
                 Catch ex As Exception
@@ -350,7 +350,7 @@ Partial Public Class GetData
                             CStr(TonerLevel) + ResourceStrings.GetString(82438990) + _
                             TonerType)
 
-                    AddExtendedSnmpProperty(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
+                    SaveSupplyLevel(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
 
 
                 Catch ex As Exception
@@ -394,7 +394,7 @@ Partial Public Class GetData
                             CStr(TonerLevel) + ResourceStrings.GetString(82438990) + _
                             TonerType)
 
-                    AddExtendedSnmpProperty(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
+                    SaveSupplyLevel(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) + cResult + ResourceStrings.GetString(82413855) + strBinIndex, ResourceStrings.GetString(82438937) + TonerDescription + ResourceStrings.GetString(82414465) + TonerType)
@@ -435,7 +435,7 @@ Partial Public Class GetData
                             CStr(TonerLevel) + ResourceStrings.GetString(82438990) + _
                             TonerType)
 
-                    AddExtendedSnmpProperty(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tBateria, TonerPartNumber, TonerLevel)
+                    SaveSupplyLevel(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tBateria, TonerPartNumber, TonerLevel)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) + cResult + ResourceStrings.GetString(82413855) + strBinIndex, ResourceStrings.GetString(82438937) + TonerDescription + ResourceStrings.GetString(82414465) + TonerType)
@@ -469,7 +469,7 @@ Partial Public Class GetData
                             CStr(TonerLevel) + ResourceStrings.GetString(82438990) + _
                             TonerType)
 
-                    AddExtendedSnmpProperty(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
+                    SaveSupplyLevel(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) + cResult + ResourceStrings.GetString(82413855) + strBinIndex, ResourceStrings.GetString(82438937) + TonerDescription + ResourceStrings.GetString(82414465) + TonerType)
@@ -502,7 +502,7 @@ Partial Public Class GetData
                             CStr(TonerLevel) + ResourceStrings.GetString(82438990) + _
                             TonerType)
 
-                    AddExtendedSnmpProperty(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
+                    SaveSupplyLevel(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) + cResult + ResourceStrings.GetString(82413855) + strBinIndex, ResourceStrings.GetString(82438937) + TonerDescription + ResourceStrings.GetString(82414465) + TonerType)
@@ -535,7 +535,7 @@ Partial Public Class GetData
                             CStr(TonerLevel) + ResourceStrings.GetString(82438990) + _
                             TonerType)
 
-                    AddExtendedSnmpProperty(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
+                    SaveSupplyLevel(_deviceName, TonerReference, strDtHr, cResult, InstalationDate, strBinIndex, TonerCMYColor, TonerType, TonerDescription, tVAInt1Mono, TonerPartNumber, TonerLevel)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) + cResult + ResourceStrings.GetString(82413855) + strBinIndex, ResourceStrings.GetString(82438937) + TonerDescription + ResourceStrings.GetString(82414465) + TonerType)
@@ -564,7 +564,7 @@ Partial Public Class GetData
 
                 ' strHDD(0) is the first comma-separated item of the second ";" part of value 8;
                 ' String.Empty fills the ninth argument.
-                Gravar(_deviceName, _deviceSerial, strPrintDateTime, cVersionSnmp, cResult, strDeviceState, strHDD(0), strVersaoMecanica, String.Empty, strSerieMapi, strNAC, aDevice, strVersaoAplicacao1, DescricaoModelo, lUsage)
+                SaveInventoryReport(_deviceName, _deviceSerial, strPrintDateTime, cVersionSnmp, cResult, strDeviceState, strHDD(0), strVersaoMecanica, String.Empty, strSerieMapi, strNAC, aDevice, strVersaoAplicacao1, DescricaoModelo, lUsage)
 
             Catch ex As Exception
                 ' The same resource line opens and closes the entry, so entries from different

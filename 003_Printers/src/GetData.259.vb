@@ -540,7 +540,7 @@ Partial Public Class GetData
                 Me.WriteXMLData(ip, comm, version, EnterpriseSpecific, TotalPaginasSeparadas, ErrorState, EventosLdv)
 
                 ' Gerando estatística
-                Me.GerarEstatistica(Me._deviceName, Me._deviceSerial, EventosLdv, EnterpriseSpecific, TotalPaginasSeparadas, _
+                Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, EventosLdv, EnterpriseSpecific, TotalPaginasSeparadas, _
                                                         ErrorState, SerialNumber, String.Empty, ColorDescrum, _
                                                         TrayTypes, MatrizTrayTypes, ip, variableBindings, SNMP_Comunity, SNMP_Version)
 

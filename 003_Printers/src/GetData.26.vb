@@ -103,7 +103,7 @@ Partial Public Class GetData
             _reportLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & _firmwareRevision & ResourceStrings.GetString(82443894) & int_bandeja1))
             _reportLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & _firmwareRevision & ResourceStrings.GetString(82443870) & int_bandeja2))
 
-            GetAlerts(host, community, version, _classCode, _firmwareRevision, BinLevel, int_bandeja2)
+            WriteXMLData(host, community, version, _classCode, _firmwareRevision, BinLevel, int_bandeja2)
 
 
             ' A failure writing XML or recording events is logged, and the poll still goes on
@@ -112,7 +112,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(host, community, version, xmlOid, _classCode, _firmwareRevision, Data)
-                GetEvents(_deviceName, _deviceSerial, Data, xmlOid, _classCode, _firmwareRevision, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, printermodel, printerserial)
+                SaveInventoryReport(_deviceName, _deviceSerial, Data, xmlOid, _classCode, _firmwareRevision, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, printermodel, printerserial)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662)) '--Rotina de gravação de Log
@@ -227,7 +227,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(host, community, version, xmlOid, _classCode, _firmwareRevision, Data)
-                GetEvents(_deviceName, _deviceSerial, Data, xmlOid, _classCode, _firmwareRevision, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, printermodel, printerserial)
+                SaveInventoryReport(_deviceName, _deviceSerial, Data, xmlOid, _classCode, _firmwareRevision, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, printermodel, printerserial)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662)) '--Rotina de gravação de Log
@@ -335,13 +335,13 @@ Partial Public Class GetData
             _reportLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & _firmwareRevision & ResourceStrings.GetString(82387280) & counter4))
             _reportLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & _firmwareRevision & ResourceStrings.GetString(82387248) & counter5))
 
-            GetAlerts(host, community, version, _classCode, _firmwareRevision, BinLevel, int_bandeja2)
+            WriteXMLData(host, community, version, _classCode, _firmwareRevision, BinLevel, int_bandeja2)
 
 
             Try
 
                 WriteXMLData(host, community, version, xmlOid, _classCode, _firmwareRevision, Data)
-                GetEvents(_deviceName, _deviceSerial, Data, xmlOid, _classCode, _firmwareRevision, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, printermodel, printerserial)
+                SaveInventoryReport(_deviceName, _deviceSerial, Data, xmlOid, _classCode, _firmwareRevision, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, printermodel, printerserial)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662)) '--Rotina de gravação de Log

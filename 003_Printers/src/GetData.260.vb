@@ -203,7 +203,7 @@ Partial Public Class GetData
                                  ResourceStrings.GetString(82438990) & tipo_suprimento &
                                  ResourceStrings.GetString(82438990) & percentual_suprimento &
                                  ResourceStrings.GetString(82438990) & cor_suprimento)
-                GravaSuprimento(_deviceName, _deviceSerial, DataHoraLeitura, SNMP_Valor_OID_B_W, SNMP_bw_valor_icmp, eventos_codigo, tipo_suprimento, cor_suprimento, arr_suprimento(0), total_paginas_impressas_impressora, codigo_suprimento, percentual_suprimento)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraLeitura, SNMP_Valor_OID_B_W, SNMP_bw_valor_icmp, eventos_codigo, tipo_suprimento, cor_suprimento, arr_suprimento(0), total_paginas_impressas_impressora, codigo_suprimento, percentual_suprimento)
 
                 arr_suprimento = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString.Split(","c)
                 codigo_suprimento = String.Empty
@@ -224,7 +224,7 @@ Partial Public Class GetData
                                  ResourceStrings.GetString(82438990) & tipo_suprimento &
                                  ResourceStrings.GetString(82438990) & percentual_suprimento &
                                  ResourceStrings.GetString(82438990) & cor_suprimento)
-                GravaSuprimento(_deviceName, _deviceSerial, DataHoraLeitura, SNMP_Valor_OID_B_W, SNMP_bw_valor_icmp, eventos_codigo, tipo_suprimento, cor_suprimento, arr_suprimento(0), total_paginas_impressas_impressora, codigo_suprimento, percentual_suprimento)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraLeitura, SNMP_Valor_OID_B_W, SNMP_bw_valor_icmp, eventos_codigo, tipo_suprimento, cor_suprimento, arr_suprimento(0), total_paginas_impressas_impressora, codigo_suprimento, percentual_suprimento)
 
             Catch ex As Exception
                 ' Each error is framed by the same separator line before and after, with
@@ -250,7 +250,7 @@ Partial Public Class GetData
 
                 ' This runs only if WriteXMLData returns without an exception. A failure there
                 ' skips the events XML.
-                Escreve_XML_eventos(_deviceName, _deviceSerial, DataHoraSNMP, SNMP_bw_valor_icmp, SNMP_Valor_OID_B_W, eventos_codigo, arr_nome_equipamento, nome_equipamento, TipoEvento, status_da_impressora, modelo_impressora, Endereco_IP, eventos_grupo, Size_pagina_impressao, ImpressaoMonoColor)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHoraSNMP, SNMP_bw_valor_icmp, SNMP_Valor_OID_B_W, eventos_codigo, arr_nome_equipamento, nome_equipamento, TipoEvento, status_da_impressora, modelo_impressora, Endereco_IP, eventos_grupo, Size_pagina_impressao, ImpressaoMonoColor)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -128,7 +128,7 @@ Partial Public Class GetData
                 toner_nivel = CInt(CInt(pkt.Pdu.VbList(11).Value.ToString) / CInt(pkt.Pdu.VbList(10).Value.ToString) * 100)
                 color = _dh.Color_Black
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & date_browser & ";" & num_serie & ";" & iUptime & ";" & vetorToner(0) & ";" & nameToner & ";" & toner_description & ";" & nivel_toner & ";" & toner_nivel & ";" & color)
-                updateReportToner(_deviceName, _deviceSerial, Date_report, description, Brand, num_serie, nivel_toner, color, vetorToner(0), iUptime, nameToner, toner_nivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_report, description, Brand, num_serie, nivel_toner, color, vetorToner(0), iUptime, nameToner, toner_nivel)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -147,7 +147,7 @@ Partial Public Class GetData
             ' If WriteXMLData throws, updateReportPage is skipped for this device.
             Try
                 WriteXMLData(IP, community, model, Brand, description, num_serie, date_browser)
-                updateReportPage(_deviceName, _deviceSerial, date_browser, Brand, description, num_serie, hardwareVersion, status_printer, status_ocorrencia, status_toner, toner_estimate, IP, versao_snmp, printWidth, status_impressora)
+                SaveInventoryReport(_deviceName, _deviceSerial, date_browser, Brand, description, num_serie, hardwareVersion, status_printer, status_ocorrencia, status_toner, toner_estimate, IP, versao_snmp, printWidth, status_impressora)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd HH:mm") & ResourceStrings.GetString(82439651))
@@ -273,7 +273,7 @@ Partial Public Class GetData
                 toner_nivel = CInt(CInt(pkt.Pdu.VbList(10).Value.ToString) / CInt(pkt.Pdu.VbList(9).Value.ToString) * 100)
                 color = _dh.Color_Black
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & date_browser & ";" & num_serie & ";" & iUptime & ResourceStrings.GetString(82362842) & nameToner & ";" & toner_description & ";" & nivel_toner & ";" & toner_nivel & ";" & color)
-                updateReportToner(_deviceName, _deviceSerial, Date_report, description, Brand, num_serie, nivel_toner, color, ResourceStrings.GetString(82397875), iUptime, nameToner, toner_nivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_report, description, Brand, num_serie, nivel_toner, color, ResourceStrings.GetString(82397875), iUptime, nameToner, toner_nivel)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -290,7 +290,7 @@ Partial Public Class GetData
             ' If WriteXMLData throws, updateReportPage is skipped for this device.
             Try
                 WriteXMLData(IP, community, model, Brand, description, num_serie, date_browser)
-                updateReportPage(_deviceName, _deviceSerial, date_browser, Brand, description, num_serie, hardwareVersion, status_printer, status_ocorrencia, status_toner, toner_estimate, IP, versao_snmp, printWidth, status_impressora)
+                SaveInventoryReport(_deviceName, _deviceSerial, date_browser, Brand, description, num_serie, hardwareVersion, status_printer, status_ocorrencia, status_toner, toner_estimate, IP, versao_snmp, printWidth, status_impressora)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd HH:mm") & ResourceStrings.GetString(82439651))

@@ -195,7 +195,7 @@ Partial Public Class GetData
                 _logger.TraceLog(deviceIp, ResourceStrings.GetString(82363163) & cadenaSnmpFabricante)
                 _logger.TraceLog(deviceIp, ResourceStrings.GetString(82363139) & cadenaSnmpSerial)
                 _logger.TraceLog(deviceIp, ResourceStrings.GetString(82363636))
-                SaveDeviceIdentification(_deviceName, _deviceSerial, fecha, serialNumber.Trim(), hostName.Trim(), nameDevice.Trim(), modelParts(0).Trim(), deviceDetail, deviceType, name, deviceSerialText, deviceIp, description, cadenaSnmpFabricante, cadenaSnmpSerial)
+                SaveInventoryReport(_deviceName, _deviceSerial, fecha, serialNumber.Trim(), hostName.Trim(), nameDevice.Trim(), modelParts(0).Trim(), deviceDetail, deviceType, name, deviceSerialText, deviceIp, description, cadenaSnmpFabricante, cadenaSnmpSerial)
             Catch ex As Exception
                 _logger.TraceLog(deviceIp, ResourceStrings.GetString(82363593))
                 _logger.TraceLog(deviceIp, ex.Message)

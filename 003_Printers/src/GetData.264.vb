@@ -132,7 +132,7 @@ Partial Public Class GetData
             ' exception is not raised again.
             Try
                 WriteXMLData(Address, Comunity, cddevice, Add, Aad, serialnumber, datetimedevice)
-                SaveDeviceRecord(_deviceName, _deviceSerial, datetimedevice, Add, Aad, serialnumber, hostname.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), aux_desc, String.Empty, leituraP.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), Numm.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), Address, leitura, Campo1, Campo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, datetimedevice, Add, Aad, serialnumber, hostname.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), aux_desc, String.Empty, leituraP.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), Numm.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), Address, leitura, Campo1, Campo2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 ' The error entries use the same timestamp format as datetimedevice, but with a

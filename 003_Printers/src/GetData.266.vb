@@ -202,7 +202,7 @@ Partial Public Class GetData
                 WriteXMLData(ip, read, version, deviceInfo, callerName, sysDescr, myDeviceVersion)
 
                 'Attempt to call the comand to get many values and write to databases
-                SaveDeviceData(_deviceName, _deviceSerial, myDeviceVersion, deviceInfo, callerName, sysDescr, prtAlertDescription(1), prtGeneralPrinterName, String.Empty, prtAlertDescription5, prtAlertDescription6, ip, prtIdentificationOEM, authStr, prvStr)
+                SaveInventoryReport(_deviceName, _deviceSerial, myDeviceVersion, deviceInfo, callerName, sysDescr, prtAlertDescription(1), prtGeneralPrinterName, String.Empty, prtAlertDescription5, prtAlertDescription6, ip, prtIdentificationOEM, authStr, prvStr)
 
             Catch ex As Exception
                 _errorLog.Add("=============================================")

@@ -199,7 +199,7 @@ Partial Public Class GetData
                 _logger.TraceLog(iPAddress, ResourceStrings.GetString(82363636))
                 ' Location, model and upgrade are trimmed here. serialNumber and printerName
                 ' are stored exactly as the device returned them.
-                StoreDeviceRecord(_deviceName, _deviceSerial, dateHour, installdate.Trim, consoleLoc.Trim, modelName.Trim, upgrade(0).Trim, serialNumber, statusText, convertedValue1, convertedValue2, iPAddress, printerName, year, dias)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateHour, installdate.Trim, consoleLoc.Trim, modelName.Trim, upgrade(0).Trim, serialNumber, statusText, convertedValue1, convertedValue2, iPAddress, printerName, year, dias)
             Catch ex As Exception
                 _logger.TraceLog(iPAddress, ResourceStrings.GetString(82363593))
                 _logger.TraceLog(iPAddress, ex.Message)

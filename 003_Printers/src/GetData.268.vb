@@ -202,7 +202,7 @@ Partial Public Class GetData
                     ' whichever report value the block passes, and the same value goes to
                     ' WriteXMLToner.
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(blackToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -226,7 +226,7 @@ Partial Public Class GetData
                     supplyColor = Me._dh.Color_Cyan
                     supplyLevel = CInt(QueryValueInt(host, community, version, "1.3.6.1.4.1.236.11.5.27.1.2.1.14.1.2") / QueryValueInt(host, community, version, "1.3.6.1.4.1.236.11.5.27.1.2.1.15.1.2") * 100)
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(magentaToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -248,7 +248,7 @@ Partial Public Class GetData
                     supplyColor = Me._dh.Color_Magenta
                     supplyLevel = CInt(QueryValueInt(host, community, version, "1.3.6.1.4.1.236.11.5.11.76.2.1.1.1.14.1") / QueryValueInt(host, community, version, "1.3.6.1.4.1.236.11.5.11.76.2.1.1.1.15.1") * 100)
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(magentaToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -269,7 +269,7 @@ Partial Public Class GetData
                     supplyColor = Me._dh.Color_Yellow
                     supplyLevel = CInt(QueryValueInt(host, community, version, "1.3.6.1.4.1.236.11.5.27.1.2.1.14.1.4") / QueryValueInt(host, community, version, "1.3.6.1.4.1.236.11.5.27.1.2.1.15.1.4") * 100)
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(magentaToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -290,7 +290,7 @@ Partial Public Class GetData
                     supplyColor = Me._dh.Color_Black
                     supplyLevel = CInt(QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.4.1.2.16.1") / QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.4.1.2.36.1") * 100)
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(blackToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -307,7 +307,7 @@ Partial Public Class GetData
                     supplyColor = Me._dh.Color_Cyan
                     supplyLevel = CInt(QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.3.1.1.60.1") / QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.3.1.1.64.1") * 100)
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(blackToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -325,7 +325,7 @@ Partial Public Class GetData
                     supplyColor = Me._dh.Color_Magenta
                     supplyLevel = CInt(QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.4.1.2.52.1") / QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.4.1.2.68.1") * 100)
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(magentaToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -343,7 +343,7 @@ Partial Public Class GetData
                     supplyColor = Me._dh.Color_Yellow
                     supplyLevel = CInt(QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.4.1.2.70.1") / QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.4.1.2.84.1") * 100)
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(magentaToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -363,7 +363,7 @@ Partial Public Class GetData
                     supplyColor = Me._dh.Color_Na
                     supplyLevel = CInt(QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.4.1.3.12.1") / QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.4.1.3.26.1") * 100)
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(magentaToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, magentaToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -380,7 +380,7 @@ Partial Public Class GetData
                     supplyColor = Me._dh.Color_Na
                     supplyLevel = CInt(QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.4.1.2.79.1") / QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.4.1.2.87.1") * 100)
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(blackToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -399,7 +399,7 @@ Partial Public Class GetData
                     supplyColor = Me._dh.Color_Na
                     supplyLevel = CInt(QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.3.1.1.3.1") / QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.3.1.1.17.1") * 100)
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(blackToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -416,7 +416,7 @@ Partial Public Class GetData
                     supplyColor = Me._dh.Color_Na
                     supplyLevel = CInt(QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.3.1.1.37.1") / QueryValueInt(host, community, version, "1.3.6.1.4.1.11.2.3.9.4.2.1.3.1.1.36.1") * 100)
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(blackToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
-                    WriteXMLToner(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     '*-------------------------------------------------
                     _logger.TraceLog("Toner (" & sourceName & ")" & " - " & supplyDescription, "No Exist " & supplyPart & " - " & supplyColor)
@@ -440,7 +440,7 @@ Partial Public Class GetData
                 ' statusDetail or services throws inside this Try and ends up in the error log.
                 WriteXMLData(host, community, version, dataType, sourceName, printerName, readDate)
                 '*-------------------------------------------------
-                WriteMpsData(_deviceName, _deviceSerial, readDate, dataType, sourceName, printerName, emptyValue, printerStatus, String.Empty, statusDetail.Replace(Chr(13), String.Empty).Replace(vbTab, String.Empty), services.Replace(Chr(13), String.Empty).Replace(vbTab, String.Empty), host, pageCount, engineBootsOid, engineTimeOid)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, dataType, sourceName, printerName, emptyValue, printerStatus, String.Empty, statusDetail.Replace(Chr(13), String.Empty).Replace(vbTab, String.Empty), services.Replace(Chr(13), String.Empty).Replace(vbTab, String.Empty), host, pageCount, engineBootsOid, engineTimeOid)
             Catch ex As Exception
                 ' Each entry is framed by "Error:" lines. The timestamps are read separately from
                 ' readDate, so they show when the write failed.

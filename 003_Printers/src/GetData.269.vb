@@ -135,7 +135,7 @@ Partial Public Class GetData
                 ' InfoField is still String.Empty here, and Status is passed empty. Each text
                 ' value has two resource strings removed, one of them the separator placed between
                 ' report line fields.
-                RecordDeviceInventory(_deviceName, _deviceSerial, DateExect, SNMPVersion, TextVer, Model, InfoField.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), DeviceInfo2, String.Empty, HexInfo1.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), HexInfo2.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), Ip, DeviceInfo1, FixedInfo1, FixedInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateExect, SNMPVersion, TextVer, Model, InfoField.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), DeviceInfo2, String.Empty, HexInfo1.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), HexInfo2.Replace(ResourceStrings.GetString(82414314), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty), Ip, DeviceInfo1, FixedInfo1, FixedInfo2)
             Catch exc As Exception
                 ' Two separator lines frame the timestamped entries so each failure forms one
                 ' block in the log.
@@ -344,7 +344,7 @@ Partial Public Class GetData
                 _logger.TraceLog(Ip, ResourceStrings.GetString(82363636))
                 ' HexInfo1 and HexInfo2 are passed without the separator stripping that
                 ' ProcessDeviceData2 applies. Status comes from the code mapping above.
-                RecordDeviceInventory(_deviceName, _deviceSerial, DateExect, SNMPVersion.Trim(), TextVer.Trim(), Model.Trim(), InfoFields(0).Trim(), DeviceInfo2, Status, HexInfo1, HexInfo2, Ip, DeviceInfo1, FixedInfo1, FixedInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateExect, SNMPVersion.Trim(), TextVer.Trim(), Model.Trim(), InfoFields(0).Trim(), DeviceInfo2, Status, HexInfo1, HexInfo2, Ip, DeviceInfo1, FixedInfo1, FixedInfo2)
             Catch exc As Exception
                 _logger.TraceLog(Ip, ResourceStrings.GetString(82363593))
                 _logger.TraceLog(Ip, exc.Message)

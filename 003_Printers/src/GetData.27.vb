@@ -170,7 +170,7 @@ Partial Public Class GetData
             ' called.
             Try
                 WriteXMLData(DeviceIP, Com, ver, Tipo, Modelo, Serie, vData)
-                SaveDeviceReport(_deviceName, _deviceSerial, vData, Tipo, Modelo, Serie, _
+                SaveInventoryReport(_deviceName, _deviceSerial, vData, Tipo, Modelo, Serie, _
                                  String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, _
                                  DeviceIP, String.Empty, CSDMsg, CSDStatus)
             Catch ex As Exception
@@ -286,7 +286,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(DeviceIP, Com, ver, Tipo, Modelo, Serie, vData)
-                SaveDeviceReport(_deviceName, _deviceSerial, vData, Tipo, Modelo, Serie, _
+                SaveInventoryReport(_deviceName, _deviceSerial, vData, Tipo, Modelo, Serie, _
                                  String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, _
                                  DeviceIP, String.Empty, CSDMsg, CSDStatus)
             Catch ex As Exception
@@ -406,7 +406,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(DeviceIP, Com, ver, Tipo, Modelo, Serie, vData)
-                SaveDeviceReport(_deviceName, _deviceSerial, vData, Tipo, Modelo, Serie, _
+                SaveInventoryReport(_deviceName, _deviceSerial, vData, Tipo, Modelo, Serie, _
                                  String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, _
                                  DeviceIP, String.Empty, CSDMsg, CSDStatus)
             Catch ex As Exception
@@ -477,7 +477,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(DeviceIP, Com, ver, Tipo, Modelo, Serie, vData)
-                SaveDeviceReport(_deviceName, _deviceSerial, vData, Tipo, Modelo, Serie, _
+                SaveInventoryReport(_deviceName, _deviceSerial, vData, Tipo, Modelo, Serie, _
                                  String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, _
                                  DeviceIP, String.Empty, CSDMsg, CSDStatus)
             Catch ex As Exception
@@ -542,7 +542,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(DeviceIP, Com, ver, Tipo, Modelo, Serie, vData)
-                SaveDeviceReport(_deviceName, _deviceSerial, vData, Tipo, Modelo, Serie, _
+                SaveInventoryReport(_deviceName, _deviceSerial, vData, Tipo, Modelo, Serie, _
                                  String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, _
                                  DeviceIP, String.Empty, CSDMsg, CSDStatus)
             Catch ex As Exception

@@ -176,7 +176,7 @@ Partial Public Class GetData
                 ' Field order here must match what consumers of the detail lines expect. The
                 ' supply value field is always empty at this point.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & lsDate & ResourceStrings.GetString(82438990) & lsModel & ResourceStrings.GetString(82438990) & CStr(liPageCount) & ResourceStrings.GetString(82438990) & laSupply(0) & ResourceStrings.GetString(82438990) & lsSupplyValue & ResourceStrings.GetString(82438990) & lsSupplyLevel & ResourceStrings.GetString(82438990) & lsSupplyName & ResourceStrings.GetString(82438990) & CStr(liSupplyPercent) & ResourceStrings.GetString(82438990) & lsSupplyColor)
-                AddSupplyDetail(_deviceName, _deviceSerial, lsDateTime, lsDescription, lsType, lsModel, lsSupplyName, lsSupplyColor, laSupply(0), liPageCount, lsSupplyValue, liSupplyPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, lsDateTime, lsDescription, lsType, lsModel, lsSupplyName, lsSupplyColor, laSupply(0), liPageCount, lsSupplyValue, liSupplyPercent)
 
                 ' The drum follows the toner pattern: text at 15, maximum at 16, level at 17.
                 laSupply = CallByName(CallByName(CallByName(Outstr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString().Split(","c)
@@ -186,7 +186,7 @@ Partial Public Class GetData
                 liSupplyPercent = CInt(CInt(CallByName(CallByName(CallByName(Outstr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(Outstr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                 lsSupplyColor = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & lsDate & ResourceStrings.GetString(82438990) & lsModel & ResourceStrings.GetString(82438990) & CStr(liPageCount) & ResourceStrings.GetString(82438990) & laSupply(0) & ResourceStrings.GetString(82438990) & lsSupplyValue & ResourceStrings.GetString(82438990) & lsSupplyLevel & ResourceStrings.GetString(82438990) & lsSupplyName & ResourceStrings.GetString(82438990) & CStr(liSupplyPercent) & ResourceStrings.GetString(82438990) & lsSupplyColor)
-                AddSupplyDetail(_deviceName, _deviceSerial, lsDateTime, lsDescription, lsType, lsModel, lsSupplyName, lsSupplyColor, laSupply(0), liPageCount, lsSupplyValue, liSupplyPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, lsDateTime, lsDescription, lsType, lsModel, lsSupplyName, lsSupplyColor, laSupply(0), liPageCount, lsSupplyValue, liSupplyPercent)
 
             Catch ex As Exception
 
@@ -209,7 +209,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(asAddress, asCommunity, asSnmpVers, lsType, lsDescription, lsModel, lsDate)
-                vbCollect(_deviceName, _deviceSerial, lsDate, lsType, lsDescription, lsModel, lsVersionInfo, lsField3, lsStatus, lsHexField4, lsHexField5, asAddress, lsField2, lsDefault1, lsDefault2)
+                SaveInventoryReport(_deviceName, _deviceSerial, lsDate, lsType, lsDescription, lsModel, lsVersionInfo, lsField3, lsStatus, lsHexField4, lsHexField5, asAddress, lsField2, lsDefault1, lsDefault2)
 
             Catch snmpE As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -230,8 +230,8 @@ Partial Public Class GetData
                         kitKitKey = String.Empty
                     End Try
 
-                    kitSerial = SupplyNames.Toner
-                    kitColorDesc = SupplyNames.Color_Black
+                    kitSerial = _dh.Toner
+                    kitColorDesc = _dh.Color_Black
 
                     ' Integer '/' gives a Double, and CInt rounds to nearest with ties to even.
                     ' For example, 3250 / 6500 * 100 = 50, 1 / 3 * 100 = 33.3 gives 33, and 5 / 8
@@ -245,7 +245,7 @@ Partial Public Class GetData
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & TrsCount & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
                     ' The detail line is added before the database write. If GravaBaseSQL throws,
                     ' the line stays in _detailLines with no matching row.
-                    GravaBaseSQL(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, TrsCount, kitKitKey, objResult)
+                    SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, TrsCount, kitKitKey, objResult)
 
                 Catch ex As Exception
                     ' kitName is logged as it stands at the failure. If the description read
@@ -266,12 +266,12 @@ Partial Public Class GetData
                         kitKitKey = String.Empty
                     End Try
 
-                    kitSerial = SupplyNames.Toner
-                    kitColorDesc = SupplyNames.Color_Black_K2
+                    kitSerial = _dh.Toner
+                    kitColorDesc = _dh.Color_Black_K2
 
                     objResult = CInt(CInt(objVersion.Pdu.VbList(24).Value.ToString()) / CInt(objVersion.Pdu.VbList(23).Value.ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & kitQtUse & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
-                    GravaBaseSQL(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
+                    SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & TrsModeloEquipHrString & ResourceStrings.GetString(82413855) & TrsNumeroSerie, ResourceStrings.GetString(82438937) & kitName & ResourceStrings.GetString(82414465) & kitColorDesc)
@@ -289,12 +289,12 @@ Partial Public Class GetData
                         kitKitKey = String.Empty
                     End Try
 
-                    kitSerial = SupplyNames.Toner
-                    kitColorDesc = SupplyNames.Color_Cyan
+                    kitSerial = _dh.Toner
+                    kitColorDesc = _dh.Color_Cyan
 
                     objResult = CInt(CInt(objVersion.Pdu.VbList(27).Value.ToString()) / CInt(objVersion.Pdu.VbList(26).Value.ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & kitQtUse & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
-                    GravaBaseSQL(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
+                    SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & TrsModeloEquipHrString & ResourceStrings.GetString(82413855) & TrsNumeroSerie, ResourceStrings.GetString(82438937) & kitName & ResourceStrings.GetString(82414465) & kitColorDesc)
@@ -312,12 +312,12 @@ Partial Public Class GetData
                         kitKitKey = String.Empty
                     End Try
 
-                    kitSerial = SupplyNames.Toner
-                    kitColorDesc = SupplyNames.Color_Magenta
+                    kitSerial = _dh.Toner
+                    kitColorDesc = _dh.Color_Magenta
 
                     objResult = CInt(CInt(objVersion.Pdu.VbList(30).Value.ToString()) / CInt(objVersion.Pdu.VbList(29).Value.ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & kitQtUse & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
-                    GravaBaseSQL(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
+                    SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & TrsModeloEquipHrString & ResourceStrings.GetString(82413855) & TrsNumeroSerie, ResourceStrings.GetString(82438937) & kitName & ResourceStrings.GetString(82414465) & kitColorDesc)
@@ -335,12 +335,12 @@ Partial Public Class GetData
                         kitKitKey = String.Empty
                     End Try
 
-                    kitSerial = SupplyNames.Toner
-                    kitColorDesc = SupplyNames.Color_Yellow
+                    kitSerial = _dh.Toner
+                    kitColorDesc = _dh.Color_Yellow
 
                     objResult = CInt(CInt(objVersion.Pdu.VbList(33).Value.ToString()) / CInt(objVersion.Pdu.VbList(32).Value.ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & kitQtUse & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
-                    GravaBaseSQL(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
+                    SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & TrsModeloEquipHrString & ResourceStrings.GetString(82413855) & TrsNumeroSerie, ResourceStrings.GetString(82438937) & kitName & ResourceStrings.GetString(82414465) & kitColorDesc)
@@ -358,12 +358,12 @@ Partial Public Class GetData
                         kitKitKey = String.Empty
                     End Try
 
-                    kitSerial = SupplyNames.Drum_Photoconductor
-                    kitColorDesc = SupplyNames.Color_Black
+                    kitSerial = _dh.Drum_Photoconductor
+                    kitColorDesc = _dh.Color_Black
 
                     objResult = CInt(CInt(objVersion.Pdu.VbList(36).Value.ToString()) / CInt(objVersion.Pdu.VbList(35).Value.ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & kitQtUse & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
-                    GravaBaseSQL(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
+                    SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & TrsModeloEquipHrString & ResourceStrings.GetString(82413855) & TrsNumeroSerie, ResourceStrings.GetString(82438937) & kitName & ResourceStrings.GetString(82414465) & kitColorDesc)
@@ -381,12 +381,12 @@ Partial Public Class GetData
                         kitKitKey = String.Empty
                     End Try
 
-                    kitSerial = SupplyNames.Drum_Photoconductor
-                    kitColorDesc = SupplyNames.Color_Cyan
+                    kitSerial = _dh.Drum_Photoconductor
+                    kitColorDesc = _dh.Color_Cyan
 
                     objResult = CInt(CInt(objVersion.Pdu.VbList(39).Value.ToString()) / CInt(objVersion.Pdu.VbList(38).Value.ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & kitQtUse & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
-                    GravaBaseSQL(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
+                    SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & TrsModeloEquipHrString & ResourceStrings.GetString(82413855) & TrsNumeroSerie, ResourceStrings.GetString(82438937) & kitName & ResourceStrings.GetString(82414465) & kitColorDesc)
@@ -404,12 +404,12 @@ Partial Public Class GetData
                         kitKitKey = String.Empty
                     End Try
 
-                    kitSerial = SupplyNames.Drum_Photoconductor
-                    kitColorDesc = SupplyNames.Color_Magenta
+                    kitSerial = _dh.Drum_Photoconductor
+                    kitColorDesc = _dh.Color_Magenta
 
                     objResult = CInt(CInt(objVersion.Pdu.VbList(42).Value.ToString()) / CInt(objVersion.Pdu.VbList(41).Value.ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & kitQtUse & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
-                    GravaBaseSQL(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
+                    SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & TrsModeloEquipHrString & ResourceStrings.GetString(82413855) & TrsNumeroSerie, ResourceStrings.GetString(82438937) & kitName & ResourceStrings.GetString(82414465) & kitColorDesc)
@@ -427,12 +427,12 @@ Partial Public Class GetData
                         kitKitKey = String.Empty
                     End Try
 
-                    kitSerial = SupplyNames.Drum_Photoconductor
-                    kitColorDesc = SupplyNames.Color_Yellow
+                    kitSerial = _dh.Drum_Photoconductor
+                    kitColorDesc = _dh.Color_Yellow
 
                     objResult = CInt(CInt(objVersion.Pdu.VbList(45).Value.ToString()) / CInt(objVersion.Pdu.VbList(44).Value.ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & kitQtUse & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
-                    GravaBaseSQL(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
+                    SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & TrsModeloEquipHrString & ResourceStrings.GetString(82413855) & TrsNumeroSerie, ResourceStrings.GetString(82438937) & kitName & ResourceStrings.GetString(82414465) & kitColorDesc)
@@ -450,12 +450,12 @@ Partial Public Class GetData
                         kitKitKey = String.Empty
                     End Try
 
-                    kitSerial = SupplyNames.Fuser
-                    kitColorDesc = SupplyNames.Color_Na
+                    kitSerial = _dh.Fuser
+                    kitColorDesc = _dh.Color_Na
 
                     objResult = CInt(CInt(objVersion.Pdu.VbList(48).Value.ToString()) / CInt(objVersion.Pdu.VbList(47).Value.ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & kitQtUse & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
-                    GravaBaseSQL(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
+                    SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & TrsModeloEquipHrString & ResourceStrings.GetString(82413855) & TrsNumeroSerie, ResourceStrings.GetString(82438937) & kitName & ResourceStrings.GetString(82414465) & kitColorDesc)
@@ -474,12 +474,12 @@ Partial Public Class GetData
                     End Try
 
                     ' The charge-unit row uses positions 52 to 54 rather than continuing from 49.
-                    kitSerial = CStr(SupplyNames.Xerox_Charge_Corotron)
-                    kitColorDesc = SupplyNames.Color_Na
+                    kitSerial = CStr(_dh.Xerox_Charge_Corotron)
+                    kitColorDesc = _dh.Color_Na
 
                     objResult = CInt(CInt(objVersion.Pdu.VbList(54).Value.ToString()) / CInt(objVersion.Pdu.VbList(53).Value.ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & kitQtUse & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
-                    GravaBaseSQL(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
+                    SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, kitQtUse, kitKitKey, objResult)
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & TrsModeloEquipHrString & ResourceStrings.GetString(82413855) & TrsNumeroSerie, ResourceStrings.GetString(82438937) & kitName & ResourceStrings.GetString(82414465) & kitColorDesc)
@@ -500,7 +500,7 @@ Partial Public Class GetData
                 ' AtualizaBaseSQL is skipped for this poll.
                 WriteXMLData(address, community, strVersion, codProduto, TrsModeloEquipHrString, TrsSerial, TimeStampInicio)
 
-                AtualizaBaseSQL(_deviceName, _deviceSerial, TimeStampInicio, codProduto, TrsModeloEquipHrString, TrsSerial, infoTempArr(0), manufacturer, String.Empty, model, printerName, address, TrsfirmwareVersion, strUsuarioProprioSistema, strIdentificadormodulocentralaplicacao)
+                SaveInventoryReport(_deviceName, _deviceSerial, TimeStampInicio, codProduto, TrsModeloEquipHrString, TrsSerial, infoTempArr(0), manufacturer, String.Empty, model, printerName, address, TrsfirmwareVersion, strUsuarioProprioSistema, strIdentificadormodulocentralaplicacao)
 
             Catch ex As Exception
                 ' The error block is framed by the same marker line before and after, and

@@ -327,7 +327,7 @@ Partial Public Class GetData
 
                     ' One database row per supply. All ten rows carry the same POid and
                     ' VersionControl.
-                    SaveToDbs(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
+                    SaveSupplyLevel(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
                               Toner_Color,
                               tonerRemaing, GPMponto, Toner_Type, TonerRemain)
 
@@ -380,7 +380,7 @@ Partial Public Class GetData
                                      Toner_Remeining & ResourceStrings.GetString(82438990) & TonerRemain & ResourceStrings.GetString(82438990) &
                                      Toner_Color)
 
-                    SaveToDbs(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
+                    SaveSupplyLevel(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
                               Toner_Color,
                               tonerRemaing, QBelts, Toner_Type, TonerRemain)
 
@@ -428,7 +428,7 @@ Partial Public Class GetData
                                      Toner_Remeining & ResourceStrings.GetString(82438990) & TonerRemain & ResourceStrings.GetString(82438990) &
                                      Toner_Color)
 
-                    SaveToDbs(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
+                    SaveSupplyLevel(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
                               Toner_Color,
                               tonerRemaing, QBelts, Toner_Type, TonerRemain)
 
@@ -477,7 +477,7 @@ Partial Public Class GetData
                                      Toner_Remeining & ResourceStrings.GetString(82438990) & TonerRemain & ResourceStrings.GetString(82438990) &
                                      Toner_Color)
 
-                    SaveToDbs(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
+                    SaveSupplyLevel(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
                               Toner_Color,
                               tonerRemaing, QBelts, Toner_Type, TonerRemain)
 
@@ -527,7 +527,7 @@ Partial Public Class GetData
                                      Toner_Remeining & ResourceStrings.GetString(82438990) & TonerRemain & ResourceStrings.GetString(82438990) &
                                      Toner_Color)
 
-                    SaveToDbs(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
+                    SaveSupplyLevel(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
                               Toner_Color,
                               tonerRemaing, QBelts, Toner_Type, TonerRemain)
 
@@ -577,7 +577,7 @@ Partial Public Class GetData
                                      Toner_Remeining & ResourceStrings.GetString(82438990) & TonerRemain & ResourceStrings.GetString(82438990) &
                                      Toner_Color)
 
-                    SaveToDbs(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
+                    SaveSupplyLevel(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
                               Toner_Color,
                               tonerRemaing, QBelts, Toner_Type, TonerRemain)
 
@@ -626,7 +626,7 @@ Partial Public Class GetData
                                      Toner_Remeining & ResourceStrings.GetString(82438990) & TonerRemain & ResourceStrings.GetString(82438990) &
                                      Toner_Color)
 
-                    SaveToDbs(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
+                    SaveSupplyLevel(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
                               Toner_Color,
                               tonerRemaing, QBelts, Toner_Type, TonerRemain)
 
@@ -676,7 +676,7 @@ Partial Public Class GetData
                                      Toner_Remeining & ResourceStrings.GetString(82438990) & TonerRemain & ResourceStrings.GetString(82438990) &
                                      Toner_Color)
 
-                    SaveToDbs(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
+                    SaveSupplyLevel(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
                               Toner_Color,
                               tonerRemaing, QBelts, Toner_Type, TonerRemain)
 
@@ -724,7 +724,7 @@ Partial Public Class GetData
                                      Toner_Type & ResourceStrings.GetString(82438990) & PTonerRemain & ResourceStrings.GetString(82438990) &
                                      Toner_Remeining & ResourceStrings.GetString(82438990) & TonerRemain & ResourceStrings.GetString(82438990) &
                                      Toner_Color)
-                    SaveToDbs(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
+                    SaveSupplyLevel(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
                               Toner_Color,
                               tonerRemaing, QBelts, Toner_Type, TonerRemain)
 
@@ -773,7 +773,7 @@ Partial Public Class GetData
                                      Toner_Type & ResourceStrings.GetString(82438990) & PTonerRemain & ResourceStrings.GetString(82438990) &
                                      Toner_Remeining & ResourceStrings.GetString(82438990) & TonerRemain & ResourceStrings.GetString(82438990) &
                                      Toner_Color)
-                    SaveToDbs(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
+                    SaveSupplyLevel(_deviceName, PData, OnlyTimeFormated, VersionControl, POidTonerTypeIndex, POid, Toner_Remeining,
                               Toner_Color,
                               tonerRemaing, QBelts, Toner_Type, TonerRemain)
 
@@ -811,7 +811,7 @@ Partial Public Class GetData
                              DataFormated)
 
                 'Save printer data to DataBase
-                SaveTodbMIB(_deviceName, _deviceSerial, DataFormated, Typo, VersionControl, PageCounter,
+                SaveInventoryReport(_deviceName, _deviceSerial, DataFormated, Typo, VersionControl, PageCounter,
                             Cabecario(0),
                             Machine, String.Empty, VersaoPrinter, MacAdd, SiteAddress,
                             DeviceId, VDescriptionPrinteres, VSerialPrinter)

@@ -177,7 +177,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82438990) & detailTime & ResourceStrings.GetString(82438990) & itemName & ResourceStrings.GetString(82438990) & counter9 & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyInfo & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                    AtualizaDados(_deviceName, serialText, detailTime, traceSource, category, itemName, supplyType, supplyColor, supplyName, counter9, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, serialText, detailTime, traceSource, category, itemName, supplyType, supplyColor, supplyName, counter9, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & traceSource & ResourceStrings.GetString(82413855) & itemName, ResourceStrings.GetString(82438937) & supplyName & ResourceStrings.GetString(82414465) & supplyColor)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & traceSource & ResourceStrings.GetString(82413855) & itemName, ResourceStrings.GetString(82439418) & traceSource & ResourceStrings.GetString(82414465) & itemName)
@@ -203,7 +203,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82438990) & detailTime & ResourceStrings.GetString(82438990) & itemName & ResourceStrings.GetString(82438990) & counter9 & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyInfo & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                    AtualizaDados(_deviceName, serialText, detailTime, traceSource, category, itemName, supplyType, supplyColor, supplyName, counter9, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, serialText, detailTime, traceSource, category, itemName, supplyType, supplyColor, supplyName, counter9, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & traceSource & ResourceStrings.GetString(82413855) & itemName, ResourceStrings.GetString(82438937) & supplyName & ResourceStrings.GetString(82414465) & supplyColor)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & traceSource & ResourceStrings.GetString(82413855) & itemName, ResourceStrings.GetString(82439418) & traceSource & ResourceStrings.GetString(82414465) & itemName)
@@ -228,7 +228,7 @@ Partial Public Class GetData
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82438990) & detailTime & ResourceStrings.GetString(82438990) & itemName & ResourceStrings.GetString(82438990) & counter9 & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyInfo & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                    AtualizaDados(_deviceName, serialText, detailTime, traceSource, category, itemName, supplyType, supplyColor, supplyName, counter9, supplyInfo, supplyLevel)
+                    SaveSupplyLevel(_deviceName, serialText, detailTime, traceSource, category, itemName, supplyType, supplyColor, supplyName, counter9, supplyInfo, supplyLevel)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & traceSource & ResourceStrings.GetString(82413855) & itemName, ResourceStrings.GetString(82438937) & supplyName & ResourceStrings.GetString(82414465) & supplyColor)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & traceSource & ResourceStrings.GetString(82413855) & itemName, ResourceStrings.GetString(82439418) & traceSource & ResourceStrings.GetString(82414465) & itemName)
@@ -250,7 +250,7 @@ Partial Public Class GetData
                 ' only the error block runs.
                 WriteXMLData(deviceIp, community, version, reportCode, traceSource, item1Text, readingTime)
 
-                SaveAssetInfo(_deviceName, _deviceSerial, readingTime, reportCode, traceSource, item1Text, item8Values(0), item4Text, String.Empty, item5Text, item6Text, deviceIp, item3Text, assetValue1, assetValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readingTime, reportCode, traceSource, item1Text, item8Values(0), item4Text, String.Empty, item5Text, item6Text, deviceIp, item3Text, assetValue1, assetValue2)
 
             Catch ex As Exception
                 ' The entry is framed by the same separator line before and after, and

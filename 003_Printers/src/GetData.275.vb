@@ -165,7 +165,7 @@ Partial Public Class GetData
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & Box_Black & ResourceStrings.GetString(82438990) & tempo_leitura & ResourceStrings.GetString(82438990) & Model & ResourceStrings.GetString(82438990) & CStr(COUNTER_ALL) & ResourceStrings.GetString(82438990) & TempParseformat_black & ResourceStrings.GetString(82438990) & parseformat_black & ResourceStrings.GetString(82438990) & Value_counter_black & ResourceStrings.GetString(82438990) & datasave_black & ResourceStrings.GetString(82438990) & CStr(indicevalor_black) & ResourceStrings.GetString(82438990) & parseformat_color)
                     ' The detail line is added first, so it stays in _detailLines even if
                     ' GravaSuprimento throws.
-                    GravaSuprimento(_deviceName, Box_Black, tempo_leitura, FABRICANTE, versaonome, Model, datasave_black, parseformat_color, TempParseformat_black, COUNTER_ALL, parseformat_black, indicevalor_black)
+                    SaveSupplyLevel(_deviceName, Box_Black, tempo_leitura, FABRICANTE, versaonome, Model, datasave_black, parseformat_color, TempParseformat_black, COUNTER_ALL, parseformat_black, indicevalor_black)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & FABRICANTE & ResourceStrings.GetString(82413855) & Model, ResourceStrings.GetString(82438937) & TempParseformat_black & ResourceStrings.GetString(82414465) & parseformat_color)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & FABRICANTE & ResourceStrings.GetString(82413855) & Model, ResourceStrings.GetString(82439418) & FABRICANTE & ResourceStrings.GetString(82414465) & Model)
@@ -186,7 +186,7 @@ Partial Public Class GetData
                     ' Same ratio as the toner block, using index 17 over index 16.
                     indicevalor_black = CInt(CInt(CallByName(CallByName(CallByName(peer, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(peer, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & Box_Black & ResourceStrings.GetString(82438990) & tempo_leitura & ResourceStrings.GetString(82438990) & Model & ResourceStrings.GetString(82438990) & CStr(COUNTER_ALL) & ResourceStrings.GetString(82438990) & TempParseformat_black & ResourceStrings.GetString(82438990) & parseformat_black & ResourceStrings.GetString(82438990) & Value_counter_black & ResourceStrings.GetString(82438990) & datasave_black & ResourceStrings.GetString(82438990) & CStr(indicevalor_black) & ResourceStrings.GetString(82438990) & parseformat_color)
-                    GravaSuprimento(_deviceName, Box_Black, tempo_leitura, FABRICANTE, versaonome, Model, datasave_black, parseformat_color, TempParseformat_black, COUNTER_ALL, parseformat_black, indicevalor_black)
+                    SaveSupplyLevel(_deviceName, Box_Black, tempo_leitura, FABRICANTE, versaonome, Model, datasave_black, parseformat_color, TempParseformat_black, COUNTER_ALL, parseformat_black, indicevalor_black)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & FABRICANTE & ResourceStrings.GetString(82413855) & Model, ResourceStrings.GetString(82438937) & TempParseformat_black & ResourceStrings.GetString(82414465) & parseformat_color)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & FABRICANTE & ResourceStrings.GetString(82413855) & Model, ResourceStrings.GetString(82439418) & FABRICANTE & ResourceStrings.GetString(82414465) & Model)
@@ -208,7 +208,7 @@ Partial Public Class GetData
                     ' in place of a colour.
                     indicevalor_black = CInt(CInt(CallByName(CallByName(CallByName(peer, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(peer, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & Box_Black & ResourceStrings.GetString(82438990) & tempo_leitura & ResourceStrings.GetString(82438990) & Model & ResourceStrings.GetString(82438990) & CStr(COUNTER_ALL) & ResourceStrings.GetString(82438990) & TempParseformat_black & ResourceStrings.GetString(82438990) & parseformat_black & ResourceStrings.GetString(82438990) & Value_counter_black & ResourceStrings.GetString(82438990) & datasave_black & ResourceStrings.GetString(82438990) & CStr(indicevalor_black) & ResourceStrings.GetString(82438990) & parseformat_color)
-                    GravaSuprimento(_deviceName, Box_Black, tempo_leitura, FABRICANTE, versaonome, Model, datasave_black, parseformat_color, TempParseformat_black, COUNTER_ALL, parseformat_black, indicevalor_black)
+                    SaveSupplyLevel(_deviceName, Box_Black, tempo_leitura, FABRICANTE, versaonome, Model, datasave_black, parseformat_color, TempParseformat_black, COUNTER_ALL, parseformat_black, indicevalor_black)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & FABRICANTE & ResourceStrings.GetString(82413855) & Model, ResourceStrings.GetString(82438937) & TempParseformat_black & ResourceStrings.GetString(82414465) & parseformat_color)
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & FABRICANTE & ResourceStrings.GetString(82413855) & Model, ResourceStrings.GetString(82439418) & FABRICANTE & ResourceStrings.GetString(82414465) & Model)
@@ -229,7 +229,7 @@ Partial Public Class GetData
                 ' Both writes share one Try. If WriteXMLData throws, WriteMpData is skipped and
                 ' only the error is logged.
                 WriteXMLData(deviceIp, snmpCommunity, protocolVersion, versiona, FABRICANTE, TYPE, tempo_consulta)
-                WriteMpData(_deviceName, _deviceSerial, tempo_consulta, versiona, FABRICANTE, TYPE, ENDERECOS(0), DESCRICAO, String.Empty, NUMERO_DE_SERIE, NOME_CUSTOMIZADO, deviceIp, MODELO, HREFNUMBER, WIFINUMBER)
+                SaveInventoryReport(_deviceName, _deviceSerial, tempo_consulta, versiona, FABRICANTE, TYPE, ENDERECOS(0), DESCRICAO, String.Empty, NUMERO_DE_SERIE, NOME_CUSTOMIZADO, deviceIp, MODELO, HREFNUMBER, WIFINUMBER)
             Catch ex As Exception
                 ' The same resource string opens and closes the block, framing its timestamped
                 ' entries in _errorLog.

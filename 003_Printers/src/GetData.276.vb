@@ -244,7 +244,7 @@ Partial Public Class GetData
 
                     ' This runs after the detail line is added. If the write throws, the detail
                     ' line for this supply stays in the list.
-                    Call WriteTonersInDbOnline(_deviceName, Current_Serial, Current_Date, labelP, LogPathDb,
+                    Call SaveSupplyLevel(_deviceName, Current_Serial, Current_Date, labelP, LogPathDb,
                                                Current_Alert_Text, Current_Supply, Current_Color_Toner,
                                                Current_Level_Toner, Current_KBytes,
                                                Current_Model_Toner, Current_AllToner)
@@ -281,7 +281,7 @@ Partial Public Class GetData
                         + ResourceStrings.GetString(82438990) + Current_Level_Drum + ResourceStrings.GetString(82438990) + Current_Supply + ResourceStrings.GetString(82438990) + CType(Current_AllToner, String) _
                         + ResourceStrings.GetString(82438990) + Current_Color_Toner)
 
-                    Call WriteTonersInDbOnline(_deviceName, Current_Serial, Current_Date, labelP, LogPathDb,
+                    Call SaveSupplyLevel(_deviceName, Current_Serial, Current_Date, labelP, LogPathDb,
                                                Current_Alert_Text, Current_Supply, Current_Color_Toner,
                                                Current_Level_Toner, Current_KBytes,
                                                Current_Model_Toner, Current_AllToner)
@@ -316,7 +316,7 @@ Partial Public Class GetData
                         + ResourceStrings.GetString(82438990) + Current_Level_Drum + ResourceStrings.GetString(82438990) + Current_Supply + ResourceStrings.GetString(82438990) + CType(Current_AllToner, String) _
                         + ResourceStrings.GetString(82438990) + Current_Color_Toner)
 
-                    Call WriteTonersInDbOnline(_deviceName, Current_Serial, Current_Date, labelP, LogPathDb,
+                    Call SaveSupplyLevel(_deviceName, Current_Serial, Current_Date, labelP, LogPathDb,
                                                Current_Alert_Text, Current_Supply, Current_Color_Toner,
                                                Current_Level_Toner, Current_KBytes,
                                                Current_Model_Toner, Current_AllToner)
@@ -342,7 +342,7 @@ Partial Public Class GetData
                 ' The XML file is written before the database row. If WriteXMLData throws,
                 ' WriteDataInDbOnline is skipped for this poll and the error is logged.
                 WriteXMLData(deviceIp, community, protocolVersion, LogPath, labelP, Current_Alert, Current_Time)
-                WriteDataInDbOnline(_deviceName, _deviceSerial, Current_Time, LogPath, labelP, Current_Alert, temp_Variables(0), Current_Order, String.Empty, Current_Desc, Current_Config, deviceIp, Current_Level, T_Data, SysDescr_Data)
+                SaveInventoryReport(_deviceName, _deviceSerial, Current_Time, LogPath, labelP, Current_Alert, temp_Variables(0), Current_Order, String.Empty, Current_Desc, Current_Config, deviceIp, Current_Level, T_Data, SysDescr_Data)
             Catch ex As Exception
                 ' Each error entry is framed by the same separator line above and below.
                 ' GravaLogError is called only after all of the entries are added.

@@ -302,7 +302,7 @@ Partial Public Class GetData
                     ' index 11 for the other toners, magenta and yellow drums and fuser.
                     ' WriteConsumableData gets the same counter, so change both together.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Toner_CapacityUnits & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     ' The error is logged with three trace lines and not rethrown, so the
@@ -330,7 +330,7 @@ Partial Public Class GetData
                     TonerLevel = CInt(CInt(result.Pdu.VbList(24).Value.ToString) / CInt(result.Pdu.VbList(23).Value.ToString) * 100)
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Total_paginas & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & output & ResourceStrings.GetString(82413855) & ip_NetVer, ResourceStrings.GetString(82438937) & ip_TonerEstoque & ResourceStrings.GetString(82414465) & ip_DeviceName)
@@ -354,7 +354,7 @@ Partial Public Class GetData
                     TonerLevel = CInt(CInt(result.Pdu.VbList(27).Value.ToString) / CInt(result.Pdu.VbList(26).Value.ToString) * 100)
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Total_paginas & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & output & ResourceStrings.GetString(82413855) & ip_NetVer, ResourceStrings.GetString(82438937) & ip_TonerEstoque & ResourceStrings.GetString(82414465) & ip_DeviceName)
@@ -376,7 +376,7 @@ Partial Public Class GetData
 
                     TonerLevel = CInt(CInt(result.Pdu.VbList(30).Value.ToString) / CInt(result.Pdu.VbList(29).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Total_paginas & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & output & ResourceStrings.GetString(82413855) & ip_NetVer, ResourceStrings.GetString(82438937) & ip_TonerEstoque & ResourceStrings.GetString(82414465) & ip_DeviceName)
@@ -398,7 +398,7 @@ Partial Public Class GetData
 
                     TonerLevel = CInt(CInt(result.Pdu.VbList(45).Value.ToString) / CInt(result.Pdu.VbList(44).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Toner_CapacityUnits & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & output & ResourceStrings.GetString(82413855) & ip_NetVer, ResourceStrings.GetString(82438937) & ip_TonerEstoque & ResourceStrings.GetString(82414465) & ip_DeviceName)
@@ -417,7 +417,7 @@ Partial Public Class GetData
 
                     TonerLevel = CInt(CInt(result.Pdu.VbList(33).Value.ToString) / CInt(result.Pdu.VbList(32).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Toner_CapacityUnits & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & output & ResourceStrings.GetString(82413855) & ip_NetVer, ResourceStrings.GetString(82438937) & ip_TonerEstoque & ResourceStrings.GetString(82414465) & ip_DeviceName)
@@ -435,7 +435,7 @@ Partial Public Class GetData
 
                     TonerLevel = CInt(CInt(result.Pdu.VbList(36).Value.ToString) / CInt(result.Pdu.VbList(35).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Total_paginas & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & output & ResourceStrings.GetString(82413855) & ip_NetVer, ResourceStrings.GetString(82438937) & ip_TonerEstoque & ResourceStrings.GetString(82414465) & ip_DeviceName)
@@ -453,7 +453,7 @@ Partial Public Class GetData
 
                     TonerLevel = CInt(CInt(result.Pdu.VbList(39).Value.ToString) / CInt(result.Pdu.VbList(38).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Total_paginas & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & output & ResourceStrings.GetString(82413855) & ip_NetVer, ResourceStrings.GetString(82438937) & ip_TonerEstoque & ResourceStrings.GetString(82414465) & ip_DeviceName)
@@ -472,7 +472,7 @@ Partial Public Class GetData
                     ip_DeviceName = _dh.Color_Na
                     TonerLevel = CInt(CInt(result.Pdu.VbList(42).Value.ToString) / CInt(result.Pdu.VbList(41).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Total_paginas & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Total_paginas, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & output & ResourceStrings.GetString(82413855) & ip_NetVer, ResourceStrings.GetString(82438937) & ip_TonerEstoque & ResourceStrings.GetString(82414465) & ip_DeviceName)
@@ -491,7 +491,7 @@ Partial Public Class GetData
                     ip_DeviceName = _dh.Color_Na
                     TonerLevel = CInt(CInt(result.Pdu.VbList(48).Value.ToString) / CInt(result.Pdu.VbList(47).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Toner_CapacityUnits & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & output & ResourceStrings.GetString(82413855) & ip_NetVer, ResourceStrings.GetString(82438937) & ip_TonerEstoque & ResourceStrings.GetString(82414465) & ip_DeviceName)
@@ -510,7 +510,7 @@ Partial Public Class GetData
                     ip_DeviceName = _dh.Color_Na
                     TonerLevel = CInt(CInt(result.Pdu.VbList(51).Value.ToString) / CInt(result.Pdu.VbList(50).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Toner_CapacityUnits & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & output & ResourceStrings.GetString(82413855) & ip_NetVer, ResourceStrings.GetString(82438937) & ip_TonerEstoque & ResourceStrings.GetString(82414465) & ip_DeviceName)
@@ -529,7 +529,7 @@ Partial Public Class GetData
                     ip_DeviceName = _dh.Color_Na
                     TonerLevel = CInt(CInt(result.Pdu.VbList(54).Value.ToString) / CInt(result.Pdu.VbList(53).Value.ToString) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Toner_CapacityUnits & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
-                    WriteConsumableData(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
+                    SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
 
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & output & ResourceStrings.GetString(82413855) & ip_NetVer, ResourceStrings.GetString(82438937) & ip_TonerEstoque & ResourceStrings.GetString(82414465) & ip_DeviceName)
@@ -557,7 +557,7 @@ Partial Public Class GetData
                 ' DeviceSerial is the serial read from index 4, separate from the _deviceSerial
                 ' field used in the line prefixes. Resultset and Device_Serial still hold the
                 ' resource values set at the top.
-                WriteMibsCollection_Price(_deviceName, _deviceSerial, DataInsert, OID_Type, output, NetVer, ConsumosTotal2(0), DeviceSerial, String.Empty, Portas, MAC_ADDRESS, IP_Address, DeviceModel, Resultset, Device_Serial)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataInsert, OID_Type, output, NetVer, ConsumosTotal2(0), DeviceSerial, String.Empty, Portas, MAC_ADDRESS, IP_Address, DeviceModel, Resultset, Device_Serial)
             Catch ex As Exception
                 ' The message is framed by separator lines and logged through GravaLogError, and
                 ' the method then returns normally.

@@ -173,7 +173,7 @@ Partial Public Class GetData
                 WriteXMLData(IP, PublicCommunity, PrivateCommunity, PcName, UserName, FinalName, ReportDate)
                 ' Commas in the serial, MAC and IP number are replaced with '#', e.g. "A,B"
                 ' becomes "A#B". The plain IP argument is passed unchanged.
-                InsertFileOnServer(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
+                SaveInventoryReport(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
             Catch ex As Exception
                 ' The entry is framed by the same resource line before and after. Its timestamps
                 ' come from DateTime.Now at failure time, not ReportDate. GravaLogError runs only
@@ -285,7 +285,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(IP, PublicCommunity, PrivateCommunity)
             Eventos = _deviceEvents.GetDeviceAlerts(IP, PublicCommunity, PrivateCommunity, FinalName, _deviceName, _deviceSerial, Counter_Used)
             WriteXMLData(IP, PublicCommunity, PrivateCommunity, PcName, UserName, FinalName, ReportDate)
-            InsertFileOnServer(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
+            SaveInventoryReport(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
 
         Catch errSnmp As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82360838), ResourceStrings.GetString(82379631) + errSnmp.Message)
@@ -371,7 +371,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(IP, PublicCommunity, PrivateCommunity, FinalName, _deviceName, _deviceSerial, Counter_Used)
 
             WriteXMLData(IP, PublicCommunity, PrivateCommunity, PcName, UserName, FinalName, ReportDate)
-            InsertFileOnServer(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
+            SaveInventoryReport(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
 
         Catch errSnmp As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361314), ResourceStrings.GetString(82379631) + errSnmp.Message)
@@ -460,7 +460,7 @@ Partial Public Class GetData
             ' Not wrapped in a Try: only an SnmpException from these calls is handled, by the
             ' trace below. Any other exception reaches the caller.
             WriteXMLData(IP, PublicCommunity, PrivateCommunity, PcName, UserName, FinalName, ReportDate)
-            InsertFileOnServer(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
+            SaveInventoryReport(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
 
         Catch errSnmp As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361295), ResourceStrings.GetString(82379631) + errSnmp.Message)

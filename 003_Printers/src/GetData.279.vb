@@ -98,7 +98,7 @@ Partial Public Class GetData
             ' Commas in the three HRS values become "#" first, so none of them reaches
             ' SaveDeviceEvents with a comma in it. Device_Model2 and SDeviceName are passed
             ' unchanged.
-            SaveDeviceEvents(_deviceName, _deviceSerial, Data_e_Hora_do_Scaneamento, StatusRet, SourceName, model, Device_Model2, SDeviceName, String.Empty, HRS_OF.Replace(","c, "#"c), HRS_IND1.Replace(","c, "#"c), ip, HRS_IND2.Replace(","c, "#"c), EventCategory, EventSource)
+            SaveInventoryReport(_deviceName, _deviceSerial, Data_e_Hora_do_Scaneamento, StatusRet, SourceName, model, Device_Model2, SDeviceName, String.Empty, HRS_OF.Replace(","c, "#"c), HRS_IND1.Replace(","c, "#"c), ip, HRS_IND2.Replace(","c, "#"c), EventCategory, EventSource)
 
         Catch pe As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361256), ResourceStrings.GetString(82379631) & pe.Message)
@@ -217,7 +217,7 @@ Partial Public Class GetData
 
                 ' Commas in the three HRS values are swapped for "#" at this call only. The
                 ' variables themselves keep their commas.
-                SaveDeviceEvents(_deviceName, _deviceSerial, Data_e_Hora_do_Scaneamento, StatusRet, SourceName, model, Device_Model2, SDeviceName, String.Empty, HRS_OF.Replace(","c, "#"c), HRS_IND1.Replace(","c, "#"c), ip, HRS_IND2.Replace(","c, "#"c), EventCategory, EventSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, Data_e_Hora_do_Scaneamento, StatusRet, SourceName, model, Device_Model2, SDeviceName, String.Empty, HRS_OF.Replace(","c, "#"c), HRS_IND1.Replace(","c, "#"c), ip, HRS_IND2.Replace(","c, "#"c), EventCategory, EventSource)
             Catch ex As Exception
                 ' Each failure adds four entries: a separator, a timestamped header, the
                 ' timestamped message and the same separator again. GravaLogError is then called.
@@ -329,7 +329,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(ip, comm, dev_mac, StatusRet, SourceName, model, Data_e_Hora_do_Scaneamento)
 
-                SaveDeviceEvents(_deviceName, _deviceSerial, Data_e_Hora_do_Scaneamento, StatusRet, SourceName, model, Device_Model2, SDeviceName, String.Empty, HRS_OF.Replace(","c, "#"c), HRS_IND1.Replace(","c, "#"c), ip, HRS_IND2.Replace(","c, "#"c), EventCategory, EventSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, Data_e_Hora_do_Scaneamento, StatusRet, SourceName, model, Device_Model2, SDeviceName, String.Empty, HRS_OF.Replace(","c, "#"c), HRS_IND1.Replace(","c, "#"c), ip, HRS_IND2.Replace(","c, "#"c), EventCategory, EventSource)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

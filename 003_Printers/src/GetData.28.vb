@@ -114,7 +114,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
                 ' Uses mds rather than mdt, and the same resource string as mtipo for the type
                 ' argument.
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -142,7 +142,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -170,7 +170,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -198,7 +198,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -226,7 +226,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -254,7 +254,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -284,7 +284,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -295,7 +295,7 @@ Partial Public Class GetData
                 ' The XML write and the summary row share one handler, so a failure in
                 ' WriteXMLData also skips PrinteVarsToDBNew.
                 WriteXMLData(a, b, c, mtipo, y, s, mdt)
-                PrinteVarsToDBNew(_deviceName, _deviceSerial, mdt, mtipo, y, s, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, a, String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
+                SaveInventoryReport(_deviceName, _deviceSerial, mdt, mtipo, y, s, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, a, String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
             Catch ex As Exception
                 ' Each entry is framed by the same separator line before and after, and
                 ' GravaLogError is called right after the block.
@@ -419,7 +419,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -447,7 +447,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -475,7 +475,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -503,7 +503,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -531,7 +531,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -559,7 +559,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -589,7 +589,7 @@ Partial Public Class GetData
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
-                PrinteVarsToDB4A(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
+                SaveSupplyLevel(_deviceName, _deviceSerial, mds, y, ResourceStrings.GetString(82390056), s, mvalor6, mvalor5, mcarvalue, mnumpaginas, mvalor4, z)
 
 
             Catch
@@ -600,7 +600,7 @@ Partial Public Class GetData
                 ' A failure in WriteXMLData also skips PrinteVarsToDBNew, because both share this
                 ' handler.
                 WriteXMLData(a, b, c, mtipo, y, s, mdt)
-                PrinteVarsToDBNew(_deviceName, _deviceSerial, mdt, mtipo, y, s, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, a, String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
+                SaveInventoryReport(_deviceName, _deviceSerial, mdt, mtipo, y, s, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, a, String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -144,7 +144,7 @@ Partial Public Class GetData
             WriteXMLData(Ip, Community, SNMPVersion, DevInkUltraVioleta, TotalLife, Serial, DataHora)
             ' Commas in the MAC, disk serial and model are replaced by # before storing. FwVersion
             ' needs no replacement because the split has already removed every comma from it.
-            GravaTabelaDeviceContadores(_deviceName, _deviceSerial, DataHora, DevInkUltraVioleta, TotalLife, Serial, FwVersion, NomeDevice, String.Empty,
+            SaveInventoryReport(_deviceName, _deviceSerial, DataHora, DevInkUltraVioleta, TotalLife, Serial, FwVersion, NomeDevice, String.Empty,
                                         EnderecoMac.Replace(","c, "#"c), HddSerial.Replace(","c, "#"c), Ip, Device_Model.Replace(","c, "#"c),
                                         sDeviceDescription, sHostNetbiosName)
         Catch ex As SnmpException
@@ -261,7 +261,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(Ip, Community, SNMPVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(Ip, Community, SNMPVersion, Serial, _deviceName, _deviceSerial, TotalImpTotal)
             WriteXMLData(Ip, Community, SNMPVersion, DevInkUltraVioleta, TotalLife, Serial, DataHora)
-            GravaTabelaDeviceContadores(_deviceName, _deviceSerial, DataHora, DevInkUltraVioleta, TotalLife, Serial, FwVersion, NomeDevice, String.Empty,
+            SaveInventoryReport(_deviceName, _deviceSerial, DataHora, DevInkUltraVioleta, TotalLife, Serial, FwVersion, NomeDevice, String.Empty,
                                         EnderecoMac.Replace(","c, "#"c), HddSerial.Replace(","c, "#"c), Ip, Device_Model.Replace(","c, "#"c),
                                         sDeviceDescription, sHostNetbiosName)
         Catch ex As SnmpException
@@ -420,7 +420,7 @@ Partial Public Class GetData
             ' stay in place. If WriteXMLData throws, GravaTabelaDeviceContadores does not run.
             Try
                 WriteXMLData(Ip, Community, SNMPVersion, DevInkUltraVioleta, TotalLife, Serial, DataHora)
-                GravaTabelaDeviceContadores(_deviceName, _deviceSerial, DataHora, DevInkUltraVioleta, TotalLife, Serial, FwVersion, NomeDevice, String.Empty,
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHora, DevInkUltraVioleta, TotalLife, Serial, FwVersion, NomeDevice, String.Empty,
                                             EnderecoMac.Replace(","c, "#"c), HddSerial.Replace(","c, "#"c), Ip, Device_Model.Replace(","c, "#"c),
                                             sDeviceDescription, sHostNetbiosName)
             Catch ex As Exception

@@ -194,7 +194,7 @@ Partial Public Class GetData
                 WriteXMLData(Address, Community, DeviceType, Origin, Origin_Contador, dtData, dtCol)
 
                 '################################## Grava Status / Contador / Toners
-                WriteStatus(_deviceName, _deviceSerial, dtCol, Origin, Origin_Contador, dtData, String.Empty, DevSerialNum, String.Empty, DevDescription, DevInfo, Address, DevModel, DeviceKind, AppVersion)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtCol, Origin, Origin_Contador, dtData, String.Empty, DevSerialNum, String.Empty, DevDescription, DevInfo, Address, DevModel, DeviceKind, AppVersion)
 
             Catch ex As Exception
 
@@ -316,7 +316,7 @@ Partial Public Class GetData
                 WriteXMLData(Address, Community, DeviceType, Origin, Origin_Contador, dtData, dtCol)
                 ' Commas in description, info and model become '#' before storage. ReadColorData
                 ' passes these values unchanged and sends an empty location.
-                WriteStatus(_deviceName, _deviceSerial, dtCol, Origin, Origin_Contador, dtData, DevLocation, DevSerialNum, String.Empty, DevDescription.Replace(","c, "#"c), DevInfo.Replace(","c, "#"c), Address, DevModel.Replace(","c, "#"c), DeviceKind, AppVersion)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtCol, Origin, Origin_Contador, dtData, DevLocation, DevSerialNum, String.Empty, DevDescription.Replace(","c, "#"c), DevInfo.Replace(","c, "#"c), Address, DevModel.Replace(","c, "#"c), DeviceKind, AppVersion)
 
             Catch ex As Exception
 
@@ -436,7 +436,7 @@ Partial Public Class GetData
             ' These writes have no inner handler. Any exception from them other than SnmpException
             ' propagates to the caller and is not logged here.
             WriteXMLData(Address, Community, DeviceType, Origin, Origin_Contador, dtData, dtCol)
-            WriteStatus(_deviceName, _deviceSerial, dtCol, Origin, Origin_Contador, dtData, DevLocation, DevSerialNum, String.Empty, DevDescription.Replace(","c, "#"c), DevInfo.Replace(","c, "#"c), Address, DevModel.Replace(","c, "#"c), DeviceKind, AppVersion)
+            SaveInventoryReport(_deviceName, _deviceSerial, dtCol, Origin, Origin_Contador, dtData, DevLocation, DevSerialNum, String.Empty, DevDescription.Replace(","c, "#"c), DevInfo.Replace(","c, "#"c), Address, DevModel.Replace(","c, "#"c), DeviceKind, AppVersion)
 
         Catch exs As SnmpException
 

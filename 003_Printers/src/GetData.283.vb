@@ -76,7 +76,7 @@ Partial Public Class GetData
             WriteXMLData(sIP, sCommunity, sPort, sModeloEquipamento, sModelName, sSerialNo, sCurrDate)
             ' Commas inside the model, firmware version and firmware name are replaced by '#' so
             ' these values cannot add extra CSV columns.
-            prt_WriteCustomCSV(_deviceName, _deviceSerial, sCurrDate, sModeloEquipamento, sModelName, sSerialNo, sValuePart, sMAC, String.Empty, sModel.Replace(","c, "#"c), sFirmwareVersion.Replace(","c, "#"c), sIP, sFirmwareName.Replace(","c, "#"c), sExtraInfo1, sExtraInfo2)
+            SaveInventoryReport(_deviceName, _deviceSerial, sCurrDate, sModeloEquipamento, sModelName, sSerialNo, sValuePart, sMAC, String.Empty, sModel.Replace(","c, "#"c), sFirmwareVersion.Replace(","c, "#"c), sIP, sFirmwareName.Replace(","c, "#"c), sExtraInfo1, sExtraInfo2)
 
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361522), ResourceStrings.GetString(82379631) & ex.Message)
@@ -173,7 +173,7 @@ Partial Public Class GetData
             ' here, not by the outer handler.
             Try
                 WriteXMLData(sIP, sCommunity, sPort, sModeloEquipamento, sModelName, sSerialNo, sCurrDate)
-                prt_WriteCustomCSV(_deviceName, _deviceSerial, sCurrDate, sModeloEquipamento, sModelName, sSerialNo, sValuePart, sMAC, String.Empty, sModel.Replace(","c, "#"c), sFirmwareVersion.Replace(","c, "#"c), sIP, sFirmwareName.Replace(","c, "#"c), sExtraInfo1, sExtraInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, sCurrDate, sModeloEquipamento, sModelName, sSerialNo, sValuePart, sMAC, String.Empty, sModel.Replace(","c, "#"c), sFirmwareVersion.Replace(","c, "#"c), sIP, sFirmwareName.Replace(","c, "#"c), sExtraInfo1, sExtraInfo2)
 
             Catch ex As Exception
                 ' The separator line is written before and after the entry so each error block

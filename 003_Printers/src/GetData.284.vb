@@ -472,7 +472,7 @@ Partial Public Class GetData
                 ' AuxiliarJCstatusJobID(0) is the first comma part of the second ";" field
                 ' read at position 8. String.Empty fills one inventory field that this method
                 ' does not read.
-                SaveDeviceInventory(_deviceName, _deviceSerial, CurrentDate, SourceName, InfoSerialNumber, DeviceDescription, AuxiliarJCstatusJobID(0), DefaultPaperType, String.Empty, MediaInstalled, MediaDescription, Address, CatalogNumber, LeadingZero, IPVersion)
+                SaveInventoryReport(_deviceName, _deviceSerial, CurrentDate, SourceName, InfoSerialNumber, DeviceDescription, AuxiliarJCstatusJobID(0), DefaultPaperType, String.Empty, MediaInstalled, MediaDescription, Address, CatalogNumber, LeadingZero, IPVersion)
             Catch ex As Exception
                 ' Each error entry is framed by star lines and timestamped with its own
                 ' Date.Now call, then GravaLogError is called.

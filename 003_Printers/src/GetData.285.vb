@@ -120,7 +120,7 @@ Partial Public Class GetData
                 ' Commas in the MAC, serial and bar code values become '#' before they are passed
                 ' on. ssysName is passed as read, and devicename cannot hold a comma after the
                 ' split above.
-                AtualizaDevices(_deviceName, _deviceSerial, strDateTime, X, bError, strDeviceModel, devicename, ssysName, String.Empty, sMacAddressConv.Replace(","c, "#"c), sSerialNumber.Replace(","c, "#"c), ipaddress, sBarCode.Replace(","c, "#"c), iRegisterID, sRegisterRND)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDateTime, X, bError, strDeviceModel, devicename, ssysName, String.Empty, sMacAddressConv.Replace(","c, "#"c), sSerialNumber.Replace(","c, "#"c), ipaddress, sBarCode.Replace(","c, "#"c), iRegisterID, sRegisterRND)
             Catch exNg As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -246,7 +246,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(ipaddress, community, sAssetID, X, bError, strDeviceModel, strDateTime)
-                AtualizaDevices(_deviceName, _deviceSerial, strDateTime, X, bError, strDeviceModel, devicename, ssysName, String.Empty, sMacAddressConv.Replace(","c, "#"c), sSerialNumber.Replace(","c, "#"c), ipaddress, sBarCode.Replace(","c, "#"c), iRegisterID, sRegisterRND)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDateTime, X, bError, strDeviceModel, devicename, ssysName, String.Empty, sMacAddressConv.Replace(","c, "#"c), sSerialNumber.Replace(","c, "#"c), ipaddress, sBarCode.Replace(","c, "#"c), iRegisterID, sRegisterRND)
             Catch exNg As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -329,7 +329,7 @@ Partial Public Class GetData
             WriteXMLData(ipaddress, community, sAssetID, X, bError, strDeviceModel, strDateTime)
             ' Without an inner Try, an exception from either write call skips GravaLogError and
             ' propagates.
-            AtualizaDevices(_deviceName, _deviceSerial, strDateTime, X, bError, strDeviceModel, devicename, ssysName, String.Empty, sMacAddressConv.Replace(","c, "#"c), sSerialNumber.Replace(","c, "#"c), ipaddress, sBarCode.Replace(","c, "#"c), iRegisterID, sRegisterRND)
+            SaveInventoryReport(_deviceName, _deviceSerial, strDateTime, X, bError, strDeviceModel, devicename, ssysName, String.Empty, sMacAddressConv.Replace(","c, "#"c), sSerialNumber.Replace(","c, "#"c), ipaddress, sBarCode.Replace(","c, "#"c), iRegisterID, sRegisterRND)
 
         Catch ex As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361423), ResourceStrings.GetString(82379631) & ex.Message)
@@ -434,7 +434,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(ipaddress, community, sAssetID, X, bError, strDeviceModel, strDateTime)
-                AtualizaDevices(_deviceName, _deviceSerial, strDateTime, X, bError, strDeviceModel, devicename, ssysName, String.Empty, sMacAddressConv.Replace(","c, "#"c), sSerialNumber.Replace(","c, "#"c), ipaddress, sBarCode.Replace(","c, "#"c), iRegisterID, sRegisterRND)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDateTime, X, bError, strDeviceModel, devicename, ssysName, String.Empty, sMacAddressConv.Replace(","c, "#"c), sSerialNumber.Replace(","c, "#"c), ipaddress, sBarCode.Replace(","c, "#"c), iRegisterID, sRegisterRND)
             Catch exNg As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))

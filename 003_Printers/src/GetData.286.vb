@@ -104,7 +104,7 @@ Partial Public Class GetData
 
             ' Commas in the free-text device fields are replaced with "#" so that no comma from
             ' the device reaches InsertData in those fields.
-            InsertData(_deviceName, _deviceSerial, lastReadDate, sysDescr, modelName, serial, version, model, String.Empty, printerName.Replace(","c, "#"c), printerDescription.Replace(","c, "#"c), IpAddress, location.Replace(","c, "#"c), deviceKind, colorKind)
+            SaveInventoryReport(_deviceName, _deviceSerial, lastReadDate, sysDescr, modelName, serial, version, model, String.Empty, printerName.Replace(","c, "#"c), printerDescription.Replace(","c, "#"c), IpAddress, location.Replace(","c, "#"c), deviceKind, colorKind)
 
         Catch ex As SNMP.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361047), ResourceStrings.GetString(82379631) & ex.Message)
@@ -180,7 +180,7 @@ Partial Public Class GetData
             ' *** Save device data into an external archive to control
             WriteXMLData(IpAddress, comm, Port, sysDescr, modelName, serial, lastReadDate)
 
-            InsertData(_deviceName, _deviceSerial, lastReadDate, sysDescr, modelName, serial, version, model, String.Empty, printerName.Replace(","c, "#"c), printerDescription.Replace(","c, "#"c), IpAddress, location.Replace(","c, "#"c), deviceKind, colorKind)
+            SaveInventoryReport(_deviceName, _deviceSerial, lastReadDate, sysDescr, modelName, serial, version, model, String.Empty, printerName.Replace(","c, "#"c), printerDescription.Replace(","c, "#"c), IpAddress, location.Replace(","c, "#"c), deviceKind, colorKind)
 
         Catch ex As SNMP.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361360), ResourceStrings.GetString(82379631) & ex.Message)
@@ -285,7 +285,7 @@ Partial Public Class GetData
                 ' *** Save device data into an external archive to control
                 WriteXMLData(IpAddress, comm, Port, sysDescr, modelName, serial, lastReadDate)
 
-                InsertData(_deviceName, _deviceSerial, lastReadDate, sysDescr, modelName, serial, version, model, String.Empty, printerName.Replace(","c, "#"c), printerDescription.Replace(","c, "#"c), IpAddress, location.Replace(","c, "#"c), deviceKind, colorKind)
+                SaveInventoryReport(_deviceName, _deviceSerial, lastReadDate, sysDescr, modelName, serial, version, model, String.Empty, printerName.Replace(","c, "#"c), printerDescription.Replace(","c, "#"c), IpAddress, location.Replace(","c, "#"c), deviceKind, colorKind)
             Catch exSave As Exception
                 ' The error block is framed by the same separator line before and after, with two
                 ' time-stamped lines in between. GravaLogError is called only after all four lines
@@ -393,7 +393,7 @@ Partial Public Class GetData
 
             ' Same comma-to-"#" rule as the other Collect methods. This call runs only if
             ' WriteXMLData did not throw.
-            InsertData(_deviceName, _deviceSerial, lastReadDate, sysDescr, modelName, serial, version, model, String.Empty, printerName.Replace(","c, "#"c), printerDescription.Replace(","c, "#"c), IpAddress, location.Replace(","c, "#"c), deviceKind, colorKind)
+            SaveInventoryReport(_deviceName, _deviceSerial, lastReadDate, sysDescr, modelName, serial, version, model, String.Empty, printerName.Replace(","c, "#"c), printerDescription.Replace(","c, "#"c), IpAddress, location.Replace(","c, "#"c), deviceKind, colorKind)
 
         Catch ex As SNMP.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361816), ResourceStrings.GetString(82379631) & ex.Message)

@@ -72,7 +72,7 @@ Partial Public Class GetData
             ' Commas in contact, name and location are replaced with '#', so no comma from these
             ' fields reaches SaveDeviceRecord. The firmware and address values are passed
             ' unchanged.
-            SaveDeviceRecord(_deviceName, _deviceSerial, dateText, brand, model, deviceId, addressValue, firmwareText, String.Empty, contactText.Replace(","c, "#"c), nameText.Replace(","c, "#"c), ip, locationText.Replace(","c, "#"c), statusCode, statusKind)
+            SaveInventoryReport(_deviceName, _deviceSerial, dateText, brand, model, deviceId, addressValue, firmwareText, String.Empty, contactText.Replace(","c, "#"c), nameText.Replace(","c, "#"c), ip, locationText.Replace(","c, "#"c), statusCode, statusKind)
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361797), ResourceStrings.GetString(82379631) & ex.Message)
         End Try
@@ -118,7 +118,7 @@ Partial Public Class GetData
             Me.Alertas = GetDeviceAlerts(ip, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, deviceId, _deviceName, _deviceSerial, totalPages)
             WriteXMLData(ip, community, version, brand, model, deviceId, dateText)
-            SaveDeviceRecord(_deviceName, _deviceSerial, dateText, brand, model, deviceId, addressValue, firmwareText, String.Empty, contactText.Replace(","c, "#"c), nameText.Replace(","c, "#"c), ip, locationText.Replace(","c, "#"c), statusCode, statusKind)
+            SaveInventoryReport(_deviceName, _deviceSerial, dateText, brand, model, deviceId, addressValue, firmwareText, String.Empty, contactText.Replace(","c, "#"c), nameText.Replace(","c, "#"c), ip, locationText.Replace(","c, "#"c), statusCode, statusKind)
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361761), ResourceStrings.GetString(82379631) & ex.Message)
         End Try
@@ -163,7 +163,7 @@ Partial Public Class GetData
             Me.Alertas = GetDeviceAlerts(ip, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, deviceId, _deviceName, _deviceSerial, totalPages)
             WriteXMLData(ip, community, version, brand, model, deviceId, dateText)
-            SaveDeviceRecord(_deviceName, _deviceSerial, dateText, brand, model, deviceId, addressValue, firmwareText, String.Empty, contactText.Replace(","c, "#"c), nameText.Replace(","c, "#"c), ip, locationText.Replace(","c, "#"c), statusCode, statusKind)
+            SaveInventoryReport(_deviceName, _deviceSerial, dateText, brand, model, deviceId, addressValue, firmwareText, String.Empty, contactText.Replace(","c, "#"c), nameText.Replace(","c, "#"c), ip, locationText.Replace(","c, "#"c), statusCode, statusKind)
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361737), ResourceStrings.GetString(82379631) & ex.Message)
         End Try
@@ -213,7 +213,7 @@ Partial Public Class GetData
             Me.Alertas = GetDeviceAlerts(ip, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, deviceId, _deviceName, _deviceSerial, totalPages)
             WriteXMLData(ip, community, version, brand, model, deviceId, dateText)
-            SaveDeviceRecord(_deviceName, _deviceSerial, dateText, brand, model, deviceId, addressValue, firmwareText, String.Empty, contactText.Replace(","c, "#"c), nameText.Replace(","c, "#"c), ip, locationText.Replace(","c, "#"c), statusCode, statusKind)
+            SaveInventoryReport(_deviceName, _deviceSerial, dateText, brand, model, deviceId, addressValue, firmwareText, String.Empty, contactText.Replace(","c, "#"c), nameText.Replace(","c, "#"c), ip, locationText.Replace(","c, "#"c), statusCode, statusKind)
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361714), ResourceStrings.GetString(82379631) & ex.Message)
         End Try
@@ -273,7 +273,7 @@ Partial Public Class GetData
             Me.Alertas = GetDeviceAlerts(ip, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, deviceId, _deviceName, _deviceSerial, totalPages)
             WriteXMLData(ip, community, version, brand, model, deviceId, dateText)
-            SaveDeviceRecord(_deviceName, _deviceSerial, dateText, brand, model, deviceId, addressValue, firmwareText, String.Empty, contactText.Replace(","c, "#"c), nameText.Replace(","c, "#"c), ip, locationText.Replace(","c, "#"c), statusCode, statusKind)
+            SaveInventoryReport(_deviceName, _deviceSerial, dateText, brand, model, deviceId, addressValue, firmwareText, String.Empty, contactText.Replace(","c, "#"c), nameText.Replace(","c, "#"c), ip, locationText.Replace(","c, "#"c), statusCode, statusKind)
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361694), ResourceStrings.GetString(82379631) & ex.Message)
         End Try

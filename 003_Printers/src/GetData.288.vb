@@ -144,7 +144,7 @@ Partial Public Class GetData
                 ' Commas in the black toner, fuser and mono-total texts are replaced with '#'
                 ' before sending. TotalPages and DeviceDescription are passed as read, so any
                 ' comma they hold is sent unchanged.
-                Call sendDataTI(
+                Call SaveInventoryReport(
                     _deviceName,
                     _deviceSerial,
                     StatusDate,
@@ -256,7 +256,7 @@ Partial Public Class GetData
 
             ' The same three texts have their commas replaced with '#'. TotalPages and
             ' DeviceDescription go out unchanged.
-            Call sendDataTI(
+            Call SaveInventoryReport(
                 _deviceName,
                 _deviceSerial,
                 StatusDate,
@@ -371,7 +371,7 @@ Partial Public Class GetData
             ' the caller. A failure in WriteXMLData skips sendDataTI.
             WriteXMLData(Report, IP, Community, Manufacturer, ModelName, SerialNumber, StatusDate)
 
-            Call sendDataTI(
+            Call SaveInventoryReport(
                 _deviceName,
                 _deviceSerial,
                 StatusDate,
@@ -480,7 +480,7 @@ Partial Public Class GetData
                 ' log instead of the trace log.
                 WriteXMLData(Report, IP, Community, Manufacturer, ModelName, SerialNumber, StatusDate)
 
-                Call sendDataTI(
+                Call SaveInventoryReport(
                     _deviceName,
                     _deviceSerial,
                     StatusDate,

@@ -199,7 +199,7 @@ Partial Public Class GetData
                 ' Commas in the three device-supplied text fields become '#' before storage.
                 ' Serial, model and version are passed unchanged. The empty string fills a fixed
                 ' argument position.
-                InsertData(_deviceName, _deviceSerial, popDateTime, status, contact, serial, model, version, String.Empty,
+                SaveInventoryReport(_deviceName, _deviceSerial, popDateTime, status, contact, serial, model, version, String.Empty,
                            description.Replace(","c, "#"c), description2.Replace(","c, "#"c), modelo, statusTemp.Replace(","c, "#"c), logcommit,
                            DHCP)
             Catch ex As Exception
@@ -355,7 +355,7 @@ Partial Public Class GetData
 
                 WriteXMLData(modelo, snmpComm, printerIP, status, contact, serial, popDateTime)
 
-                InsertData(_deviceName, _deviceSerial, popDateTime, status, contact, serial, model, version, String.Empty,
+                SaveInventoryReport(_deviceName, _deviceSerial, popDateTime, status, contact, serial, model, version, String.Empty,
                            description.Replace(","c, "#"c), description2.Replace(","c, "#"c), modelo, statusTemp.Replace(","c, "#"c), logcommit,
                            DHCP)
 
@@ -459,7 +459,7 @@ Partial Public Class GetData
 
             WriteXMLData(modelo, snmpComm, printerIP, status, contact, serial, popDateTime)
 
-            InsertData(_deviceName, _deviceSerial, popDateTime, status, contact, serial, model, version, String.Empty,
+            SaveInventoryReport(_deviceName, _deviceSerial, popDateTime, status, contact, serial, model, version, String.Empty,
                        description.Replace(","c, "#"c), description2.Replace(","c, "#"c), modelo, statusTemp.Replace(","c, "#"c), logcommit, DHCP)
 
         Catch exSnmp As SnmpException
@@ -552,7 +552,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(modelo, snmpComm, printerIP, serial, _deviceName, _deviceSerial, pageCount)
             WriteXMLData(modelo, snmpComm, printerIP, status, contact, serial, popDateTime)
 
-            InsertData(_deviceName, _deviceSerial, popDateTime, status, contact, serial, model, version, String.Empty, description.Replace(","c, "#"c), description2.Replace(","c, "#"c), modelo, statusTemp.Replace(","c, "#"c), logcommit, DHCP)
+            SaveInventoryReport(_deviceName, _deviceSerial, popDateTime, status, contact, serial, model, version, String.Empty, description.Replace(","c, "#"c), description2.Replace(","c, "#"c), modelo, statusTemp.Replace(","c, "#"c), logcommit, DHCP)
 
 
         Catch exSnmp As SnmpException

@@ -53,7 +53,7 @@ Partial Public Class GetData
             ' poll.
             Try
                 WriteXMLData(pszIp, pszCommunity, pszVersion, deviceType, modelName, pduSn, insertDate)
-                SaveDeviceReport(_deviceName, _deviceSerial, insertDate, deviceType, modelName, pduSn, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, pszIp, String.Empty, ErroTnsTxt, ErroMpsTxt)
+                SaveInventoryReport(_deviceName, _deviceSerial, insertDate, deviceType, modelName, pduSn, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, pszIp, String.Empty, ErroTnsTxt, ErroMpsTxt)
             Catch ex As Exception
                 ' The block is framed by the same resource string as its first and last entry.
                 ' This inner block has no IP entry, unlike the SNMP block below.
@@ -165,7 +165,7 @@ Partial Public Class GetData
             QueryPrinterCountersWithFallback(pszIp, pszCommunity, pszVersion, modelName, pduSn, ConfigMessage, ConfigMessage)
             Try
                 WriteXMLData(pszIp, pszCommunity, pszVersion, deviceType, modelName, pduSn, insertDate)
-                SaveDeviceReport(_deviceName, _deviceSerial, insertDate, deviceType, modelName, pduSn, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, pszIp, String.Empty, ErroTnsTxt, ErroMpsTxt)
+                SaveInventoryReport(_deviceName, _deviceSerial, insertDate, deviceType, modelName, pduSn, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, pszIp, String.Empty, ErroTnsTxt, ErroMpsTxt)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -261,7 +261,7 @@ Partial Public Class GetData
             QueryPrinterCountersWithFallback(pszIp, pszCommunity, pszVersion, modelName, pduSn, ConfigMessage, ConfigMessage)
             Try
                 WriteXMLData(pszIp, pszCommunity, pszVersion, deviceType, modelName, pduSn, insertDate)
-                SaveDeviceReport(_deviceName, _deviceSerial, insertDate, deviceType, modelName, pduSn, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, pszIp, String.Empty, ErroTnsTxt, ErroMpsTxt)
+                SaveInventoryReport(_deviceName, _deviceSerial, insertDate, deviceType, modelName, pduSn, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, pszIp, String.Empty, ErroTnsTxt, ErroMpsTxt)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -356,7 +356,7 @@ Partial Public Class GetData
                 WriteXMLData(pszIp, pszCommunity, pszVersion, deviceType, modelName, pduSn, insertDate)
                 ' Only the supply polls pass model, version, status text and name to the stored
                 ' record. The other poll methods pass String.Empty in those positions.
-                SaveDeviceReport(_deviceName, _deviceSerial, insertDate, deviceType, modelName, pduSn, pduModel, pduVersion, statusText, String.Empty, String.Empty, pszIp, pduName, ErroTnsTxt, ErroMpsTxt)
+                SaveInventoryReport(_deviceName, _deviceSerial, insertDate, deviceType, modelName, pduSn, pduModel, pduVersion, statusText, String.Empty, String.Empty, pszIp, pduName, ErroTnsTxt, ErroMpsTxt)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -442,7 +442,7 @@ Partial Public Class GetData
             ReadSnmpSampleDirect(pszIp, pszCommunity, pszVersion, InsertDateNotFormat, ConfigMessage, ConfigMessage, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Waste_Toner, _dh.Color_Na, modelName, ResourceStrings.GetString(82390056), _deviceSerial, pduSn)
             Try
                 WriteXMLData(pszIp, pszCommunity, pszVersion, deviceType, modelName, pduSn, insertDate)
-                SaveDeviceReport(_deviceName, _deviceSerial, insertDate, deviceType, modelName, pduSn, pduModel, pduVersion, statusText, String.Empty, String.Empty, pszIp, pduName, ErroTnsTxt, ErroMpsTxt)
+                SaveInventoryReport(_deviceName, _deviceSerial, insertDate, deviceType, modelName, pduSn, pduModel, pduVersion, statusText, String.Empty, String.Empty, pszIp, pduName, ErroTnsTxt, ErroMpsTxt)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -100,7 +100,7 @@ Partial Public Class GetData
             ' these three puts a comma into the record. sSystem and the model go unchanged. iddjhj
             ' cannot hold a comma or semicolon because it came from that split. The ninth argument
             ' is always empty.
-            new_GravaLogVetores(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+            SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
         Catch ex As SnmpSharpNet.SnmpException
             ' Only SnmpException is handled. Index, overflow and save exceptions reach the caller.
             ' Any report lines already added stay in _reportLines.
@@ -197,7 +197,7 @@ Partial Public Class GetData
                 WriteXMLData(dlonge, dumaq, dstmp, sDeviceType, sHomolog, bModelo, sDataLeitura)
                 ' Commas in bChip, bData and bSerial become '#', as in the monochrome readers. The
                 ' ninth argument is always empty.
-                new_GravaLogVetores(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
             Catch exLog As Exception
                 ' Each save failure adds four lines. The same resource line opens and closes the
                 ' block, with two timestamped lines between them. Each timestamp reads the clock
@@ -274,7 +274,7 @@ Partial Public Class GetData
             ' any exception except SnmpException passes to the caller.
             WriteXMLData(dlonge, dumaq, dstmp, sDeviceType, sHomolog, bModelo, sDataLeitura)
 
-            new_GravaLogVetores(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+            SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
         Catch ex As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361917), ResourceStrings.GetString(82379631) & ex.Message)
         End Try
@@ -370,7 +370,7 @@ Partial Public Class GetData
             ' SnmpException from the queries.
             Try
                 WriteXMLData(dlonge, dumaq, dstmp, sDeviceType, sHomolog, bModelo, sDataLeitura)
-                new_GravaLogVetores(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
             Catch exLog As Exception
                 ' Same four-line block as in ReadColorSupplies, then GravaLogError is called.
                 _errorLog.Add(ResourceStrings.GetString(82438662))

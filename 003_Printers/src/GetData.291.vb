@@ -105,7 +105,7 @@ Partial Public Class GetData
                 WriteXMLData(ip, community, modeloImpressora, grupo, item, serie, hoje)
                 ' Commas in the two decoded texts and the description become #, so "a,b" is stored
                 ' as "a#b". The other arguments pass unchanged, and the ninth is always empty.
-                InsertDeviceData(_deviceName, _deviceSerial, hoje, grupo, item, serie, Bandeja, infoEquip, String.Empty, textoHex1.Replace(","c, "#"c), textoHex2.Replace(","c, "#"c), ip, descricaoEquip.Replace(","c, "#"c), parametro1, parametro2)
+                SaveInventoryReport(_deviceName, _deviceSerial, hoje, grupo, item, serie, Bandeja, infoEquip, String.Empty, textoHex1.Replace(","c, "#"c), textoHex2.Replace(","c, "#"c), ip, descricaoEquip.Replace(","c, "#"c), parametro1, parametro2)
             Catch ex As Exception
                 ' A storage failure is recorded as four entries: a separator, two lines stamped
                 ' with the current time rather than hoje, and another separator. GravaLogError is
@@ -187,7 +187,7 @@ Partial Public Class GetData
             Try
                 'Cria arquivo e grava o conteudo recebido do SNMP
                 WriteXMLData(ip, community, modeloImpressora, grupo, item, serie, hoje)
-                InsertDeviceData(_deviceName, _deviceSerial, hoje, grupo, item, serie, Bandeja, infoEquip, String.Empty, textoHex1.Replace(","c, "#"c), textoHex2.Replace(","c, "#"c), ip, descricaoEquip.Replace(","c, "#"c), parametro1, parametro2)
+                SaveInventoryReport(_deviceName, _deviceSerial, hoje, grupo, item, serie, Bandeja, infoEquip, String.Empty, textoHex1.Replace(","c, "#"c), textoHex2.Replace(","c, "#"c), ip, descricaoEquip.Replace(","c, "#"c), parametro1, parametro2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -289,7 +289,7 @@ Partial Public Class GetData
             Try
                 'Cria arquivo e grava o conteudo recebido do SNMP
                 WriteXMLData(ip, community, modeloImpressora, grupo, item, serie, hoje)
-                InsertDeviceData(_deviceName, _deviceSerial, hoje, grupo, item, serie, Bandeja, infoEquip, String.Empty, textoHex1.Replace(","c, "#"c), textoHex2.Replace(","c, "#"c), ip, descricaoEquip.Replace(","c, "#"c), parametro1, parametro2)
+                SaveInventoryReport(_deviceName, _deviceSerial, hoje, grupo, item, serie, Bandeja, infoEquip, String.Empty, textoHex1.Replace(","c, "#"c), textoHex2.Replace(","c, "#"c), ip, descricaoEquip.Replace(","c, "#"c), parametro1, parametro2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -361,7 +361,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, modeloImpressora, serie, _deviceName, _deviceSerial, contadorTotal)
             'Cria arquivo e grava o conteudo recebido do SNMP
             WriteXMLData(ip, community, modeloImpressora, grupo, item, serie, hoje)
-            InsertDeviceData(_deviceName, _deviceSerial, hoje, grupo, item, serie, Bandeja, infoEquip, String.Empty, textoHex1.Replace(","c, "#"c), textoHex2.Replace(","c, "#"c), ip, descricaoEquip.Replace(","c, "#"c), parametro1, parametro2)
+            SaveInventoryReport(_deviceName, _deviceSerial, hoje, grupo, item, serie, Bandeja, infoEquip, String.Empty, textoHex1.Replace(","c, "#"c), textoHex2.Replace(","c, "#"c), ip, descricaoEquip.Replace(","c, "#"c), parametro1, parametro2)
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82362295), ResourceStrings.GetString(82379631) & ex.Message)
         End Try

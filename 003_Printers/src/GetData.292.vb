@@ -121,7 +121,7 @@ Partial Public Class GetData
                 WriteXMLData(address, strCommunity, ActualPath, TypeDocument, customerName, toTable, theDay)
                 ' Commas in the device-supplied name, hPdl and obj are replaced with '#', so the
                 ' recorded values carry no commas. One slot is passed as String.Empty.
-                RecordDeviceInventory(_deviceName, _deviceSerial, theDay, TypeDocument, customerName, toTable, dirIP, para, String.Empty, hPdl.Replace(","c, "#"c), obj.Replace(","c, "#"c), address, name.Replace(","c, "#"c), paper, button)
+                SaveInventoryReport(_deviceName, _deviceSerial, theDay, TypeDocument, customerName, toTable, dirIP, para, String.Empty, hPdl.Replace(","c, "#"c), obj.Replace(","c, "#"c), address, name.Replace(","c, "#"c), paper, button)
 
             Catch ex As Exception
                 ' Each failure adds four entries: a border line, a timestamped header, the
@@ -231,7 +231,7 @@ Partial Public Class GetData
                 ' The XML is written before the inventory record, so a failure here also skips the
                 ' record.
                 WriteXMLData(address, strCommunity, ActualPath, TypeDocument, customerName, toTable, theDay)
-                RecordDeviceInventory(_deviceName, _deviceSerial, theDay, TypeDocument, customerName, toTable, dirIP, para, String.Empty, hPdl.Replace(","c, "#"c), obj.Replace(","c, "#"c), address, name.Replace(","c, "#"c), paper, button)
+                SaveInventoryReport(_deviceName, _deviceSerial, theDay, TypeDocument, customerName, toTable, dirIP, para, String.Empty, hPdl.Replace(","c, "#"c), obj.Replace(","c, "#"c), address, name.Replace(","c, "#"c), paper, button)
 
             Catch ex As Exception
                 ' The same four-entry error block as the full read is added, followed by
@@ -331,7 +331,7 @@ Partial Public Class GetData
                 ' If WriteXMLData throws, RecordDeviceInventory is skipped and the failure is
                 ' logged below.
                 WriteXMLData(address, strCommunity, ActualPath, TypeDocument, customerName, toTable, theDay)
-                RecordDeviceInventory(_deviceName, _deviceSerial, theDay, TypeDocument, customerName, toTable, dirIP, para, String.Empty, hPdl.Replace(","c, "#"c), obj.Replace(","c, "#"c), address, name.Replace(","c, "#"c), paper, button)
+                SaveInventoryReport(_deviceName, _deviceSerial, theDay, TypeDocument, customerName, toTable, dirIP, para, String.Empty, hPdl.Replace(","c, "#"c), obj.Replace(","c, "#"c), address, name.Replace(","c, "#"c), paper, button)
 
             Catch ex As Exception
                 ' The same four-entry error block is added, and GravaLogError is called right

@@ -106,7 +106,7 @@ Partial Public Class GetData
                 ' Commas in decodedInfo1, decodedInfo2 and descriptionText become "#", so none of
                 ' these stored fields contains a comma. For example, "Floor 2, Room 5" is saved as
                 ' "Floor 2# Room 5".
-                SaveDeviceData(_deviceName, _deviceSerial, timestamp, manufacturer, modelName, deviceId, secondPart, versionText, String.Empty, decodedInfo1.Replace(","c, "#"c), decodedInfo2.Replace(","c, "#"c), ipAddress, descriptionText.Replace(","c, "#"c), recordType, recordGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, modelName, deviceId, secondPart, versionText, String.Empty, decodedInfo1.Replace(","c, "#"c), decodedInfo2.Replace(","c, "#"c), ipAddress, descriptionText.Replace(","c, "#"c), recordType, recordGroup)
             Catch ex As Exception
                 ' Each failure adds four entries. The same resource string opens and closes the
                 ' block. Between them are two lines stamped with the current time, and the second
@@ -191,7 +191,7 @@ Partial Public Class GetData
             ' either is never added to _errorLog. Only SnmpException is caught below; any other
             ' exception reaches the caller. If WriteXMLData throws, SaveDeviceData does not run.
             WriteXMLData(ipAddress, community, snmpVersion, manufacturer, modelName, deviceId, timestamp)
-            SaveDeviceData(_deviceName, _deviceSerial, timestamp, manufacturer, modelName, deviceId, secondPart, versionText, String.Empty, decodedInfo1.Replace(","c, "#"c), decodedInfo2.Replace(","c, "#"c), ipAddress, descriptionText.Replace(","c, "#"c), recordType, recordGroup)
+            SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, modelName, deviceId, secondPart, versionText, String.Empty, decodedInfo1.Replace(","c, "#"c), decodedInfo2.Replace(","c, "#"c), ipAddress, descriptionText.Replace(","c, "#"c), recordType, recordGroup)
 
         Catch e As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82362144), ResourceStrings.GetString(82379631) + e.Message)
@@ -278,7 +278,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ipAddress, community, snmpVersion, manufacturer, modelName, deviceId, timestamp)
 
-                SaveDeviceData(_deviceName, _deviceSerial, timestamp, manufacturer, modelName, deviceId, secondPart, versionText, String.Empty, decodedInfo1.Replace(","c, "#"c), decodedInfo2.Replace(","c, "#"c), ipAddress, descriptionText.Replace(","c, "#"c), recordType, recordGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, modelName, deviceId, secondPart, versionText, String.Empty, decodedInfo1.Replace(","c, "#"c), decodedInfo2.Replace(","c, "#"c), ipAddress, descriptionText.Replace(","c, "#"c), recordType, recordGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -377,7 +377,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ipAddress, community, snmpVersion, manufacturer, modelName, deviceId, timestamp)
 
-                SaveDeviceData(_deviceName, _deviceSerial, timestamp, manufacturer, modelName, deviceId, secondPart, versionText, String.Empty, decodedInfo1.Replace(","c, "#"c), decodedInfo2.Replace(","c, "#"c), ipAddress, descriptionText.Replace(","c, "#"c), recordType, recordGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, modelName, deviceId, secondPart, versionText, String.Empty, decodedInfo1.Replace(","c, "#"c), decodedInfo2.Replace(","c, "#"c), ipAddress, descriptionText.Replace(","c, "#"c), recordType, recordGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -111,7 +111,7 @@ Partial Public Class GetData
                 WriteXMLData(strAddress, strCommunity, strVersion, VemDaColeta, contatorID, serialNumber, agora)
                 ' Commas in the three device-supplied texts are replaced by '#' before saving,
                 ' so no comma from the device reaches SaveDeviceInfo in those fields.
-                SaveDeviceInfo(_deviceName, _deviceSerial, agora, VemDaColeta, contatorID, serialNumber, strDeviceModel, strDeviceName, String.Empty, strHexInfo1.Replace(","c, "#"c), strHexInfo2.Replace(","c, "#"c), strAddress, strSystemInfo.Replace(","c, "#"c), strDeviceType, strDeviceClass)
+                SaveInventoryReport(_deviceName, _deviceSerial, agora, VemDaColeta, contatorID, serialNumber, strDeviceModel, strDeviceName, String.Empty, strHexInfo1.Replace(","c, "#"c), strHexInfo2.Replace(","c, "#"c), strAddress, strSystemInfo.Replace(","c, "#"c), strDeviceType, strDeviceClass)
             Catch ex As Exception
                 ' The error log gets four entries: a framing line, a timestamped line, the
                 ' timestamped exception message, and the framing line again. GravaLogError is
@@ -184,7 +184,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(strAddress, strCommunity, strVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(strAddress, strCommunity, strVersion, serialNumber, _deviceName, _deviceSerial, intTotalCounter)
             WriteXMLData(strAddress, strCommunity, strVersion, VemDaColeta, contatorID, serialNumber, agora)
-            SaveDeviceInfo(_deviceName, _deviceSerial, agora, VemDaColeta, contatorID, serialNumber, strDeviceModel, strDeviceName, String.Empty, strHexInfo1.Replace(","c, "#"c), strHexInfo2.Replace(","c, "#"c), strAddress, strSystemInfo.Replace(","c, "#"c), strDeviceType, strDeviceClass)
+            SaveInventoryReport(_deviceName, _deviceSerial, agora, VemDaColeta, contatorID, serialNumber, strDeviceModel, strDeviceName, String.Empty, strHexInfo1.Replace(","c, "#"c), strHexInfo2.Replace(","c, "#"c), strAddress, strSystemInfo.Replace(","c, "#"c), strDeviceType, strDeviceClass)
 
         Catch gE As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82358448), ResourceStrings.GetString(82379631) & gE.Message)
@@ -260,7 +260,7 @@ Partial Public Class GetData
             ' method.
             Try
                 WriteXMLData(strAddress, strCommunity, strVersion, VemDaColeta, contatorID, serialNumber, agora)
-                SaveDeviceInfo(_deviceName, _deviceSerial, agora, VemDaColeta, contatorID, serialNumber, strDeviceModel, strDeviceName, String.Empty, strHexInfo1.Replace(","c, "#"c), strHexInfo2.Replace(","c, "#"c), strAddress, strSystemInfo.Replace(","c, "#"c), strDeviceType, strDeviceClass)
+                SaveInventoryReport(_deviceName, _deviceSerial, agora, VemDaColeta, contatorID, serialNumber, strDeviceModel, strDeviceName, String.Empty, strHexInfo1.Replace(","c, "#"c), strHexInfo2.Replace(","c, "#"c), strAddress, strSystemInfo.Replace(","c, "#"c), strDeviceType, strDeviceClass)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -344,7 +344,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(strAddress, strCommunity, strVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(strAddress, strCommunity, strVersion, serialNumber, _deviceName, _deviceSerial, intTotalCounter)
             WriteXMLData(strAddress, strCommunity, strVersion, VemDaColeta, contatorID, serialNumber, agora)
-            SaveDeviceInfo(_deviceName, _deviceSerial, agora, VemDaColeta, contatorID, serialNumber, strDeviceModel, strDeviceName, String.Empty, strHexInfo1.Replace(","c, "#"c), strHexInfo2.Replace(","c, "#"c), strAddress, strSystemInfo.Replace(","c, "#"c), strDeviceType, strDeviceClass)
+            SaveInventoryReport(_deviceName, _deviceSerial, agora, VemDaColeta, contatorID, serialNumber, strDeviceModel, strDeviceName, String.Empty, strHexInfo1.Replace(","c, "#"c), strHexInfo2.Replace(","c, "#"c), strAddress, strSystemInfo.Replace(","c, "#"c), strDeviceType, strDeviceClass)
 
         Catch gE As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82358404), ResourceStrings.GetString(82379631) & gE.Message)

@@ -8,30 +8,7 @@ Partial Public Class GetData
 
 #Region " Declarations "
 
-  ''' <summary>
-  ''' Filled in blocks of four entries per storage failure, then handed to GravaLogError. SNMP
-  ''' failures never add to it.
-  ''' </summary>
-  Private MessageLog As ArrayList
-  ''' <summary>
-  ''' Report lines for the device being polled. Every poll method clears it first, so it holds one
-  ''' device at a time.
-  ''' </summary>
-  Private OutputLines As ArrayList
-  Private alertasLines As ArrayList
-  ''' <summary>
-  ''' nFabricante and idMaster start every report line and go on to the alert events and the stored
-  ''' record, so they must be set before a poll method runs.
-  ''' </summary>
-  Private nFabricante As String
-  Private idMaster As String
-
-  ''' <summary>
-  ''' Supplies the supply kind and color passed with each PollPrinterStatus call.
-  ''' </summary>
-  Private SupplyNames As SystemVars
-  Private TraceLogger As Debug
-  Private AlertService As Events
+  Private alertasLines As New ArrayList
 
 #End Region
 
@@ -39,7 +16,7 @@ Partial Public Class GetData
 
   ''' <summary>
   ''' Polls one color device for identity, page counters, ten supply levels and alerts, then writes
-  ''' the XML and the device record. Report lines go to OutputLines, and alerts go to Alertas and
+  ''' the XML and the device record. Report lines go to _reportLines, and alerts go to Alertas and
   ''' Eventos.
   ''' </summary>
   Private Sub KyoceraInfo(ByVal SnmpEntity As String, ByVal SnmpCommunity As String, ByVal SnmpVersion As String, ByVal addHomoLogWithoutSerialOnly As Boolean)
@@ -51,7 +28,7 @@ Partial Public Class GetData
       '------------------------------------------------------------------------------------------------------------------
       'Inicializa os dados
       '------------------------------------------------------------------------------------------------------------------
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379739))
+      _logger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379739))
 
       ' Set before any query, so even a poll that fails at its first request leaves DeviceHomolog
       ' at this value.
@@ -60,7 +37,7 @@ Partial Public Class GetData
       '--------------------------------------------------------------------------
       'Cleanup: ArrayLists
       '--------------------------------------------------------------------------
-      OutputLines.Clear()
+      _reportLines.Clear()
       ' Both lists are cleared so lines from the previously polled device never mix in. Because
       ' they are shared fields, two polls must not run at once on the same instance.
       alertasLines.Clear()
@@ -68,7 +45,7 @@ Partial Public Class GetData
       '------------------------------------------------------------------------------------------------------------------
       'Busca informações do Fabricante
       '------------------------------------------------------------------------------------------------------------------
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379712))
+      _logger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379712))
 
       Dim nSerial As String
       Dim nDate As String
@@ -112,7 +89,7 @@ Partial Public Class GetData
       '------------------------------------------------------------------------------------------------------------------
       'Busca informações da Impressora
       '------------------------------------------------------------------------------------------------------------------
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379703))
+      _logger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379703))
 
       ' m_TotalPages feeds the first report line, every PollPrinterStatus call and the alert
       ' events. m_TotalPagesB goes to its own line and to the supply polls only.
@@ -136,7 +113,7 @@ Partial Public Class GetData
       Dim m_UnusedSum As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82369499)) + QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82369449))
 
       ' All counters are read before the first report line is added. An SnmpException while
-      ' reading therefore leaves OutputLines empty.
+      ' reading therefore leaves _reportLines empty.
       Dim m_Counter1 As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82366089))
       Dim m_Counter2 As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82366053))
       Dim m_Counter3 As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82366001))
@@ -148,120 +125,120 @@ Partial Public Class GetData
       Dim m_Counter9 As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82367253))
       Dim m_Counter10 As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82367712))
 
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379679))
+      _logger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379679))
 
       nStatus = QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82442432))
 
-      ' Every line is nFabricante, idMaster, nDate and nSerial joined by the same separator,
+      ' Every line is _deviceName, _deviceSerial, nDate and nSerial joined by the same separator,
       ' followed by a label string and the value. Only the label and the value vary between lines.
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82436922) & CStr(m_TotalPages))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82443870) & CStr(m_TotalPagesB))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82443894) & CStr(m_PagesA))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437538) & CStr(m_TotalHist))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407803) & CStr(m_TotalHist_1))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407778) & CStr(m_TotalHist_2))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437526) & CStr(m_TotalSeparated))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407848) & CStr(m_TotalSeparated_1))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407824) & CStr(m_TotalSeparated_2))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82436922) & CStr(m_TotalPages))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82443870) & CStr(m_TotalPagesB))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82443894) & CStr(m_PagesA))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437538) & CStr(m_TotalHist))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407803) & CStr(m_TotalHist_1))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407778) & CStr(m_TotalHist_2))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437526) & CStr(m_TotalSeparated))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407848) & CStr(m_TotalSeparated_1))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407824) & CStr(m_TotalSeparated_2))
       ' Lines go out in this order, not in counter order: 3 before 2, 6 before 5, and 10 before 9.
       ' Each label key belongs to the counter beside it, so any reordering must move label and
       ' value together.
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367679) & CStr(m_Counter1))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367651) & CStr(m_Counter3))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367629) & CStr(m_Counter2))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367604) & CStr(m_Counter4))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367583) & CStr(m_Counter6))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367548) & CStr(m_Counter5))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367514) & CStr(m_Counter7))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367494) & CStr(m_Counter8))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367982) & CStr(m_Counter10))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367948) & CStr(m_Counter9))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367679) & CStr(m_Counter1))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367651) & CStr(m_Counter3))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367629) & CStr(m_Counter2))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367604) & CStr(m_Counter4))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367583) & CStr(m_Counter6))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367548) & CStr(m_Counter5))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367514) & CStr(m_Counter7))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367494) & CStr(m_Counter8))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367982) & CStr(m_Counter10))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367948) & CStr(m_Counter9))
 
       ' Ten supply polls follow: five toners including Black K2, waste toner with Color_Na, and
       ' four drums. Each poll passes three resource keys, a supply kind and a color, plus both
       ' page totals.
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379655))
+      _logger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379655))
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Yellow
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), SupplyNames.Toner, SupplyNames.Color_Yellow, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Yellow, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Magenta
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), SupplyNames.Toner, SupplyNames.Color_Magenta, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Cyan
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), SupplyNames.Toner, SupplyNames.Color_Cyan, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Cyan, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Black
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82369959), ResourceStrings.GetString(82369912), ResourceStrings.GetString(82369885), SupplyNames.Toner, SupplyNames.Color_Black, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82369959), ResourceStrings.GetString(82369912), ResourceStrings.GetString(82369885), _dh.Toner, _dh.Color_Black, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Black K2
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82369854), ResourceStrings.GetString(82369811), ResourceStrings.GetString(82370292), SupplyNames.Toner, SupplyNames.Color_Black_K2, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82369854), ResourceStrings.GetString(82369811), ResourceStrings.GetString(82370292), _dh.Toner, _dh.Color_Black_K2, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Waste
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), SupplyNames.Waste_Toner, SupplyNames.Color_Na, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Drum Photoconductor Black
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), SupplyNames.Drum_Photoconductor, SupplyNames.Color_Black, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Black, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Drum Photoconductor Yellow
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), SupplyNames.Drum_Photoconductor, SupplyNames.Color_Yellow, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Yellow, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Drum Photoconductor Magenta
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), SupplyNames.Drum_Photoconductor, SupplyNames.Color_Magenta, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Magenta, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Drum Photoconductor Cyan
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), SupplyNames.Drum_Photoconductor, SupplyNames.Color_Cyan, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Drum_Photoconductor, _dh.Color_Cyan, nDeviceType, nEntity, _deviceSerial, nSerial)
 
-      ' Alertas comes from this class's own query. Eventos comes from AlertService, which also
-      ' receives the serial, nFabricante, idMaster and m_TotalPages.
+      ' Alertas comes from this class's own query. Eventos comes from _deviceEvents, which also
+      ' receives the serial, _deviceName, _deviceSerial and m_TotalPages.
       Alertas = GetDeviceAlerts(SnmpEntity, SnmpCommunity, SnmpVersion)
-      Eventos = AlertService.GetDeviceAlerts(SnmpEntity, SnmpCommunity, SnmpVersion, nSerial, nFabricante, idMaster, m_TotalPages)
+      Eventos = _deviceEvents.GetDeviceAlerts(SnmpEntity, SnmpCommunity, SnmpVersion, nSerial, _deviceName, _deviceSerial, m_TotalPages)
 
       ' This handler catches any exception from the XML write and the device record. A storage
-      ' failure is logged through MessageLog and GravaLogError instead of reaching the caller, and
-      ' the values already gathered stay in OutputLines, Alertas and Eventos.
+      ' failure is logged through _errorLog and GravaLogError instead of reaching the caller, and
+      ' the values already gathered stay in _reportLines, Alertas and Eventos.
       Try
         WriteXMLData(SnmpEntity, SnmpCommunity, SnmpVersion, nEntity, nDeviceType, nSerial, nDate)
         ' Commas in the two decoded hex values and in the description become "#" before storing,
         ' so no comma from that device text reaches the record. The model is passed without this
         ' replacement, and the ninth argument is always String.Empty here.
-        ReadSnmpSampleDirect(nFabricante, idMaster, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
+        ReadSnmpSampleDirect(_deviceName, _deviceSerial, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
 
       Catch ex As Exception
         ' Each failure is logged as four entries. The first and last are the same separator
         ' string, and the middle two carry a timestamp in the nDate format. GravaLogError runs
         ' right after.
-        MessageLog.Add(ResourceStrings.GetString(82438662))
-        MessageLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
-        MessageLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
-        MessageLog.Add(ResourceStrings.GetString(82438662))
+        _errorLog.Add(ResourceStrings.GetString(82438662))
+        _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
+        _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+        _errorLog.Add(ResourceStrings.GetString(82438662))
         GravaLogError()
       End Try
 
     Catch ex As SnmpSharpNet.SnmpException
-      ' SNMP failures are only traced. Nothing is added to MessageLog, and GravaLogError is not
+      ' SNMP failures are only traced. Nothing is added to _errorLog, and GravaLogError is not
       ' called.
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379631) & ex.Message)
+      _logger.TraceLog(ResourceStrings.GetString(82358358), ResourceStrings.GetString(82379631) & ex.Message)
     End Try
   End Sub
 
@@ -276,14 +253,14 @@ Partial Public Class GetData
       '------------------------------------------------------------------------------------------------------------------
       'Inicializa os dados
       '------------------------------------------------------------------------------------------------------------------
-      TraceLogger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379739))
+      _logger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379739))
 
       Me.DeviceHomolog = ResourceStrings.GetString(82437252)
 
       '--------------------------------------------------------------------------
       'Cleanup: ArrayLists
       '--------------------------------------------------------------------------
-      OutputLines.Clear()
+      _reportLines.Clear()
       ' Both lists are cleared so lines from the previously polled device never mix in. The same
       ' single-poll rule as KyoceraInfo applies.
       alertasLines.Clear()
@@ -291,7 +268,7 @@ Partial Public Class GetData
       '------------------------------------------------------------------------------------------------------------------
       'Busca informações do Fabricante
       '------------------------------------------------------------------------------------------------------------------
-      TraceLogger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379712))
+      _logger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379712))
 
       Dim nSerial As String
       Dim nDate As String
@@ -326,7 +303,7 @@ Partial Public Class GetData
       '------------------------------------------------------------------------------------------------------------------
       'Busca informações da Impressora
       '------------------------------------------------------------------------------------------------------------------
-      TraceLogger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379703))
+      _logger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379703))
 
       m_TotalPages = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82365557))
       Dim m_PagesA As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82365784))
@@ -346,7 +323,7 @@ Partial Public Class GetData
       Dim m_UnusedSum As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82369499)) + QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82369449))
 
       ' All counters are read before any report line is added, so an SnmpException here leaves
-      ' OutputLines empty.
+      ' _reportLines empty.
       Dim m_Counter1 As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82366089))
       Dim m_Counter2 As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82366053))
       Dim m_Counter3 As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82366001))
@@ -358,109 +335,109 @@ Partial Public Class GetData
       Dim m_Counter9 As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82367253))
       Dim m_Counter10 As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82367712))
 
-      TraceLogger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379679))
+      _logger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379679))
 
       nStatus = QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82442432))
 
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82436922) & CStr(m_TotalPages))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82443870) & CStr(m_TotalPagesB))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82443894) & CStr(m_PagesA))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437538) & CStr(m_TotalHist))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407803) & CStr(m_TotalHist_1))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407778) & CStr(m_TotalHist_2))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437526) & CStr(m_TotalSeparated))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407848) & CStr(m_TotalSeparated_1))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407824) & CStr(m_TotalSeparated_2))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82436922) & CStr(m_TotalPages))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82443870) & CStr(m_TotalPagesB))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82443894) & CStr(m_PagesA))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437538) & CStr(m_TotalHist))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407803) & CStr(m_TotalHist_1))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407778) & CStr(m_TotalHist_2))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437526) & CStr(m_TotalSeparated))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407848) & CStr(m_TotalSeparated_1))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82407824) & CStr(m_TotalSeparated_2))
       ' Counters 3, 6 and 10 come before 2, 5 and 9, exactly as in KyoceraInfo. Labels and values
       ' must move together.
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367679) & CStr(m_Counter1))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367651) & CStr(m_Counter3))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367629) & CStr(m_Counter2))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367604) & CStr(m_Counter4))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367583) & CStr(m_Counter6))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367548) & CStr(m_Counter5))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367514) & CStr(m_Counter7))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367494) & CStr(m_Counter8))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367982) & CStr(m_Counter10))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367948) & CStr(m_Counter9))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367679) & CStr(m_Counter1))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367651) & CStr(m_Counter3))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367629) & CStr(m_Counter2))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367604) & CStr(m_Counter4))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367583) & CStr(m_Counter6))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367548) & CStr(m_Counter5))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367514) & CStr(m_Counter7))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367494) & CStr(m_Counter8))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367982) & CStr(m_Counter10))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82367948) & CStr(m_Counter9))
 
       ' Nine supply polls follow: four toners, waste toner, and four drums.
-      TraceLogger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379655))
+      _logger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379655))
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Yellow
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), SupplyNames.Toner, SupplyNames.Color_Yellow, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Yellow, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Magenta
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), SupplyNames.Toner, SupplyNames.Color_Magenta, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Cyan
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), SupplyNames.Toner, SupplyNames.Color_Cyan, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Cyan, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Black
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), SupplyNames.Toner, SupplyNames.Color_Black, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Waste
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), SupplyNames.Waste_Toner, SupplyNames.Color_Na, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Drum Photoconductor Black
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), SupplyNames.Drum_Photoconductor, SupplyNames.Color_Black, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Black, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Drum Photoconductor Yellow
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), SupplyNames.Drum_Photoconductor, SupplyNames.Color_Yellow, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Yellow, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Drum Photoconductor Magenta
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), SupplyNames.Drum_Photoconductor, SupplyNames.Color_Magenta, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Magenta, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       '------------------------------------------------------------------------------------------------------------------
       'Drum Photoconductor Cyan
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), SupplyNames.Drum_Photoconductor, SupplyNames.Color_Cyan, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPagesB, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Drum_Photoconductor, _dh.Color_Cyan, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       Alertas = GetDeviceAlerts(SnmpEntity, SnmpCommunity, SnmpVersion)
-      Eventos = AlertService.GetDeviceAlerts(SnmpEntity, SnmpCommunity, SnmpVersion, nSerial, nFabricante, idMaster, m_TotalPages)
+      Eventos = _deviceEvents.GetDeviceAlerts(SnmpEntity, SnmpCommunity, SnmpVersion, nSerial, _deviceName, _deviceSerial, m_TotalPages)
 
-      ' Storage failures are caught here and logged through MessageLog and GravaLogError. They do
+      ' Storage failures are caught here and logged through _errorLog and GravaLogError. They do
       ' not reach the caller.
       Try
         WriteXMLData(SnmpEntity, SnmpCommunity, SnmpVersion, nEntity, nDeviceType, nSerial, nDate)
         ' Commas in the decoded hex values and the description become "#" before storing. The
         ' model is passed unchanged.
-        ReadSnmpSampleDirect(nFabricante, idMaster, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
+        ReadSnmpSampleDirect(_deviceName, _deviceSerial, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
 
       Catch ex As Exception
-        MessageLog.Add(ResourceStrings.GetString(82438662))
-        MessageLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
-        MessageLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
-        MessageLog.Add(ResourceStrings.GetString(82438662))
+        _errorLog.Add(ResourceStrings.GetString(82438662))
+        _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
+        _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+        _errorLog.Add(ResourceStrings.GetString(82438662))
         GravaLogError()
       End Try
 
     Catch ex As SnmpSharpNet.SnmpException
-      ' SNMP failures are only traced, with no MessageLog entry.
-      TraceLogger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379631) & ex.Message)
+      ' SNMP failures are only traced, with no _errorLog entry.
+      _logger.TraceLog(ResourceStrings.GetString(82368191), ResourceStrings.GetString(82379631) & ex.Message)
     End Try
   End Sub
 
   ''' <summary>
   ''' Polls a monochrome device: the serial under its own key, four counters, and black toner only.
   ''' Unlike the color methods, the XML write and the device record have no handler of their own. A
-  ''' failure there other than SnmpException leaves this method with no MessageLog entry.
+  ''' failure there other than SnmpException leaves this method with no _errorLog entry.
   ''' </summary>
   Private Sub MonoDeviceInfo(ByVal SnmpEntity As String, ByVal SnmpCommunity As String, ByVal SnmpVersion As String, ByVal addHomoLogWithoutSerialOnly As Boolean)
     Try
@@ -468,20 +445,20 @@ Partial Public Class GetData
       '------------------------------------------------------------------------------------------------------------------
       'Inicializa os dados
       '------------------------------------------------------------------------------------------------------------------
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379739))
+      _logger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379739))
 
       Me.DeviceHomolog = ResourceStrings.GetString(82437252)
 
       '--------------------------------------------------------------------------
       'Cleanup: ArrayLists
       '--------------------------------------------------------------------------
-      OutputLines.Clear()
+      _reportLines.Clear()
       alertasLines.Clear()
 
       '------------------------------------------------------------------------------------------------------------------
       'Busca informações do Fabricante
       '------------------------------------------------------------------------------------------------------------------
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379712))
+      _logger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379712))
 
       Dim nSerial As String
       Dim nDate As String
@@ -514,7 +491,7 @@ Partial Public Class GetData
       '------------------------------------------------------------------------------------------------------------------
       'Busca informações da Impressora
       '------------------------------------------------------------------------------------------------------------------
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379703))
+      _logger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379703))
 
       m_TotalPages = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82365557))
       ' A and B are written under the labels the color methods use for the separated and history
@@ -524,37 +501,37 @@ Partial Public Class GetData
       Dim m_CounterB As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82365965))
       Dim m_CounterC As Integer = QueryValueInt(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82367006))
 
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379679))
+      _logger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379679))
 
       nStatus = QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82442432))
 
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82436922) & CStr(m_TotalPages))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437526) & CStr(m_CounterA))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437538) & CStr(m_CounterB))
-      OutputLines.Add(nFabricante & ResourceStrings.GetString(82438990) & idMaster & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82396728) & CStr(m_CounterC))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82436922) & CStr(m_TotalPages))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437526) & CStr(m_CounterA))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82437538) & CStr(m_CounterB))
+      _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & nDate & ResourceStrings.GetString(82438990) & nSerial & ResourceStrings.GetString(82396728) & CStr(m_CounterC))
 
       ' One toner poll follows. m_TotalPages fills both page-total arguments because this model
       ' reads no second total.
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379655))
+      _logger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379655))
 
       '------------------------------------------------------------------------------------------------------------------
       'Cor Toner Black
       '------------------------------------------------------------------------------------------------------------------
-      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPages, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), SupplyNames.Toner, SupplyNames.Color_Black, nDeviceType, nEntity, idMaster, nSerial)
+      PollPrinterStatus(SnmpEntity, SnmpCommunity, SnmpVersion, nTime, m_TotalPages, m_TotalPages, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, nDeviceType, nEntity, _deviceSerial, nSerial)
 
       ' Alertas and Eventos are set only when every query before this point succeeded. Otherwise
       ' they keep the previous poll's values.
       Alertas = GetDeviceAlerts(SnmpEntity, SnmpCommunity, SnmpVersion)
-      Eventos = AlertService.GetDeviceAlerts(SnmpEntity, SnmpCommunity, SnmpVersion, nSerial, nFabricante, idMaster, m_TotalPages)
+      Eventos = _deviceEvents.GetDeviceAlerts(SnmpEntity, SnmpCommunity, SnmpVersion, nSerial, _deviceName, _deviceSerial, m_TotalPages)
 
       ' No inner handler wraps these calls, so a storage failure other than SnmpException reaches
       ' the caller.
       WriteXMLData(SnmpEntity, SnmpCommunity, SnmpVersion, nEntity, nDeviceType, nSerial, nDate)
-      ReadSnmpSampleDirect(nFabricante, idMaster, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
+      ReadSnmpSampleDirect(_deviceName, _deviceSerial, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
 
     Catch ex As SnmpSharpNet.SnmpException
-      ' SNMP failures are only traced. Nothing is added to MessageLog.
-      TraceLogger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379631) & ex.Message)
+      ' SNMP failures are only traced. Nothing is added to _errorLog.
+      _logger.TraceLog(ResourceStrings.GetString(82358304), ResourceStrings.GetString(82379631) & ex.Message)
     End Try
   End Sub
 

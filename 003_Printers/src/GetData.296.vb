@@ -169,7 +169,7 @@ Partial Public Class GetData
                 WriteXMLData(ipAddress, community, snmpVersion, sourceName, moduleName, model, timeStamp)
 
                 '// Insert data on database
-                dm(_deviceName, _deviceSerial, timeStamp, sourceName, moduleName, model, ipText, firmware, String.Empty, hostName.Replace(","c, "#"c), hostInfo.Replace(","c, "#"c), ipAddress, serialNumber.Replace(","c, "#"c), userText, commandText)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, sourceName, moduleName, model, ipText, firmware, String.Empty, hostName.Replace(","c, "#"c), hostInfo.Replace(","c, "#"c), ipAddress, serialNumber.Replace(","c, "#"c), userText, commandText)
 
             Catch ex As Exception
 
@@ -320,7 +320,7 @@ Partial Public Class GetData
 
 
                 ' //write data in database
-                dm(_deviceName, _deviceSerial, timeStamp, sourceName, moduleName, model, ipText, firmware, String.Empty, hostName.Replace(","c, "#"c), hostInfo.Replace(","c, "#"c), ipAddress, serialNumber.Replace(","c, "#"c), userText, commandText)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, sourceName, moduleName, model, ipText, firmware, String.Empty, hostName.Replace(","c, "#"c), hostInfo.Replace(","c, "#"c), ipAddress, serialNumber.Replace(","c, "#"c), userText, commandText)
 
 
             Catch ex As Exception
@@ -446,7 +446,7 @@ Partial Public Class GetData
 
                 ' Commas in host name, host info and serial are replaced by '#' before this call.
                 ' Other values are passed unchanged.
-                dm(_deviceName, _deviceSerial, timeStamp, sourceName, moduleName, model, ipText, firmware, String.Empty, hostName.Replace(","c, "#"c), hostInfo.Replace(","c, "#"c), ipAddress, serialNumber.Replace(","c, "#"c), userText, commandText)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, sourceName, moduleName, model, ipText, firmware, String.Empty, hostName.Replace(","c, "#"c), hostInfo.Replace(","c, "#"c), ipAddress, serialNumber.Replace(","c, "#"c), userText, commandText)
 
             Catch ex As Exception
 
@@ -596,7 +596,7 @@ Partial Public Class GetData
                 WriteXMLData(ipAddress, community, snmpVersion, sourceName, moduleName, model, timeStamp)
 
                 '// Add data on database
-                dm(_deviceName, _deviceSerial, timeStamp, sourceName, moduleName, model, ipText, firmware, String.Empty, hostName.Replace(","c, "#"c), hostInfo.Replace(","c, "#"c), ipAddress, serialNumber.Replace(","c, "#"c), userText, commandText)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, sourceName, moduleName, model, ipText, firmware, String.Empty, hostName.Replace(","c, "#"c), hostInfo.Replace(","c, "#"c), ipAddress, serialNumber.Replace(","c, "#"c), userText, commandText)
 
             Catch ex As Exception
 
@@ -744,7 +744,7 @@ Partial Public Class GetData
                 WriteXMLData(ipAddress, community, snmpVersion, sourceName, moduleName, model, timeStamp)
 
                 '// Add data on database
-                dm(_deviceName, _deviceSerial, timeStamp, sourceName, moduleName, model, ipText, firmware, String.Empty, hostName.Replace(","c, "#"c), hostInfo.Replace(","c, "#"c), ipAddress, serialNumber.Replace(","c, "#"c), userText, commandText)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, sourceName, moduleName, model, ipText, firmware, String.Empty, hostName.Replace(","c, "#"c), hostInfo.Replace(","c, "#"c), ipAddress, serialNumber.Replace(","c, "#"c), userText, commandText)
 
             Catch ex As Exception
 

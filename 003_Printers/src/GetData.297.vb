@@ -145,7 +145,7 @@ Partial Public Class GetData
                 WriteXMLData(Device, Notation, Community, vModel, vClass, vLocal, vTempo)
                 ' Commas in the device-supplied text are swapped for '#' before it reaches the
                 ' counter record. The empty string fills a slot this family does not supply.
-                SystemResourcesCounter(_deviceName, _deviceSerial, vTempo, vModel, vClass, vLocal, vUpdt, vSN, String.Empty, ValueXTostring.Replace(","c, "#"c), vValueXHTostring.Replace(","c, "#"c), Device, vSystemInfo.Replace(","c, "#"c), vAccountCode, vAccountName)
+                SaveInventoryReport(_deviceName, _deviceSerial, vTempo, vModel, vClass, vLocal, vUpdt, vSN, String.Empty, ValueXTostring.Replace(","c, "#"c), vValueXHTostring.Replace(","c, "#"c), Device, vSystemInfo.Replace(","c, "#"c), vAccountCode, vAccountName)
             Catch ex As Exception
                 ' One log block: a separator line, a timestamped line, a timestamped line carrying
                 ' ex.Message, and a closing separator. GravaLogError is then called to write it
@@ -237,7 +237,7 @@ Partial Public Class GetData
             ' Unlike the other methods, an exception here is not written to _errorLog. Only an
             ' SnmpException is handled, by the trace below.
             WriteXMLData(Device, Notation, Community, vModel, vClass, vLocal, vTempo)
-            SystemResourcesCounter(_deviceName, _deviceSerial, vTempo, vModel, vClass, vLocal, vUpdt, vSN, String.Empty, ValueXTostring.Replace(","c, "#"c), vValueXHTostring.Replace(","c, "#"c), Device, vSystemInfo.Replace(","c, "#"c), vAccountCode, vAccountName)
+            SaveInventoryReport(_deviceName, _deviceSerial, vTempo, vModel, vClass, vLocal, vUpdt, vSN, String.Empty, ValueXTostring.Replace(","c, "#"c), vValueXHTostring.Replace(","c, "#"c), Device, vSystemInfo.Replace(","c, "#"c), vAccountCode, vAccountName)
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82358600), ResourceStrings.GetString(82379631) + ex.Message)
         End Try
@@ -348,7 +348,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(Device, Notation, Community, vModel, vClass, vLocal, vTempo)
-                SystemResourcesCounter(_deviceName, _deviceSerial, vTempo, vModel, vClass, vLocal, vUpdt, vSN, String.Empty, ValueXTostring.Replace(","c, "#"c), vValueXHTostring.Replace(","c, "#"c), Device, vSystemInfo.Replace(","c, "#"c), vAccountCode, vAccountName)
+                SaveInventoryReport(_deviceName, _deviceSerial, vTempo, vModel, vClass, vLocal, vUpdt, vSN, String.Empty, ValueXTostring.Replace(","c, "#"c), vValueXHTostring.Replace(","c, "#"c), Device, vSystemInfo.Replace(","c, "#"c), vAccountCode, vAccountName)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -425,7 +425,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(Device, Notation, Community, vModel, vClass, vLocal, vTempo)
-                SystemResourcesCounter(_deviceName, _deviceSerial, vTempo, vModel, vClass, vLocal, vUpdt, vSN, String.Empty, ValueXTostring.Replace(","c, "#"c), vValueXHTostring.Replace(","c, "#"c), Device, vSystemInfo.Replace(","c, "#"c), vAccountCode, vAccountName)
+                SaveInventoryReport(_deviceName, _deviceSerial, vTempo, vModel, vClass, vLocal, vUpdt, vSN, String.Empty, ValueXTostring.Replace(","c, "#"c), vValueXHTostring.Replace(","c, "#"c), Device, vSystemInfo.Replace(","c, "#"c), vAccountCode, vAccountName)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

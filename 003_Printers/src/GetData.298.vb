@@ -97,7 +97,7 @@ Partial Public Class GetData
                 ' Commas in the device info, memory and total replies become '#', so none of these
                 ' three values passes a comma to InsertDevices. An empty string fills the ninth
                 ' argument.
-                InsertDevices(_deviceName, _deviceSerial, actualDateTime, brand, sourceName, deviceId, firmware, model, String.Empty, infoDevice.Replace(","c, "#"c), memory.Replace(","c, "#"c), snmpVersion, total.Replace(","c, "#"c), serialLabel, brandSnmp)
+                SaveInventoryReport(_deviceName, _deviceSerial, actualDateTime, brand, sourceName, deviceId, firmware, model, String.Empty, infoDevice.Replace(","c, "#"c), memory.Replace(","c, "#"c), snmpVersion, total.Replace(","c, "#"c), serialLabel, brandSnmp)
             Catch ex2 As Exception
                 ' The error block is framed by the same line before and after, with the time
                 ' prefixed on the two message lines; GravaLogError runs once per failure.
@@ -179,7 +179,7 @@ Partial Public Class GetData
             ' SnmpException leaves this method. An exception from WriteXMLData also skips
             ' InsertDevices.
             WriteXMLData(snmpVersion, host, community, brand, sourceName, deviceId, actualDateTime)
-            InsertDevices(_deviceName, _deviceSerial, actualDateTime, brand, sourceName, deviceId, firmware, model, String.Empty, infoDevice.Replace(","c, "#"c), memory.Replace(","c, "#"c), snmpVersion, total.Replace(","c, "#"c), serialLabel, brandSnmp)
+            SaveInventoryReport(_deviceName, _deviceSerial, actualDateTime, brand, sourceName, deviceId, firmware, model, String.Empty, infoDevice.Replace(","c, "#"c), memory.Replace(","c, "#"c), snmpVersion, total.Replace(","c, "#"c), serialLabel, brandSnmp)
         Catch ex3 As SnmpException
             ' Only SnmpException is caught. A conversion or indexing failure above propagates to
             ' the caller with the report buffers partly filled.
@@ -261,7 +261,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(snmpVersion, host, community, deviceId, _deviceName, _deviceSerial, totalCount)
             Try
                 WriteXMLData(snmpVersion, host, community, brand, sourceName, deviceId, actualDateTime)
-                InsertDevices(_deviceName, _deviceSerial, actualDateTime, brand, sourceName, deviceId, firmware, model, String.Empty, infoDevice.Replace(","c, "#"c), memory.Replace(","c, "#"c), snmpVersion, total.Replace(","c, "#"c), serialLabel, brandSnmp)
+                SaveInventoryReport(_deviceName, _deviceSerial, actualDateTime, brand, sourceName, deviceId, firmware, model, String.Empty, infoDevice.Replace(","c, "#"c), memory.Replace(","c, "#"c), snmpVersion, total.Replace(","c, "#"c), serialLabel, brandSnmp)
             Catch ex2 As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -343,7 +343,7 @@ Partial Public Class GetData
             ' method returns normally with the report lines kept.
             Try
                 WriteXMLData(snmpVersion, host, community, brand, sourceName, deviceId, actualDateTime)
-                InsertDevices(_deviceName, _deviceSerial, actualDateTime, brand, sourceName, deviceId, firmware, model, String.Empty, infoDevice.Replace(","c, "#"c), memory.Replace(","c, "#"c), snmpVersion, total.Replace(","c, "#"c), serialLabel, brandSnmp)
+                SaveInventoryReport(_deviceName, _deviceSerial, actualDateTime, brand, sourceName, deviceId, firmware, model, String.Empty, infoDevice.Replace(","c, "#"c), memory.Replace(","c, "#"c), snmpVersion, total.Replace(","c, "#"c), serialLabel, brandSnmp)
             Catch ex2 As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

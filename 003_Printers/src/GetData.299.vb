@@ -119,7 +119,7 @@ Partial Public Class GetData
                 ' Location, contact and type have commas swapped for '#' before storing.
                 ' Fornecedor needs no swap, because the split above leaves no comma in any element
                 ' of texto.
-                GravaDadosDispositivo(_deviceName, _deviceSerial, DataVerificacao, Marca, Modelo, Identificador, Fornecedor, Firmware, String.Empty, Localizacao.Replace(","c, "#"c), Contato.Replace(","c, "#"c), sDeviceIP, Tipo.Replace(","c, "#"c), Classificacao, Homologacao)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataVerificacao, Marca, Modelo, Identificador, Fornecedor, Firmware, String.Empty, Localizacao.Replace(","c, "#"c), Contato.Replace(","c, "#"c), sDeviceIP, Tipo.Replace(","c, "#"c), Classificacao, Homologacao)
             Catch ex As Exception
                 ' Each entry is framed by the same line before and after. The two middle lines are
                 ' timestamped in the same format as DataVerificacao.
@@ -237,7 +237,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(sDeviceIP, sCommunity, sDeviceUnique, Marca, Modelo, Identificador, DataVerificacao)
-                GravaDadosDispositivo(_deviceName, _deviceSerial, DataVerificacao, Marca, Modelo, Identificador, Fornecedor, Firmware, String.Empty, Localizacao.Replace(","c, "#"c), Contato.Replace(","c, "#"c), sDeviceIP, Tipo.Replace(","c, "#"c), Classificacao, Homologacao)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataVerificacao, Marca, Modelo, Identificador, Fornecedor, Firmware, String.Empty, Localizacao.Replace(","c, "#"c), Contato.Replace(","c, "#"c), sDeviceIP, Tipo.Replace(","c, "#"c), Classificacao, Homologacao)
             Catch ex As Exception
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))
                 Me._errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -340,7 +340,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(sDeviceIP, sCommunity, sDeviceUnique, Marca, Modelo, Identificador, DataVerificacao)
-                GravaDadosDispositivo(_deviceName, _deviceSerial, DataVerificacao, Marca, Modelo, Identificador, Fornecedor, Firmware, String.Empty, Localizacao.Replace(","c, "#"c), Contato.Replace(","c, "#"c), sDeviceIP, Tipo.Replace(","c, "#"c), Classificacao, Homologacao)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataVerificacao, Marca, Modelo, Identificador, Fornecedor, Firmware, String.Empty, Localizacao.Replace(","c, "#"c), Contato.Replace(","c, "#"c), sDeviceIP, Tipo.Replace(","c, "#"c), Classificacao, Homologacao)
             Catch ex As Exception
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))
                 Me._errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -104,7 +104,7 @@ Partial Public Class GetData
             Try
                 Call WriteXMLData(hostAddress, community, versionName, recordType, deviceKey, printerName, collectTime)
                 'adiciona na tabela de coletor
-                Call WriteCollectorData(_deviceName, _deviceSerial, collectTime, recordType, deviceKey, printerName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, hostAddress, String.Empty, collectorCode, collectorGroup)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, collectTime, recordType, deviceKey, printerName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, hostAddress, String.Empty, collectorCode, collectorGroup)
 
             Catch ex As Exception
                 ' Error block: a separator line, a timestamped header, a timestamped message, and
@@ -246,11 +246,11 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectTime & ResourceStrings.GetString(82438990) & printerName & ResourceStrings.GetString(82437485) & scanOrCopy)
 
             'Adiciona o ultimo contador na tabela de RCF
-            Call WriteRFCFile(hostAddress, community, versionName, deviceKey, printerName, totalPages, nonPbPages)
+            Call WriteXMLData(hostAddress, community, versionName, deviceKey, printerName, totalPages, nonPbPages)
 
             Try
                 Call WriteXMLData(hostAddress, community, versionName, recordType, deviceKey, printerName, collectTime)
-                Call WriteCollectorData(_deviceName, _deviceSerial, collectTime, recordType, deviceKey, printerName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, hostAddress, String.Empty, collectorCode, collectorGroup)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, collectTime, recordType, deviceKey, printerName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, hostAddress, String.Empty, collectorCode, collectorGroup)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -350,7 +350,7 @@ Partial Public Class GetData
                 Call WriteXMLData(hostAddress, community, versionName, recordType, deviceKey, printerName, collectTime)
                 ' This is the only poll that fills location, model, colour mode and association in
                 ' the collector record.
-                Call WriteCollectorData(_deviceName, _deviceSerial, collectTime, recordType, deviceKey, printerName, location, model, colorMode, String.Empty, String.Empty, hostAddress, association, collectorCode, collectorGroup)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, collectTime, recordType, deviceKey, printerName, location, model, colorMode, String.Empty, String.Empty, hostAddress, association, collectorCode, collectorGroup)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -465,11 +465,11 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectTime & ResourceStrings.GetString(82438990) & printerName & ResourceStrings.GetString(82437485) & scanOrCopy)
 
             'Adiciona o ultimo contador na tabela de RCF
-            Call WriteRFCCounters(hostAddress, community, versionName, deviceKey, printerName, totalPages, monoPages)
+            Call WriteXMLData(hostAddress, community, versionName, deviceKey, printerName, totalPages, monoPages)
 
             Try
                 Call WriteXMLData(hostAddress, community, versionName, recordType, deviceKey, printerName, collectTime)
-                Call WriteCollectorData(_deviceName, _deviceSerial, collectTime, recordType, deviceKey, printerName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, hostAddress, String.Empty, collectorCode, collectorGroup)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, collectTime, recordType, deviceKey, printerName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, hostAddress, String.Empty, collectorCode, collectorGroup)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

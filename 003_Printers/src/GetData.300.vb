@@ -129,7 +129,7 @@ Partial Public Class GetData
                 ' Commas in the two hex values and the description become '#' before saving.
                 ' secondPart cannot hold a comma after the split, and firmwareText is passed
                 ' unchanged.
-                SaveDeviceReport(_deviceName, _deviceSerial, timestamp, moduleText, methodName, deviceCode, secondPart, firmwareText, String.Empty, firstHexValue.Replace(","c, "#"c), secondHexValue.Replace(","c, "#"c), as400, descriptionText.Replace(","c, "#"c), extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, moduleText, methodName, deviceCode, secondPart, firmwareText, String.Empty, firstHexValue.Replace(","c, "#"c), secondHexValue.Replace(","c, "#"c), as400, descriptionText.Replace(","c, "#"c), extraText1, extraText2)
             Catch ex As Exception
                 ' The four entries are a delimiter, a timestamped message, the timestamped
                 ' exception message, and the delimiter again. GravaLogError runs only after all
@@ -220,7 +220,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(as400, Campo, deviceId)
             Eventos = _deviceEvents.GetDeviceAlerts(as400, Campo, deviceId, deviceCode, _deviceName, _deviceSerial, totalCount)
             WriteXMLData(as400, Campo, deviceId, moduleText, methodName, deviceCode, timestamp)
-            SaveDeviceReport(_deviceName, _deviceSerial, timestamp, moduleText, methodName, deviceCode, secondPart, firmwareText, String.Empty, firstHexValue.Replace(","c, "#"c), secondHexValue.Replace(","c, "#"c), as400, descriptionText.Replace(","c, "#"c), extraText1, extraText2)
+            SaveInventoryReport(_deviceName, _deviceSerial, timestamp, moduleText, methodName, deviceCode, secondPart, firmwareText, String.Empty, firstHexValue.Replace(","c, "#"c), secondHexValue.Replace(","c, "#"c), as400, descriptionText.Replace(","c, "#"c), extraText1, extraText2)
 
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82358831), ResourceStrings.GetString(82379631) & ex.Message)
@@ -363,7 +363,7 @@ Partial Public Class GetData
             ' write skips SaveDeviceReport.
             Try
                 WriteXMLData(as400, Campo, deviceId, moduleText, methodName, deviceCode, timestamp)
-                SaveDeviceReport(_deviceName, _deviceSerial, timestamp, moduleText, methodName, deviceCode, secondPart, firmwareText, String.Empty, firstHexValue.Replace(","c, "#"c), secondHexValue.Replace(","c, "#"c), as400, descriptionText.Replace(","c, "#"c), extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, moduleText, methodName, deviceCode, secondPart, firmwareText, String.Empty, firstHexValue.Replace(","c, "#"c), secondHexValue.Replace(","c, "#"c), as400, descriptionText.Replace(","c, "#"c), extraText1, extraText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

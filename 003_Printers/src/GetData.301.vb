@@ -20,16 +20,6 @@ Imports DOCX86.SNMPScan
 
 Partial Public Class GetData
 
-    Private _errorLog As ArrayList
-    Private _reportLines As ArrayList
-    Private _detailLines As ArrayList
-    Dim _deviceName As String
-    Dim _deviceSerial As String
-    Public Alertas As String
-    Public Eventos As DataTable
-    Public DeviceHomolog As String
-    Private _logger As Debug
-    Private _deviceEvents As Events
     '
     Private Sub ExportDeviceRecords2(ByVal AppHost As String,
                                      ByVal AppUser As String,
@@ -128,7 +118,7 @@ Partial Public Class GetData
                 'De acordo com código do cliente, grava a lista no Banco de Dados
                 '-----------  BEGIN GRAVAÇÃO DO ARQUIVO    ----------------
                 '-----------------------------------------------------------
-                SaveDeviceRecord(_deviceName,
+                SaveInventoryReport(_deviceName,
                    _deviceSerial,
                    dtColl,
                    GUID,

@@ -107,7 +107,7 @@ Partial Public Class GetData
                 ' Commas in location, availability and machine name are stored as '#'.
                 ' PrinterModel cannot hold a comma, as noted above. TamanhoCerial and toner are
                 ' passed unchanged.
-                InsertDeviceHomolog(Me._deviceName, Me._deviceSerial, Time, IDImpressora, Marca, IP, PrinterModel, TamanhoCerial, String.Empty, Localizacao.Replace(","c, "#"c), Disponibilidade.Replace(","c, "#"c), toner, MachineName.Replace(","c, "#"c), LangTotalPages, LangStatus)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, Time, IDImpressora, Marca, IP, PrinterModel, TamanhoCerial, String.Empty, Localizacao.Replace(","c, "#"c), Disponibilidade.Replace(","c, "#"c), toner, MachineName.Replace(","c, "#"c), LangTotalPages, LangStatus)
 
             Catch ex As Exception
                 ' The message is framed by the same separator entry before and after. Each
@@ -220,7 +220,7 @@ Partial Public Class GetData
             Try
                 Me.WriteXMLData(toner, vet_IPs, vet_Counter, IDImpressora, Marca, IP, Time)
 
-                InsertDeviceHomolog(Me._deviceName, Me._deviceSerial, Time, IDImpressora, Marca, IP, PrinterModel, TamanhoCerial, String.Empty, Localizacao.Replace(","c, "#"c), Disponibilidade.Replace(","c, "#"c), toner, MachineName.Replace(","c, "#"c), LangTotalPages, LangStatus)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, Time, IDImpressora, Marca, IP, PrinterModel, TamanhoCerial, String.Empty, Localizacao.Replace(","c, "#"c), Disponibilidade.Replace(","c, "#"c), toner, MachineName.Replace(","c, "#"c), LangTotalPages, LangStatus)
             Catch ex As Exception
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))
                 Me._errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -323,7 +323,7 @@ Partial Public Class GetData
             Try
                 Me.WriteXMLData(toner, vet_IPs, vet_Counter, IDImpressora, Marca, IP, Time)
 
-                InsertDeviceHomolog(Me._deviceName, Me._deviceSerial, Time, IDImpressora, Marca, IP, PrinterModel, TamanhoCerial, String.Empty, Localizacao.Replace(","c, "#"c), Disponibilidade.Replace(","c, "#"c), toner, MachineName.Replace(","c, "#"c), LangTotalPages, LangStatus)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, Time, IDImpressora, Marca, IP, PrinterModel, TamanhoCerial, String.Empty, Localizacao.Replace(","c, "#"c), Disponibilidade.Replace(","c, "#"c), toner, MachineName.Replace(","c, "#"c), LangTotalPages, LangStatus)
             Catch ex As Exception
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))
                 Me._errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -392,7 +392,7 @@ Partial Public Class GetData
             Try
                 Me.WriteXMLData(toner, vet_IPs, vet_Counter, IDImpressora, Marca, IP, Time)
 
-                InsertDeviceHomolog(Me._deviceName, Me._deviceSerial, Time, IDImpressora, Marca, IP, PrinterModel, TamanhoCerial, String.Empty, Localizacao.Replace(","c, "#"c), Disponibilidade.Replace(","c, "#"c), toner, MachineName.Replace(","c, "#"c), LangTotalPages, LangStatus)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, Time, IDImpressora, Marca, IP, PrinterModel, TamanhoCerial, String.Empty, Localizacao.Replace(","c, "#"c), Disponibilidade.Replace(","c, "#"c), toner, MachineName.Replace(","c, "#"c), LangTotalPages, LangStatus)
             Catch ex As Exception
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))
                 Me._errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -463,7 +463,7 @@ Partial Public Class GetData
             ' is not written to _errorLog, and it leaves the method unless it is an SnmpException.
             Me.WriteXMLData(toner, vet_IPs, vet_Counter, IDImpressora, Marca, IP, Time)
 
-            InsertDeviceHomolog(Me._deviceName, Me._deviceSerial, Time, IDImpressora, Marca, IP, PrinterModel, TamanhoCerial, String.Empty, Localizacao.Replace(","c, "#"c), Disponibilidade.Replace(","c, "#"c), toner, MachineName.Replace(","c, "#"c), LangTotalPages, LangStatus)
+            SaveInventoryReport(Me._deviceName, Me._deviceSerial, Time, IDImpressora, Marca, IP, PrinterModel, TamanhoCerial, String.Empty, Localizacao.Replace(","c, "#"c), Disponibilidade.Replace(","c, "#"c), toner, MachineName.Replace(","c, "#"c), LangTotalPages, LangStatus)
 
         Catch ex As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82359132), ResourceStrings.GetString(82379631) & ex.Message)

@@ -136,7 +136,7 @@ Partial Public Class GetData
                 WriteXMLData(ipAddress, community, version, defaultAccess, modelName, serialNumber, dtProcesso)
                 ' Commas in the decoded name, decoded text and location become "#" before saving.
                 ' fieldValue and the description are passed exactly as read.
-                GravaDados(_deviceName, _deviceSerial, dtProcesso, defaultAccess, modelName, serialNumber, fieldValue, deviceDescription, String.Empty, decodedName.Replace(","c, "#"c), decodedText.Replace(","c, "#"c), ipAddress, deviceLocation.Replace(","c, "#"c), deviceClass, deviceGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtProcesso, defaultAccess, modelName, serialNumber, fieldValue, deviceDescription, String.Empty, decodedName.Replace(","c, "#"c), decodedText.Replace(","c, "#"c), ipAddress, deviceLocation.Replace(","c, "#"c), deviceClass, deviceGroup)
 
             Catch ex As Exception
                 ' Each failure adds four entries: a delimiter, two timestamped lines and the same
@@ -245,7 +245,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ipAddress, community, version, defaultAccess, modelName, serialNumber, dtProcesso)
-                GravaDados(_deviceName, _deviceSerial, dtProcesso, defaultAccess, modelName, serialNumber, fieldValue, deviceDescription, String.Empty, decodedName.Replace(","c, "#"c), decodedText.Replace(","c, "#"c), ipAddress, deviceLocation.Replace(","c, "#"c), deviceClass, deviceGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtProcesso, defaultAccess, modelName, serialNumber, fieldValue, deviceDescription, String.Empty, decodedName.Replace(","c, "#"c), decodedText.Replace(","c, "#"c), ipAddress, deviceLocation.Replace(","c, "#"c), deviceClass, deviceGroup)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -337,7 +337,7 @@ Partial Public Class GetData
             ' handler. A non-SNMP exception from either passes straight to the caller without an
             ' error log entry.
             WriteXMLData(ipAddress, community, version, defaultAccess, modelName, serialNumber, dtProcesso)
-            GravaDados(_deviceName, _deviceSerial, dtProcesso, defaultAccess, modelName, serialNumber, fieldValue, deviceDescription, String.Empty, decodedName.Replace(","c, "#"c), decodedText.Replace(","c, "#"c), ipAddress, deviceLocation.Replace(","c, "#"c), deviceClass, deviceGroup)
+            SaveInventoryReport(_deviceName, _deviceSerial, dtProcesso, defaultAccess, modelName, serialNumber, fieldValue, deviceDescription, String.Empty, decodedName.Replace(","c, "#"c), decodedText.Replace(","c, "#"c), ipAddress, deviceLocation.Replace(","c, "#"c), deviceClass, deviceGroup)
 
         Catch pEx As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82359051), ResourceStrings.GetString(82379631) & pEx.Message)
@@ -414,7 +414,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, serialNumber, _deviceName, _deviceSerial, printTotal)
 
             WriteXMLData(ipAddress, community, version, defaultAccess, modelName, serialNumber, dtProcesso)
-            GravaDados(_deviceName, _deviceSerial, dtProcesso, defaultAccess, modelName, serialNumber, fieldValue, deviceDescription, String.Empty, decodedName.Replace(","c, "#"c), decodedText.Replace(","c, "#"c), ipAddress, deviceLocation.Replace(","c, "#"c), deviceClass, deviceGroup)
+            SaveInventoryReport(_deviceName, _deviceSerial, dtProcesso, defaultAccess, modelName, serialNumber, fieldValue, deviceDescription, String.Empty, decodedName.Replace(","c, "#"c), decodedText.Replace(","c, "#"c), ipAddress, deviceLocation.Replace(","c, "#"c), deviceClass, deviceGroup)
 
         Catch pEx As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82359546), ResourceStrings.GetString(82379631) & pEx.Message)

@@ -108,7 +108,7 @@ Partial Public Class GetData
                 WriteXMLData(IP, Community, portSNMP, modelo, origem, serial, hojeComHora)
                 ' Commas in the model, error-code and alert texts are changed to '#' before being
                 ' passed on. The other arguments are passed as read.
-                somaChamadasInicioERodaChamadasFinal(_deviceName, _deviceSerial, hojeComHora, modelo, origem, serial, localizacao, infoEquipamento, String.Empty, codigoErro.Replace(","c, "#"c), textoAlertas.Replace(","c, "#"c), IP, modeloManual.Replace(","c, "#"c), waterMark, sufixo)
+                SaveInventoryReport(_deviceName, _deviceSerial, hojeComHora, modelo, origem, serial, localizacao, infoEquipamento, String.Empty, codigoErro.Replace(","c, "#"c), textoAlertas.Replace(","c, "#"c), IP, modeloManual.Replace(","c, "#"c), waterMark, sufixo)
             Catch ex As Exception
                 ' Four entries per failure: an opening delimiter, a timestamped line, a
                 ' timestamped line with the message, and a closing delimiter. GravaLogError is
@@ -196,7 +196,7 @@ Partial Public Class GetData
             ' is not written.
             WriteXMLData(IP, Community, portSNMP, modelo, origem, serial, hojeComHora)
 
-            somaChamadasInicioERodaChamadasFinal(_deviceName, _deviceSerial, hojeComHora, modelo, origem, serial, localizacao, infoEquipamento, String.Empty, codigoErro.Replace(","c, "#"c), textoAlertas.Replace(","c, "#"c), IP, modeloManual.Replace(","c, "#"c), waterMark, sufixo)
+            SaveInventoryReport(_deviceName, _deviceSerial, hojeComHora, modelo, origem, serial, localizacao, infoEquipamento, String.Empty, codigoErro.Replace(","c, "#"c), textoAlertas.Replace(","c, "#"c), IP, modeloManual.Replace(","c, "#"c), waterMark, sufixo)
 
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82359495), ResourceStrings.GetString(82379631) & ex.Message)
@@ -312,7 +312,7 @@ Partial Public Class GetData
             ' error log and does not propagate.
             Try
                 WriteXMLData(IP, Community, portSNMP, modelo, origem, serial, hojeComHora)
-                somaChamadasInicioERodaChamadasFinal(_deviceName, _deviceSerial, hojeComHora, modelo, origem, serial, localizacao, infoEquipamento, String.Empty, codigoErro.Replace(","c, "#"c), textoAlertas.Replace(","c, "#"c), IP, modeloManual.Replace(","c, "#"c), waterMark, sufixo)
+                SaveInventoryReport(_deviceName, _deviceSerial, hojeComHora, modelo, origem, serial, localizacao, infoEquipamento, String.Empty, codigoErro.Replace(","c, "#"c), textoAlertas.Replace(","c, "#"c), IP, modeloManual.Replace(","c, "#"c), waterMark, sufixo)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -401,7 +401,7 @@ Partial Public Class GetData
             ' error log, and the method returns normally.
             Try
                 WriteXMLData(IP, Community, portSNMP, modelo, origem, serial, hojeComHora)
-                somaChamadasInicioERodaChamadasFinal(_deviceName, _deviceSerial, hojeComHora, modelo, origem, serial, localizacao, infoEquipamento, String.Empty, codigoErro.Replace(","c, "#"c), textoAlertas.Replace(","c, "#"c), IP, modeloManual.Replace(","c, "#"c), waterMark, sufixo)
+                SaveInventoryReport(_deviceName, _deviceSerial, hojeComHora, modelo, origem, serial, localizacao, infoEquipamento, String.Empty, codigoErro.Replace(","c, "#"c), textoAlertas.Replace(","c, "#"c), IP, modeloManual.Replace(","c, "#"c), waterMark, sufixo)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -122,7 +122,7 @@ Partial Public Class GetData
                 WriteXMLData(ipaddress, comunidade, serie, modelo, EventoID, retorno, data)
                 ' Commas in the name, serial and tag values are changed to "#" before storing, so
                 ' these fields never carry a comma. The ninth argument is always empty.
-                RegisterDeviceData(_deviceName, _deviceSerial, data, modelo, EventoID, retorno, Modelo_SHORT, serie_inf, String.Empty, nsr_epson_ascii.Replace(","c, "#"c), tag_epson_ascii.Replace(","c, "#"c), ipaddress, nome_inf.Replace(","c, "#"c), IP_ATRIBFIXO, MAC_ATRIBFIXO)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, modelo, EventoID, retorno, Modelo_SHORT, serie_inf, String.Empty, nsr_epson_ascii.Replace(","c, "#"c), tag_epson_ascii.Replace(","c, "#"c), ipaddress, nome_inf.Replace(","c, "#"c), IP_ATRIBFIXO, MAC_ATRIBFIXO)
             Catch ex As Exception
                 ' Each error entry is four lines bracketed by the same separator, with the
                 ' timestamp in the data format.
@@ -222,7 +222,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ipaddress, comunidade, serie, modelo, EventoID, retorno, data)
-                RegisterDeviceData(_deviceName, _deviceSerial, data, modelo, EventoID, retorno, Modelo_SHORT, serie_inf, String.Empty, nsr_epson_ascii.Replace(","c, "#"c), tag_epson_ascii.Replace(","c, "#"c), ipaddress, nome_inf.Replace(","c, "#"c), IP_ATRIBFIXO, MAC_ATRIBFIXO)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, modelo, EventoID, retorno, Modelo_SHORT, serie_inf, String.Empty, nsr_epson_ascii.Replace(","c, "#"c), tag_epson_ascii.Replace(","c, "#"c), ipaddress, nome_inf.Replace(","c, "#"c), IP_ATRIBFIXO, MAC_ATRIBFIXO)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -312,7 +312,7 @@ Partial Public Class GetData
             ' one should be mirrored in all three.
             Try
                 WriteXMLData(ipaddress, comunidade, serie, modelo, EventoID, retorno, data)
-                RegisterDeviceData(_deviceName, _deviceSerial, data, modelo, EventoID, retorno, Modelo_SHORT, serie_inf, String.Empty, nsr_epson_ascii.Replace(","c, "#"c), tag_epson_ascii.Replace(","c, "#"c), ipaddress, nome_inf.Replace(","c, "#"c), IP_ATRIBFIXO, MAC_ATRIBFIXO)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, modelo, EventoID, retorno, Modelo_SHORT, serie_inf, String.Empty, nsr_epson_ascii.Replace(","c, "#"c), tag_epson_ascii.Replace(","c, "#"c), ipaddress, nome_inf.Replace(","c, "#"c), IP_ATRIBFIXO, MAC_ATRIBFIXO)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

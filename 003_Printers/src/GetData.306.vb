@@ -155,7 +155,7 @@ Partial Public Class GetData
 
                 ' Every comma in nome, local2 and description is turned into #, so "Floor 2, Room
                 ' 5" is stored as "Floor 2# Room 5". The other values are passed as read.
-                InsertBanco(_deviceName, _deviceSerial, dateTimeFormat, local, txtlog, serial, iDevice, command, String.Empty, nome.Replace(","c, "#"c), local2.Replace(","c, "#"c), ip, description.Replace(","c, "#"c), link, fabricante)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateTimeFormat, local, txtlog, serial, iDevice, command, String.Empty, nome.Replace(","c, "#"c), local2.Replace(","c, "#"c), ip, description.Replace(","c, "#"c), link, fabricante)
 
             Catch ex As Exception
                 ' The entry starts and ends with the same marker line, and each message line
@@ -243,7 +243,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, comm, ver, local, txtlog, serial, dateTimeFormat)
 
-                InsertBanco(_deviceName, _deviceSerial, dateTimeFormat, local, txtlog, serial, iDevice, command, String.Empty, nome.Replace(","c, "#"c), local2.Replace(","c, "#"c), ip, description.Replace(","c, "#"c), link, fabricante)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateTimeFormat, local, txtlog, serial, iDevice, command, String.Empty, nome.Replace(","c, "#"c), local2.Replace(","c, "#"c), ip, description.Replace(","c, "#"c), link, fabricante)
 
             Catch ex As Exception
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))
@@ -364,7 +364,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, comm, ver, local, txtlog, serial, dateTimeFormat)
 
-                InsertBanco(_deviceName, _deviceSerial, dateTimeFormat, local, txtlog, serial, iDevice, command, String.Empty, nome.Replace(","c, "#"c), local2.Replace(","c, "#"c), ip, description.Replace(","c, "#"c), link, fabricante)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateTimeFormat, local, txtlog, serial, iDevice, command, String.Empty, nome.Replace(","c, "#"c), local2.Replace(","c, "#"c), ip, description.Replace(","c, "#"c), link, fabricante)
 
             Catch ex As Exception
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))
@@ -465,7 +465,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, comm, ver, local, txtlog, serial, dateTimeFormat)
 
-                InsertBanco(_deviceName, _deviceSerial, dateTimeFormat, local, txtlog, serial, iDevice, command, String.Empty, nome.Replace(","c, "#"c), local2.Replace(","c, "#"c), ip, description.Replace(","c, "#"c), link, fabricante)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateTimeFormat, local, txtlog, serial, iDevice, command, String.Empty, nome.Replace(","c, "#"c), local2.Replace(","c, "#"c), ip, description.Replace(","c, "#"c), link, fabricante)
 
             Catch ex As Exception
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))

@@ -116,7 +116,7 @@ Partial Public Class GetData
 
                 ' Commas in the device's free-text values become '#' before they reach
                 ' InserirDados. The ninth argument is always empty here.
-                InserirDados(_deviceName, _deviceSerial, strDataPrinter, Print_Part, Part_Name, prnHostName, idPart, contactInfo, String.Empty, valoriUp1.Replace(","c, "#"c), valoriUp2.Replace(","c, "#"c), ipAddress, locationInfo.Replace(","c, "#"c), nomeCliente, siglaCliente)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDataPrinter, Print_Part, Part_Name, prnHostName, idPart, contactInfo, String.Empty, valoriUp1.Replace(","c, "#"c), valoriUp2.Replace(","c, "#"c), ipAddress, locationInfo.Replace(","c, "#"c), nomeCliente, siglaCliente)
             Catch ex As Exception
                 ' Each failure adds a four-entry block to the error log: separator,
                 ' timestamped message, timestamped message with the exception text, separator.
@@ -210,7 +210,7 @@ Partial Public Class GetData
             ' Without an inner Try, an exception from WriteXMLData or InserirDados is not
             ' written to _errorLog. Unless it is an SnmpException, it leaves this method for
             ' the caller.
-            InserirDados(_deviceName, _deviceSerial, strDataPrinter, Print_Part, Part_Name, prnHostName, idPart, contactInfo, String.Empty, valoriUp1.Replace(","c, "#"c), valoriUp2.Replace(","c, "#"c), ipAddress, locationInfo.Replace(","c, "#"c), nomeCliente, siglaCliente)
+            SaveInventoryReport(_deviceName, _deviceSerial, strDataPrinter, Print_Part, Part_Name, prnHostName, idPart, contactInfo, String.Empty, valoriUp1.Replace(","c, "#"c), valoriUp2.Replace(","c, "#"c), ipAddress, locationInfo.Replace(","c, "#"c), nomeCliente, siglaCliente)
 
         Catch generatedExceptionName As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82359691), ResourceStrings.GetString(82379631) & generatedExceptionName.Message)
@@ -303,7 +303,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(ipAddress, comunidade, numeroSerie, Print_Part, Part_Name, prnHostName, strDataPrinter)
 
-                InserirDados(_deviceName, _deviceSerial, strDataPrinter, Print_Part, Part_Name, prnHostName, idPart, contactInfo, String.Empty, valoriUp1.Replace(","c, "#"c), valoriUp2.Replace(","c, "#"c), ipAddress, locationInfo.Replace(","c, "#"c), nomeCliente, siglaCliente)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDataPrinter, Print_Part, Part_Name, prnHostName, idPart, contactInfo, String.Empty, valoriUp1.Replace(","c, "#"c), valoriUp2.Replace(","c, "#"c), ipAddress, locationInfo.Replace(","c, "#"c), nomeCliente, siglaCliente)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -416,7 +416,7 @@ Partial Public Class GetData
                 ' Both failures are logged below.
                 WriteXMLData(ipAddress, comunidade, numeroSerie, Print_Part, Part_Name, prnHostName, strDataPrinter)
 
-                InserirDados(_deviceName, _deviceSerial, strDataPrinter, Print_Part, Part_Name, prnHostName, idPart, contactInfo, String.Empty, valoriUp1.Replace(","c, "#"c), valoriUp2.Replace(","c, "#"c), ipAddress, locationInfo.Replace(","c, "#"c), nomeCliente, siglaCliente)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDataPrinter, Print_Part, Part_Name, prnHostName, idPart, contactInfo, String.Empty, valoriUp1.Replace(","c, "#"c), valoriUp2.Replace(","c, "#"c), ipAddress, locationInfo.Replace(","c, "#"c), nomeCliente, siglaCliente)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -153,7 +153,7 @@ Partial Public Class GetData
                 '************************************************************************************
                 '* Inserção na tabela DeviceDemanda                                                 *
                 '************************************************************************************
-                RecordDeviceMetrics(Me._deviceName, Me._deviceSerial, logTimeStamp, sequenceType, collectorName, contentID, l100_10_1_1_Contador_de_Completadas, l100_10_2_1_Endereco_MAC, String.Empty, l100_10_1_1_Numero_de_Serie.Replace(","c, "#"c), l100_10_2_1_Numero_de_Serie.Replace(","c, "#"c), ipAddress, l100_10_1_1_Localizacao.Replace(","c, "#"c), Ciclos, ErrSomenteMono)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, logTimeStamp, sequenceType, collectorName, contentID, l100_10_1_1_Contador_de_Completadas, l100_10_2_1_Endereco_MAC, String.Empty, l100_10_1_1_Numero_de_Serie.Replace(","c, "#"c), l100_10_2_1_Numero_de_Serie.Replace(","c, "#"c), ipAddress, l100_10_1_1_Localizacao.Replace(","c, "#"c), Ciclos, ErrSomenteMono)
             Catch writeError As Exception
                 ' The same resource string opens and closes the four-entry block, so each
                 ' failure stays delimited in the error log. GravaLogError runs only after all
@@ -339,7 +339,7 @@ Partial Public Class GetData
                 '************************************************************************************
                 '* Inserção na tabela DeviceDemanda                                                 *
                 '************************************************************************************
-                RecordDeviceMetrics(Me._deviceName, Me._deviceSerial, logTimeStamp, sequenceType, collectorName, contentID, l100_10_1_1_Contador_de_Completadas, l100_10_2_1_Endereco_MAC, String.Empty, l100_10_1_1_Numero_de_Serie.Replace(","c, "#"c), l100_10_2_1_Numero_de_Serie.Replace(","c, "#"c), ipAddress, l100_10_1_1_Localizacao.Replace(","c, "#"c), Ciclos, ErrSomenteMono)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, logTimeStamp, sequenceType, collectorName, contentID, l100_10_1_1_Contador_de_Completadas, l100_10_2_1_Endereco_MAC, String.Empty, l100_10_1_1_Numero_de_Serie.Replace(","c, "#"c), l100_10_2_1_Numero_de_Serie.Replace(","c, "#"c), ipAddress, l100_10_1_1_Localizacao.Replace(","c, "#"c), Ciclos, ErrSomenteMono)
             Catch writeError As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -437,7 +437,7 @@ Partial Public Class GetData
             '************************************************************************************
             '* Inserção na tabela DeviceDemanda                                                 *
             '************************************************************************************
-            RecordDeviceMetrics(Me._deviceName, Me._deviceSerial, logTimeStamp, sequenceType, collectorName, contentID, l100_10_1_1_Contador_de_Completadas, l100_10_2_1_Endereco_MAC, String.Empty, l100_10_1_1_Numero_de_Serie.Replace(","c, "#"c), l100_10_2_1_Numero_de_Serie.Replace(","c, "#"c), ipAddress, l100_10_1_1_Localizacao.Replace(","c, "#"c), Ciclos, ErrSomenteMono)
+            SaveInventoryReport(Me._deviceName, Me._deviceSerial, logTimeStamp, sequenceType, collectorName, contentID, l100_10_1_1_Contador_de_Completadas, l100_10_2_1_Endereco_MAC, String.Empty, l100_10_1_1_Numero_de_Serie.Replace(","c, "#"c), l100_10_2_1_Numero_de_Serie.Replace(","c, "#"c), ipAddress, l100_10_1_1_Localizacao.Replace(","c, "#"c), Ciclos, ErrSomenteMono)
 
         Catch ex As SnmpSharpNet.SnmpException
             ' SNMP agent may not be running at the given address.
@@ -568,7 +568,7 @@ Partial Public Class GetData
                 '************************************************************************************
                 '* Inserção na tabela DeviceDemanda                                                 *
                 '************************************************************************************
-                RecordDeviceMetrics(Me._deviceName, Me._deviceSerial, logTimeStamp, sequenceType, collectorName, contentID, l100_10_1_1_Contador_de_Completadas, l100_10_2_1_Endereco_MAC, String.Empty, l100_10_1_1_Numero_de_Serie.Replace(","c, "#"c), l100_10_2_1_Numero_de_Serie.Replace(","c, "#"c), ipAddress, l100_10_1_1_Localizacao.Replace(","c, "#"c), Ciclos, ErrSomenteMono)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, logTimeStamp, sequenceType, collectorName, contentID, l100_10_1_1_Contador_de_Completadas, l100_10_2_1_Endereco_MAC, String.Empty, l100_10_1_1_Numero_de_Serie.Replace(","c, "#"c), l100_10_2_1_Numero_de_Serie.Replace(","c, "#"c), ipAddress, l100_10_1_1_Localizacao.Replace(","c, "#"c), Ciclos, ErrSomenteMono)
             Catch writeError As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -666,7 +666,7 @@ Partial Public Class GetData
             '************************************************************************************
             '* Inserção na tabela DeviceDemanda                                                 *
             '************************************************************************************
-            RecordDeviceMetrics(Me._deviceName, Me._deviceSerial, logTimeStamp, sequenceType, collectorName, contentID, l100_10_1_1_Contador_de_Completadas, l100_10_2_1_Endereco_MAC, String.Empty, l100_10_1_1_Numero_de_Serie.Replace(","c, "#"c), l100_10_2_1_Numero_de_Serie.Replace(","c, "#"c), ipAddress, l100_10_1_1_Localizacao.Replace(","c, "#"c), Ciclos, ErrSomenteMono)
+            SaveInventoryReport(Me._deviceName, Me._deviceSerial, logTimeStamp, sequenceType, collectorName, contentID, l100_10_1_1_Contador_de_Completadas, l100_10_2_1_Endereco_MAC, String.Empty, l100_10_1_1_Numero_de_Serie.Replace(","c, "#"c), l100_10_2_1_Numero_de_Serie.Replace(","c, "#"c), ipAddress, l100_10_1_1_Localizacao.Replace(","c, "#"c), Ciclos, ErrSomenteMono)
 
         Catch ex As SnmpSharpNet.SnmpException
             ' SNMP agent may not be running at the given address.

@@ -115,7 +115,7 @@ Partial Public Class GetData
             WriteXMLData(ip, com, ver, tmpGroup, tmpAgent, tmpSerial, tmpTimestamp)
 
             'Grava Log via Layout Novo..
-            SaveDeviceLog(_deviceName, _deviceSerial, tmpTimestamp, tmpGroup, tmpAgent, tmpSerial, tmpDeviceID, tmpModelName, String.Empty, tmpModelHex.Replace(","c, "#"c), tmpSerialHex.Replace(","c, "#"c), ip, tmpDeviceInfo.Replace(","c, "#"c), tmpCode, tmpDeviceType)
+            SaveInventoryReport(_deviceName, _deviceSerial, tmpTimestamp, tmpGroup, tmpAgent, tmpSerial, tmpDeviceID, tmpModelName, String.Empty, tmpModelHex.Replace(","c, "#"c), tmpSerialHex.Replace(","c, "#"c), ip, tmpDeviceInfo.Replace(","c, "#"c), tmpCode, tmpDeviceType)
 
         Catch sex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82359987), ResourceStrings.GetString(82379631) & sex.Message)
@@ -201,7 +201,7 @@ Partial Public Class GetData
             WriteXMLData(ip, com, ver, tmpGroup, tmpAgent, tmpSerial, tmpTimestamp)
 
             'Grava Log via Layout Novo..
-            SaveDeviceLog(_deviceName, _deviceSerial, tmpTimestamp, tmpGroup, tmpAgent, tmpSerial, tmpDeviceID, tmpModelName, String.Empty, tmpModelHex.Replace(","c, "#"c), tmpSerialHex.Replace(","c, "#"c), ip, tmpDeviceInfo.Replace(","c, "#"c), tmpCode, tmpDeviceType)
+            SaveInventoryReport(_deviceName, _deviceSerial, tmpTimestamp, tmpGroup, tmpAgent, tmpSerial, tmpDeviceID, tmpModelName, String.Empty, tmpModelHex.Replace(","c, "#"c), tmpSerialHex.Replace(","c, "#"c), ip, tmpDeviceInfo.Replace(","c, "#"c), tmpCode, tmpDeviceType)
 
         Catch sex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361737), ResourceStrings.GetString(82379631) & sex.Message)
@@ -293,7 +293,7 @@ Partial Public Class GetData
             WriteXMLData(ip, com, ver, tmpGroup, tmpAgent, tmpSerial, tmpTimestamp)
 
             'Grava Log via Layout Novo..
-            SaveDeviceLog(_deviceName, _deviceSerial, tmpTimestamp, tmpGroup, tmpAgent, tmpSerial, tmpDeviceID, tmpModelName, String.Empty, tmpModelHex.Replace(","c, "#"c), tmpSerialHex.Replace(","c, "#"c), ip, tmpDeviceInfo.Replace(","c, "#"c), tmpCode, tmpDeviceType)
+            SaveInventoryReport(_deviceName, _deviceSerial, tmpTimestamp, tmpGroup, tmpAgent, tmpSerial, tmpDeviceID, tmpModelName, String.Empty, tmpModelHex.Replace(","c, "#"c), tmpSerialHex.Replace(","c, "#"c), ip, tmpDeviceInfo.Replace(","c, "#"c), tmpCode, tmpDeviceType)
 
         Catch sex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82359928), ResourceStrings.GetString(82379631) & sex.Message)
@@ -394,7 +394,7 @@ Partial Public Class GetData
                 WriteXMLData(ip, com, ver, tmpGroup, tmpAgent, tmpSerial, tmpTimestamp)
 
                 'Grava Log via Layout Novo..
-                SaveDeviceLog(_deviceName, _deviceSerial, tmpTimestamp, tmpGroup, tmpAgent, tmpSerial, tmpDeviceID, tmpModelName, String.Empty, tmpModelHex.Replace(","c, "#"c), tmpSerialHex.Replace(","c, "#"c), ip, tmpDeviceInfo.Replace(","c, "#"c), tmpCode, tmpDeviceType)
+                SaveInventoryReport(_deviceName, _deviceSerial, tmpTimestamp, tmpGroup, tmpAgent, tmpSerial, tmpDeviceID, tmpModelName, String.Empty, tmpModelHex.Replace(","c, "#"c), tmpSerialHex.Replace(","c, "#"c), ip, tmpDeviceInfo.Replace(","c, "#"c), tmpCode, tmpDeviceType)
             Catch ex As Exception
                 ' The error entry is four lines: a separator, two timestamped lines (the second
                 ' ends with the exception message), and a closing separator. Each timestamp reads
@@ -544,7 +544,7 @@ Partial Public Class GetData
                 WriteXMLData(ip, com, ver, tmpGroup, tmpAgent, tmpSerial, tmpTimestamp)
 
                 'Grava Log via Layout Novo..
-                SaveDeviceLog(_deviceName, _deviceSerial, tmpTimestamp, tmpGroup, tmpAgent, tmpSerial, tmpDeviceID, tmpModelName, String.Empty, tmpModelHex.Replace(","c, "#"c), tmpSerialHex.Replace(","c, "#"c), ip, tmpDeviceInfo.Replace(","c, "#"c), tmpCode, tmpDeviceType)
+                SaveInventoryReport(_deviceName, _deviceSerial, tmpTimestamp, tmpGroup, tmpAgent, tmpSerial, tmpDeviceID, tmpModelName, String.Empty, tmpModelHex.Replace(","c, "#"c), tmpSerialHex.Replace(","c, "#"c), ip, tmpDeviceInfo.Replace(","c, "#"c), tmpCode, tmpDeviceType)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

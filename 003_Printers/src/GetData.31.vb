@@ -108,13 +108,13 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82437485) & magenBlack)
             ' ManageTonerLevels receives the derived saturCino, so it sees the subtraction
             ' result rather than a device value.
-            ManageTonerLevels(deviceIp, community, versionText, objVBSub, objOID, saturColor, saturCino)
+            WriteXMLData(deviceIp, community, versionText, objVBSub, objOID, saturColor, saturCino)
 
             ' Write failures are caught here so that alerts and events are still refreshed
             ' afterwards. Any exception type is caught here, unlike the outer handler.
             Try
                 WriteXMLData(deviceIp, community, versionText, objVBShutDown, objVBSub, objOID, readDate)
-                WriteMPSWebData(_deviceName, _deviceSerial, readDate, objVBShutDown, objVBSub, objOID, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, deviceIp, String.Empty, objGenCompany, objDeviceModel)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, objVBShutDown, objVBSub, objOID, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, deviceIp, String.Empty, objGenCompany, objDeviceModel)
 
             Catch writeError As Exception
                 ' A separator entry written first and last frames one failure in the log.
@@ -231,11 +231,11 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82380222) & amareColor)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82380196) & OutrosSaturColor)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82437485) & magenBlack)
-            ManageTonerLevels(deviceIp, community, versionText, objVBSub, objOID, saturColor, saturCino)
+            WriteXMLData(deviceIp, community, versionText, objVBSub, objOID, saturColor, saturCino)
 
             Try
                 WriteXMLData(deviceIp, community, versionText, objVBShutDown, objVBSub, objOID, readDate)
-                WriteMPSWebData(_deviceName, _deviceSerial, readDate, objVBShutDown, objVBSub, objOID, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, deviceIp, String.Empty, objGenCompany, objDeviceModel)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, objVBShutDown, objVBSub, objOID, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, deviceIp, String.Empty, objGenCompany, objDeviceModel)
 
             Catch writeError As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -347,7 +347,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(deviceIp, community, versionText, objVBShutDown, objVBSub, objOID, readDate)
-                WriteMPSWebData(_deviceName, _deviceSerial, readDate, objVBShutDown, objVBSub, objOID, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, deviceIp, String.Empty, objGenCompany, objDeviceModel)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, objVBShutDown, objVBSub, objOID, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, deviceIp, String.Empty, objGenCompany, objDeviceModel)
 
             Catch objException As Exception
 
@@ -460,7 +460,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(deviceIp, community, versionText, objVBShutDown, objVBSub, objOID, readDate)
-                WriteMPSWebData(_deviceName, _deviceSerial, readDate, objVBShutDown, objVBSub, objOID, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, deviceIp, String.Empty, objGenCompany, objDeviceModel)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, objVBShutDown, objVBSub, objOID, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, deviceIp, String.Empty, objGenCompany, objDeviceModel)
 
             Catch objException As Exception
 

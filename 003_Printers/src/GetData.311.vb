@@ -112,7 +112,7 @@ Partial Public Class GetData
                 ' error log is written.
                 WriteXMLData(hostIp, comp_reading, snmp_type, printerType, result.VbList.Item(0).Value.ToString, varList, startTime)
 
-                SavePrinterRecord(_deviceName, _deviceSerial, startTime, printerType, result.VbList.Item(0).Value.ToString, _
+                SaveInventoryReport(_deviceName, _deviceSerial, startTime, printerType, result.VbList.Item(0).Value.ToString, _
                                   varList, PrintName, result.VbList.Item(4).Value.ToString, String.Empty, String.Empty, String.Empty, _
                                   hostIp, result.VbList.Item(3).Value.ToString, OID_ColorType, OID_SupplieClass)
             Catch ex As Exception
@@ -208,7 +208,7 @@ Partial Public Class GetData
                                  tonerSuppClass & ResourceStrings.GetString(82438990) & Percentual & ResourceStrings.GetString(82438990) & _
                                  ColorSupply)
 
-                SaveSupplyRecord(_deviceName, Ip, Color, Modelo, brand, SerialNumber, tonerSuppClass, ColorSupply, AddSupply, _
+                SaveSupplyLevel(_deviceName, Ip, Color, Modelo, brand, SerialNumber, tonerSuppClass, ColorSupply, AddSupply, _
                                  Emp_code, SuppValueSN, Percentual)
             Catch ex As Exception
                 ' This handler also catches SnmpException from the queries above, so an SNMP
@@ -289,7 +289,7 @@ Partial Public Class GetData
                                  tonerSuppClass & ResourceStrings.GetString(82438990) & Percentual & ResourceStrings.GetString(82438990) & _
                                  ColorSupply)
 
-                SaveSupplyRecord(_deviceName, Ip, Color, Modelo, brand, SerialNumber, tonerSuppClass, ColorSupply, AddSupply, _
+                SaveSupplyLevel(_deviceName, Ip, Color, Modelo, brand, SerialNumber, tonerSuppClass, ColorSupply, AddSupply, _
                                  Emp_code, SuppValueSN, Percentual)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & SerialNumber, _
@@ -362,7 +362,7 @@ Partial Public Class GetData
                                  tonerSuppClass & ResourceStrings.GetString(82438990) & Percentual & ResourceStrings.GetString(82438990) & _
                                  ColorSupply)
 
-                SaveSupplyRecord(_deviceName, Ip, Color, Modelo, brand, SerialNumber, tonerSuppClass, ColorSupply, AddSupply, _
+                SaveSupplyLevel(_deviceName, Ip, Color, Modelo, brand, SerialNumber, tonerSuppClass, ColorSupply, AddSupply, _
                                  Emp_code, SuppValueSN, Percentual)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & SerialNumber, _

@@ -119,7 +119,7 @@ Partial Public Class GetData
                              CallByName(CallByName(CallByName(Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString(),
                              SysDate)
 
-                InsertDeviceInfo(_deviceName, _deviceSerial, SysDate, DeviceAdditional,
+                SaveInventoryReport(_deviceName, _deviceSerial, SysDate, DeviceAdditional,
                                  CallByName(CallByName(CallByName(Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString(),
                                  CallByName(CallByName(CallByName(Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString(),
                                  DecodedText,
@@ -254,7 +254,7 @@ Partial Public Class GetData
                     ' type, level, color.
                     _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & SysDate & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & MonoCounter & ResourceStrings.GetString(82438990) & SupplyName & ResourceStrings.GetString(82438990) & CartridgeSerial & ResourceStrings.GetString(82438990) & SupplyInfo & ResourceStrings.GetString(82438990) & SupplyType & ResourceStrings.GetString(82438990) & Level & ResourceStrings.GetString(82438990) & SupplyColor)
 
-                    InsertEntityType(Revenda, Cliente, SysDate, Modelo, DeviceAdditional, DeviceSerial,
+                    SaveSupplyLevel(Revenda, Cliente, SysDate, Modelo, DeviceAdditional, DeviceSerial,
                                      SupplyType, SupplyColor, SupplyName, MonoCounter, CartridgeSerial, Level)
                 Else
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82373091))

@@ -122,7 +122,7 @@ Partial Public Class GetData
                 _detailLines.Add(Revenda & ";" & Cliente & ";" & Data2 & ";" & DeviceSerial & ";" & VarCounterMono & ";" & TonerSerial & ";" & TonerPNExt & ";" & TonerPN & ";" & Cor & ";" & TonerPercent & ";" & TonerLevel)
                 ' The detail line is added before saving. If SaveTonerImpressora throws, the line
                 ' stays in _detailLines, but the failure is logged as if it were a read error.
-                SaveTonerImpressora(Revenda, Cliente, Data2, Modelo, ModeloFiltrado, DeviceSerial_, Cor, TonerLevel, TonerSerial, VarCounterMono, TonerPNExt, TonerPercent)
+                SaveSupplyLevel(Revenda, Cliente, Data2, Modelo, ModeloFiltrado, DeviceSerial_, Cor, TonerLevel, TonerSerial, VarCounterMono, TonerPNExt, TonerPercent)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & "@" & DeviceSerial_, ResourceStrings.GetString(82438937) & TonerSerial & " - " & TonerLevel)
@@ -145,7 +145,7 @@ Partial Public Class GetData
                 TonerPercent = CInt(respData.Pdu.VbList(9).Value.ToString) / CInt(respData.Pdu.VbList(8).Value.ToString) * 100
                 ' From cyan onward the colour counter is written in place of the mono counter.
                 _detailLines.Add(Revenda & ";" & Cliente & ";" & Data2 & ";" & DeviceSerial & ";" & VarCounterColor & ";" & TonerSerial & ";" & TonerPNExt & ";" & TonerPN & ";" & Cor & ";" & TonerPercent & ";" & TonerLevel)
-                SaveTonerImpressora(Revenda, Cliente, Data2, Modelo, ModeloFiltrado, DeviceSerial_, Cor, TonerLevel, TonerSerial, VarCounterColor, TonerPNExt, TonerPercent)
+                SaveSupplyLevel(Revenda, Cliente, Data2, Modelo, ModeloFiltrado, DeviceSerial_, Cor, TonerLevel, TonerSerial, VarCounterColor, TonerPNExt, TonerPercent)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & "@" & DeviceSerial_, ResourceStrings.GetString(82438937) & TonerSerial & " - " & TonerLevel)
@@ -167,7 +167,7 @@ Partial Public Class GetData
                 TonerLevel = _dh.Color_Magenta
                 TonerPercent = CInt(respData.Pdu.VbList(14).Value.ToString) / CInt(respData.Pdu.VbList(13).Value.ToString) * 100
                 _detailLines.Add(Revenda & ";" & Cliente & ";" & Data2 & ";" & DeviceSerial & ";" & VarCounterColor & ";" & TonerSerial & ";" & TonerPNExt & ";" & TonerPN & ";" & Cor & ";" & TonerPercent & ";" & TonerLevel)
-                SaveTonerImpressora(Revenda, Cliente, Data2, Modelo, ModeloFiltrado, DeviceSerial_, Cor, TonerLevel, TonerSerial, VarCounterColor, TonerPNExt, TonerPercent)
+                SaveSupplyLevel(Revenda, Cliente, Data2, Modelo, ModeloFiltrado, DeviceSerial_, Cor, TonerLevel, TonerSerial, VarCounterColor, TonerPNExt, TonerPercent)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & "@" & DeviceSerial_, ResourceStrings.GetString(82438937) & TonerSerial & " - " & TonerLevel)
@@ -189,7 +189,7 @@ Partial Public Class GetData
                 TonerLevel = _dh.Color_Yellow
                 TonerPercent = CInt(respData.Pdu.VbList(19).Value.ToString) / CInt(respData.Pdu.VbList(18).Value.ToString) * 100
                 _detailLines.Add(Revenda & ";" & Cliente & ";" & Data2 & ";" & DeviceSerial & ";" & VarCounterColor & ";" & TonerSerial & ";" & TonerPNExt & ";" & TonerPN & ";" & Cor & ";" & TonerPercent & ";" & TonerLevel)
-                SaveTonerImpressora(Revenda, Cliente, Data2, Modelo, ModeloFiltrado, DeviceSerial_, Cor, TonerLevel, TonerSerial, VarCounterColor, TonerPNExt, TonerPercent)
+                SaveSupplyLevel(Revenda, Cliente, Data2, Modelo, ModeloFiltrado, DeviceSerial_, Cor, TonerLevel, TonerSerial, VarCounterColor, TonerPNExt, TonerPercent)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & "@" & DeviceSerial_, ResourceStrings.GetString(82438937) & TonerSerial & " - " & TonerLevel)

@@ -90,7 +90,7 @@ Partial Public Class GetData
 
                 ' The list line is added first, so if this call throws, the list holds a record
                 ' that the CSV lacks.
-                GravaLinhaCSV(Revenda, Cliente, Data_Hora, Modelo, CounterDiv, DeviceSerial, Toner, Cor, SN, MonoCounter, CurrentToner, TonerPercent)
+                SaveSupplyLevel(Revenda, Cliente, Data_Hora, Modelo, CounterDiv, DeviceSerial, Toner, Cor, SN, MonoCounter, CurrentToner, TonerPercent)
 
             Catch ex As Exception
                 ' An empty Cor in this log means the failure came before the colour was set, while
@@ -171,7 +171,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(Revenda & ";" & Cliente & ";" & Data_Hora & ";" & DeviceSerial & ";" & ColorCounter & ";" & SN & ";" & CurrentToner & ";" & Equipamento & ";" & Toner & ";" & TonerPercent & ";" & Cor)
 
-                GravaLinhaCSV(Revenda, Cliente, Data_Hora, Modelo, CounterDiv, DeviceSerial, Toner, Cor, SN, ColorCounter, CurrentToner, TonerPercent)
+                SaveSupplyLevel(Revenda, Cliente, Data_Hora, Modelo, CounterDiv, DeviceSerial, Toner, Cor, SN, ColorCounter, CurrentToner, TonerPercent)
 
             Catch ex As Exception
                 _logger.TraceLog("[" & Modelo & "] " & DeviceSerial, "Série [" & SN & "]; Cor [" & Cor)
@@ -248,7 +248,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(Revenda & ";" & Cliente & ";" & Data_Hora & ";" & DeviceSerial & ";" & ColorCounter & ";" & SN & ";" & CurrentToner & ";" & Equipamento & ";" & Toner & ";" & TonerPercent & ";" & Cor)
 
-                GravaLinhaCSV(Revenda, Cliente, Data_Hora, Modelo, CounterDiv, DeviceSerial, Toner, Cor, SN, ColorCounter, CurrentToner, TonerPercent)
+                SaveSupplyLevel(Revenda, Cliente, Data_Hora, Modelo, CounterDiv, DeviceSerial, Toner, Cor, SN, ColorCounter, CurrentToner, TonerPercent)
 
             Catch ex As Exception
                 _logger.TraceLog("[" & Modelo & "] " & DeviceSerial, "Série [" & SN & "]; Cor [" & Cor)

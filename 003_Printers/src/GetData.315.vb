@@ -122,7 +122,7 @@ Partial Public Class GetData
                           VV & ResourceStrings.GetString(82438990) & SD & ResourceStrings.GetString(82438990) & DF & ResourceStrings.GetString(82438990) & NA)
 
                 'Grava LOG Resultados
-                Call InfoLog(Revenda, Cliente, VR, Modelo, RR, DeviceSerial, SD, NA, _
+                Call SaveSupplyLevel(Revenda, Cliente, VR, Modelo, RR, DeviceSerial, SD, NA, _
                              BK, ColorCounter, DV, DF)
 
             Catch ex As Exception
@@ -227,7 +227,7 @@ Partial Public Class GetData
                           SD & ResourceStrings.GetString(82438990) & DV & ResourceStrings.GetString(82438990) & DF & ResourceStrings.GetString(82438990) & NA)
 
                 'Grava LOG Resultados
-                Call InfoLog(Revenda, Cliente, VR, Modelo, RR, DeviceSerial, DV, NA, _
+                Call SaveSupplyLevel(Revenda, Cliente, VR, Modelo, RR, DeviceSerial, DV, NA, _
                              BK, MonoCounter, VV, DF)
 
             Catch ex As Exception

@@ -123,7 +123,7 @@ Partial Public Class GetData
                 ' leaves the line in the list.
                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & VerificaData & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & MonoCounter & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Tipo & ResourceStrings.GetString(82438990) & PorcentagemToner & ResourceStrings.GetString(82438990) & Cor)
 
-                SaveToDBTonerOnly(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, MonoCounter, ID, PorcentagemToner)
+                SaveSupplyLevel(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, MonoCounter, ID, PorcentagemToner)
             Catch ex As Exception
                 ' Suprimento and Cor keep the previous supply's values until this block reassigns
                 ' them. A failure early in a block therefore logs the earlier supply's name and
@@ -145,7 +145,7 @@ Partial Public Class GetData
                 ' fuser record MonoCounter.
                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & VerificaData & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & ColorCounter & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Tipo & ResourceStrings.GetString(82438990) & PorcentagemToner & ResourceStrings.GetString(82438990) & Cor)
 
-                SaveToDBTonerOnly(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, ColorCounter, ID, PorcentagemToner)
+                SaveSupplyLevel(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, ColorCounter, ID, PorcentagemToner)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82438937) & Suprimento & ResourceStrings.GetString(82414465) & Cor)
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82439418) + Modelo & ResourceStrings.GetString(82414465) & DeviceSerial)
@@ -162,7 +162,7 @@ Partial Public Class GetData
                 PorcentagemToner = CInt(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & VerificaData & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & ColorCounter & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Tipo & ResourceStrings.GetString(82438990) & PorcentagemToner & ResourceStrings.GetString(82438990) & Cor)
 
-                SaveToDBTonerOnly(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, ColorCounter, ID, PorcentagemToner)
+                SaveSupplyLevel(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, ColorCounter, ID, PorcentagemToner)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82438937) & Suprimento & ResourceStrings.GetString(82414465) & Cor)
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82439418) + Modelo & ResourceStrings.GetString(82414465) & DeviceSerial)
@@ -179,7 +179,7 @@ Partial Public Class GetData
                 PorcentagemToner = CInt(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & VerificaData & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & ColorCounter & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Tipo & ResourceStrings.GetString(82438990) & PorcentagemToner & ResourceStrings.GetString(82438990) & Cor)
 
-                SaveToDBTonerOnly(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, ColorCounter, ID, PorcentagemToner)
+                SaveSupplyLevel(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, ColorCounter, ID, PorcentagemToner)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82438937) & Suprimento & ResourceStrings.GetString(82414465) & Cor)
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82439418) + Modelo & ResourceStrings.GetString(82414465) & DeviceSerial)
@@ -200,7 +200,7 @@ Partial Public Class GetData
                 PorcentagemToner = CInt(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & VerificaData & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & MonoCounter & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Tipo & ResourceStrings.GetString(82438990) & PorcentagemToner & ResourceStrings.GetString(82438990) & Cor)
 
-                SaveToDBTonerOnly(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, MonoCounter, ID, PorcentagemToner)
+                SaveSupplyLevel(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, MonoCounter, ID, PorcentagemToner)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82438937) & Suprimento & ResourceStrings.GetString(82414465) & Cor)
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82439418) + Modelo & ResourceStrings.GetString(82414465) & DeviceSerial)
@@ -217,7 +217,7 @@ Partial Public Class GetData
                 PorcentagemToner = CInt(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 25), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 24), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & VerificaData & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & MonoCounter & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Tipo & ResourceStrings.GetString(82438990) & PorcentagemToner & ResourceStrings.GetString(82438990) & Cor)
 
-                SaveToDBTonerOnly(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, MonoCounter, ID, PorcentagemToner)
+                SaveSupplyLevel(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, MonoCounter, ID, PorcentagemToner)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82438937) & Suprimento & ResourceStrings.GetString(82414465) & Cor)

@@ -86,7 +86,7 @@ Partial Public Class GetData
                 ' Eleven tab-separated fields. RefValueOID and ValueOID are always empty here, and
                 ' black reports MonoCounter where the colours report ColorCounter.
                 _detailLines.Add(Revenda + Chr(9) + Cliente + Chr(9) + dDate + Chr(9) + DeviceSerial + Chr(9) + MonoCounter.ToString + Chr(9) + TotalPgsPB + Chr(9) + RefValueOID + Chr(9) + ValueOID + Chr(9) + TonerType + Chr(9) + CStr(Percent) + Chr(9) + ColorValueOID)
-                RecordSupplyLevel(Revenda, Cliente, dDate, Modelo, OIDType, DeviceSerial, TonerType, ColorValueOID, TotalPgsPB, MonoCounter, RefValueOID, Percent)
+                SaveSupplyLevel(Revenda, Cliente, dDate, Modelo, OIDType, DeviceSerial, TonerType, ColorValueOID, TotalPgsPB, MonoCounter, RefValueOID, Percent)
             Catch ex As Exception
                 _logger.TraceLog("Equipamento: " & Modelo & "/" & DeviceSerial, "Leitura OID Retorno: " & TotalPgsPB & "   ValueOID: " & ColorValueOID)
                 _logger.TraceLog("Equipamento: " & Modelo & "/" & DeviceSerial, "SNMP Nao Retornado: " & Modelo & "   ValueOID: " & DeviceSerial)
@@ -102,7 +102,7 @@ Partial Public Class GetData
                 Percent = CInt(CInt(counterpb.VbList(5).Value.ToString) / CInt(counterpb.VbList(4).Value.ToString) * 100)
 
                 _detailLines.Add(Revenda + Chr(9) + Cliente + Chr(9) + dDate + Chr(9) + DeviceSerial + Chr(9) + ColorCounter.ToString + Chr(9) + TotalPgsPB + Chr(9) + RefValueOID + Chr(9) + ValueOID + Chr(9) + TonerType + Chr(9) + CStr(Percent) + Chr(9) + ColorValueOID)
-                RecordSupplyLevel(Revenda, Cliente, dDate, Modelo, OIDType, DeviceSerial, TonerType, ColorValueOID, TotalPgsPB, ColorCounter, RefValueOID, Percent)
+                SaveSupplyLevel(Revenda, Cliente, dDate, Modelo, OIDType, DeviceSerial, TonerType, ColorValueOID, TotalPgsPB, ColorCounter, RefValueOID, Percent)
             Catch ex As Exception
                 ' If index 3 failed, TotalPgsPB and ColorValueOID still hold the previous
                 ' cartridge's values in these log lines.
@@ -120,7 +120,7 @@ Partial Public Class GetData
                 Percent = CInt(CInt(counterpb.VbList(8).Value.ToString) / CInt(counterpb.VbList(7).Value.ToString) * 100)
 
                 _detailLines.Add(Revenda + Chr(9) + Cliente + Chr(9) + dDate + Chr(9) + DeviceSerial + Chr(9) + ColorCounter.ToString + Chr(9) + TotalPgsPB + Chr(9) + RefValueOID + Chr(9) + ValueOID + Chr(9) + TonerType + Chr(9) + CStr(Percent) + Chr(9) + ColorValueOID)
-                RecordSupplyLevel(Revenda, Cliente, dDate, Modelo, OIDType, DeviceSerial, TonerType, ColorValueOID, TotalPgsPB, ColorCounter, RefValueOID, Percent)
+                SaveSupplyLevel(Revenda, Cliente, dDate, Modelo, OIDType, DeviceSerial, TonerType, ColorValueOID, TotalPgsPB, ColorCounter, RefValueOID, Percent)
             Catch ex As Exception
                 _logger.TraceLog("Equipamento: " & Modelo & "/" & DeviceSerial, "Leitura OID Retorno: " & TotalPgsPB & "   ValueOID: " & ColorValueOID)
                 _logger.TraceLog("Equipamento: " & Modelo & "/" & DeviceSerial, "SNMP Nao Retornado: " & Modelo & "   ValueOID: " & DeviceSerial)
@@ -136,7 +136,7 @@ Partial Public Class GetData
                 Percent = CInt(CInt(counterpb.VbList(11).Value.ToString) / CInt(counterpb.VbList(10).Value.ToString) * 100)
 
                 _detailLines.Add(Revenda + Chr(9) + Cliente + Chr(9) + dDate + Chr(9) + DeviceSerial + Chr(9) + ColorCounter.ToString + Chr(9) + TotalPgsPB + Chr(9) + RefValueOID + Chr(9) + ValueOID + Chr(9) + TonerType + Chr(9) + CStr(Percent) + Chr(9) + ColorValueOID)
-                RecordSupplyLevel(Revenda, Cliente, dDate, Modelo, OIDType, DeviceSerial, TonerType, ColorValueOID, TotalPgsPB, ColorCounter, RefValueOID, Percent)
+                SaveSupplyLevel(Revenda, Cliente, dDate, Modelo, OIDType, DeviceSerial, TonerType, ColorValueOID, TotalPgsPB, ColorCounter, RefValueOID, Percent)
             Catch ex As Exception
                 _logger.TraceLog("Equipamento: " & Modelo & "/" & DeviceSerial, "Leitura OID Retorno: " & TotalPgsPB & "   ValueOID: " & ColorValueOID)
                 _logger.TraceLog("Equipamento: " & Modelo & "/" & DeviceSerial, "SNMP Nao Retornado: " & Modelo & "   ValueOID: " & DeviceSerial)

@@ -60,7 +60,7 @@ Partial Public Class GetData
 
             End Select
 
-            Dim Sender As IpAddress = New IpAddress(Endereco)
+            Dim Sender As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(Endereco)
             Dim Target As UdpTarget = New UdpTarget(Sender, 161, 2000, 1)
 
             Pdu = New Pdu(PduType.Get)
@@ -105,7 +105,7 @@ Partial Public Class GetData
                 Level = CInt(Response.Pdu.VbList(4).Value.ToString)
 
                 _detailLines.Add(Revenda & "|" & Cliente & "|" & DateCounter & "|" & DeviceSerial & "|" & MonoCounter & "|" & ReciveStr & "|" & UnitStr & "|" & TypeStr & "|" & RedeType & "|" & Level & "|" & ColorStr)
-                AddSysCounterAlert(Revenda, Cliente, DateCounter, Modelo, ID, DeviceSerial, RedeType, ColorStr, ReciveStr, MonoCounter, UnitStr, Level)
+                SaveSupplyLevel(Revenda, Cliente, DateCounter, Modelo, ID, DeviceSerial, RedeType, ColorStr, ReciveStr, MonoCounter, UnitStr, Level)
 
             Catch ex As Exception
 
@@ -129,7 +129,7 @@ Partial Public Class GetData
                 Level = CInt(Response.Pdu.VbList(9).Value.ToString)
 
                 _detailLines.Add(Revenda & "|" & Cliente & "|" & DateCounter & "|" & DeviceSerial & "|" & ColorCounter & "|" & ReciveStr & "|" & UnitStr & "|" & TypeStr & "|" & RedeType & "|" & Level & "|" & ColorStr)
-                AddSysCounterAlert(Revenda, Cliente, DateCounter, Modelo, ID, DeviceSerial, RedeType, ColorStr, ReciveStr, ColorCounter, UnitStr, Level)
+                SaveSupplyLevel(Revenda, Cliente, DateCounter, Modelo, ID, DeviceSerial, RedeType, ColorStr, ReciveStr, ColorCounter, UnitStr, Level)
 
             Catch ex As Exception
 
@@ -153,7 +153,7 @@ Partial Public Class GetData
                 Level = CInt(Response.Pdu.VbList(14).Value.ToString)
 
                 _detailLines.Add(Revenda & "|" & Cliente & "|" & DateCounter & "|" & DeviceSerial & "|" & ColorCounter & "|" & ReciveStr & "|" & UnitStr & "|" & TypeStr & "|" & RedeType & "|" & Level & "|" & ColorStr)
-                AddSysCounterAlert(Revenda, Cliente, DateCounter, Modelo, ID, DeviceSerial, RedeType, ColorStr, ReciveStr, ColorCounter, UnitStr, Level)
+                SaveSupplyLevel(Revenda, Cliente, DateCounter, Modelo, ID, DeviceSerial, RedeType, ColorStr, ReciveStr, ColorCounter, UnitStr, Level)
 
             Catch ex As Exception
 
@@ -177,7 +177,7 @@ Partial Public Class GetData
                 Level = CInt(Response.Pdu.VbList(19).Value.ToString)
 
                 _detailLines.Add(Revenda & "|" & Cliente & "|" & DateCounter & "|" & DeviceSerial & "|" & ColorCounter & "|" & ReciveStr & "|" & UnitStr & "|" & TypeStr & "|" & RedeType & "|" & Level & "|" & ColorStr)
-                AddSysCounterAlert(Revenda, Cliente, DateCounter, Modelo, ID, DeviceSerial, RedeType, ColorStr, ReciveStr, ColorCounter, UnitStr, Level)
+                SaveSupplyLevel(Revenda, Cliente, DateCounter, Modelo, ID, DeviceSerial, RedeType, ColorStr, ReciveStr, ColorCounter, UnitStr, Level)
 
             Catch ex As Exception
 
@@ -228,7 +228,7 @@ Partial Public Class GetData
                     ColorAlert = _dh.Color_Black
 
                     _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Data & "|" & ReciveAlert & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                    AddSysCounterAlert(_deviceName, _deviceSerial, SplUpdate, Modelo, ID, DeviceSerial, RedeAlert, ColorAlert, Data, MonoCounter, ReciveAlert, Counter)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, ID, DeviceSerial, RedeAlert, ColorAlert, Data, MonoCounter, ReciveAlert, Counter)
 
                 End If
 
@@ -241,7 +241,7 @@ Partial Public Class GetData
                     ColorAlert = _dh.Color_Cyan
 
                     _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Data & "|" & ReciveAlert & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                    AddSysCounterAlert(_deviceName, _deviceSerial, SplUpdate, Modelo, ID, DeviceSerial, RedeAlert, ColorAlert, Data, ColorCount, ReciveAlert, Counter)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, ID, DeviceSerial, RedeAlert, ColorAlert, Data, ColorCount, ReciveAlert, Counter)
 
                 End If
 
@@ -254,7 +254,7 @@ Partial Public Class GetData
                     ColorAlert = _dh.Color_Magenta
 
                     _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Data & "|" & ReciveAlert & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                    AddSysCounterAlert(_deviceName, _deviceSerial, SplUpdate, Modelo, ID, DeviceSerial, RedeAlert, ColorAlert, Data, ColorCount, ReciveAlert, Counter)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, ID, DeviceSerial, RedeAlert, ColorAlert, Data, ColorCount, ReciveAlert, Counter)
 
                 End If
 
@@ -267,7 +267,7 @@ Partial Public Class GetData
                     ColorAlert = _dh.Color_Yellow
 
                     _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Data & "|" & ReciveAlert & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                    AddSysCounterAlert(_deviceName, _deviceSerial, SplUpdate, Modelo, ID, DeviceSerial, RedeAlert, ColorAlert, Data, ColorCount, ReciveAlert, Counter)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, ID, DeviceSerial, RedeAlert, ColorAlert, Data, ColorCount, ReciveAlert, Counter)
 
                 End If
 
@@ -339,7 +339,7 @@ Partial Public Class GetData
                                 Counter = 0
                             End Try
                             _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & AlertLevel & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                            AddSysCounterAlert(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, AlertLevel, Counter)
+                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, AlertLevel, Counter)
                         Catch ex As Exception
 
                         End Try
@@ -354,7 +354,7 @@ Partial Public Class GetData
                                 Counter = 0
                             End Try
                             _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & AlertLevel & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                            AddSysCounterAlert(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, AlertLevel, Counter)
+                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, AlertLevel, Counter)
                         Catch ex As Exception
 
                         End Try
@@ -369,7 +369,7 @@ Partial Public Class GetData
                                 Counter = 0
                             End Try
                             _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & AlertLevel & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                            AddSysCounterAlert(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, AlertLevel, Counter)
+                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, AlertLevel, Counter)
                         Catch ex As Exception
 
                         End Try
@@ -384,7 +384,7 @@ Partial Public Class GetData
                                 Counter = 0
                             End Try
                             _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & AlertLevel & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                            AddSysCounterAlert(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, MonoCounter, AlertLevel, Counter)
+                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, MonoCounter, AlertLevel, Counter)
                         Catch ex As Exception
 
                         End Try

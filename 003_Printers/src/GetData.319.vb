@@ -55,7 +55,7 @@ Partial Public Class GetData
                                 NivelMagenta = 0
                             End Try
                             _detailLines.Add(Me._deviceName & "','" & Me._deviceSerial & "','" & SplUpdate & "','" & DeviceSerial & "','" & MonoCounter & "','" & Numero_Tonner & "','" & ModeloCartridge_ProductCode & "','" & NomeCartridge_Label & "','" & Descricao_Tipo_tonner & "','" & NivelMagenta & "','" & CorCartridge)
-                            Call sbrAtualizaTonner2(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
+                            Call SaveSupplyLevel(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
 
                         Catch
                         End Try
@@ -70,7 +70,7 @@ Partial Public Class GetData
                                 NivelMagenta = 0
                             End Try
                             _detailLines.Add(Me._deviceName & "','" & Me._deviceSerial & "','" & SplUpdate & "','" & DeviceSerial & "','" & MonoCounter & "','" & Numero_Tonner & "','" & ModeloCartridge_ProductCode & "','" & NomeCartridge_Label & "','" & Descricao_Tipo_tonner & "','" & NivelMagenta & "','" & CorCartridge)
-                            Call sbrAtualizaTonner2(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
+                            Call SaveSupplyLevel(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
 
                         Catch
                         End Try
@@ -85,7 +85,7 @@ Partial Public Class GetData
                                 NivelMagenta = 0
                             End Try
                             _detailLines.Add(Me._deviceName & "','" & Me._deviceSerial & "','" & SplUpdate & "','" & DeviceSerial & "','" & MonoCounter & "','" & Numero_Tonner & "','" & ModeloCartridge_ProductCode & "','" & NomeCartridge_Label & "','" & Descricao_Tipo_tonner & "','" & NivelMagenta & "','" & CorCartridge)
-                            Call sbrAtualizaTonner2(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
+                            Call SaveSupplyLevel(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
 
                         Catch
                         End Try
@@ -100,7 +100,7 @@ Partial Public Class GetData
                                 NivelMagenta = 0
                             End Try
                             _detailLines.Add(Me._deviceName & "','" & Me._deviceSerial & "','" & SplUpdate & "','" & DeviceSerial & "','" & MonoCounter & "','" & Numero_Tonner & "','" & ModeloCartridge_ProductCode & "','" & NomeCartridge_Label & "','" & Descricao_Tipo_tonner & "','" & NivelMagenta & "','" & CorCartridge)
-                            Call sbrAtualizaTonner2(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, MonoCounter, ModeloCartridge_ProductCode, NivelMagenta)
+                            Call SaveSupplyLevel(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, MonoCounter, ModeloCartridge_ProductCode, NivelMagenta)
                         Catch
                         End Try
                 End Select
@@ -163,7 +163,7 @@ Partial Public Class GetData
                                 NivelMagenta = 0
                             End Try
                             _detailLines.Add(Me._deviceName & "','" & Me._deviceSerial & "','" & SplUpdate & "','" & DeviceSerial & "','" & MonoCounter & "','" & Numero_Tonner & "','" & ModeloCartridge_ProductCode & "','" & NomeCartridge_Label & "','" & Descricao_Tipo_tonner & "','" & NivelMagenta & "','" & CorCartridge)
-                            Call sbrAtualizaTonner2(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
+                            Call SaveSupplyLevel(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
 
                         Catch
                         End Try
@@ -178,7 +178,7 @@ Partial Public Class GetData
                                 NivelMagenta = 0
                             End Try
                             _detailLines.Add(Me._deviceName & "','" & Me._deviceSerial & "','" & SplUpdate & "','" & DeviceSerial & "','" & MonoCounter & "','" & Numero_Tonner & "','" & ModeloCartridge_ProductCode & "','" & NomeCartridge_Label & "','" & Descricao_Tipo_tonner & "','" & NivelMagenta & "','" & CorCartridge)
-                            Call sbrAtualizaTonner2(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
+                            Call SaveSupplyLevel(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
 
                         Catch
                         End Try
@@ -193,7 +193,7 @@ Partial Public Class GetData
                                 NivelMagenta = 0
                             End Try
                             _detailLines.Add(Me._deviceName & "','" & Me._deviceSerial & "','" & SplUpdate & "','" & DeviceSerial & "','" & MonoCounter & "','" & Numero_Tonner & "','" & ModeloCartridge_ProductCode & "','" & NomeCartridge_Label & "','" & Descricao_Tipo_tonner & "','" & NivelMagenta & "','" & CorCartridge)
-                            Call sbrAtualizaTonner2(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
+                            Call SaveSupplyLevel(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, ColorCount, ModeloCartridge_ProductCode, NivelMagenta)
 
                         Catch
                         End Try
@@ -208,7 +208,7 @@ Partial Public Class GetData
                                 NivelMagenta = 0
                             End Try
                             _detailLines.Add(Me._deviceName & "','" & Me._deviceSerial & "','" & SplUpdate & "','" & DeviceSerial & "','" & MonoCounter & "','" & Numero_Tonner & "','" & ModeloCartridge_ProductCode & "','" & NomeCartridge_Label & "','" & Descricao_Tipo_tonner & "','" & NivelMagenta & "','" & CorCartridge)
-                            Call sbrAtualizaTonner2(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, MonoCounter, ModeloCartridge_ProductCode, NivelMagenta)
+                            Call SaveSupplyLevel(Me._deviceName, Me._deviceSerial, SplUpdate, Modelo, "NORMAL", DeviceSerial, Descricao_Tipo_tonner, CorCartridge, Numero_Tonner, MonoCounter, ModeloCartridge_ProductCode, NivelMagenta)
                         Catch
                         End Try
                 End Select
@@ -250,7 +250,7 @@ Partial Public Class GetData
             End Select
 
             'Target Host
-            Dim Ip = New IpAddress(Dispositivo)
+            Dim Ip = New SnmpSharpNet.IpAddress(Dispositivo)
             Dim peer As New UdpTarget(Ip, 161, 2000, 1)
             Dim pdu1 As New Pdu(PduType.Get)
 
@@ -286,7 +286,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(Dispositivo, PublicComunit, VersaoSNMP, Ciclo, Modelo, NumeroSerie, Data_Atual)
-                SaveDeviceData(Me._deviceName, Me._deviceSerial, Data_Atual, Ciclo, Modelo, NumeroSerie, DescricaoDispositivo, SituacaoDispositivo, StatusImpressora, String.Empty, String.Empty, Dispositivo, LocalDispositivo, Aux_OID_SerialNumber, Aux_OID_MacAddress)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, Data_Atual, Ciclo, Modelo, NumeroSerie, DescricaoDispositivo, SituacaoDispositivo, StatusImpressora, String.Empty, String.Empty, Dispositivo, LocalDispositivo, Aux_OID_SerialNumber, Aux_OID_MacAddress)
             Catch ex As Exception
                 _errorLog.Add("------------------------------------------------------------")
                 _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss:fff") & " - Exception")

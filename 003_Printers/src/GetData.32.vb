@@ -56,7 +56,7 @@ Partial Public Class GetData
                 _deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strCreatedAt &
                 ResourceStrings.GetString(82438990) & strPrinterSerial & ResourceStrings.GetString(82436922) & intPrinterPage)
 
-            MakeCSVData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intPrinterPage, intPrinterPage)
+            WriteXMLData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intPrinterPage, intPrinterPage)
 
 #Region "SENDING DATA"
 
@@ -67,7 +67,7 @@ Partial Public Class GetData
 
                 WriteXMLData(strIP, strDevComm, strSNMP, strTonerModel, strPrinterModel, strPrinterSerial, strCreatedAt)
 
-                SendMpsDataToWS(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, String.Empty,
+                SaveInventoryReport(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, String.Empty,
                                 String.Empty,
                                 String.Empty, String.Empty, String.Empty, strIP, String.Empty, strWsParamM,
                                 strWsParamS)
@@ -159,7 +159,7 @@ Partial Public Class GetData
 
             ' Here the web service call comes before WriteXMLData, the reverse of the other
             ' collectors, so a send failure also stops the XML from being written.
-            SendMpsDataToWS(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, strMpsPageCount,
+            SaveInventoryReport(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, strMpsPageCount,
                             strPrintDriverPageCount, String.Empty, String.Empty, String.Empty, strIP, strDeviceInfo,
                             strWsParamM,
                             strWsParamS)
@@ -203,9 +203,9 @@ Partial Public Class GetData
             _logger.TraceLog(strIP & ResourceStrings.GetString(82388359), strPrinterModel)
 
             strPrinterSerial = QueryValueText(strIP, strDevComm, strSNMP, ResourceStrings.GetString(82388340))
-            ' Keeps only the characters accepted by IsCharInSetB. If none pass, the serial becomes
+            ' Keeps only the characters accepted by IsCharInSetC. If none pass, the serial becomes
             ' an empty string and is still reported, written and sent.
-            strPrinterSerial = String.Concat(strPrinterSerial.Where(AddressOf CertificateCallbacks.IsCharInSetB))
+            strPrinterSerial = String.Concat(strPrinterSerial.Where(AddressOf IsCharInSetC))
             _logger.TraceLog(strIP & ResourceStrings.GetString(82388359), strPrinterSerial)
 
             intPrinterPage = QueryValueInt(strIP, strDevComm, strSNMP, ResourceStrings.GetString(82388296))
@@ -233,7 +233,7 @@ Partial Public Class GetData
 
             WriteXMLData(strIP, strDevComm, strSNMP, strTonerModel, strPrinterModel, strPrinterSerial, strCreatedAt)
 
-            SendMpsDataToWS(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, String.Empty,
+            SaveInventoryReport(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, String.Empty,
                             String.Empty, String.Empty, String.Empty, String.Empty, strIP, String.Empty,
                             strWsParamM, strWsParamS)
 
@@ -347,13 +347,13 @@ Partial Public Class GetData
 
             ' MakeDeltaCSVData receives only the total and the first delta. The second and last
             ' counters appear only in the report lines.
-            MakeDeltaCSVData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
+            WriteXMLData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
 
             Try
 
                 WriteXMLData(strIP, strDevComm, strSNMP, strTonerModel, strPrinterModel, strPrinterSerial, strCreatedAt)
 
-                SendMpsDataToWS(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, String.Empty,
+                SaveInventoryReport(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, String.Empty,
                                 String.Empty, String.Empty, String.Empty, String.Empty, strIP, String.Empty,
                                 strWsParamM, strWsParamS)
 
@@ -482,13 +482,13 @@ Partial Public Class GetData
 
             ' The CSV gets the total and the first delta. The third and fourth counters and their
             ' delta appear only in the report lines.
-            MakeCSVData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
+            WriteXMLData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
 
             Try
 
                 WriteXMLData(strIP, strDevComm, strSNMP, strTonerModel, strPrinterModel, strPrinterSerial, strCreatedAt)
 
-                SendMpsDataToWS(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, String.Empty,
+                SaveInventoryReport(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, String.Empty,
                                 String.Empty, String.Empty, String.Empty, String.Empty, strIP, String.Empty,
                                 strWsParamM, strWsParamS)
 
@@ -610,13 +610,13 @@ Partial Public Class GetData
 
             ' The CSV gets the total and the first delta. The third counter and its delta appear
             ' only in the report lines.
-            MakeDeltaCSVData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
+            WriteXMLData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
 
             Try
 
                 WriteXMLData(strIP, strDevComm, strSNMP, strTonerModel, strPrinterModel, strPrinterSerial, strCreatedAt)
 
-                SendMpsDataToWS(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, String.Empty,
+                SaveInventoryReport(_deviceName, _deviceSerial, strCreatedAt, strTonerModel, strPrinterModel, strPrinterSerial, String.Empty,
                                 String.Empty, String.Empty, String.Empty, String.Empty, strIP, String.Empty,
                                 strWsParamM, strWsParamS)
 

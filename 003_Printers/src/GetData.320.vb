@@ -123,7 +123,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & "','" & _deviceSerial & "','" & Hora_Leitura & "','" & Printer_Name & "','" & Contador_Real_01 & "','" & Consumivel_Uso & ResourceStrings.GetString(82370627) & _dh.Toner & "','" & Total_Porcento & "','" & _dh.Color_Black)
 
-                Call GravaStatusSupply(_deviceName, _deviceSerial, Hora_Leitura, Printer_Description, "SNMP_V2", Printer_Name, _dh.Toner, _dh.Color_Black, Consumivel_Uso, Contador_Real_01, gc_Percent, Total_Porcento)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, Hora_Leitura, Printer_Description, "SNMP_V2", Printer_Name, _dh.Toner, _dh.Color_Black, Consumivel_Uso, Contador_Real_01, gc_Percent, Total_Porcento)
 
             Catch ex As Exception
 
@@ -135,7 +135,7 @@ Partial Public Class GetData
             Try
 
                 Call WriteXMLData(strIP, Community, SNMP_Version, "SNMP_V2", responsePacket.Pdu.VbList(0).Value.ToString, responsePacket.Pdu.VbList(1).Value.ToString, Data_Leitura)
-                Call GravaSysLog(_deviceName, _deviceSerial, Data_Leitura, "SNMP_V2", responsePacket.Pdu.VbList(0).Value.ToString, responsePacket.Pdu.VbList(1).Value.ToString, responsePacket.Pdu.VbList(2).Value.ToString, responsePacket.Pdu.VbList(4).Value.ToString, PrinterStatus, String.Empty, String.Empty, strIP, responsePacket.Pdu.VbList(3).Value.ToString, str_Contexto, str_Obs)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, Data_Leitura, "SNMP_V2", responsePacket.Pdu.VbList(0).Value.ToString, responsePacket.Pdu.VbList(1).Value.ToString, responsePacket.Pdu.VbList(2).Value.ToString, responsePacket.Pdu.VbList(4).Value.ToString, PrinterStatus, String.Empty, String.Empty, strIP, responsePacket.Pdu.VbList(3).Value.ToString, str_Contexto, str_Obs)
 
             Catch ex As Exception
 
@@ -293,7 +293,7 @@ Partial Public Class GetData
             Try
 
                 Call WriteXMLData(strIP, Community, SNMP_Version, Protocolo, Printer_Description, Printer_Name, Data_Leitura)
-                Call GravaSysLog(_deviceName, _deviceSerial, Data_Leitura, Protocolo, Printer_Description, Printer_Name, strContact, strDeviceInfo, PrinterStatus, strExtra1, strExtra2, strIP, strLocation, str_Contexto, str_Obs)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, Data_Leitura, Protocolo, Printer_Description, Printer_Name, strContact, strDeviceInfo, PrinterStatus, strExtra1, strExtra2, strIP, strLocation, str_Contexto, str_Obs)
 
             Catch ex As Exception
 

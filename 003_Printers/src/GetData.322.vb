@@ -109,11 +109,11 @@ Partial Public Class GetData
                 client.Dispose()
 
                 'salva local para atualizar dados
-                folderMissing = Directory.Exists(MyProviders.GetApplication().Info.DirectoryPath + ResourceStrings.GetString(82395651)).Equals(False)
+                folderMissing = Directory.Exists(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651)).Equals(False)
                 If folderMissing Then
-                    Directory.CreateDirectory(MyProviders.GetApplication().Info.DirectoryPath + ResourceStrings.GetString(82395651))
+                    Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
-                xmlPath = MyProviders.GetApplication().Info.DirectoryPath + ResourceStrings.GetString(82396135) & ip & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                xmlPath = My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135) & ip & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
                 File.WriteAllText(xmlPath, xmlString.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 xmlDoc = New XmlDocument
@@ -144,7 +144,7 @@ Partial Public Class GetData
 
                 Call HP_Ink_OfficeJet_MCYK_XML(ip, readTime, statusValue, tonerDescription, pageCount, monoPages)
                 Call WriteXMLData(ip, community, version, deviceInfo, statusValue, tonerDescription, readDate)
-                Call SaveFileTXT(_deviceName, _deviceSerial, readDate, deviceInfo, statusValue, tonerDescription, trayInfo, colorCounter, tonerSerialName, String.Empty, String.Empty, ip, totalCounter, branchCode, documentCode)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, readDate, deviceInfo, statusValue, tonerDescription, trayInfo, colorCounter, tonerSerialName, String.Empty, String.Empty, ip, totalCounter, branchCode, documentCode)
                 Me.Alertas = Me.GetDeviceAlerts(ip, community, version)
                 Me.Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, tonerDescription, _deviceName, _deviceSerial, pageCount)
             Catch ex As Exception
@@ -153,7 +153,7 @@ Partial Public Class GetData
 
             Try
                 Call WriteXMLData(ip, community, version, deviceInfo, statusValue, tonerDescription, readDate)
-                Call SaveFileTXT(_deviceName, _deviceSerial, readDate, deviceInfo, statusValue, tonerDescription, trayInfo, colorCounter, tonerSerialName, tonerColor2, tonerColor1, ip, totalCounter, branchCode, documentCode)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, readDate, deviceInfo, statusValue, tonerDescription, trayInfo, colorCounter, tonerSerialName, tonerColor2, tonerColor1, ip, totalCounter, branchCode, documentCode)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -273,7 +273,7 @@ Partial Public Class GetData
             Me.Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, tonerDescription, _deviceName, _deviceSerial, pageCount)
             Try
                 Call WriteXMLData(ip, community, version, deviceInfo, statusValue, tonerDescription, readDate)
-                Call SaveFileTXT(_deviceName, _deviceSerial, readDate, deviceInfo, statusValue, tonerDescription, trayInfo, colorCounter, tonerSerialName, tonerColor2, tonerColor1, ip, totalCounter, branchCode, documentCode)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, readDate, deviceInfo, statusValue, tonerDescription, trayInfo, colorCounter, tonerSerialName, tonerColor2, tonerColor1, ip, totalCounter, branchCode, documentCode)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

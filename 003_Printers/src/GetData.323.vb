@@ -103,7 +103,7 @@ Partial Public Class GetData
                              _result.Pdu.VbList(0).Value.ToString,
                              _html(3).Trim,
                              _dataleitura)
-                WriteMetaData(Me._deviceName,
+                SaveInventoryReport(Me._deviceName,
                               Me._deviceSerial,
                               _dataleitura,
                               arrTmData(0),
@@ -272,7 +272,7 @@ Partial Public Class GetData
                              scode,
                              _name,
                              _dataleitura)
-                WriteMetaData(Me._deviceName,
+                SaveInventoryReport(Me._deviceName,
                               Me._deviceSerial,
                               _dataleitura,
                               xstatus_arr(0),

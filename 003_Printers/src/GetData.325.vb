@@ -55,7 +55,7 @@ Partial Public Class GetData
             End Select
 
 
-            Dim agent As New IpAddress(ip)
+            Dim agent As New SnmpSharpNet.IpAddress(ip)
             ' Port 161, a 2000 ms timeout and one retry, so a silent device blocks this thread for
             ' at least the timeout before the SnmpException arrives.
             Dim target As New UdpTarget(agent, 161, 2000, 1)
@@ -116,7 +116,7 @@ Partial Public Class GetData
                 'Grava no arquivo XML
                 WriteXMLData(ip, community, version, firm, dev_status, mod_eq, dataReadingTime)
                 ' The toner serial, toner and colour arguments are passed empty on this path.
-                RecordTonerReading(_deviceName, _deviceSerial, dataReadingTime, firm, dev_status, mod_eq, String.Empty, serie, statusImpressora, String.Empty, String.Empty, ip, mac, marca, modelo)
+                SaveInventoryReport(_deviceName, _deviceSerial, dataReadingTime, firm, dev_status, mod_eq, String.Empty, serie, statusImpressora, String.Empty, String.Empty, ip, mac, marca, modelo)
             Catch ex As Exception
                 ' The same resource line opens and closes each error block, and each entry in
                 ' between is timestamped before GravaLogError is called.
@@ -180,7 +180,7 @@ Partial Public Class GetData
             End Select
 
 
-            Dim agent As New IpAddress(ip)
+            Dim agent As New SnmpSharpNet.IpAddress(ip)
             Dim target As New UdpTarget(agent, 161, 2000, 1)
             result = New Pdu(PduType.Get)
 
@@ -254,7 +254,7 @@ Partial Public Class GetData
             Try
                 'Grava no arquivo XML
                 WriteXMLData(ip, community, version, firm, dev_status, mod_eq, dataReadingTime)
-                RecordTonerReading(_deviceName, _deviceSerial, dataReadingTime, firm, dev_status, mod_eq, num_serie_toner, serie, statusImpressora, toner, col_toner, ip, mac, marca, modelo)
+                SaveInventoryReport(_deviceName, _deviceSerial, dataReadingTime, firm, dev_status, mod_eq, num_serie_toner, serie, statusImpressora, toner, col_toner, ip, mac, marca, modelo)
 
 
             Catch ex As Exception

@@ -93,7 +93,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82433432), mac, serial, dataLeitura)
-                dm(_deviceName, _deviceSerial, dataLeitura, ResourceStrings.GetString(82433432), mac, serial, versao, estado, statusDescricao, statusCartucho, descricaoErro, deviceAddress, nomeDns, campoExtra1, campoExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dataLeitura, ResourceStrings.GetString(82433432), mac, serial, versao, estado, statusDescricao, statusCartucho, descricaoErro, deviceAddress, nomeDns, campoExtra1, campoExtra2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -153,7 +153,7 @@ Partial Public Class GetData
 
             End Select
 
-            Dim addr As New IpAddress(deviceAddress)
+            Dim addr As New SnmpSharpNet.IpAddress(deviceAddress)
             Dim target As New UdpTarget(addr, 161, 2000, 1)
             pkt = New Pdu(PduType.Get)
             pkt.VbList.Add(ResourceStrings.GetString(82412720))
@@ -203,7 +203,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(deviceAddress, deviceReadCom, deviceModel, versaoPartes(0), versaoCompleta, descricao, dataLeitura)
-                dm(_deviceName, _deviceSerial, dataLeitura, versaoPartes(0), versaoCompleta, descricao, erroTecnico, estado, statusDescricao, statusCartucho, descricaoErro, deviceAddress, nomeDns, campoExtra1, campoExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dataLeitura, versaoPartes(0), versaoCompleta, descricao, erroTecnico, estado, statusDescricao, statusCartucho, descricaoErro, deviceAddress, nomeDns, campoExtra1, campoExtra2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -389,7 +389,7 @@ Partial Public Class GetData
 
                 HP_Ink_OfficeJet_MCYK_XML(deviceAddress, dataArquivo, mac, serial, total, contador2)
                 WriteXMLData(deviceAddress, deviceReadCom, deviceModel, versaoXml, mac, serial, dataLeitura)
-                dm(_deviceName, _deviceSerial, dataLeitura, versaoXml, mac, serial, versao, estado, statusDescricao, String.Empty, String.Empty, deviceAddress, nomeDns, campoExtra1, campoExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dataLeitura, versaoXml, mac, serial, versao, estado, statusDescricao, String.Empty, String.Empty, deviceAddress, nomeDns, campoExtra1, campoExtra2)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82378301) & deviceAddress, ResourceStrings.GetString(82371497) & ex.Message)

@@ -75,7 +75,7 @@ Partial Public Class GetData
                 WriteXMLData(ip, community, version, primaryToken, primaryValue, modelName, timestamp)
                 '-
 
-                GravaAssets(_deviceName, _deviceSerial, timestamp, primaryToken, primaryValue, modelName, labelText, tertiaryValue, deviceType, total1, total2, ip, secondaryValue, assetCode, assetTag)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, primaryToken, primaryValue, modelName, labelText, tertiaryValue, deviceType, total1, total2, ip, secondaryValue, assetCode, assetTag)
 
             Catch ex As Exception
                 ' Every error entry has the same shape: a separator line, timestamped lines, a
@@ -272,7 +272,7 @@ Partial Public Class GetData
                 WriteXMLData(ip, community, version, primaryTokens(0), primaryValue, modelName, timestamp)
                 '-
 
-                GravaAssets(_deviceName, _deviceSerial, timestamp, primaryTokens(0), primaryValue, modelName, labelText, tertiaryValue, deviceType, total1, total2, ip, secondaryValue, assetCode, assetTag)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, primaryTokens(0), primaryValue, modelName, labelText, tertiaryValue, deviceType, total1, total2, ip, secondaryValue, assetCode, assetTag)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

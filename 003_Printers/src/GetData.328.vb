@@ -54,7 +54,7 @@ Partial Public Class GetData
                     pkt_in = New SnmpV3Packet
             End Select
 
-            Dim ipp As New IpAddress(sIP)
+            Dim ipp As New SnmpSharpNet.IpAddress(sIP)
 
             Dim UDPTarget As New SnmpSharpNet.UdpTarget(ipp, 161, 2000, 1) 'Target para equipamentos UDP
 
@@ -132,7 +132,7 @@ Partial Public Class GetData
 
                 WriteXMLData(sIP, sCommunity, sVersion, arrayOID(0), valor_oid, modelo, dataatual)
 
-                InsertEquipmentData(Me._deviceName, Me._deviceSerial, dataatual, arrayOID(0), valor_oid, modelo, fw, serie, grupo, dataultimaleituratotal, dataultimaleituracolor, sIP, nomeSistema, infoColeta, infoMetodo)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, dataatual, arrayOID(0), valor_oid, modelo, fw, serie, grupo, dataultimaleituratotal, dataultimaleituracolor, sIP, nomeSistema, infoColeta, infoMetodo)
 
             Catch ex As Exception
 
@@ -229,7 +229,7 @@ Partial Public Class GetData
                     pkt_in = New SnmpV3Packet
             End Select
 
-            Dim ipp As New IpAddress(sIP)
+            Dim ipp As New SnmpSharpNet.IpAddress(sIP)
 
             Dim UDPTarget As New SnmpSharpNet.UdpTarget(ipp, 161, 2000, 1) 'Target para equipamentos UDP
 
@@ -358,7 +358,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(sIP, sCommunity, sVersion, arrayOID(0), valor_oid, modelo, dataatual)
-                InsertEquipmentData(Me._deviceName, Me._deviceSerial, dataatual, arrayOID(0), valor_oid, modelo, fw, serie, grupo, dataultimaleituratotal, dataultimaleituracolor, sIP, nomeSistema, infoColeta, infoMetodo)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, dataatual, arrayOID(0), valor_oid, modelo, fw, serie, grupo, dataultimaleituratotal, dataultimaleituracolor, sIP, nomeSistema, infoColeta, infoMetodo)
 
             Catch ex As Exception
 

@@ -231,7 +231,7 @@ Partial Public Class GetData
                 ' for this poll.
                 WriteXMLData(bc_Ip, tx_Com, bc_Ver, sb_Val(0), mib_Des, mib_Dat, st_Dat)
 
-                grav_dado(_deviceName, _deviceSerial, st_Dat, sb_Val(0), mib_Des, mib_Dat, mib_Ser, mib_Loc, sb_Eve, bc_Oid_1, bc_Oid_2, bc_Ip, mib_Val, st_Gal, st_Sub)
+                SaveInventoryReport(_deviceName, _deviceSerial, st_Dat, sb_Val(0), mib_Des, mib_Dat, mib_Ser, mib_Loc, sb_Eve, bc_Oid_1, bc_Oid_2, bc_Ip, mib_Val, st_Gal, st_Sub)
 
             Catch ex As Exception
 

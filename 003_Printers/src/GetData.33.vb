@@ -92,7 +92,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82437485) & extraCounterA)
             ' This call is outside the inner Try, so only an SnmpException from it is caught. Any
             ' failure here skips the XML write, the local insert and the alerts.
-            StoreFullCounterTotals(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
+            WriteXMLData(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
             ' Write failures are logged here without stopping the method, so the alert and event
             ' calls below still run. Unlike the other two collectors, an SnmpException from those
             ' calls goes to the outer catch and is logged as an SNMP failure.
@@ -100,7 +100,7 @@ Partial Public Class GetData
                 WriteXMLData(host, community, versionText, statusCode, modelCode, responseValue, dateText)
                 ' Arguments are positional. The empty strings and host must stay in these slots.
                 ' totalLabel differs between this method and the other two collectors.
-                InsertLocalReading(_deviceName, _deviceSerial, dateText, statusCode, modelCode, responseValue, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, counterLabel, totalLabel)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, statusCode, modelCode, responseValue, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, counterLabel, totalLabel)
             Catch ex As Exception
                 ' Each entry group is bracketed by the same marker line at start and end. All
                 ' entries are added before GravaLogError is called.
@@ -175,13 +175,13 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82443870) & firstDiff)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82380239) & secondCounter)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82437485) & extraCounter)
-            StoreCounterTotals(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
+            WriteXMLData(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
             ' This catch also covers the alert and event calls. A failed XML write or local insert
             ' skips them, and any exception they raise, SnmpException included, is logged by this
             ' inner block rather than the outer one.
             Try
                 WriteXMLData(host, community, versionText, statusCode, modelCode, responseValue, dateText)
-                InsertLocalReading(_deviceName, _deviceSerial, dateText, statusCode, modelCode, responseValue, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, counterLabel, totalLabel)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, statusCode, modelCode, responseValue, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, counterLabel, totalLabel)
                 ' Reached only after both writes succeed; otherwise Alertas and Eventos keep the
                 ' previous device's values.
                 Alertas = GetDeviceAlerts(host, community, versionText)
@@ -255,13 +255,13 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82443870) & firstDiff)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82380239) & secondCounter)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82437485) & extraCounter)
-            StoreCounterTotals(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
+            WriteXMLData(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
             ' This catch also covers the alert and event calls, so a failed write skips them and
             ' their exceptions, SnmpException included, are logged here rather than in the outer
             ' catch.
             Try
                 WriteXMLData(host, community, versionText, statusCode, modelCode, responseValue, dateText)
-                InsertLocalReading(_deviceName, _deviceSerial, dateText, statusCode, modelCode, responseValue, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, counterLabel, totalLabel)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, statusCode, modelCode, responseValue, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, counterLabel, totalLabel)
                 Alertas = GetDeviceAlerts(host, community, versionText)
                 Eventos = _deviceEvents.GetDeviceAlerts(host, community, versionText, responseValue, _deviceName, _deviceSerial, totalPages)
             Catch ex As Exception

@@ -128,16 +128,16 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + collectTime + ResourceStrings.GetString(82438990) + device_location + ResourceStrings.GetString(82438990) + CStr(level1) + ResourceStrings.GetString(82438990) + pcl_input_name(1) + ResourceStrings.GetString(82438990) + pcl_input_level(1) + ResourceStrings.GetString(82438990) + regs_cor(1) + ResourceStrings.GetString(82438990) + regs_status(1) + ResourceStrings.GetString(82438990) + pcl_input_max(1) + ResourceStrings.GetString(82438990) + pcl_input_type(1))
                 ' CInt on the maximum throws if the page value is not numeric. Colours after that
                 ' point are then not written.
-                SaveConsumableData(_deviceName, _deviceSerial, readTime, lst, ResourceStrings.GetString(82433432), device_location, _dh.Toner, _dh.Color_Black, pcl_input_name(1), level1, pcl_input_level(1), CInt(pcl_input_max(1)))
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, lst, ResourceStrings.GetString(82433432), device_location, _dh.Toner, _dh.Color_Black, pcl_input_name(1), level1, pcl_input_level(1), CInt(pcl_input_max(1)))
                 'CYAN
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + collectTime + ResourceStrings.GetString(82438990) + device_location + ResourceStrings.GetString(82438990) + CStr(level1) + ResourceStrings.GetString(82438990) + pcl_input_name(2) + ResourceStrings.GetString(82438990) + pcl_input_level(2) + ResourceStrings.GetString(82438990) + regs_cor(2) + ResourceStrings.GetString(82438990) + regs_status(2) + ResourceStrings.GetString(82438990) + pcl_input_max(2) + ResourceStrings.GetString(82438990) + pcl_input_type(2))
-                SaveConsumableData(_deviceName, _deviceSerial, readTime, lst, ResourceStrings.GetString(82433432), device_location, _dh.Toner, _dh.Color_Cyan, pcl_input_name(2), level1, pcl_input_level(2), CInt(pcl_input_max(2)))
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, lst, ResourceStrings.GetString(82433432), device_location, _dh.Toner, _dh.Color_Cyan, pcl_input_name(2), level1, pcl_input_level(2), CInt(pcl_input_max(2)))
                 'MAGENTA
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + collectTime + ResourceStrings.GetString(82438990) + device_location + ResourceStrings.GetString(82438990) + CStr(level1) + ResourceStrings.GetString(82438990) + pcl_input_name(3) + ResourceStrings.GetString(82438990) + pcl_input_level(3) + ResourceStrings.GetString(82438990) + regs_cor(3) + ResourceStrings.GetString(82438990) + regs_status(3) + ResourceStrings.GetString(82438990) + pcl_input_max(3) + ResourceStrings.GetString(82438990) + pcl_input_type(3))
-                SaveConsumableData(_deviceName, _deviceSerial, readTime, lst, ResourceStrings.GetString(82433432), device_location, _dh.Toner, _dh.Color_Magenta, pcl_input_name(3), level1, pcl_input_level(3), CInt(pcl_input_max(3)))
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, lst, ResourceStrings.GetString(82433432), device_location, _dh.Toner, _dh.Color_Magenta, pcl_input_name(3), level1, pcl_input_level(3), CInt(pcl_input_max(3)))
                 'YELLOW
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + collectTime + ResourceStrings.GetString(82438990) + device_location + ResourceStrings.GetString(82438990) + CStr(level1) + ResourceStrings.GetString(82438990) + pcl_input_name(4) + ResourceStrings.GetString(82438990) + pcl_input_level(4) + ResourceStrings.GetString(82438990) + regs_cor(4) + ResourceStrings.GetString(82438990) + regs_status(4) + ResourceStrings.GetString(82438990) + pcl_input_max(4) + ResourceStrings.GetString(82438990) + pcl_input_type(4))
-                SaveConsumableData(_deviceName, _deviceSerial, readTime, lst, ResourceStrings.GetString(82433432), device_location, _dh.Toner, _dh.Color_Yellow, pcl_input_name(4), level1, pcl_input_level(4), CInt(pcl_input_max(4)))
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, lst, ResourceStrings.GetString(82433432), device_location, _dh.Toner, _dh.Color_Yellow, pcl_input_name(4), level1, pcl_input_level(4), CInt(pcl_input_max(4)))
 
                 ' Takes the last carriage-return-separated part. Split always returns at least one
                 ' element, so Count() - 1 is never negative.
@@ -170,7 +170,7 @@ Partial Public Class GetData
                 'Grava XML
                 WriteXMLData(deviceIp, community, versionName, lst_split(0), lst, device_location, collectTime)
                 'Atualiza Variáveis
-                UpdateSnapshotTable(_deviceName, _deviceSerial, collectTime, lst_split(0), lst, device_location, device_alerts, device_make_model, device_status, device_input_designation, device_input_model, deviceIp, device_serial, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectTime, lst_split(0), lst, device_location, device_alerts, device_make_model, device_status, device_input_designation, device_input_model, deviceIp, device_serial, fixedValue1, fixedValue2)
 
             Catch ex As Exception
                 'Grava no Log e manda alertas

@@ -42,7 +42,7 @@ Partial Public Class GetData
                     response = New SnmpV3Packet()
             End Select
 
-            Dim agentAddress As IpAddress = New IpAddress(deviceAddress)
+            Dim agentAddress As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(deviceAddress)
             Dim target As UdpTarget = New UdpTarget(agentAddress, 161, 2000, 1)
 
             'Formação de PDU
@@ -144,7 +144,7 @@ Partial Public Class GetData
 
                 WriteXMLData(deviceAddress, community, connectionType, devicedescr(0), StringSysDescr, StringModel, reportDate)
 
-                dm(_deviceName, _deviceSerial, reportDate, devicedescr(0), StringSysDescr, StringModel, StringSerialnumber, StringSpeed, StringMacAddress, FlagStatus, FlagAlerts, deviceAddress, StringNome, profileDevices, profileMps)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, devicedescr(0), StringSysDescr, StringModel, StringSerialnumber, StringSpeed, StringMacAddress, FlagStatus, FlagAlerts, deviceAddress, StringNome, profileDevices, profileMps)
 
             Catch snmpex As Exception
 

@@ -56,7 +56,7 @@ Partial Public Class GetData
                     versosnmp = New SnmpV3Packet()
             End Select
 
-            Dim Comando As New IpAddress(as1)
+            Dim Comando As New SnmpSharpNet.IpAddress(as1)
             ' Port 161, 2000 ms timeout and one retry.
             Dim Target As New UdpTarget(Comando, 161, 2000, 1)
 
@@ -175,7 +175,7 @@ Partial Public Class GetData
                 WriteXMLData(as1, by1, s3, DeviceString(0), resultadosds, Jam_Tray1, SnmpTimeString)
                 ' Arguments are positional. The counter value and label fill the slots where
                 ' the basic poll passes empty strings.
-                SaveDeviceReading(_deviceName, _deviceSerial, SnmpTimeString, DeviceString(0), resultadosds, Jam_Tray1, Jam_Tray2, deviceID, statusImpressoraText, lastCounterValue, lastCounterLabel, as1, model, Uptime, LastSnmpTime)
+                SaveInventoryReport(_deviceName, _deviceSerial, SnmpTimeString, DeviceString(0), resultadosds, Jam_Tray1, Jam_Tray2, deviceID, statusImpressoraText, lastCounterValue, lastCounterLabel, as1, model, Uptime, LastSnmpTime)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -237,7 +237,7 @@ Partial Public Class GetData
                     versosnmp = New SnmpV3Packet()
             End Select
 
-            Dim Comando As New IpAddress(as1)
+            Dim Comando As New SnmpSharpNet.IpAddress(as1)
             ' Port 161, 2000 ms timeout and one retry, the same as the full poll.
             Dim Host As New UdpTarget(Comando, 161, 2000, 1)
 
@@ -308,7 +308,7 @@ Partial Public Class GetData
             ' If WriteXMLData throws, SaveDeviceReading is skipped.
             Try
                 WriteXMLData(as1, by1, s3, DeviceString(0), resultadosds, Leituras_Id, SnmpTimeString)
-                SaveDeviceReading(_deviceName, _deviceSerial, SnmpTimeString, DeviceString(0), resultadosds, Leituras_Id, DeviceInfo, DeviceID, statusImpressoraText, Alertas_Stuff, Drum_ID, as1, model123, Uptime, LastSnmpTime)
+                SaveInventoryReport(_deviceName, _deviceSerial, SnmpTimeString, DeviceString(0), resultadosds, Leituras_Id, DeviceInfo, DeviceID, statusImpressoraText, Alertas_Stuff, Drum_ID, as1, model123, Uptime, LastSnmpTime)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -169,7 +169,7 @@ Partial Public Class GetData
                 ' add the values read to arraylist
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & timestamp & ";" & cpuText & ";" & CStr(statusValue) & ";" & cartridgeName & ";" & cartridgeDescription & ";" & cartridgeInfo & ";" & supplyType & ";" & CStr(levelPercent) & ";" & colorName)
                 ' This runs only when every cartridge reading converted without error.
-                Call InsertDeviceCart(_deviceName, _deviceSerial, dateText, systemText, "HP Laser Printer", cpuText, supplyType, colorName, cartridgeName, statusValue, cartridgeDescription, levelPercent)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, dateText, systemText, "HP Laser Printer", cpuText, supplyType, colorName, cartridgeName, statusValue, cartridgeDescription, levelPercent)
 
             Catch ex As Exception
 
@@ -194,7 +194,7 @@ Partial Public Class GetData
                 ' logged.
                 WriteXMLData(host, community, versionName, systemParts(0), systemText, cpuText, timestamp)
 
-                Call InsertDeviceNet(_deviceName, _deviceSerial, timestamp, systemParts(0), systemText, cpuText, value5, value2, modeText, hexValue7, hexValue6, host, value1, ipInLabel, ipOutLabel)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, timestamp, systemParts(0), systemText, cpuText, value5, value2, modeText, hexValue7, hexValue6, host, value1, ipInLabel, ipOutLabel)
 
             Catch ex As Exception
 

@@ -144,7 +144,7 @@ Partial Public Class GetData
 
                 ' This runs only when every read above succeeded, so no partial supply reading is
                 ' saved.
-                SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, description, ResourceStrings.GetString(82433432), deviceModel, supplyType, supplyColor, supplyIndex, pageCount, supplyName, levelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, description, ResourceStrings.GetString(82433432), deviceModel, supplyType, supplyColor, supplyIndex, pageCount, supplyName, levelPercent)
             Catch ex As Exception
                 ' Each error block opens and closes with the same delimiter line and is written
                 ' out at once by GravaLogError.
@@ -167,7 +167,7 @@ Partial Public Class GetData
                 ' saved.
                 WriteXMLData(host, communityName, snmpVersion, descriptionParts(0), description, deviceModel, timestamp)
 
-                SaveDeviceInventory(_deviceName, _deviceSerial, timestamp, descriptionParts(0), description, deviceModel, errorState, deviceDescription, statusText, location, contact, host, objectId, reportValue1, reportValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, descriptionParts(0), description, deviceModel, errorState, deviceDescription, statusText, location, contact, host, objectId, reportValue1, reportValue2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

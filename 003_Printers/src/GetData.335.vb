@@ -122,7 +122,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & enderecoMAC & ResourceStrings.GetString(82438990) & Supplie & ResourceStrings.GetString(82438990) & printerName_2(1) & ResourceStrings.GetString(82438990) & Contadores(1) & ResourceStrings.GetString(82438990) & Impresso(1) & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & TonerNivel(1) & ResourceStrings.GetString(82438990) & _dh.Color_Black)
                 ' CInt(TonerNivel(1)) needs a numeric second line on that page, or the save is
                 ' skipped and logged.
-                SaveData(_deviceName, _deviceSerial, timeStampFull, TipoHost, ResourceStrings.GetString(82433432), enderecoMAC, _dh.Toner, _dh.Color_Black, printerName_2(1), Supplie, Contadores(1), CInt(TonerNivel(1)))
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStampFull, TipoHost, ResourceStrings.GetString(82433432), enderecoMAC, _dh.Toner, _dh.Color_Black, printerName_2(1), Supplie, Contadores(1), CInt(TonerNivel(1)))
             Catch exx As Exception
                 ' Falha ao gravar DB
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -143,7 +143,7 @@ Partial Public Class GetData
                 ' skips saving the equipment record.
                 WriteXMLData(ipAddress, community, version, parts(0), TipoHost, enderecoMAC, timeStamp)
 
-                SaveEquipment(_deviceName, _deviceSerial, timeStamp, parts(0), TipoHost, enderecoMAC, trayStatus, tonerBlack, portaEtiquetada, Status, coverStatus, ipAddress, printerName, downloadSoftwareRev, deviceSoftwareRev)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, parts(0), TipoHost, enderecoMAC, trayStatus, tonerBlack, portaEtiquetada, Status, coverStatus, ipAddress, printerName, downloadSoftwareRev, deviceSoftwareRev)
             Catch ex As Exception
                 ' Falha ao gravar DB
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -59,7 +59,7 @@ Partial Public Class GetData
 
             End Select
 
-            Dim Target As New IpAddress(IP)
+            Dim Target As New SnmpSharpNet.IpAddress(IP)
 
             Dim Agent As New UdpTarget(Target, 161, 2000, 1)
 
@@ -423,7 +423,7 @@ Partial Public Class GetData
 
                 WriteXMLData(IP, Community, SNMPVer, vb_list_0(0), DeviceDescription, GetModel, ToDay__Date)
 
-                Call WriteCSVToServer(_deviceName, _deviceSerial, ToDay__Date, vb_list_0(0), DeviceDescription, GetModel, GetSerial, GetName, getCliente, GetMAC, GetFirmware, IP, GetPrinterIP, DeviceModel, DeviceAgent)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, ToDay__Date, vb_list_0(0), DeviceDescription, GetModel, GetSerial, GetName, getCliente, GetMAC, GetFirmware, IP, GetPrinterIP, DeviceModel, DeviceAgent)
 
             Catch ex As Exception
 

@@ -246,7 +246,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(printerIp, securGroup, versionSNMP, ArrayversionFW(0), sysInf, serialNumb, dateTimeNow)
-                SaveDeviceInfo(_deviceName, _deviceSerial, dateTimeNow, ArrayversionFW(0), sysInf, serialNumb, decodedValue5, snmpValue2, tonGeneric, decodedValue7, decodedValue6, printerIp, snmpValue1, oidSysDescr, oidSysFil)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateTimeNow, ArrayversionFW(0), sysInf, serialNumb, decodedValue5, snmpValue2, tonGeneric, decodedValue7, decodedValue6, printerIp, snmpValue1, oidSysDescr, oidSysFil)
 
             Catch ex As Exception
 

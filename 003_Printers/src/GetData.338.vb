@@ -138,10 +138,10 @@ Partial Public Class GetData
                 ' In the Printer MIB a negative level is a status code, not an amount, so the raw
                 ' code is stored instead of a percentage.
                 If CInt(result.Pdu.VbList(12).Value.ToString) < 0 Then
-                    Call grava_contador(_deviceName, _deviceSerial, dt_log, Sysdesc, ResourceStrings.GetString(82433432), Serial_Num, _dh.Toner, _dh.Color_Black, Versao, max_cont, impmodel, CInt(result.Pdu.VbList(12).Value.ToString))
+                    Call SaveSupplyLevel(_deviceName, _deviceSerial, dt_log, Sysdesc, ResourceStrings.GetString(82433432), Serial_Num, _dh.Toner, _dh.Color_Black, Versao, max_cont, impmodel, CInt(result.Pdu.VbList(12).Value.ToString))
                     _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & dt_coleta & ";" & Serial_Num & ";" & max_cont & ";" & Versao & ";" & impmodel & ";" & tipo_limpeza & ResourceStrings.GetString(82437433) & CInt(result.Pdu.VbList(12).Value.ToString) & ResourceStrings.GetString(82436911))
                 Else
-                    Call grava_contador(_deviceName, _deviceSerial, dt_log, Sysdesc, ResourceStrings.GetString(82433432), Serial_Num, _dh.Toner, _dh.Color_Black, Versao, max_cont, impmodel, Toner_Curr_Percent)
+                    Call SaveSupplyLevel(_deviceName, _deviceSerial, dt_log, Sysdesc, ResourceStrings.GetString(82433432), Serial_Num, _dh.Toner, _dh.Color_Black, Versao, max_cont, impmodel, Toner_Curr_Percent)
                     _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & dt_coleta & ";" & Serial_Num & ";" & max_cont & ";" & Versao & ";" & impmodel & ";" & tipo_limpeza & ResourceStrings.GetString(82437433) & Toner_Curr_Percent & ResourceStrings.GetString(82436911))
                 End If
 
@@ -164,7 +164,7 @@ Partial Public Class GetData
             ' after alerts and events were already fetched.
             Try
                 Call WriteXMLData(address, community, Version, fabricante, Sysdesc, Serial_Num, dt_coleta)
-                Call grava_printerstat(_deviceName, _deviceSerial, dt_coleta, fabricante, Sysdesc, Serial_Num, memoria, num_serie, tipo_toner, espacolivre, disco, address, nome_equip, CurrentCommunity, CurrentCommunityV3)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, dt_coleta, fabricante, Sysdesc, Serial_Num, memoria, num_serie, tipo_toner, espacolivre, disco, address, nome_equip, CurrentCommunity, CurrentCommunityV3)
             Catch ex As Exception
                 _errorLog.Add("-----------------------------------------------------------------")
                 _errorLog.Add(Format(Date.Now, "dd/MM/yyyy HH:mm:ss") & " Erro de Gravacao dos Arquivos XML")

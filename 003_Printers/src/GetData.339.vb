@@ -40,7 +40,7 @@ Partial Public Class GetData
 
             '############# DADOS DE CONEXÂO SNMP #############
             Dim Ip = New SnmpSharpNet.IpAddress(DeviceIP)
-            Dim Target = New SnmpSharpNet.UdpTarget(DirectCast(Ip, System.Net.IPAddress), 161, 2000, 1)
+            Dim Target = New SnmpSharpNet.UdpTarget(CType(Ip, System.Net.IPAddress), 161, 2000, 1)
             Dim pdu As New SnmpSharpNet.Pdu(SnmpSharpNet.PduType.Get)
 
             '############### MÉTODOS SNMP
@@ -191,7 +191,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(DeviceIP, SnmpCommunity, SnmpVersion, Tipo, Modelo, SerialNumber, ExecutionDate)
-                SaveDeviceInfo(_deviceName, _deviceSerial, ExecutionDate, Tipo, Modelo, SerialNumber, ColorHexa5, PrinterName, StatusText, ColorHexa7, ColorHexa6, DeviceIP, Toner, OID_Price, OID_Serial)
+                SaveInventoryReport(_deviceName, _deviceSerial, ExecutionDate, Tipo, Modelo, SerialNumber, ColorHexa5, PrinterName, StatusText, ColorHexa7, ColorHexa6, DeviceIP, Toner, OID_Price, OID_Serial)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

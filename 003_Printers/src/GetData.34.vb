@@ -160,14 +160,14 @@ Partial Public Class GetData
 
             ' pageCount and the total are passed as already computed, so any change to their sums
             ' above also changes what this call receives.
-            QueryPrinterCounters(ip, comunitario, dispositivo, snmpVariable, deviceId, pageCount, reportedTotal)
+            QueryPrinterCountersWithFallback(ip, comunitario, dispositivo, snmpVariable, deviceId, pageCount, reportedTotal)
 
             'comienza la escritura en la db
             Try  'Write data to database
                 ' The XML write runs first. If it throws, SaveDeviceRecord is skipped for this
                 ' poll, and the failure is only logged.
                 WriteXMLData(ip, comunitario, dispositivo, naValue, snmpVariable, deviceId, timestamp)
-                SaveDeviceRecord(_deviceName, _deviceSerial, timestamp, naValue, snmpVariable, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, auxValue1, auxValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, naValue, snmpVariable, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, auxValue1, auxValue2)
 
             Catch ex As Exception
                 ' Storage failures are logged here so that polling still goes on to collect alerts
@@ -288,7 +288,7 @@ Partial Public Class GetData
             ' are still collected.
             Try  'Write data to database
                 WriteXMLData(ip, comunitario, dispositivo, naValue, snmpVariable, deviceId, timestamp)
-                SaveDeviceRecord(_deviceName, _deviceSerial, timestamp, naValue, snmpVariable, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, auxValue1, auxValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, naValue, snmpVariable, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, auxValue1, auxValue2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -351,7 +351,7 @@ Partial Public Class GetData
                 ' The XML write runs before the database save. A failure in either is logged, and
                 ' polling still goes on to alerts and events.
                 WriteXMLData(ip, comunitario, dispositivo, naValue, snmpVariable, deviceId, timestamp)
-                SaveDeviceRecord(_deviceName, _deviceSerial, timestamp, naValue, snmpVariable, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, auxValue1, auxValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, naValue, snmpVariable, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, auxValue1, auxValue2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

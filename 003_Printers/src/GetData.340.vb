@@ -183,7 +183,7 @@ Partial Public Class GetData
             Try
                 ' Criação do Arquivo XML
                 WriteXMLData(_Address, _Community, _Snmpversion, _Marca, _SerialNumberPrinter, _Model, VarDataHora)
-                dm(_deviceName, _deviceSerial, VarDataHora, _Marca, _SerialNumberPrinter, _Model, _UnitTonerCurrentCapacity, _TonerDescription, _Color, _
+                SaveInventoryReport(_deviceName, _deviceSerial, VarDataHora, _Marca, _SerialNumberPrinter, _Model, _UnitTonerCurrentCapacity, _TonerDescription, _Color, _
                    _SupplyDescription, _UnitTonerMaxCapacity, _Address, _PrinterName, _AssetID, _SerialID)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -54,10 +54,10 @@ Partial Public Class GetData
                     AgentReply = New SnmpV3Packet
             End Select
 
-            Dim oIP_Add As New IpAddress(hostAddress)
+            Dim oIP_Add As New SnmpSharpNet.IpAddress(hostAddress)
             ' Port 161, a 2000 ms timeout and one retry. An unreachable host therefore costs about
             ' two timeouts before the library raises an error.
-            Dim udpTarget As New UdpTarget(CType(oIP_Add, IPAddress), 161, 2000, 1)
+            Dim udpTarget As New UdpTarget(CType(oIP_Add, System.Net.IPAddress), 161, 2000, 1)
             oPdu = New Pdu(PduType.Get)
 
             ' The order of these eleven variables fixes the reply index read below. Index 0 is the
@@ -128,7 +128,7 @@ Partial Public Class GetData
                 ' still returns normally. By then Alertas and Eventos are already set.
                 WriteXMLData(hostAddress, community, snmpVersion, oget, ModelName, Serial, LastUpdate)
 
-                SaveTonerStatus(_deviceName, _deviceSerial, LastUpdate, oget, ModelName, Serial, BlackToner, TonerBlack, ModelStatusToner, MagentaToner, CyanToner, hostAddress, location, SNMP_user_mset, SNMP_user_mget)
+                SaveInventoryReport(_deviceName, _deviceSerial, LastUpdate, oget, ModelName, Serial, BlackToner, TonerBlack, ModelStatusToner, MagentaToner, CyanToner, hostAddress, location, SNMP_user_mset, SNMP_user_mget)
 
             Catch ex As Exception
                 ' Each error entry is bracketed by the same delimiter line and holds a header, the

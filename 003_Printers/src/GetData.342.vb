@@ -317,7 +317,7 @@ Partial Public Class GetData
 
                 ' grava dados no banco
 
-                Grava_Dados_BD(_deviceName, _deviceSerial, data_Hour, brand, eqTipoImpr, Serial, modelo_printer, status, alert_marca, plataform, dataprint_Load, ip, dataprint, userpsw_new, adminpsw_new)
+                SaveInventoryReport(_deviceName, _deviceSerial, data_Hour, brand, eqTipoImpr, Serial, modelo_printer, status, alert_marca, plataform, dataprint_Load, ip, dataprint, userpsw_new, adminpsw_new)
 
             Catch ex As Exception
 

@@ -174,7 +174,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & Print_Download_Date & ";" & Print_Serial_Number & ";" & Print_Contador & ";" & Print_Toner(1) & ";" & Print_Capacidade_Total_Toner(1) & ";" & Print_Unidade_imagem(1) & ";" & _dh.Toner & ";" & Print_Nivel_Toner(1) & ";" & _dh.Color_Black)
                 ' CInt throws on a non-numeric level. The detail line above has already been added
                 ' by then, so it can exist without a recorded supply level.
-                RecordSupplyLevel(_deviceName, _deviceSerial, Print_Download_Stamp, SNMPParametersFunction, ResourceStrings.GetString(82433432), Print_Serial_Number, _dh.Toner, _dh.Color_Black, Print_Toner(1), Print_Contador, Print_Capacidade_Total_Toner(1), CInt(Print_Nivel_Toner(1)))
+                SaveSupplyLevel(_deviceName, _deviceSerial, Print_Download_Stamp, SNMPParametersFunction, ResourceStrings.GetString(82433432), Print_Serial_Number, _dh.Toner, _dh.Color_Black, Print_Toner(1), Print_Contador, Print_Capacidade_Total_Toner(1), CInt(Print_Nivel_Toner(1)))
 
                 ' The last element is taken. If a response ends with a carriage return, that
                 ' element is empty.
@@ -197,7 +197,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(Ip_Address, Comunity, Snmp_Version, SNMPParametersFile(0), SNMPParametersFunction, Print_Serial_Number, Print_Download_Date)
-                GravaFilePersistent(_deviceName, _deviceSerial, Print_Download_Date, SNMPParametersFile(0), SNMPParametersFunction, Print_Serial_Number, Print_Erp, Compose_Value_2, Print_Comunity, Print_Info_1, Print_Info_2, Ip_Address, Compose_Value_1, SNMPSecurityLevel, SNMPContextName)
+                SaveInventoryReport(_deviceName, _deviceSerial, Print_Download_Date, SNMPParametersFile(0), SNMPParametersFunction, Print_Serial_Number, Print_Erp, Compose_Value_2, Print_Comunity, Print_Info_1, Print_Info_2, Ip_Address, Compose_Value_1, SNMPSecurityLevel, SNMPContextName)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, "dd/MM/yyyy HH:mm:ss") & ResourceStrings.GetString(82439651))

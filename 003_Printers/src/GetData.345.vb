@@ -130,7 +130,7 @@ Partial Public Class GetData
 
                 Dim validationCallback As RemoteCertificateValidationCallback =
                     Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors)
-                        Dim alwaysTrue As ResultCallback(Of Boolean) = Function() True
+                        Dim alwaysTrue As Func(Of Boolean) = Function() True
                         Return alwaysTrue.Invoke()
                     End Function
                 ServicePointManager.ServerCertificateValidationCallback = validationCallback
@@ -197,7 +197,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, community, version, StringName(0), name, serialNumber, dateTimeGet)
 
-                Call SaveDeviceData(_deviceName, _deviceSerial, dateTimeGet, StringName(0), name, serialNumber, pontoDados, enderecoIP, modeloPerrosServiceTag, p2, p1, ip, modelo, fixedValue1, fixedValue2)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, dateTimeGet, StringName(0), name, serialNumber, pontoDados, enderecoIP, modeloPerrosServiceTag, p2, p1, ip, modelo, fixedValue1, fixedValue2)
             Catch ex As Exception
                 _errorLog.Add("")
                 _errorLog.Add(Format(DateTime.Now(), "yyyy.MM.dd HH:mm:ss") + "")

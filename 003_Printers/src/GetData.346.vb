@@ -238,7 +238,7 @@ Partial Public Class GetData
                 ' WriteXMLData and SaveDeviceRecord share one handler, so if the XML write throws,
                 ' the device record is not saved.
                 WriteXMLData(ipAddress, community, snmpVersion, category, deviceDescription, deviceId, timestamp)
-                SaveDeviceRecord(_deviceName, _deviceSerial, timestamp, category, deviceDescription, deviceId, decodedValue5, value2, statusText, value7, value6, ipAddress, value1, extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, category, deviceDescription, deviceId, decodedValue5, value2, statusText, value7, value6, ipAddress, value1, extraText1, extraText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -155,7 +155,7 @@ Partial Public Class GetData
             ' framed by separator lines in the log.
             Try
                 WriteXMLData(host, community, version, ResourceStrings.GetString(82433432), deviceInfo, tonerSize, dateText)
-                SaveDeviceData(_deviceName, _deviceSerial, dateText, ResourceStrings.GetString(82433432), deviceInfo, tonerSize, Toner_Level, info2, status, valor, valor2, host, info1, hail, comp)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, ResourceStrings.GetString(82433432), deviceInfo, tonerSize, Toner_Level, info2, status, valor, valor2, host, info1, hail, comp)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

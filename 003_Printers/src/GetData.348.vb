@@ -36,7 +36,7 @@ Partial Public Class GetData
                     result = New SnmpV3Packet()
             End Select
 
-            Dim agent As New IpAddress(IP)
+            Dim agent As New SnmpSharpNet.IpAddress(IP)
 
             ' Construct target
             Dim target As New UdpTarget(CType(agent, System.Net.IPAddress), 161, 2000, 1)
@@ -181,13 +181,13 @@ Partial Public Class GetData
             End Try
 
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data & ResourceStrings.GetString(82438990) & modelo & "TC - " & Total)
-            HP_TonerOnly_BCMY_SNMP_INK(IP, comunidade, versao, _deviceName, _deviceSerial, todasasinf, modelo, Total, pagColoradf)
+            HP_TonerOnly_BCMY_SNMP_INK_2800(IP, comunidade, versao, _deviceName, _deviceSerial, todasasinf, modelo, Total, pagColoradf)
             Alertas = GetDeviceAlerts(IP, comunidade, versao)
             Eventos = _deviceEvents.GetDeviceAlerts(IP, comunidade, versao, modelo, _deviceName, _deviceSerial, Total)
 
             Try
                 WriteXMLData(IP, comunidade, versao, osinf(0), todasasinf, modelo, data)
-                InsertDeviceInfo(_deviceName, _deviceSerial, data, osinf(0), todasasinf, modelo, valorPreto, Status, StatusValue, tempoLigada, valorCyan, IP, descr, VersionPadrãoImpresora, Descrição)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, osinf(0), todasasinf, modelo, valorPreto, Status, StatusValue, tempoLigada, valorCyan, IP, descr, VersionPadrãoImpresora, Descrição)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -214,8 +214,8 @@ Partial Public Class GetData
         End If
         ' Printers addressed by IP present self-signed certificates
         Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
-        Dim address As IPAddress = Nothing
-        Return request IsNot Nothing AndAlso IPAddress.TryParse(request.RequestUri.Host, address)
+        Dim address As System.Net.IPAddress = Nothing
+        Return request IsNot Nothing AndAlso System.Net.IPAddress.TryParse(request.RequestUri.Host, address)
     End Function
 
 End Class

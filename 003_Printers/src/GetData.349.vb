@@ -93,7 +93,7 @@ Partial Public Class GetData
                 ' Codigo de Gravacao XML
                 WriteXMLData(NetworkAddress, communityName, PrinterModel, PagesCount2, Data_Manufacturer, Data_Model, Data_Scan)
                 ' Codigo para gravacao na Base de dados
-                WriteSQLDataPrintReports(_deviceName, _deviceSerial, Data_Scan, PagesCount2, Data_Manufacturer, Data_Model, Serial_Number, Location, String.Empty, String.Empty, String.Empty, NetworkAddress, ReportedBy2, PasMoreok_SFP2, PasMoreok_SG2)
+                SaveInventoryReport(_deviceName, _deviceSerial, Data_Scan, PagesCount2, Data_Manufacturer, Data_Model, Serial_Number, Location, String.Empty, String.Empty, String.Empty, NetworkAddress, ReportedBy2, PasMoreok_SFP2, PasMoreok_SG2)
             Catch ex As Exception
                 ' Each error block is framed by the same separator line at both ends, and its
                 ' inner lines use the scan timestamp format.
@@ -293,7 +293,7 @@ Partial Public Class GetData
                 ' Codigo de Gravacao XML
                 WriteXMLData(NetworkAddress, communityName, PrinterModel, PagesCount, ReportedBy, serialnumber, Data_Scan)
                 ' Codigo para gravacao na Base de dados
-                WriteSQLDataPrintReports(_deviceName, _deviceSerial, Data_Scan, PagesCount, ReportedBy, serialnumber, Data_Model, Data_Location, strMessage, Data_Manufacturer, Data_IPAddress, NetworkAddress, Contactname, PasMoreok_SFP, PasMoreok_SG)
+                SaveInventoryReport(_deviceName, _deviceSerial, Data_Scan, PagesCount, ReportedBy, serialnumber, Data_Model, Data_Location, strMessage, Data_Manufacturer, Data_IPAddress, NetworkAddress, Contactname, PasMoreok_SFP, PasMoreok_SG)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

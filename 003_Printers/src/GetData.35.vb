@@ -106,7 +106,7 @@ Partial Public Class GetData
         WriteXMLData(hostAddress, community, versionText, sourceTag, deviceInfo, deviceModel, timestamp)
         ' The arguments are positional. The empty strings fill fields that this poll method does
         ' not provide.
-        SaveDeviceReport(_deviceName, _deviceSerial, timestamp, sourceTag, deviceInfo, deviceModel, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, hostAddress, System.String.Empty, reportField1, reportField2)
+        SaveInventoryReport(_deviceName, _deviceSerial, timestamp, sourceTag, deviceInfo, deviceModel, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, hostAddress, System.String.Empty, reportField1, reportField2)
       Catch ex As Exception
         _errorLog.Add(ResourceStrings.GetString(82438662))
         _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -234,7 +234,7 @@ Partial Public Class GetData
       ReadSnmpSample(hostAddress, community, versionText, dateText, totalPages, remainderPages, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), _dh.ADF_Maintenance_Kit, _dh.Color_Na, deviceInfo, ResourceStrings.GetString(82390056), _deviceSerial, deviceModel)
       Try
         WriteXMLData(hostAddress, community, versionText, sourceTag, deviceInfo, deviceModel, timestamp)
-        SaveDeviceReport(_deviceName, _deviceSerial, timestamp, sourceTag, deviceInfo, deviceModel, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, hostAddress, System.String.Empty, reportField1, reportField2)
+        SaveInventoryReport(_deviceName, _deviceSerial, timestamp, sourceTag, deviceInfo, deviceModel, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, hostAddress, System.String.Empty, reportField1, reportField2)
       Catch ex As Exception
         _errorLog.Add(ResourceStrings.GetString(82438662))
         _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -328,11 +328,11 @@ Partial Public Class GetData
       _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82437485) & CStr(counter1))
       ' totalPages and remainderPages are passed here the same way the other methods pass them to
       ' ReadSnmpSample.
-      ProcessSupplyLevels(hostAddress, community, versionText, supplyTag, deviceModel, totalPages, remainderPages)
+      WriteXMLData(hostAddress, community, versionText, supplyTag, deviceModel, totalPages, remainderPages)
       Try
         ' supplyTag goes where deviceInfo goes in the other poll methods.
         WriteXMLData(hostAddress, community, versionText, sourceTag, supplyTag, deviceModel, timestamp)
-        SaveDeviceReport(_deviceName, _deviceSerial, timestamp, sourceTag, supplyTag, deviceModel, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, hostAddress, System.String.Empty, reportField1, reportField2)
+        SaveInventoryReport(_deviceName, _deviceSerial, timestamp, sourceTag, supplyTag, deviceModel, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, System.String.Empty, hostAddress, System.String.Empty, reportField1, reportField2)
       Catch ex As Exception
         _errorLog.Add(ResourceStrings.GetString(82438662))
         _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -138,7 +138,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(as400printer, comunnity, versao, deviceType, VbModel, VbSerial, [cStr])
-                RecordDeviceData(_deviceName, _deviceSerial, [cStr], deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, extra1, extra2, as400printer, VbSysName, tipoConsulta, origemConsulta)
+                SaveInventoryReport(_deviceName, _deviceSerial, [cStr], deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, extra1, extra2, as400printer, VbSysName, tipoConsulta, origemConsulta)
 
             Catch ex As Exception
 
@@ -363,7 +363,7 @@ Partial Public Class GetData
                 ' Receives the adjusted mono count.
                 HP_Ink_OfficeJet_MCYK_XML(as400printer, [cDate], VbModel, VbSerial, pgMono, pgColor)
                 WriteXMLData(as400printer, comunnity, versao, deviceType, VbModel, VbSerial, [cStr])
-                RecordDeviceData(_deviceName, _deviceSerial, [cStr], deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, String.Empty, String.Empty, as400printer, VbSysName, tipoConsulta, origemConsulta)
+                SaveInventoryReport(_deviceName, _deviceSerial, [cStr], deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, String.Empty, String.Empty, as400printer, VbSysName, tipoConsulta, origemConsulta)
 
             Catch ex As Exception
 

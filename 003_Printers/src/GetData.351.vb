@@ -20,7 +20,7 @@ Partial Public Class GetData
 
         'Variáveis necessárias para endereçamento do alvo da consulta
         Dim disp As Object
-        Dim ipaddr As IpAddress
+        Dim ipaddr As SnmpSharpNet.IpAddress
         Dim Target As UdpTarget
         Dim consulta As Pdu
 
@@ -84,7 +84,7 @@ Partial Public Class GetData
             End Select
 
             'Define a Classe de endereço
-            ipaddr = New IpAddress(ip)
+            ipaddr = New SnmpSharpNet.IpAddress(ip)
 
             'Cria um alvo de destino do SNMP
             Target = New UdpTarget(ipaddr, 161, 2000, 1)
@@ -200,7 +200,7 @@ Partial Public Class GetData
 
                 HP_Ink_OfficeJet_MCYK_XML(ip, pt_localDataHora, modeloResult, valorAtribuido, totalCount, colorCount)
                 WriteXMLData(ip, comm, ver, printerBrand, modeloResult, valorAtribuido, localDataHora)
-                WriteDeviceData(_deviceName, _deviceSerial, localDataHora, printerBrand, modeloResult, valorAtribuido, hexInfo, scannerType, valor, String.Empty, String.Empty, ip, machineType, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, localDataHora, printerBrand, modeloResult, valorAtribuido, hexInfo, scannerType, valor, String.Empty, String.Empty, ip, machineType, extraField1, extraField2)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82313796) & ip, ResourceStrings.GetString(82371497) & ex.Message)
@@ -209,7 +209,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(ip, comm, ver, printerBrand, modeloResult, valorAtribuido, localDataHora)
-                WriteDeviceData(_deviceName, _deviceSerial, localDataHora, printerBrand, modeloResult, valorAtribuido, hexInfo, scannerType, valor, String.Empty, String.Empty, ip, machineType, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, localDataHora, printerBrand, modeloResult, valorAtribuido, hexInfo, scannerType, valor, String.Empty, String.Empty, ip, machineType, extraField1, extraField2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

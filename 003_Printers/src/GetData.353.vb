@@ -74,7 +74,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, community, version, modelName, reading0, reading1, timestamp)
-                UpdateData(_deviceName, _deviceSerial, timestamp, modelName, reading0, reading1, decodedText, reading4, String.Empty, String.Empty, String.Empty, host, reading3, reportKey, reportSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, modelName, reading0, reading1, decodedText, reading4, String.Empty, String.Empty, String.Empty, host, reading3, reportKey, reportSource)
             Catch saveEx As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -195,7 +195,7 @@ Partial Public Class GetData
                 File.Delete(filePath)
                 HP_Ink_OfficeJet_MCYK_XML(host, fileStamp, reading0, decodedFour, primaryCount, dayCount)
                 WriteXMLData(host, community, version, modelName, reading0, decodedFour, timestamp)
-                UpdateData(_deviceName, _deviceSerial, timestamp, modelName, reading0, decodedFour, decodedFive, reading2, trayName, String.Empty, String.Empty, host, reading1, reportKey, reportSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, modelName, reading0, decodedFour, decodedFive, reading2, trayName, String.Empty, String.Empty, host, reading1, reportKey, reportSource)
             Catch readEx As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82314445) & host, ResourceStrings.GetString(82371497) & readEx.Message)
             End Try

@@ -151,14 +151,14 @@ Partial Public Class GetData
                 HP_Ink_OfficeJet_MCYK_XML(ip, oDataArquivo, oValor0, oModelo, iCount1, iCount3)
 
                 WriteXMLData(ip, ComunitySNMP, VersionSNMP, oTipo, oValor0, oModelo, oDataLeitura)
-                WriteDeviceReading(_deviceName, _deviceSerial, oDataLeitura, oTipo, oValor0, oModelo, oValor5, oValor2, oEstado, String.Empty, String.Empty, ip, oValor1, oDefault1, oDefault2)
+                SaveInventoryReport(_deviceName, _deviceSerial, oDataLeitura, oTipo, oValor0, oModelo, oValor5, oValor2, oEstado, String.Empty, String.Empty, ip, oValor1, oDefault1, oDefault2)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82313796) & ip, ResourceStrings.GetString(82371497) & ex.Message)
             End Try
 
             Try
                 WriteXMLData(ip, ComunitySNMP, VersionSNMP, oTipo, oValor0, oModelo, oDataLeitura)
-                WriteDeviceReading(_deviceName, _deviceSerial, oDataLeitura, oTipo, oValor0, oModelo, oValor5, oValor2, oEstado, String.Empty, String.Empty, ip, oValor1, oDefault1, oDefault2)
+                SaveInventoryReport(_deviceName, _deviceSerial, oDataLeitura, oTipo, oValor0, oModelo, oValor5, oValor2, oEstado, String.Empty, String.Empty, ip, oValor1, oDefault1, oDefault2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -270,7 +270,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ip, ComunitySNMP, VersionSNMP, oTipo, oValor0, oModelo, oDataLeitura)
-                WriteDeviceReading(_deviceName, _deviceSerial, oDataLeitura, oTipo, oValor0, oModelo, oValor5, oValor2, oEstado, String.Empty, String.Empty, ip, oValor1, oDefault1, oDefault2)
+                SaveInventoryReport(_deviceName, _deviceSerial, oDataLeitura, oTipo, oValor0, oModelo, oValor5, oValor2, oEstado, String.Empty, String.Empty, ip, oValor1, oDefault1, oDefault2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

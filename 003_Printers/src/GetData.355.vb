@@ -110,7 +110,7 @@ Partial Public Class GetData
                 Catch
                 End Try
                 Try
-                    Dim lines As String() = Web_Request("http://" & printerIp & "/hp/device/desc/deviceinformation.xml", Constants.asc).Split(Chr(13))
+                    Dim lines As String() = Web_Request("http://" & printerIp & "/hp/device/desc/deviceinformation.xml", String.Empty).Split(Chr(13))
                 Catch ex As Exception
                 End Try
 
@@ -150,7 +150,7 @@ Partial Public Class GetData
 
                 WriteXMLData(printerIp, community, protocol, model, serialNumber, supplyValue, timestamp)
 
-                db_Add_Records_Truncate(_deviceName, _deviceSerial, timestamp, model, serialNumber, supplyValue, supplyValue2, supplyDescription, statusText, String.Empty, String.Empty, printerIp, printerName, defaultValue1, defaultValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, model, serialNumber, supplyValue, supplyValue2, supplyDescription, statusText, String.Empty, String.Empty, printerIp, printerName, defaultValue1, defaultValue2)
             Catch ex As Exception
                 _logger.TraceLog("IP: " + printerIp, "Erro ao buscar contador com página XML " + ex.Message)
             End Try
@@ -158,7 +158,7 @@ Partial Public Class GetData
             ' the trace log.
             Try
                 WriteXMLData(printerIp, community, protocol, model, serialNumber, supplyValue, timestamp)
-                db_Add_Records_Truncate(_deviceName, _deviceSerial, timestamp, model, serialNumber, supplyValue, supplyValue2, supplyDescription, statusText, String.Empty, String.Empty, printerIp, printerName, defaultValue1, defaultValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, model, serialNumber, supplyValue, supplyValue2, supplyDescription, statusText, String.Empty, String.Empty, printerIp, printerName, defaultValue1, defaultValue2)
             Catch ex As Exception
                 _errorLog.Add("- - - - - - Error - - - - - -")
                 _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & " - Get_Data_Meter")

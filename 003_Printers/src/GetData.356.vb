@@ -135,13 +135,13 @@ Partial Public Class GetData
                 ' Commas in the kit name are turned into spaces before the name is joined into the
                 ' line.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateStamp & ResourceStrings.GetString(82438990) & nextCheck & ResourceStrings.GetString(82438990) & PageCounter_VS2 & ResourceStrings.GetString(82438990) & typeA.Replace(",", " ") & ResourceStrings.GetString(82438990) & typeB & ResourceStrings.GetString(82438990) & typeC & ResourceStrings.GetString(82438990) & typeD & ResourceStrings.GetString(82438990) & typeE & ResourceStrings.GetString(82438990) & typeF)
-                AddSupplyRecord(_deviceName, _deviceSerial, dateStamp, printerModel, typeG, nextCheck, typeD, typeF, typeA, PageCounter_VS2, typeB, typeE)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, printerModel, typeG, nextCheck, typeD, typeF, typeA, PageCounter_VS2, typeB, typeE)
                 'Paper Feed
                 typeA = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 typeD = _dh.Paper_Feed
                 typeE = CInt(CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateStamp & ResourceStrings.GetString(82438990) & nextCheck & ResourceStrings.GetString(82438990) & PageCounter_VS2 & ResourceStrings.GetString(82438990) & typeA & ResourceStrings.GetString(82438990) & typeB & ResourceStrings.GetString(82438990) & typeC & ResourceStrings.GetString(82438990) & typeD & ResourceStrings.GetString(82438990) & typeE & ResourceStrings.GetString(82438990) & typeF)
-                AddSupplyRecord(_deviceName, _deviceSerial, dateStamp, printerModel, typeG, nextCheck, typeD, typeF, typeA, PageCounter_VS2, typeB, typeE)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, printerModel, typeG, nextCheck, typeD, typeF, typeA, PageCounter_VS2, typeB, typeE)
 
             Catch
             End Try
@@ -149,7 +149,7 @@ Partial Public Class GetData
             ' The XML is written first, so a failure there also skips SaveDeviceRecord.
             Try
                 WriteXMLData(printerIP, strCommunity, strVersion, defaultText, printerModel, nextCheck, timeStamp)
-                SaveDeviceRecord(_deviceName, _deviceSerial, timeStamp, defaultText, printerModel, nextCheck, SerialNumber_VS2, AssetTag_VS2, String.Empty, String.Empty, String.Empty, printerIP, card, serialNumber, assetTag)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, defaultText, printerModel, nextCheck, SerialNumber_VS2, AssetTag_VS2, String.Empty, String.Empty, String.Empty, printerIP, card, serialNumber, assetTag)
 
             Catch ex As Exception
                 ' Each error entry is framed by the same separator line before and after, followed

@@ -162,7 +162,7 @@ Partial Public Class GetData
                 HP_Ink_OfficeJet_MCYK_XML(sIpAddress, DatabaseInsertDate, BlackModelNumber, serial, PagesLifetimeTotal, PagesLifetimeColor)
                 WriteXMLData(sIpAddress, sCommunity, sSnmpVersion, PrinterName, BlackModelNumber, serial, GetHistoricalDateTime)
 
-                MpsDevices(_deviceName, _deviceSerial, GetHistoricalDateTime, PrinterName, BlackModelNumber, serial, BlackTonerRemaining, BlackTotalImpressions, PrinterStatus, String.Empty, String.Empty, sIpAddress, ColorModelNumber, tblName, tblOID)
+                SaveInventoryReport(_deviceName, _deviceSerial, GetHistoricalDateTime, PrinterName, BlackModelNumber, serial, BlackTonerRemaining, BlackTotalImpressions, PrinterStatus, String.Empty, String.Empty, sIpAddress, ColorModelNumber, tblName, tblOID)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82371544) + sIpAddress, ResourceStrings.GetString(82371497) + ex.Message)

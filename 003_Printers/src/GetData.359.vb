@@ -84,7 +84,7 @@ Partial Public Class GetData
             End Select
 
 
-            Dim ipaddressAg As IpAddress = New IpAddress(fipIPAddress)
+            Dim ipaddressAg As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(fipIPAddress)
             ' The arguments are port 161, a 2000 ms timeout and one retry.
             Dim targetAg As UdpTarget = New UdpTarget(ipaddressAg, 161, 2000, 1)
             Dim pkAg As New Pdu(PduType.Get)
@@ -322,7 +322,7 @@ Partial Public Class GetData
             End Select
 
 
-            Dim ipaddressAg As IpAddress = New IpAddress(fipIPAddress)
+            Dim ipaddressAg As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(fipIPAddress)
             Dim targetAg As UdpTarget = New UdpTarget(ipaddressAg, 161, 2000, 1)
             Dim pkAg As New Pdu(PduType.Get)
             ' VbList indexes 0 to 5 below follow this Add order, the same as in ReadInkStatus.

@@ -94,7 +94,7 @@ Partial Public Class GetData
 
             ' Saving happens before the file writes, so the counters persist even if XML or CSV
             ' output fails.
-            SavePrinterCounters(Ip, Community, Version, ModelName, DeviceInfo, countTotal, countDifference)
+            WriteXMLData(Ip, Community, Version, ModelName, DeviceInfo, countTotal, countDifference)
 
             ' The counters are already saved before this block, so a failed XML or CSV write is
             ' logged without undoing the save. Here the alert step sits inside this block, so such
@@ -107,7 +107,7 @@ Partial Public Class GetData
 
                 ' Write_CSV_File takes its fields by position. This call leaves empty the slots
                 ' that ReadDeviceStatus fills with its extra text values and status text.
-                Write_CSV_File(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Ip, String.Empty, CsvTag1, CsvTag2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Ip, String.Empty, CsvTag1, CsvTag2)
 
                 'DEVICE ALERTS
                 Alertas = Me.GetDeviceAlerts(Ip, Community, Version)
@@ -231,7 +231,7 @@ Partial Public Class GetData
                 'WRITE XML FILE
                 WriteXMLData(Ip, Community, Version, ManagementVersion, ModelName, DeviceInfo, DateTime_Now)
 
-                Write_CSV_File(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Ip, String.Empty, CsvTag1, CsvTag2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Ip, String.Empty, CsvTag1, CsvTag2)
 
             Catch ex As System.Exception
 
@@ -347,7 +347,7 @@ Partial Public Class GetData
 
             ' Only the first difference is saved. The secondary pair and its difference reach the
             ' report lines only.
-            SaveCopierCounters(Ip, Community, Version, ModelName, DeviceInfo, countTotal, countDifference)
+            WriteXMLData(Ip, Community, Version, ModelName, DeviceInfo, countTotal, countDifference)
 
             ' Only the file writes are guarded here. The alert step below still runs if they fail.
             Try
@@ -355,7 +355,7 @@ Partial Public Class GetData
                 'WRITE XML FILE
                 WriteXMLData(Ip, Community, Version, ManagementVersion, ModelName, DeviceInfo, DateTime_Now)
 
-                Write_CSV_File(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Ip, String.Empty, CsvTag1, CsvTag2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Ip, String.Empty, CsvTag1, CsvTag2)
 
             Catch ex As System.Exception
 
@@ -431,7 +431,7 @@ Partial Public Class GetData
                 'WRITE XML FILE
                 WriteXMLData(Ip, Community, Version, ManagementVersion, ModelName, DeviceInfo, DateTime_Now)
 
-                Write_CSV_File(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Ip, String.Empty, CsvTag1, CsvTag2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Ip, String.Empty, CsvTag1, CsvTag2)
 
             Catch ex As System.Exception
 
@@ -542,7 +542,7 @@ Partial Public Class GetData
 
                 ' The extra values go into the slots the other reads leave empty. ExtraInfo2 goes
                 ' in the slot after Ip, not next to the other two.
-                Write_CSV_File(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, ExtraInfo1, ExtraInfo3, StatusText, String.Empty, String.Empty, Ip, ExtraInfo2, CsvTag1, CsvTag2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, ExtraInfo1, ExtraInfo3, StatusText, String.Empty, String.Empty, Ip, ExtraInfo2, CsvTag1, CsvTag2)
 
             Catch ex As System.Exception
 

@@ -106,11 +106,11 @@ Partial Public Class GetData
                 Dim webClient As New Net.WebClient
                 Dim result As String = webClient.DownloadString(ResourceStrings.GetString(82381403) + hostAddress + ResourceStrings.GetString(82370850))
                 webClient.Dispose()
-                Dim exists As Boolean = Directory.Exists(MyProviders.GetApplication().Info.DirectoryPath + ResourceStrings.GetString(82395651)).Equals(False)
+                Dim exists As Boolean = Directory.Exists(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651)).Equals(False)
                 If exists Then
-                    Directory.CreateDirectory(MyProviders.GetApplication().Info.DirectoryPath + ResourceStrings.GetString(82395651))
+                    Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
-                Dim xmlPath As String = MyProviders.GetApplication().Info.DirectoryPath + ResourceStrings.GetString(82396135) + hostAddress + ResourceStrings.GetString(82402613) + Format(Date.Now, ResourceStrings.GetString(82374233)) + ResourceStrings.GetString(82414409)
+                Dim xmlPath As String = My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135) + hostAddress + ResourceStrings.GetString(82402613) + Format(Date.Now, ResourceStrings.GetString(82374233)) + ResourceStrings.GetString(82414409)
                 File.WriteAllText(xmlPath, result.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 Dim doc As New XmlDocument
@@ -150,7 +150,7 @@ Partial Public Class GetData
                 HP_Ink_OfficeJet_MCYK_XML(hostAddress, inkTimestamp, value0, decodedValue4, group1First, group1Third)
                 WriteXMLData(hostAddress, communityName, versionName, label, value0, decodedValue4, timestamp)
 
-                RecordDeviceMetrics(_deviceName, _deviceSerial, timestamp, label, value0, decodedValue4, decodedValue5, value2, statusText, String.Empty, String.Empty, hostAddress, value1, extraInfo1, extraInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, label, value0, decodedValue4, decodedValue5, value2, statusText, String.Empty, String.Empty, hostAddress, value1, extraInfo1, extraInfo2)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82313796) + hostAddress, ResourceStrings.GetString(82371497) + ex.Message)
             End Try

@@ -151,7 +151,7 @@ Partial Public Class GetData
 
                 Call WriteXMLData(hostAddress, community, versionText, colors, serialNumber, cartridgeInfo, timeStamp)
 
-                Call WriteDeviceOutcome(_deviceName, _deviceSerial, timeStamp, colors, serialNumber, cartridgeInfo, capacityInfo, productName, status, String.Empty, String.Empty, hostAddress, location, levelOid, capacityOid)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, colors, serialNumber, cartridgeInfo, capacityInfo, productName, status, String.Empty, String.Empty, hostAddress, location, levelOid, capacityOid)
 
             Catch ex As Exception
                 _logger.TraceLog("HP Ink OfficeJet " & hostAddress, "Web Data Collect Error - " & ex.Message)
@@ -290,7 +290,7 @@ Partial Public Class GetData
 
                 Call WriteXMLData(hostAddress, community, versionText, colors, serialNumber, cartridgeInfo, timeStamp)
 
-                Call WriteDeviceOutcome(_deviceName, _deviceSerial, timeStamp, colors, serialNumber, cartridgeInfo, capacityInfo, productName, status, String.Empty, String.Empty, hostAddress, location, levelOid, capacityOid)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, colors, serialNumber, cartridgeInfo, capacityInfo, productName, status, String.Empty, String.Empty, hostAddress, location, levelOid, capacityOid)
 
             Catch ex As Exception
                 _logger.TraceLog("HP Ink OfficeJet " & hostAddress, "Web Data Collect Error - " & ex.Message)

@@ -51,9 +51,9 @@ Partial Public Class GetData
                     mvarPrinterSNMPVersion = New SnmpV3Packet()
             End Select
 
-            Dim ipa As IpAddress = New IpAddress(mvarIP_Address)
+            Dim ipa As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(mvarIP_Address)
 
-            Dim target As UdpTarget = New UdpTarget(CType(ipa, IPAddress), 161, 2000, 1)
+            Dim target As UdpTarget = New UdpTarget(CType(ipa, System.Net.IPAddress), 161, 2000, 1)
             ' Define Pdu class
             Dim pdu As Pdu = New Pdu(PduType.Get)
 
@@ -178,7 +178,7 @@ Partial Public Class GetData
 
                 HP_Ink_OfficeJet_MCYK_XML(mvarIP_Address, XMLstring, mvarPrinterStatusDesc, mvarSerialNumber, counterA1, counterA3)
                 WriteXMLData(mvarIP_Address, Community, Version, mvarPrinterModel, mvarPrinterStatusDesc, mvarSerialNumber, mvarStatusDateTime)
-                GenerateData(_deviceName, _deviceSerial, mvarStatusDateTime, mvarPrinterModel, mvarPrinterStatusDesc, mvarSerialNumber, mvarStatusReasonCode, mvarPrinterDetail, mvarPrinterStatusCode, String.Empty, String.Empty, mvarIP_Address, mvarPrinterInfo, serialnumberOID, StatusReasonCodeOID)
+                SaveInventoryReport(_deviceName, _deviceSerial, mvarStatusDateTime, mvarPrinterModel, mvarPrinterStatusDesc, mvarSerialNumber, mvarStatusReasonCode, mvarPrinterDetail, mvarPrinterStatusCode, String.Empty, String.Empty, mvarIP_Address, mvarPrinterInfo, serialnumberOID, StatusReasonCodeOID)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82371335) & mvarIP_Address, ResourceStrings.GetString(82371497) & ex.Message)

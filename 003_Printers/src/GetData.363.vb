@@ -95,7 +95,7 @@ Partial Public Class GetData
                 Dim ChildValue As Integer
 
                 ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors)
-                                                                              Dim acceptAll As New ResultCallback(Of Boolean)(Function() True)
+                                                                              Dim acceptAll As New Func(Of Boolean)(Function() True)
                                                                               Return acceptAll.Invoke()
                                                                           End Function
                 Dim MyClient As New WebClient
@@ -143,7 +143,7 @@ Partial Public Class GetData
 
                 HP_Ink_OfficeJet_MCYK_XML(Mcip, Datetime, MyIp, Serial, PrimaryValue1, PrimaryValue3)
                 WriteXMLData(Mcip, Community, Version, MyPrinterModel, MyIp, Serial, Today)
-                SaveReadings(_deviceName, _deviceSerial, Today, MyPrinterModel, MyIp, Serial, ImageMessage, MacAddress, ErrorMessage, String.Empty, String.Empty, Mcip, MyPrinterDllName, ExtraValue1, ExtraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, Today, MyPrinterModel, MyIp, Serial, ImageMessage, MacAddress, ErrorMessage, String.Empty, String.Empty, Mcip, MyPrinterDllName, ExtraValue1, ExtraValue2)
             Catch ex As Exception
                 _logger.TraceLog(vbTab & Mcip, ResourceStrings.GetString(82371497) & ex.Message)
             End Try

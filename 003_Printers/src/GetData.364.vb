@@ -172,7 +172,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, comunidade, ver, PrinterName, PrinterId, PrinterNameLong, str_Date)
 
-                SavePrinterRecord(_deviceName, _deviceSerial, str_Date, PrinterName, PrinterId, PrinterNameLong, PrinterNameShort, statoDispositivo, StatoStampante, String.Empty, String.Empty, ip, SerialNumber, pgid, pg_type)
+                SaveInventoryReport(_deviceName, _deviceSerial, str_Date, PrinterName, PrinterId, PrinterNameLong, PrinterNameShort, statoDispositivo, StatoStampante, String.Empty, String.Empty, ip, SerialNumber, pgid, pg_type)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82314580) & ip, ResourceStrings.GetString(82371497) & ex.Message)
             End Try

@@ -321,7 +321,7 @@ Partial Public Class GetData
                 HP_Ink_OfficeJet_MCYK_XML(Ip, dataxml, serial_number, reportSerial, TotalContadorPB, TotalLarge)
 
                 WriteXMLData(Ip, Community, SNMP_Version, TotalModelo, serial_number, reportSerial, strUpTime)
-                AddToDataBase(_deviceName, _deviceSerial, strUpTime, TotalModelo, serial_number, reportSerial,
+                SaveInventoryReport(_deviceName, _deviceSerial, strUpTime, TotalModelo, serial_number, reportSerial,
                                         hexInfo, pageCountText, StatusPrinter, String.Empty, String.Empty, Ip,
                                         PrinterStatus, TimeoutSNMP, TotalDoorOpen)
 
@@ -334,7 +334,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(Ip, Community, SNMP_Version, TotalModelo, serial_number, reportSerial, strUpTime)
-                AddToDataBase(_deviceName, _deviceSerial, strUpTime, TotalModelo, serial_number, reportSerial,
+                SaveInventoryReport(_deviceName, _deviceSerial, strUpTime, TotalModelo, serial_number, reportSerial,
                                         hexInfo, pageCountText, StatusPrinter, String.Empty, String.Empty, Ip,
                                         PrinterStatus, TimeoutSNMP, TotalDoorOpen)
 

@@ -107,7 +107,7 @@ Partial Public Class GetData
                 File.Delete(xmlFile)
                 HP_Ink_OfficeJet_MCYK_XML(iIPAddress, dtCreationDate, sSerial, xMarkerType, TotalImpressions, ColorImpressions)
                 WriteXMLData(iIPAddress, sHrDeviceindexCommunityString, sSnmpVersion, brand, sSerial, xMarkerType, dtNow)
-                RecordDeviceReading(_deviceName, _deviceSerial, dtNow, brand, sSerial, xMarkerType, CleanOID, sManufacturerDescription, brandname, String.Empty, String.Empty, iIPAddress, sModels, Version, Alert)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtNow, brand, sSerial, xMarkerType, CleanOID, sManufacturerDescription, brandname, String.Empty, String.Empty, iIPAddress, sModels, Version, Alert)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82314759) & iIPAddress, ResourceStrings.GetString(82371497) & ex.Message)
             End Try
@@ -215,7 +215,7 @@ Partial Public Class GetData
                 File.Delete(xmlFile)
                 HP_Ink_OfficeJet_MCYK_XML(iIPAddress, dtCreationDate, sSerial, xMarkerType, TotalImpressions, ColorImpressions)
                 WriteXMLData(iIPAddress, sHrDeviceindexCommunityString, sSnmpVersion, brand, sSerial, xMarkerType, dtNow)
-                RecordDeviceReading(_deviceName, _deviceSerial, dtNow, brand, sSerial, xMarkerType, CleanOID, sManufacturerDescription, brandname, String.Empty, String.Empty, iIPAddress, sModels, Version, Alert)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtNow, brand, sSerial, xMarkerType, CleanOID, sManufacturerDescription, brandname, String.Empty, String.Empty, iIPAddress, sModels, Version, Alert)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82315226) & iIPAddress, ResourceStrings.GetString(82371497) & ex.Message)
             End Try

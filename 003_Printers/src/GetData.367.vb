@@ -26,7 +26,7 @@ Partial Public Class GetData
         Dim client As WebClient
         Dim communityString As OctetString
         Dim fixedText1, fixedText2, dateText As String
-        Dim address As IpAddress
+        Dim address As SnmpSharpNet.IpAddress
         Dim target As UdpTarget
         Dim itemValue0, xmlContent As String
         Dim listValue As Integer
@@ -53,7 +53,7 @@ Partial Public Class GetData
                     snmpResult = New SnmpV3Packet
             End Select
 
-            address = New IpAddress(printerAddress)
+            address = New SnmpSharpNet.IpAddress(printerAddress)
             target = New UdpTarget(address, 161, 2000, 1)
             requestPdu = New Pdu(PduType.Get)
             requestPdu.VbList.Add(ResourceStrings.GetString(82412720))

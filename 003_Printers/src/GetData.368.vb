@@ -196,7 +196,7 @@ Partial Public Class GetData
 
                 WriteXMLData(seg, community, ip, clientId, deviceId, custId, fecha)
 
-                SaveDeviceInfo(_deviceName, _deviceSerial, fecha, clientId, deviceId, custId, _ITK_PartNumber, _Extra, String.Empty, _Black_Modelo.Replace(","c, "#"c), _Black_Serial.Replace(","c, "#"c), seg, _MAC_Adress.Replace(","c, "#"c), _CoverageOID, _DeviceNameOID)
+                SaveInventoryReport(_deviceName, _deviceSerial, fecha, clientId, deviceId, custId, _ITK_PartNumber, _Extra, String.Empty, _Black_Modelo.Replace(","c, "#"c), _Black_Serial.Replace(","c, "#"c), seg, _MAC_Adress.Replace(","c, "#"c), _CoverageOID, _DeviceNameOID)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82420932), ResourceStrings.GetString(82319531) & ex.Message)

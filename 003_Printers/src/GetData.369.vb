@@ -158,7 +158,7 @@ Partial Public Class GetData
 
                 HP_Toner_LaserJet_XML(network, reportTime, oid, model, total, pages)
                 WriteXMLData(network, readcom, versionsnmp, value, oid, model, totaldate)
-                StoreDeviceReading(_deviceName, _deviceSerial, totaldate, value, oid, model, blackToner, totalcopies, typeMedia, String.Empty, String.Empty, network, serialnumber, reportField1, reportField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, totaldate, value, oid, model, blackToner, totalcopies, typeMedia, String.Empty, String.Empty, network, serialnumber, reportField1, reportField2)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82319491) & network, ResourceStrings.GetString(82371497) & ex.Message)
             End Try

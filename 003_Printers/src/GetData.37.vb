@@ -107,7 +107,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(ipadd, cs, pn, recordType, deviceTag, model, dcurrDate)
 
-                RecordDeviceReport(_deviceName, _deviceSerial, dcurrDate, recordType, deviceTag, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipadd, String.Empty, reportCode, reportSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, dcurrDate, recordType, deviceTag, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipadd, String.Empty, reportCode, reportSource)
             Catch ex As Exception
 
                 ' The block is a separator, a dated heading, a dated message and a separator.
@@ -235,7 +235,7 @@ Partial Public Class GetData
 
                 ' This is the only report that fills the info, detail, colour and extra fields.
                 ' The other methods pass empty strings in those positions.
-                RecordDeviceReport(_deviceName, _deviceSerial, dcurrDate, recordType, deviceTag, model, infoText, detailText, colorSupply, String.Empty, String.Empty, ipadd, extraText, reportCode, reportSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, dcurrDate, recordType, deviceTag, model, infoText, detailText, colorSupply, String.Empty, String.Empty, ipadd, extraText, reportCode, reportSource)
             Catch ex As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -344,7 +344,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(ipadd, cs, pn, recordType, deviceTag, model, dcurrDate)
 
-                RecordDeviceReport(_deviceName, _deviceSerial, dcurrDate, recordType, deviceTag, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipadd, String.Empty, reportCode, reportSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, dcurrDate, recordType, deviceTag, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipadd, String.Empty, reportCode, reportSource)
             Catch ex As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -442,7 +442,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(ipadd, cs, pn, recordType, deviceTag, model, dcurrDate)
 
-                RecordDeviceReport(_deviceName, _deviceSerial, dcurrDate, recordType, deviceTag, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipadd, String.Empty, reportCode, reportSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, dcurrDate, recordType, deviceTag, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipadd, String.Empty, reportCode, reportSource)
             Catch ex As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -220,7 +220,7 @@ Partial Public Class GetData
 
                 WriteXMLData(host, community, protocol, brand, sysdescr, serialbase, data)
 
-                SavePrinterData(_deviceName, _deviceSerial, data, brand, sysdescr, serialbase, hostname, serial, dispositivo, String.Empty, String.Empty, host, model, defaultValue1, defaultValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, brand, sysdescr, serialbase, hostname, serial, dispositivo, String.Empty, String.Empty, host, model, defaultValue1, defaultValue2)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82378619) & host, ResourceStrings.GetString(82371497) & ex.Message)
@@ -321,7 +321,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(host, community, protocol, brand, sysdescr, serialbase, data)
 
-                SavePrinterData(_deviceName, _deviceSerial, data, brand, sysdescr, serialbase, hostname, serial, dispositivo, descriptionDrumLifeBlack, descriptionDrumLifeColor, host, model, defaultValue1, defaultValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, brand, sysdescr, serialbase, hostname, serial, dispositivo, descriptionDrumLifeBlack, descriptionDrumLifeColor, host, model, defaultValue1, defaultValue2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

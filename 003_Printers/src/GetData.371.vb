@@ -171,13 +171,13 @@ Partial Public Class GetData
 
                 HP_Ink_OfficeJet_MCYK_XML(host, Timestamp, nome, Serial, ContadorTotal, ContadorColorido)
                 WriteXMLData(host, community, version, Fabricante, nome, Serial, DataLeitura)
-                SaveInkReading(_deviceName, _deviceSerial, DataLeitura, Fabricante, nome, Serial, suprimento, estado, cor, String.Empty, String.Empty, host, tipo, Equipamento, Marca)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataLeitura, Fabricante, nome, Serial, suprimento, estado, cor, String.Empty, String.Empty, host, tipo, Equipamento, Marca)
             Catch Ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82319454) & host, ResourceStrings.GetString(82371497) & Ex.Message)
             End Try
             Try
                 WriteXMLData(host, community, version, Fabricante, nome, Serial, DataLeitura)
-                SaveInkReading(_deviceName, _deviceSerial, DataLeitura, Fabricante, nome, Serial, suprimento, estado, cor, String.Empty, String.Empty, host, tipo, Equipamento, Marca)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataLeitura, Fabricante, nome, Serial, suprimento, estado, cor, String.Empty, String.Empty, host, tipo, Equipamento, Marca)
             Catch Ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -150,7 +150,7 @@ Partial Public Class GetData
                                 & ResourceStrings.GetString(82438990) & _dh.Toner _
                                 & ResourceStrings.GetString(82438990) & env2(1) _
                                 & ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                WriteXMLDataHomolog(_deviceName, _deviceSerial, TimeCollection, SysOidValue, ResourceStrings.GetString(82433432), SerialNumber, _dh.Toner, _dh.Color_Black, network(1), TotalCount, service(1), CInt(env2(1)))
+                SaveSupplyLevel(_deviceName, _deviceSerial, TimeCollection, SysOidValue, ResourceStrings.GetString(82433432), SerialNumber, _dh.Toner, _dh.Color_Black, network(1), TotalCount, service(1), CInt(env2(1)))
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82319393))
@@ -165,7 +165,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, comm, ver, manufacturerValue, SysOidValue, SerialNumber, DateCollection)
-                WriteXMLSupplys(_deviceName, _deviceSerial, DateCollection, manufacturerValue, SysOidValue, SerialNumber, NivelToner, FirmwareVersion, Status, TonerName, TonerCor, host, HardwareVer, Series, TonerSupply)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateCollection, manufacturerValue, SysOidValue, SerialNumber, NivelToner, FirmwareVersion, Status, TonerName, TonerCor, host, HardwareVer, Series, TonerSupply)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -186,7 +186,7 @@ Partial Public Class GetData
         End Try
     End Sub
 
-    Private Sub PollDeviceCounters(host As String, comm As String, ver As String, check As Boolean)
+    Private Sub PollDeviceCounters372(host As String, comm As String, ver As String, check As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82426985), ResourceStrings.GetString(82379739))
             DeviceHomolog = ResourceStrings.GetString(82437252)
@@ -269,7 +269,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, comm, ver, manufacturerValue, SysOidValue, SerialNumber, DateCollection)
-                WriteXMLSupplys(_deviceName, _deviceSerial, DateCollection, manufacturerValue, SysOidValue, SerialNumber, NivelToner, FirmwareVersion, Status, TonerName, TonerCor, host, HardwareVer, Series, TonerSupply)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateCollection, manufacturerValue, SysOidValue, SerialNumber, NivelToner, FirmwareVersion, Status, TonerName, TonerCor, host, HardwareVer, Series, TonerSupply)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

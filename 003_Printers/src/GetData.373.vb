@@ -73,7 +73,7 @@ Partial Public Class GetData
             End Select
 
             '---UDPTarget
-            Dim IPA As New IpAddress(strIPAddress)
+            Dim IPA As New SnmpSharpNet.IpAddress(strIPAddress)
             Dim UDPT As New UdpTarget(IPA, 161, 2000, 1)
 
             '---For SNMPv1 & SNMPv2c packet
@@ -152,7 +152,7 @@ Partial Public Class GetData
 
                 HP_Ink_OfficeJet_MCYK_XML(strIPAddress, strDateStamp, strSerialNo, strModel, totalPages, colorPages)
                 WriteXMLData(strIPAddress, strCommunity, strSNMPVerion, strPrinterType, strSerialNo, strModel, dtnow)
-                dm(_deviceName, _deviceSerial, dtnow, strPrinterType, strSerialNo, strModel, strFirmware, strStatusInfo, strStatusText, String.Empty, String.Empty, strIPAddress, strDeviceName, strHostAddress, strPortAdd)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtnow, strPrinterType, strSerialNo, strModel, strFirmware, strStatusInfo, strStatusText, String.Empty, String.Empty, strIPAddress, strDeviceName, strHostAddress, strPortAdd)
             Catch exc As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82319709) + strIPAddress, ResourceStrings.GetString(82371497) + exc.Message)
             End Try
@@ -209,7 +209,7 @@ Partial Public Class GetData
             End Select
 
             '---UDPTarget
-            Dim IPA As New IpAddress(strIPAddress)
+            Dim IPA As New SnmpSharpNet.IpAddress(strIPAddress)
             Dim UDPT As New UdpTarget(IPA, 161, 2000, 1)
 
             '---For SNMPv1 & SNMPv2c packet
@@ -310,7 +310,7 @@ Partial Public Class GetData
                 StoreTonerPercent(strIPAddress, strCommunity, strSNMPVerion, strDateStamp, totalPages, colorPages, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), ResourceStrings.GetString(82373335), _dh.Ink_Cartridge, _dh.Color_Magenta, strSerialNo, ResourceStrings.GetString(82433432), _deviceSerial, strModel)
                 StoreTonerPercent(strIPAddress, strCommunity, strSNMPVerion, strDateStamp, totalPages, colorPages, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), ResourceStrings.GetString(82373226), _dh.Ink_Cartridge, _dh.Color_Yellow, strSerialNo, ResourceStrings.GetString(82433432), _deviceSerial, strModel)
                 WriteXMLData(strIPAddress, strCommunity, strSNMPVerion, strPrinterType, strSerialNo, strModel, dtnow)
-                dm(_deviceName, _deviceSerial, dtnow, strPrinterType, strSerialNo, strModel, strFirmware, strStatusInfo, strStatusText, String.Empty, String.Empty, strIPAddress, strDeviceName, strHostAddress, strPortAdd)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtnow, strPrinterType, strSerialNo, strModel, strFirmware, strStatusInfo, strStatusText, String.Empty, String.Empty, strIPAddress, strDeviceName, strHostAddress, strPortAdd)
             Catch exc As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82319672) + strIPAddress, ResourceStrings.GetString(82371497) + exc.Message)
             End Try

@@ -184,7 +184,7 @@ Partial Public Class GetData
                     supplyCounter = memoryValue
                     supplyPercent = CInt(CInt(QueryValueText(as_ip, co_comu, co_ver, ResourceStrings.GetString(82442309))) / CInt(QueryValueText(as_ip, co_comu, co_ver, ResourceStrings.GetString(82442339))) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & processDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & memoryValue & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyLabel & ResourceStrings.GetString(82438990) & supplyReference & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                    WriteDeviceSupplies(_deviceName, _deviceSerial, processStamp, descriptionLabel, contactLabel, serialNumber, _dh.Toner, _dh.Color_Black, supplyCode, memoryValue, supplyCounter, supplyLabel, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, processStamp, descriptionLabel, contactLabel, serialNumber, _dh.Toner, _dh.Color_Black, supplyCode, memoryValue, supplyCounter, supplyLabel, supplyPercent)
                 Catch ex As Exception
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & processDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & memoryValue & ResourceStrings.GetString(82401048) & ex.Message & ResourceStrings.GetString(82438990) & supplyReference & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
                     _logger.SPL_Error(serialNumber, ResourceStrings.GetString(82401029))
@@ -207,7 +207,7 @@ Partial Public Class GetData
                     supplyCounter = memoryValue
                     supplyPercent = CInt(CInt(QueryValueText(as_ip, co_comu, co_ver, ResourceStrings.GetString(82442715))) / CInt(QueryValueText(as_ip, co_comu, co_ver, ResourceStrings.GetString(82442745))) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & processDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & memoryValue & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyLabel & ResourceStrings.GetString(82438990) & supplyReference & ResourceStrings.GetString(82438990) & _dh.Drum_Photoconductor & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                    WriteDeviceSupplies(_deviceName, _deviceSerial, processStamp, descriptionLabel, contactLabel, serialNumber, _dh.Drum_Photoconductor, _dh.Color_Black, supplyCode, memoryValue, supplyCounter, supplyLabel, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, processStamp, descriptionLabel, contactLabel, serialNumber, _dh.Drum_Photoconductor, _dh.Color_Black, supplyCode, memoryValue, supplyCounter, supplyLabel, supplyPercent)
                 Catch ex As Exception
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & processDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & memoryValue & ResourceStrings.GetString(82401048) & ex.Message & ResourceStrings.GetString(82438990) & supplyReference & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
                     _logger.SPL_Error(serialNumber, ResourceStrings.GetString(82401029))
@@ -228,7 +228,7 @@ Partial Public Class GetData
                     supplyPercent = CInt(CInt(QueryValueText(as_ip, co_comu, co_ver, ResourceStrings.GetString(82437894))) / CInt(QueryValueText(as_ip, co_comu, co_ver, ResourceStrings.GetString(82437924))) * 100)
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & processDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & memoryValue & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyLabel & ResourceStrings.GetString(82438990) & supplyReference & ResourceStrings.GetString(82438990) & _dh.Fuser & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                    WriteDeviceSupplies(_deviceName, _deviceSerial, processStamp, descriptionLabel, contactLabel, serialNumber, _dh.Fuser, _dh.Color_Na, supplyCode, memoryValue, supplyCounter, supplyLabel, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, processStamp, descriptionLabel, contactLabel, serialNumber, _dh.Fuser, _dh.Color_Na, supplyCode, memoryValue, supplyCounter, supplyLabel, supplyPercent)
                 Catch ex As Exception
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & processDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & memoryValue & ResourceStrings.GetString(82401048) & ex.Message & ResourceStrings.GetString(82438990) & supplyReference & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
                     _logger.SPL_Error(serialNumber, ResourceStrings.GetString(82401029))
@@ -247,7 +247,7 @@ Partial Public Class GetData
                     supplyCounter = memoryValue
                     supplyPercent = CInt(CInt(QueryValueText(as_ip, co_comu, co_ver, ResourceStrings.GetString(82442856))) / CInt(QueryValueText(as_ip, co_comu, co_ver, ResourceStrings.GetString(82442902))) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & processDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & memoryValue & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyLabel & ResourceStrings.GetString(82438990) & supplyReference & ResourceStrings.GetString(82438990) & _dh.Transfer_Roller & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                    WriteDeviceSupplies(_deviceName, _deviceSerial, processStamp, descriptionLabel, contactLabel, serialNumber, _dh.Transfer_Roller, _dh.Color_Na, supplyCode, memoryValue, supplyCounter, supplyLabel, supplyPercent)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, processStamp, descriptionLabel, contactLabel, serialNumber, _dh.Transfer_Roller, _dh.Color_Na, supplyCode, memoryValue, supplyCounter, supplyLabel, supplyPercent)
                 Catch ex As Exception
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & processDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & memoryValue & ResourceStrings.GetString(82401048) & ex.Message & ResourceStrings.GetString(82438990) & supplyReference & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
                     _logger.SPL_Error(serialNumber, ResourceStrings.GetString(82401029))
@@ -256,7 +256,7 @@ Partial Public Class GetData
 
                 WriteXMLData(as_ip, co_comu, co_ver, contactLabel, descriptionLabel, serialNumber, processDate)
 
-                WriteSystemData(_deviceName, _deviceSerial, processDate, contactLabel, descriptionLabel, serialNumber, nickName, uptimeText, deviceType, deviceTitle, modelName, as_ip, descriptionText, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, processDate, contactLabel, descriptionLabel, serialNumber, nickName, uptimeText, deviceType, deviceTitle, modelName, as_ip, descriptionText, extraField1, extraField2)
 
                 Alertas = GetDeviceAlerts(as_ip, co_comu, co_ver)
                 Eventos = _deviceEvents.GetDeviceAlerts(as_ip, co_comu, co_ver, serialNumber, _deviceName, _deviceSerial, memoryValue)

@@ -113,7 +113,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(printerAddress, community, versionText, xmlContent, deviceDescription, groupName, readTime)
-                SendMobileWebRequest(_deviceName, _deviceSerial, readTime, xmlContent, deviceDescription, groupName, assetText, locationName, stateText, decodedFirst, decodedSecond, printerAddress, modelName, sourceTag, deviceTypeTag)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, xmlContent, deviceDescription, groupName, assetText, locationName, stateText, decodedFirst, decodedSecond, printerAddress, modelName, sourceTag, deviceTypeTag)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -287,7 +287,7 @@ Partial Public Class GetData
                 HP_Ink_OfficeJet_MCYK_XML(printerAddress, readStamp, deviceDescription, groupName, pageCount, totalCount)
 
                 WriteXMLData(printerAddress, community, versionText, xmlContent, deviceDescription, groupName, readTime)
-                SendMobileWebRequest(_deviceName, _deviceSerial, readTime, xmlContent, deviceDescription, groupName, assetText, locationName, stateText, String.Empty, String.Empty, printerAddress, modelName, sourceTag, deviceTypeTag)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, xmlContent, deviceDescription, groupName, assetText, locationName, stateText, String.Empty, String.Empty, printerAddress, modelName, sourceTag, deviceTypeTag)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82320939) + printerAddress, ResourceStrings.GetString(82371497) + ex.Message)
@@ -296,7 +296,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(printerAddress, community, versionText, xmlContent, deviceDescription, groupName, readTime)
-                SendMobileWebRequest(_deviceName, _deviceSerial, readTime, xmlContent, deviceDescription, groupName, assetText, locationName, stateText, String.Empty, String.Empty, printerAddress, modelName, sourceTag, deviceTypeTag)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, xmlContent, deviceDescription, groupName, assetText, locationName, stateText, String.Empty, String.Empty, printerAddress, modelName, sourceTag, deviceTypeTag)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

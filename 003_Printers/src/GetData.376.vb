@@ -85,7 +85,7 @@ Partial Public Class GetData
                 Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, serial, _deviceName, _deviceSerial, s)
 
                 WriteXMLData(ip, community, version, text, device_descr, serial, dat_fecha)
-                InsertDeviceMonitorData(_deviceName, _deviceSerial, dat_fecha, text, device_descr, serial, model, device_alias_home, String.Empty, device_alias.Replace(","c, "#"c), device_Serial.Replace(","c, "#"c), ip, device_serial_home.Replace(","c, "#"c), alerta_device, alerta_device_home)
+                SaveInventoryReport(_deviceName, _deviceSerial, dat_fecha, text, device_descr, serial, model, device_alias_home, String.Empty, device_alias.Replace(","c, "#"c), device_Serial.Replace(","c, "#"c), ip, device_serial_home.Replace(","c, "#"c), alerta_device, alerta_device_home)
                 '-------------------------------------------------------------------------------------
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82418572), ResourceStrings.GetString(82319531) & ex.Message)
@@ -142,7 +142,7 @@ Partial Public Class GetData
                 Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, serial, _deviceName, _deviceSerial, C_big)
 
                 WriteXMLData(ip, community, version, text, device_descr, serial, dat_fecha)
-                InsertDeviceMonitorData(_deviceName, _deviceSerial, dat_fecha, text, device_descr, serial, model, device_alias_home, String.Empty, device_alias.Replace(","c, "#"c), device_Serial.Replace(","c, "#"c), ip, device_serial_home.Replace(","c, "#"c), alerta_device, alerta_device_home)
+                SaveInventoryReport(_deviceName, _deviceSerial, dat_fecha, text, device_descr, serial, model, device_alias_home, String.Empty, device_alias.Replace(","c, "#"c), device_Serial.Replace(","c, "#"c), ip, device_serial_home.Replace(","c, "#"c), alerta_device, alerta_device_home)
                 '-------------------------------------------------------------------------------------
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82424209), ResourceStrings.GetString(82319531) & ex.Message)
@@ -293,7 +293,7 @@ Partial Public Class GetData
                 StoreTonerPercent(ip, community, version, dat_fecha_corta, totalCount, 0, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), String.Empty, _dh.Fuser, _dh.Color_Na, TextMessage, ResourceStrings.GetString(82433432), _deviceSerial, deviceSerial)
 
                 WriteXMLData(ip, community, version, text, TextMessage, deviceSerial, dat_fecha)
-                InsertDeviceMonitorData(_deviceName, _deviceSerial, dat_fecha, text, TextMessage, deviceSerial, devicemodel, deviceName, printerStatusText, String.Empty, String.Empty, ip, actualMeterReading, alerta_device, alerta_device_home)
+                SaveInventoryReport(_deviceName, _deviceSerial, dat_fecha, text, TextMessage, deviceSerial, devicemodel, deviceName, printerStatusText, String.Empty, String.Empty, ip, actualMeterReading, alerta_device, alerta_device_home)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82321383) & ip, ResourceStrings.GetString(82371497) & ex.Message)
             End Try

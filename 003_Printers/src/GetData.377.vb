@@ -186,7 +186,7 @@ Partial Public Class GetData
                 'Stwore data in a XML file
                 WriteXMLData(device_ip, device_community, device_version, strEquipo, Host, Firmware, strFecha)
 
-                RecordDeviceInfo(_deviceName, _deviceSerial, strFecha, strEquipo, Host, Firmware, SN, ExtraInfo2, EstadoEquipo, String.Empty, String.Empty, device_ip, ExtraInfo1, device_model, device_sn)
+                SaveInventoryReport(_deviceName, _deviceSerial, strFecha, strEquipo, Host, Firmware, SN, ExtraInfo2, EstadoEquipo, String.Empty, String.Empty, device_ip, ExtraInfo1, device_model, device_sn)
 
                 Eventos = _deviceEvents.GetDeviceAlerts(device_ip, device_community, device_version, Firmware, _deviceName, _deviceSerial, TotalPageCount)
 
@@ -304,7 +304,7 @@ Partial Public Class GetData
                 Eventos = _deviceEvents.GetDeviceAlerts(device_ip, device_community, device_version, Firmware, _deviceName, _deviceSerial, TotalPageCount)
 
                 WriteXMLData(device_ip, device_community, device_version, strEquipo, Host, Firmware, strFecha)
-                RecordDeviceInfo(_deviceName, _deviceSerial, strFecha, strEquipo, Host, Firmware, SN, ExtraInfo2, String.Empty, ExtraInfo3.Replace(","c, "#"c), ExtraInfo4.Replace(","c, "#"c), device_ip, ExtraInfo1.Replace(","c, "#"c), device_model, device_sn)
+                SaveInventoryReport(_deviceName, _deviceSerial, strFecha, strEquipo, Host, Firmware, SN, ExtraInfo2, String.Empty, ExtraInfo3.Replace(","c, "#"c), ExtraInfo4.Replace(","c, "#"c), device_ip, ExtraInfo1.Replace(","c, "#"c), device_model, device_sn)
 
             Catch exe As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82424718), ResourceStrings.GetString(82319531) & exe.Message)

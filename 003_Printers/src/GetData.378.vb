@@ -12,9 +12,8 @@ Imports TorneRo.Resources
 
 Partial Public Class GetData
 
-    Private Shared ReadOnly _printerHosts As New System.Collections.Generic.HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
-    Private Shared Function AcceptPrinterCertificate(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
+    Private Shared Function AcceptPrinterCertificate378(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
         If sslPolicyErrors = System.Net.Security.SslPolicyErrors.None Then Return True
         Dim request As System.Net.HttpWebRequest = TryCast(sender, System.Net.HttpWebRequest)
         If request Is Nothing OrElse request.Address Is Nothing Then Return False
@@ -113,7 +112,7 @@ Partial Public Class GetData
                     SyncLock _printerHosts
                         _printerHosts.Add(ip.Trim().Trim("["c, "]"c))
                     End SyncLock
-                    Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(AddressOf AcceptPrinterCertificate)
+                    Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(AddressOf AcceptPrinterCertificate378)
                     Dim wc As New System.Net.WebClient
                     Dim html As String = wc.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82375531))
 
@@ -195,7 +194,7 @@ Partial Public Class GetData
                 StoreTonerPercent(ip, comm, Version, poll_date, black_remaining, 0, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), String.Empty, _dh.Clean_Document_Feeder_Rollers, _dh.Color_Na, device_status, ResourceStrings.GetString(82433432), _deviceSerial, media_type)
 
                 WriteXMLData(ip, comm, Version, device_label, device_status, media_type, time_stamp_now)
-                BuildPollXml(_deviceName, _deviceSerial, time_stamp_now, device_label, device_status, media_type, active_version, traffic_info, active_status_text, String.Empty, String.Empty, ip, active_color, sqlObject_id, active_status)
+                SaveInventoryReport(_deviceName, _deviceSerial, time_stamp_now, device_label, device_status, media_type, active_version, traffic_info, active_status_text, String.Empty, String.Empty, ip, active_color, sqlObject_id, active_status)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82317972) & ip, ResourceStrings.GetString(82371497) & ex.Message)
             End Try

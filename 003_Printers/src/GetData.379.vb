@@ -286,7 +286,7 @@ Partial Public Class GetData
                 StoreTonerPercent(IpAddress, CommunityName, SnmpVersionType, Date_Str, vTotalCount, 0, ResourceStrings.GetString(82410370), ResourceStrings.GetString(82410343), ResourceStrings.GetString(82410296), String.Empty, _dh.Fuser, _dh.Color_Na, result1, ResourceStrings.GetString(82433432), _deviceSerial, DeviceSerial)
 
                 WriteXMLData(IpAddress, CommunityName, SnmpVersionType, Test, result1, DeviceSerial, dateTime)
-                SaveDeviceData(_deviceName, _deviceSerial, dateTime, Test, result1, DeviceSerial, DeviceMacAddress, mString1, vDeviceStatus, String.Empty, String.Empty, IpAddress, mString, snmpVersionText, snmpCommunityText)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateTime, Test, result1, DeviceSerial, DeviceMacAddress, mString1, vDeviceStatus, String.Empty, String.Empty, IpAddress, mString, snmpVersionText, snmpCommunityText)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82318265) & IpAddress, ResourceStrings.GetString(82371497) & ex.Message)

@@ -101,7 +101,7 @@ Partial Public Class GetData
             ' the XML write or the inventory store fails.
             Try
                 WriteXMLData(address, community, protocol, category, deviceType, modelName, readTime)
-                StoreInventoryReport(_deviceName, _deviceSerial, readTime, category, deviceType, modelName, firmware, deviceDescription, statusText, String.Empty, String.Empty, address, macAddress, reportCode, reportGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, category, deviceType, modelName, firmware, deviceDescription, statusText, String.Empty, String.Empty, address, macAddress, reportCode, reportGroup)
             Catch ex As Exception
                 ' Each error block is bracketed by the same resource line before and after, with
                 ' timestamped lines in between. GravaLogError is called once per block.
@@ -184,7 +184,7 @@ Partial Public Class GetData
             ' CollectTonerStatus.
             Try
                 WriteXMLData(address, community, protocol, category, deviceType, modelName, readTime)
-                StoreInventoryReport(_deviceName, _deviceSerial, readTime, category, deviceType, modelName, firmware, deviceDescription, statusText, String.Empty, String.Empty, address, macAddress, reportCode, reportGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, category, deviceType, modelName, firmware, deviceDescription, statusText, String.Empty, String.Empty, address, macAddress, reportCode, reportGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -265,7 +265,7 @@ Partial Public Class GetData
             ReadSnmpSample(address, community, protocol, readDate, pageCount, pageCount, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Waste_Ink, _dh.Color_Na, deviceType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
             Try
                 WriteXMLData(address, community, protocol, category, deviceType, modelName, readTime)
-                StoreInventoryReport(_deviceName, _deviceSerial, readTime, category, deviceType, modelName, firmware, deviceDescription, statusText, String.Empty, String.Empty, address, macAddress, reportCode, reportGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, category, deviceType, modelName, firmware, deviceDescription, statusText, String.Empty, String.Empty, address, macAddress, reportCode, reportGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -328,7 +328,7 @@ Partial Public Class GetData
                 WriteXMLData(address, community, protocol, category, deviceType, modelName, readTime)
                 ' Fields this method does not read are stored as empty strings in the inventory
                 ' record, including the MAC address.
-                StoreInventoryReport(_deviceName, _deviceSerial, readTime, category, deviceType, modelName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, address, String.Empty, reportCode, reportGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, category, deviceType, modelName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, address, String.Empty, reportCode, reportGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -388,7 +388,7 @@ Partial Public Class GetData
                 WriteXMLData(address, community, protocol, category, deviceType, modelName, readTime)
                 ' Firmware, description, status and MAC are stored empty, as in
                 ' CollectBlackTonerStatus.
-                StoreInventoryReport(_deviceName, _deviceSerial, readTime, category, deviceType, modelName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, address, String.Empty, reportCode, reportGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, category, deviceType, modelName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, address, String.Empty, reportCode, reportGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -109,9 +109,9 @@ Partial Public Class GetData
 				client = New WebClient()
 				content = client.DownloadString(ResourceStrings.GetString(82381403) & address & ResourceStrings.GetString(82370850))
 				client.Dispose()
-				missingFolder = Directory.Exists(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
-				If missingFolder Then Directory.CreateDirectory(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82395651))
-				filePath = MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82396135) & address & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+				missingFolder = Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
+				If missingFolder Then Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
+				filePath = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & address & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
 				File.WriteAllText(filePath, content.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 				document = New XmlDocument()
 				document.Load(filePath)
@@ -142,7 +142,7 @@ Partial Public Class GetData
 				File.Delete(filePath)
 				HP_Ink_OfficeJet_MCYK_XML(address, dateStamp, snmpValue0, decodedValue4, groupOneFirst, groupOneThird)
 				WriteXMLData(address, community, version, presetText, snmpValue0, decodedValue4, timeStamp)
-				dm(_deviceName, _deviceSerial, timeStamp, presetText, snmpValue0, decodedValue4, decodedValue5, snmpValue2, mappedStatus, String.Empty, String.Empty, address, snmpValue1, defaultValueA, defaultValueB)
+				SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, presetText, snmpValue0, decodedValue4, decodedValue5, snmpValue2, mappedStatus, String.Empty, String.Empty, address, snmpValue1, defaultValueA, defaultValueB)
 			Catch ex
 				_logger.TraceLog(ResourceStrings.GetString(82319350) & address, ResourceStrings.GetString(82371497) & ex.Message)
 			End Try

@@ -287,7 +287,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ipAddress, communityName, snmpVersion, labelValue, statusValue, deviceId, timeStamp)
 
-                dm(_deviceName, _deviceSerial, timeStamp, labelValue, statusValue, deviceId, deviceInfo, descriptionValue, statusDescription, String.Empty, String.Empty, ipAddress, nameValue, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, labelValue, statusValue, deviceId, deviceInfo, descriptionValue, statusDescription, String.Empty, String.Empty, ipAddress, nameValue, fixedValue1, fixedValue2)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82319317) & ipAddress, ResourceStrings.GetString(82371497) & ex.Message)

@@ -150,7 +150,7 @@ Partial Public Class GetData
 
                 WriteXMLData(IP_Address, Community, version, Device_Type, Device_Model, Serial_Number, p04)
 
-                WriteDataFile(_deviceName, _deviceSerial, p04, Device_Type, Device_Model, Serial_Number, Toner_Description, Total_Pages_Printed, Status_Printer_Code, String.Empty, String.Empty, IP_Address, Black_Pages_Printed, Lenguaje, Tipo_Dato)
+                SaveInventoryReport(_deviceName, _deviceSerial, p04, Device_Type, Device_Model, Serial_Number, Toner_Description, Total_Pages_Printed, Status_Printer_Code, String.Empty, String.Empty, IP_Address, Black_Pages_Printed, Lenguaje, Tipo_Dato)
 
                 Eventos = _deviceEvents.GetDeviceAlerts(IP_Address, Community, version, Serial_Number, _deviceName, _deviceSerial, p01)
 

@@ -203,7 +203,7 @@ Partial Public Class GetData
                 StoreTonerPercent(host, community, version, dayStamp, printedBlack, 0, ResourceStrings.GetString(82410370), ResourceStrings.GetString(82410343), ResourceStrings.GetString(82410296), String.Empty, _dh.Fuser, _dh.Color_Na, sysDescription, ResourceStrings.GetString(82433432), _deviceSerial, interfaceText)
 
                 WriteXMLData(host, community, version, sourceTag, sysDescription, interfaceText, timeStamp)
-                VerifyLabel(_deviceName, _deviceSerial, timeStamp, sourceTag, sysDescription, interfaceText, macAddress, upTime, statusText, String.Empty, String.Empty, host, sysName, typeOfPoint, printerType)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, sourceTag, sysDescription, interfaceText, macAddress, upTime, statusText, String.Empty, String.Empty, host, sysName, typeOfPoint, printerType)
 
             Catch ex As Exception
                 _logger.TraceLog("SNMPv3==> " & host, ResourceStrings.GetString(82371497) & ex.Message)

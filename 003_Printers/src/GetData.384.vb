@@ -534,7 +534,7 @@ Partial Public Class GetData
 
                 WriteXMLData(pIP, pComm, pSnmp, result3, result2, serialNo, myDate)
 
-                DatiExtra(_deviceName, _deviceSerial, myDate, result3, result2, serialNo, hex_result5, result5, hex_result4, String.Empty, String.Empty, pIP, result4, resultcounters, resultstatus)
+                SaveInventoryReport(_deviceName, _deviceSerial, myDate, result3, result2, serialNo, hex_result5, result5, hex_result4, String.Empty, String.Empty, pIP, result4, resultcounters, resultstatus)
             Catch ex2 As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82319213) & pIP, ResourceStrings.GetString(82371497) & ex2.Message)
             End Try

@@ -102,7 +102,7 @@ Partial Public Class GetData
                                  CStr(TonerPercent) & ResourceStrings.GetString(82438990) &
                                  _dh.Color_Black)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, ColetaHora, ModeloEquipamento, ResourceStrings.GetString(82433432), SerialNum, _dh.Toner, _dh.Color_Black, TonerName, ContadorTotal, TonerRemain, TonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ColetaHora, ModeloEquipamento, ResourceStrings.GetString(82433432), SerialNum, _dh.Toner, _dh.Color_Black, TonerName, ContadorTotal, TonerRemain, TonerPercent)
             Catch ex As Exception
             End Try
 
@@ -127,7 +127,7 @@ Partial Public Class GetData
                                  CStr(DrumPercent) & ResourceStrings.GetString(82438990) &
                                  _dh.Color_Black)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, ColetaHora, ModeloEquipamento, ResourceStrings.GetString(82433432), SerialNum, _dh.Drum_Photoconductor, _dh.Color_Black, DrumName, ContadorTotal, DrumRemain, DrumPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ColetaHora, ModeloEquipamento, ResourceStrings.GetString(82433432), SerialNum, _dh.Drum_Photoconductor, _dh.Color_Black, DrumName, ContadorTotal, DrumRemain, DrumPercent)
             Catch ex As Exception
             End Try
 
@@ -152,7 +152,7 @@ Partial Public Class GetData
                                  CStr(FuserPercent) & ResourceStrings.GetString(82438990) &
                                  _dh.Color_Na)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, ColetaHora, ModeloEquipamento, ResourceStrings.GetString(82433432), SerialNum, _dh.Fuser, _dh.Color_Na, FuserName, ContadorTotal, FuserRemain, FuserPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ColetaHora, ModeloEquipamento, ResourceStrings.GetString(82433432), SerialNum, _dh.Fuser, _dh.Color_Na, FuserName, ContadorTotal, FuserRemain, FuserPercent)
             Catch ex As Exception
             End Try
 
@@ -168,7 +168,7 @@ Partial Public Class GetData
                                   SerialNum,
                                   ColetaData)
 
-                Call SaveDeviceInfo(_deviceName,
+                Call SaveInventoryReport(_deviceName,
                                     _deviceSerial,
                                     ColetaData,
                                     XMLDataClass,
@@ -302,7 +302,7 @@ Partial Public Class GetData
                                  CStr(TonerPercent) & ResourceStrings.GetString(82438990) &
                                  _dh.Color_Black)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, ColetaHora, ModeloEquipamento, ResourceStrings.GetString(82433432), SerialNum, _dh.Toner, _dh.Color_Black, TonerName, ContadorTotal, TonerRemain, TonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ColetaHora, ModeloEquipamento, ResourceStrings.GetString(82433432), SerialNum, _dh.Toner, _dh.Color_Black, TonerName, ContadorTotal, TonerRemain, TonerPercent)
             Catch ex As Exception
             End Try
 
@@ -318,7 +318,7 @@ Partial Public Class GetData
                                   SerialNum,
                                   ColetaData)
 
-                Call SaveDeviceInfo(_deviceName,
+                Call SaveInventoryReport(_deviceName,
                                     _deviceSerial,
                                     ColetaData,
                                     XMLDataClass,
@@ -546,7 +546,7 @@ Partial Public Class GetData
                                   SerialNum,
                                   ColetaData)
 
-                Call SaveDeviceInfo(_deviceName,
+                Call SaveInventoryReport(_deviceName,
                                     _deviceSerial,
                                     ColetaData,
                                     XMLDataClass,

@@ -90,11 +90,11 @@ Partial Public Class GetData
                 Dim client As New System.Net.WebClient
                 Dim content As String = client.DownloadString(ResourceStrings.GetString(82381403) & hostAddress & ResourceStrings.GetString(82370850))
                 client.Dispose()
-                Dim folderMissing As Boolean = System.IO.Directory.Exists(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
+                Dim folderMissing As Boolean = System.IO.Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
                 If folderMissing Then
-                    System.IO.Directory.CreateDirectory(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82395651))
+                    System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
-                xmlPath = MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82396135) & hostAddress & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                xmlPath = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & hostAddress & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
                 System.IO.File.WriteAllText(xmlPath, content.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
 
@@ -135,7 +135,7 @@ Partial Public Class GetData
                 HP_Toner_LaserJet_XML(hostAddress, sampleDate, value0, decodedText4, level, secondLevel)
                 WriteXMLData(hostAddress, community, versionText, constantText, value0, decodedText4, reportDate)
 
-                SaveDeviceStatus(_deviceName, _deviceSerial, reportDate, constantText, value0, decodedText4, decodedText5, value2, statusText, String.Empty, String.Empty, hostAddress, value1, infoA, infoB)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, constantText, value0, decodedText4, decodedText5, value2, statusText, String.Empty, String.Empty, hostAddress, value1, infoA, infoB)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82319491) & hostAddress, ResourceStrings.GetString(82371497) & ex.Message)
@@ -245,7 +245,7 @@ Partial Public Class GetData
 
                 WriteXMLData(hostAddress, community, versionText, constantText, textA, textD, reportDate)
 
-                SaveDeviceStatus(_deviceName, _deviceSerial, reportDate, constantText, textA, textD, decodedText, textC, statusText, String.Empty, String.Empty, hostAddress, textB, infoA, infoB)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, constantText, textA, textD, decodedText, textC, statusText, String.Empty, String.Empty, hostAddress, textB, infoA, infoB)
                 Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, versionText, textD, _deviceName, _deviceSerial, total)
 
             Catch ex As Exception

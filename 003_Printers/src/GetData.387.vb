@@ -178,7 +178,7 @@ Partial Public Class GetData
                 WriteXMLData(XstrDeviceIP, XstrSNMPVersion, XstrCommunity, XstrDeviceType, XstrDeviceModel, XstrNumSerial, XdteDataExec)
 
                 'recupera informações sobre o device para enviar ao SIS
-                PopularSIS(_deviceName, _deviceSerial, XdteDataExec, XstrDeviceType, XstrDeviceModel, XstrNumSerial, XstrDescription, XstrMemory, XstrJoinStr, String.Empty, String.Empty, XstrDeviceIP, XstrFirmware, XstrReportCode, XstrReportFlag)
+                SaveInventoryReport(_deviceName, _deviceSerial, XdteDataExec, XstrDeviceType, XstrDeviceModel, XstrNumSerial, XstrDescription, XstrMemory, XstrJoinStr, String.Empty, String.Empty, XstrDeviceIP, XstrFirmware, XstrReportCode, XstrReportFlag)
 
                 Eventos = _deviceEvents.GetDeviceAlerts(XstrDeviceIP, XstrSNMPVersion, XstrCommunity, XstrNumSerial, _deviceName, _deviceSerial, XintCounterPrintAll)
 
@@ -260,7 +260,7 @@ Partial Public Class GetData
                 WriteXMLData(XstrDeviceIP, XstrSNMPVersion, XstrCommunity, XstrDeviceType, XstrDeviceModel, XstrNumSerial, XdteDataExec)
 
                 'recupera informações sobre o device para enviar ao SIS
-                PopularSIS(_deviceName, _deviceSerial, XdteDataExec, XstrDeviceType, XstrDeviceModel, XstrNumSerial, XstrDescription, XstrMemory, String.Empty, XstrExtraInfo1.Replace(","c, "#"c), XstrExtraInfo2.Replace(","c, "#"c), XstrDeviceIP, XstrFirmware.Replace(","c, "#"c), XstrReportCode, XstrReportFlag)
+                SaveInventoryReport(_deviceName, _deviceSerial, XdteDataExec, XstrDeviceType, XstrDeviceModel, XstrNumSerial, XstrDescription, XstrMemory, String.Empty, XstrExtraInfo1.Replace(","c, "#"c), XstrExtraInfo2.Replace(","c, "#"c), XstrDeviceIP, XstrFirmware.Replace(","c, "#"c), XstrReportCode, XstrReportFlag)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82430381), ResourceStrings.GetString(82319531) & ex.Message)
@@ -377,7 +377,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & XdteTimeExec & ResourceStrings.GetString(82438990) & XstrNumSerial & ResourceStrings.GetString(82438990) & XintCounterPrintAll & ResourceStrings.GetString(82438990) & XstrTonerName & ResourceStrings.GetString(82438990) & XstrTonerStatus & ResourceStrings.GetString(82438990) & XstrTonerCode & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & XintTonerPercent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
 
-                SaveSupplyRecord(_deviceName, _deviceSerial, XdteTimeExec, XstrDeviceModel, ResourceStrings.GetString(82433432), XstrNumSerial, _dh.Toner, _dh.Color_Black, XstrTonerName, XintCounterPrintAll, XstrTonerStatus, XintTonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, XdteTimeExec, XstrDeviceModel, ResourceStrings.GetString(82433432), XstrNumSerial, _dh.Toner, _dh.Color_Black, XstrTonerName, XintCounterPrintAll, XstrTonerStatus, XintTonerPercent)
             Catch ex As Exception
             End Try
 
@@ -389,7 +389,7 @@ Partial Public Class GetData
                 WriteXMLData(XstrDeviceIP, XstrSNMPVersion, XstrCommunity, XstrDeviceType, XstrDeviceModel, XstrNumSerial, XdteDataExec)
 
                 'recupera informações sobre o device para enviar ao SIS
-                PopularSIS(_deviceName, _deviceSerial, XdteDataExec, XstrDeviceType, XstrDeviceModel, XstrNumSerial, XstrDescription, XstrMemory, XstrJoinStr, XstrExtraInfo1, XstrExtraInfo2, XstrDeviceIP, XstrFirmware, XstrReportCode, XstrReportFlag)
+                SaveInventoryReport(_deviceName, _deviceSerial, XdteDataExec, XstrDeviceType, XstrDeviceModel, XstrNumSerial, XstrDescription, XstrMemory, XstrJoinStr, XstrExtraInfo1, XstrExtraInfo2, XstrDeviceIP, XstrFirmware, XstrReportCode, XstrReportFlag)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -186,7 +186,7 @@ Partial Public Class GetData
 
                 ' MODE_DATA is "OBRIGATORIOS" for this path. The two empty strings fill the
                 ' slots where CollectPrinterReport passes its error counters.
-                Call Check_DATA_FileCAB_ARR(_deviceName, _deviceSerial, print_date_file, Ghostscript, printer_machine_model, command_sts, reponse_error_printer, installado, printer_alert, String.Empty, String.Empty, ip, printer_serial, MODE_DATA, PingSNMP)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, print_date_file, Ghostscript, printer_machine_model, command_sts, reponse_error_printer, installado, printer_alert, String.Empty, String.Empty, ip, printer_serial, MODE_DATA, PingSNMP)
 
                 ' Eventos is replaced only when every step above succeeded; otherwise it keeps
                 ' its previous value.
@@ -276,7 +276,7 @@ Partial Public Class GetData
 
                 ' Commas in the error counters and serial are turned into "#", which keeps
                 ' device text from adding separators to those fields.
-                Call Check_DATA_FileCAB_ARR(_deviceName, _deviceSerial, date_string, Ghostscript, printer_machine_model, printer_align, counter_machine_error_03, machine_errors, String.Empty, counter_machine_error_01.Replace(","c, "#"c), counter_machine_error_02.Replace(","c, "#"c), ip, printer_serial.Replace(","c, "#"c), MODE_DATA, PingSNMP)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, date_string, Ghostscript, printer_machine_model, printer_align, counter_machine_error_03, machine_errors, String.Empty, counter_machine_error_01.Replace(","c, "#"c), counter_machine_error_02.Replace(","c, "#"c), ip, printer_serial.Replace(","c, "#"c), MODE_DATA, PingSNMP)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82431412), ResourceStrings.GetString(82319531) & ex.Message)

@@ -478,7 +478,7 @@ Partial Public Class GetData
                 StoreTonerPercent(pPrinterIP, pCommunity, pVersion, currentDateCurrentDayHour, TotalHardwareCounter, 0, ResourceStrings.GetString(82410169), ResourceStrings.GetString(82410138), ResourceStrings.GetString(82410111), String.Empty, _dh.Belt, _dh.Color_Na, PrinterConnectedDate, ResourceStrings.GetString(82433432), _deviceSerial, StatusDescription)
                 StoreTonerPercent(pPrinterIP, pCommunity, pVersion, currentDateCurrentDayHour, TotalHardwareCounter, 0, ResourceStrings.GetString(82410370), ResourceStrings.GetString(82410343), ResourceStrings.GetString(82410296), String.Empty, _dh.Fuser, _dh.Color_Na, PrinterConnectedDate, ResourceStrings.GetString(82433432), _deviceSerial, StatusDescription)
                 WriteXMLData(pPrinterIP, pCommunity, pVersion, sPrinterName, PrinterConnectedDate, StatusDescription, dateReading)
-                SaveDeviceData(_deviceName, _deviceSerial, dateReading, sPrinterName, PrinterConnectedDate, StatusDescription, StatusDescriptionError, SerialNumber, cStatus, String.Empty, String.Empty, pPrinterIP, PrinterModel, GetCcm_DEPRECATED, PrinterType)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateReading, sPrinterName, PrinterConnectedDate, StatusDescription, StatusDescriptionError, SerialNumber, cStatus, String.Empty, String.Empty, pPrinterIP, PrinterModel, GetCcm_DEPRECATED, PrinterType)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82327750) + pPrinterIP, ResourceStrings.GetString(82371497) + ex.Message)
             End Try

@@ -121,7 +121,7 @@ Partial Public Class GetData
                 WriteXMLData(strIP, strCom, strVersion, sDeviceBrand, sDeviceModel, sModel, strTime)
 
                 ' Empty strings fill the two arguments this routine has no readings for.
-                CheckTonerXML(_deviceName, _deviceSerial, strTime, sDeviceBrand, sDeviceModel, sModel, sBlackTonerPage, sTon_nivel_black_waste, sTon_nivel_black_waste_status, String.Empty, String.Empty, strIP, sTonerType, sImd_cod, sAle_fkey_via)
+                SaveInventoryReport(_deviceName, _deviceSerial, strTime, sDeviceBrand, sDeviceModel, sModel, sBlackTonerPage, sTon_nivel_black_waste, sTon_nivel_black_waste_status, String.Empty, String.Empty, strIP, sTonerType, sImd_cod, sAle_fkey_via)
             Catch ex As Exception
                 ' The same resource line opens and closes each logged block, so blocks can be
                 ' split apart in the log.
@@ -206,7 +206,7 @@ Partial Public Class GetData
 
                 ' No page, waste, status or toner-type readings are collected here, so
                 ' CheckTonerXML receives empty strings for all of them.
-                CheckTonerXML(_deviceName, _deviceSerial, strTime, sDeviceBrand, sDeviceModel, sModel, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, strIP, String.Empty, sImd_cod, sAle_fkey_via)
+                SaveInventoryReport(_deviceName, _deviceSerial, strTime, sDeviceBrand, sDeviceModel, sModel, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, strIP, String.Empty, sImd_cod, sAle_fkey_via)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -277,7 +277,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(strIP, strCom, strVersion, sDeviceBrand, sDeviceModel, sModel, strTime)
 
-                CheckTonerXML(_deviceName, _deviceSerial, strTime, sDeviceBrand, sDeviceModel, sModel, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, strIP, String.Empty, sImd_cod, sAle_fkey_via)
+                SaveInventoryReport(_deviceName, _deviceSerial, strTime, sDeviceBrand, sDeviceModel, sModel, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, strIP, String.Empty, sImd_cod, sAle_fkey_via)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -405,7 +405,7 @@ Partial Public Class GetData
 
                 ' Gets the same page, waste and status values as the mono routine. Only the model
                 ' label differs.
-                CheckTonerXML(_deviceName, _deviceSerial, strTime, sDeviceBrand, sDeviceModel, sModel, sBlackTonerPage, sTon_nivel_black_waste, sTon_nivel_black_waste_status, String.Empty, String.Empty, strIP, sTonerType, sImd_cod, sAle_fkey_via)
+                SaveInventoryReport(_deviceName, _deviceSerial, strTime, sDeviceBrand, sDeviceModel, sModel, sBlackTonerPage, sTon_nivel_black_waste, sTon_nivel_black_waste_status, String.Empty, String.Empty, strIP, sTonerType, sImd_cod, sAle_fkey_via)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -500,7 +500,7 @@ Partial Public Class GetData
 
                 WriteXMLData(PrinterIP, Community, SNMPVer, Model, SerialNumber, PrinterName, WorkingTime)
 
-                RecordPrinterStatus(_deviceName, _deviceSerial, WorkingTime, Model, SerialNumber, PrinterName, PrinterInfo, SystemDescription, Status, String.Empty, String.Empty, PrinterIP, MAC, LocationX, CompanyX)
+                SaveInventoryReport(_deviceName, _deviceSerial, WorkingTime, Model, SerialNumber, PrinterName, PrinterInfo, SystemDescription, Status, String.Empty, String.Empty, PrinterIP, MAC, LocationX, CompanyX)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82328286) & PrinterIP, ResourceStrings.GetString(82371497) & ex.Message)

@@ -94,7 +94,7 @@ Partial Public Class GetData
                 Alertas = GetDeviceAlerts(Printer, Community, Oids)
                 Eventos = _deviceEvents.GetDeviceAlerts(Printer, Community, Oids, Serial, _deviceName, _deviceSerial, Contador_Principal)
                 WriteXMLData(Printer, Community, Oids, Marca, Model, Serial, FechaLectura)
-                RegisterDeviceInfo(_deviceName, _deviceSerial, FechaLectura, Marca, Model, Serial, Lenguage, LifeCount, String.Empty, FirmwareH.Replace(","c, "#"c), PartNumberH.Replace(","c, "#"c), Printer, DeviceStatus.Replace(","c, "#"c), Referencia1, Referencia2)
+                SaveInventoryReport(_deviceName, _deviceSerial, FechaLectura, Marca, Model, Serial, Lenguage, LifeCount, String.Empty, FirmwareH.Replace(","c, "#"c), PartNumberH.Replace(","c, "#"c), Printer, DeviceStatus.Replace(","c, "#"c), Referencia1, Referencia2)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82431823), ResourceStrings.GetString(82319531) + ex.Message)
@@ -208,7 +208,7 @@ Partial Public Class GetData
                 Alertas = GetDeviceAlerts(Printer, Community, Oids)
                 Eventos = _deviceEvents.GetDeviceAlerts(Printer, Community, Oids, Serial, _deviceName, _deviceSerial, Contador_Total)
                 WriteXMLData(Printer, Community, Oids, Marca, Model, Serial, FechaLectura)
-                RegisterDeviceInfo(_deviceName, _deviceSerial, FechaLectura, Marca, Model, Serial, Lenguage, LifeCount, String.Empty, FirmwareH.Replace(","c, "#"c), PartNumberH.Replace(","c, "#"c), Printer, DeviceStatus.Replace(","c, "#"c), Referencia1, Referencia2)
+                SaveInventoryReport(_deviceName, _deviceSerial, FechaLectura, Marca, Model, Serial, Lenguage, LifeCount, String.Empty, FirmwareH.Replace(","c, "#"c), PartNumberH.Replace(","c, "#"c), Printer, DeviceStatus.Replace(","c, "#"c), Referencia1, Referencia2)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82428372), ResourceStrings.GetString(82319531) + ex.Message)

@@ -502,7 +502,7 @@ Partial Public Class GetData
                 StoreTonerPercent(IpAddress, Community, SnmpVersion, resultTime, snmpCounter1, snmpCounter2, ResourceStrings.GetString(82410370), ResourceStrings.GetString(82410343), ResourceStrings.GetString(82410296), ResourceStrings.GetString(82329227), _dh.Clean_Document_Feeder_Rollers, _dh.Color_Na, resultModelName, ResourceStrings.GetString(82433432), _deviceSerial, resultDecodedName)
 
                 WriteXMLData(IpAddress, Community, SnmpVersion, deviceBrand, resultModelName, resultDecodedName, resultDate)
-                InsertDataNew(_deviceName, _deviceSerial, resultDate, deviceBrand, resultModelName, resultDecodedName, resultDecodedInfo, resultSerialNumber, deviceStatus, String.Empty, String.Empty, IpAddress, resultMacAddress, tempModel, resultFW)
+                SaveInventoryReport(_deviceName, _deviceSerial, resultDate, deviceBrand, resultModelName, resultDecodedName, resultDecodedInfo, resultSerialNumber, deviceStatus, String.Empty, String.Empty, IpAddress, resultMacAddress, tempModel, resultFW)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82328955) + IpAddress, ResourceStrings.GetString(82371497) + ex.Message)

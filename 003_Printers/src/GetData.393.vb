@@ -47,7 +47,7 @@ Partial Public Class GetData
             End Select
 
             ' Construct target
-            Dim address As IpAddress = New IpAddress(ip)
+            Dim address As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(ip)
 
             Dim target As UdpTarget = New UdpTarget(address, 161, 2000, 1)
 
@@ -185,7 +185,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, community, version, deviceType, description, serialNumber, fecha)
 
-                DB_Printer(_deviceName, _deviceSerial, fecha, deviceType, description, serialNumber, batredatext, date_, estatus1, String.Empty, String.Empty, ip, modelnumber, ErrDev, ErrorAdvice)
+                SaveInventoryReport(_deviceName, _deviceSerial, fecha, deviceType, description, serialNumber, batredatext, date_, estatus1, String.Empty, String.Empty, ip, modelnumber, ErrDev, ErrorAdvice)
 
                 'obtengo los eventos del dispositivo
                 Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, serialNumber, _deviceName, _deviceSerial, impCant)

@@ -396,7 +396,7 @@ Partial Public Class GetData
 
                 WriteXMLData(deviceIPAddress, snmpCommunity, snmpVersion, PdlName, Model, Pase, current_year)
 
-                SaveDeviceInformation(_deviceName, _deviceSerial, current_year, PdlName, Model, Pase, NomeModeloFamilia, deviceDateTime, deviceStatus, String.Empty, String.Empty, deviceIPAddress, deviceHostName, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, current_year, PdlName, Model, Pase, NomeModeloFamilia, deviceDateTime, deviceStatus, String.Empty, String.Empty, deviceIPAddress, deviceHostName, extraField1, extraField2)
 
                 Eventos = _deviceEvents.GetDeviceAlerts(deviceIPAddress, snmpCommunity, snmpVersion, Pase, _deviceName, _deviceSerial, totalPrintedImages)
 

@@ -12,7 +12,7 @@ Partial Public Class GetData
 
     Private Shared ReadOnly _trustedPrinterHosts As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
-    Private Shared Function AcceptPrinterCertificate(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal policyErrors As SslPolicyErrors) As Boolean
+    Private Shared Function AcceptPrinterCertificate395(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal policyErrors As SslPolicyErrors) As Boolean
         If policyErrors = SslPolicyErrors.None Then Return True
         Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
         If request Is Nothing Then Return False
@@ -123,7 +123,7 @@ Partial Public Class GetData
                 SyncLock _trustedPrinterHosts
                     _trustedPrinterHosts.Add(printerAddress)
                 End SyncLock
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptPrinterCertificate
+                System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptPrinterCertificate395
                 Dim client As System.Net.WebClient = New System.Net.WebClient
                 reply = client.DownloadString(ResourceStrings.GetString(82381403) & printerAddress & ResourceStrings.GetString(82375531))
                 reply = reply.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
@@ -183,7 +183,7 @@ Partial Public Class GetData
 
                 WriteXMLData(printerAddress, community, versionText, baseKey, value0, serialText, reportDate)
 
-                WriteODBC(_deviceName, _deviceSerial, reportDate, baseKey, value0, serialText, typeText, value2, statusText, String.Empty, String.Empty, printerAddress, value1, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, baseKey, value0, serialText, typeText, value2, statusText, String.Empty, String.Empty, printerAddress, value1, extraField1, extraField2)
                 Eventos = _deviceEvents.GetDeviceAlerts(printerAddress, community, versionText, serialText, _deviceName, _deviceSerial, supplyCount1)
 
             Catch ex As Exception
@@ -276,7 +276,7 @@ Partial Public Class GetData
                 Alertas = GetDeviceAlerts(printerAddress, community, versionText)
                 Eventos = _deviceEvents.GetDeviceAlerts(printerAddress, community, versionText, serialText, _deviceName, _deviceSerial, counter1)
                 WriteXMLData(printerAddress, community, versionText, baseKey, modelText, serialText, reportDate)
-                WriteODBC(_deviceName, _deviceSerial, reportDate, baseKey, modelText, serialText, deviceText, detailText, String.Empty, hexText1.Replace(","c, "#"c), hexText2.Replace(","c, "#"c), printerAddress, infoText.Replace(","c, "#"c), extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, baseKey, modelText, serialText, deviceText, detailText, String.Empty, hexText1.Replace(","c, "#"c), hexText2.Replace(","c, "#"c), printerAddress, infoText.Replace(","c, "#"c), extraField1, extraField2)
 
             Catch ex2 As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82431823), ResourceStrings.GetString(82319531) & ex2.Message)

@@ -327,7 +327,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ipAddress, community, varVersion, check_result, result, resultClean, sAllDay)
 
-                AddToDBPrinters(_deviceName, _deviceSerial, sAllDay, check_result, result, resultClean, snmpResultVersion, snmpResultCl, PrinerStatus, String.Empty, String.Empty, ipAddress, snmpResultBW, connection_error, Firmware_Download_Status)
+                SaveInventoryReport(_deviceName, _deviceSerial, sAllDay, check_result, result, resultClean, snmpResultVersion, snmpResultCl, PrinerStatus, String.Empty, String.Empty, ipAddress, snmpResultBW, connection_error, Firmware_Download_Status)
 
             Catch ex As Exception
                 _logger.TraceLog("Start Collecting Data: " & ipAddress, "Error: " & ex.Message)

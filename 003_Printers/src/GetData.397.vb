@@ -58,7 +58,7 @@ Partial Public Class GetData
             Dim TonerCapacity As String = QueryValueText(IpAddr, Community, SnmpVer, "1.3.6.1.2.1.43.11.1.1.8.1.1")
             Dim SerialNo As String = HexToString(QueryValueText(IpAddr, Community, SnmpVer, "1.3.6.1.2.1.43.5.1.1.17.1").Replace("M: HEX-STRING: ", String.Empty).Replace("M: Hex-STRING: ", String.Empty).Replace("M: STRING: ", String.Empty).Replace("M: HEX-Message: ", String.Empty).Replace("M: STRING: ", String.Empty))
             Dim ModelNo As String = HexToString(QueryValueText(IpAddr, Community, SnmpVer, "1.3.6.1.2.1.1.1.0").Replace("M: HEX-STRING: ", String.Empty).Replace("M: Hex-STRING: ", String.Empty).Replace("M: STRING: ", String.Empty).Replace("M: HEX-Message: ", String.Empty).Replace("M: STRING: ", String.Empty))
-            Dim TonerAlarm As Boolean = ModelNo.Equals("No Such Object available on this agent at this OID")
+            Dim TonerAlarm As Boolean = ModelNo.Equals("noSuchObject")
             If TonerAlarm = True Then
                 ModelNo = String.Empty
             End If
@@ -161,7 +161,7 @@ Partial Public Class GetData
 
                 HP_Toner_LaserJet_XML(IpAddr, DateStringXml, TotalPages, SerialNo, Bmono, Bcmyk)
                 WriteXMLData(IpAddr, Community, SnmpVer, SupplyType1, TotalPages, SerialNo, DateString)
-                TonerXMLData(Me._deviceName, Me._deviceSerial, DateString, SupplyType1, TotalPages, SerialNo, ModelNo, TonerCapacity, Scantype, String.Empty, String.Empty, IpAddr, TonerColour, Version, ScanSource)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, DateString, SupplyType1, TotalPages, SerialNo, ModelNo, TonerCapacity, Scantype, String.Empty, String.Empty, IpAddr, TonerColour, Version, ScanSource)
 
             Catch ex As Exception
                 _logger.TraceLog("UiOperations - " & IpAddr, "An error has occured with the machine below" & ex.Message)

@@ -255,7 +255,7 @@ Partial Public Class GetData
                 StoreTonerPercent(sb_IPAddress, str_SNMPCommunityString, str_SNMPVersion, str_JobSendingDate, OC_Number_BW, 0, ResourceStrings.GetString(82410370), ResourceStrings.GetString(82410343), ResourceStrings.GetString(82410296), String.Empty, _dh.Fuser, _dh.Color_Na, str_ModelVal, ResourceStrings.GetString(82433432), _deviceSerial, str_Serial)
 
                 WriteXMLData(sb_IPAddress, str_SNMPCommunityString, str_SNMPVersion, str_RES, str_ModelVal, str_Serial, str_JobReceptionDate)
-                BuildXmlFile(_deviceName, _deviceSerial, str_JobReceptionDate, str_RES, str_ModelVal, str_Serial, strTonerIp, str_IsTonerAmeliorated, str_Type, String.Empty, String.Empty, sb_IPAddress, str_TonerColVal, sb_UrlToImport, sb_DirectoryToImport)
+                SaveInventoryReport(_deviceName, _deviceSerial, str_JobReceptionDate, str_RES, str_ModelVal, str_Serial, strTonerIp, str_IsTonerAmeliorated, str_Type, String.Empty, String.Empty, sb_IPAddress, str_TonerColVal, sb_UrlToImport, sb_DirectoryToImport)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82325634) & sb_IPAddress, ResourceStrings.GetString(82371497) & ex.Message)

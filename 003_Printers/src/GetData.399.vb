@@ -645,7 +645,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip, community, vtype, pstrRawValueSDDC, pintFinalResultadoSDDC, pstrBlackConsumible, pdatCurrentTimeOriginalSDDC)
 
-                SaveDeviceStatus(_deviceName, _deviceSerial, pdatCurrentTimeOriginalSDDC, pstrRawValueSDDC, pintFinalResultadoSDDC, pstrBlackConsumible, pstrColorConsumible, pstrModelo, pstrComponentSDDC, String.Empty, String.Empty, ip, pstrRealValueSDDC, pstrExtraValue1SDDC, pstrExtraValue2SDDC)
+                SaveInventoryReport(_deviceName, _deviceSerial, pdatCurrentTimeOriginalSDDC, pstrRawValueSDDC, pintFinalResultadoSDDC, pstrBlackConsumible, pstrColorConsumible, pstrModelo, pstrComponentSDDC, String.Empty, String.Empty, ip, pstrRealValueSDDC, pstrExtraValue1SDDC, pstrExtraValue2SDDC)
 
                 Eventos = _deviceEvents.GetDeviceAlerts(ip, community, vtype, pstrBlackConsumible, _deviceName, _deviceSerial, pIntClientTotalPagesSDDC)
 

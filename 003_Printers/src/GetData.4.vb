@@ -89,7 +89,7 @@ Partial Public Class GetData
             ' here and the alert and event steps still run.
             Try
                 WriteXMLData(ip, community, version, vendorName, hostName, serialNumber, collectDate)
-                SaveDeviceInventory(_deviceName, _deviceSerial, collectDate, vendorName, hostName, serialNumber, itemValue2, itemValue4, String.Empty, String.Empty, String.Empty, ip, itemValue3, reportField1, reportField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectDate, vendorName, hostName, serialNumber, itemValue2, itemValue4, String.Empty, String.Empty, String.Empty, ip, itemValue3, reportField1, reportField2)
             Catch ex As Exception
                 ' The entry is framed by the same line at top and bottom, and GravaLogError is
                 ' called once the lines are added.

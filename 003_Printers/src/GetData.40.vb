@@ -73,7 +73,7 @@ Partial Public Class GetData
             ' database write fails.
             Try
                 WriteXMLData(hostAddress, community, versionText, sourceName, deviceType, deviceId, readTime)
-                InsertData(_deviceName, _deviceSerial, readTime, sourceName, deviceType, deviceId, modelText, locationText, statusText, String.Empty, String.Empty, hostAddress, serialText, vendorName, vendorFamily)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, sourceName, deviceType, deviceId, modelText, locationText, statusText, String.Empty, String.Empty, hostAddress, serialText, vendorName, vendorFamily)
             Catch ex As Exception
                 ' Each log entry is bracketed by the same marker line before and after, and
                 ' GravaLogError is called after every entry.
@@ -142,7 +142,7 @@ Partial Public Class GetData
                     agentParams.Version = SnmpVersion.Ver3
                     response = New SnmpV3Packet()
             End Select
-            Dim targetAddress As New IpAddress(hostAddress)
+            Dim targetAddress As New SnmpSharpNet.IpAddress(hostAddress)
             ' 161 is the standard SNMP agent port. 2000 is the timeout in milliseconds and 1 the
             ' retry count, so an unanswered request waits for up to two attempts before failing.
             Dim target As New UdpTarget(targetAddress, 161, 2000, 1)
@@ -234,13 +234,13 @@ Partial Public Class GetData
 
             ' Runs before the save block. If it throws anything other than SnmpException, saving,
             ' alerts and events are all skipped.
-            UpdatePageTotals(hostAddress, community, versionText, deviceType, deviceId, totalPages, combinedCount)
+            WriteXMLData(hostAddress, community, versionText, deviceType, deviceId, totalPages, combinedCount)
 
             Try
                 ' Same save-and-log pattern as the other collectors. A save failure is logged and
                 ' does not stop alert collection.
                 WriteXMLData(hostAddress, community, versionText, sourceName, deviceType, deviceId, readTime)
-                InsertData(_deviceName, _deviceSerial, readTime, sourceName, deviceType, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, hostAddress, String.Empty, vendorName, vendorFamily)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, sourceName, deviceType, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, hostAddress, String.Empty, vendorName, vendorFamily)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -335,7 +335,7 @@ Partial Public Class GetData
             ' runs.
             Try
                 WriteXMLData(hostAddress, community, versionText, sourceName, deviceType, deviceId, readTime)
-                InsertData(_deviceName, _deviceSerial, readTime, sourceName, deviceType, deviceId, modelText, locationText, statusText, String.Empty, String.Empty, hostAddress, serialText, vendorName, vendorFamily)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, sourceName, deviceType, deviceId, modelText, locationText, statusText, String.Empty, String.Empty, hostAddress, serialText, vendorName, vendorFamily)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -420,7 +420,7 @@ Partial Public Class GetData
             ' afterwards.
             Try
                 WriteXMLData(hostAddress, community, versionText, sourceName, deviceType, deviceId, readTime)
-                InsertData(_deviceName, _deviceSerial, readTime, sourceName, deviceType, deviceId, modelText, locationText, statusText, String.Empty, String.Empty, hostAddress, serialText, vendorName, vendorFamily)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, sourceName, deviceType, deviceId, modelText, locationText, statusText, String.Empty, String.Empty, hostAddress, serialText, vendorName, vendorFamily)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

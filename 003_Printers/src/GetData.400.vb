@@ -199,7 +199,7 @@ Partial Public Class GetData
 
                 HP_Ink_OfficeJet_MCYK_XML(Ip, Fecha3, tiempo_encendido_, Serial, Tray1, TrayCurr1)
                 WriteXMLData(Ip, Community, Version, NombreImpresora, tiempo_encendido_, Serial, Fecha)
-                ReadXMLData(_deviceName, _deviceSerial, Fecha, NombreImpresora, tiempo_encendido_, Serial, Serial1, SerialNumber, RespuestaE, String.Empty, String.Empty, Ip, ModeloImpresora, Empresa, Departamento)
+                SaveInventoryReport(_deviceName, _deviceSerial, Fecha, NombreImpresora, tiempo_encendido_, Serial, Serial1, SerialNumber, RespuestaE, String.Empty, String.Empty, Ip, ModeloImpresora, Empresa, Departamento)
 
 
             Catch ex As Exception

@@ -175,7 +175,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeText & ResourceStrings.GetString(82438990) & value4 & ResourceStrings.GetString(82438990) & CStr(counterValue) & ResourceStrings.GetString(82438990) & responseLines1(1) & ResourceStrings.GetString(82438990) & responseLines2(1) & ResourceStrings.GetString(82438990) & responseLines3(1) & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & responseLines5(1) & ResourceStrings.GetString(82438990) & _dh.Color_Black)
                 ' responseLines5(1) must be numeric here, or CInt throws and the row is not
                 ' stored.
-                dl(_deviceName, _deviceSerial, dateText, value0, ResourceStrings.GetString(82433432), value4, _dh.Toner, _dh.Color_Black, responseLines1(1), counterValue, responseLines2(1), CInt(responseLines5(1)))
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, value0, ResourceStrings.GetString(82433432), value4, _dh.Toner, _dh.Color_Black, responseLines1(1), counterValue, responseLines2(1), CInt(responseLines5(1)))
             Catch ex As Exception
                 ' Entries are framed by separator lines and flushed by GravaLogError. The Catch
                 ' below follows the same pattern.
@@ -198,7 +198,7 @@ Partial Public Class GetData
 
                 ' Both calls share one Try, so if the XML write throws, dm is skipped.
                 WriteXMLData(ipImpressora, comunidade, versao, value0Parts(0), value0, value4, dateTimeText)
-                dm(_deviceName, _deviceSerial, dateTimeText, value0Parts(0), value0, value4, text5, value2, statusText, text7, text6, ipImpressora, value1, defaultText1, defaultText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateTimeText, value0Parts(0), value0, value4, text5, value2, statusText, text7, text6, ipImpressora, value1, defaultText1, defaultText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

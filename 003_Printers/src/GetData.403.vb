@@ -9,7 +9,7 @@ Partial Public Class GetData
 
 #Region "Declarations"
 
-    Private Shared ReadOnly _trustedPrinterHosts As New ConcurrentDictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
+    Private Shared ReadOnly _trustedPrinterHosts403 As New ConcurrentDictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
 #End Region
 #Region "Canon"
     Private Sub PollPrinter8(ByVal address As String, ByVal community As String, ByVal versionText As String, ByVal flag As Boolean)
@@ -26,7 +26,7 @@ Partial Public Class GetData
             Dim timeText As String
 
             Dim response As Object
-            Dim agentAddress As IpAddress
+            Dim agentAddress As SnmpSharpNet.IpAddress
             Dim target As UdpTarget
             Dim requestPdu As SnmpSharpNet.Pdu
 
@@ -78,7 +78,7 @@ Partial Public Class GetData
 
             End Select
 
-            agentAddress = New IpAddress(address)
+            agentAddress = New SnmpSharpNet.IpAddress(address)
 
             target = New UdpTarget(agentAddress, 161, 2000, 1)
             requestPdu = New SnmpSharpNet.Pdu(PduType.Get)
@@ -99,8 +99,8 @@ Partial Public Class GetData
 
             varValue2 = response.Pdu.VbList(2).Value.ToString()
 
-            decodedValue4 = Me.HexToString(response.Pdu.VbList(4).Value.ToString.Replace(Characters.Quotation, String.Empty).Replace(Characters.LF, String.Empty).Replace(Characters.FormFeed, String.Empty).Replace(Characters.CarriageReturn, String.Empty).Replace(Characters.VerticalTab, String.Empty))
-            decodedValue5 = Me.HexToString(response.Pdu.VbList(5).Value.ToString.Replace(Characters.Quotation, String.Empty).Replace(Characters.LF, String.Empty).Replace(Characters.FormFeed, String.Empty).Replace(Characters.CarriageReturn, String.Empty).Replace(Characters.VerticalTab, String.Empty))
+            decodedValue4 = Me.HexToString(response.Pdu.VbList(4).Value.ToString.Replace(ControlChars.Quote, String.Empty).Replace(ControlChars.Lf, String.Empty).Replace(ControlChars.FormFeed, String.Empty).Replace(ControlChars.Cr, String.Empty).Replace(ControlChars.VerticalTab, String.Empty))
+            decodedValue5 = Me.HexToString(response.Pdu.VbList(5).Value.ToString.Replace(ControlChars.Quote, String.Empty).Replace(ControlChars.Lf, String.Empty).Replace(ControlChars.FormFeed, String.Empty).Replace(ControlChars.Cr, String.Empty).Replace(ControlChars.VerticalTab, String.Empty))
 
             _logger.TraceLog(Resources.Printers_txt6 + address, varValue0)
             _logger.TraceLog(Resources.Printers_txt6 + address, fixedText)
@@ -157,7 +157,7 @@ Partial Public Class GetData
 
                 Dim _resultStr As String
                 If address IsNot Nothing Then
-                    _trustedPrinterHosts(address) = True
+                    _trustedPrinterHosts403(address) = True
                 End If
                 ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidatePrinterCertificate
                 Dim client As New System.Net.WebClient
@@ -165,7 +165,7 @@ Partial Public Class GetData
 
                 _resultStr = _resultStr.ToString().Replace("<br>", "|").Replace(""""c, "'"c)
                 _logger.TraceLog(Resources.Printers_txt6 + address, _resultStr)
-                _logger.TraceLog(Resources.Printers_txt6 + address, Characters.Apostrophe)
+                _logger.TraceLog(Resources.Printers_txt6 + address, "'")
 
                 Dim _uList As New ArrayList
                 Dim _line As Object
@@ -336,7 +336,7 @@ Partial Public Class GetData
 
                 StoreTonerPercent(address, community, versionText, timeText, total1, 0, Resources.Printers_txt44, Resources.Printers_txt45, Resources.Printers_txt46, Resources.Printers_txt30, _dh.Toner, _dh.Color_Black, varValue0, Resources.Printers_txt31, _deviceSerial, decodedValue4)
                 WriteXMLData(address, community, versionText, fixedText, varValue0, decodedValue4, timestampText)
-                RngCntAD(_deviceName, _deviceSerial, timestampText, fixedText, varValue0, decodedValue4, decodedValue5, varValue2, statusText, String.Empty, String.Empty, address, varValue1, detailText1, detailText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestampText, fixedText, varValue0, decodedValue4, decodedValue5, varValue2, statusText, String.Empty, String.Empty, address, varValue1, detailText1, detailText2)
 
                 Eventos = _deviceEvents.GetDeviceAlerts(address, community, versionText, decodedValue4, _deviceName, _deviceSerial, total1)
 
@@ -359,7 +359,7 @@ Partial Public Class GetData
     Private Shared Function ValidatePrinterCertificate(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal policyErrors As SslPolicyErrors) As Boolean
         If policyErrors = SslPolicyErrors.None Then Return True
         Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
-        Return request IsNot Nothing AndAlso _trustedPrinterHosts.ContainsKey(request.RequestUri.Host)
+        Return request IsNot Nothing AndAlso _trustedPrinterHosts403.ContainsKey(request.RequestUri.Host)
     End Function
 
 #End Region

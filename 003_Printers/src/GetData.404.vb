@@ -270,7 +270,7 @@ Partial Public Class GetData
                 Call StoreTonerPercent(printerIp, community, snmpVersion, dateText, counter1, 0, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), String.Empty, _dh.Document_Feeder, _dh.Color_Na, value0, ResourceStrings.GetString(82433432), _deviceSerial, text4)
                 Call StoreTonerPercent(printerIp, community, snmpVersion, dateText, counter1, 0, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), String.Empty, _dh.Clean_Document_Feeder_Rollers, _dh.Color_Na, value0, ResourceStrings.GetString(82433432), _deviceSerial, text4)
                 WriteXMLData(printerIp, community, snmpVersion, fixedText, value0, text4, timeStamp)
-                dm(_deviceName, _deviceSerial, timeStamp, fixedText, value0, text4, text5, value2, mappedText, String.Empty, String.Empty, printerIp, value1, extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, fixedText, value0, text4, text5, value2, mappedText, String.Empty, String.Empty, printerIp, value1, extraText1, extraText2)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82326490) & printerIp, ResourceStrings.GetString(82371497) & ex.Message)
             End Try

@@ -146,7 +146,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ipAddress, communityName, snmpVersion, colHxD(0), rsp, serialNumber, dt1)
 
-                XmlEntrada(_deviceName, _deviceSerial, dt1, colHxD(0), rsp, serialNumber, modelVersion, printerDescription, statusText, patrimaT, patrimaS, ipAddress, macPrinter, componente, alStatus)
+                SaveInventoryReport(_deviceName, _deviceSerial, dt1, colHxD(0), rsp, serialNumber, modelVersion, printerDescription, statusText, patrimaT, patrimaS, ipAddress, macPrinter, componente, alStatus)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -238,7 +238,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ipAddress, communityName, snmpVersion, serialPrinter, statusPrinter, serialPrinter_TG, dt1)
 
-                XmlEntrada(_deviceName, _deviceSerial, dt1, serialPrinter, statusPrinter, serialPrinter_TG, modelVersion, printerDescription, deviceStatus, String.Empty, String.Empty, ipAddress, macPrinter, Componente, al_status)
+                SaveInventoryReport(_deviceName, _deviceSerial, dt1, serialPrinter, statusPrinter, serialPrinter_TG, modelVersion, printerDescription, deviceStatus, String.Empty, String.Empty, ipAddress, macPrinter, Componente, al_status)
                 Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, communityName, snmpVersion, serialPrinter_TG, _deviceName, _deviceSerial, totalPapelToner)
 
             Catch ex As Exception

@@ -15,7 +15,7 @@ Partial Public Class GetData
 
     Private Shared ReadOnly _deviceWebHosts As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
-    Private Shared Function ValidateDeviceCertificate(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal errors As SslPolicyErrors) As Boolean
+    Private Shared Function ValidateDeviceCertificate406(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal errors As SslPolicyErrors) As Boolean
         If errors = SslPolicyErrors.None Then Return True
         Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
         If request Is Nothing OrElse request.Address Is Nothing Then Return False
@@ -112,7 +112,7 @@ Partial Public Class GetData
                     End SyncLock
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidateDeviceCertificate
+                ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidateDeviceCertificate406
 
                 Dim client As New WebClient
 
@@ -180,7 +180,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ipPrinter, Community, Ver, Brand, Printer, SeriePrinter, DateOk) 'ESCRITURA DEL XML
 
-                DBconnect(_deviceName, _deviceSerial, DateOk, Brand, Printer, SeriePrinter, tipo, DeviceInfo, Estado, String.Empty, String.Empty, ipPrinter, PrinterName, ImageGrayscale, ImageMax) 'SE GUARDAN LOS DATOS EN LA BBDD
+                SaveInventoryReport(_deviceName, _deviceSerial, DateOk, Brand, Printer, SeriePrinter, tipo, DeviceInfo, Estado, String.Empty, String.Empty, ipPrinter, PrinterName, ImageGrayscale, ImageMax) 'SE GUARDAN LOS DATOS EN LA BBDD
 
                 'CAPTURA DE EVENTOS
                 Eventos = _deviceEvents.GetDeviceAlerts(ipPrinter, Community, Ver, SeriePrinter, _deviceName, _deviceSerial, Previous_Scans)

@@ -216,7 +216,7 @@ Partial Public Class GetData
                 StoreTonerPercent(printerIp, community, version, dateScanned, countA, 0, ResourceStrings.GetString(82410169), ResourceStrings.GetString(82410138), ResourceStrings.GetString(82410111), String.Empty, _dh.Belt, _dh.Color_Na, value0, ResourceStrings.GetString(82433432), _deviceSerial, decodedValue4)
                 StoreTonerPercent(printerIp, community, version, dateScanned, countA, 0, ResourceStrings.GetString(82410370), ResourceStrings.GetString(82410343), ResourceStrings.GetString(82410296), String.Empty, _dh.Fuser, _dh.Color_Na, value0, ResourceStrings.GetString(82433432), _deviceSerial, decodedValue4)
                 WriteXMLData(printerIp, community, version, deviceLabel, value0, decodedValue4, dateAdded)
-                SaveDeviceRecord(_deviceName, _deviceSerial, dateAdded, deviceLabel, value0, decodedValue4, decodedValue5, value2, statusText, String.Empty, String.Empty, printerIp, value1, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateAdded, deviceLabel, value0, decodedValue4, decodedValue5, value2, statusText, String.Empty, String.Empty, printerIp, value1, extraField1, extraField2)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82326364) & printerIp, ResourceStrings.GetString(82371497) & ex.Message)
             End Try

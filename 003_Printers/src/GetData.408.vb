@@ -55,7 +55,7 @@ Partial Public Class GetData
 
             Dim agentIp As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(IP_Imp)
             ' Port 161 is the standard SNMP agent port; 2000 ms timeout with one retry.
-            Dim target As UdpTarget = New UdpTarget(CType(agentIp, IPAddress), 161, 2000, 1)
+            Dim target As UdpTarget = New UdpTarget(CType(agentIp, System.Net.IPAddress), 161, 2000, 1)
 
             ' The order of these adds fixes the indexes read below: 0 model, 1 and 2 raw values, 3
             ' colour code, 4 and 5 hex-encoded text. Adding or reordering OIDs shifts every index.
@@ -138,7 +138,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(IP_Imp, Community, Versao, defaultText, modelo, decodedValue4, monoDat_Hp)
                 '
-                RecordPrinterReading(_deviceName, _deviceSerial, monoDat_Hp, defaultText, modelo, decodedValue4, decodedValue5, value2, TipoCor, _
+                SaveInventoryReport(_deviceName, _deviceSerial, monoDat_Hp, defaultText, modelo, decodedValue4, decodedValue5, value2, TipoCor, _
                 String.Empty, String.Empty, IP_Imp, value1, PrivCommunity, PublicCommunity)
             Catch ex As Exception
                 ' Each error entry is framed by the same separator line before and after, with

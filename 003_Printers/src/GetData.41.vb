@@ -80,7 +80,7 @@ Partial Public Class GetData
             ' unreachable device.
             Try
                 Me.WriteXMLData(host, community, version, deviceType, modelName, deviceId, timeStamp)
-                SaveDeviceReport(_deviceName, _deviceSerial, timeStamp, deviceType, modelName, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, reportOption1, reportOption2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, deviceType, modelName, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, reportOption1, reportOption2)
             Catch ex As Exception
                 ' A save failure uses the same framing as an SNMP failure but logs no host.
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -153,7 +153,7 @@ Partial Public Class GetData
 
             Try
                 Me.WriteXMLData(host, community, version, deviceType, modelName, deviceId, timeStamp)
-                SaveDeviceReport(_deviceName, _deviceSerial, timeStamp, deviceType, modelName, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, reportOption1, reportOption2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, deviceType, modelName, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, reportOption1, reportOption2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -216,7 +216,7 @@ Partial Public Class GetData
 
             Try
                 Me.WriteXMLData(host, community, version, deviceType, modelName, deviceId, timeStamp)
-                SaveDeviceReport(_deviceName, _deviceSerial, timeStamp, deviceType, modelName, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, reportOption1, reportOption2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, deviceType, modelName, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, reportOption1, reportOption2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -279,7 +279,7 @@ Partial Public Class GetData
 
             Try
                 Me.WriteXMLData(host, community, version, deviceType, modelName, deviceId, timeStamp)
-                SaveDeviceReport(_deviceName, _deviceSerial, timeStamp, deviceType, modelName, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, reportOption1, reportOption2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, deviceType, modelName, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, reportOption1, reportOption2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -403,7 +403,7 @@ Partial Public Class GetData
                 Me.WriteXMLData(host, community, version, deviceType, modelName, deviceId, timeStamp)
                 ' The argument order differs from the query order. detail1, detail3 and
                 ' statusText follow deviceId, and detail2 goes after host.
-                SaveDeviceReport(_deviceName, _deviceSerial, timeStamp, deviceType, modelName, deviceId, detail1, detail3, statusText, String.Empty, String.Empty, host, detail2, reportOption1, reportOption2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, deviceType, modelName, deviceId, detail1, detail3, statusText, String.Empty, String.Empty, host, detail2, reportOption1, reportOption2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

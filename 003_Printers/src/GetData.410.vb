@@ -260,7 +260,7 @@ Partial Public Class GetData
 
                 WriteXMLData(strPrinterIP, strPrinterCustomerID, strSnmpVersion, strModelTable, strHostName, strSerialNumber, strCurrentDate)
 
-                SaveDeviceDetails(_deviceName, _deviceSerial, strCurrentDate, strModelTable, strHostName, strSerialNumber, strPrinterSysOid, strFirmware, strPrinterVendor, String.Empty, String.Empty, strPrinterIP, strModel, strExtraInfo1, strExtraInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, strCurrentDate, strModelTable, strHostName, strSerialNumber, strPrinterSysOid, strFirmware, strPrinterVendor, String.Empty, String.Empty, strPrinterIP, strModel, strExtraInfo1, strExtraInfo2)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82326298) & strPrinterIP, ResourceStrings.GetString(82371497) & ex.Message)

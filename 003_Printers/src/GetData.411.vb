@@ -103,7 +103,7 @@ Partial Public Class GetData
 
             End Select
 
-            Dim ipAddr As New IpAddress(deviceIp)
+            Dim ipAddr As New SnmpSharpNet.IpAddress(deviceIp)
 
             ' The target uses port 161 with a 2000 ms timeout and 1 retry. A device that does not
             ' answer makes the request below fail, and SnmpSharpNet reports this as an
@@ -289,7 +289,7 @@ Partial Public Class GetData
                 ' CInt rounding half to even. For example, 37 of 120 gives 30.83, stored as 31. A
                 ' maximum of 0 gives infinity or NaN, so CInt throws and the Catch below ends the
                 ' supply block.
-                RecordSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAtual & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyInfo1 & ResourceStrings.GetString(82438990) & supplyInfo2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
@@ -307,7 +307,7 @@ Partial Public Class GetData
 
                 supplyLevel = CInt(CInt(CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
 
-                RecordSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAtual & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyInfo1 & ResourceStrings.GetString(82438990) & supplyInfo2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
@@ -325,7 +325,7 @@ Partial Public Class GetData
 
                 supplyLevel = CInt(CInt(CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
 
-                RecordSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAtual & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyInfo1 & ResourceStrings.GetString(82438990) & supplyInfo2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
@@ -343,7 +343,7 @@ Partial Public Class GetData
 
                 supplyLevel = CInt(CInt(CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
 
-                RecordSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAtual & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyInfo1 & ResourceStrings.GetString(82438990) & supplyInfo2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
@@ -361,7 +361,7 @@ Partial Public Class GetData
 
                 supplyLevel = CInt(CInt(CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
 
-                RecordSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAtual & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyInfo1 & ResourceStrings.GetString(82438990) & supplyInfo2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
@@ -379,7 +379,7 @@ Partial Public Class GetData
 
                 supplyLevel = CInt(CInt(CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 25), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 24), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
 
-                RecordSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateAlerta, oidValue0, ResourceStrings.GetString(82433432), serialNumber, supplyType, supplyColor, supplyName, totalCounter, supplyInfo1, supplyLevel)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAtual & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyInfo1 & ResourceStrings.GetString(82438990) & supplyInfo2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
@@ -414,7 +414,7 @@ Partial Public Class GetData
                 ' WriteXMLData and SaveDeviceData share one Try, so if WriteXMLData throws,
                 ' SaveDeviceData is not called for this poll.
                 WriteXMLData(deviceIp, community, snmpVersion, defaultText, oidValue0, serialNumber, dateAtual)
-                SaveDeviceData(_deviceName, _deviceSerial, dateAtual, defaultText, oidValue0, serialNumber, decodedValue, oidValue2, statusText, oidValue7, oidValue6, deviceIp, oidValue1, oid2, oid3)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateAtual, defaultText, oidValue0, serialNumber, decodedValue, oidValue2, statusText, oidValue7, oidValue6, deviceIp, oidValue1, oid2, oid3)
                 'Dados para arquivo XML - FB - 22400 - Final
             Catch ex As Exception
 

@@ -7,7 +7,7 @@ Partial Public Class GetData
 
     Private Shared ReadOnly _printerCertificateHosts As New System.Collections.Generic.HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
-    Private Shared Function AcceptPrinterCertificate(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal policyErrors As System.Net.Security.SslPolicyErrors) As Boolean
+    Private Shared Function AcceptPrinterCertificate412(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal policyErrors As System.Net.Security.SslPolicyErrors) As Boolean
 
         If policyErrors = System.Net.Security.SslPolicyErrors.None Then Return True
 
@@ -249,7 +249,7 @@ Partial Public Class GetData
 
                     End SyncLock
 
-                    System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptPrinterCertificate
+                    System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptPrinterCertificate412
 
                     Dim client As System.Net.WebClient = New System.Net.WebClient()
 
@@ -477,7 +477,7 @@ Partial Public Class GetData
 
                 WriteXMLData(address, community, versionName, systemVersion, deviceId, serialNumber, readTime)
 
-                SaveDeviceInfo(_deviceName, _deviceSerial, readTime, systemVersion, deviceId, serialNumber, vendorName, modelName, deviceStatus, String.Empty, String.Empty, address, displayName, deviceType, emptyMarker)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, systemVersion, deviceId, serialNumber, vendorName, modelName, deviceStatus, String.Empty, String.Empty, address, displayName, deviceType, emptyMarker)
 
             Catch ex As Exception
 
@@ -503,13 +503,13 @@ Partial Public Class GetData
 
             Dim xmlWriter As XmlTextWriter
 
-            If Directory.Exists(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82326741)).Equals(False) Then
+            If Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82326741)).Equals(False) Then
 
-                Directory.CreateDirectory(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82326741))
+                Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82326741))
 
             End If
 
-            xmlWriter = New XmlTextWriter(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82326696) & Endereco.Trim & ResourceStrings.GetString(82414409), Nothing)
+            xmlWriter = New XmlTextWriter(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82326696) & Endereco.Trim & ResourceStrings.GetString(82414409), Nothing)
 
             xmlWriter.WriteStartDocument()
 

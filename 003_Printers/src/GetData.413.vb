@@ -147,7 +147,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateStamp & ResourceStrings.GetString(82438990) & deviceIndex & ResourceStrings.GetString(82438990) & CStr(counter) & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & emptyValue & ResourceStrings.GetString(82438990) & emptyValue2 & ResourceStrings.GetString(82438990) & toner & ResourceStrings.GetString(82438990) & CStr(tonerPercent) & ResourceStrings.GetString(82438990) & tonerColor)
 
-                EnviaDadosEasyPrint(_deviceName, _deviceSerial, timeStamp, description, serialNumber, deviceIndex, toner, tonerColor, supplyValue, counter, emptyValue, tonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, description, serialNumber, deviceIndex, toner, tonerColor, supplyValue, counter, emptyValue, tonerPercent)
 
             Catch exij As Exception
                 ' Each error entry is framed by separator lines and then written by GravaLogError.
@@ -168,7 +168,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(host, community, version, serialNumber, description, deviceIndex, dateStamp)
 
-                EnviaDadosArvoreXAMPP(_deviceName, _deviceSerial, dateStamp, serialNumber, description, deviceIndex, value5, value2, statusText, hexValue6, hexValue7, host, value1, extraValue1, extraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateStamp, serialNumber, description, deviceIndex, value5, value2, statusText, hexValue6, hexValue7, host, value1, extraValue1, extraValue2)
             Catch exej As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -208,7 +208,7 @@ Partial Public Class GetData
 
                 ' extraField1 and extraField2 are fixed resource values and are passed as the last
                 ' two arguments.
-                InsertOrUpdate_Dsk_Printers(_deviceName, _deviceSerial, readTime, modelName, sysName, serialNumber, description, model, statusText, macAddress, systemLocation, host, upTime, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, modelName, sysName, serialNumber, description, model, statusText, macAddress, systemLocation, host, upTime, extraField1, extraField2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

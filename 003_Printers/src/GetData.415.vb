@@ -191,7 +191,7 @@ Partial Public Class GetData
                 ' code, description, type, percent, colour. Code and description are always empty
                 ' here, so two empty fields appear side by side.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & idEquipamento & ResourceStrings.GetString(82438990) & CStr(contadorPrincipal) & ResourceStrings.GetString(82438990) & leituraSuprimento & ResourceStrings.GetString(82438990) & codigoSuprimento & ResourceStrings.GetString(82438990) & descricaoSuprimento & ResourceStrings.GetString(82438990) & tipoSuprimento & ResourceStrings.GetString(82438990) & CStr(percentual) & ResourceStrings.GetString(82438990) & corSuprimento)
-                SaveTonerLevel(_deviceName, _deviceSerial, dataHoraColeta, descricao, modelo, idEquipamento, tipoSuprimento, corSuprimento, leituraSuprimento, contadorPrincipal, codigoSuprimento, percentual)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dataHoraColeta, descricao, modelo, idEquipamento, tipoSuprimento, corSuprimento, leituraSuprimento, contadorPrincipal, codigoSuprimento, percentual)
 
             Catch ex3 As Exception
 
@@ -219,7 +219,7 @@ Partial Public Class GetData
                 ' Both calls share one handler, so if WriteXMLData throws, SaveStatusReport is
                 ' skipped for this device.
                 WriteXMLData(ip, comunidade, protocolo, modelo, descricao, idEquipamento, dataHora)
-                SaveStatusReport(_deviceName, _deviceSerial, dataHora, modelo, descricao, idEquipamento, valorOid5, valorOid2, statusTexto, valorOid6, valorOid7, ip, valorOid1, serialPadrao, statusPadrao)
+                SaveInventoryReport(_deviceName, _deviceSerial, dataHora, modelo, descricao, idEquipamento, valorOid5, valorOid2, statusTexto, valorOid6, valorOid7, ip, valorOid1, serialPadrao, statusPadrao)
 
             Catch ex3 As Exception
 

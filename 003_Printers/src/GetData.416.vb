@@ -66,7 +66,7 @@ Partial Public Class GetData
 
             'define o alvo
             '-----------------------------------
-            Dim address As New IpAddress(srv_address)
+            Dim address As New SnmpSharpNet.IpAddress(srv_address)
             ' Port 161, 2000 ms timeout, one retry.
             Dim target As UdpTarget = New UdpTarget(address, 161, 2000, 1)
 
@@ -197,7 +197,7 @@ Partial Public Class GetData
                                  CStr(toner_remaining) & ResourceStrings.GetString(82438990) & toner_color)
 
                 ' Saves with time_created, while the text lines use date_created.
-                InsertDataToMySQL(_deviceName, _deviceSerial, time_created, system_description, system_name, machine_serial, toner_type, toner_color, page_count, error_status,
+                SaveSupplyLevel(_deviceName, _deviceSerial, time_created, system_description, system_name, machine_serial, toner_type, toner_color, page_count, error_status,
                                   scan_count, toner_remaining)
             Catch ex As Exception
                 ' Each error entry is framed by separator lines and flushed with
@@ -220,7 +220,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(srv_address, snmp_community, snmp_version, system_name, system_description, machine_serial, date_created)
                 '---------------------------
-                WriteXMLAlerts(_deviceName, _deviceSerial, date_created, system_name, system_description, machine_serial, system_uptime, system_location, device_status,
+                SaveInventoryReport(_deviceName, _deviceSerial, date_created, system_name, system_description, machine_serial, system_uptime, system_location, device_status,
                                device_description, device_model, srv_address, system_contact, regKey_group, regKey_item)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -303,7 +303,7 @@ Partial Public Class GetData
 				' description, supply type, supply data, percentage and colour, all joined by the
 				' same separator.
 				_detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & modelo & ResourceStrings.GetString(82438990) & currentlevel & ResourceStrings.GetString(82438990) & tipoentrada & ResourceStrings.GetString(82438990) & Description_Toner & ResourceStrings.GetString(82438990) & Tipo_Port_Suply & ResourceStrings.GetString(82438990) & Data_Suply & ResourceStrings.GetString(82438990) & Nivel_Toner & ResourceStrings.GetString(82438990) & cor)
-				Call RecordSupplyLevel(_deviceName, _deviceSerial, hora, sysdesc, hrDeviceIndex, modelo, Data_Suply, cor, tipoentrada, TonerdePretoBW, Description_Toner, Nivel_Toner)
+				Call SaveSupplyLevel(_deviceName, _deviceSerial, hora, sysdesc, hrDeviceIndex, modelo, Data_Suply, cor, tipoentrada, TonerdePretoBW, Description_Toner, Nivel_Toner)
 				tipoentrada = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString
 				Description_Toner = CStr(_dh.Spl_Serial_Doc)
 
@@ -314,7 +314,7 @@ Partial Public Class GetData
 				Nivel_Toner = (Id_Port_supply / Max_Capacity) * 100
 				cor = _dh.Color_Magenta
 				_detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & modelo & ResourceStrings.GetString(82438990) & currentlevel & ResourceStrings.GetString(82438990) & tipoentrada & ResourceStrings.GetString(82438990) & Description_Toner & ResourceStrings.GetString(82438990) & Tipo_Port_Suply & ResourceStrings.GetString(82438990) & Data_Suply & ResourceStrings.GetString(82438990) & Nivel_Toner & ResourceStrings.GetString(82438990) & cor)
-				Call RecordSupplyLevel(_deviceName, _deviceSerial, hora, sysdesc, hrDeviceIndex, modelo, Data_Suply, cor, tipoentrada, TonerdePretoBW, Description_Toner, Nivel_Toner)
+				Call SaveSupplyLevel(_deviceName, _deviceSerial, hora, sysdesc, hrDeviceIndex, modelo, Data_Suply, cor, tipoentrada, TonerdePretoBW, Description_Toner, Nivel_Toner)
 				tipoentrada = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString
 				Description_Toner = CStr(_dh.Spl_Serial_Doc)
 
@@ -325,7 +325,7 @@ Partial Public Class GetData
 				Nivel_Toner = (Id_Port_supply / Max_Capacity) * 100
 				cor = _dh.Color_Yellow
 				_detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & modelo & ResourceStrings.GetString(82438990) & currentlevel & ResourceStrings.GetString(82438990) & tipoentrada & ResourceStrings.GetString(82438990) & Description_Toner & ResourceStrings.GetString(82438990) & Tipo_Port_Suply & ResourceStrings.GetString(82438990) & Data_Suply & ResourceStrings.GetString(82438990) & Nivel_Toner & ResourceStrings.GetString(82438990) & cor)
-				Call RecordSupplyLevel(_deviceName, _deviceSerial, hora, sysdesc, hrDeviceIndex, modelo, Data_Suply, cor, tipoentrada, TonerdePretoBW, Description_Toner, Nivel_Toner)
+				Call SaveSupplyLevel(_deviceName, _deviceSerial, hora, sysdesc, hrDeviceIndex, modelo, Data_Suply, cor, tipoentrada, TonerdePretoBW, Description_Toner, Nivel_Toner)
 				tipoentrada = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 24), ResourceStrings.GetString(82414521), CallType.Get).ToString
 				Description_Toner = CStr(_dh.Spl_Serial_Doc)
 
@@ -336,7 +336,7 @@ Partial Public Class GetData
 				Nivel_Toner = (Id_Port_supply / Max_Capacity) * 100
 				cor = _dh.Color_Black
 				_detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & modelo & ResourceStrings.GetString(82438990) & currentlevel & ResourceStrings.GetString(82438990) & tipoentrada & ResourceStrings.GetString(82438990) & Description_Toner & ResourceStrings.GetString(82438990) & Tipo_Port_Suply & ResourceStrings.GetString(82438990) & Data_Suply & ResourceStrings.GetString(82438990) & Nivel_Toner & ResourceStrings.GetString(82438990) & cor)
-				Call RecordSupplyLevel(_deviceName, _deviceSerial, hora, sysdesc, hrDeviceIndex, modelo, Data_Suply, cor, tipoentrada, currentlevel, Description_Toner, Nivel_Toner)
+				Call SaveSupplyLevel(_deviceName, _deviceSerial, hora, sysdesc, hrDeviceIndex, modelo, Data_Suply, cor, tipoentrada, currentlevel, Description_Toner, Nivel_Toner)
 
 			Catch Exception As Exception
 				' Every log block has the same shape: a separator line, a timestamped message, the
@@ -358,7 +358,7 @@ Partial Public Class GetData
 			' skipped.
 			Try
 				WriteXMLData(ipaddress, community, snmpversion, hrDeviceIndex, sysdesc, modelo, Data)
-				Call RecordPrinterStatus(_deviceName, _deviceSerial, Data, hrDeviceIndex, sysdesc, modelo, hrDeviceErrors, hrDeviceSerial, statuscounter, prtMarkerSuppliesType, prtMarkerSuppliesDescription, ipaddress, hrDeviceName, hrDeviceDescr, prtGeneralPrinterName)
+				Call SaveInventoryReport(_deviceName, _deviceSerial, Data, hrDeviceIndex, sysdesc, modelo, hrDeviceErrors, hrDeviceSerial, statuscounter, prtMarkerSuppliesType, prtMarkerSuppliesDescription, ipaddress, hrDeviceName, hrDeviceDescr, prtGeneralPrinterName)
 			Catch Exception As Exception
 				_errorLog.Add(ResourceStrings.GetString(82438662))
 				_errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

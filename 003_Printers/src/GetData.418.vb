@@ -367,7 +367,7 @@ Partial Public Class GetData
             ' the failure is logged below.
             Try
                 WriteXMLData(ipaddress, community, snmpVersionName, sourceTag, serialNumber, deviceDescription, date_data)
-                SavePrinterInfo(_deviceName, _deviceSerial, date_data, sourceTag, serialNumber, deviceDescription, statusValue, timestamp, statusText, firstHexText, secondHexText, ipaddress, Enterprise, reportField1, reportField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, date_data, sourceTag, serialNumber, deviceDescription, statusValue, timestamp, statusText, firstHexText, secondHexText, ipaddress, Enterprise, reportField1, reportField2)
             Catch ex As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -310,7 +310,7 @@ Partial Public Class GetData
                 ' moving a field.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & myDate & ResourceStrings.GetString(82438990) & Serial_Number & ResourceStrings.GetString(82438990) & Total_Pages_Count & ResourceStrings.GetString(82438990) & Toner_Value & ResourceStrings.GetString(82438990) & Tipo_De_Unidade_De_Toner &
                                  ResourceStrings.GetString(82438990) & Monocromatico_Preparacao & ResourceStrings.GetString(82438990) & Monocromatico & ResourceStrings.GetString(82438990) & Tamanho_Maximo_Porcent & ResourceStrings.GetString(82438990) & Cor_Do_Toner)
-                gravaSuprimentoBanco(_deviceName, _deviceSerial, DataHoraAtual, Model, Fabricante, Serial_Number, Monocromatico, Cor_Do_Toner, Toner_Value, Counter_Restante, Tipo_De_Unidade_De_Toner, Tamanho_Maximo_Porcent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraAtual, Model, Fabricante, Serial_Number, Monocromatico, Cor_Do_Toner, Toner_Value, Counter_Restante, Tipo_De_Unidade_De_Toner, Tamanho_Maximo_Porcent)
 
                 Toner_Value = CallByName(CallByName(CallByName(SnmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 Tipo_De_Unidade_De_Toner = CStr(_dh.Spl_Serial_Doc)
@@ -325,7 +325,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & myDate & ResourceStrings.GetString(82438990) & Serial_Number & ResourceStrings.GetString(82438990) & Total_Pages_Count & ResourceStrings.GetString(82438990) & Toner_Value & ResourceStrings.GetString(82438990) & Tipo_De_Unidade_De_Toner &
                                  ResourceStrings.GetString(82438990) & Monocromatico_Preparacao & ResourceStrings.GetString(82438990) & Monocromatico & ResourceStrings.GetString(82438990) & Tamanho_Maximo_Porcent & ResourceStrings.GetString(82438990) & Cor_Do_Toner)
-                gravaSuprimentoBanco(_deviceName, _deviceSerial, DataHoraAtual, Model, Fabricante, Serial_Number, Monocromatico, Cor_Do_Toner, Toner_Value, Counter_Restante, Tipo_De_Unidade_De_Toner, Tamanho_Maximo_Porcent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraAtual, Model, Fabricante, Serial_Number, Monocromatico, Cor_Do_Toner, Toner_Value, Counter_Restante, Tipo_De_Unidade_De_Toner, Tamanho_Maximo_Porcent)
 
                 Toner_Value = CallByName(CallByName(CallByName(SnmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 Tipo_De_Unidade_De_Toner = CStr(_dh.Spl_Serial_Doc)
@@ -340,7 +340,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & myDate & ResourceStrings.GetString(82438990) & Serial_Number & ResourceStrings.GetString(82438990) & Total_Pages_Count & ResourceStrings.GetString(82438990) & Toner_Value & ResourceStrings.GetString(82438990) & Tipo_De_Unidade_De_Toner &
                                  ResourceStrings.GetString(82438990) & Monocromatico_Preparacao & ResourceStrings.GetString(82438990) & Monocromatico & ResourceStrings.GetString(82438990) & Tamanho_Maximo_Porcent & ResourceStrings.GetString(82438990) & Cor_Do_Toner)
-                gravaSuprimentoBanco(_deviceName, _deviceSerial, DataHoraAtual, Model, Fabricante, Serial_Number, Monocromatico, Cor_Do_Toner, Toner_Value, Counter_Restante, Tipo_De_Unidade_De_Toner, Tamanho_Maximo_Porcent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraAtual, Model, Fabricante, Serial_Number, Monocromatico, Cor_Do_Toner, Toner_Value, Counter_Restante, Tipo_De_Unidade_De_Toner, Tamanho_Maximo_Porcent)
 
                 Toner_Value = CallByName(CallByName(CallByName(SnmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 24), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 Tipo_De_Unidade_De_Toner = CStr(_dh.Spl_Serial_Doc)
@@ -356,7 +356,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & myDate & ResourceStrings.GetString(82438990) & Serial_Number & ResourceStrings.GetString(82438990) & Total_Pages_Count & ResourceStrings.GetString(82438990) & Toner_Value & ResourceStrings.GetString(82438990) & Tipo_De_Unidade_De_Toner &
                                  ResourceStrings.GetString(82438990) & Monocromatico_Preparacao & ResourceStrings.GetString(82438990) & Monocromatico & ResourceStrings.GetString(82438990) & Tamanho_Maximo_Porcent & ResourceStrings.GetString(82438990) & Cor_Do_Toner)
                 ' This call receives Total_Pages_Count in the counter position.
-                gravaSuprimentoBanco(_deviceName, _deviceSerial, DataHoraAtual, Model, Fabricante, Serial_Number, Monocromatico, Cor_Do_Toner, Toner_Value, Total_Pages_Count, Tipo_De_Unidade_De_Toner, Tamanho_Maximo_Porcent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataHoraAtual, Model, Fabricante, Serial_Number, Monocromatico, Cor_Do_Toner, Toner_Value, Total_Pages_Count, Tipo_De_Unidade_De_Toner, Tamanho_Maximo_Porcent)
 
             Catch ex As Exception
                 ' The log entry is framed by the same resource line before and after. The
@@ -382,7 +382,7 @@ Partial Public Class GetData
                 ' XML is written before the inventory record. If WriteXMLData throws,
                 ' gravaEstoqueBanco is skipped and only the log entry below is made.
                 WriteXMLData(IP, Comunidade, verSNMP, Fabricante, Model, Serial_Number, myDate)
-                gravaEstoqueBanco(_deviceName, _deviceSerial, myDate, Fabricante, Model, Serial_Number, MPSLock_Value,
+                SaveInventoryReport(_deviceName, _deviceSerial, myDate, Fabricante, Model, Serial_Number, MPSLock_Value,
                           MPS_Value, Status_Text, Hardware_Version_Value, Firmware_Version_Value, IP,
                           Descricao, Versao_Lib, Versao_SNMP)
 

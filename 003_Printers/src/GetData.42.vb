@@ -108,7 +108,7 @@ Partial Public Class GetData
         ' The two String.Empty arguments are left blank by all three Read methods. Argument order
         ' must match SaveDeviceInventory's parameters, since all of them are strings and a swap
         ' would still compile.
-        SaveDeviceInventory(_deviceName, _deviceSerial, strTimeDate, reportKind, modelText, modelName, firstInfo, secondInfo, statusText, String.Empty, String.Empty, ip, thirdInfo, fixedText1, fixedText2)
+        SaveInventoryReport(_deviceName, _deviceSerial, strTimeDate, reportKind, modelText, modelName, firstInfo, secondInfo, statusText, String.Empty, String.Empty, ip, thirdInfo, fixedText1, fixedText2)
       Catch ex As Exception
         ' Each error entry is framed by the same separator line before and after. GravaLogError is
         ' called only after the whole entry has been added.
@@ -194,7 +194,7 @@ Partial Public Class GetData
         WriteXMLData(ip, community, port, reportKind, modelText, modelName, strTimeDate)
         ' No status code is read in this method, so the status argument is String.Empty along with
         ' the two trailing blanks.
-        SaveDeviceInventory(_deviceName, _deviceSerial, strTimeDate, reportKind, modelText, modelName, firstInfo, secondInfo, String.Empty, String.Empty, String.Empty, ip, thirdInfo, fixedText1, fixedText2)
+        SaveInventoryReport(_deviceName, _deviceSerial, strTimeDate, reportKind, modelText, modelName, firstInfo, secondInfo, String.Empty, String.Empty, String.Empty, ip, thirdInfo, fixedText1, fixedText2)
       Catch ex As Exception
         _errorLog.Add(ResourceStrings.GetString(82438662))
         _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) &
@@ -308,7 +308,7 @@ Partial Public Class GetData
       ' that follow.
       Try
         WriteXMLData(ip, community, port, reportKind, modelText, modelName, strTimeDate)
-        SaveDeviceInventory(_deviceName, _deviceSerial, strTimeDate, reportKind, modelText, modelName, firstInfo, secondInfo, statusText, String.Empty, String.Empty, ip, thirdInfo, fixedText1, fixedText2)
+        SaveInventoryReport(_deviceName, _deviceSerial, strTimeDate, reportKind, modelText, modelName, firstInfo, secondInfo, statusText, String.Empty, String.Empty, ip, thirdInfo, fixedText1, fixedText2)
       Catch ex As Exception
         _errorLog.Add(ResourceStrings.GetString(82438662))
         _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) &

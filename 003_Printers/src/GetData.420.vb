@@ -205,7 +205,7 @@ Partial Public Class GetData
             ' WriteXMLData runs first, and if it throws, SaveDeviceInfo is skipped for this poll.
             Try
                 WriteXMLData(hostAddress, community, versionText, fixedLabel, value0, value4, timeStamp)
-                SaveDeviceInfo(_deviceName, _deviceSerial, timeStamp, fixedLabel, value0, value4, value5, value2, statusText, hexValue6, hexValue7, hostAddress, value1, reportField1, reportField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, fixedLabel, value0, value4, value5, value2, statusText, hexValue6, hexValue7, hostAddress, value1, reportField1, reportField2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

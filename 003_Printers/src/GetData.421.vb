@@ -176,7 +176,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs first, and if it throws, SaveDeviceStatus is skipped for this
                 ' poll.
                 WriteXMLData(host, community, snmpVersion, notes, description, printerState, timestamp)
-                SaveDeviceStatus(_deviceName, _deviceSerial, timestamp, notes, description, printerState, deviceType, alertValue, stateText, location, details, host, statusValue, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, notes, description, printerState, deviceType, alertValue, stateText, location, details, host, statusValue, fixedValue1, fixedValue2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

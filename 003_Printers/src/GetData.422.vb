@@ -305,7 +305,7 @@ Partial Public Class GetData
                 ' device serial, DatNow, printer name, total prints, supply description, supply
                 ' serial, user name, toner, percentage and colour.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DatNow + ResourceStrings.GetString(82438990) + Prt_Name + ResourceStrings.GetString(82438990) + CStr(TotalPrints) + ResourceStrings.GetString(82438990) + Supply_Desc + ResourceStrings.GetString(82438990) + SNMP_Spl_Serial + ResourceStrings.GetString(82438990) + tmpusname + ResourceStrings.GetString(82438990) + tmpToNer + ResourceStrings.GetString(82438990) + CStr(TonerPct) + ResourceStrings.GetString(82438990) + color_material)
-                Grava_Status_Tonners(_deviceName, _deviceSerial, DatColeta, Prt_Serial, Prt_Model, Prt_Name, tmpToNer, color_material, Supply_Desc, TotalMono, SNMP_Spl_Serial, TonerPct)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DatColeta, Prt_Serial, Prt_Model, Prt_Name, tmpToNer, color_material, Supply_Desc, TotalMono, SNMP_Spl_Serial, TonerPct)
 
                 Supply_Desc = PrtObj.Pdu.VbList(18).Value.ToString
                 SNMP_Spl_Serial = CStr(_dh.Spl_Serial_Doc)
@@ -316,7 +316,7 @@ Partial Public Class GetData
                 TonerPct = CInt(CInt(PrtObj.Pdu.VbList(20).Value.ToString) / CInt(PrtObj.Pdu.VbList(19).Value.ToString) * 100)
                 color_material = _dh.Color_Magenta
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DatNow + ResourceStrings.GetString(82438990) + Prt_Name + ResourceStrings.GetString(82438990) + CStr(TotalPrints) + ResourceStrings.GetString(82438990) + Supply_Desc + ResourceStrings.GetString(82438990) + SNMP_Spl_Serial + ResourceStrings.GetString(82438990) + tmpusname + ResourceStrings.GetString(82438990) + tmpToNer + ResourceStrings.GetString(82438990) + CStr(TonerPct) + ResourceStrings.GetString(82438990) + color_material)
-                Grava_Status_Tonners(_deviceName, _deviceSerial, DatColeta, Prt_Serial, Prt_Model, Prt_Name, tmpToNer, color_material, Supply_Desc, TotalMono, SNMP_Spl_Serial, TonerPct)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DatColeta, Prt_Serial, Prt_Model, Prt_Name, tmpToNer, color_material, Supply_Desc, TotalMono, SNMP_Spl_Serial, TonerPct)
 
                 Supply_Desc = PrtObj.Pdu.VbList(21).Value.ToString
                 SNMP_Spl_Serial = CStr(_dh.Spl_Serial_Doc)
@@ -327,7 +327,7 @@ Partial Public Class GetData
                 TonerPct = CInt(CInt(PrtObj.Pdu.VbList(23).Value.ToString) / CInt(PrtObj.Pdu.VbList(22).Value.ToString) * 100)
                 color_material = _dh.Color_Yellow
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DatNow + ResourceStrings.GetString(82438990) + Prt_Name + ResourceStrings.GetString(82438990) + CStr(TotalPrints) + ResourceStrings.GetString(82438990) + Supply_Desc + ResourceStrings.GetString(82438990) + SNMP_Spl_Serial + ResourceStrings.GetString(82438990) + tmpusname + ResourceStrings.GetString(82438990) + tmpToNer + ResourceStrings.GetString(82438990) + CStr(TonerPct) + ResourceStrings.GetString(82438990) + color_material)
-                Grava_Status_Tonners(_deviceName, _deviceSerial, DatColeta, Prt_Serial, Prt_Model, Prt_Name, tmpToNer, color_material, Supply_Desc, TotalMono, SNMP_Spl_Serial, TonerPct)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DatColeta, Prt_Serial, Prt_Model, Prt_Name, tmpToNer, color_material, Supply_Desc, TotalMono, SNMP_Spl_Serial, TonerPct)
 
                 Supply_Desc = PrtObj.Pdu.VbList(24).Value.ToString
                 SNMP_Spl_Serial = CStr(_dh.Spl_Serial_Doc)
@@ -338,7 +338,7 @@ Partial Public Class GetData
                 TonerPct = CInt(CInt(PrtObj.Pdu.VbList(26).Value.ToString) / CInt(PrtObj.Pdu.VbList(25).Value.ToString) * 100)
                 color_material = _dh.Color_Black
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DatNow + ResourceStrings.GetString(82438990) + Prt_Name + ResourceStrings.GetString(82438990) + CStr(TotalPrints) + ResourceStrings.GetString(82438990) + Supply_Desc + ResourceStrings.GetString(82438990) + SNMP_Spl_Serial + ResourceStrings.GetString(82438990) + tmpusname + ResourceStrings.GetString(82438990) + tmpToNer + ResourceStrings.GetString(82438990) + CStr(TonerPct) + ResourceStrings.GetString(82438990) + color_material)
-                Grava_Status_Tonners(_deviceName, _deviceSerial, DatColeta, Prt_Serial, Prt_Model, Prt_Name, tmpToNer, color_material, Supply_Desc, TotalPrints, SNMP_Spl_Serial, TonerPct)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DatColeta, Prt_Serial, Prt_Model, Prt_Name, tmpToNer, color_material, Supply_Desc, TotalPrints, SNMP_Spl_Serial, TonerPct)
 
             Catch ex As Exception
                 ' All three handlers use the same entry layout: a marker line, a timestamped
@@ -360,7 +360,7 @@ Partial Public Class GetData
                 ' GrPrt_Status runs only if WriteXMLData returns normally, since both share this
                 ' Try.
                 WriteXMLData(Prt_Address, Prt_Community, Prt_Version, Prt_Model, Prt_Serial, Prt_Name, DatNow)
-                GrPrt_Status(_deviceName, _deviceSerial, DatNow, Prt_Model, Prt_Serial, Prt_Name, Prt_Info5, Prt_Info2, Prt_Status_Desc, Prt_Hex6, Prt_Hex7, Prt_Address, Prt_Info1, Prt_Extra1, Prt_Extra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DatNow, Prt_Model, Prt_Serial, Prt_Name, Prt_Info5, Prt_Info2, Prt_Status_Desc, Prt_Hex6, Prt_Hex7, Prt_Address, Prt_Info1, Prt_Extra1, Prt_Extra2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

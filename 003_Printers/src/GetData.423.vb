@@ -211,7 +211,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & "{sep}" & _deviceSerial & "{sep}" & currentDate & "{sep}" & deviceId & "{sep}" & CType(blackCartridge, String) & "{sep}" & supplyDescription & "{sep}" & supplyColorName & "{sep}" & supplyExtra & "{sep}" & supplyType & "{sep}" & CType(supplyPercent, String) & "{sep}" & supplyColor)
 
 
-                SaveSupplyLevels(_deviceName, _deviceSerial, currentTime, deviceModel, deviceType, deviceId, supplyType, supplyColor, supplyDescription, blackCartridge, supplyColorName, supplyPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, currentTime, deviceModel, deviceType, deviceId, supplyType, supplyColor, supplyDescription, blackCartridge, supplyColorName, supplyPercent)
 
 
             Catch ex As Exception
@@ -232,7 +232,7 @@ Partial Public Class GetData
 
                 WriteXMLData(address, community, version, deviceType, deviceModel, deviceId, currentDate)
 
-                SaveDeviceStatus(_deviceName, _deviceSerial, currentDate, deviceType, deviceModel, deviceId, value5, value2, alertName, text6, text7, address, value1, trayNameOid, trayStatusOid)
+                SaveInventoryReport(_deviceName, _deviceSerial, currentDate, deviceType, deviceModel, deviceId, value5, value2, alertName, text6, text7, address, value1, trayNameOid, trayStatusOid)
 
 
             Catch ex As Exception

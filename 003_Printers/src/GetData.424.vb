@@ -280,7 +280,7 @@ Partial Public Class GetData
                           & xColor)
 
                 ' MontaInserts receives the compact strDate, while the detail line uses strData.
-                MontaInserts(_deviceName, _
+                SaveSupplyLevel(_deviceName, _
                          _deviceSerial, _
                          strDate, _
                          xProduct, _
@@ -321,7 +321,7 @@ Partial Public Class GetData
                 WriteXMLData(xIP, xComunidade, xVersaoSNMP, xName, xProduct, xSerial, strData)
                 ' Importa configurações do equipamento
 
-                ImportDeviceDataA(_deviceName, _deviceSerial, strData, xName, xProduct, _
+                SaveInventoryReport(_deviceName, _deviceSerial, strData, xName, xProduct, _
                                   xSerial, xProduct2, xSysName, xProductName, xHexValue1, _
                                   xHexValue2, xIP, xDescr, strDeviceType, strDeviceSubType)
 

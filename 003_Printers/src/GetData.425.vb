@@ -149,7 +149,7 @@ Partial Public Class GetData
                 ' description, toner name, percent, color. A reader of these lines depends on that
                 ' order.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeText & ResourceStrings.GetString(82438990) & statusText & ResourceStrings.GetString(82438990) & counterValue & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & emptyText & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & tonerName & ResourceStrings.GetString(82438990) & tonerPercent & ResourceStrings.GetString(82438990) & colorName)
-                RecordSupplyLevel(_deviceName, _deviceSerial, dateStamp, modelText, deviceType, statusText, tonerName, colorName, supplyText, counterValue, emptyText, tonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, modelText, deviceType, statusText, tonerName, colorName, supplyText, counterValue, emptyText, tonerPercent)
 
             Catch ex As Exception
                 ' Each error entry is framed by the same marker line before and after, followed by
@@ -168,7 +168,7 @@ Partial Public Class GetData
             ' for this poll.
             Try
                 WriteXMLData(address, community, versionName, deviceType, modelText, statusText, timeText)
-                WriteDeviceRecord(_deviceName, _deviceSerial, timeText, deviceType, modelText, statusText, stateValue, versionText, stateText, displayText, tonerText, address, serialText, serial, model)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeText, deviceType, modelText, statusText, stateValue, versionText, stateText, displayText, tonerText, address, serialText, serial, model)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -297,7 +297,7 @@ Partial Public Class GetData
                 ' Detail lines use the same separator and carry the total DevCounters, followed by
                 ' description, serial, model, supply type, percent and colour.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateNow & ResourceStrings.GetString(82438990) & DevEstado & ResourceStrings.GetString(82438990) & CStr(DevCounters) & ResourceStrings.GetString(82438990) & tonerDescription & ResourceStrings.GetString(82438990) & tonerSerial & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(tonerPercent) & ResourceStrings.GetString(82438990) & tonerColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dayDate, DevName, DevFamily, DevEstado, supplyType, tonerColor, tonerDescription, DevCountersCor, tonerSerial, tonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dayDate, DevName, DevFamily, DevEstado, supplyType, tonerColor, tonerDescription, DevCountersCor, tonerSerial, tonerPercent)
 
                 tonerDescription = result.Pdu.VbList(18).Value.ToString
                 tonerSerial = CStr(_dh.Spl_Serial_Doc)
@@ -308,7 +308,7 @@ Partial Public Class GetData
                 tonerPercent = CInt(CInt(result.Pdu.VbList(20).Value.ToString) / CInt(result.Pdu.VbList(19).Value.ToString) * 100)
                 tonerColor = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateNow & ResourceStrings.GetString(82438990) & DevEstado & ResourceStrings.GetString(82438990) & CStr(DevCounters) & ResourceStrings.GetString(82438990) & tonerDescription & ResourceStrings.GetString(82438990) & tonerSerial & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(tonerPercent) & ResourceStrings.GetString(82438990) & tonerColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dayDate, DevName, DevFamily, DevEstado, supplyType, tonerColor, tonerDescription, DevCountersCor, tonerSerial, tonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dayDate, DevName, DevFamily, DevEstado, supplyType, tonerColor, tonerDescription, DevCountersCor, tonerSerial, tonerPercent)
 
                 tonerDescription = result.Pdu.VbList(21).Value.ToString
                 tonerSerial = CStr(_dh.Spl_Serial_Doc)
@@ -319,7 +319,7 @@ Partial Public Class GetData
                 tonerPercent = CInt(CInt(result.Pdu.VbList(23).Value.ToString) / CInt(result.Pdu.VbList(22).Value.ToString) * 100)
                 tonerColor = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateNow & ResourceStrings.GetString(82438990) & DevEstado & ResourceStrings.GetString(82438990) & CStr(DevCounters) & ResourceStrings.GetString(82438990) & tonerDescription & ResourceStrings.GetString(82438990) & tonerSerial & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(tonerPercent) & ResourceStrings.GetString(82438990) & tonerColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dayDate, DevName, DevFamily, DevEstado, supplyType, tonerColor, tonerDescription, DevCountersCor, tonerSerial, tonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dayDate, DevName, DevFamily, DevEstado, supplyType, tonerColor, tonerDescription, DevCountersCor, tonerSerial, tonerPercent)
 
                 tonerDescription = result.Pdu.VbList(24).Value.ToString
                 tonerSerial = CStr(_dh.Spl_Serial_Doc)
@@ -332,7 +332,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateNow & ResourceStrings.GetString(82438990) & DevEstado & ResourceStrings.GetString(82438990) & CStr(DevCounters) & ResourceStrings.GetString(82438990) & tonerDescription & ResourceStrings.GetString(82438990) & tonerSerial & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(tonerPercent) & ResourceStrings.GetString(82438990) & tonerColor)
                 ' Black passes DevCounters to SaveSupplyReading, while the three colour supplies
                 ' pass DevCountersCor.
-                SaveSupplyReading(_deviceName, _deviceSerial, dayDate, DevName, DevFamily, DevEstado, supplyType, tonerColor, tonerDescription, DevCounters, tonerSerial, tonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dayDate, DevName, DevFamily, DevEstado, supplyType, tonerColor, tonerDescription, DevCounters, tonerSerial, tonerPercent)
             Catch ex As Exception
                 ' Each failure adds a framed group of entries to _errorLog and then calls
                 ' GravaLogError.
@@ -352,7 +352,7 @@ Partial Public Class GetData
             ' device data is not saved.
             Try
                 WriteXMLData(ip, port, snmpversion, DevFamily, DevName, DevEstado, dateNow)
-                SaveDeviceInfo(_deviceName, _deviceSerial, dateNow, DevFamily, DevName, DevEstado, DevLocation, DevDescription, DevStatusText, DevContact, DevAssetTag, ip, DevSerialNumber, DefaultSystemUsername, DefaultSystemPassword)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateNow, DevFamily, DevName, DevEstado, DevLocation, DevDescription, DevStatusText, DevContact, DevAssetTag, ip, DevSerialNumber, DefaultSystemUsername, DefaultSystemPassword)
             Catch ex As Exception
                 _errorLog.Add("---------------------------------")
                 _errorLog.Add(Format(Date.Now, "dd/MM/yyyy HH:mm:ss") & ResourceStrings.GetString(82439651))

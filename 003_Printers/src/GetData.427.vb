@@ -132,7 +132,7 @@ Partial Public Class GetData
                 ' lines depend on this order.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceLabel & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyColor & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & levelPercent & ResourceStrings.GetString(82438990) & colorName)
 
-                RecordSupplyLevel(_deviceName, _deviceSerial, shortDate, model, defaultValue, deviceLabel, supplyName, colorName, supplyDescription, totalPages, supplyColor, levelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, shortDate, model, defaultValue, deviceLabel, supplyName, colorName, supplyDescription, totalPages, supplyColor, levelPercent)
 
             Catch ex As Exception
 
@@ -150,7 +150,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceLabel & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & wasteDescription & ResourceStrings.GetString(82438990) & wasteColor & ResourceStrings.GetString(82438990) & wastePart & ResourceStrings.GetString(82438990) & wasteName & ResourceStrings.GetString(82438990) & wasteLevel & ResourceStrings.GetString(82438990) & wasteColorName)
 
-                RecordSupplyLevel(_deviceName, _deviceSerial, shortDate, model, defaultValue, deviceLabel, wasteName, wasteColorName, wasteDescription, totalPages, wasteColor, wasteLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, shortDate, model, defaultValue, deviceLabel, wasteName, wasteColorName, wasteDescription, totalPages, wasteColor, wasteLevel)
 
             Catch ex As Exception
 
@@ -168,7 +168,7 @@ Partial Public Class GetData
                 ' the report store is not written for this poll.
                 WriteXMLData(host, community, version, defaultValue, model, deviceLabel, timestamp)
 
-                SaveDeviceReport(_deviceName, _deviceSerial, timestamp, defaultValue, model, deviceLabel, colorPages, serial, colorModeName, hexValue, macAddress, host, pageTotal, resultOIDcdf, resultOIDcde)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, defaultValue, model, deviceLabel, colorPages, serial, colorModeName, hexValue, macAddress, host, pageTotal, resultOIDcdf, resultOIDcde)
 
             Catch ex As Exception
 

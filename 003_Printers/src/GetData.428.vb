@@ -170,7 +170,7 @@ Partial Public Class GetData
                 ' Field order is name, serial, time, id, total, description, part, extra, type,
                 ' percent, colour. Part and extra are always empty here.
                 _detailLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & cyanDescription & ResourceStrings.GetString(82438990) & cyanPart & ResourceStrings.GetString(82438990) & cyanExtra & ResourceStrings.GetString(82438990) & cyanType & ResourceStrings.GetString(82438990) & CStr(cyanPercent) & ResourceStrings.GetString(82438990) & cyanColor))
-                StoreSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, deviceType, deviceId, cyanType, cyanColor, cyanDescription, totalCount, cyanPart, cyanPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, deviceType, deviceId, cyanType, cyanColor, cyanDescription, totalCount, cyanPart, cyanPercent)
             Catch ex As Exception
 
             End Try
@@ -195,7 +195,7 @@ Partial Public Class GetData
                 Dim magentaColor As String = _dh.Color_Magenta
 
                 _detailLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & magentaDescription & ResourceStrings.GetString(82438990) & magentaPart & ResourceStrings.GetString(82438990) & magentaExtra & ResourceStrings.GetString(82438990) & magentaType & ResourceStrings.GetString(82438990) & CStr(magentaPercent) & ResourceStrings.GetString(82438990) & magentaColor))
-                StoreSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, deviceType, deviceId, magentaType, magentaColor, magentaDescription, totalCount, magentaPart, magentaPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, deviceType, deviceId, magentaType, magentaColor, magentaDescription, totalCount, magentaPart, magentaPercent)
             Catch ex As Exception
 
             End Try
@@ -219,7 +219,7 @@ Partial Public Class GetData
                 Dim yellowColor As String = _dh.Color_Yellow
 
                 _detailLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & yellowDescription & ResourceStrings.GetString(82438990) & yellowPart & ResourceStrings.GetString(82438990) & yellowExtra & ResourceStrings.GetString(82438990) & yellowType & ResourceStrings.GetString(82438990) & CStr(yellowPercent) & ResourceStrings.GetString(82438990) & yellowColor))
-                StoreSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, deviceType, deviceId, yellowType, yellowColor, yellowDescription, totalCount, yellowPart, yellowPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, deviceType, deviceId, yellowType, yellowColor, yellowDescription, totalCount, yellowPart, yellowPercent)
             Catch ex As Exception
 
             End Try
@@ -243,7 +243,7 @@ Partial Public Class GetData
                 Dim blackColor As String = _dh.Color_Black
 
                 _detailLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & blackDescription & ResourceStrings.GetString(82438990) & blackPart & ResourceStrings.GetString(82438990) & blackExtra & ResourceStrings.GetString(82438990) & blackType & ResourceStrings.GetString(82438990) & CStr(blackPercent) & ResourceStrings.GetString(82438990) & blackColor))
-                StoreSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, deviceType, deviceId, blackType, blackColor, blackDescription, totalCount, blackPart, blackPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, deviceType, deviceId, blackType, blackColor, blackDescription, totalCount, blackPart, blackPercent)
             Catch ex As Exception
 
             End Try
@@ -263,7 +263,7 @@ Partial Public Class GetData
                 Dim wasteColor As String = _dh.Color_Na
 
                 _detailLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & wasteDescription & ResourceStrings.GetString(82438990) & wastePart & ResourceStrings.GetString(82438990) & wasteExtra & ResourceStrings.GetString(82438990) & wasteType & ResourceStrings.GetString(82438990) & CStr(wasteLevel) & ResourceStrings.GetString(82438990) & wasteColor))
-                StoreSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, deviceType, deviceId, wasteType, wasteColor, wasteDescription, totalCount, wastePart, wasteLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceDescription, deviceType, deviceId, wasteType, wasteColor, wasteDescription, totalCount, wastePart, wasteLevel)
             Catch ex As Exception
 
             End Try
@@ -276,7 +276,7 @@ Partial Public Class GetData
             ' If WriteXMLData throws, SaveDeviceReading does not run for this poll.
             Try
                 WriteXMLData(ip, comunnity, versao, deviceType, deviceDescription, deviceId, readTime)
-                SaveDeviceReading(_deviceName, _deviceSerial, readTime, deviceType, deviceDescription, deviceId, snmpValue5, snmpValue2, tipoConsult, hexValue6, hexValue7, ip, snmpValue1, defaultField1, defaultField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, deviceType, deviceDescription, deviceId, snmpValue5, snmpValue2, tipoConsult, hexValue6, hexValue7, ip, snmpValue1, defaultField1, defaultField2)
             Catch ex As Exception
                 ' The error entries are bracketed by the same delimiter entry, before and after.
                 _errorLog.Add(ResourceStrings.GetString(82438662))

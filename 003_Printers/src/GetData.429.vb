@@ -244,7 +244,7 @@ Partial Public Class GetData
             ' skipped and only the error block is logged.
             Try
                 WriteXMLData(ip, community, deviceType, printerName, representative, serialNumber, timestamp)
-                WriteToDatabase(_deviceName, _deviceSerial, timestamp, printerName, representative, serialNumber, deviceProperty, deviceDetail, statusText, decodedText1, decodedText2, ip, deviceInfo, _connectionString, reportSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, printerName, representative, serialNumber, deviceProperty, deviceDetail, statusText, decodedText1, decodedText2, ip, deviceInfo, _connectionString, reportSource)
             Catch err As Exception
                 ' The error block holds a frame line, a timestamped message, a timestamped
                 ' exception text and a closing frame line, in that order.

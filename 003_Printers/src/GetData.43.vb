@@ -120,7 +120,7 @@ Partial Public Class GetData
             ' offline handler.
             Try
                 WriteXMLData(host, community, version, recordKind, deviceType, model, readDate)
-                SaveDeviceRecord(_deviceName, _deviceSerial, readDate, recordKind, deviceType, model, description, serial, statusText, String.Empty, String.Empty, host, location, groupName, categoryName)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, recordKind, deviceType, model, description, serial, statusText, String.Empty, String.Empty, host, location, groupName, categoryName)
             Catch ex As Exception
                 ' The log entry is framed by blank lines, and each text line carries its own
                 ' timestamp. GravaLogError is called right after the lines are added.
@@ -241,7 +241,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, community, version, recordKind, deviceType, model, readDate)
-                SaveDeviceRecord(_deviceName, _deviceSerial, readDate, recordKind, deviceType, model, description, serial, statusText, String.Empty, String.Empty, host, location, groupName, categoryName)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, recordKind, deviceType, model, description, serial, statusText, String.Empty, String.Empty, host, location, groupName, categoryName)
             Catch ex As Exception
                 _errorLog.Add("")
                 _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd HH:mm") & "  It is not possible to connect to MySQL")
@@ -336,7 +336,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, community, version, recordKind, deviceType, model, readDate)
-                SaveDeviceRecord(_deviceName, _deviceSerial, readDate, recordKind, deviceType, model, description, serial, statusText, String.Empty, String.Empty, host, location, groupName, categoryName)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, recordKind, deviceType, model, description, serial, statusText, String.Empty, String.Empty, host, location, groupName, categoryName)
             Catch ex As Exception
                 _errorLog.Add("")
                 _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd HH:mm") & "  It is not possible to connect to MySQL")

@@ -130,7 +130,7 @@ Partial Public Class GetData
                 ' always empty here.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDate & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & strPageCount & ResourceStrings.GetString(82438990) & strSupply_Description & ResourceStrings.GetString(82438990) & strSupply_Type & ResourceStrings.GetString(82438990) & strSupply_Level & ResourceStrings.GetString(82438990) & strSupply_ColorValue & ResourceStrings.GetString(82438990) & strSupply_Percent & ResourceStrings.GetString(82438990) & strSupply_ColorName)
 
-                InsertSuppliesFull(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
 
             Catch Ex As Exception
 
@@ -152,7 +152,7 @@ Partial Public Class GetData
                 strSupply_ColorName = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDate & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & strPageCount & ResourceStrings.GetString(82438990) & strSupply_Description & ResourceStrings.GetString(82438990) & strSupply_Type & ResourceStrings.GetString(82438990) & strSupply_Level & ResourceStrings.GetString(82438990) & strSupply_ColorValue & ResourceStrings.GetString(82438990) & strSupply_Percent & ResourceStrings.GetString(82438990) & strSupply_ColorName)
 
-                InsertSuppliesFull(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
 
             Catch Ex As Exception
 
@@ -174,7 +174,7 @@ Partial Public Class GetData
                 strSupply_ColorName = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDate & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & strPageCount & ResourceStrings.GetString(82438990) & strSupply_Description & ResourceStrings.GetString(82438990) & strSupply_Type & ResourceStrings.GetString(82438990) & strSupply_Level & ResourceStrings.GetString(82438990) & strSupply_ColorValue & ResourceStrings.GetString(82438990) & strSupply_Percent & ResourceStrings.GetString(82438990) & strSupply_ColorName)
 
-                InsertSuppliesFull(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
 
             Catch Ex As Exception
 
@@ -196,7 +196,7 @@ Partial Public Class GetData
                 strSupply_ColorName = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDate & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & strPageCount & ResourceStrings.GetString(82438990) & strSupply_Description & ResourceStrings.GetString(82438990) & strSupply_Type & ResourceStrings.GetString(82438990) & strSupply_Level & ResourceStrings.GetString(82438990) & strSupply_ColorValue & ResourceStrings.GetString(82438990) & strSupply_Percent & ResourceStrings.GetString(82438990) & strSupply_ColorName)
 
-                InsertSuppliesFull(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
 
             Catch Ex As Exception
 
@@ -219,7 +219,7 @@ Partial Public Class GetData
                 strSupply_ColorName = _dh.Color_Na
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDate & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & strPageCount & ResourceStrings.GetString(82438990) & strSupply_Description & ResourceStrings.GetString(82438990) & strSupply_Type & ResourceStrings.GetString(82438990) & strSupply_Level & ResourceStrings.GetString(82438990) & strSupply_ColorValue & ResourceStrings.GetString(82438990) & intWaste_Level & ResourceStrings.GetString(82438990) & strSupply_ColorName)
 
-                InsertSuppliesFull(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, intWaste_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, intWaste_Level)
 
             Catch Ex As Exception
 
@@ -234,7 +234,7 @@ Partial Public Class GetData
                 ' one error entry is written.
                 WriteXMLData(strIp, strCommunity, strCommunity_Send_Trap, strDeviceType, strModel, strSerial, strDate)
 
-                WriteXMLPrinterData(_deviceName, _deviceSerial, strDate, strDeviceType, strModel, strSerial, strSystemInfo, strManufacturer, _
+                SaveInventoryReport(_deviceName, _deviceSerial, strDate, strDeviceType, strModel, strSerial, strSystemInfo, strManufacturer, _
                                  strStatus, strLocation, strHostname, strIp, strSNMPDescription, strSNMPContact, strSNMPLocation)
             Catch Ex As Exception
                 ' The entry is framed by separator lines. GravaLogError is called only after all

@@ -146,7 +146,7 @@ Partial Public Class GetData
                 ' name, percent, color. Status and note are always empty here.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & reading1 & ResourceStrings.GetString(82438990) & tonerLevel & ResourceStrings.GetString(82438990) & tonerStatus & ResourceStrings.GetString(82438990) & tonerNote & ResourceStrings.GetString(82438990) & tonerName & ResourceStrings.GetString(82438990) & tonerPercent & ResourceStrings.GetString(82438990) & tonerColor)
                 ' Takes dateStamp, not the timeStamp used in the lines above.
-                AddSupplyInfo(_deviceName, _deviceSerial, dateStamp, field0, keyText, deviceKey, tonerName, tonerColor, tonerLevel, reading1, tonerStatus, tonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, field0, keyText, deviceKey, tonerName, tonerColor, tonerLevel, reading1, tonerStatus, tonerPercent)
 
             Catch ex As Exception
 
@@ -174,7 +174,7 @@ Partial Public Class GetData
 
                 ' wasteCapacity sits in the slot that carries tonerPercent in the toner line.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & reading1 & ResourceStrings.GetString(82438990) & wasteLevel & ResourceStrings.GetString(82438990) & wasteStatus & ResourceStrings.GetString(82438990) & wasteNote & ResourceStrings.GetString(82438990) & wasteName & ResourceStrings.GetString(82438990) & wasteCapacity & ResourceStrings.GetString(82438990) & wasteColor)
-                AddSupplyInfo(_deviceName, _deviceSerial, dateStamp, field0, keyText, deviceKey, wasteName, wasteColor, wasteLevel, reading1, wasteStatus, wasteCapacity)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, field0, keyText, deviceKey, wasteName, wasteColor, wasteLevel, reading1, wasteStatus, wasteCapacity)
 
             Catch ex As Exception
 
@@ -196,7 +196,7 @@ Partial Public Class GetData
                 ' log entry.
                 WriteXMLData(address, community, versionText, keyText, field0, deviceKey, timeStamp)
 
-                AddInfoBas(_deviceName, _deviceSerial, timeStamp, keyText, field0, deviceKey, field5, field2, unitName, hexField6, hexField7, address, field1, fixedText1, fixedText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, keyText, field0, deviceKey, field5, field2, unitName, hexField6, hexField7, address, field1, fixedText1, fixedText2)
 
             Catch ex As Exception
 

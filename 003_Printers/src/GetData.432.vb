@@ -223,7 +223,7 @@ Partial Public Class GetData
 
                 ' The detail line is added before this call. If GravaDados throws, the line stays
                 ' in the list but no reading is stored.
-                Call GravaDados(_deviceName, _deviceSerial, DataAtual, NumeroSerie, Fabricante, Modelo, TonerName_C, ConsumableHex_C,
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, DataAtual, NumeroSerie, Fabricante, Modelo, TonerName_C, ConsumableHex_C,
                                 NomeDoColor_C, Bandeja, Complemento_C, ConsumableColor_C)
 
             Catch ex As Exception
@@ -257,7 +257,7 @@ Partial Public Class GetData
                        + Complemento_M + ResourceStrings.GetString(82438990) + Descricao_M + ResourceStrings.GetString(82438990) + TonerName_M + ResourceStrings.GetString(82438990) _
                        + CStr(ConsumableColor_M) + ResourceStrings.GetString(82438990) + ConsumableHex_M)
 
-                Call GravaDados(_deviceName, _deviceSerial, DataAtual, NumeroSerie, Fabricante, Modelo, TonerName_M, ConsumableHex_M,
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, DataAtual, NumeroSerie, Fabricante, Modelo, TonerName_M, ConsumableHex_M,
                                 NomeDoColor_M, Bandeja, Complemento_M, ConsumableColor_M)
 
             Catch ex As Exception
@@ -284,7 +284,7 @@ Partial Public Class GetData
                        + Complemento_Y + ResourceStrings.GetString(82438990) + Descricao_Y + ResourceStrings.GetString(82438990) + TonerName_Y + ResourceStrings.GetString(82438990) _
                        + CStr(ConsumableColor_Y) + ResourceStrings.GetString(82438990) + ConsumableHex_Y)
 
-                Call GravaDados(_deviceName, _deviceSerial, DataAtual, NumeroSerie, Fabricante, Modelo, TonerName_Y, ConsumableHex_Y,
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, DataAtual, NumeroSerie, Fabricante, Modelo, TonerName_Y, ConsumableHex_Y,
                                 NomeDoColor_Y, Bandeja, Complemento_Y, ConsumableColor_Y)
 
             Catch ex As Exception
@@ -311,7 +311,7 @@ Partial Public Class GetData
                        + Complemento_K + ResourceStrings.GetString(82438990) + Descricao_K + ResourceStrings.GetString(82438990) + TonerName_K + ResourceStrings.GetString(82438990) _
                        + CStr(ConsumableColor_K) + ResourceStrings.GetString(82438990) + ConsumableHex_K)
 
-                Call GravaDados(_deviceName, _deviceSerial, DataAtual, NumeroSerie, Fabricante, Modelo, TonerName_K, ConsumableHex_K,
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, DataAtual, NumeroSerie, Fabricante, Modelo, TonerName_K, ConsumableHex_K,
                                 NomeDoColor_K, Bandeja, Complemento_K, ConsumableColor_K)
 
             Catch ex As Exception
@@ -340,7 +340,7 @@ Partial Public Class GetData
                        + Complemento_W + ResourceStrings.GetString(82438990) + Descricao_W + ResourceStrings.GetString(82438990) + TonerName_W + ResourceStrings.GetString(82438990) _
                        + CStr(ConsumableColor_W) + ResourceStrings.GetString(82438990) + ConsumableHex_W)
 
-                Call GravaDados(_deviceName, _deviceSerial, DataAtual, NumeroSerie, Fabricante, Modelo, TonerName_W, ConsumableHex_W,
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, DataAtual, NumeroSerie, Fabricante, Modelo, TonerName_W, ConsumableHex_W,
                                 NomeDoColor_W, Bandeja, Complemento_W, ConsumableColor_W)
 
             Catch ex As Exception
@@ -364,7 +364,7 @@ Partial Public Class GetData
                 ' GravaDispositivos is not called.
                 Call WriteXMLData(IP, Community, Versao, Fabricante, NumeroSerie, Modelo, Data)
 
-                Call GravaDispositivos(_deviceName, _deviceSerial, Data, Fabricante, NumeroSerie, Modelo, HostName, TipoDispositivo,
+                Call SaveInventoryReport(_deviceName, _deviceSerial, Data, Fabricante, NumeroSerie, Modelo, HostName, TipoDispositivo,
                                        StatusDescricao, InfoHex1, InfoHex2, IP, Hora, ValorFixo1, ValorFixo2)
 
             Catch ex As Exception

@@ -178,7 +178,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & p_Now & ResourceStrings.GetString(82438990) & p_Identifier & ResourceStrings.GetString(82438990) & d_Total_Pages_Prt & ResourceStrings.GetString(82438990) & p_Toner_Serial & ResourceStrings.GetString(82438990) & p_Toner_CapTier & ResourceStrings.GetString(82438990) & p_Toner_Level & ResourceStrings.GetString(82438990) & p_Toner_Color & ResourceStrings.GetString(82438990) & p_Toner_Perc & ResourceStrings.GetString(82438990) & p_Color)
 
-                SaveTonerReading(_deviceName, _deviceSerial, p_Read, p_Model, p_Serial_Number, p_Identifier, p_Toner_Color, p_Color, p_Toner_Serial, d_Total_Pages_Prt, p_Toner_CapTier, p_Toner_Perc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, p_Read, p_Model, p_Serial_Number, p_Identifier, p_Toner_Color, p_Color, p_Toner_Serial, d_Total_Pages_Prt, p_Toner_CapTier, p_Toner_Perc)
 
             Catch ex As Exception
 
@@ -199,7 +199,7 @@ Partial Public Class GetData
 
                 ' If WriteXMLData throws, SaveDeviceDetails is skipped for this reading.
                 Call WriteXMLData(DeviceIP, DeviceCommunity, DeviceSNMPVersion, p_Serial_Number, p_Model, p_Identifier, p_Now)
-                SaveDeviceDetails(_deviceName, _deviceSerial, p_Now, p_Serial_Number, p_Model, p_Identifier, p_Host, p_Description, p_Status, p_Serial_Ali, p_Serial_Ali2, DeviceIP, p_Name, Machine_Name, Machine_Key)
+                SaveInventoryReport(_deviceName, _deviceSerial, p_Now, p_Serial_Number, p_Model, p_Identifier, p_Host, p_Description, p_Status, p_Serial_Ali, p_Serial_Ali2, DeviceIP, p_Name, Machine_Name, Machine_Key)
 
             Catch ex As Exception
 

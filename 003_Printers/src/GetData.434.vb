@@ -170,7 +170,7 @@ Partial Public Class GetData
                 ' time, name, life count, toner id, printer serial, type, model, level, color. The
                 ' same order is repeated for each toner.
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & readingTime & ";" & printerName & ";" & lifeCount & ";" & toneroid & ";" & printerserial & ";" & tonertype & ";" & tonerModel & ";" & level & ";" & color)
-                SaveDevMarkerSupplies(_deviceName, _deviceSerial, readingDate, deviceInfo, dataTag, printerName, tonerModel, color, toneroid, remainingCount, printerserial, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceInfo, dataTag, printerName, tonerModel, color, toneroid, remainingCount, printerserial, level)
 
                 ' The toners are read in the order cyan, magenta, yellow, black. Each one adds
                 ' exactly one detail line and makes one SaveDevMarkerSupplies call.
@@ -184,7 +184,7 @@ Partial Public Class GetData
                 color = _dh.Color_Magenta
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & readingTime & ";" & printerName & ";" & lifeCount & ";" & toneroid & ";" & printerserial & ";" & tonertype & ";" & tonerModel & ";" & level & ";" & color)
-                SaveDevMarkerSupplies(_deviceName, _deviceSerial, readingDate, deviceInfo, dataTag, printerName, tonerModel, color, toneroid, remainingCount, printerserial, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceInfo, dataTag, printerName, tonerModel, color, toneroid, remainingCount, printerserial, level)
 
                 toneroid = QueryValueText(host, community, snmpVer, "devColorToner3Serial")
                 printerserial = _dh.Spl_Serial_Doc
@@ -196,7 +196,7 @@ Partial Public Class GetData
                 color = _dh.Color_Yellow
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & readingTime & ";" & printerName & ";" & lifeCount & ";" & toneroid & ";" & printerserial & ";" & tonertype & ";" & tonerModel & ";" & level & ";" & color)
-                SaveDevMarkerSupplies(_deviceName, _deviceSerial, readingDate, deviceInfo, dataTag, printerName, tonerModel, color, toneroid, remainingCount, printerserial, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceInfo, dataTag, printerName, tonerModel, color, toneroid, remainingCount, printerserial, level)
 
                 toneroid = QueryValueText(host, community, snmpVer, "devColorToner4Serial")
                 printerserial = _dh.Spl_Serial_Doc
@@ -208,7 +208,7 @@ Partial Public Class GetData
                 color = _dh.Color_Black
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & readingTime & ";" & printerName & ";" & lifeCount & ";" & toneroid & ";" & printerserial & ";" & tonertype & ";" & tonerModel & ";" & level & ";" & color)
-                SaveDevMarkerSupplies(_deviceName, _deviceSerial, readingDate, deviceInfo, dataTag, printerName, tonerModel, color, toneroid, lifeCount, printerserial, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceInfo, dataTag, printerName, tonerModel, color, toneroid, lifeCount, printerserial, level)
 
             Catch ex As Exception
 
@@ -234,7 +234,7 @@ Partial Public Class GetData
 
                 ' printstatus and printstatusdetail are still empty here. statusText is empty when
                 ' devStatus matched none of the cases above.
-                WriteSQLRegistryData(_deviceName, _deviceSerial, readingTime, dataTag, deviceInfo, printerName, printerModel, infoText2, statusText, printstatus, printstatusdetail, host, infoText1, recordKey1, recordKey2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readingTime, dataTag, deviceInfo, printerName, printerModel, infoText2, statusText, printstatus, printstatusdetail, host, infoText1, recordKey1, recordKey2)
             Catch ex As Exception
                 _errorLog.Add("***************************************")
                 _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & " - Erro ao atualizar o banco SQL.")

@@ -104,7 +104,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + CounterDate + ResourceStrings.GetString(82438990) + ID_Supplier + ResourceStrings.GetString(82438990) + CStr(totPages) + ResourceStrings.GetString(82438990) + Descr + ResourceStrings.GetString(82438990) + Perc1 + ResourceStrings.GetString(82438990) + Perc2 + ResourceStrings.GetString(82438990) + Level + ResourceStrings.GetString(82438990) + CStr(CurrentToner) + ResourceStrings.GetString(82438990) + SensorColor)
                 ' The detail line is added before UpdateSamples runs, so it stays in
                 ' _detailLines even if UpdateSamples throws.
-                UpdateSamples(_deviceName, _deviceSerial, TimeStamp, ID_Device, n_puter, ID_Supplier, Level, SensorColor, Descr, totPages, Perc1, CurrentToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, TimeStamp, ID_Device, n_puter, ID_Supplier, Level, SensorColor, Descr, totPages, Perc1, CurrentToner)
 
             Catch
             End Try
@@ -121,7 +121,7 @@ Partial Public Class GetData
                 Dim SensorColor As String = _dh.Color_Magenta
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + CounterDate + ResourceStrings.GetString(82438990) + ID_Supplier + ResourceStrings.GetString(82438990) + CStr(totPages) + ResourceStrings.GetString(82438990) + Descr + ResourceStrings.GetString(82438990) + Perc1 + ResourceStrings.GetString(82438990) + Perc2 + ResourceStrings.GetString(82438990) + Level + ResourceStrings.GetString(82438990) + CStr(CurrentToner) + ResourceStrings.GetString(82438990) + SensorColor)
-                UpdateSamples(_deviceName, _deviceSerial, TimeStamp, ID_Device, n_puter, ID_Supplier, Level, SensorColor, Descr, totPages, Perc1, CurrentToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, TimeStamp, ID_Device, n_puter, ID_Supplier, Level, SensorColor, Descr, totPages, Perc1, CurrentToner)
 
             Catch
             End Try
@@ -138,7 +138,7 @@ Partial Public Class GetData
                 Dim SensorColor As String = _dh.Color_Yellow
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + CounterDate + ResourceStrings.GetString(82438990) + ID_Supplier + ResourceStrings.GetString(82438990) + CStr(totPages) + ResourceStrings.GetString(82438990) + Descr + ResourceStrings.GetString(82438990) + Perc1 + ResourceStrings.GetString(82438990) + Perc2 + ResourceStrings.GetString(82438990) + Level + ResourceStrings.GetString(82438990) + CStr(CurrentToner) + ResourceStrings.GetString(82438990) + SensorColor)
-                UpdateSamples(_deviceName, _deviceSerial, TimeStamp, ID_Device, n_puter, ID_Supplier, Level, SensorColor, Descr, totPages, Perc1, CurrentToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, TimeStamp, ID_Device, n_puter, ID_Supplier, Level, SensorColor, Descr, totPages, Perc1, CurrentToner)
 
             Catch
             End Try
@@ -155,7 +155,7 @@ Partial Public Class GetData
                 Dim SensorColor As String = _dh.Color_Black
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + CounterDate + ResourceStrings.GetString(82438990) + ID_Supplier + ResourceStrings.GetString(82438990) + CStr(totPages) + ResourceStrings.GetString(82438990) + Descr + ResourceStrings.GetString(82438990) + Perc1 + ResourceStrings.GetString(82438990) + Perc2 + ResourceStrings.GetString(82438990) + Level + ResourceStrings.GetString(82438990) + CStr(CurrentToner) + ResourceStrings.GetString(82438990) + SensorColor)
-                UpdateSamples(_deviceName, _deviceSerial, TimeStamp, ID_Device, n_puter, ID_Supplier, Level, SensorColor, Descr, totPages, Perc1, CurrentToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, TimeStamp, ID_Device, n_puter, ID_Supplier, Level, SensorColor, Descr, totPages, Perc1, CurrentToner)
 
             Catch
             End Try
@@ -175,7 +175,7 @@ Partial Public Class GetData
                 ' Same field layout as the toner lines, with Waste_Toner as the level label
                 ' and Color_Na as the colour.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + CounterDate + ResourceStrings.GetString(82438990) + ID_Supplier + ResourceStrings.GetString(82438990) + CStr(totPages) + ResourceStrings.GetString(82438990) + Descr + ResourceStrings.GetString(82438990) + Perc1 + ResourceStrings.GetString(82438990) + Perc2 + ResourceStrings.GetString(82438990) + Level + ResourceStrings.GetString(82438990) + CStr(CurrentToner) + ResourceStrings.GetString(82438990) + SensorColor)
-                UpdateSamples(_deviceName, _deviceSerial, TimeStamp, ID_Device, n_puter, ID_Supplier, Level, SensorColor, Descr, totPages, Perc1, CurrentToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, TimeStamp, ID_Device, n_puter, ID_Supplier, Level, SensorColor, Descr, totPages, Perc1, CurrentToner)
 
             Catch
             End Try
@@ -189,7 +189,7 @@ Partial Public Class GetData
                 ' Create XML file
                 WriteXMLData(stringCommunity, ip, port, n_puter, ID_Device, ID_Supplier, CounterDate)
 
-                CreateXml(_deviceName, _deviceSerial, CounterDate, n_puter, ID_Device, ID_Supplier, PrinterBrand, DeviceSerial, ID_Prt_Type, decodedText1, decodedText2, stringCommunity, DeviceModel, reportValue1, reportValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, CounterDate, n_puter, ID_Device, ID_Supplier, PrinterBrand, DeviceSerial, ID_Prt_Type, decodedText1, decodedText2, stringCommunity, DeviceModel, reportValue1, reportValue2)
 
             Catch ex As Exception
 

@@ -308,7 +308,7 @@ Partial Public Class GetData
                 NivelToner = CInt(CInt(oid.Pdu.VbList(17).Value.ToString) / CInt(oid.Pdu.VbList(16).Value.ToString) * 100)
                 Color_Toner = _dh.Color_Cyan
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Datahora & ResourceStrings.GetString(82438990) & NroSerie & ResourceStrings.GetString(82438990) & Total_O & ResourceStrings.GetString(82438990) & txt & ResourceStrings.GetString(82438990) & SerialCartucho & ResourceStrings.GetString(82438990) & TipoSuprimento & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & NivelToner & ResourceStrings.GetString(82438990) & Color_Toner)
-                dl(_deviceName, _deviceSerial, DataMedicao, Modelo, verStatus, NroSerie, Toner, Color_Toner, txt, Total_k, SerialCartucho, NivelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataMedicao, Modelo, verStatus, NroSerie, Toner, Color_Toner, txt, Total_k, SerialCartucho, NivelToner)
 
                 'Toner Magenta
                 txt = oid.Pdu.VbList(18).Value.ToString
@@ -318,7 +318,7 @@ Partial Public Class GetData
                 NivelToner = CInt(CInt(oid.Pdu.VbList(20).Value.ToString) / CInt(oid.Pdu.VbList(19).Value.ToString) * 100)
                 Color_Toner = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Datahora & ResourceStrings.GetString(82438990) & NroSerie & ResourceStrings.GetString(82438990) & Total_O & ResourceStrings.GetString(82438990) & txt & ResourceStrings.GetString(82438990) & SerialCartucho & ResourceStrings.GetString(82438990) & TipoSuprimento & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & NivelToner & ResourceStrings.GetString(82438990) & Color_Toner)
-                dl(_deviceName, _deviceSerial, DataMedicao, Modelo, verStatus, NroSerie, Toner, Color_Toner, txt, Total_k, SerialCartucho, NivelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataMedicao, Modelo, verStatus, NroSerie, Toner, Color_Toner, txt, Total_k, SerialCartucho, NivelToner)
 
                 'Toner Yellow
                 txt = oid.Pdu.VbList(21).Value.ToString
@@ -328,7 +328,7 @@ Partial Public Class GetData
                 NivelToner = CInt(CInt(oid.Pdu.VbList(23).Value.ToString) / CInt(oid.Pdu.VbList(22).Value.ToString) * 100)
                 Color_Toner = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Datahora & ResourceStrings.GetString(82438990) & NroSerie & ResourceStrings.GetString(82438990) & Total_O & ResourceStrings.GetString(82438990) & txt & ResourceStrings.GetString(82438990) & SerialCartucho & ResourceStrings.GetString(82438990) & TipoSuprimento & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & NivelToner & ResourceStrings.GetString(82438990) & Color_Toner)
-                dl(_deviceName, _deviceSerial, DataMedicao, Modelo, verStatus, NroSerie, Toner, Color_Toner, txt, Total_k, SerialCartucho, NivelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataMedicao, Modelo, verStatus, NroSerie, Toner, Color_Toner, txt, Total_k, SerialCartucho, NivelToner)
 
                 'Toner Black
                 txt = oid.Pdu.VbList(24).Value.ToString
@@ -339,7 +339,7 @@ Partial Public Class GetData
                 Color_Toner = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Datahora & ResourceStrings.GetString(82438990) & NroSerie & ResourceStrings.GetString(82438990) & Total_O & ResourceStrings.GetString(82438990) & txt & ResourceStrings.GetString(82438990) & SerialCartucho & ResourceStrings.GetString(82438990) & TipoSuprimento & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & NivelToner & ResourceStrings.GetString(82438990) & Color_Toner)
                 ' This call passes Total_O, while the other three colours pass Total_k.
-                dl(_deviceName, _deviceSerial, DataMedicao, Modelo, verStatus, NroSerie, Toner, Color_Toner, txt, Total_O, SerialCartucho, NivelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataMedicao, Modelo, verStatus, NroSerie, Toner, Color_Toner, txt, Total_O, SerialCartucho, NivelToner)
 
             Catch ex As Exception
                 ' The error entry is framed by the same separator line before and after it. Each
@@ -365,7 +365,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(ipz, comunity, versao, verStatus, Modelo, NroSerie, Datahora)
-                dm(_deviceName, _deviceSerial, Datahora, verStatus, Modelo, NroSerie, Page16, Page8, TonerKit, Contador_Hex_1, Contador_Hex_2, ipz, Estado, DescriptionOID, NameOID)
+                SaveInventoryReport(_deviceName, _deviceSerial, Datahora, verStatus, Modelo, NroSerie, Page16, Page8, TonerKit, Contador_Hex_1, Contador_Hex_2, ipz, Estado, DescriptionOID, NameOID)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

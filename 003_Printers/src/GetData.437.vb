@@ -284,7 +284,7 @@ Partial Public Class GetData
                 ' this field order.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & InicioConsulta & ResourceStrings.GetString(82438990) & SN & ResourceStrings.GetString(82438990) & FIM & ResourceStrings.GetString(82438990) & Alert & ResourceStrings.GetString(82438990) & SerialDoc & ResourceStrings.GetString(82438990) & SupplyType & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & TonerColor)
                 ' The colour supplies pass ContCor as the counter argument to NivelToner.
-                NivelToner(_deviceName, _deviceSerial, DT, OIDValue, oid, SN, Toner, TonerColor, Alert, ContCor, SerialDoc, TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DT, OIDValue, oid, SN, Toner, TonerColor, Alert, ContCor, SerialDoc, TonerLevel)
                 Alert = CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 SerialDoc = CStr(_dh.Spl_Serial_Doc)
                 SupplyType = ResourceStrings.GetString(82392178)
@@ -294,7 +294,7 @@ Partial Public Class GetData
                 TonerLevel = CInt(CInt(CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                 TonerColor = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & InicioConsulta & ResourceStrings.GetString(82438990) & SN & ResourceStrings.GetString(82438990) & FIM & ResourceStrings.GetString(82438990) & Alert & ResourceStrings.GetString(82438990) & SerialDoc & ResourceStrings.GetString(82438990) & SupplyType & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & TonerColor)
-                NivelToner(_deviceName, _deviceSerial, DT, OIDValue, oid, SN, Toner, TonerColor, Alert, ContCor, SerialDoc, TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DT, OIDValue, oid, SN, Toner, TonerColor, Alert, ContCor, SerialDoc, TonerLevel)
                 Alert = CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 SerialDoc = CStr(_dh.Spl_Serial_Doc)
                 SupplyType = ResourceStrings.GetString(82392178)
@@ -304,7 +304,7 @@ Partial Public Class GetData
                 TonerLevel = CInt(CInt(CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 23), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                 TonerColor = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & InicioConsulta & ResourceStrings.GetString(82438990) & SN & ResourceStrings.GetString(82438990) & FIM & ResourceStrings.GetString(82438990) & Alert & ResourceStrings.GetString(82438990) & SerialDoc & ResourceStrings.GetString(82438990) & SupplyType & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & TonerColor)
-                NivelToner(_deviceName, _deviceSerial, DT, OIDValue, oid, SN, Toner, TonerColor, Alert, ContCor, SerialDoc, TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DT, OIDValue, oid, SN, Toner, TonerColor, Alert, ContCor, SerialDoc, TonerLevel)
                 Alert = CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 24), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 SerialDoc = CStr(_dh.Spl_Serial_Doc)
                 SupplyType = ResourceStrings.GetString(82392178)
@@ -316,7 +316,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & InicioConsulta & ResourceStrings.GetString(82438990) & SN & ResourceStrings.GetString(82438990) & FIM & ResourceStrings.GetString(82438990) & Alert & ResourceStrings.GetString(82438990) & SerialDoc & ResourceStrings.GetString(82438990) & SupplyType & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & TonerColor)
                 ' Black passes FIM, the total counter, in the argument where the colour supplies
                 ' pass ContCor.
-                NivelToner(_deviceName, _deviceSerial, DT, OIDValue, oid, SN, Toner, TonerColor, Alert, FIM, SerialDoc, TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DT, OIDValue, oid, SN, Toner, TonerColor, Alert, FIM, SerialDoc, TonerLevel)
             Catch ex As Exception
                 ' All three handlers in this method write the same block: separator text,
                 ' timestamped message, timestamped detail, separator. Each then calls
@@ -340,7 +340,7 @@ Partial Public Class GetData
                 WriteXMLData(Address, Community, SNMPVersion, oid, OIDValue, SN, InicioConsulta)
                 ' IP and HostName are fixed resource texts, not values taken from Address. RESP,
                 ' Model, LOC, Red and Delv come from the identity positions of the response.
-                WriteTempSNMPData(_deviceName, _deviceSerial, InicioConsulta, oid, OIDValue, SN, LOC, Model, capa, Red, Delv, Address, RESP, IP, HostName)
+                SaveInventoryReport(_deviceName, _deviceSerial, InicioConsulta, oid, OIDValue, SN, LOC, Model, capa, Red, Delv, Address, RESP, IP, HostName)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

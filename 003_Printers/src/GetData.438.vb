@@ -136,7 +136,7 @@ Partial Public Class GetData
                 _logger.TraceLog(ResourceStrings.GetString(82331641), TonerLevelD.ToString)
                 ColorNA = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & TimeField & ResourceStrings.GetString(82438990) & DeviceName & ResourceStrings.GetString(82438990) & HourCounter & ResourceStrings.GetString(82438990) & ColorLevel & ResourceStrings.GetString(82438990) & TonerLifeCount & ResourceStrings.GetString(82438990) & LifeCount & ResourceStrings.GetString(82438990) & SupplyName & ResourceStrings.GetString(82438990) & TonerLevelD & ResourceStrings.GetString(82438990) & ColorNA)
-                InsertDataBase(_deviceName, _deviceSerial, TimeAlert, FirmwareVersion, SerialNumber, DeviceName, SupplyName, ColorNA, ColorLevel, HourCounter, TonerLifeCount, TonerLevelD)
+                SaveSupplyLevel(_deviceName, _deviceSerial, TimeAlert, FirmwareVersion, SerialNumber, DeviceName, SupplyName, ColorNA, ColorLevel, HourCounter, TonerLifeCount, TonerLevelD)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82331641), ex.Message)
             End Try
@@ -155,7 +155,7 @@ Partial Public Class GetData
                 WasteLevel = QueryValueInt(IP, Comunidade, Versao, ResourceStrings.GetString(82442715))
                 ColorNA = _dh.Color_Na
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & TimeField & ResourceStrings.GetString(82438990) & DeviceName & ResourceStrings.GetString(82438990) & HourCounter & ResourceStrings.GetString(82438990) & WasteColor & ResourceStrings.GetString(82438990) & TonerLifeCount & ResourceStrings.GetString(82438990) & LifeCount & ResourceStrings.GetString(82438990) & SupplyName & ResourceStrings.GetString(82438990) & WasteLevel & ResourceStrings.GetString(82438990) & ColorNA)
-                InsertDataBase(_deviceName, _deviceSerial, TimeAlert, FirmwareVersion, SerialNumber, DeviceName, SupplyName, ColorNA, WasteColor, HourCounter, TonerLifeCount, WasteLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, TimeAlert, FirmwareVersion, SerialNumber, DeviceName, SupplyName, ColorNA, WasteColor, HourCounter, TonerLifeCount, WasteLevel)
             Catch ex As Exception
 
             End Try
@@ -168,7 +168,7 @@ Partial Public Class GetData
             ' flushed by GravaLogError.
             Try
                 WriteXMLData(IP, Comunidade, Versao, SerialNumber, FirmwareVersion, DeviceName, TimeField)
-                WriteLog(_deviceName, _deviceSerial, TimeField, SerialNumber, FirmwareVersion, DeviceName, Status, Contact, TonerColor, ModelName, Manufacturer, IP, TonerLevel, Delimiter, FileName)
+                SaveInventoryReport(_deviceName, _deviceSerial, TimeField, SerialNumber, FirmwareVersion, DeviceName, Status, Contact, TonerColor, ModelName, Manufacturer, IP, TonerLevel, Delimiter, FileName)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -307,7 +307,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs first. If it throws, SaveDeviceData is skipped for this poll
                 ' and the error is logged.
                 WriteXMLData(hostAddress, community, versionText, decommunity, vb1, vb4, vbconta)
-                SaveDeviceData(_deviceName, _deviceSerial, vbconta, decommunity, vb1, vb4, vb5, vb2, ims, vb6, vb7, hostAddress, valor1, hpid, hpserial)
+                SaveInventoryReport(_deviceName, _deviceSerial, vbconta, decommunity, vb1, vb4, vb5, vb2, ims, vb6, vb7, hostAddress, valor1, hpid, hpserial)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
 

@@ -261,7 +261,7 @@ Partial Public Class GetData
                 ' can differ without any check. The two empty strings and the two resource fields
                 ' fill fixed positions in the argument list, and their order must match the
                 ' SaveDeviceSummary parameters.
-                SaveDeviceSummary(_deviceName, _deviceSerial, reportDate, dataSource, category, model, series, pagesPerMinute, orientation, String.Empty, String.Empty, host, serialNumber, reportFieldA, reportFieldB)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, dataSource, category, model, series, pagesPerMinute, orientation, String.Empty, String.Empty, host, serialNumber, reportFieldA, reportFieldB)
             Catch ex As Exception
                 ' Each log entry block is framed by the same separator line before and after, and
                 ' each inner line gets its own current timestamp.
@@ -498,7 +498,7 @@ Partial Public Class GetData
             ' goes on to alerts and events.
             Try
                 WriteXMLData(host, community, agentSettings, dataSource, category, model, reportDate)
-                SaveDeviceSummary(_deviceName, _deviceSerial, reportDate, dataSource, category, model, series, pagesPerMinute, orientation, String.Empty, String.Empty, host, serialNumber, reportFieldA, reportFieldB)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, dataSource, category, model, series, pagesPerMinute, orientation, String.Empty, String.Empty, host, serialNumber, reportFieldA, reportFieldB)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -174,7 +174,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_log & ResourceStrings.GetString(82438990) & sSerial & ResourceStrings.GetString(82438990) & CStr(iPagTotal) & ResourceStrings.GetString(82438990) & tcncr_sn & ResourceStrings.GetString(82438990) & tcncr_model & ResourceStrings.GetString(82438990) & tcncr_extra & ResourceStrings.GetString(82438990) & tcncr_toner & ResourceStrings.GetString(82438990) & tcncr_perc & ResourceStrings.GetString(82438990) & tcncr_color)
                 ' The detail line is added before the reading is saved. If SaveSupplyReading
                 ' throws, the line stays in _detailLines even though no reading was recorded.
-                SaveSupplyReading(_deviceName, _deviceSerial, data_coleta, sModelo, sMarca, sSerial, tcncr_toner, tcncr_color, tcncr_sn, iPagTotal, tcncr_model, tcncr_perc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_coleta, sModelo, sMarca, sSerial, tcncr_toner, tcncr_color, tcncr_sn, iPagTotal, tcncr_model, tcncr_perc)
             Catch ex As Exception
             End Try
 
@@ -190,7 +190,7 @@ Partial Public Class GetData
                 tmtmcr_color = _dh.Color_Magenta
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_log & ResourceStrings.GetString(82438990) & sSerial & ResourceStrings.GetString(82438990) & CStr(iPagTotal) & ResourceStrings.GetString(82438990) & tmtmcr_sn & ResourceStrings.GetString(82438990) & tmtmcr_model & ResourceStrings.GetString(82438990) & tmtmcr_extra & ResourceStrings.GetString(82438990) & tmtmcr_toner & ResourceStrings.GetString(82438990) & tmtmcr_perc & ResourceStrings.GetString(82438990) & tmtmcr_color)
-                SaveSupplyReading(_deviceName, _deviceSerial, data_coleta, sModelo, sMarca, sSerial, tmtmcr_toner, tmtmcr_color, tmtmcr_sn, iPagTotal, tmtmcr_model, tmtmcr_perc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_coleta, sModelo, sMarca, sSerial, tmtmcr_toner, tmtmcr_color, tmtmcr_sn, iPagTotal, tmtmcr_model, tmtmcr_perc)
             Catch ex As Exception
             End Try
 
@@ -206,7 +206,7 @@ Partial Public Class GetData
                 tyewcr_color = _dh.Color_Yellow
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_log & ResourceStrings.GetString(82438990) & sSerial & ResourceStrings.GetString(82438990) & CStr(iPagTotal) & ResourceStrings.GetString(82438990) & tyewcr_sn & ResourceStrings.GetString(82438990) & tyewcr_model & ResourceStrings.GetString(82438990) & tyewcr_extra & ResourceStrings.GetString(82438990) & tyewcr_toner & ResourceStrings.GetString(82438990) & tyewcr_perc & ResourceStrings.GetString(82438990) & tyewcr_color)
-                SaveSupplyReading(_deviceName, _deviceSerial, data_coleta, sModelo, sMarca, sSerial, tyewcr_toner, tyewcr_color, tyewcr_sn, iPagTotal, tyewcr_model, tyewcr_perc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_coleta, sModelo, sMarca, sSerial, tyewcr_toner, tyewcr_color, tyewcr_sn, iPagTotal, tyewcr_model, tyewcr_perc)
             Catch ex As Exception
             End Try
 
@@ -222,7 +222,7 @@ Partial Public Class GetData
                 tbnkcr_color = _dh.Color_Black
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_log & ResourceStrings.GetString(82438990) & sSerial & ResourceStrings.GetString(82438990) & CStr(iPagTotal) & ResourceStrings.GetString(82438990) & tbnkcr_sn & ResourceStrings.GetString(82438990) & tbnkcr_model & ResourceStrings.GetString(82438990) & tbnkcr_extra & ResourceStrings.GetString(82438990) & tbnkcr_toner & ResourceStrings.GetString(82438990) & tbnkcr_perc & ResourceStrings.GetString(82438990) & tbnkcr_color)
-                SaveSupplyReading(_deviceName, _deviceSerial, data_coleta, sModelo, sMarca, sSerial, tbnkcr_toner, tbnkcr_color, tbnkcr_sn, iPagTotal, tbnkcr_model, tbnkcr_perc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_coleta, sModelo, sMarca, sSerial, tbnkcr_toner, tbnkcr_color, tbnkcr_sn, iPagTotal, tbnkcr_model, tbnkcr_perc)
             Catch ex As Exception
             End Try
 
@@ -239,7 +239,7 @@ Partial Public Class GetData
                 wsback_color = _dh.Color_Na
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_log & ResourceStrings.GetString(82438990) & sSerial & ResourceStrings.GetString(82438990) & CStr(iPagTotal) & ResourceStrings.GetString(82438990) & wsback_sn & ResourceStrings.GetString(82438990) & wsback_model & ResourceStrings.GetString(82438990) & wsback_extra & ResourceStrings.GetString(82438990) & wsback_toner & ResourceStrings.GetString(82438990) & wsback_perc & ResourceStrings.GetString(82438990) & wsback_color)
-                SaveSupplyReading(_deviceName, _deviceSerial, data_coleta, sModelo, sMarca, sSerial, wsback_toner, wsback_color, wsback_sn, iPagTotal, wsback_model, wsback_perc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_coleta, sModelo, sMarca, sSerial, wsback_toner, wsback_color, wsback_sn, iPagTotal, wsback_model, wsback_perc)
             Catch ex As Exception
             End Try
 
@@ -251,7 +251,7 @@ Partial Public Class GetData
             'Grava o XML
             Try
                 WriteXMLData(lpAddress, lpComunidade, pbPorta, sMarca, sModelo, sSerial, data_log)
-                SaveDeviceData(_deviceName, _deviceSerial, data_log, sMarca, sModelo, sSerial, sMac, sDescricao, sStatusTraduzido, sHexTexto1, sHexTexto2, lpAddress, sIdentificacao, firmware_server_ver, firmware_server_date)
+                SaveInventoryReport(_deviceName, _deviceSerial, data_log, sMarca, sModelo, sSerial, sMac, sDescricao, sStatusTraduzido, sHexTexto1, sHexTexto2, lpAddress, sIdentificacao, firmware_server_ver, firmware_server_date)
             Catch ex As Exception
                 ' The entry is framed by the same separator line before and after, with timestamps
                 ' in the data_log format. GravaLogError runs only after all four entries are

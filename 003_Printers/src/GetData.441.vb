@@ -148,7 +148,7 @@ Partial Public Class GetData
                 ' serial code, capacity, id, description, type, unit, level, colour.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + Dt_Now + ResourceStrings.GetString(82438990) + Printer_SNCode + ResourceStrings.GetString(82438990) + CStr(Printer_BW_Capacity) + ResourceStrings.GetString(82438990) + Printer_MKI_ID + ResourceStrings.GetString(82438990) + Printer_MKI_Descr + ResourceStrings.GetString(82438990) + Printer_MKI_Type + ResourceStrings.GetString(82438990) + Printer_MKI_Unit + ResourceStrings.GetString(82438990) + CStr(MKI_Level) + ResourceStrings.GetString(82438990) + MKI_Color)
 
-                GravaConsuEr(_deviceName, _deviceSerial, Hr_Now, Printer_Model, Printer_SN, Printer_SNCode, Printer_MKI_Unit, MKI_Color, Printer_MKI_ID, Printer_BW_Capacity, Printer_MKI_Descr, MKI_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Hr_Now, Printer_Model, Printer_SN, Printer_SNCode, Printer_MKI_Unit, MKI_Color, Printer_MKI_ID, Printer_BW_Capacity, Printer_MKI_Descr, MKI_Level)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -170,7 +170,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + Dt_Now + ResourceStrings.GetString(82438990) + Printer_SNCode + ResourceStrings.GetString(82438990) + CStr(Printer_BW_Capacity) + ResourceStrings.GetString(82438990) + Printer_MKI_ID + ResourceStrings.GetString(82438990) + Printer_MKI_Descr + ResourceStrings.GetString(82438990) + Printer_MKI_Type + ResourceStrings.GetString(82438990) + Printer_MKI_Unit + ResourceStrings.GetString(82438990) + CStr(MKI_Level) + ResourceStrings.GetString(82438990) + MKI_Color)
 
-                GravaConsuEr(_deviceName, _deviceSerial, Hr_Now, Printer_Model, Printer_SN, Printer_SNCode, Printer_MKI_Unit, MKI_Color, Printer_MKI_ID, Printer_BW_Capacity, Printer_MKI_Descr, MKI_Level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Hr_Now, Printer_Model, Printer_SN, Printer_SNCode, Printer_MKI_Unit, MKI_Color, Printer_MKI_ID, Printer_BW_Capacity, Printer_MKI_Descr, MKI_Level)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -189,7 +189,7 @@ Partial Public Class GetData
             ' inventory record.
             Try
                 WriteXMLData(host, community, brand, Printer_SN, Printer_Model, Printer_SNCode, Dt_Now)
-                GravaPrnt(_deviceName, _deviceSerial, Dt_Now, Printer_SN, Printer_Model, Printer_SNCode, Printer_BW_InUse, Printer_DeviceStatus, Printer_StatusText, Printer_Alerts, Printer_SM_InUse, host, Printer_DeviceType, Hostname, Location)
+                SaveInventoryReport(_deviceName, _deviceSerial, Dt_Now, Printer_SN, Printer_Model, Printer_SNCode, Printer_BW_InUse, Printer_DeviceStatus, Printer_StatusText, Printer_Alerts, Printer_SM_InUse, host, Printer_DeviceType, Hostname, Location)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

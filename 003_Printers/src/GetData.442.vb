@@ -161,7 +161,7 @@ Partial Public Class GetData
 
                 ' The supply type, color and description come from _dh and the query above, so
                 ' each cartridge is saved under its own color name.
-                SaveSupplyReading(_deviceName, _deviceSerial, DataOK, InfoImpressora, ClasseGrafico, ID_impressora, InfoBaseFun04, InfoBaseFun05, InfoBaseFun01, ContadorGeral, InfoBaseFun02, PercentCyan)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataOK, InfoImpressora, ClasseGrafico, ID_impressora, InfoBaseFun04, InfoBaseFun05, InfoBaseFun01, ContadorGeral, InfoBaseFun02, PercentCyan)
 
             Catch
 
@@ -187,7 +187,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataLog & ResourceStrings.GetString(82438990) & ID_impressora & ResourceStrings.GetString(82438990) & ContadorGeral & ResourceStrings.GetString(82438990) & InfoBaseFun06 & ResourceStrings.GetString(82438990) & InfoBaseFun07 & ResourceStrings.GetString(82438990) & InfoVazio & ResourceStrings.GetString(82438990) & InfoBaseFun08 & ResourceStrings.GetString(82438990) & PercentMagenta & ResourceStrings.GetString(82438990) & InfoBaseFun09)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, DataOK, InfoImpressora, ClasseGrafico, ID_impressora, InfoBaseFun08, InfoBaseFun09, InfoBaseFun06, ContadorGeral, InfoBaseFun07, PercentMagenta)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataOK, InfoImpressora, ClasseGrafico, ID_impressora, InfoBaseFun08, InfoBaseFun09, InfoBaseFun06, ContadorGeral, InfoBaseFun07, PercentMagenta)
 
             Catch
 
@@ -213,7 +213,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataLog & ResourceStrings.GetString(82438990) & ID_impressora & ResourceStrings.GetString(82438990) & ContadorGeral & ResourceStrings.GetString(82438990) & InfoBaseFun10 & ResourceStrings.GetString(82438990) & InfoBaseFun11 & ResourceStrings.GetString(82438990) & InfoVazio & ResourceStrings.GetString(82438990) & InfoBaseFun12 & ResourceStrings.GetString(82438990) & PercentAmarelo & ResourceStrings.GetString(82438990) & InfoBaseFun13)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, DataOK, InfoImpressora, ClasseGrafico, ID_impressora, InfoBaseFun12, InfoBaseFun13, InfoBaseFun10, ContadorGeral, InfoBaseFun11, PercentAmarelo)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataOK, InfoImpressora, ClasseGrafico, ID_impressora, InfoBaseFun12, InfoBaseFun13, InfoBaseFun10, ContadorGeral, InfoBaseFun11, PercentAmarelo)
 
             Catch
 
@@ -239,7 +239,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataLog & ResourceStrings.GetString(82438990) & ID_impressora & ResourceStrings.GetString(82438990) & ContadorGeral & ResourceStrings.GetString(82438990) & InfoBaseFun14 & ResourceStrings.GetString(82438990) & InfoBaseFun15 & ResourceStrings.GetString(82438990) & InfoVazio & ResourceStrings.GetString(82438990) & InfoBaseFun16 & ResourceStrings.GetString(82438990) & PercentPreto & ResourceStrings.GetString(82438990) & InfoBaseFun17)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, DataOK, InfoImpressora, ClasseGrafico, ID_impressora, InfoBaseFun16, InfoBaseFun17, InfoBaseFun14, ContadorGeral, InfoBaseFun15, PercentPreto)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataOK, InfoImpressora, ClasseGrafico, ID_impressora, InfoBaseFun16, InfoBaseFun17, InfoBaseFun14, ContadorGeral, InfoBaseFun15, PercentPreto)
 
             Catch
 
@@ -263,7 +263,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataLog & ResourceStrings.GetString(82438990) & ID_impressora & ResourceStrings.GetString(82438990) & ContadorGeral & ResourceStrings.GetString(82438990) & InfoBaseFun18 & ResourceStrings.GetString(82438990) & InfoBaseFun19 & ResourceStrings.GetString(82438990) & InfoVazio & ResourceStrings.GetString(82438990) & InfoBaseFun20 & ResourceStrings.GetString(82438990) & PercentWaste & ResourceStrings.GetString(82438990) & InfoBaseFun21)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, DataOK, InfoImpressora, ClasseGrafico, ID_impressora, InfoBaseFun20, InfoBaseFun21, InfoBaseFun18, ContadorGeral, InfoBaseFun19, PercentWaste)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DataOK, InfoImpressora, ClasseGrafico, ID_impressora, InfoBaseFun20, InfoBaseFun21, InfoBaseFun18, ContadorGeral, InfoBaseFun19, PercentWaste)
 
             Catch
 
@@ -279,7 +279,7 @@ Partial Public Class GetData
 
                 'Grava em XML
                 WriteXMLData(ipAddress, community, snmpVersion, ClasseGrafico, InfoImpressora, ID_impressora, DataLog)
-                SaveDeviceInventory(_deviceName, _deviceSerial, DataLog, ClasseGrafico, InfoImpressora, ID_impressora, PagesPerMinute, TypePrintMonochrome, TipoCor, hexString1, hexString2, ipAddress, TypePrintColor, SoftwareVersion, WebVersion)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataLog, ClasseGrafico, InfoImpressora, ID_impressora, PagesPerMinute, TypePrintMonochrome, TipoCor, hexString1, hexString2, ipAddress, TypePrintColor, SoftwareVersion, WebVersion)
 
             Catch ex As Exception
 

@@ -161,7 +161,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & errmsg & ResourceStrings.GetString(82438990) & stver & ResourceStrings.GetString(82438990) & vdcom & ResourceStrings.GetString(82438990) & intp4 & ResourceStrings.GetString(82438990) & intp5 & ResourceStrings.GetString(82438990) & ipvcpc & ResourceStrings.GetString(82438990) & ipvcpd & ResourceStrings.GetString(82438990) & rnumaux & ResourceStrings.GetString(82438990) & Color_Black)
 
                 ' This receives htmp1, the second timestamp format, rather than errmsg.
-                RecordSupplyLevel(_deviceName, _deviceSerial, htmp1, stdrv, stnome, stver, ipvcpd, Color_Black, intp4, vdcom, intp5, rnumaux)
+                SaveSupplyLevel(_deviceName, _deviceSerial, htmp1, stdrv, stnome, stver, ipvcpd, Color_Black, intp4, vdcom, intp5, rnumaux)
 
             Catch ex As Exception
                 ' Each failure block is bracketed by the same marker line and written out at once
@@ -184,7 +184,7 @@ Partial Public Class GetData
             ' already gathered.
             Try
                 WriteXMLData(stip, vcomm, vaversao, stnome, stdrv, stver, errmsg)
-                SaveDeviceReport(_deviceName, _deviceSerial, errmsg, stnome, stdrv, stver, stsit, stres, acson, vd, ier, stip, stges, aest, aend)
+                SaveInventoryReport(_deviceName, _deviceSerial, errmsg, stnome, stdrv, stver, stsit, stres, acson, vd, ier, stip, stges, aest, aend)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

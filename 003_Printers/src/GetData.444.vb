@@ -193,7 +193,7 @@ Partial Public Class GetData
                 ' type, percent, color.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & _datacoleta & ResourceStrings.GetString(82438990) & _Model & ResourceStrings.GetString(82438990) & _Status & ResourceStrings.GetString(82438990) & _Toner & ResourceStrings.GetString(82438990) & _Consumable_1 & ResourceStrings.GetString(82438990) & _Level_1 & ResourceStrings.GetString(82438990) & _Consumable_Type & ResourceStrings.GetString(82438990) & _LevelPercent_1 & ResourceStrings.GetString(82438990) & _Toner_Color)
 
-                WriteSNMP4Consumable(_deviceName, _deviceSerial, _hora, _receive_string, _send_string, _Model, _Consumable_Type, _Toner_Color, _Toner, _Status, _Consumable_1, _LevelPercent_1)
+                SaveSupplyLevel(_deviceName, _deviceSerial, _hora, _receive_string, _send_string, _Model, _Consumable_Type, _Toner_Color, _Toner, _Status, _Consumable_1, _LevelPercent_1)
 
             Catch ex As Exception
 
@@ -216,7 +216,7 @@ Partial Public Class GetData
 
                 WriteXMLData(_address, _community, _version, _send_string, _receive_string, _Model, _datacoleta)
 
-                WriteSNMP4Data(_deviceName, _deviceSerial, _datacoleta, _send_string, _receive_string, _Model,
+                SaveInventoryReport(_deviceName, _deviceSerial, _datacoleta, _send_string, _receive_string, _Model,
                                _ModelID, _security_string, _id_subversion, _SerialNumber, _InfoText, _address, _equipment_value, _id_equipment, _id_alert)
 
             Catch ex As Exception

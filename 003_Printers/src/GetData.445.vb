@@ -8,20 +8,6 @@ Imports TorneRo.Resources.Library
 #End If
 
 Partial Public Class GetData
-    ''' <summary>
-    ''' Per-device state shared by the polling methods. The two line lists are cleared at the start
-    ''' of each PollPrinter17 call, and _errorLog gathers entries for GravaLogError.
-    ''' </summary>
-    Dim _errorLog As ArrayList
-    Dim _reportLines As ArrayList
-    Dim _detailLines As ArrayList
-    Dim _deviceName As String
-    Dim _deviceSerial As String
-    Public Alertas As String
-    Public Eventos As DataTable
-    Dim _dh As SystemVars
-    Dim _logger As Debug
-    Dim _deviceEvents As Events
 
     ''' <summary>
     ''' Reads one printer with a single SNMP Get and builds four report lines and one toner line. It
@@ -163,7 +149,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateStamp & ResourceStrings.GetString(82438990) & assetText & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & _
                        tonerName & ResourceStrings.GetString(82438990) & tonerColorText & ResourceStrings.GetString(82438990) & tonerState & ResourceStrings.GetString(82438990) & tonerType & ResourceStrings.GetString(82438990) & CStr(tonerPercent) & ResourceStrings.GetString(82438990) & tonerColor)
 
-                dl(_deviceName, _deviceSerial, timestamp, serialNumber, pageCount, assetText, tonerType, tonerColor, tonerName, supplyLevel, tonerColorText, tonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timestamp, serialNumber, pageCount, assetText, tonerType, tonerColor, tonerName, supplyLevel, tonerColorText, tonerPercent)
 
             Catch ex As Exception
                 ' Falha ao gravar as informações de toner
@@ -186,7 +172,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(printerIp, community, versionText, pageCount, serialNumber, assetText, dateStamp)
 
-                dm(_deviceName, _deviceSerial, dateStamp, pageCount, serialNumber, assetText, serviceStatus, colorPoints, newAlert, serviceText, statusText, printerIp, lifeCount, modelPrefix, oidPrefix)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateStamp, pageCount, serialNumber, assetText, serviceStatus, colorPoints, newAlert, serviceText, statusText, printerIp, lifeCount, modelPrefix, oidPrefix)
 
             Catch ex As Exception
                 ' Falha em gravar as novas informações
@@ -293,7 +279,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & assetText & ResourceStrings.GetString(82438990) & CStr(tonerLevel) & ResourceStrings.GetString(82438990) & _
                        tonerName & ResourceStrings.GetString(82438990) & tonerColorText & ResourceStrings.GetString(82438990) & tonerState & ResourceStrings.GetString(82438990) & tonerTypeText & ResourceStrings.GetString(82438990) & CStr(tonerPercent) & ResourceStrings.GetString(82438990) & tonerColorName)
 
-                dl(_deviceName, deviceSerial, dateText, serialNumber, pageCount, assetText, tonerTypeText, tonerColorName, tonerName, tonerLevel, tonerColorText, tonerPercent)
+                SaveSupplyLevel(_deviceName, deviceSerial, dateText, serialNumber, pageCount, assetText, tonerTypeText, tonerColorName, tonerName, tonerLevel, tonerColorText, tonerPercent)
 
             Catch exx As Exception
                 ' All three traces use the same serial and asset heading so they group together.

@@ -161,28 +161,28 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & devst_tsSystemMonitoring & vbTab & Model & vbTab & it_PagePrintTotal & vbTab & CartTag & vbTab & CartUnid & vbTab & CartNomeCor & vbTab & CartDesc & vbTab & CartNivelAtual & vbTab & CorNome)
 
-                pg_InsertPerformanceChartImp(_deviceName, _deviceSerial, Date_, devst_SerialNumber, devst_PrinterStatus2, Model, CartDesc, CorNome, CartTag, it_PagePrintTotal, CartUnid, CartNivelAtual)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_, devst_SerialNumber, devst_PrinterStatus2, Model, CartDesc, CorNome, CartTag, it_PagePrintTotal, CartUnid, CartNivelAtual)
                 CartTag = ob_report.Pdu.VbList(13).Value.ToString()
                 CartNivelAtual = CInt(ob_report.Pdu.VbList(14).Value.ToString())
                 CorNome = _dh.Color_Cyan
                 CartNomeCor = String.Empty
                 _detailLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & devst_tsSystemMonitoring & vbTab & Model & vbTab & it_PagePrintTotal & vbTab & CartTag & vbTab & CartUnid & vbTab & CartNomeCor & vbTab & CartDesc & vbTab & CartNivelAtual & vbTab & CorNome)
 
-                pg_InsertPerformanceChartImp(_deviceName, _deviceSerial, Date_, devst_SerialNumber, devst_PrinterStatus2, Model, CartDesc, CorNome, CartTag, it_PagesPrinted, CartUnid, CartNivelAtual)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_, devst_SerialNumber, devst_PrinterStatus2, Model, CartDesc, CorNome, CartTag, it_PagesPrinted, CartUnid, CartNivelAtual)
                 CartTag = ob_report.Pdu.VbList(15).Value.ToString()
                 CartNivelAtual = CInt(ob_report.Pdu.VbList(16).Value.ToString())
                 CorNome = _dh.Color_Magenta
                 CartNomeCor = String.Empty
                 _detailLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & devst_tsSystemMonitoring & vbTab & Model & vbTab & it_PagePrintTotal & vbTab & CartTag & vbTab & CartUnid & vbTab & CartNomeCor & vbTab & CartDesc & vbTab & CartNivelAtual & vbTab & CorNome)
 
-                pg_InsertPerformanceChartImp(_deviceName, _deviceSerial, Date_, devst_SerialNumber, devst_PrinterStatus2, Model, CartDesc, CorNome, CartTag, it_PagesPrinted, CartUnid, CartNivelAtual)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_, devst_SerialNumber, devst_PrinterStatus2, Model, CartDesc, CorNome, CartTag, it_PagesPrinted, CartUnid, CartNivelAtual)
                 CartTag = ob_report.Pdu.VbList(17).Value.ToString()
                 CartNivelAtual = CInt(ob_report.Pdu.VbList(18).Value.ToString())
                 CorNome = _dh.Color_Yellow
                 CartNomeCor = String.Empty
                 _detailLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & devst_tsSystemMonitoring & vbTab & Model & vbTab & it_PagePrintTotal & vbTab & CartTag & vbTab & CartUnid & vbTab & CartNomeCor & vbTab & CartDesc & vbTab & CartNivelAtual & vbTab & CorNome)
 
-                pg_InsertPerformanceChartImp(_deviceName, _deviceSerial, Date_, devst_SerialNumber, devst_PrinterStatus2, Model, CartDesc, CorNome, CartTag, it_PagesPrinted, CartUnid, CartNivelAtual)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_, devst_SerialNumber, devst_PrinterStatus2, Model, CartDesc, CorNome, CartTag, it_PagesPrinted, CartUnid, CartNivelAtual)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -240,7 +240,7 @@ Partial Public Class GetData
                 ' the XML write skips the chart insert.
                 WriteXMLData(as_host, by_community, do_versao, devst_PrinterStatus2, devst_SerialNumber, Model, devst_tsSystemMonitoring)
 
-                pg_InsertPerformanceChart(_deviceName, _deviceSerial, devst_tsSystemMonitoring, devst_PrinterStatus2, devst_SerialNumber, Model, CartuchoCodigo, PresentStatus_Orig, devst_PrinterStatus3, CartuchoDescricao, CartuchoCores, as_host, PrinterStatValue, srSQL, dateStartDate)
+                SaveInventoryReport(_deviceName, _deviceSerial, devst_tsSystemMonitoring, devst_PrinterStatus2, devst_SerialNumber, Model, CartuchoCodigo, PresentStatus_Orig, devst_PrinterStatus3, CartuchoDescricao, CartuchoCores, as_host, PrinterStatValue, srSQL, dateStartDate)
             Catch ex As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -344,7 +344,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeNow & ResourceStrings.GetString(82438990) & Sn & ResourceStrings.GetString(82438990) & PesoX & ResourceStrings.GetString(82438990) & dpToner2 & ResourceStrings.GetString(82438990) & dpToner1LifeRemaining & ResourceStrings.GetString(82438990) & dpToner1SerialNumber & ResourceStrings.GetString(82438990) & dpColorModelInstalledSupply & ResourceStrings.GetString(82438990) & dpColorMax & ResourceStrings.GetString(82438990) & dpdpAlerta)
 
-                InsertXmlTonerEletronic(_deviceName, _deviceSerial, Dt1, ModelAB, ModelAA, Sn, _dh.Ink_Cartridge, _dh.Color_Black, dpToner2, PesoX, CStr(_dh.Spl_Serial_Doc), dpColorMax)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Dt1, ModelAB, ModelAA, Sn, _dh.Ink_Cartridge, _dh.Color_Black, dpToner2, PesoX, CStr(_dh.Spl_Serial_Doc), dpColorMax)
 
                 dpToner2 = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
@@ -358,7 +358,7 @@ Partial Public Class GetData
 
                 ' Black rows carry PesoX, while cyan, magenta and yellow rows carry Peso5 as
                 ' the page counter.
-                InsertXmlTonerEletronic(_deviceName, _deviceSerial, Dt1, ModelAB, ModelAA, Sn, _dh.Ink_Cartridge, _dh.Color_Cyan, dpToner2, Peso5, CStr(_dh.Spl_Serial_Doc), dpColorMax)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Dt1, ModelAB, ModelAA, Sn, _dh.Ink_Cartridge, _dh.Color_Cyan, dpToner2, Peso5, CStr(_dh.Spl_Serial_Doc), dpColorMax)
 
                 dpToner2 = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
@@ -370,7 +370,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeNow & ResourceStrings.GetString(82438990) & Sn & ResourceStrings.GetString(82438990) & PesoX & ResourceStrings.GetString(82438990) & dpToner2 & ResourceStrings.GetString(82438990) & dpToner1LifeRemaining & ResourceStrings.GetString(82438990) & dpToner1SerialNumber & ResourceStrings.GetString(82438990) & dpColorModelInstalledSupply & ResourceStrings.GetString(82438990) & dpColorMax & ResourceStrings.GetString(82438990) & dpdpAlerta)
 
-                InsertXmlTonerEletronic(_deviceName, _deviceSerial, Dt1, ModelAB, ModelAA, Sn, _dh.Ink_Cartridge, _dh.Color_Magenta, dpToner2, Peso5, CStr(_dh.Spl_Serial_Doc), dpColorMax)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Dt1, ModelAB, ModelAA, Sn, _dh.Ink_Cartridge, _dh.Color_Magenta, dpToner2, Peso5, CStr(_dh.Spl_Serial_Doc), dpColorMax)
 
                 dpToner2 = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
@@ -382,7 +382,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeNow & ResourceStrings.GetString(82438990) & Sn & ResourceStrings.GetString(82438990) & PesoX & ResourceStrings.GetString(82438990) & dpToner2 & ResourceStrings.GetString(82438990) & dpToner1LifeRemaining & ResourceStrings.GetString(82438990) & dpToner1SerialNumber & ResourceStrings.GetString(82438990) & dpColorModelInstalledSupply & ResourceStrings.GetString(82438990) & dpColorMax & ResourceStrings.GetString(82438990) & dpdpAlerta)
 
-                InsertXmlTonerEletronic(_deviceName, _deviceSerial, Dt1, ModelAB, ModelAA, Sn, _dh.Ink_Cartridge, _dh.Color_Yellow, dpToner2, Peso5, CStr(_dh.Spl_Serial_Doc), dpColorMax)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Dt1, ModelAB, ModelAA, Sn, _dh.Ink_Cartridge, _dh.Color_Yellow, dpToner2, Peso5, CStr(_dh.Spl_Serial_Doc), dpColorMax)
 
             Catch ex As Exception
 
@@ -443,7 +443,7 @@ Partial Public Class GetData
                 ' A failure while writing XML is logged, and the method then ends normally.
                 WriteXMLData(IpAddress, Community, sType, ModelAA, ModelAB, Sn, DateTimeNow)
 
-                WritePrinterMibToXml(_deviceName, _deviceSerial, DateTimeNow, ModelAA, ModelAB, Sn, dpPrinterMibOctetDaysPrinted, dpPrinterMibDaysPrinted, dpPrinterMibColorSopported, dpPrinterMibPrintedColorMode, dpPrinterMibCopiesEfetectPrinted, IpAddress, dpMibPagesPrinted, dpDocumentMaxSpeedLetterBlack, dpDocumentMaxSpeedLegalBlack)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeNow, ModelAA, ModelAB, Sn, dpPrinterMibOctetDaysPrinted, dpPrinterMibDaysPrinted, dpPrinterMibColorSopported, dpPrinterMibPrintedColorMode, dpPrinterMibCopiesEfetectPrinted, IpAddress, dpMibPagesPrinted, dpDocumentMaxSpeedLetterBlack, dpDocumentMaxSpeedLegalBlack)
 
             Catch ex As Exception
 

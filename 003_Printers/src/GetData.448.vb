@@ -199,7 +199,7 @@ Partial Public Class GetData
 
                 ' Raised once per colour, right after that colour's detail line, with its own
                 ' level.
-                WriteAlertsData(_deviceName, _deviceSerial, dateText, modelText, vendorName, serialNumber, _dh.Ink_Cartridge, _dh.Color_Black, supplyDescription, totalCount, CStr(_dh.Spl_Serial_Doc), supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, modelText, vendorName, serialNumber, _dh.Ink_Cartridge, _dh.Color_Black, supplyDescription, totalCount, CStr(_dh.Spl_Serial_Doc), supplyLevel)
 
                 supplyDescription = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
@@ -210,7 +210,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + timeStamp + ResourceStrings.GetString(82438990) + serialNumber + ResourceStrings.GetString(82438990) + CStr(totalCount) + ResourceStrings.GetString(82438990) + supplyDescription + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + supplyInfo + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
 
-                WriteAlertsData(_deviceName, _deviceSerial, dateText, modelText, vendorName, serialNumber, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyDescription, tp1Br1, CStr(_dh.Spl_Serial_Doc), supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, modelText, vendorName, serialNumber, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyDescription, tp1Br1, CStr(_dh.Spl_Serial_Doc), supplyLevel)
 
                 supplyDescription = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
@@ -221,7 +221,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + timeStamp + ResourceStrings.GetString(82438990) + serialNumber + ResourceStrings.GetString(82438990) + CStr(totalCount) + ResourceStrings.GetString(82438990) + supplyDescription + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + supplyInfo + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
 
-                WriteAlertsData(_deviceName, _deviceSerial, dateText, modelText, vendorName, serialNumber, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyDescription, tp1Br1, CStr(_dh.Spl_Serial_Doc), supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, modelText, vendorName, serialNumber, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyDescription, tp1Br1, CStr(_dh.Spl_Serial_Doc), supplyLevel)
 
                 supplyDescription = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
@@ -232,7 +232,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + timeStamp + ResourceStrings.GetString(82438990) + serialNumber + ResourceStrings.GetString(82438990) + CStr(totalCount) + ResourceStrings.GetString(82438990) + supplyDescription + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + supplyInfo + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
 
-                WriteAlertsData(_deviceName, _deviceSerial, dateText, modelText, vendorName, serialNumber, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyDescription, tp1Br1, CStr(_dh.Spl_Serial_Doc), supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, modelText, vendorName, serialNumber, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyDescription, tp1Br1, CStr(_dh.Spl_Serial_Doc), supplyLevel)
 
             Catch ex As Exception
 
@@ -261,7 +261,7 @@ Partial Public Class GetData
                 ' WriteXMLData skips WriteToBase.
                 WriteXMLData(host, community, versionName, vendorName, modelText, serialNumber, timeStamp)
 
-                WriteToBase(_deviceName, _deviceSerial, timeStamp, vendorName, modelText, serialNumber, counterText, infoText, modelName, firmwareVersion, firmwareMinor, host, nameText, tagText, kindText)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, vendorName, modelText, serialNumber, counterText, infoText, modelName, firmwareVersion, firmwareMinor, host, nameText, tagText, kindText)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -117,7 +117,7 @@ Partial Public Class GetData
 
                 WriteXMLData(address, community, versionText, fixedValue, firstValue, alertText, dateText)
 
-                SaveDeviceReading(Me._deviceName, Me._deviceSerial, dateText, fixedValue, firstValue, alertText, emptyValue, thirdValue, statusText, hexValue1, hexValue2, address, secondValue, extraText1, extraText2)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, dateText, fixedValue, firstValue, alertText, emptyValue, thirdValue, statusText, hexValue1, hexValue2, address, secondValue, extraText1, extraText2)
 
             Catch ex As Exception
 

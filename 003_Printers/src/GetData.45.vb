@@ -150,7 +150,7 @@ Partial Public Class GetData
             ' still lets the alerts below be gathered for this device.
             Try
                 WriteXMLData(ipAddr, pComm, pVersion, dataFormat, templateName, deviceId, readingTime)
-                SaveDeviceReport(_deviceName, _deviceSerial, readingTime, dataFormat, templateName, deviceId, modelName, description, statusText, String.Empty, String.Empty, ipAddr, locationName, reportKind, reportOption)
+                SaveInventoryReport(_deviceName, _deviceSerial, readingTime, dataFormat, templateName, deviceId, modelName, description, statusText, String.Empty, String.Empty, ipAddr, locationName, reportKind, reportOption)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -236,7 +236,7 @@ Partial Public Class GetData
             ' logged and swallowed so that alert collection still runs.
             Try
                 WriteXMLData(ipAddr, pComm, pVersion, dataFormat, templateName, deviceId, readingTime)
-                SaveDeviceReport(_deviceName, _deviceSerial, readingTime, dataFormat, templateName, deviceId, modelName, description, statusText, String.Empty, String.Empty, ipAddr, locationName, reportKind, reportOption)
+                SaveInventoryReport(_deviceName, _deviceSerial, readingTime, dataFormat, templateName, deviceId, modelName, description, statusText, String.Empty, String.Empty, ipAddr, locationName, reportKind, reportOption)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -311,7 +311,7 @@ Partial Public Class GetData
             ' Storage failures are contained here so that the alert calls below still run.
             Try
                 WriteXMLData(ipAddr, pComm, pVersion, dataFormat, templateName, deviceId, readingTime)
-                SaveDeviceReport(_deviceName, _deviceSerial, readingTime, dataFormat, templateName, deviceId, modelName, description, statusText, String.Empty, String.Empty, ipAddr, locationName, reportKind, reportOption)
+                SaveInventoryReport(_deviceName, _deviceSerial, readingTime, dataFormat, templateName, deviceId, modelName, description, statusText, String.Empty, String.Empty, ipAddr, locationName, reportKind, reportOption)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

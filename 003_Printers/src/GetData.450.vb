@@ -211,7 +211,7 @@ Partial Public Class GetData
                 ' The XML write and status save share one handler, so if the XML write fails the
                 ' status is not saved.
                 WriteXMLData(ipAddress, community, snmpVersion, fixedText, sysDescription, deviceModel, timestamp)
-                SaveDeviceStatus(_deviceName, _deviceSerial, timestamp, fixedText, sysDescription, deviceModel, infoValue5, infoValue2, statusText, hexText6, hexText7, ipAddress, infoValue1, extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, fixedText, sysDescription, deviceModel, infoValue5, infoValue2, statusText, hexText6, hexText7, ipAddress, infoValue1, extraText1, extraText2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

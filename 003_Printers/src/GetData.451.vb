@@ -137,28 +137,28 @@ Partial Public Class GetData
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(count1) & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & docSerial & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & cartridge & ResourceStrings.GetString(82438990) & CStr(supplyValue) & ResourceStrings.GetString(82438990) & colorName)
                 ' The black reading is saved with count1. The cyan, magenta and yellow readings
                 ' below are saved with count3. Every detail line still shows count1.
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, readTime, value0, kind, deviceId, cartridge, colorName, supplyText, count1, docSerial, supplyValue)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, readTime, value0, kind, deviceId, cartridge, colorName, supplyText, count1, docSerial, supplyValue)
 
                 supplyText = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 supplyValue = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 colorName = Me._dh.Color_Cyan
                 supplyType = ResourceStrings.GetString(82392178)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(count1) & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & docSerial & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & cartridge & ResourceStrings.GetString(82438990) & CStr(supplyValue) & ResourceStrings.GetString(82438990) & colorName)
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, readTime, value0, kind, deviceId, cartridge, colorName, supplyText, count3, docSerial, supplyValue)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, readTime, value0, kind, deviceId, cartridge, colorName, supplyText, count3, docSerial, supplyValue)
 
                 supplyText = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 supplyValue = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 colorName = Me._dh.Color_Magenta
                 supplyType = ResourceStrings.GetString(82392178)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(count1) & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & docSerial & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & cartridge & ResourceStrings.GetString(82438990) & CStr(supplyValue) & ResourceStrings.GetString(82438990) & colorName)
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, readTime, value0, kind, deviceId, cartridge, colorName, supplyText, count3, docSerial, supplyValue)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, readTime, value0, kind, deviceId, cartridge, colorName, supplyText, count3, docSerial, supplyValue)
 
                 supplyText = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 supplyValue = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 colorName = Me._dh.Color_Yellow
                 supplyType = ResourceStrings.GetString(82392178)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(count1) & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & docSerial & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & cartridge & ResourceStrings.GetString(82438990) & CStr(supplyValue) & ResourceStrings.GetString(82438990) & colorName)
-                SaveSupplyReading(Me._deviceName, Me._deviceSerial, readTime, value0, kind, deviceId, cartridge, colorName, supplyText, count3, docSerial, supplyValue)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, readTime, value0, kind, deviceId, cartridge, colorName, supplyText, count3, docSerial, supplyValue)
             Catch ex As Exception
                 ' Each error entry is framed by the same marker line at start and end. Middle
                 ' lines are prefixed with the date. GravaLogError is called once the block is
@@ -178,7 +178,7 @@ Partial Public Class GetData
             ' SaveDeviceStatus is not reached for this poll.
             Try
                 Me.WriteXMLData(address, community, version, kind, value0, deviceId, readDate)
-                SaveDeviceStatus(Me._deviceName, Me._deviceSerial, readDate, kind, value0, deviceId, value5, value2, statusText, hexText6, hexText7, address, value1, extraField1, extraField2)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, readDate, kind, value0, deviceId, value5, value2, statusText, hexText6, hexText7, address, value1, extraField1, extraField2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

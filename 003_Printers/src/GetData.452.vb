@@ -146,7 +146,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & d & ResourceStrings.GetString(82438990) & info & ResourceStrings.GetString(82438990) & Total & ResourceStrings.GetString(82438990) & status_ & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Contador & ResourceStrings.GetString(82438990) & cartucho & ResourceStrings.GetString(82438990) & c & ResourceStrings.GetString(82438990) & cor)
 
                 '-----------------------------------
-                ALert(_deviceName, _deviceSerial, hr, nl, inf, info, _dh.Ink_Cartridge, _dh.Color_Black, status_, Total, Serial, c)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hr, nl, inf, info, _dh.Ink_Cartridge, _dh.Color_Black, status_, Total, Serial, c)
                 '------------
 
                 status_ = CallByName(CallByName(CallByName(resp, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -158,7 +158,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & d & ResourceStrings.GetString(82438990) & info & ResourceStrings.GetString(82438990) & Total & ResourceStrings.GetString(82438990) & status_ & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Contador & ResourceStrings.GetString(82438990) & cartucho & ResourceStrings.GetString(82438990) & c & ResourceStrings.GetString(82438990) & cor)
 
                 '-----------------------------------
-                ALert(_deviceName, _deviceSerial, hr, nl, inf, info, _dh.Ink_Cartridge, _dh.Color_Cyan, status_, leitura, Serial, c)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hr, nl, inf, info, _dh.Ink_Cartridge, _dh.Color_Cyan, status_, leitura, Serial, c)
                 '------------
                 status_ = CallByName(CallByName(CallByName(resp, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 ' Magenta's status and level come from indexes 15 and 16.
@@ -169,7 +169,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & d & ResourceStrings.GetString(82438990) & info & ResourceStrings.GetString(82438990) & Total & ResourceStrings.GetString(82438990) & status_ & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Contador & ResourceStrings.GetString(82438990) & cartucho & ResourceStrings.GetString(82438990) & c & ResourceStrings.GetString(82438990) & cor)
 
                 '-----------------------------------
-                ALert(_deviceName, _deviceSerial, hr, nl, inf, info, _dh.Ink_Cartridge, _dh.Color_Magenta, status_, leitura, Serial, c)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hr, nl, inf, info, _dh.Ink_Cartridge, _dh.Color_Magenta, status_, leitura, Serial, c)
                 '------------
                 status_ = CallByName(CallByName(CallByName(resp, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 ' Yellow's status and level come from indexes 17 and 18.
@@ -180,7 +180,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & d & ResourceStrings.GetString(82438990) & info & ResourceStrings.GetString(82438990) & Total & ResourceStrings.GetString(82438990) & status_ & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Contador & ResourceStrings.GetString(82438990) & cartucho & ResourceStrings.GetString(82438990) & c & ResourceStrings.GetString(82438990) & cor)
 
                 '-----------------------------------
-                ALert(_deviceName, _deviceSerial, hr, nl, inf, info, _dh.Ink_Cartridge, _dh.Color_Yellow, status_, leitura, Serial, c)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hr, nl, inf, info, _dh.Ink_Cartridge, _dh.Color_Yellow, status_, leitura, Serial, c)
 
 
                 '------------
@@ -195,7 +195,7 @@ Partial Public Class GetData
                 ' The status field and the cartridge field both carry _dh.Waste_Ink for this line.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & d & ResourceStrings.GetString(82438990) & info & ResourceStrings.GetString(82438990) & Total & ResourceStrings.GetString(82438990) & status_ & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Contador & ResourceStrings.GetString(82438990) & _dh.Waste_Ink & ResourceStrings.GetString(82438990) & c & ResourceStrings.GetString(82438990) & cor)
                 '-----------------------------------
-                ALert(_deviceName, _deviceSerial, hr, nl, inf, info, _dh.Waste_Ink, _dh.Color_Na, status_, Total, Serial, c)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hr, nl, inf, info, _dh.Waste_Ink, _dh.Color_Na, status_, Total, Serial, c)
 
                 '-------------
             Catch ex As Exception
@@ -216,7 +216,7 @@ Partial Public Class GetData
                 ' Both XML writers share one handler, so if the first one throws, the second one
                 ' is not run.
                 WriteXMLData(Printer, cmt, Versao, inf, nl, info, d)
-                Write_XML(_deviceName, _deviceSerial, d, inf, nl, info, total_, Modelo, Status, interpreter, extraInfo, Printer, nser, HrIniPrint, HrEndPrint)
+                SaveInventoryReport(_deviceName, _deviceSerial, d, inf, nl, info, total_, Modelo, Status, interpreter, extraInfo, Printer, nser, HrIniPrint, HrEndPrint)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -202,7 +202,7 @@ Partial Public Class GetData
                 supplyDescription = String.Empty
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceType & ResourceStrings.GetString(82438990) & totalPages.ToString & ResourceStrings.GetString(82438990) & supplyData & ResourceStrings.GetString(82438990) & docSerial & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel.ToString & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateText, serialNumber, sourceName, deviceType, _dh.Ink_Cartridge, _dh.Color_Black, supplyData, totalPages, docSerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, serialNumber, sourceName, deviceType, _dh.Ink_Cartridge, _dh.Color_Black, supplyData, totalPages, docSerial, supplyLevel)
 
                 supplyData = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString)
@@ -212,7 +212,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceType & ResourceStrings.GetString(82438990) & totalPages.ToString & ResourceStrings.GetString(82438990) & supplyData & ResourceStrings.GetString(82438990) & docSerial & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel.ToString & ResourceStrings.GetString(82438990) & supplyColor)
                 ' The saved reading gets colorPages for cyan, magenta and yellow and
                 ' totalPages for black. The detail line above always carries totalPages.
-                SaveSupplyReading(_deviceName, _deviceSerial, dateText, serialNumber, sourceName, deviceType, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyData, colorPages, docSerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, serialNumber, sourceName, deviceType, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyData, colorPages, docSerial, supplyLevel)
 
                 supplyData = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString)
@@ -220,7 +220,7 @@ Partial Public Class GetData
                 supplyDescription = String.Empty
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceType & ResourceStrings.GetString(82438990) & totalPages.ToString & ResourceStrings.GetString(82438990) & supplyData & ResourceStrings.GetString(82438990) & docSerial & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel.ToString & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateText, serialNumber, sourceName, deviceType, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyData, colorPages, docSerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, serialNumber, sourceName, deviceType, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyData, colorPages, docSerial, supplyLevel)
 
                 supplyData = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString)
@@ -228,7 +228,7 @@ Partial Public Class GetData
                 supplyDescription = String.Empty
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceType & ResourceStrings.GetString(82438990) & totalPages.ToString & ResourceStrings.GetString(82438990) & supplyData & ResourceStrings.GetString(82438990) & docSerial & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel.ToString & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateText, serialNumber, sourceName, deviceType, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyData, colorPages, docSerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, serialNumber, sourceName, deviceType, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyData, colorPages, docSerial, supplyLevel)
 
             Catch ex As Exception
                 ' Every error block is written between two copies of the same marker line,
@@ -251,7 +251,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(ipAddress, community, version, sourceName, serialNumber, deviceType, timeStamp)
-                SaveDeviceReport(_deviceName, _deviceSerial, timeStamp, sourceName, serialNumber, deviceType, printerData, deviceDateText, statusText, brand, model, ipAddress, pageTotalText, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, sourceName, serialNumber, deviceType, printerData, deviceDateText, statusText, brand, model, ipAddress, pageTotalText, fixedValue1, fixedValue2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -304,7 +304,7 @@ Partial Public Class GetData
                 'Registra dados obtidos do equipamento
                 _detailLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataLeituraStr & ResourceStrings.GetString(82438990) & NumeroSerial & ResourceStrings.GetString(82438990) & CStr(TotalPrinterOld) & ResourceStrings.GetString(82438990) & TechnologyMonitorType & ResourceStrings.GetString(82438990) & DeviceSerialColor & ResourceStrings.GetString(82438990) & DeviceSerialInk & ResourceStrings.GetString(82438990) & DeviceInk & ResourceStrings.GetString(82438990) & CStr(DeviceInkLevel) & ResourceStrings.GetString(82438990) & DeviceInkType))
                 'Grava dados no Banco de dados.
-                GrupoInformation(_deviceName, _deviceSerial, horaLeituraStr, IdentificacaoOID, TypeOID, NumeroSerial, _dh.Ink_Cartridge, _dh.Color_Black, TechnologyMonitorType, TotalPrinterOld, DeviceSerialColor, DeviceInkLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, horaLeituraStr, IdentificacaoOID, TypeOID, NumeroSerial, _dh.Ink_Cartridge, _dh.Color_Black, TechnologyMonitorType, TotalPrinterOld, DeviceSerialColor, DeviceInkLevel)
 #End Region
 
 #Region "Leitura de nivel de refil de Cyan"
@@ -316,7 +316,7 @@ Partial Public Class GetData
                 _detailLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataLeituraStr & ResourceStrings.GetString(82438990) & NumeroSerial & ResourceStrings.GetString(82438990) & CStr(TotalPrinterOld) & ResourceStrings.GetString(82438990) & TechnologyMonitorType & ResourceStrings.GetString(82438990) & DeviceSerialColor & ResourceStrings.GetString(82438990) & DeviceSerialInk & ResourceStrings.GetString(82438990) & DeviceInk & ResourceStrings.GetString(82438990) & CStr(DeviceInkLevel) & ResourceStrings.GetString(82438990) & DeviceInkType))
 
                 'Grava dados no Banco de dados.
-                GrupoInformation(_deviceName, _deviceSerial, horaLeituraStr, IdentificacaoOID, TypeOID, NumeroSerial, _dh.Ink_Cartridge, _dh.Color_Cyan, TechnologyMonitorType, TotalFaxOld, DeviceSerialColor, DeviceInkLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, horaLeituraStr, IdentificacaoOID, TypeOID, NumeroSerial, _dh.Ink_Cartridge, _dh.Color_Cyan, TechnologyMonitorType, TotalFaxOld, DeviceSerialColor, DeviceInkLevel)
 #End Region
 
 #Region "Leitura de nivel de refil de Magenta"
@@ -328,7 +328,7 @@ Partial Public Class GetData
                 _detailLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataLeituraStr & ResourceStrings.GetString(82438990) & NumeroSerial & ResourceStrings.GetString(82438990) & CStr(TotalPrinterOld) & ResourceStrings.GetString(82438990) & TechnologyMonitorType & ResourceStrings.GetString(82438990) & DeviceSerialColor & ResourceStrings.GetString(82438990) & DeviceSerialInk & ResourceStrings.GetString(82438990) & DeviceInk & ResourceStrings.GetString(82438990) & CStr(DeviceInkLevel) & ResourceStrings.GetString(82438990) & DeviceInkType))
 
                 'Grava dados no Banco de dados.
-                GrupoInformation(_deviceName, _deviceSerial, horaLeituraStr, IdentificacaoOID, TypeOID, NumeroSerial, _dh.Ink_Cartridge, _dh.Color_Magenta, TechnologyMonitorType, TotalFaxOld, DeviceSerialColor, DeviceInkLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, horaLeituraStr, IdentificacaoOID, TypeOID, NumeroSerial, _dh.Ink_Cartridge, _dh.Color_Magenta, TechnologyMonitorType, TotalFaxOld, DeviceSerialColor, DeviceInkLevel)
 #End Region
 
 #Region "Leitura de nivel de refil de Yellow"
@@ -340,7 +340,7 @@ Partial Public Class GetData
                 _detailLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataLeituraStr & ResourceStrings.GetString(82438990) & NumeroSerial & ResourceStrings.GetString(82438990) & CStr(TotalPrinterOld) & ResourceStrings.GetString(82438990) & TechnologyMonitorType & ResourceStrings.GetString(82438990) & DeviceSerialColor & ResourceStrings.GetString(82438990) & DeviceSerialInk & ResourceStrings.GetString(82438990) & DeviceInk & ResourceStrings.GetString(82438990) & CStr(DeviceInkLevel) & ResourceStrings.GetString(82438990) & DeviceInkType))
 
                 'Grava dados no Banco de dados.
-                GrupoInformation(_deviceName, _deviceSerial, horaLeituraStr, IdentificacaoOID, TypeOID, NumeroSerial, _dh.Ink_Cartridge, _dh.Color_Yellow, TechnologyMonitorType, TotalFaxOld, DeviceSerialColor, DeviceInkLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, horaLeituraStr, IdentificacaoOID, TypeOID, NumeroSerial, _dh.Ink_Cartridge, _dh.Color_Yellow, TechnologyMonitorType, TotalFaxOld, DeviceSerialColor, DeviceInkLevel)
 #End Region
 
             Catch exErrorReadingEventsOIDs As Exception
@@ -372,7 +372,7 @@ Partial Public Class GetData
                 ' error block is logged.
                 Call WriteXMLData(ip, Community, SnmpVersion, TypeOID, IdentificacaoOID, NumeroSerial, dataLeituraStr)
 
-                Call GrupoRecord(_deviceName, _deviceSerial, dataLeituraStr, TypeOID, IdentificacaoOID, NumeroSerial, version, DescricaoImpressora, ModeloImpressora, [type], type2, ip, NumeroSerialBruto, PrinterImpressionsType, FaxImpressionsType)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, dataLeituraStr, TypeOID, IdentificacaoOID, NumeroSerial, version, DescricaoImpressora, ModeloImpressora, [type], type2, ip, NumeroSerialBruto, PrinterImpressionsType, FaxImpressionsType)
 
             Catch ErrorOnWriteData As Exception
 

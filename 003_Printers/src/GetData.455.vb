@@ -67,10 +67,10 @@ Partial Public Class GetData
                     snmpversion = New SnmpV3Packet()
             End Select
 
-            Dim peer_address As IpAddress = New IpAddress(ip_address)
+            Dim peer_address As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(ip_address)
 
             ' Port 161, a 2000 ms timeout and one retry.
-            Dim target As UdpTarget = New UdpTarget(CType(peer_address, IPAddress), 161, 2000, 1)
+            Dim target As UdpTarget = New UdpTarget(CType(peer_address, System.Net.IPAddress), 161, 2000, 1)
 
             p = New Pdu(PduType.Get)
             ' The agent answers in the order the OIDs are added here, and the code below reads the
@@ -214,28 +214,28 @@ Partial Public Class GetData
                 ' strNivel is always empty here. It keeps the detail line at a fixed column count.
                 strNivel = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strlastrefresh & ResourceStrings.GetString(82438990) & straux1 & ResourceStrings.GetString(82438990) & coverage6 & ResourceStrings.GetString(82438990) & strMARCA & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & strNivel & ResourceStrings.GetString(82438990) & strCORV1 & ResourceStrings.GetString(82438990) & intNivel & ResourceStrings.GetString(82438990) & strCOR)
-                WriteSPLData(_deviceName, _deviceSerial, strLastRefreshSPL, strsystemdescription, strsystemobjectid, straux1, _dh.Ink_Cartridge, _dh.Color_Black, strMARCA, coverage6, strSerial, intNivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strLastRefreshSPL, strsystemdescription, strsystemobjectid, straux1, _dh.Ink_Cartridge, _dh.Color_Black, strMARCA, coverage6, strSerial, intNivel)
 
                 strMARCA = snmpversion.VbList.Item(13).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 intNivel = CInt(snmpversion.VbList.Item(14).Value.ToString)
                 strCOR = _dh.Color_Cyan
                 strNivel = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strlastrefresh & ResourceStrings.GetString(82438990) & straux1 & ResourceStrings.GetString(82438990) & coverage6 & ResourceStrings.GetString(82438990) & strMARCA & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & strNivel & ResourceStrings.GetString(82438990) & strCORV1 & ResourceStrings.GetString(82438990) & intNivel & ResourceStrings.GetString(82438990) & strCOR)
-                WriteSPLData(_deviceName, _deviceSerial, strLastRefreshSPL, strsystemdescription, strsystemobjectid, straux1, _dh.Ink_Cartridge, _dh.Color_Cyan, strMARCA, intAddress, strSerial, intNivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strLastRefreshSPL, strsystemdescription, strsystemobjectid, straux1, _dh.Ink_Cartridge, _dh.Color_Cyan, strMARCA, intAddress, strSerial, intNivel)
 
                 strMARCA = snmpversion.VbList.Item(15).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 intNivel = CInt(snmpversion.VbList.Item(16).Value.ToString)
                 strCOR = _dh.Color_Magenta
                 strNivel = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strlastrefresh & ResourceStrings.GetString(82438990) & straux1 & ResourceStrings.GetString(82438990) & coverage6 & ResourceStrings.GetString(82438990) & strMARCA & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & strNivel & ResourceStrings.GetString(82438990) & strCORV1 & ResourceStrings.GetString(82438990) & intNivel & ResourceStrings.GetString(82438990) & strCOR)
-                WriteSPLData(_deviceName, _deviceSerial, strLastRefreshSPL, strsystemdescription, strsystemobjectid, straux1, _dh.Ink_Cartridge, _dh.Color_Magenta, strMARCA, intAddress, strSerial, intNivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strLastRefreshSPL, strsystemdescription, strsystemobjectid, straux1, _dh.Ink_Cartridge, _dh.Color_Magenta, strMARCA, intAddress, strSerial, intNivel)
 
                 strMARCA = snmpversion.VbList.Item(17).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 intNivel = CInt(snmpversion.VbList.Item(18).Value.ToString)
                 strCOR = _dh.Color_Yellow
                 strNivel = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strlastrefresh & ResourceStrings.GetString(82438990) & straux1 & ResourceStrings.GetString(82438990) & coverage6 & ResourceStrings.GetString(82438990) & strMARCA & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & strNivel & ResourceStrings.GetString(82438990) & strCORV1 & ResourceStrings.GetString(82438990) & intNivel & ResourceStrings.GetString(82438990) & strCOR)
-                WriteSPLData(_deviceName, _deviceSerial, strLastRefreshSPL, strsystemdescription, strsystemobjectid, straux1, _dh.Ink_Cartridge, _dh.Color_Yellow, strMARCA, intAddress, strSerial, intNivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strLastRefreshSPL, strsystemdescription, strsystemobjectid, straux1, _dh.Ink_Cartridge, _dh.Color_Yellow, strMARCA, intAddress, strSerial, intNivel)
 
                 ' Waste ink is not part of the main request, so its level comes from its own
                 ' query. The waste-ink name fills both the brand and the type columns.
@@ -244,7 +244,7 @@ Partial Public Class GetData
                 strCOR = _dh.Color_Na
                 strNivel = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strlastrefresh & ResourceStrings.GetString(82438990) & straux1 & ResourceStrings.GetString(82438990) & coverage6 & ResourceStrings.GetString(82438990) & strMARCA & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82438990) & strNivel & ResourceStrings.GetString(82438990) & _dh.Waste_Ink & ResourceStrings.GetString(82438990) & intNivel & ResourceStrings.GetString(82438990) & strCOR)
-                WriteSPLData(_deviceName, _deviceSerial, strLastRefreshSPL, strsystemdescription, strsystemobjectid, straux1, _dh.Waste_Ink, _dh.Color_Na, strMARCA, coverage6, strSerial, intNivel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, strLastRefreshSPL, strsystemdescription, strsystemobjectid, straux1, _dh.Waste_Ink, _dh.Color_Na, strMARCA, coverage6, strSerial, intNivel)
 
             Catch ex As Exception
                 ' A failure at any colour stops the rest, including waste ink, but lines already
@@ -267,7 +267,7 @@ Partial Public Class GetData
                 ' XML and history have their own handler, so their failure is logged apart from
                 ' the supply failure. Alerts and events are already stored by the time this runs.
                 WriteXMLData(ip_address, comm_str, snmp_version, strsystemobjectid, strsystemdescription, straux1, strlastrefresh)
-                write_history(_deviceName, _deviceSerial, strlastrefresh, strsystemobjectid, strsystemdescription, straux1, strserialno, strsystemurl, strsystemvendor, strmodelname, varValue7, ip_address, strsystemname, strSetDados, strGetDados)
+                SaveInventoryReport(_deviceName, _deviceSerial, strlastrefresh, strsystemobjectid, strsystemdescription, straux1, strserialno, strsystemurl, strsystemvendor, strmodelname, varValue7, ip_address, strsystemname, strSetDados, strGetDados)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -115,7 +115,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + "|" + _deviceSerial + "|" + dateText + "|" + serialNumber + "|" + CStr(totalPages) + "|" + supplyName + "|" + supplySerial + "|" + supplyInfo + "|" + cartridgeType + "|" + CStr(supplyLevel) + "|" + supplyColor)
 
                 'Realiza Inserção
-                Sup_LogIns(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalPages, supplySerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalPages, supplySerial, supplyLevel)
 
                 supplyName = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.43.11.1.1.9.1.2").Replace("|", String.Empty)
                 supplyLevel = QueryValueInt(ipaddress, community, senha, "1.3.6.1.2.1.43.11.1.1.8.1.2") 'Valor Atual
@@ -124,7 +124,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + "|" + _deviceSerial + "|" + dateText + "|" + serialNumber + "|" + CStr(totalPages) + "|" + supplyName + "|" + supplySerial + "|" + supplyInfo + "|" + cartridgeType + "|" + CStr(supplyLevel) + "|" + supplyColor)
 
                 'Realiza Inserção
-                Sup_LogIns(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyName, oneSidePages, supplySerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyName, oneSidePages, supplySerial, supplyLevel)
 
                 supplyName = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.43.11.1.1.9.1.3").Replace("|", String.Empty)
                 supplyLevel = QueryValueInt(ipaddress, community, senha, "1.3.6.1.2.1.43.11.1.1.8.1.3") 'Valor Atual
@@ -133,7 +133,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + "|" + _deviceSerial + "|" + dateText + "|" + serialNumber + "|" + CStr(totalPages) + "|" + supplyName + "|" + supplySerial + "|" + supplyInfo + "|" + cartridgeType + "|" + CStr(supplyLevel) + "|" + supplyColor)
 
                 'Realiza Inserção
-                Sup_LogIns(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyName, oneSidePages, supplySerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyName, oneSidePages, supplySerial, supplyLevel)
 
                 supplyName = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.43.11.1.1.9.1.4").Replace("|", String.Empty)
                 supplyLevel = QueryValueInt(ipaddress, community, senha, "1.3.6.1.2.1.43.11.1.1.8.1.4") 'Valor Atual
@@ -142,7 +142,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + "|" + _deviceSerial + "|" + dateText + "|" + serialNumber + "|" + CStr(totalPages) + "|" + supplyName + "|" + supplySerial + "|" + supplyInfo + "|" + cartridgeType + "|" + CStr(supplyLevel) + "|" + supplyColor)
 
                 'Realiza Inserção
-                Sup_LogIns(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyName, oneSidePages, supplySerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyName, oneSidePages, supplySerial, supplyLevel)
 
             Catch ex As Exception
                 'Escreve Log Erro
@@ -177,7 +177,7 @@ Partial Public Class GetData
             'Grava XML
             Try
                 WriteXMLData(ipaddress, community, senha, deviceType, deviceCode, serialNumber, dateText)
-                XMLLote(_deviceName, _deviceSerial, dateText, deviceType, deviceCode, serialNumber, firmware, modelName, statusText, supply1, supply2, ipaddress, location, batchParam1, batchParam2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, deviceType, deviceCode, serialNumber, firmware, modelName, statusText, supply1, supply2, ipaddress, location, batchParam1, batchParam2)
             Catch ex As Exception
                 'Escreve Log Erro
                 _errorLog.Add("===============================================================")
@@ -302,7 +302,7 @@ Partial Public Class GetData
                 supplyInfo = String.Empty
                 _detailLines.Add(_deviceName + "|" + _deviceSerial + "|" + dateText + "|" + serialNumber + "|" + CStr(totalPages) + "|" + supplyName + "|" + supplySerial + "|" + supplyInfo + "|" + cartridgeType + "|" + CStr(supplyLevel) + "|" + supplyColor)
                 'Realiza Inserção
-                Sup_LogIns(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalPages, supplySerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalPages, supplySerial, supplyLevel)
 
             Catch ex As Exception
                 'Escreve Log Erro
@@ -325,7 +325,7 @@ Partial Public Class GetData
             'Grava XML
             Try
                 WriteXMLData(ipaddress, community, senha, deviceType, deviceCode, serialNumber, dateText)
-                XMLLote(_deviceName, _deviceSerial, dateText, deviceType, deviceCode, serialNumber, firmware, modelName, statusText, supply1, supply2, ipaddress, location, batchParam1, batchParam2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, deviceType, deviceCode, serialNumber, firmware, modelName, statusText, supply1, supply2, ipaddress, location, batchParam1, batchParam2)
             Catch ex As Exception
                 'Escreve Log Erro
                 _errorLog.Add("===============================================================")
@@ -417,7 +417,7 @@ Partial Public Class GetData
                 supplyInfo = String.Empty
                 _detailLines.Add(_deviceName + "|" + _deviceSerial + "|" + dateText + "|" + serialNumber + "|" + CStr(totalPages) + "|" + supplyName + "|" + supplySerial + "|" + supplyInfo + "|" + cartridgeType + "|" + CStr(supplyLevel) + "|" + supplyColor)
                 'Realiza Inserção
-                Sup_LogIns(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalPages, supplySerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeText, deviceCode, deviceType, serialNumber, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalPages, supplySerial, supplyLevel)
 
             Catch ex As Exception
                 'Escreve Log Erro
@@ -440,7 +440,7 @@ Partial Public Class GetData
             'Grava XML
             Try
                 WriteXMLData(ipaddress, community, senha, deviceType, deviceCode, serialNumber, dateText)
-                XMLLote(_deviceName, _deviceSerial, dateText, deviceType, deviceCode, serialNumber, firmware, modelName, statusText, supply1, supply2, ipaddress, location, batchParam1, batchParam2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, deviceType, deviceCode, serialNumber, firmware, modelName, statusText, supply1, supply2, ipaddress, location, batchParam1, batchParam2)
             Catch ex As Exception
                 'Escreve Log Erro
                 _errorLog.Add("===============================================================")

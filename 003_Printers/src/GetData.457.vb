@@ -115,7 +115,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs first. If it throws, AddPrinterPart2 is skipped and only the
                 ' log entry is written.
                 WriteXMLData(sRedeIP, strComunSNMP, strVersaoSNMP, strDescricao, OIDnodeMPSTime, nameDevice, DataMedicao)
-                AddPrinterPart2(_deviceName, _deviceSerial, DataMedicao, strDescricao, OIDnodeMPSTime, nameDevice, strIPAddr, OIDnodeMPSSerialNumber, redeStatus, OIDdevFWVersion, OIDdevOSVersion, sRedeIP, OIDdevMPSNumber, sParamFixo1, sParamFixo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataMedicao, strDescricao, OIDnodeMPSTime, nameDevice, strIPAddr, OIDnodeMPSSerialNumber, redeStatus, OIDdevFWVersion, OIDdevOSVersion, sRedeIP, OIDdevMPSNumber, sParamFixo1, sParamFixo2)
 
             Catch ex As Exception
                 ' Each log entry is framed by the same marker line before and after. GravaLogError
@@ -204,7 +204,7 @@ Partial Public Class GetData
             'snmp version (1,2 or 3)
 
             ' IpAddress class is easy way to pass string IPAddress to Agent and Target Class
-            Dim oIp As New IpAddress(sRedeIP)
+            Dim oIp As New SnmpSharpNet.IpAddress(sRedeIP)
             'Construct target
 
             Dim Target As New UdpTarget(CType(oIp, System.Net.IPAddress), 161, 2000, 1)
@@ -324,7 +324,7 @@ Partial Public Class GetData
                 'GRAVANDO VALORES DE TONER
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataMedicao & ResourceStrings.GetString(82438990) & nameDevice & ResourceStrings.GetString(82438990) & nTotalPages & ResourceStrings.GetString(82438990) & OIDdevCurrentTime & ResourceStrings.GetString(82438990) & OIDPrinterName & ResourceStrings.GetString(82438990) & OIDconsPrinterSerialNumber & ResourceStrings.GetString(82438990) & nToner & ResourceStrings.GetString(82438990) & nVLNormalTonerBlack & ResourceStrings.GetString(82438990) & nVLNormalTonerYellow)
 
-                AddAdditionalInfoPrinter(_deviceName, _deviceSerial, HoraMedicao, OIDnodeMPSTime, strDescricao, nameDevice, nToner, nVLNormalTonerYellow, OIDdevCurrentTime, nTotalPages, OIDPrinterName, nVLNormalTonerBlack)
+                SaveSupplyLevel(_deviceName, _deviceSerial, HoraMedicao, OIDnodeMPSTime, strDescricao, nameDevice, nToner, nVLNormalTonerYellow, OIDdevCurrentTime, nTotalPages, OIDPrinterName, nVLNormalTonerBlack)
 
             Catch ex As Exception
                 'So cai dentro da exceção se alguma variavel retornar OIDnosuch (no such instance) Não cai por Timeout
@@ -347,7 +347,7 @@ Partial Public Class GetData
             Try
                 ' If WriteXMLData throws, AddPrinterPart2 does not run for this device.
                 WriteXMLData(sRedeIP, strComunSNMP, strVersaoSNMP, strDescricao, OIDnodeMPSTime, nameDevice, DataMedicao)
-                AddPrinterPart2(_deviceName, _deviceSerial, DataMedicao, strDescricao, OIDnodeMPSTime, nameDevice, strIPAddr, OIDnodeMPSSerialNumber, redeStatus, OIDdevFWVersion, OIDdevOSVersion, sRedeIP, OIDdevMPSNumber, sParamFixo1, sParamFixo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataMedicao, strDescricao, OIDnodeMPSTime, nameDevice, strIPAddr, OIDnodeMPSSerialNumber, redeStatus, OIDdevFWVersion, OIDdevOSVersion, sRedeIP, OIDdevMPSNumber, sParamFixo1, sParamFixo2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

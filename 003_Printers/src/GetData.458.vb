@@ -150,28 +150,28 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + timeStamp + ResourceStrings.GetString(82438990) + printerId + ResourceStrings.GetString(82438990) + CStr(counter1) + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + docSerial + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
                 ' The black reading is saved with counter1, and the cyan, magenta and yellow
                 ' readings with counter3. Every detail line shows counter1.
-                SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, upTime, deviceCode, printerId, _dh.Ink_Cartridge, _dh.Color_Black, supplySerial, counter1, docSerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, upTime, deviceCode, printerId, _dh.Ink_Cartridge, _dh.Color_Black, supplySerial, counter1, docSerial, supplyLevel)
 
                 supplySerial = result.Pdu.VbList(13).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(result.Pdu.VbList(14).Value.ToString())
                 supplyColor = _dh.Color_Cyan
                 supplyNote = String.Empty
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + timeStamp + ResourceStrings.GetString(82438990) + printerId + ResourceStrings.GetString(82438990) + CStr(counter1) + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + docSerial + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, upTime, deviceCode, printerId, _dh.Ink_Cartridge, _dh.Color_Cyan, supplySerial, counter3, docSerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, upTime, deviceCode, printerId, _dh.Ink_Cartridge, _dh.Color_Cyan, supplySerial, counter3, docSerial, supplyLevel)
 
                 supplySerial = result.Pdu.VbList(15).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(result.Pdu.VbList(16).Value.ToString())
                 supplyColor = _dh.Color_Magenta
                 supplyNote = String.Empty
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + timeStamp + ResourceStrings.GetString(82438990) + printerId + ResourceStrings.GetString(82438990) + CStr(counter1) + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + docSerial + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, upTime, deviceCode, printerId, _dh.Ink_Cartridge, _dh.Color_Magenta, supplySerial, counter3, docSerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, upTime, deviceCode, printerId, _dh.Ink_Cartridge, _dh.Color_Magenta, supplySerial, counter3, docSerial, supplyLevel)
 
                 supplySerial = result.Pdu.VbList(17).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(result.Pdu.VbList(18).Value.ToString())
                 supplyColor = _dh.Color_Yellow
                 supplyNote = String.Empty
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + timeStamp + ResourceStrings.GetString(82438990) + printerId + ResourceStrings.GetString(82438990) + CStr(counter1) + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + docSerial + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, upTime, deviceCode, printerId, _dh.Ink_Cartridge, _dh.Color_Yellow, supplySerial, counter3, docSerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, upTime, deviceCode, printerId, _dh.Ink_Cartridge, _dh.Color_Yellow, supplySerial, counter3, docSerial, supplyLevel)
 
                 ' The waste-ink values are not in the batched request. They come from two extra
                 ' queries to the same host with the same community and version.
@@ -181,7 +181,7 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Na
                 supplyNote = String.Empty
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + timeStamp + ResourceStrings.GetString(82438990) + printerId + ResourceStrings.GetString(82438990) + CStr(counter1) + ResourceStrings.GetString(82438990) + supplySerial + ResourceStrings.GetString(82438990) + docSerial + ResourceStrings.GetString(82438990) + supplyNote + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, upTime, deviceCode, printerId, supplyType, supplyColor, supplySerial, counter1, docSerial, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, upTime, deviceCode, printerId, supplyType, supplyColor, supplySerial, counter1, docSerial, supplyLevel)
 
             Catch ex As Exception
                 ' Each failure writes a bracketed block of entries: marker, timestamped context,
@@ -203,7 +203,7 @@ Partial Public Class GetData
             ' logged and not rethrown, so Alertas and Eventos keep their values.
             Try
                 WriteXMLData(host, community, versionText, deviceCode, upTime, printerId, timeStamp)
-                SaveDeviceDetails(_deviceName, _deviceSerial, timeStamp, deviceCode, upTime, printerId, printerInfo, firmware, modelName, decodedText1, decodedText2, host, brand, fieldA, fieldB)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, deviceCode, upTime, printerId, printerInfo, firmware, modelName, decodedText1, decodedText2, host, brand, fieldA, fieldB)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

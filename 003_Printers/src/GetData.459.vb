@@ -167,7 +167,7 @@ Partial Public Class GetData
                 MyCartsSerial = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeNowData & ResourceStrings.GetString(82438990) & serialCode & ResourceStrings.GetString(82438990) & totalPaginas & ResourceStrings.GetString(82438990) & MyCarts & ResourceStrings.GetString(82438990) & MyCartsserialSpl & ResourceStrings.GetString(82438990) & MyCartsSerial & ResourceStrings.GetString(82438990) & cartridgeDoc & ResourceStrings.GetString(82438990) & cartridgeColorVal & ResourceStrings.GetString(82438990) & cartridgeColor)
 
-                mySaveArticles(_deviceName, _deviceSerial, DateTimeNow, upTime, gerenciador, serialCode, _dh.Ink_Cartridge, _dh.Color_Black, MyCarts, totalPaginas, MyCartsserialSpl, cartridgeColorVal)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateTimeNow, upTime, gerenciador, serialCode, _dh.Ink_Cartridge, _dh.Color_Black, MyCarts, totalPaginas, MyCartsserialSpl, cartridgeColorVal)
 
                 MyCarts = Status.Pdu.VbList(13).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 cartridgeColorVal = CInt(Status.Pdu.VbList(14).Value.ToString)
@@ -176,7 +176,7 @@ Partial Public Class GetData
                 MyCartsSerial = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeNowData & ResourceStrings.GetString(82438990) & serialCode & ResourceStrings.GetString(82438990) & totalPaginas & ResourceStrings.GetString(82438990) & MyCarts & ResourceStrings.GetString(82438990) & MyCartsserialSpl & ResourceStrings.GetString(82438990) & MyCartsSerial & ResourceStrings.GetString(82438990) & cartridgeDoc & ResourceStrings.GetString(82438990) & cartridgeColorVal & ResourceStrings.GetString(82438990) & cartridgeColor)
 
-                mySaveArticles(_deviceName, _deviceSerial, DateTimeNow, upTime, gerenciador, serialCode, _dh.Ink_Cartridge, _dh.Color_Cyan, MyCarts, totalPaginasDuplex, MyCartsserialSpl, cartridgeColorVal)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateTimeNow, upTime, gerenciador, serialCode, _dh.Ink_Cartridge, _dh.Color_Cyan, MyCarts, totalPaginasDuplex, MyCartsserialSpl, cartridgeColorVal)
 
                 MyCarts = Status.Pdu.VbList(15).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 cartridgeColorVal = CInt(Status.Pdu.VbList(16).Value.ToString)
@@ -185,7 +185,7 @@ Partial Public Class GetData
                 MyCartsSerial = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeNowData & ResourceStrings.GetString(82438990) & serialCode & ResourceStrings.GetString(82438990) & totalPaginas & ResourceStrings.GetString(82438990) & MyCarts & ResourceStrings.GetString(82438990) & MyCartsserialSpl & ResourceStrings.GetString(82438990) & MyCartsSerial & ResourceStrings.GetString(82438990) & cartridgeDoc & ResourceStrings.GetString(82438990) & cartridgeColorVal & ResourceStrings.GetString(82438990) & cartridgeColor)
 
-                mySaveArticles(_deviceName, _deviceSerial, DateTimeNow, upTime, gerenciador, serialCode, _dh.Ink_Cartridge, _dh.Color_Magenta, MyCarts, totalPaginasDuplex, MyCartsserialSpl, cartridgeColorVal)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateTimeNow, upTime, gerenciador, serialCode, _dh.Ink_Cartridge, _dh.Color_Magenta, MyCarts, totalPaginasDuplex, MyCartsserialSpl, cartridgeColorVal)
 
                 MyCarts = Status.Pdu.VbList(17).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 cartridgeColorVal = CInt(Status.Pdu.VbList(18).Value.ToString)
@@ -194,7 +194,7 @@ Partial Public Class GetData
                 MyCartsSerial = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeNowData & ResourceStrings.GetString(82438990) & serialCode & ResourceStrings.GetString(82438990) & totalPaginas & ResourceStrings.GetString(82438990) & MyCarts & ResourceStrings.GetString(82438990) & MyCartsserialSpl & ResourceStrings.GetString(82438990) & MyCartsSerial & ResourceStrings.GetString(82438990) & cartridgeDoc & ResourceStrings.GetString(82438990) & cartridgeColorVal & ResourceStrings.GetString(82438990) & cartridgeColor)
 
-                mySaveArticles(_deviceName, _deviceSerial, DateTimeNow, upTime, gerenciador, serialCode, _dh.Ink_Cartridge, _dh.Color_Yellow, MyCarts, totalPaginasDuplex, MyCartsserialSpl, cartridgeColorVal)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateTimeNow, upTime, gerenciador, serialCode, _dh.Ink_Cartridge, _dh.Color_Yellow, MyCarts, totalPaginasDuplex, MyCartsserialSpl, cartridgeColorVal)
 
             Catch ex As Exception
 
@@ -220,7 +220,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(impressora, comunnity, versao, gerenciador, upTime, serialCode, DateTimeNowData)
-                mySaveSerialnew(_deviceName, _deviceSerial, DateTimeNowData, gerenciador, upTime, serialCode, serialCodeNew, printerName, printerStatusText, serialCodeHex1, serialCodeHex2, impressora, versaoEquip, totalHRDPrinters, totalHRDPrintersStatus)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeNowData, gerenciador, upTime, serialCode, serialCodeNew, printerName, printerStatusText, serialCodeHex1, serialCodeHex2, impressora, versaoEquip, totalHRDPrinters, totalHRDPrintersStatus)
 
             Catch ex As Exception
 

@@ -160,7 +160,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip_rede, descricao, comunidade, strBrand, strModel, strNumSerie, data_hora)
 
-                WriteBDData(_deviceName, _deviceSerial, data_hora, strBrand, strModel, strNumSerie, strDetailA, strDetailC, strStatus, String.Empty, String.Empty, ip_rede, strDetailB, strCode1, strCode2)
+                SaveInventoryReport(_deviceName, _deviceSerial, data_hora, strBrand, strModel, strNumSerie, strDetailA, strDetailC, strStatus, String.Empty, String.Empty, ip_rede, strDetailB, strCode1, strCode2)
 
             Catch ex As Exception
                 ' The error block always has four lines: a separator line, a timestamped
@@ -299,7 +299,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip_rede, descricao, comunidade, strBrand, strModel, strNumSerie, data_hora)
 
-                WriteBDData(_deviceName, _deviceSerial, data_hora, strBrand, strModel, strNumSerie, strDetailA, strDetailC, strStatus, String.Empty, String.Empty, ip_rede, strDetailB, strCode1, strCode2)
+                SaveInventoryReport(_deviceName, _deviceSerial, data_hora, strBrand, strModel, strNumSerie, strDetailA, strDetailC, strStatus, String.Empty, String.Empty, ip_rede, strDetailB, strCode1, strCode2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -427,7 +427,7 @@ Partial Public Class GetData
 
                 WriteXMLData(ip_rede, descricao, comunidade, strBrand, strModel, strNumSerie, data_hora)
 
-                WriteBDData(_deviceName, _deviceSerial, data_hora, strBrand, strModel, strNumSerie, strDetailA, strDetailC, strStatus, String.Empty, String.Empty, ip_rede, strDetailB, strCode1, strCode2)
+                SaveInventoryReport(_deviceName, _deviceSerial, data_hora, strBrand, strModel, strNumSerie, strDetailA, strDetailC, strStatus, String.Empty, String.Empty, ip_rede, strDetailB, strCode1, strCode2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

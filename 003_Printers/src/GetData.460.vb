@@ -228,7 +228,7 @@ Partial Public Class GetData
                 ' lines depends on this order.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_registro & ResourceStrings.GetString(82438990) & Val_Serie_Impresora & ResourceStrings.GetString(82438990) & Cont_ID & ResourceStrings.GetString(82438990) & Cartucho_Alerta & ResourceStrings.GetString(82438990) & Serial_Doc & ResourceStrings.GetString(82438990) & Cartucho_Val_Alerta & ResourceStrings.GetString(82438990) & CartuchoName_HP_CLJ_4005 & ResourceStrings.GetString(82438990) & perc_cartucho & ResourceStrings.GetString(82438990) & cartucho_cor)
                 ' The black reading is stored with Cont_ID as its counter.
-                SaveCartridgeReading(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Ink_Cartridge, _dh.Color_Black, Cartucho_Alerta, Cont_ID, Serial_Doc, perc_cartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Ink_Cartridge, _dh.Color_Black, Cartucho_Alerta, Cont_ID, Serial_Doc, perc_cartucho)
 
                 'No info available so we use the generic Waste_Ink
                 Cartucho_Alerta = _dh.Waste_Ink
@@ -238,7 +238,7 @@ Partial Public Class GetData
                 ' The cartridge-name field carries _dh.Waste_Ink here instead of the Ink_Cartridge
                 ' name used in the black line.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_registro & ResourceStrings.GetString(82438990) & Val_Serie_Impresora & ResourceStrings.GetString(82438990) & Cont_ID & ResourceStrings.GetString(82438990) & Cartucho_Alerta & ResourceStrings.GetString(82438990) & Serial_Doc & ResourceStrings.GetString(82438990) & Cartucho_Val_Alerta & ResourceStrings.GetString(82438990) & _dh.Waste_Ink & ResourceStrings.GetString(82438990) & perc_cartucho & ResourceStrings.GetString(82438990) & cartucho_cor)
-                SaveCartridgeReading(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Waste_Ink, _dh.Color_Na, Cartucho_Alerta, Cont_ID, Serial_Doc, perc_cartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Waste_Ink, _dh.Color_Na, Cartucho_Alerta, Cont_ID, Serial_Doc, perc_cartucho)
             Catch ex As Exception
                 ' Each error block is framed by the same line at top and bottom, holds three
                 ' timestamped lines (message, ip, exception text), and is followed by
@@ -263,7 +263,7 @@ Partial Public Class GetData
                 ' The XML is written before the table. If WriteXMLData throws, WriteTable is
                 ' skipped and only the error is logged.
                 WriteXMLData(ip, community, snmp_v, descr, Serie_Imp, Val_Serie_Impresora, data_registro)
-                WriteTable(_deviceName, _deviceSerial, data_registro, descr, Serie_Imp, Val_Serie_Impresora, modelo, Name_Printer, Alert_INFO, contador_total_paginas, tempo_Processamento_str, ip, status_printer, formato_registro, nome_arquivo_xml)
+                SaveInventoryReport(_deviceName, _deviceSerial, data_registro, descr, Serie_Imp, Val_Serie_Impresora, modelo, Name_Printer, Alert_INFO, contador_total_paginas, tempo_Processamento_str, ip, status_printer, formato_registro, nome_arquivo_xml)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -483,7 +483,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_registro & ResourceStrings.GetString(82438990) & Val_Serie_Impresora & ResourceStrings.GetString(82438990) & Cont_ID & ResourceStrings.GetString(82438990) & Cartucho_Alerta & ResourceStrings.GetString(82438990) & Serial_Doc & ResourceStrings.GetString(82438990) & Cartucho_Val_Alerta & ResourceStrings.GetString(82438990) & CartuchoName_HP_CLJ_4005 & ResourceStrings.GetString(82438990) & perc_cartucho & ResourceStrings.GetString(82438990) & cartucho_cor)
                 ' Black is stored with Cont_ID as its counter. Cyan, magenta and yellow are stored
                 ' with Contador_Desvio_Cyan.
-                SaveCartridgeReading(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Ink_Cartridge, _dh.Color_Black, Cartucho_Alerta, Cont_ID, Serial_Doc, perc_cartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Ink_Cartridge, _dh.Color_Black, Cartucho_Alerta, Cont_ID, Serial_Doc, perc_cartucho)
 
                 Cartucho_Alerta = QueryValueText(ip, community, snmp_v, ResourceStrings.GetString(82442279))
                 perc_cartucho = QueryValueInt(ip, community, snmp_v, ResourceStrings.GetString(82442715))
@@ -492,21 +492,21 @@ Partial Public Class GetData
                 ' Every colour line carries the same Ink_Cartridge name. Only the colour field
                 ' tells them apart.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_registro & ResourceStrings.GetString(82438990) & Val_Serie_Impresora & ResourceStrings.GetString(82438990) & Cont_ID & ResourceStrings.GetString(82438990) & Cartucho_Alerta & ResourceStrings.GetString(82438990) & Serial_Doc & ResourceStrings.GetString(82438990) & Cartucho_Val_Alerta & ResourceStrings.GetString(82438990) & CartuchoName_HP_CLJ_4005 & ResourceStrings.GetString(82438990) & perc_cartucho & ResourceStrings.GetString(82438990) & cartucho_cor)
-                SaveCartridgeReading(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Ink_Cartridge, _dh.Color_Cyan, Cartucho_Alerta, Contador_Desvio_Cyan, Serial_Doc, perc_cartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Ink_Cartridge, _dh.Color_Cyan, Cartucho_Alerta, Contador_Desvio_Cyan, Serial_Doc, perc_cartucho)
 
                 Cartucho_Alerta = QueryValueText(ip, community, snmp_v, ResourceStrings.GetString(82437954))
                 perc_cartucho = QueryValueInt(ip, community, snmp_v, ResourceStrings.GetString(82437894))
                 cartucho_cor = _dh.Color_Magenta
                 Cartucho_Val_Alerta = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_registro & ResourceStrings.GetString(82438990) & Val_Serie_Impresora & ResourceStrings.GetString(82438990) & Cont_ID & ResourceStrings.GetString(82438990) & Cartucho_Alerta & ResourceStrings.GetString(82438990) & Serial_Doc & ResourceStrings.GetString(82438990) & Cartucho_Val_Alerta & ResourceStrings.GetString(82438990) & CartuchoName_HP_CLJ_4005 & ResourceStrings.GetString(82438990) & perc_cartucho & ResourceStrings.GetString(82438990) & cartucho_cor)
-                SaveCartridgeReading(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Ink_Cartridge, _dh.Color_Magenta, Cartucho_Alerta, Contador_Desvio_Cyan, Serial_Doc, perc_cartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Ink_Cartridge, _dh.Color_Magenta, Cartucho_Alerta, Contador_Desvio_Cyan, Serial_Doc, perc_cartucho)
 
                 Cartucho_Alerta = QueryValueText(ip, community, snmp_v, ResourceStrings.GetString(82442932))
                 perc_cartucho = QueryValueInt(ip, community, snmp_v, ResourceStrings.GetString(82442856))
                 cartucho_cor = _dh.Color_Yellow
                 Cartucho_Val_Alerta = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_registro & ResourceStrings.GetString(82438990) & Val_Serie_Impresora & ResourceStrings.GetString(82438990) & Cont_ID & ResourceStrings.GetString(82438990) & Cartucho_Alerta & ResourceStrings.GetString(82438990) & Serial_Doc & ResourceStrings.GetString(82438990) & Cartucho_Val_Alerta & ResourceStrings.GetString(82438990) & CartuchoName_HP_CLJ_4005 & ResourceStrings.GetString(82438990) & perc_cartucho & ResourceStrings.GetString(82438990) & cartucho_cor)
-                SaveCartridgeReading(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Ink_Cartridge, _dh.Color_Yellow, Cartucho_Alerta, Contador_Desvio_Cyan, Serial_Doc, perc_cartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Leitura_log, Serie_Imp, descr, Val_Serie_Impresora, _dh.Ink_Cartridge, _dh.Color_Yellow, Cartucho_Alerta, Contador_Desvio_Cyan, Serial_Doc, perc_cartucho)
 
             Catch ex As Exception
 
@@ -565,7 +565,7 @@ Partial Public Class GetData
                 ' skipped.
                 WriteXMLData(ip, community, snmp_v, descr, Serie_Imp, Val_Serie_Impresora, data_registro)
 
-                WriteTable(_deviceName, _deviceSerial, data_registro, descr, Serie_Imp, Val_Serie_Impresora, modelo, Name_Printer, Alert_INFO, contador_total_paginas, tempo_Processamento_str, ip, status_printer, formato_registro, nome_arquivo_xml)
+                SaveInventoryReport(_deviceName, _deviceSerial, data_registro, descr, Serie_Imp, Val_Serie_Impresora, modelo, Name_Printer, Alert_INFO, contador_total_paginas, tempo_Processamento_str, ip, status_printer, formato_registro, nome_arquivo_xml)
 
             Catch ex As Exception
 

@@ -173,7 +173,7 @@ Partial Public Class GetData
                        pLabel & ResourceStrings.GetString(82438990) & pCartridge & ResourceStrings.GetString(82438990) & pSupplyLevel & ResourceStrings.GetString(82438990) & pColor)
                 ' Black is saved with the mono counter, while cyan, magenta and yellow below get
                 ' the colour counter. Every detail line carries the mono counter.
-                SaveSupplyCounter(_deviceName, _deviceSerial, pTime, pModel, pBrand, pDeviceMode, _dh.Ink_Cartridge, _dh.Color_Black, pSupplyName, pMonoCount, pSplSerial, pSupplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, pTime, pModel, pBrand, pDeviceMode, _dh.Ink_Cartridge, _dh.Color_Black, pSupplyName, pMonoCount, pSplSerial, pSupplyLevel)
 
                 pSupplyName = CallByName(CallByName(CallByName(pResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 pSupplyLevel = CInt(CallByName(CallByName(CallByName(pResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString)
@@ -183,7 +183,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & pBegin & ResourceStrings.GetString(82438990) & pDeviceMode & ResourceStrings.GetString(82438990) &
                        pMonoCount & ResourceStrings.GetString(82438990) & pSupplyName & ResourceStrings.GetString(82438990) & pSplSerial & ResourceStrings.GetString(82438990) &
                        pLabel & ResourceStrings.GetString(82438990) & pCartridge & ResourceStrings.GetString(82438990) & pSupplyLevel & ResourceStrings.GetString(82438990) & pColor)
-                SaveSupplyCounter(_deviceName, _deviceSerial, pTime, pModel, pBrand, pDeviceMode, _dh.Ink_Cartridge, _dh.Color_Cyan, pSupplyName, pColorCount, pSplSerial, pSupplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, pTime, pModel, pBrand, pDeviceMode, _dh.Ink_Cartridge, _dh.Color_Cyan, pSupplyName, pColorCount, pSplSerial, pSupplyLevel)
 
                 pSupplyName = CallByName(CallByName(CallByName(pResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 pSupplyLevel = CInt(CallByName(CallByName(CallByName(pResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString)
@@ -193,7 +193,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & pBegin & ResourceStrings.GetString(82438990) & pDeviceMode & ResourceStrings.GetString(82438990) &
                        pMonoCount & ResourceStrings.GetString(82438990) & pSupplyName & ResourceStrings.GetString(82438990) & pSplSerial & ResourceStrings.GetString(82438990) &
                        pLabel & ResourceStrings.GetString(82438990) & pCartridge & ResourceStrings.GetString(82438990) & pSupplyLevel & ResourceStrings.GetString(82438990) & pColor)
-                SaveSupplyCounter(_deviceName, _deviceSerial, pTime, pModel, pBrand, pDeviceMode, _dh.Ink_Cartridge, _dh.Color_Magenta, pSupplyName, pColorCount, pSplSerial, pSupplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, pTime, pModel, pBrand, pDeviceMode, _dh.Ink_Cartridge, _dh.Color_Magenta, pSupplyName, pColorCount, pSplSerial, pSupplyLevel)
 
                 pSupplyName = CallByName(CallByName(CallByName(pResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 pSupplyLevel = CInt(CallByName(CallByName(CallByName(pResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString)
@@ -203,7 +203,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & pBegin & ResourceStrings.GetString(82438990) & pDeviceMode & ResourceStrings.GetString(82438990) &
                        pMonoCount & ResourceStrings.GetString(82438990) & pSupplyName & ResourceStrings.GetString(82438990) & pSplSerial & ResourceStrings.GetString(82438990) &
                        pLabel & ResourceStrings.GetString(82438990) & pCartridge & ResourceStrings.GetString(82438990) & pSupplyLevel & ResourceStrings.GetString(82438990) & pColor)
-                SaveSupplyCounter(_deviceName, _deviceSerial, pTime, pModel, pBrand, pDeviceMode, _dh.Ink_Cartridge, _dh.Color_Yellow, pSupplyName, pColorCount, pSplSerial, pSupplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, pTime, pModel, pBrand, pDeviceMode, _dh.Ink_Cartridge, _dh.Color_Yellow, pSupplyName, pColorCount, pSplSerial, pSupplyLevel)
 
             Catch ex As Exception
                 ' Each failure adds a block of a separator, a timestamped message, the IP, the
@@ -228,7 +228,7 @@ Partial Public Class GetData
                 '1.15.8.2017 - Grava contadores XML
                 WriteXMLData(pIPAddress, pCommunity, pSnmpVersion, pBrand, pModel, pDeviceMode, pBegin)
 
-                SaveDeviceStatus(_deviceName, _deviceSerial, pBegin, pBrand, pModel, pDeviceMode, pFavorited, pDeviceName, pAlerts, pAlertCode, pAlertError, pIPAddress, pSerial, pExtraInfo, pSourceTag)
+                SaveInventoryReport(_deviceName, _deviceSerial, pBegin, pBrand, pModel, pDeviceMode, pFavorited, pDeviceName, pAlerts, pAlertCode, pAlertError, pIPAddress, pSerial, pExtraInfo, pSourceTag)
 
             Catch ex As Exception
                 '3.0.14.2018

@@ -314,7 +314,7 @@ Partial Public Class GetData
                 ' Gravar o XML 
                 Me.WriteXMLData(ip, comm, tipo, model, brand, total1, stx)
 
-                Me.SaveDeviceData(_deviceName, _deviceSerial, stx, model, brand, total1, _
+                Me.SaveInventoryReport(_deviceName, _deviceSerial, stx, model, brand, total1, _
                       serial, serialBW, vendor, decodedText1, decodedText2, ip, _
                       printerName, oidDateTime, oidIdImp)
 

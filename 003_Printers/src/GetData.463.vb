@@ -178,28 +178,28 @@ Partial Public Class GetData
                 tonerhp = String.Empty
                 _detailLines.Add(_deviceName + vbTab + _deviceSerial + vbTab + fecha + vbTab + sStatus + vbTab + confImpX.ToString + vbTab + tonerssp + vbTab + tonersubtot + vbTab + tonerhp + vbTab + celda + vbTab + largo.ToString + vbTab + colorX)
                 ' Toner 1 stores confImpX, while toners 2 to 4 store EstadoImp.
-                InsertarE70W(_deviceName, _deviceSerial, fechaSQL, descversion, sysserialnumberX, sStatus, _dh.Ink_Cartridge, _dh.Color_Black, tonerssp, confImpX, tonersubtot, largo)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fechaSQL, descversion, sysserialnumberX, sStatus, _dh.Ink_Cartridge, _dh.Color_Black, tonerssp, confImpX, tonersubtot, largo)
                 'Toner 2
                 tonerssp = QueryValueText(ip, comunidad, version, "1.3.6.1.2.1.43.8.2.1.12.1.2").Replace(",", " ")
                 largo = QueryValueInt(ip, comunidad, version, "1.3.6.1.2.1.43.11.1.1.8.1.2")
                 colorX = _dh.Color_Cyan
                 tonerhp = String.Empty
                 _detailLines.Add(_deviceName + vbTab + _deviceSerial + vbTab + fecha + vbTab + sStatus + vbTab + confImpX.ToString + vbTab + tonerssp + vbTab + tonersubtot + vbTab + tonerhp + vbTab + celda + vbTab + largo.ToString + vbTab + colorX)
-                InsertarE70W(_deviceName, _deviceSerial, fechaSQL, descversion, sysserialnumberX, sStatus, _dh.Ink_Cartridge, _dh.Color_Cyan, tonerssp, EstadoImp, tonersubtot, largo)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fechaSQL, descversion, sysserialnumberX, sStatus, _dh.Ink_Cartridge, _dh.Color_Cyan, tonerssp, EstadoImp, tonersubtot, largo)
                 'Toner 3
                 tonerssp = QueryValueText(ip, comunidad, version, "1.3.6.1.2.1.43.8.2.1.12.1.3").Replace(",", " ")
                 largo = QueryValueInt(ip, comunidad, version, "1.3.6.1.2.1.43.11.1.1.8.1.3")
                 colorX = _dh.Color_Magenta
                 tonerhp = String.Empty
                 _detailLines.Add(_deviceName + vbTab + _deviceSerial + vbTab + fecha + vbTab + sStatus + vbTab + confImpX.ToString + vbTab + tonerssp + vbTab + tonersubtot + vbTab + tonerhp + vbTab + celda + vbTab + largo.ToString + vbTab + colorX)
-                InsertarE70W(_deviceName, _deviceSerial, fechaSQL, descversion, sysserialnumberX, sStatus, _dh.Ink_Cartridge, _dh.Color_Magenta, tonerssp, EstadoImp, tonersubtot, largo)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fechaSQL, descversion, sysserialnumberX, sStatus, _dh.Ink_Cartridge, _dh.Color_Magenta, tonerssp, EstadoImp, tonersubtot, largo)
                 'Toner 4
                 tonerssp = QueryValueText(ip, comunidad, version, "1.3.6.1.2.1.43.8.2.1.12.1.4").Replace(",", " ")
                 largo = QueryValueInt(ip, comunidad, version, "1.3.6.1.2.1.43.11.1.1.8.1.4")
                 colorX = _dh.Color_Yellow
                 tonerhp = String.Empty
                 _detailLines.Add(_deviceName + vbTab + _deviceSerial + vbTab + fecha + vbTab + sStatus + vbTab + confImpX.ToString + vbTab + tonerssp + vbTab + tonersubtot + vbTab + tonerhp + vbTab + celda + vbTab + largo.ToString + vbTab + colorX)
-                InsertarE70W(_deviceName, _deviceSerial, fechaSQL, descversion, sysserialnumberX, sStatus, _dh.Ink_Cartridge, _dh.Color_Yellow, tonerssp, EstadoImp, tonersubtot, largo)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fechaSQL, descversion, sysserialnumberX, sStatus, _dh.Ink_Cartridge, _dh.Color_Yellow, tonerssp, EstadoImp, tonersubtot, largo)
 
             Catch ex As Exception
                 _logger.TraceLog("FUNC GetDataSys", "tomatoners ERROR: " + ex.Message)
@@ -213,7 +213,7 @@ Partial Public Class GetData
             ' If WriteXMLData throws, InsertarSysE30W is skipped for this poll.
             Try
                 WriteXMLData(ip, comunidad, version, sysserialnumberX, descversion, sStatus, fecha)
-                InsertarSysE30W(_deviceName, _deviceSerial, fecha, sysserialnumberX, descversion, sStatus, estado, arearegistro2, estadoImpX, sspool, ssdev, ip, descripcion2, vbUriPubNetWarmUp, vbUriPubNetAlertaMant)
+                SaveInventoryReport(_deviceName, _deviceSerial, fecha, sysserialnumberX, descversion, sStatus, estado, arearegistro2, estadoImpX, sspool, ssdev, ip, descripcion2, vbUriPubNetWarmUp, vbUriPubNetAlertaMant)
             Catch ex As Exception
                 _logger.TraceLog("FUNC GetDataSys", "error writexml, e30, e50: " + ex.Message)
             End Try

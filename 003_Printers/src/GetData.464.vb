@@ -193,7 +193,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & cdChar_Pipe & _deviceSerial & cdChar_Pipe & scan_start & cdChar_Pipe & a & cdChar_Pipe & CStr(c) & cdChar_Pipe & _
                        ik_descricao & cdChar_Pipe & serial_doc & cdChar_Pipe & serial & cdChar_Pipe & cartridge & cdChar_Pipe & CStr(ik_max_capacidade) & cdChar_Pipe & ink_color)
 
-                PrinterInfo_Insert(_deviceName, _deviceSerial, date_scan, system_description, object_family, a, _dh.Ink_Cartridge, _dh.Color_Black, ik_descricao, c, serial_doc, ik_max_capacidade)
+                SaveSupplyLevel(_deviceName, _deviceSerial, date_scan, system_description, object_family, a, _dh.Ink_Cartridge, _dh.Color_Black, ik_descricao, c, serial_doc, ik_max_capacidade)
 
                 ik_descricao = v.Pdu.VbList(13).Value.ToString.Replace(cdChar_Pipe, String.Empty)
                 ik_max_capacidade = CInt(v.Pdu.VbList(14).Value.ToString)
@@ -204,7 +204,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & cdChar_Pipe & _deviceSerial & cdChar_Pipe & scan_start & cdChar_Pipe & a & cdChar_Pipe & CStr(c) & cdChar_Pipe & _
                       ik_descricao & cdChar_Pipe & serial_doc & cdChar_Pipe & serial & cdChar_Pipe & cartridge & cdChar_Pipe & CStr(ik_max_capacidade) & cdChar_Pipe & ink_color)
 
-                PrinterInfo_Insert(_deviceName, _deviceSerial, date_scan, system_description, object_family, a, _dh.Ink_Cartridge, _dh.Color_Cyan, ik_descricao, c5, serial_doc, ik_max_capacidade)
+                SaveSupplyLevel(_deviceName, _deviceSerial, date_scan, system_description, object_family, a, _dh.Ink_Cartridge, _dh.Color_Cyan, ik_descricao, c5, serial_doc, ik_max_capacidade)
 
                 ik_descricao = v.Pdu.VbList(15).Value.ToString.Replace(cdChar_Pipe, String.Empty)
                 ik_max_capacidade = CInt(v.Pdu.VbList(16).Value.ToString)
@@ -215,7 +215,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & cdChar_Pipe & _deviceSerial & cdChar_Pipe & scan_start & cdChar_Pipe & a & cdChar_Pipe & CStr(c) & cdChar_Pipe & _
                        ik_descricao & cdChar_Pipe & serial_doc & cdChar_Pipe & serial & cdChar_Pipe & cartridge & cdChar_Pipe & CStr(ik_max_capacidade) & cdChar_Pipe & ink_color)
 
-                PrinterInfo_Insert(_deviceName, _deviceSerial, date_scan, system_description, object_family, a, _dh.Ink_Cartridge, _dh.Color_Magenta, ik_descricao, c5, serial_doc, ik_max_capacidade)
+                SaveSupplyLevel(_deviceName, _deviceSerial, date_scan, system_description, object_family, a, _dh.Ink_Cartridge, _dh.Color_Magenta, ik_descricao, c5, serial_doc, ik_max_capacidade)
 
                 ik_descricao = v.Pdu.VbList(17).Value.ToString.Replace(cdChar_Pipe, String.Empty)
                 ik_max_capacidade = CInt(v.Pdu.VbList(18).Value.ToString)
@@ -226,7 +226,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & cdChar_Pipe & _deviceSerial & cdChar_Pipe & scan_start & cdChar_Pipe & a & cdChar_Pipe & CStr(c) & cdChar_Pipe & _
                        ik_descricao & cdChar_Pipe & serial_doc & cdChar_Pipe & serial & cdChar_Pipe & cartridge & cdChar_Pipe & CStr(ik_max_capacidade) & cdChar_Pipe & ink_color)
 
-                PrinterInfo_Insert(_deviceName, _deviceSerial, date_scan, system_description, object_family, a, _dh.Ink_Cartridge, _dh.Color_Yellow, ik_descricao, c5, serial_doc, ik_max_capacidade)
+                SaveSupplyLevel(_deviceName, _deviceSerial, date_scan, system_description, object_family, a, _dh.Ink_Cartridge, _dh.Color_Yellow, ik_descricao, c5, serial_doc, ik_max_capacidade)
 
             Catch ex As Exception
 
@@ -253,7 +253,7 @@ Partial Public Class GetData
                 ' device.
                 WriteXMLData(ThreadValue, ThreadComunnity, ThreadVersion, object_family, system_description, a, scan_start)
 
-                SavePrinterScan(_deviceName, _deviceSerial, scan_start, object_family, system_description, a, step_01, serial_number, bl, c1, c2, ThreadValue, ip, extra_info_1, extra_info_2)
+                SaveInventoryReport(_deviceName, _deviceSerial, scan_start, object_family, system_description, a, step_01, serial_number, bl, c1, c2, ThreadValue, ip, extra_info_1, extra_info_2)
 
             Catch ex As Exception
 

@@ -142,28 +142,28 @@ Partial Public Class GetData
                 LevelPct = _dh.Color_Black
                 Ink_Desc = "HP"
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ActualTime & ResourceStrings.GetString(82438990) & i_sn & ResourceStrings.GetString(82438990) & PageCount_1 & ResourceStrings.GetString(82438990) & iNum_pag & ResourceStrings.GetString(82438990) & iSeq & ResourceStrings.GetString(82438990) & Ink_Desc & ResourceStrings.GetString(82438990) & RGBCode & ResourceStrings.GetString(82438990) & TonnerLevel & ResourceStrings.GetString(82438990) & LevelPct)
-                InsertData(_deviceName, _deviceSerial, Date_Time, sySName, i_mdl, i_sn, RGBCode, LevelPct, iNum_pag, PageCount_1, iSeq, TonnerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_Time, sySName, i_mdl, i_sn, RGBCode, LevelPct, iNum_pag, PageCount_1, iSeq, TonnerLevel)
 
                 iNum_pag = i.Pdu.VbList(13).Value.ToString
                 TonnerLevel = i.Pdu.VbList(14).Value.ToString
                 LevelPct = _dh.Color_Cyan
                 Ink_Desc = "HP"
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ActualTime & ResourceStrings.GetString(82438990) & i_sn & ResourceStrings.GetString(82438990) & PageCount_1 & ResourceStrings.GetString(82438990) & iNum_pag & ResourceStrings.GetString(82438990) & iSeq & ResourceStrings.GetString(82438990) & Ink_Desc & ResourceStrings.GetString(82438990) & RGBCode & ResourceStrings.GetString(82438990) & TonnerLevel & ResourceStrings.GetString(82438990) & LevelPct)
-                InsertData(_deviceName, _deviceSerial, Date_Time, sySName, i_mdl, i_sn, RGBCode, LevelPct, iNum_pag, TonnerLevel_1, iSeq, TonnerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_Time, sySName, i_mdl, i_sn, RGBCode, LevelPct, iNum_pag, TonnerLevel_1, iSeq, TonnerLevel)
 
                 iNum_pag = i.Pdu.VbList(15).Value.ToString
                 TonnerLevel = i.Pdu.VbList(16).Value.ToString
                 LevelPct = _dh.Color_Magenta
                 Ink_Desc = "HP"
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ActualTime & ResourceStrings.GetString(82438990) & i_sn & ResourceStrings.GetString(82438990) & PageCount_1 & ResourceStrings.GetString(82438990) & iNum_pag & ResourceStrings.GetString(82438990) & iSeq & ResourceStrings.GetString(82438990) & Ink_Desc & ResourceStrings.GetString(82438990) & RGBCode & ResourceStrings.GetString(82438990) & TonnerLevel & ResourceStrings.GetString(82438990) & LevelPct)
-                InsertData(_deviceName, _deviceSerial, Date_Time, sySName, i_mdl, i_sn, RGBCode, LevelPct, iNum_pag, TonnerLevel_1, iSeq, TonnerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_Time, sySName, i_mdl, i_sn, RGBCode, LevelPct, iNum_pag, TonnerLevel_1, iSeq, TonnerLevel)
 
                 iNum_pag = i.Pdu.VbList(17).Value.ToString
                 TonnerLevel = i.Pdu.VbList(18).Value.ToString
                 LevelPct = _dh.Color_Yellow
                 Ink_Desc = "HP"
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ActualTime & ResourceStrings.GetString(82438990) & i_sn & ResourceStrings.GetString(82438990) & PageCount_1 & ResourceStrings.GetString(82438990) & iNum_pag & ResourceStrings.GetString(82438990) & iSeq & ResourceStrings.GetString(82438990) & Ink_Desc & ResourceStrings.GetString(82438990) & RGBCode & ResourceStrings.GetString(82438990) & TonnerLevel & ResourceStrings.GetString(82438990) & LevelPct)
-                InsertData(_deviceName, _deviceSerial, Date_Time, sySName, i_mdl, i_sn, RGBCode, LevelPct, iNum_pag, TonnerLevel_1, iSeq, TonnerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_Time, sySName, i_mdl, i_sn, RGBCode, LevelPct, iNum_pag, TonnerLevel_1, iSeq, TonnerLevel)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, "g") & " Erro no Tonner do Equipamento...")
@@ -183,7 +183,7 @@ Partial Public Class GetData
             ' current state is not saved.
             Try
                 WriteXMLData(ip, community, version, i_mdl, sySName, i_sn, ActualTime)
-                savedata_Atual(_deviceName, _deviceSerial, ActualTime, i_mdl, sySName, i_sn, code_vendor, sySDescr, iStatus, ProtectDate, Data_Manufacture, ip, hrDeviceStatus, Data_entrada, targetVersion)
+                SaveInventoryReport(_deviceName, _deviceSerial, ActualTime, i_mdl, sySName, i_sn, code_vendor, sySDescr, iStatus, ProtectDate, Data_Manufacture, ip, hrDeviceStatus, Data_entrada, targetVersion)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, "g") & " Erro no Arquivo de Log...")

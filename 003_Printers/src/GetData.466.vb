@@ -271,7 +271,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sFecha & ResourceStrings.GetString(82438990) & sModel & ResourceStrings.GetString(82438990) & iMonoPages & ResourceStrings.GetString(82438990) & sTonerDescription & ResourceStrings.GetString(82438990) & sSerieToner & ResourceStrings.GetString(82438990) & sCartridgeToner & ResourceStrings.GetString(82438990) & sTypeToner & ResourceStrings.GetString(82438990) & sLevelToner & ResourceStrings.GetString(82438990) & sColorToner)
                 ' Black is recorded with the mono page count. The colour cartridges below are
                 ' recorded with the colour page count.
-                RecordSupplyLevel(_deviceName, _deviceSerial, sFechaHora, sDescription, sManufacturer, sModel, _dh.Ink_Cartridge, _dh.Color_Black, sTonerDescription, iMonoPages, sSerieToner, sLevelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sFechaHora, sDescription, sManufacturer, sModel, _dh.Ink_Cartridge, _dh.Color_Black, sTonerDescription, iMonoPages, sSerieToner, sLevelToner)
 
                 ' A failure in any cartridge leaves the earlier colours recorded and skips the
                 ' later ones.
@@ -280,21 +280,21 @@ Partial Public Class GetData
                 sColorToner = _dh.Color_Cyan
                 sCartridgeToner = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sFecha & ResourceStrings.GetString(82438990) & sModel & ResourceStrings.GetString(82438990) & iMonoPages & ResourceStrings.GetString(82438990) & sTonerDescription & ResourceStrings.GetString(82438990) & sSerieToner & ResourceStrings.GetString(82438990) & sCartridgeToner & ResourceStrings.GetString(82438990) & sTypeToner & ResourceStrings.GetString(82438990) & sLevelToner & ResourceStrings.GetString(82438990) & sColorToner)
-                RecordSupplyLevel(_deviceName, _deviceSerial, sFechaHora, sDescription, sManufacturer, sModel, _dh.Ink_Cartridge, _dh.Color_Cyan, sTonerDescription, iColorPages, sSerieToner, sLevelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sFechaHora, sDescription, sManufacturer, sModel, _dh.Ink_Cartridge, _dh.Color_Cyan, sTonerDescription, iColorPages, sSerieToner, sLevelToner)
 
                 sTonerDescription = oPkt.VbList.Item(15).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 sLevelToner = CInt(oPkt.VbList.Item(16).Value.ToString)
                 sColorToner = _dh.Color_Magenta
                 sCartridgeToner = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sFecha & ResourceStrings.GetString(82438990) & sModel & ResourceStrings.GetString(82438990) & iMonoPages & ResourceStrings.GetString(82438990) & sTonerDescription & ResourceStrings.GetString(82438990) & sSerieToner & ResourceStrings.GetString(82438990) & sCartridgeToner & ResourceStrings.GetString(82438990) & sTypeToner & ResourceStrings.GetString(82438990) & sLevelToner & ResourceStrings.GetString(82438990) & sColorToner)
-                RecordSupplyLevel(_deviceName, _deviceSerial, sFechaHora, sDescription, sManufacturer, sModel, _dh.Ink_Cartridge, _dh.Color_Magenta, sTonerDescription, iColorPages, sSerieToner, sLevelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sFechaHora, sDescription, sManufacturer, sModel, _dh.Ink_Cartridge, _dh.Color_Magenta, sTonerDescription, iColorPages, sSerieToner, sLevelToner)
 
                 sTonerDescription = oPkt.VbList.Item(17).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 sLevelToner = CInt(oPkt.VbList.Item(18).Value.ToString)
                 sColorToner = _dh.Color_Yellow
                 sCartridgeToner = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sFecha & ResourceStrings.GetString(82438990) & sModel & ResourceStrings.GetString(82438990) & iMonoPages & ResourceStrings.GetString(82438990) & sTonerDescription & ResourceStrings.GetString(82438990) & sSerieToner & ResourceStrings.GetString(82438990) & sCartridgeToner & ResourceStrings.GetString(82438990) & sTypeToner & ResourceStrings.GetString(82438990) & sLevelToner & ResourceStrings.GetString(82438990) & sColorToner)
-                RecordSupplyLevel(_deviceName, _deviceSerial, sFechaHora, sDescription, sManufacturer, sModel, _dh.Ink_Cartridge, _dh.Color_Yellow, sTonerDescription, iColorPages, sSerieToner, sLevelToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sFechaHora, sDescription, sManufacturer, sModel, _dh.Ink_Cartridge, _dh.Color_Yellow, sTonerDescription, iColorPages, sSerieToner, sLevelToner)
 
             Catch ex As Exception
 
@@ -321,7 +321,7 @@ Partial Public Class GetData
                 ' The XML is written before the device details. If WriteXMLData fails,
                 ' SaveDeviceDetails is not reached.
                 WriteXMLData(ip, community, SNMPVersion, sManufacturer, sDescription, sModel, sFecha)
-                SaveDeviceDetails(_deviceName, _deviceSerial, sFecha, sManufacturer, sDescription, sModel, sFirmware, sLocation, sStatus, sSerial, sAssetTag, ip, sSystemName, sDeviceType, sDataSource)
+                SaveInventoryReport(_deviceName, _deviceSerial, sFecha, sManufacturer, sDescription, sModel, sFirmware, sLocation, sStatus, sSerial, sAssetTag, ip, sSystemName, sDeviceType, sDataSource)
 
             Catch ex As Exception
 

@@ -237,28 +237,28 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & szSysDate & ResourceStrings.GetString(82438990) & szDeviceSerial & ResourceStrings.GetString(82438990) & iTotalPages & ResourceStrings.GetString(82438990) & szCartData & ResourceStrings.GetString(82438990) & szSupplyDoc & ResourceStrings.GetString(82438990) & szSupplyInfo & ResourceStrings.GetString(82438990) & szSupplyType & ResourceStrings.GetString(82438990) & iCartLevel & ResourceStrings.GetString(82438990) & szSupplyColor)
                 ' Black is saved with iTotalPages. Cyan, magenta and yellow are saved with
                 ' iColorPages. The detail lines carry iTotalPages for all four.
-                SaveSupplyData(_deviceName, _deviceSerial, szSysTime, szDeviceHostname, szDeviceModel, szDeviceSerial, _dh.Ink_Cartridge, _dh.Color_Black, szCartData, iTotalPages, szSupplyDoc, iCartLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, szSysTime, szDeviceHostname, szDeviceModel, szDeviceSerial, _dh.Ink_Cartridge, _dh.Color_Black, szCartData, iTotalPages, szSupplyDoc, iCartLevel)
 
                 szCartData = CallByName(CallByName(CallByName(oResponse, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 iCartLevel = CInt(CallByName(CallByName(CallByName(oResponse, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 szSupplyColor = _dh.Color_Cyan
                 szSupplyInfo = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & szSysDate & ResourceStrings.GetString(82438990) & szDeviceSerial & ResourceStrings.GetString(82438990) & iTotalPages & ResourceStrings.GetString(82438990) & szCartData & ResourceStrings.GetString(82438990) & szSupplyDoc & ResourceStrings.GetString(82438990) & szSupplyInfo & ResourceStrings.GetString(82438990) & szSupplyType & ResourceStrings.GetString(82438990) & iCartLevel & ResourceStrings.GetString(82438990) & szSupplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, szSysTime, szDeviceHostname, szDeviceModel, szDeviceSerial, _dh.Ink_Cartridge, _dh.Color_Cyan, szCartData, iColorPages, szSupplyDoc, iCartLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, szSysTime, szDeviceHostname, szDeviceModel, szDeviceSerial, _dh.Ink_Cartridge, _dh.Color_Cyan, szCartData, iColorPages, szSupplyDoc, iCartLevel)
 
                 szCartData = CallByName(CallByName(CallByName(oResponse, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 iCartLevel = CInt(CallByName(CallByName(CallByName(oResponse, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 szSupplyColor = _dh.Color_Magenta
                 szSupplyInfo = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & szSysDate & ResourceStrings.GetString(82438990) & szDeviceSerial & ResourceStrings.GetString(82438990) & iTotalPages & ResourceStrings.GetString(82438990) & szCartData & ResourceStrings.GetString(82438990) & szSupplyDoc & ResourceStrings.GetString(82438990) & szSupplyInfo & ResourceStrings.GetString(82438990) & szSupplyType & ResourceStrings.GetString(82438990) & iCartLevel & ResourceStrings.GetString(82438990) & szSupplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, szSysTime, szDeviceHostname, szDeviceModel, szDeviceSerial, _dh.Ink_Cartridge, _dh.Color_Magenta, szCartData, iColorPages, szSupplyDoc, iCartLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, szSysTime, szDeviceHostname, szDeviceModel, szDeviceSerial, _dh.Ink_Cartridge, _dh.Color_Magenta, szCartData, iColorPages, szSupplyDoc, iCartLevel)
 
                 szCartData = CallByName(CallByName(CallByName(oResponse, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 iCartLevel = CInt(CallByName(CallByName(CallByName(oResponse, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 szSupplyColor = _dh.Color_Yellow
                 szSupplyInfo = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & szSysDate & ResourceStrings.GetString(82438990) & szDeviceSerial & ResourceStrings.GetString(82438990) & iTotalPages & ResourceStrings.GetString(82438990) & szCartData & ResourceStrings.GetString(82438990) & szSupplyDoc & ResourceStrings.GetString(82438990) & szSupplyInfo & ResourceStrings.GetString(82438990) & szSupplyType & ResourceStrings.GetString(82438990) & iCartLevel & ResourceStrings.GetString(82438990) & szSupplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, szSysTime, szDeviceHostname, szDeviceModel, szDeviceSerial, _dh.Ink_Cartridge, _dh.Color_Yellow, szCartData, iColorPages, szSupplyDoc, iCartLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, szSysTime, szDeviceHostname, szDeviceModel, szDeviceSerial, _dh.Ink_Cartridge, _dh.Color_Yellow, szCartData, iColorPages, szSupplyDoc, iCartLevel)
 
             Catch exs As Exception
                 ' An error block is a separator line, then a title, the IP and the exception
@@ -283,7 +283,7 @@ Partial Public Class GetData
             ' not saved for this poll.
             Try
                 WriteXMLData(IP, Community, Version, szDeviceModel, szDeviceHostname, szDeviceSerial, szSysDate)
-                SaveSQLite_v4(_deviceName, _deviceSerial, szSysDate, szDeviceModel, szDeviceHostname, szDeviceSerial, szDeviceType, szDevicePageCount, szDeviceStatus, szDeviceEngineMode, szDeviceIntValue, IP, szDeviceFirmware, szPrintHead, szControllerPartNumber)
+                SaveInventoryReport(_deviceName, _deviceSerial, szSysDate, szDeviceModel, szDeviceHostname, szDeviceSerial, szDeviceType, szDevicePageCount, szDeviceStatus, szDeviceEngineMode, szDeviceIntValue, IP, szDeviceFirmware, szPrintHead, szControllerPartNumber)
             Catch excc As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

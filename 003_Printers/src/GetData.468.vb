@@ -167,7 +167,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & inDate & ResourceStrings.GetString(82438990) & esthour & ResourceStrings.GetString(82438990) & General_Cycles & ResourceStrings.GetString(82438990) & Reading & ResourceStrings.GetString(82438990) & splSerial & ResourceStrings.GetString(82438990) & Changed & ResourceStrings.GetString(82438990) & Ink_Cartridge & ResourceStrings.GetString(82438990) & Index_Ink & ResourceStrings.GetString(82438990) & Color)
                 ' Black passes General_Cycles to the XML file. Every other colour passes
                 ' Marker_Cycles.
-                WriteXMLInkSupply(_deviceName, _deviceSerial, inTime, model, Manufacturer, esthour, _dh.Ink_Cartridge, _dh.Color_Black, Reading, General_Cycles, splSerial, Index_Ink)
+                SaveSupplyLevel(_deviceName, _deviceSerial, inTime, model, Manufacturer, esthour, _dh.Ink_Cartridge, _dh.Color_Black, Reading, General_Cycles, splSerial, Index_Ink)
 
                 ''Color_Black_K2
                 Reading = Result.Pdu.VbList(13).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -175,7 +175,7 @@ Partial Public Class GetData
                 Color = _dh.Color_Black_K2
                 Changed = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & inDate & ResourceStrings.GetString(82438990) & esthour & ResourceStrings.GetString(82438990) & General_Cycles & ResourceStrings.GetString(82438990) & Reading & ResourceStrings.GetString(82438990) & splSerial & ResourceStrings.GetString(82438990) & Changed & ResourceStrings.GetString(82438990) & Ink_Cartridge & ResourceStrings.GetString(82438990) & Index_Ink & ResourceStrings.GetString(82438990) & Color)
-                WriteXMLInkSupply(_deviceName, _deviceSerial, inTime, model, Manufacturer, esthour, _dh.Ink_Cartridge, _dh.Color_Black_K2, Reading, Marker_Cycles, splSerial, Index_Ink)
+                SaveSupplyLevel(_deviceName, _deviceSerial, inTime, model, Manufacturer, esthour, _dh.Ink_Cartridge, _dh.Color_Black_K2, Reading, Marker_Cycles, splSerial, Index_Ink)
 
                 ''Color_Cyan
                 Reading = Result.Pdu.VbList(15).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -183,7 +183,7 @@ Partial Public Class GetData
                 Color = _dh.Color_Cyan
                 Changed = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & inDate & ResourceStrings.GetString(82438990) & esthour & ResourceStrings.GetString(82438990) & General_Cycles & ResourceStrings.GetString(82438990) & Reading & ResourceStrings.GetString(82438990) & splSerial & ResourceStrings.GetString(82438990) & Changed & ResourceStrings.GetString(82438990) & Ink_Cartridge & ResourceStrings.GetString(82438990) & Index_Ink & ResourceStrings.GetString(82438990) & Color)
-                WriteXMLInkSupply(_deviceName, _deviceSerial, inTime, model, Manufacturer, esthour, _dh.Ink_Cartridge, _dh.Color_Cyan, Reading, Marker_Cycles, splSerial, Index_Ink)
+                SaveSupplyLevel(_deviceName, _deviceSerial, inTime, model, Manufacturer, esthour, _dh.Ink_Cartridge, _dh.Color_Cyan, Reading, Marker_Cycles, splSerial, Index_Ink)
 
                 ''Color_Magenta
                 Reading = Result.Pdu.VbList(17).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -191,7 +191,7 @@ Partial Public Class GetData
                 Color = _dh.Color_Magenta
                 Changed = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & inDate & ResourceStrings.GetString(82438990) & esthour & ResourceStrings.GetString(82438990) & General_Cycles & ResourceStrings.GetString(82438990) & Reading & ResourceStrings.GetString(82438990) & splSerial & ResourceStrings.GetString(82438990) & Changed & ResourceStrings.GetString(82438990) & Ink_Cartridge & ResourceStrings.GetString(82438990) & Index_Ink & ResourceStrings.GetString(82438990) & Color)
-                WriteXMLInkSupply(_deviceName, _deviceSerial, inTime, model, Manufacturer, esthour, _dh.Ink_Cartridge, _dh.Color_Magenta, Reading, Marker_Cycles, splSerial, Index_Ink)
+                SaveSupplyLevel(_deviceName, _deviceSerial, inTime, model, Manufacturer, esthour, _dh.Ink_Cartridge, _dh.Color_Magenta, Reading, Marker_Cycles, splSerial, Index_Ink)
 
                 ''Color_Yellow
                 Reading = Result.Pdu.VbList(19).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -199,7 +199,7 @@ Partial Public Class GetData
                 Color = _dh.Color_Yellow
                 Changed = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & inDate & ResourceStrings.GetString(82438990) & esthour & ResourceStrings.GetString(82438990) & General_Cycles & ResourceStrings.GetString(82438990) & Reading & ResourceStrings.GetString(82438990) & splSerial & ResourceStrings.GetString(82438990) & Changed & ResourceStrings.GetString(82438990) & Ink_Cartridge & ResourceStrings.GetString(82438990) & Index_Ink & ResourceStrings.GetString(82438990) & Color)
-                WriteXMLInkSupply(_deviceName, _deviceSerial, inTime, model, Manufacturer, esthour, _dh.Ink_Cartridge, _dh.Color_Yellow, Reading, Marker_Cycles, splSerial, Index_Ink)
+                SaveSupplyLevel(_deviceName, _deviceSerial, inTime, model, Manufacturer, esthour, _dh.Ink_Cartridge, _dh.Color_Yellow, Reading, Marker_Cycles, splSerial, Index_Ink)
 
             Catch ex As Exception
                 ' Each error entry is bracketed by separator lines, and each inner line starts
@@ -221,7 +221,7 @@ Partial Public Class GetData
             ' does not stop the other.
             Try
                 WriteXMLData(Ip, Comunity, Protocol, Manufacturer, model, esthour, inDate)
-                WriteXmlSystem(_deviceName, _deviceSerial, inDate, Manufacturer, model, esthour, status, hostName, equipGroup, mono, colorText, Ip, serial, groupIn, groupMono)
+                SaveInventoryReport(_deviceName, _deviceSerial, inDate, Manufacturer, model, esthour, status, hostName, equipGroup, mono, colorText, Ip, serial, groupIn, groupMono)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

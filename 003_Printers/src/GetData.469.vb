@@ -184,7 +184,7 @@ Partial Public Class GetData
                             splSerialDoc & ResourceStrings.GetString(82438990) & hpRegReplaceString & ResourceStrings.GetString(82438990) & inkCartridge & ResourceStrings.GetString(82438990) & cartridgeIndex & ResourceStrings.GetString(82438990) & ColorType)
 
                 'LOG
-                Call grava_logClaria(_deviceName, _deviceSerial, hjOnlyDate, dpInkReplace, hp_modMib, hp_snMib, _dh.Ink_Cartridge, _dh.Color_Black, inkLevel, hp_Prt_self_insert_0_INTEGERTotalClaria, splSerialDoc, cartridgeIndex)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, hjOnlyDate, dpInkReplace, hp_modMib, hp_snMib, _dh.Ink_Cartridge, _dh.Color_Black, inkLevel, hp_Prt_self_insert_0_INTEGERTotalClaria, splSerialDoc, cartridgeIndex)
 
                 'CYAN
                 inkLevel = QueryValueText(ip, community, version, ResourceStrings.GetString(82442279)).Replace(ResourceStrings.GetString(82438990), String.Empty) 'Nível de Impressão do Ciano
@@ -195,7 +195,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hjDBT & ResourceStrings.GetString(82438990) & hp_snMib & ResourceStrings.GetString(82438990) & hp_Prt_self_insert_0_INTEGERTotalClaria & ResourceStrings.GetString(82438990) & inkLevel & ResourceStrings.GetString(82438990) & _
                             splSerialDoc & ResourceStrings.GetString(82438990) & hpRegReplaceString & ResourceStrings.GetString(82438990) & inkCartridge & ResourceStrings.GetString(82438990) & cartridgeIndex & ResourceStrings.GetString(82438990) & ColorType)
-                Call grava_logClaria(_deviceName, _deviceSerial, hjOnlyDate, dpInkReplace, hp_modMib, hp_snMib, _dh.Ink_Cartridge, _dh.Color_Cyan, inkLevel, hp_Prt_self_insert_1_INTEGER32Claria, splSerialDoc, cartridgeIndex)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, hjOnlyDate, dpInkReplace, hp_modMib, hp_snMib, _dh.Ink_Cartridge, _dh.Color_Cyan, inkLevel, hp_Prt_self_insert_1_INTEGER32Claria, splSerialDoc, cartridgeIndex)
 
                 'MAGENTA
                 inkLevel = QueryValueText(ip, community, version, ResourceStrings.GetString(82437954)).Replace(ResourceStrings.GetString(82438990), String.Empty) 'Nível de Impressão do Magenta
@@ -206,7 +206,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hjDBT & ResourceStrings.GetString(82438990) & hp_snMib & ResourceStrings.GetString(82438990) & hp_Prt_self_insert_0_INTEGERTotalClaria & ResourceStrings.GetString(82438990) & inkLevel & ResourceStrings.GetString(82438990) & _
                             splSerialDoc & ResourceStrings.GetString(82438990) & hpRegReplaceString & ResourceStrings.GetString(82438990) & inkCartridge & ResourceStrings.GetString(82438990) & cartridgeIndex & ResourceStrings.GetString(82438990) & ColorType)
-                Call grava_logClaria(_deviceName, _deviceSerial, hjOnlyDate, dpInkReplace, hp_modMib, hp_snMib, _dh.Ink_Cartridge, _dh.Color_Magenta, inkLevel, hp_Prt_self_insert_1_INTEGER32Claria, splSerialDoc, cartridgeIndex)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, hjOnlyDate, dpInkReplace, hp_modMib, hp_snMib, _dh.Ink_Cartridge, _dh.Color_Magenta, inkLevel, hp_Prt_self_insert_1_INTEGER32Claria, splSerialDoc, cartridgeIndex)
 
                 'YELLOW
                 inkLevel = QueryValueText(ip, community, version, ResourceStrings.GetString(82442932)).Replace(ResourceStrings.GetString(82438990), String.Empty) 'Nível de Impressão do Amarelo
@@ -216,7 +216,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hjDBT & ResourceStrings.GetString(82438990) & hp_snMib & ResourceStrings.GetString(82438990) & hp_Prt_self_insert_0_INTEGERTotalClaria & ResourceStrings.GetString(82438990) & inkLevel & ResourceStrings.GetString(82438990) & _
                             splSerialDoc & ResourceStrings.GetString(82438990) & hpRegReplaceString & ResourceStrings.GetString(82438990) & inkCartridge & ResourceStrings.GetString(82438990) & cartridgeIndex & ResourceStrings.GetString(82438990) & ColorType)
-                Call grava_logClaria(_deviceName, _deviceSerial, hjOnlyDate, dpInkReplace, hp_modMib, hp_snMib, _dh.Ink_Cartridge, _dh.Color_Yellow, inkLevel, hp_Prt_self_insert_1_INTEGER32Claria, splSerialDoc, cartridgeIndex)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, hjOnlyDate, dpInkReplace, hp_modMib, hp_snMib, _dh.Ink_Cartridge, _dh.Color_Yellow, inkLevel, hp_Prt_self_insert_1_INTEGER32Claria, splSerialDoc, cartridgeIndex)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -230,7 +230,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, hp_snMib, _deviceName, _deviceSerial, hp_Prt_self_insert_0_INTEGERTotalClaria)
             Try
                 WriteXMLData(ip, community, version, hp_modMib, dpInkReplace, hp_snMib, hjDBT)
-                Call Send_data_to_Sever(_deviceName, _deviceSerial, hjDBT, hp_modMib, dpInkReplace, hp_snMib, deviceInfo, hp_Prt_alrt_0_Code, ImpressorStatus, decodedText1, decodedText2, ip, hp_Prt_alrt_0_Index, modelSerialMib, modelNameMib)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, hjDBT, hp_modMib, dpInkReplace, hp_snMib, deviceInfo, hp_Prt_alrt_0_Code, ImpressorStatus, decodedText1, decodedText2, ip, hp_Prt_alrt_0_Index, modelSerialMib, modelNameMib)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

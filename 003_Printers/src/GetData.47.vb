@@ -200,7 +200,7 @@ Partial Public Class GetData
 
                 WriteXMLData(p_iAddress, p_Comunidade, p_Versao, Prod, type, Modelo, infoDate)
 
-                WriteData(_deviceName, _deviceSerial, infoDate, Prod, type, Modelo, Color_Modello, status_E, Status, String.Empty, String.Empty, p_iAddress, Cor_Existe, l_TonerLevelTreatment, l_TonerNewQty)
+                SaveInventoryReport(_deviceName, _deviceSerial, infoDate, Prod, type, Modelo, Color_Modello, status_E, Status, String.Empty, String.Empty, p_iAddress, Cor_Existe, l_TonerLevelTreatment, l_TonerNewQty)
 
             Catch theException As Exception
 
@@ -315,7 +315,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(iAddress, comunidade, pVersao, produc, type, Mode, infoDate)
 
-                WriteData(_deviceName, _deviceSerial, infoDate, produc, type, Mode, Modell_Col_Mono, Cor_Existe, Status, String.Empty, String.Empty, iAddress, Color_Version, l_TonerLevelTreatment, l_TonerNewQty)
+                SaveInventoryReport(_deviceName, _deviceSerial, infoDate, produc, type, Mode, Modell_Col_Mono, Cor_Existe, Status, String.Empty, String.Empty, iAddress, Color_Version, l_TonerLevelTreatment, l_TonerNewQty)
 
             Catch theException As Exception
 
@@ -451,7 +451,7 @@ Partial Public Class GetData
 
                 WriteXMLData(p_iAddress, p_Comunidade, p_Versao, Prod, type, Modello, infoDate)
 
-                WriteData(_deviceName, _deviceSerial, infoDate, Prod, type, Modello, Color_Modello, status_E, Status, String.Empty, String.Empty, p_iAddress, Cor_Existe, l_TonerLevelTreatment, l_TonerNewQty)
+                SaveInventoryReport(_deviceName, _deviceSerial, infoDate, Prod, type, Modello, Color_Modello, status_E, Status, String.Empty, String.Empty, p_iAddress, Cor_Existe, l_TonerLevelTreatment, l_TonerNewQty)
 
             Catch theException As Exception
 

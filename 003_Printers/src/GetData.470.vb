@@ -257,7 +257,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(hostname, community, version, deviceType, dataPosition, Serial_Doc, dt)
-                SaveDeviceInfo(_deviceName, _deviceSerial, dt, deviceType, dataPosition, Serial_Doc, deviceModel, systemInfo, printerStatus, decodedField1, decodedField2, hostname, hp_serial, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dt, deviceType, dataPosition, Serial_Doc, deviceModel, systemInfo, printerStatus, decodedField1, decodedField2, hostname, hp_serial, fixedValue1, fixedValue2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -191,7 +191,7 @@ Partial Public Class GetData
                 ' doc, extra info, cartridge, level, colour. Every entry must keep this order.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & extraInfo & ResourceStrings.GetString(82438990) & cartridgeName & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & colorName)
                 '###############################################################
-                dl(_deviceName, _deviceSerial, dateText, deviceDescription, deviceType, hostName, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalPages, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, deviceDescription, deviceType, hostName, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalPages, serialDoc, supplyLevel)
                 '###############################################################
                 supplyName = _dh.Waste_Ink
                 ' The waste-ink entry reuses the black-ink values for name, serial doc and total
@@ -203,7 +203,7 @@ Partial Public Class GetData
                 ' column.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & extraInfo & ResourceStrings.GetString(82438990) & _dh.Waste_Ink & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & colorName)
                 '###############################################################
-                dl(_deviceName, _deviceSerial, dateText, deviceDescription, deviceType, hostName, _dh.Waste_Ink, _dh.Color_Na, supplyName, totalPages, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, deviceDescription, deviceType, hostName, _dh.Waste_Ink, _dh.Color_Na, supplyName, totalPages, serialDoc, supplyLevel)
                 '###############################################################
             Catch ex As Exception
                 ' If the black-ink step fails, the waste-ink step is skipped too. A black-ink line
@@ -228,7 +228,7 @@ Partial Public Class GetData
                 ' Both writes share one handler, so a failure in WriteXMLData also skips dm.
                 WriteXMLData(host, community, version, deviceType, deviceDescription, hostName, timestamp)
                 ' printCounter and copyCounter arrive here with their separators already removed.
-                dm(_deviceName, _deviceSerial, timestamp, deviceType, deviceDescription, hostName, printerIp, equipmentSerial, statusText, printCounter, copyCounter, host, printerId, stationVersion, macAddress)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, deviceType, deviceDescription, hostName, printerIp, equipmentSerial, statusText, printCounter, copyCounter, host, printerId, stationVersion, macAddress)
                 '###########################################################################
             Catch ex As Exception
                 ' Same framed error block as the supply handler, with a different message line.

@@ -190,28 +190,28 @@ Partial Public Class [GetData]
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & captureDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
                 ' dl gets totalCounter for black. The three colour calls below pass colorCounter
                 ' instead.
-                dl(_deviceName, _deviceSerial, registerDate, deviceDescription, modelText, deviceId, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, registerDate, deviceDescription, modelText, deviceId, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalCounter, serialDoc, supplyLevel)
 
                 supplyName = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Cyan
                 supplyDescription = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & captureDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                dl(_deviceName, _deviceSerial, registerDate, deviceDescription, modelText, deviceId, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyName, colorCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, registerDate, deviceDescription, modelText, deviceId, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyName, colorCounter, serialDoc, supplyLevel)
 
                 supplyName = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Magenta
                 supplyDescription = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & captureDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                dl(_deviceName, _deviceSerial, registerDate, deviceDescription, modelText, deviceId, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyName, colorCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, registerDate, deviceDescription, modelText, deviceId, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyName, colorCounter, serialDoc, supplyLevel)
 
                 supplyName = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Yellow
                 supplyDescription = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & captureDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                dl(_deviceName, _deviceSerial, registerDate, deviceDescription, modelText, deviceId, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyName, colorCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, registerDate, deviceDescription, modelText, deviceId, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyName, colorCounter, serialDoc, supplyLevel)
 
             Catch ex1 As Exception
                 ' Each error block is framed by the same delimiter line. It holds a timestamped
@@ -236,7 +236,7 @@ Partial Public Class [GetData]
             Try
                 ' If the XML write throws, dm is skipped for this device.
                 WriteXMLData(deviceAddress, community, versionName, modelText, deviceDescription, deviceId, captureDate)
-                dm(_deviceName, _deviceSerial, captureDate, modelText, deviceDescription, deviceId, valueText5, valueText2, supplyType, hexText6, hexText7, deviceAddress, valueText1, clientCode, printerCode)
+                SaveInventoryReport(_deviceName, _deviceSerial, captureDate, modelText, deviceDescription, deviceId, valueText5, valueText2, supplyType, hexText6, hexText7, deviceAddress, valueText1, clientCode, printerCode)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -266,35 +266,35 @@ Partial Public Class GetData
                 ReplacementPart1 = _dh.Color_Black
                 ReplacementPart2 = String.Empty
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + szDate + ResourceStrings.GetString(82438990) + szDeviceName + ResourceStrings.GetString(82438990) + CStr(szTotalPrintedPages) + ResourceStrings.GetString(82438990) + szFirmware + ResourceStrings.GetString(82438990) + PrinterSerialNumber + ResourceStrings.GetString(82438990) + ReplacementPart2 + ResourceStrings.GetString(82438990) + ConsumableName + ResourceStrings.GetString(82438990) + CStr(Level_Quantity) + ResourceStrings.GetString(82438990) + ReplacementPart1)
-                WriteNewDataSet(_deviceName, _deviceSerial, InsertDate, szUserName, szIPAddress, szDeviceName, _dh.Ink_Cartridge, _dh.Color_Black, szFirmware, szTotalPrintedPages, PrinterSerialNumber, Level_Quantity)
+                SaveSupplyLevel(_deviceName, _deviceSerial, InsertDate, szUserName, szIPAddress, szDeviceName, _dh.Ink_Cartridge, _dh.Color_Black, szFirmware, szTotalPrintedPages, PrinterSerialNumber, Level_Quantity)
 
                 szFirmware = printer.Pdu.VbList(13).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 Level_Quantity = CInt(printer.Pdu.VbList(14).Value.ToString())
                 ReplacementPart1 = _dh.Color_Cyan
                 ReplacementPart2 = String.Empty
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + szDate + ResourceStrings.GetString(82438990) + szDeviceName + ResourceStrings.GetString(82438990) + CStr(szTotalPrintedPages) + ResourceStrings.GetString(82438990) + szFirmware + ResourceStrings.GetString(82438990) + PrinterSerialNumber + ResourceStrings.GetString(82438990) + ReplacementPart2 + ResourceStrings.GetString(82438990) + ConsumableName + ResourceStrings.GetString(82438990) + CStr(Level_Quantity) + ResourceStrings.GetString(82438990) + ReplacementPart1)
-                WriteNewDataSet(_deviceName, _deviceSerial, InsertDate, szUserName, szIPAddress, szDeviceName, _dh.Ink_Cartridge, _dh.Color_Cyan, szFirmware, szTotalScanDonePages, PrinterSerialNumber, Level_Quantity)
+                SaveSupplyLevel(_deviceName, _deviceSerial, InsertDate, szUserName, szIPAddress, szDeviceName, _dh.Ink_Cartridge, _dh.Color_Cyan, szFirmware, szTotalScanDonePages, PrinterSerialNumber, Level_Quantity)
 
                 szFirmware = printer.Pdu.VbList(15).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 Level_Quantity = CInt(printer.Pdu.VbList(16).Value.ToString())
                 ReplacementPart1 = _dh.Color_Magenta
                 ReplacementPart2 = String.Empty
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + szDate + ResourceStrings.GetString(82438990) + szDeviceName + ResourceStrings.GetString(82438990) + CStr(szTotalPrintedPages) + ResourceStrings.GetString(82438990) + szFirmware + ResourceStrings.GetString(82438990) + PrinterSerialNumber + ResourceStrings.GetString(82438990) + ReplacementPart2 + ResourceStrings.GetString(82438990) + ConsumableName + ResourceStrings.GetString(82438990) + CStr(Level_Quantity) + ResourceStrings.GetString(82438990) + ReplacementPart1)
-                WriteNewDataSet(_deviceName, _deviceSerial, InsertDate, szUserName, szIPAddress, szDeviceName, _dh.Ink_Cartridge, _dh.Color_Magenta, szFirmware, szTotalScanDonePages, PrinterSerialNumber, Level_Quantity)
+                SaveSupplyLevel(_deviceName, _deviceSerial, InsertDate, szUserName, szIPAddress, szDeviceName, _dh.Ink_Cartridge, _dh.Color_Magenta, szFirmware, szTotalScanDonePages, PrinterSerialNumber, Level_Quantity)
 
                 szFirmware = printer.Pdu.VbList(17).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 Level_Quantity = CInt(printer.Pdu.VbList(18).Value.ToString())
                 ReplacementPart1 = _dh.Color_Yellow
                 ReplacementPart2 = String.Empty
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + szDate + ResourceStrings.GetString(82438990) + szDeviceName + ResourceStrings.GetString(82438990) + CStr(szTotalPrintedPages) + ResourceStrings.GetString(82438990) + szFirmware + ResourceStrings.GetString(82438990) + PrinterSerialNumber + ResourceStrings.GetString(82438990) + ReplacementPart2 + ResourceStrings.GetString(82438990) + ConsumableName + ResourceStrings.GetString(82438990) + CStr(Level_Quantity) + ResourceStrings.GetString(82438990) + ReplacementPart1)
-                WriteNewDataSet(_deviceName, _deviceSerial, InsertDate, szUserName, szIPAddress, szDeviceName, _dh.Ink_Cartridge, _dh.Color_Yellow, szFirmware, szTotalScanDonePages, PrinterSerialNumber, Level_Quantity)
+                SaveSupplyLevel(_deviceName, _deviceSerial, InsertDate, szUserName, szIPAddress, szDeviceName, _dh.Ink_Cartridge, _dh.Color_Yellow, szFirmware, szTotalScanDonePages, PrinterSerialNumber, Level_Quantity)
 
                 szFirmware = _dh.Waste_Ink
                 Level_Quantity = QueryValueInt(ipAddress, Community, Version, ResourceStrings.GetString(82336463))
                 ReplacementPart1 = _dh.Color_Na
                 ReplacementPart2 = String.Empty
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + szDate + ResourceStrings.GetString(82438990) + szDeviceName + ResourceStrings.GetString(82438990) + CStr(szTotalPrintedPages) + ResourceStrings.GetString(82438990) + szFirmware + ResourceStrings.GetString(82438990) + PrinterSerialNumber + ResourceStrings.GetString(82438990) + ReplacementPart2 + ResourceStrings.GetString(82438990) + _dh.Waste_Ink + ResourceStrings.GetString(82438990) + CStr(Level_Quantity) + ResourceStrings.GetString(82438990) + ReplacementPart1)
-                WriteNewDataSet(_deviceName, _deviceSerial, InsertDate, szUserName, szIPAddress, szDeviceName, _dh.Waste_Ink, _dh.Color_Na, szFirmware, szTotalPrintedPages, PrinterSerialNumber, Level_Quantity)
+                SaveSupplyLevel(_deviceName, _deviceSerial, InsertDate, szUserName, szIPAddress, szDeviceName, _dh.Waste_Ink, _dh.Color_Na, szFirmware, szTotalPrintedPages, PrinterSerialNumber, Level_Quantity)
 
             Catch ex As Exception
 
@@ -313,7 +313,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(ipAddress, Community, Version, szIPAddress, szUserName, szDeviceName, szDate)
-                SendReport(_deviceName, _deviceSerial, szDate, szIPAddress, szUserName, szDeviceName, szSerialNumber, szFlagStatus, ColorPrint, szModel, szPrinterSupply, ipAddress, szPrinterStatus, insertSQL, SQL)
+                SaveInventoryReport(_deviceName, _deviceSerial, szDate, szIPAddress, szUserName, szDeviceName, szSerialNumber, szFlagStatus, ColorPrint, szModel, szPrinterSupply, ipAddress, szPrinterStatus, insertSQL, SQL)
 
             Catch ex As Exception
 

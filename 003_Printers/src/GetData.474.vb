@@ -158,7 +158,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + sDtLocal + ResourceStrings.GetString(82438990) + sModelo + ResourceStrings.GetString(82438990) + CStr(itotal) + ResourceStrings.GetString(82438990) + colorconsumivel + ResourceStrings.GetString(82438990) + numserieerto + ResourceStrings.GetString(82438990) + colormodelo + ResourceStrings.GetString(82438990) + Cartridge + ResourceStrings.GetString(82438990) + CStr(colorconsumivelrestantes) + ResourceStrings.GetString(82438990) + colorconsumivelhexcode)
                 '
-                Insert_Routine(_deviceName, _deviceSerial, sHrLocal, sfirmware, sNumserie, sModelo, _dh.Ink_Cartridge, _dh.Color_Black, colorconsumivel, itotal, numserieerto, colorconsumivelrestantes)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sHrLocal, sfirmware, sNumserie, sModelo, _dh.Ink_Cartridge, _dh.Color_Black, colorconsumivel, itotal, numserieerto, colorconsumivelrestantes)
                 '
                 colorconsumivel = result.Pdu.VbList(13).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 colorconsumivelrestantes = CInt(result.Pdu.VbList(14).Value.ToString())
@@ -167,7 +167,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + sDtLocal + ResourceStrings.GetString(82438990) + sModelo + ResourceStrings.GetString(82438990) + CStr(itotal) + ResourceStrings.GetString(82438990) + colorconsumivel + ResourceStrings.GetString(82438990) + numserieerto + ResourceStrings.GetString(82438990) + colormodelo + ResourceStrings.GetString(82438990) + Cartridge + ResourceStrings.GetString(82438990) + CStr(colorconsumivelrestantes) + ResourceStrings.GetString(82438990) + colorconsumivelhexcode)
                 '
-                Insert_Routine(_deviceName, _deviceSerial, sHrLocal, sfirmware, sNumserie, sModelo, _dh.Ink_Cartridge, _dh.Color_Cyan, colorconsumivel, icolor, numserieerto, colorconsumivelrestantes)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sHrLocal, sfirmware, sNumserie, sModelo, _dh.Ink_Cartridge, _dh.Color_Cyan, colorconsumivel, icolor, numserieerto, colorconsumivelrestantes)
                 '
                 colorconsumivel = result.Pdu.VbList(15).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 colorconsumivelrestantes = CInt(result.Pdu.VbList(16).Value.ToString())
@@ -176,7 +176,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + sDtLocal + ResourceStrings.GetString(82438990) + sModelo + ResourceStrings.GetString(82438990) + CStr(itotal) + ResourceStrings.GetString(82438990) + colorconsumivel + ResourceStrings.GetString(82438990) + numserieerto + ResourceStrings.GetString(82438990) + colormodelo + ResourceStrings.GetString(82438990) + Cartridge + ResourceStrings.GetString(82438990) + CStr(colorconsumivelrestantes) + ResourceStrings.GetString(82438990) + colorconsumivelhexcode)
                 '
-                Insert_Routine(_deviceName, _deviceSerial, sHrLocal, sfirmware, sNumserie, sModelo, _dh.Ink_Cartridge, _dh.Color_Magenta, colorconsumivel, icolor, numserieerto, colorconsumivelrestantes)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sHrLocal, sfirmware, sNumserie, sModelo, _dh.Ink_Cartridge, _dh.Color_Magenta, colorconsumivel, icolor, numserieerto, colorconsumivelrestantes)
                 '
                 colorconsumivel = result.Pdu.VbList(17).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 colorconsumivelrestantes = CInt(result.Pdu.VbList(18).Value.ToString())
@@ -185,7 +185,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + sDtLocal + ResourceStrings.GetString(82438990) + sModelo + ResourceStrings.GetString(82438990) + CStr(itotal) + ResourceStrings.GetString(82438990) + colorconsumivel + ResourceStrings.GetString(82438990) + numserieerto + ResourceStrings.GetString(82438990) + colormodelo + ResourceStrings.GetString(82438990) + Cartridge + ResourceStrings.GetString(82438990) + CStr(colorconsumivelrestantes) + ResourceStrings.GetString(82438990) + colorconsumivelhexcode)
                 '
-                Insert_Routine(_deviceName, _deviceSerial, sHrLocal, sfirmware, sNumserie, sModelo, _dh.Ink_Cartridge, _dh.Color_Yellow, colorconsumivel, icolor, numserieerto, colorconsumivelrestantes)
+                SaveSupplyLevel(_deviceName, _deviceSerial, sHrLocal, sfirmware, sNumserie, sModelo, _dh.Ink_Cartridge, _dh.Color_Yellow, colorconsumivel, icolor, numserieerto, colorconsumivelrestantes)
                 '
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -230,7 +230,7 @@ Partial Public Class GetData
                 ' Both saves share one Try, so if WriteXMLData throws, SaveDeviceInventory is not
                 ' called.
                 WriteXMLData(IpAddress, Password, Version, sNumserie, sfirmware, sModelo, sDtLocal)
-                SaveDeviceInventory(_deviceName, _deviceSerial, sDtLocal, sNumserie, sfirmware, sModelo, sDeviceName, sDeviceDescription, sstatus, sHexValue1, sHexValue2, IpAddress, sDeviceId, FUNIT_INIT, FUNIT_TERM)
+                SaveInventoryReport(_deviceName, _deviceSerial, sDtLocal, sNumserie, sfirmware, sModelo, sDeviceName, sDeviceDescription, sstatus, sHexValue1, sHexValue2, IpAddress, sDeviceId, FUNIT_INIT, FUNIT_TERM)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -191,7 +191,7 @@ Partial Public Class GetData
                 ' here, while UpdatePaperId gets ColorCount for cyan, magenta and yellow.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & NowDate & ResourceStrings.GetString(82438990) & StrHrStatus & ResourceStrings.GetString(82438990) & TotalCount & ResourceStrings.GetString(82438990) & PaperId & ResourceStrings.GetString(82438990) & paperComment & ResourceStrings.GetString(82438990) & inkTypeComment & ResourceStrings.GetString(82438990) & inkType & ResourceStrings.GetString(82438990) & inkColorNumber & ResourceStrings.GetString(82438990) & inkColor)
 
-                UpdatePaperId(_deviceName, _deviceSerial, DateFormat1, DeviceDescription, ComponentType, StrHrStatus, _dh.Ink_Cartridge, _dh.Color_Black, PaperId, TotalCount, paperComment, inkColorNumber)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateFormat1, DeviceDescription, ComponentType, StrHrStatus, _dh.Ink_Cartridge, _dh.Color_Black, PaperId, TotalCount, paperComment, inkColorNumber)
 
                 'INKBLUE************************************
                 PaperId = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -201,7 +201,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & NowDate & ResourceStrings.GetString(82438990) & StrHrStatus & ResourceStrings.GetString(82438990) & TotalCount & ResourceStrings.GetString(82438990) & PaperId & ResourceStrings.GetString(82438990) & paperComment & ResourceStrings.GetString(82438990) & inkTypeComment & ResourceStrings.GetString(82438990) & inkType & ResourceStrings.GetString(82438990) & inkColorNumber & ResourceStrings.GetString(82438990) & inkColor)
 
-                UpdatePaperId(_deviceName, _deviceSerial, DateFormat1, DeviceDescription, ComponentType, StrHrStatus, _dh.Ink_Cartridge, _dh.Color_Cyan, PaperId, ColorCount, paperComment, inkColorNumber)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateFormat1, DeviceDescription, ComponentType, StrHrStatus, _dh.Ink_Cartridge, _dh.Color_Cyan, PaperId, ColorCount, paperComment, inkColorNumber)
 
                 'INKMajenta************************************
                 PaperId = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -212,14 +212,14 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & NowDate & ResourceStrings.GetString(82438990) & StrHrStatus & ResourceStrings.GetString(82438990) & TotalCount & ResourceStrings.GetString(82438990) & PaperId & ResourceStrings.GetString(82438990) & paperComment & ResourceStrings.GetString(82438990) & inkTypeComment & ResourceStrings.GetString(82438990) & inkType & ResourceStrings.GetString(82438990) & inkColorNumber & ResourceStrings.GetString(82438990) & inkColor)
 
 
-                UpdatePaperId(_deviceName, _deviceSerial, DateFormat1, DeviceDescription, ComponentType, StrHrStatus, _dh.Ink_Cartridge, _dh.Color_Magenta, PaperId, ColorCount, paperComment, inkColorNumber)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateFormat1, DeviceDescription, ComponentType, StrHrStatus, _dh.Ink_Cartridge, _dh.Color_Magenta, PaperId, ColorCount, paperComment, inkColorNumber)
                 'INKYELLOW************************************
                 PaperId = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 inkColorNumber = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 inkColor = _dh.Color_Yellow
                 inkTypeComment = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & NowDate & ResourceStrings.GetString(82438990) & StrHrStatus & ResourceStrings.GetString(82438990) & TotalCount & ResourceStrings.GetString(82438990) & PaperId & ResourceStrings.GetString(82438990) & paperComment & ResourceStrings.GetString(82438990) & inkTypeComment & ResourceStrings.GetString(82438990) & inkType & ResourceStrings.GetString(82438990) & inkColorNumber & ResourceStrings.GetString(82438990) & inkColor)
-                UpdatePaperId(_deviceName, _deviceSerial, DateFormat1, DeviceDescription, ComponentType, StrHrStatus, _dh.Ink_Cartridge, _dh.Color_Yellow, PaperId, ColorCount, paperComment, inkColorNumber)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateFormat1, DeviceDescription, ComponentType, StrHrStatus, _dh.Ink_Cartridge, _dh.Color_Yellow, PaperId, ColorCount, paperComment, inkColorNumber)
 
 
             Catch e As Exception
@@ -243,7 +243,7 @@ Partial Public Class GetData
             Try
                 ' WriteXMLData runs first. If it throws, UpdateDeviceNew is skipped for this poll.
                 WriteXMLData(strHostIp, ComponentSN, strStatus, ComponentType, DeviceDescription, StrHrStatus, NowDate)
-                UpdateDeviceNew(_deviceName, _deviceSerial, NowDate, ComponentType, DeviceDescription, StrHrStatus, ExtraInfo, UserContact, StatusText, DecodedInfo1, DecodedInfo2, strHostIp, ComponentOID, v2, v1)
+                SaveInventoryReport(_deviceName, _deviceSerial, NowDate, ComponentType, DeviceDescription, StrHrStatus, ExtraInfo, UserContact, StatusText, DecodedInfo1, DecodedInfo2, strHostIp, ComponentOID, v2, v1)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

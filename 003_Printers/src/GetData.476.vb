@@ -182,7 +182,7 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Black
                 supplyNote = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyNote & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                RecordSupplyLevel(_deviceName, _deviceSerial, recordTime, value0Text, stateText, deviceId, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalCount, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, recordTime, value0Text, stateText, deviceId, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalCount, serialDoc, supplyLevel)
 
                 'C
                 supplyName = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -190,7 +190,7 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Cyan
                 supplyNote = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyNote & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                RecordSupplyLevel(_deviceName, _deviceSerial, recordTime, value0Text, stateText, deviceId, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyName, thirdCount, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, recordTime, value0Text, stateText, deviceId, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyName, thirdCount, serialDoc, supplyLevel)
 
                 'M
                 supplyName = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -198,7 +198,7 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Magenta
                 supplyNote = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyNote & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                RecordSupplyLevel(_deviceName, _deviceSerial, recordTime, value0Text, stateText, deviceId, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyName, thirdCount, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, recordTime, value0Text, stateText, deviceId, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyName, thirdCount, serialDoc, supplyLevel)
 
                 'Y
                 supplyName = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -206,7 +206,7 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Yellow
                 supplyNote = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyNote & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                RecordSupplyLevel(_deviceName, _deviceSerial, recordTime, value0Text, stateText, deviceId, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyName, thirdCount, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, recordTime, value0Text, stateText, deviceId, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyName, thirdCount, serialDoc, supplyLevel)
 
                 If _deviceName.Equals(ResourceStrings.GetString(82334146)) Then
                     'waste ink
@@ -215,7 +215,7 @@ Partial Public Class GetData
                     supplyColor = _dh.Color_Na
                     supplyNote = String.Empty
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyNote & ResourceStrings.GetString(82438990) & _dh.Maintenance_Kit & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
-                    RecordSupplyLevel(_deviceName, _deviceSerial, recordTime, value0Text, stateText, deviceId, _dh.Waste_Ink, _dh.Color_Na, supplyName, totalCount, serialDoc, supplyLevel)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, recordTime, value0Text, stateText, deviceId, _dh.Waste_Ink, _dh.Color_Na, supplyName, totalCount, serialDoc, supplyLevel)
                 End If
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -230,7 +230,7 @@ Partial Public Class GetData
 
             Try 'Try 5
                 WriteXMLData(hostAddress, communityName, versionText, stateText, value0Text, deviceId, reportTime)
-                SaveDeviceHistory(_deviceName, _deviceSerial, reportTime, stateText, value0Text, deviceId, value5Text, value2Text, severityText, hexValue6, hexValue7, hostAddress, value1Text, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportTime, stateText, value0Text, deviceId, value5Text, value2Text, severityText, hexValue6, hexValue7, hostAddress, value1Text, extraField1, extraField2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -225,7 +225,7 @@ Partial Public Class GetData
                 supplyExtra = String.Empty
                 Me._detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                Me.WriteSupplyData(Me._deviceName, Me._deviceSerial, timeText, modelText, brandText, serialText, _dh.Ink_Cartridge, _dh.Color_Black, supplyText, totalCount, supplySerial, supplyLevel)
+                Me.SaveSupplyLevel(Me._deviceName, Me._deviceSerial, timeText, modelText, brandText, serialText, _dh.Ink_Cartridge, _dh.Color_Black, supplyText, totalCount, supplySerial, supplyLevel)
 
                 supplyText = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString())
@@ -233,7 +233,7 @@ Partial Public Class GetData
                 supplyExtra = String.Empty
                 Me._detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                Me.WriteSupplyData(Me._deviceName, Me._deviceSerial, timeText, modelText, brandText, serialText, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyText, thirdCount, supplySerial, supplyLevel)
+                Me.SaveSupplyLevel(Me._deviceName, Me._deviceSerial, timeText, modelText, brandText, serialText, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyText, thirdCount, supplySerial, supplyLevel)
 
                 supplyText = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString())
@@ -241,7 +241,7 @@ Partial Public Class GetData
                 supplyExtra = String.Empty
                 Me._detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                Me.WriteSupplyData(Me._deviceName, Me._deviceSerial, timeText, modelText, brandText, serialText, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyText, thirdCount, supplySerial, supplyLevel)
+                Me.SaveSupplyLevel(Me._deviceName, Me._deviceSerial, timeText, modelText, brandText, serialText, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyText, thirdCount, supplySerial, supplyLevel)
 
                 supplyText = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 supplyLevel = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString())
@@ -249,7 +249,7 @@ Partial Public Class GetData
                 supplyExtra = String.Empty
                 Me._detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & supplyText & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                Me.WriteSupplyData(Me._deviceName, Me._deviceSerial, timeText, modelText, brandText, serialText, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyText, thirdCount, supplySerial, supplyLevel)
+                Me.SaveSupplyLevel(Me._deviceName, Me._deviceSerial, timeText, modelText, brandText, serialText, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyText, thirdCount, supplySerial, supplyLevel)
 
             Catch ex As Exception
 
@@ -269,7 +269,7 @@ Partial Public Class GetData
             Try
 
                 Me.WriteXMLData(deviceIp, community, versionText, brandText, modelText, serialText, dateText)
-                Me.WriteDBData(Me._deviceName, Me._deviceSerial, dateText, brandText, modelText, serialText, infoText5, infoText2, statusText, decodedText6, decodedText7, deviceIp, infoText1, firstCode, secondCode)
+                Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, dateText, brandText, modelText, serialText, infoText5, infoText2, statusText, decodedText6, decodedText7, deviceIp, infoText1, firstCode, secondCode)
 
             Catch ex As Exception
 

@@ -167,7 +167,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(pageCount) & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & docSerial & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & cartridgeType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
 
-                SetCounter(Me._deviceName, Me._deviceSerial, fileStamp, description, deviceType, deviceId, Me._dh.Ink_Cartridge, Me._dh.Color_Black, supplySerial, pageCount, docSerial, supplyLevel)
+                SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fileStamp, description, deviceType, deviceId, Me._dh.Ink_Cartridge, Me._dh.Color_Black, supplySerial, pageCount, docSerial, supplyLevel)
 
             Catch ex As Exception
                 ' Each error block is framed by the same marker line. Its entries carry a
@@ -191,7 +191,7 @@ Partial Public Class GetData
 
                 WriteXMLData(hostAddress, community, protocolVersion, deviceType, description, deviceId, timeStamp)
 
-                SpoolCSV(Me._deviceName, Me._deviceSerial, timeStamp, deviceType, description, deviceId, hardwareInfo, systemLocation, statusText, decodedInfo1, decodedInfo2, hostAddress, systemName, reportKind, reportGroup)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, timeStamp, deviceType, description, deviceId, hardwareInfo, systemLocation, statusText, decodedInfo1, decodedInfo2, hostAddress, systemName, reportKind, reportGroup)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -299,7 +299,7 @@ Partial Public Class GetData
             Me.Eventos = Me._deviceEvents.GetDeviceAlerts(hostAddress, community, protocolVersion, deviceId, Me._deviceName, Me._deviceSerial, pageCount)
             Try
                 WriteXMLData(hostAddress, community, protocolVersion, deviceType, description, deviceId, timeStamp)
-                SpoolCSV(Me._deviceName, Me._deviceSerial, timeStamp, deviceType, description, deviceId, hardwareInfo, systemLocation, statusText, decodedInfo1, decodedInfo2, hostAddress, systemName, reportKind, reportGroup)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, timeStamp, deviceType, description, deviceId, hardwareInfo, systemLocation, statusText, decodedInfo1, decodedInfo2, hostAddress, systemName, reportKind, reportGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

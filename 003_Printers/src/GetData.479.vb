@@ -271,7 +271,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & ds_Date_Time & ";" & ds_Num_Serie_Prn & ";" & in_Counter_Main_01 & ";" & ds_Tmp_Alt_Supply & ";" & ds_Tmp_Serial_Doc & ";" & ds_Tmp_Serial_Doc_Toner_Cartridge & ";" & ds_Cartridge_Type & ";" & in_Ds_Tmp_Serial_Doc & ";" & ds_Tmp_Alt_Color)
 
                 'Grava o status do suprimento BK
-                Alterar_Prn_Supply_Status(_deviceName, _deviceSerial, ds_Tmp_Date_Time, ds_Sysname, ds_Version_Check, ds_Num_Serie_Prn, _dh.Ink_Cartridge, _dh.Color_Black, ds_Tmp_Alt_Supply, in_Counter_Main_01, ds_Tmp_Serial_Doc, in_Ds_Tmp_Serial_Doc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ds_Tmp_Date_Time, ds_Sysname, ds_Version_Check, ds_Num_Serie_Prn, _dh.Ink_Cartridge, _dh.Color_Black, ds_Tmp_Alt_Supply, in_Counter_Main_01, ds_Tmp_Serial_Doc, in_Ds_Tmp_Serial_Doc)
 
                 ' The colour supplies pass in_Counter_MainCl_01 to Alterar_Prn_Supply_Status,
                 ' while black and waste pass in_Counter_Main_01. The detail line always carries
@@ -283,7 +283,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & ds_Date_Time & ";" & ds_Num_Serie_Prn & ";" & in_Counter_Main_01 & ";" & ds_Tmp_Alt_Supply & ";" & ds_Tmp_Serial_Doc & ";" & ds_Tmp_Serial_Doc_Toner_Cartridge & ";" & ds_Cartridge_Type & ";" & in_Ds_Tmp_Serial_Doc & ";" & ds_Tmp_Alt_Color)
 
                 'Grava o status do suprimento CY
-                Alterar_Prn_Supply_Status(_deviceName, _deviceSerial, ds_Tmp_Date_Time, ds_Sysname, ds_Version_Check, ds_Num_Serie_Prn, _dh.Ink_Cartridge, _dh.Color_Cyan, ds_Tmp_Alt_Supply, in_Counter_MainCl_01, ds_Tmp_Serial_Doc, in_Ds_Tmp_Serial_Doc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ds_Tmp_Date_Time, ds_Sysname, ds_Version_Check, ds_Num_Serie_Prn, _dh.Ink_Cartridge, _dh.Color_Cyan, ds_Tmp_Alt_Supply, in_Counter_MainCl_01, ds_Tmp_Serial_Doc, in_Ds_Tmp_Serial_Doc)
 
                 ds_Tmp_Alt_Supply = ob_Packet.Pdu.VbList(15).Value.ToString().Replace(";", String.Empty)
                 in_Ds_Tmp_Serial_Doc = CInt(ob_Packet.Pdu.VbList(16).Value.ToString())
@@ -292,7 +292,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & ds_Date_Time & ";" & ds_Num_Serie_Prn & ";" & in_Counter_Main_01 & ";" & ds_Tmp_Alt_Supply & ";" & ds_Tmp_Serial_Doc & ";" & ds_Tmp_Serial_Doc_Toner_Cartridge & ";" & ds_Cartridge_Type & ";" & in_Ds_Tmp_Serial_Doc & ";" & ds_Tmp_Alt_Color)
 
                 'Grava o status do suprimento MG
-                Alterar_Prn_Supply_Status(_deviceName, _deviceSerial, ds_Tmp_Date_Time, ds_Sysname, ds_Version_Check, ds_Num_Serie_Prn, _dh.Ink_Cartridge, _dh.Color_Magenta, ds_Tmp_Alt_Supply, in_Counter_MainCl_01, ds_Tmp_Serial_Doc, in_Ds_Tmp_Serial_Doc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ds_Tmp_Date_Time, ds_Sysname, ds_Version_Check, ds_Num_Serie_Prn, _dh.Ink_Cartridge, _dh.Color_Magenta, ds_Tmp_Alt_Supply, in_Counter_MainCl_01, ds_Tmp_Serial_Doc, in_Ds_Tmp_Serial_Doc)
 
                 ds_Tmp_Alt_Supply = ob_Packet.Pdu.VbList(17).Value.ToString().Replace(";", String.Empty)
                 in_Ds_Tmp_Serial_Doc = CInt(ob_Packet.Pdu.VbList(18).Value.ToString())
@@ -301,7 +301,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & ds_Date_Time & ";" & ds_Num_Serie_Prn & ";" & in_Counter_Main_01 & ";" & ds_Tmp_Alt_Supply & ";" & ds_Tmp_Serial_Doc & ";" & ds_Tmp_Serial_Doc_Toner_Cartridge & ";" & ds_Cartridge_Type & ";" & in_Ds_Tmp_Serial_Doc & ";" & ds_Tmp_Alt_Color)
 
                 'Grava o status do suprimento YL
-                Alterar_Prn_Supply_Status(_deviceName, _deviceSerial, ds_Tmp_Date_Time, ds_Sysname, ds_Version_Check, ds_Num_Serie_Prn, _dh.Ink_Cartridge, _dh.Color_Yellow, ds_Tmp_Alt_Supply, in_Counter_MainCl_01, ds_Tmp_Serial_Doc, in_Ds_Tmp_Serial_Doc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ds_Tmp_Date_Time, ds_Sysname, ds_Version_Check, ds_Num_Serie_Prn, _dh.Ink_Cartridge, _dh.Color_Yellow, ds_Tmp_Alt_Supply, in_Counter_MainCl_01, ds_Tmp_Serial_Doc, in_Ds_Tmp_Serial_Doc)
 
                 ds_Tmp_Alt_Supply = _dh.Waste_Ink
                 ' The waste level is not part of the batched Get, so it costs an extra request.
@@ -312,7 +312,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & ds_Date_Time & ";" & ds_Num_Serie_Prn & ";" & in_Counter_Main_01 & ";" & ds_Tmp_Alt_Supply & ";" & ds_Tmp_Serial_Doc & ";" & ds_Tmp_Serial_Doc_Toner_Cartridge & ";" & _dh.Waste_Ink & ";" & in_Ds_Tmp_Serial_Doc & ";" & ds_Tmp_Alt_Color)
 
                 'Grava o status do suprimento da Waste_Tank
-                Alterar_Prn_Supply_Status(_deviceName, _deviceSerial, ds_Tmp_Date_Time, ds_Sysname, ds_Version_Check, ds_Num_Serie_Prn, _dh.Waste_Ink, _dh.Color_Na, ds_Tmp_Alt_Supply, in_Counter_Main_01, ds_Tmp_Serial_Doc, in_Ds_Tmp_Serial_Doc)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ds_Tmp_Date_Time, ds_Sysname, ds_Version_Check, ds_Num_Serie_Prn, _dh.Waste_Ink, _dh.Color_Na, ds_Tmp_Alt_Supply, in_Counter_Main_01, ds_Tmp_Serial_Doc, in_Ds_Tmp_Serial_Doc)
 
 
             Catch ex As Exception
@@ -341,7 +341,7 @@ Partial Public Class GetData
                 WriteXMLData(as_Num_Serie, as_Community, as_Snmp_Ver, ds_Version_Check, ds_Sysname, ds_Num_Serie_Prn, ds_Date_Time)
 
                 'Grava o status geral do Equipamento
-                Alterar_Prn_Status(_deviceName, _deviceSerial, ds_Date_Time, ds_Version_Check, ds_Sysname, ds_Num_Serie_Prn, ds_Counter_Toner_Type, ds_MD_Printer, ds_Tipo_Impr_Imagem, ds_Firmware_Main, ds_Firmware_Sub, as_Num_Serie, ds_Host_Name, ds_Job_Id, ds_Prn_Sysname)
+                SaveInventoryReport(_deviceName, _deviceSerial, ds_Date_Time, ds_Version_Check, ds_Sysname, ds_Num_Serie_Prn, ds_Counter_Toner_Type, ds_MD_Printer, ds_Tipo_Impr_Imagem, ds_Firmware_Main, ds_Firmware_Sub, as_Num_Serie, ds_Host_Name, ds_Job_Id, ds_Prn_Sysname)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & "Erro no arquivo Detalhe das impressoras")

@@ -59,7 +59,7 @@ Partial Public Class GetData
                 WriteXMLData(IP, CommunityString, TrapsCommunityString, status, brand, model, currentDateTime)
                 ' The empty strings fill fields this report has no value for, keeping every
                 ' argument in its position.
-                update_device(_deviceName, _deviceSerial, currentDateTime, status, brand, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, IP, String.Empty, deviceFlag, deviceOption)
+                SaveInventoryReport(_deviceName, _deviceSerial, currentDateTime, status, brand, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, IP, String.Empty, deviceFlag, deviceOption)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -112,7 +112,7 @@ Partial Public Class GetData
             ReadSnmpSampleRounded(IP, CommunityString, TrapsCommunityString, realTimeResolution, totalCount, totalCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Waste_Toner, _dh.Color_Na, brand, ResourceStrings.GetString(82390056), _deviceSerial, model)
             Try
                 WriteXMLData(IP, CommunityString, TrapsCommunityString, status, brand, model, currentDateTime)
-                update_device(_deviceName, _deviceSerial, currentDateTime, status, brand, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, IP, String.Empty, deviceFlag, deviceOption)
+                SaveInventoryReport(_deviceName, _deviceSerial, currentDateTime, status, brand, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, IP, String.Empty, deviceFlag, deviceOption)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -303,7 +303,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(IP, CommunityString, TrapsCommunityString, status, brand, model, currentDateTime)
-                update_device(_deviceName, _deviceSerial, currentDateTime, status, brand, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, IP, String.Empty, deviceFlag, deviceOption)
+                SaveInventoryReport(_deviceName, _deviceSerial, currentDateTime, status, brand, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, IP, String.Empty, deviceFlag, deviceOption)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

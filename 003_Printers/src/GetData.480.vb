@@ -255,7 +255,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & vInvetoryDate & ResourceStrings.GetString(82438990) & vModel & ResourceStrings.GetString(82438990) & vTotalPrinted & ResourceStrings.GetString(82438990) & vSerialTone & ResourceStrings.GetString(82438990) & vSerialSpl & ResourceStrings.GetString(82438990) & vDrumSerial & ResourceStrings.GetString(82438990) & vCartridgeSN & ResourceStrings.GetString(82438990) & vLifeTimeCartridge & ResourceStrings.GetString(82438990) & vDrumLabel)
                 ' Black is saved against the total page count. Cyan, magenta and yellow use
                 ' vColorsPrinted instead.
-                SaveCartridgeReading(_deviceName, _deviceSerial, vAvisionDate, vCounterNameOrig, vDeviceLabel, vModel, _dh.Ink_Cartridge, _dh.Color_Black, vSerialTone, vTotalPrinted, vSerialSpl, vLifeTimeCartridge)
+                SaveSupplyLevel(_deviceName, _deviceSerial, vAvisionDate, vCounterNameOrig, vDeviceLabel, vModel, _dh.Ink_Cartridge, _dh.Color_Black, vSerialTone, vTotalPrinted, vSerialSpl, vLifeTimeCartridge)
 
                 'cartucho cyan
                 vSerialTone = vData.VbList.Item(13).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -268,7 +268,7 @@ Partial Public Class GetData
                 End If
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & vInvetoryDate & ResourceStrings.GetString(82438990) & vModel & ResourceStrings.GetString(82438990) & vTotalPrinted & ResourceStrings.GetString(82438990) & vSerialTone & ResourceStrings.GetString(82438990) & vSerialSpl & ResourceStrings.GetString(82438990) & vDrumSerial & ResourceStrings.GetString(82438990) & vCartridgeSN & ResourceStrings.GetString(82438990) & vLifeTimeCartridge & ResourceStrings.GetString(82438990) & vDrumLabel)
-                SaveCartridgeReading(_deviceName, _deviceSerial, vAvisionDate, vCounterNameOrig, vDeviceLabel, vModel, _dh.Ink_Cartridge, _dh.Color_Cyan, vSerialTone, vColorsPrinted, vSerialSpl, vLifeTimeCartridge)
+                SaveSupplyLevel(_deviceName, _deviceSerial, vAvisionDate, vCounterNameOrig, vDeviceLabel, vModel, _dh.Ink_Cartridge, _dh.Color_Cyan, vSerialTone, vColorsPrinted, vSerialSpl, vLifeTimeCartridge)
 
                 'cartucho Magenta
                 vSerialTone = vData.VbList.Item(15).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -281,7 +281,7 @@ Partial Public Class GetData
                 End If
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & vInvetoryDate & ResourceStrings.GetString(82438990) & vModel & ResourceStrings.GetString(82438990) & vTotalPrinted & ResourceStrings.GetString(82438990) & vSerialTone & ResourceStrings.GetString(82438990) & vSerialSpl & ResourceStrings.GetString(82438990) & vDrumSerial & ResourceStrings.GetString(82438990) & vCartridgeSN & ResourceStrings.GetString(82438990) & vLifeTimeCartridge & ResourceStrings.GetString(82438990) & vDrumLabel)
-                SaveCartridgeReading(_deviceName, _deviceSerial, vAvisionDate, vCounterNameOrig, vDeviceLabel, vModel, _dh.Ink_Cartridge, _dh.Color_Magenta, vSerialTone, vColorsPrinted, vSerialSpl, vLifeTimeCartridge)
+                SaveSupplyLevel(_deviceName, _deviceSerial, vAvisionDate, vCounterNameOrig, vDeviceLabel, vModel, _dh.Ink_Cartridge, _dh.Color_Magenta, vSerialTone, vColorsPrinted, vSerialSpl, vLifeTimeCartridge)
 
                 'cartucho Yellow
                 vSerialTone = vData.VbList.Item(17).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -294,7 +294,7 @@ Partial Public Class GetData
                 End If
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & vInvetoryDate & ResourceStrings.GetString(82438990) & vModel & ResourceStrings.GetString(82438990) & vTotalPrinted & ResourceStrings.GetString(82438990) & vSerialTone & ResourceStrings.GetString(82438990) & vSerialSpl & ResourceStrings.GetString(82438990) & vDrumSerial & ResourceStrings.GetString(82438990) & vCartridgeSN & ResourceStrings.GetString(82438990) & vLifeTimeCartridge & ResourceStrings.GetString(82438990) & vDrumLabel)
-                SaveCartridgeReading(_deviceName, _deviceSerial, vAvisionDate, vCounterNameOrig, vDeviceLabel, vModel, _dh.Ink_Cartridge, _dh.Color_Yellow, vSerialTone, vColorsPrinted, vSerialSpl, vLifeTimeCartridge)
+                SaveSupplyLevel(_deviceName, _deviceSerial, vAvisionDate, vCounterNameOrig, vDeviceLabel, vModel, _dh.Ink_Cartridge, _dh.Color_Yellow, vSerialTone, vColorsPrinted, vSerialSpl, vLifeTimeCartridge)
 
                 'cartucho waste
                 vSerialTone = _dh.Waste_Ink
@@ -314,7 +314,7 @@ Partial Public Class GetData
                 ' than vCartridgeSN.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & vInvetoryDate & ResourceStrings.GetString(82438990) & vModel & ResourceStrings.GetString(82438990) & vTotalPrinted & ResourceStrings.GetString(82438990) & vSerialTone & ResourceStrings.GetString(82438990) & vSerialSpl & ResourceStrings.GetString(82438990) & vDrumSerial & ResourceStrings.GetString(82438990) & _dh.Waste_Ink & ResourceStrings.GetString(82438990) & vLifeTimeCartridge & ResourceStrings.GetString(82438990) & vDrumLabel)
                 ' Waste is saved against the total page count, as black is.
-                SaveCartridgeReading(_deviceName, _deviceSerial, vAvisionDate, vCounterNameOrig, vDeviceLabel, vModel, _dh.Waste_Ink, _dh.Color_Na, vSerialTone, vTotalPrinted, vSerialSpl, vLifeTimeCartridge)
+                SaveSupplyLevel(_deviceName, _deviceSerial, vAvisionDate, vCounterNameOrig, vDeviceLabel, vModel, _dh.Waste_Ink, _dh.Color_Na, vSerialTone, vTotalPrinted, vSerialSpl, vLifeTimeCartridge)
 
             Catch ex As Exception
                 ' A failure here stops the remaining cartridges. Detail lines and readings already
@@ -337,7 +337,7 @@ Partial Public Class GetData
                 ' The XML is written before the inventory record. If WriteXMLData throws,
                 ' RecordDeviceInventory is skipped.
                 WriteXMLData(ip, community, version, vDeviceLabel, vCounterNameOrig, vModel, vInvetoryDate)
-                RecordDeviceInventory(_deviceName, _deviceSerial, vInvetoryDate, vDeviceLabel, vCounterNameOrig, vModel, vDeviceInfo, vNetworkInfo, vThisDevice, vHexText1, vHexText2, ip, vSNValue, vSplSerialDoc, vIpDevicesKM)
+                SaveInventoryReport(_deviceName, _deviceSerial, vInvetoryDate, vDeviceLabel, vCounterNameOrig, vModel, vDeviceInfo, vNetworkInfo, vThisDevice, vHexText1, vHexText2, ip, vSNValue, vSplSerialDoc, vIpDevicesKM)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

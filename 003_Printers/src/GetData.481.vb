@@ -313,7 +313,7 @@ Partial Public Class GetData
                 ' The XML is written before the status report. If WriteXMLData throws,
                 ' SaveStatusReport is skipped and the failure is logged.
                 WriteXMLData(host, community, versionText, tagText, value0, deviceId, timeStamp)
-                SaveStatusReport(_deviceName, _deviceSerial, timeStamp, tagText, value0, deviceId, value5, value2, statusText, hexText6, hexText7, host, value1, infoText1, infoText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, tagText, value0, deviceId, value5, value2, statusText, hexText6, hexText7, host, value1, infoText1, infoText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now(), ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

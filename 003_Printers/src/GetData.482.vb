@@ -235,7 +235,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs first, so if it throws, SaveDeviceInfo is skipped for this
                 ' printer.
                 WriteXMLData(host, community, protocol, location, printerName, model, dateText)
-                SaveDeviceInfo(_deviceName, _deviceSerial, dateText, location, printerName, model, serialNumber, contactText, statusText, decodedValue1, decodedValue2, host, descriptionText, extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, location, printerName, model, serialNumber, contactText, statusText, decodedValue1, decodedValue2, host, descriptionText, extraText1, extraText2)
             Catch xmlEx As System.Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

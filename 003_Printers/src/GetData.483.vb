@@ -84,7 +84,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82438990) & int_CounterPrintTotal & ResourceStrings.GetString(82438990) & str_StatusCode_SupplyType & ResourceStrings.GetString(82438990) & str_Spl_Serial_Doc & ResourceStrings.GetString(82438990) & str_Spl_TypeUsage & ResourceStrings.GetString(82438990) & str_Ink_Cartridge & ResourceStrings.GetString(82438990) & int_Ink_level & ResourceStrings.GetString(82438990) & str_Ink_Color)
 
                 '-- Add eventos.
-                Data_Add_Events(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Cyan
                 str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334855))
@@ -95,7 +95,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82438990) & int_CounterPrintTotal & ResourceStrings.GetString(82438990) & str_StatusCode_SupplyType & ResourceStrings.GetString(82438990) & str_Spl_Serial_Doc & ResourceStrings.GetString(82438990) & str_Spl_TypeUsage & ResourceStrings.GetString(82438990) & str_Ink_Cartridge & ResourceStrings.GetString(82438990) & int_Ink_level & ResourceStrings.GetString(82438990) & str_Ink_Color)
 
                 '-- Add eventos.
-                Data_Add_Events(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Magenta
                 str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334801))
@@ -106,7 +106,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82438990) & int_CounterPrintTotal & ResourceStrings.GetString(82438990) & str_StatusCode_SupplyType & ResourceStrings.GetString(82438990) & str_Spl_Serial_Doc & ResourceStrings.GetString(82438990) & str_Spl_TypeUsage & ResourceStrings.GetString(82438990) & str_Ink_Cartridge & ResourceStrings.GetString(82438990) & int_Ink_level & ResourceStrings.GetString(82438990) & str_Ink_Color)
 
                 '-- Add eventos.
-                Data_Add_Events(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Yellow
                 str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334725))
@@ -117,7 +117,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82438990) & int_CounterPrintTotal & ResourceStrings.GetString(82438990) & str_StatusCode_SupplyType & ResourceStrings.GetString(82438990) & str_Spl_Serial_Doc & ResourceStrings.GetString(82438990) & str_Spl_TypeUsage & ResourceStrings.GetString(82438990) & str_Ink_Cartridge & ResourceStrings.GetString(82438990) & int_Ink_level & ResourceStrings.GetString(82438990) & str_Ink_Color)
 
                 '-- Add eventos.
-                Data_Add_Events(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Waste
                 str_Ink_Cartridge = _dh.Waste_Ink
@@ -129,7 +129,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82438990) & int_CounterPrintTotal & ResourceStrings.GetString(82438990) & str_StatusCode_SupplyType & ResourceStrings.GetString(82438990) & str_Spl_Serial_Doc & ResourceStrings.GetString(82438990) & str_Spl_TypeUsage & ResourceStrings.GetString(82438990) & str_Ink_Cartridge & ResourceStrings.GetString(82438990) & int_Ink_level & ResourceStrings.GetString(82438990) & str_Ink_Color)
 
                 '-- Add eventos.
-                Data_Add_Events(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
             Catch ex As Exception
                 '-- Adiciona log de erro.
@@ -166,7 +166,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(str_Ip, str_Community, str_Port, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_Date)
-                SaveDeviceInfo(_deviceName, _deviceSerial, str_Date, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_DeviceName, str_Memory, str_EnergyStar, str_HexInfo1, str_HexInfo2, str_Ip, str_Location, str_Reserved1, str_Reserved2)
+                SaveInventoryReport(_deviceName, _deviceSerial, str_Date, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_DeviceName, str_Memory, str_EnergyStar, str_HexInfo1, str_HexInfo2, str_Ip, str_Location, str_Reserved1, str_Reserved2)
             Catch ex As Exception
                 '-- Adiciona log de erro.
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -269,7 +269,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82438990) & int_CounterPrintTotal & ResourceStrings.GetString(82438990) & str_StatusCode_SupplyType & ResourceStrings.GetString(82438990) & str_Spl_Serial_Doc & ResourceStrings.GetString(82438990) & str_Spl_TypeUsage & ResourceStrings.GetString(82438990) & str_Ink_Cartridge & ResourceStrings.GetString(82438990) & int_Ink_level & ResourceStrings.GetString(82438990) & str_Ink_Color)
 
                 '-- Add eventos.
-                Data_Add_Events(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Cyan
                 str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334855))
@@ -280,7 +280,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82438990) & int_CounterPrintTotal & ResourceStrings.GetString(82438990) & str_StatusCode_SupplyType & ResourceStrings.GetString(82438990) & str_Spl_Serial_Doc & ResourceStrings.GetString(82438990) & str_Spl_TypeUsage & ResourceStrings.GetString(82438990) & str_Ink_Cartridge & ResourceStrings.GetString(82438990) & int_Ink_level & ResourceStrings.GetString(82438990) & str_Ink_Color)
 
                 '-- Add eventos.
-                Data_Add_Events(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Magenta
                 str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334801))
@@ -291,7 +291,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82438990) & int_CounterPrintTotal & ResourceStrings.GetString(82438990) & str_StatusCode_SupplyType & ResourceStrings.GetString(82438990) & str_Spl_Serial_Doc & ResourceStrings.GetString(82438990) & str_Spl_TypeUsage & ResourceStrings.GetString(82438990) & str_Ink_Cartridge & ResourceStrings.GetString(82438990) & int_Ink_level & ResourceStrings.GetString(82438990) & str_Ink_Color)
 
                 '-- Add eventos.
-                Data_Add_Events(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Yellow
                 str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334725))
@@ -302,7 +302,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82438990) & int_CounterPrintTotal & ResourceStrings.GetString(82438990) & str_StatusCode_SupplyType & ResourceStrings.GetString(82438990) & str_Spl_Serial_Doc & ResourceStrings.GetString(82438990) & str_Spl_TypeUsage & ResourceStrings.GetString(82438990) & str_Ink_Cartridge & ResourceStrings.GetString(82438990) & int_Ink_level & ResourceStrings.GetString(82438990) & str_Ink_Color)
 
                 '-- Add eventos.
-                Data_Add_Events(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Waste
                 str_Ink_Cartridge = _dh.Waste_Ink
@@ -314,7 +314,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82438990) & int_CounterPrintTotal & ResourceStrings.GetString(82438990) & str_StatusCode_SupplyType & ResourceStrings.GetString(82438990) & str_Spl_Serial_Doc & ResourceStrings.GetString(82438990) & str_Spl_TypeUsage & ResourceStrings.GetString(82438990) & str_Ink_Cartridge & ResourceStrings.GetString(82438990) & int_Ink_level & ResourceStrings.GetString(82438990) & str_Ink_Color)
 
                 '-- Add eventos.
-                Data_Add_Events(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
             Catch ex As Exception
                 '-- Adiciona log de erro.
@@ -359,7 +359,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(str_Ip, str_Community, str_Port, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_Date)
-                SaveDeviceInfo(_deviceName, _deviceSerial, str_Date, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_DeviceName, str_Memory, str_EnergyStar, str_HexInfo1, str_HexInfo2, str_Ip, str_Location, str_Reserved1, str_Reserved2)
+                SaveInventoryReport(_deviceName, _deviceSerial, str_Date, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_DeviceName, str_Memory, str_EnergyStar, str_HexInfo1, str_HexInfo2, str_Ip, str_Location, str_Reserved1, str_Reserved2)
             Catch ex As Exception
                 '-- Adiciona log de erro.
                 _errorLog.Add(ResourceStrings.GetString(82438662))

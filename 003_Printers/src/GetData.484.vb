@@ -120,7 +120,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(address, community, version, deviceKey, _deviceName, _deviceSerial, totalPages)
             Try
                 WriteXMLData(address, community, version, infoText2, infoText1, deviceKey, readTime)
-                SaveDeviceData(_deviceName, _deviceSerial, readTime, infoText2, infoText1, deviceKey, infoText5, infoText4, statusText, infoText7, infoText6, address, infoText3, tagText1, tagText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readTime, infoText2, infoText1, deviceKey, infoText5, infoText4, statusText, infoText7, infoText6, address, infoText3, tagText1, tagText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

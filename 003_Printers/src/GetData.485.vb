@@ -376,7 +376,7 @@ Partial Public Class GetData
                 ' SaveDeviceData is skipped and only the error is logged.
                 WriteXMLData(strIpAddress, strCommunity, strVersion, strModel, strNr_Serie, strDeviceDate, DateTime_Local)
 
-                SaveDeviceData(_deviceName,
+                SaveInventoryReport(_deviceName,
                                _deviceSerial,
                                DateTime_Local,
                                strModel,

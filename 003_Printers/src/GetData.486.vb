@@ -161,7 +161,7 @@ Partial Public Class GetData
                 ' text, spl_Serial_Doc, cartridge serial (always empty here), cartridge name,
                 ' level and colour. Inserting or dropping a field shifts every field after it.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_datetime & ResourceStrings.GetString(82438990) & ManufacturerOID & ResourceStrings.GetString(82438990) & pagesprinted & ResourceStrings.GetString(82438990) & CurLevel & ResourceStrings.GetString(82438990) & spl_Serial_Doc & ResourceStrings.GetString(82438990) & seriecartucho & ResourceStrings.GetString(82438990) & nomecartucho & ResourceStrings.GetString(82438990) & nivelcartucho & ResourceStrings.GetString(82438990) & percent_Toner)
-                AddSupplies(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Black, CurLevel, pagesprinted, spl_Serial_Doc, nivelcartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Black, CurLevel, pagesprinted, spl_Serial_Doc, nivelcartucho)
 
                 ' The cyan, magenta and yellow blocks repeat the black one with their own
                 ' OIDs. If one throws, the colours after it are skipped, but lines and
@@ -171,21 +171,21 @@ Partial Public Class GetData
                 percent_Toner = _dh.Color_Cyan
                 seriecartucho = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_datetime & ResourceStrings.GetString(82438990) & ManufacturerOID & ResourceStrings.GetString(82438990) & pagesprinted & ResourceStrings.GetString(82438990) & CurLevel & ResourceStrings.GetString(82438990) & spl_Serial_Doc & ResourceStrings.GetString(82438990) & seriecartucho & ResourceStrings.GetString(82438990) & nomecartucho & ResourceStrings.GetString(82438990) & nivelcartucho & ResourceStrings.GetString(82438990) & percent_Toner)
-                AddSupplies(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Cyan, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Cyan, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
 
                 CurLevel = QueryValueText(ip, community, version, ResourceStrings.GetString(82437954)).Replace(ResourceStrings.GetString(82438990), String.Empty)
                 nivelcartucho = QueryValueInt(ip, community, version, ResourceStrings.GetString(82437894))
                 percent_Toner = _dh.Color_Magenta
                 seriecartucho = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_datetime & ResourceStrings.GetString(82438990) & ManufacturerOID & ResourceStrings.GetString(82438990) & pagesprinted & ResourceStrings.GetString(82438990) & CurLevel & ResourceStrings.GetString(82438990) & spl_Serial_Doc & ResourceStrings.GetString(82438990) & seriecartucho & ResourceStrings.GetString(82438990) & nomecartucho & ResourceStrings.GetString(82438990) & nivelcartucho & ResourceStrings.GetString(82438990) & percent_Toner)
-                AddSupplies(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Magenta, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Magenta, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
 
                 CurLevel = QueryValueText(ip, community, version, ResourceStrings.GetString(82442932)).Replace(ResourceStrings.GetString(82438990), String.Empty)
                 nivelcartucho = QueryValueInt(ip, community, version, ResourceStrings.GetString(82442856))
                 percent_Toner = _dh.Color_Yellow
                 seriecartucho = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_datetime & ResourceStrings.GetString(82438990) & ManufacturerOID & ResourceStrings.GetString(82438990) & pagesprinted & ResourceStrings.GetString(82438990) & CurLevel & ResourceStrings.GetString(82438990) & spl_Serial_Doc & ResourceStrings.GetString(82438990) & seriecartucho & ResourceStrings.GetString(82438990) & nomecartucho & ResourceStrings.GetString(82438990) & nivelcartucho & ResourceStrings.GetString(82438990) & percent_Toner)
-                AddSupplies(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Yellow, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Yellow, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
 
             Catch ex As Exception
                 ' Each error is framed by the same marker entry before and after, with the
@@ -208,7 +208,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs first, so if it throws, WriteData is skipped for this
                 ' poll.
                 WriteXMLData(ip, community, version, behavior_value, host_name, ManufacturerOID, str_datetime)
-                WriteData(_deviceName, _deviceSerial, str_datetime, behavior_value, host_name, ManufacturerOID, serialnumber, serialnumber_value, Orientation_value, BlackCurCartridge, ColorCurCartridge, ip, Date_Value, behavior, Orientation)
+                SaveInventoryReport(_deviceName, _deviceSerial, str_datetime, behavior_value, host_name, ManufacturerOID, serialnumber, serialnumber_value, Orientation_value, BlackCurCartridge, ColorCurCartridge, ip, Date_Value, behavior, Orientation)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -366,7 +366,7 @@ Partial Public Class GetData
                 percent_Toner = _dh.Color_Black
                 seriecartucho = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_datetime & ResourceStrings.GetString(82438990) & ManufacturerOID & ResourceStrings.GetString(82438990) & pagesprinted & ResourceStrings.GetString(82438990) & CurLevel & ResourceStrings.GetString(82438990) & spl_Serial_Doc & ResourceStrings.GetString(82438990) & seriecartucho & ResourceStrings.GetString(82438990) & nomecartucho & ResourceStrings.GetString(82438990) & nivelcartucho & ResourceStrings.GetString(82438990) & percent_Toner)
-                AddSupplies(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Black, CurLevel, pagesprinted, spl_Serial_Doc, nivelcartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Black, CurLevel, pagesprinted, spl_Serial_Doc, nivelcartucho)
 
                 ' If any colour throws, the colours after it and the waste ink row are
                 ' skipped. Rows already added stay.
@@ -375,21 +375,21 @@ Partial Public Class GetData
                 percent_Toner = _dh.Color_Cyan
                 seriecartucho = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_datetime & ResourceStrings.GetString(82438990) & ManufacturerOID & ResourceStrings.GetString(82438990) & pagesprinted & ResourceStrings.GetString(82438990) & CurLevel & ResourceStrings.GetString(82438990) & spl_Serial_Doc & ResourceStrings.GetString(82438990) & seriecartucho & ResourceStrings.GetString(82438990) & nomecartucho & ResourceStrings.GetString(82438990) & nivelcartucho & ResourceStrings.GetString(82438990) & percent_Toner)
-                AddSupplies(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Cyan, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Cyan, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
 
                 CurLevel = QueryValueText(ip, community, version, ResourceStrings.GetString(82437954)).Replace(ResourceStrings.GetString(82438990), String.Empty)
                 nivelcartucho = QueryValueInt(ip, community, version, ResourceStrings.GetString(82437894))
                 percent_Toner = _dh.Color_Magenta
                 seriecartucho = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_datetime & ResourceStrings.GetString(82438990) & ManufacturerOID & ResourceStrings.GetString(82438990) & pagesprinted & ResourceStrings.GetString(82438990) & CurLevel & ResourceStrings.GetString(82438990) & spl_Serial_Doc & ResourceStrings.GetString(82438990) & seriecartucho & ResourceStrings.GetString(82438990) & nomecartucho & ResourceStrings.GetString(82438990) & nivelcartucho & ResourceStrings.GetString(82438990) & percent_Toner)
-                AddSupplies(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Magenta, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Magenta, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
 
                 CurLevel = QueryValueText(ip, community, version, ResourceStrings.GetString(82442932)).Replace(ResourceStrings.GetString(82438990), String.Empty)
                 nivelcartucho = QueryValueInt(ip, community, version, ResourceStrings.GetString(82442856))
                 percent_Toner = _dh.Color_Yellow
                 seriecartucho = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_datetime & ResourceStrings.GetString(82438990) & ManufacturerOID & ResourceStrings.GetString(82438990) & pagesprinted & ResourceStrings.GetString(82438990) & CurLevel & ResourceStrings.GetString(82438990) & spl_Serial_Doc & ResourceStrings.GetString(82438990) & seriecartucho & ResourceStrings.GetString(82438990) & nomecartucho & ResourceStrings.GetString(82438990) & nivelcartucho & ResourceStrings.GetString(82438990) & percent_Toner)
-                AddSupplies(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Yellow, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Ink_Cartridge, _dh.Color_Yellow, CurLevel, pagespageblack, spl_Serial_Doc, nivelcartucho)
 
                 'Waste Ink
                 CurLevel = _dh.Waste_Ink
@@ -402,7 +402,7 @@ Partial Public Class GetData
                 ' The cartridge name field holds _dh.Waste_Ink here instead of nomecartucho,
                 ' so this row carries the same value in two fields.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_datetime & ResourceStrings.GetString(82438990) & ManufacturerOID & ResourceStrings.GetString(82438990) & pagesprinted & ResourceStrings.GetString(82438990) & CurLevel & ResourceStrings.GetString(82438990) & spl_Serial_Doc & ResourceStrings.GetString(82438990) & seriecartucho & ResourceStrings.GetString(82438990) & _dh.Waste_Ink & ResourceStrings.GetString(82438990) & nivelcartucho & ResourceStrings.GetString(82438990) & percent_Toner)
-                AddSupplies(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Waste_Ink, _dh.Color_Na, CurLevel, pagesprinted, spl_Serial_Doc, nivelcartucho)
+                SaveSupplyLevel(_deviceName, _deviceSerial, snmpdatetime, host_name, behavior_value, ManufacturerOID, _dh.Waste_Ink, _dh.Color_Na, CurLevel, pagesprinted, spl_Serial_Doc, nivelcartucho)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -421,7 +421,7 @@ Partial Public Class GetData
             Try
                 ' If WriteXMLData throws, WriteData is skipped for this poll.
                 WriteXMLData(ip, community, version, behavior_value, host_name, ManufacturerOID, str_datetime)
-                WriteData(_deviceName, _deviceSerial, str_datetime, behavior_value, host_name, ManufacturerOID, serialnumber, serialnumber_value, Orientation_value, BlackCurCartridge, ColorCurCartridge, ip, Date_Value, behavior, Orientation)
+                SaveInventoryReport(_deviceName, _deviceSerial, str_datetime, behavior_value, host_name, ManufacturerOID, serialnumber, serialnumber_value, Orientation_value, BlackCurCartridge, ColorCurCartridge, ip, Date_Value, behavior, Orientation)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -222,7 +222,7 @@ Partial Public Class GetData
                 ' Grava runs once per supply, right after its detail line. If any query or Grava
                 ' throws, the remaining supplies are skipped and the error goes through _errorLog
                 ' and GravaLogError.
-                Call Grava(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Ink_Cartridge, _dh.Color_Black, id, pageCount, serdoc, percent)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Ink_Cartridge, _dh.Color_Black, id, pageCount, serdoc, percent)
                 ' For that same device name the waste-ink record is skipped. Every other device
                 ' gets a second record with id set to _dh.Waste_Ink and colour _dh.Color_Na.
                 If (_deviceName.Equals(ResourceStrings.GetString(82444050))) Then
@@ -233,7 +233,7 @@ Partial Public Class GetData
                     tpcor = _dh.Color_Na
                     pag = String.Empty
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & operStatus & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & id & ResourceStrings.GetString(82438990) & serdoc & ResourceStrings.GetString(82438990) & pag & ResourceStrings.GetString(82438990) & _dh.Waste_Ink & ResourceStrings.GetString(82438990) & percent & ResourceStrings.GetString(82438990) & tpcor)
-                    Call Grava(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Waste_Ink, _dh.Color_Na, id, pageCount, serdoc, percent)
+                    Call SaveSupplyLevel(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Waste_Ink, _dh.Color_Na, id, pageCount, serdoc, percent)
                 End If
 
 
@@ -260,7 +260,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs first. If it throws, GravaEstado is skipped for this poll and
                 ' the failure is logged like the supply errors.
                 WriteXMLData(deviceIp, community, versionText, vendorName, equipmentName, operStatus, timestamp)
-                Call GravaEstado(_deviceName, _deviceSerial, timestamp, vendorName, equipmentName, operStatus, deviceState, contador, color, stateText, detailText, deviceIp, serial, configValue1, configValue2)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, timestamp, vendorName, equipmentName, operStatus, deviceState, contador, color, stateText, detailText, deviceIp, serial, configValue1, configValue2)
             Catch ex As Exception
                 'TCP
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -432,7 +432,7 @@ Partial Public Class GetData
                 pag = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & operStatus & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & id & ResourceStrings.GetString(82438990) & serdoc & ResourceStrings.GetString(82438990) & pag & ResourceStrings.GetString(82438990) & preto & ResourceStrings.GetString(82438990) & percent & ResourceStrings.GetString(82438990) & tpcor)
 
-                Call Grava(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Ink_Cartridge, _dh.Color_Black, id, pageCount, serdoc, percent)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Ink_Cartridge, _dh.Color_Black, id, pageCount, serdoc, percent)
 
                 ' Each colour repeats the black pattern. An exception in any of them skips the
                 ' later colours and the waste-ink record.
@@ -444,7 +444,7 @@ Partial Public Class GetData
 
                 ' This record is stored against clTotalPb, while the detail line above still
                 ' carries pageCount.
-                Call Grava(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Ink_Cartridge, _dh.Color_Cyan, id, clTotalPb, serdoc, percent)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Ink_Cartridge, _dh.Color_Cyan, id, clTotalPb, serdoc, percent)
 
                 id = QueryValueText(deviceIp, community, versionText, ResourceStrings.GetString(82437954)).Replace(ResourceStrings.GetString(82438990), String.Empty) 'GET ID Magent
                 percent = QueryValueInt(deviceIp, community, versionText, ResourceStrings.GetString(82437894)) 'GET Estado do Toner
@@ -452,7 +452,7 @@ Partial Public Class GetData
                 pag = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & operStatus & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & id & ResourceStrings.GetString(82438990) & serdoc & ResourceStrings.GetString(82438990) & pag & ResourceStrings.GetString(82438990) & preto & ResourceStrings.GetString(82438990) & percent & ResourceStrings.GetString(82438990) & tpcor)
 
-                Call Grava(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Ink_Cartridge, _dh.Color_Magenta, id, clTotalPb, serdoc, percent)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Ink_Cartridge, _dh.Color_Magenta, id, clTotalPb, serdoc, percent)
 
                 id = QueryValueText(deviceIp, community, versionText, ResourceStrings.GetString(82442932)).Replace(ResourceStrings.GetString(82438990), String.Empty) 'GET ID Yellow
                 percent = QueryValueInt(deviceIp, community, versionText, ResourceStrings.GetString(82442856)) 'GET Estado do Toner
@@ -460,7 +460,7 @@ Partial Public Class GetData
                 pag = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & operStatus & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & id & ResourceStrings.GetString(82438990) & serdoc & ResourceStrings.GetString(82438990) & pag & ResourceStrings.GetString(82438990) & preto & ResourceStrings.GetString(82438990) & percent & ResourceStrings.GetString(82438990) & tpcor)
 
-                Call Grava(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Ink_Cartridge, _dh.Color_Yellow, id, clTotalPb, serdoc, percent)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Ink_Cartridge, _dh.Color_Yellow, id, clTotalPb, serdoc, percent)
 
                 'Waste Encha 
                 id = _dh.Waste_Ink
@@ -471,7 +471,7 @@ Partial Public Class GetData
                 pag = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & operStatus & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & id & ResourceStrings.GetString(82438990) & serdoc & ResourceStrings.GetString(82438990) & pag & ResourceStrings.GetString(82438990) & _dh.Waste_Ink & ResourceStrings.GetString(82438990) & percent & ResourceStrings.GetString(82438990) & tpcor)
 
-                Call Grava(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Waste_Ink, _dh.Color_Na, id, pageCount, serdoc, percent)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, hora, equipmentName, vendorName, operStatus, _dh.Waste_Ink, _dh.Color_Na, id, pageCount, serdoc, percent)
 
 
             Catch ex As Exception
@@ -490,7 +490,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(deviceIp, community, versionText, vendorName, equipmentName, operStatus, timestamp)
-                Call GravaEstado(_deviceName, _deviceSerial, timestamp, vendorName, equipmentName, operStatus, deviceState, contador, color, stateText, detailText, deviceIp, serial, configValue1, configValue2)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, timestamp, vendorName, equipmentName, operStatus, deviceState, contador, color, stateText, detailText, deviceIp, serial, configValue1, configValue2)
             Catch ex As Exception
                 'TCP
                 _errorLog.Add(ResourceStrings.GetString(82438662))

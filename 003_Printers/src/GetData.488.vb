@@ -274,7 +274,7 @@ Partial Public Class GetData
                 ' capacity and colour. Calibragem is always empty here. The mono counter appears
                 ' on every detail line, including the colour ones.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeGet & ResourceStrings.GetString(82438990) & num_serie_imp & ResourceStrings.GetString(82438990) & valor_contador_pb_cp & ResourceStrings.GetString(82438990) & Suprimentos & ResourceStrings.GetString(82438990) & Dr_Serial & ResourceStrings.GetString(82438990) & Calibragem & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & Capacidade_Folhas & ResourceStrings.GetString(82438990) & Cor)
-                InsereDadosSuprimento(_deviceName, _deviceSerial, ActionTime, data, Descricao_Modelo, num_serie_imp, _dh.Ink_Cartridge, _dh.Color_Black, Suprimentos, valor_contador_pb_cp, Dr_Serial, Capacidade_Folhas)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ActionTime, data, Descricao_Modelo, num_serie_imp, _dh.Ink_Cartridge, _dh.Color_Black, Suprimentos, valor_contador_pb_cp, Dr_Serial, Capacidade_Folhas)
 
                 Suprimentos = CallByName(CallByName(CallByName(componentGetBulkRequest, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 Capacidade_Folhas = CInt(CallByName(CallByName(CallByName(componentGetBulkRequest, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString())
@@ -283,21 +283,21 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeGet & ResourceStrings.GetString(82438990) & num_serie_imp & ResourceStrings.GetString(82438990) & valor_contador_pb_cp & ResourceStrings.GetString(82438990) & Suprimentos & ResourceStrings.GetString(82438990) & Dr_Serial & ResourceStrings.GetString(82438990) & Calibragem & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & Capacidade_Folhas & ResourceStrings.GetString(82438990) & Cor)
                 ' The stored record for cyan, magenta and yellow takes the colour counter. The
                 ' detail line above keeps the mono counter.
-                InsereDadosSuprimento(_deviceName, _deviceSerial, ActionTime, data, Descricao_Modelo, num_serie_imp, _dh.Ink_Cartridge, _dh.Color_Cyan, Suprimentos, valor_contador_color_cp, Dr_Serial, Capacidade_Folhas)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ActionTime, data, Descricao_Modelo, num_serie_imp, _dh.Ink_Cartridge, _dh.Color_Cyan, Suprimentos, valor_contador_color_cp, Dr_Serial, Capacidade_Folhas)
 
                 Suprimentos = CallByName(CallByName(CallByName(componentGetBulkRequest, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 Capacidade_Folhas = CInt(CallByName(CallByName(CallByName(componentGetBulkRequest, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 Cor = _dh.Color_Magenta
                 Calibragem = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeGet & ResourceStrings.GetString(82438990) & num_serie_imp & ResourceStrings.GetString(82438990) & valor_contador_pb_cp & ResourceStrings.GetString(82438990) & Suprimentos & ResourceStrings.GetString(82438990) & Dr_Serial & ResourceStrings.GetString(82438990) & Calibragem & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & Capacidade_Folhas & ResourceStrings.GetString(82438990) & Cor)
-                InsereDadosSuprimento(_deviceName, _deviceSerial, ActionTime, data, Descricao_Modelo, num_serie_imp, _dh.Ink_Cartridge, _dh.Color_Magenta, Suprimentos, valor_contador_color_cp, Dr_Serial, Capacidade_Folhas)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ActionTime, data, Descricao_Modelo, num_serie_imp, _dh.Ink_Cartridge, _dh.Color_Magenta, Suprimentos, valor_contador_color_cp, Dr_Serial, Capacidade_Folhas)
 
                 Suprimentos = CallByName(CallByName(CallByName(componentGetBulkRequest, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 Capacidade_Folhas = CInt(CallByName(CallByName(CallByName(componentGetBulkRequest, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 Cor = _dh.Color_Yellow
                 Calibragem = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeGet & ResourceStrings.GetString(82438990) & num_serie_imp & ResourceStrings.GetString(82438990) & valor_contador_pb_cp & ResourceStrings.GetString(82438990) & Suprimentos & ResourceStrings.GetString(82438990) & Dr_Serial & ResourceStrings.GetString(82438990) & Calibragem & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & Capacidade_Folhas & ResourceStrings.GetString(82438990) & Cor)
-                InsereDadosSuprimento(_deviceName, _deviceSerial, ActionTime, data, Descricao_Modelo, num_serie_imp, _dh.Ink_Cartridge, _dh.Color_Yellow, Suprimentos, valor_contador_color_cp, Dr_Serial, Capacidade_Folhas)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ActionTime, data, Descricao_Modelo, num_serie_imp, _dh.Ink_Cartridge, _dh.Color_Yellow, Suprimentos, valor_contador_color_cp, Dr_Serial, Capacidade_Folhas)
 
                 ' The waste ink row does not come from the first GET. Its text is fixed from _dh
                 ' and its capacity is a separate query. A failure here ends this block after the
@@ -307,7 +307,7 @@ Partial Public Class GetData
                 Cor = _dh.Color_Na
                 Calibragem = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeGet & ResourceStrings.GetString(82438990) & num_serie_imp & ResourceStrings.GetString(82438990) & valor_contador_pb_cp & ResourceStrings.GetString(82438990) & Suprimentos & ResourceStrings.GetString(82438990) & Dr_Serial & ResourceStrings.GetString(82438990) & Calibragem & ResourceStrings.GetString(82438990) & _dh.Waste_Ink & ResourceStrings.GetString(82438990) & Capacidade_Folhas & ResourceStrings.GetString(82438990) & Cor)
-                InsereDadosSuprimento(_deviceName, _deviceSerial, ActionTime, data, Descricao_Modelo, num_serie_imp, _dh.Waste_Ink, _dh.Color_Na, Suprimentos, valor_contador_pb_cp, Dr_Serial, Capacidade_Folhas)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ActionTime, data, Descricao_Modelo, num_serie_imp, _dh.Waste_Ink, _dh.Color_Na, Suprimentos, valor_contador_pb_cp, Dr_Serial, Capacidade_Folhas)
 
             Catch ex As Exception
 
@@ -336,7 +336,7 @@ Partial Public Class GetData
                 ' and the failure is logged the same way as the supply errors.
                 WriteXMLData(endereco, ComunidadeSNMP, VersaoSNMP, Descricao_Modelo, data, num_serie_imp, DateTimeGet)
 
-                InsereDadosOID(_deviceName, _deviceSerial, DateTimeGet, Descricao_Modelo, data, num_serie_imp, Complemento, DataHora_Dispositivo, Tipo_Impressora, Texto_Convertido_1, Texto_Convertido_2, endereco, nome_Impressora, oid_Serial, oid_Printer_Name)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeGet, Descricao_Modelo, data, num_serie_imp, Complemento, DataHora_Dispositivo, Tipo_Impressora, Texto_Convertido_1, Texto_Convertido_2, endereco, nome_Impressora, oid_Serial, oid_Printer_Name)
 
             Catch ex As Exception
 

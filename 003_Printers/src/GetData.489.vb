@@ -177,7 +177,7 @@ Partial Public Class GetData
 
         ' Black is saved against totalPages, while the cyan, magenta and yellow saves below pass
         ' colorPages. The detail lines carry totalPages for every supply.
-        SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, infoText, profileName, deviceId, _dh.Ink_Cartridge, _dh.Color_Black, supplyId, totalPages, serialDoc, supplyLevel)
+        SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, infoText, profileName, deviceId, _dh.Ink_Cartridge, _dh.Color_Black, supplyId, totalPages, serialDoc, supplyLevel)
 
         supplyId = pkt.Pdu.VbList(13).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
         supplyLevel = CInt(pkt.Pdu.VbList(14).Value.ToString())
@@ -186,7 +186,7 @@ Partial Public Class GetData
 
         _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalPages) & ResourceStrings.GetString(82438990) & supplyId & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
 
-        SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, infoText, profileName, deviceId, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyId, colorPages, serialDoc, supplyLevel)
+        SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, infoText, profileName, deviceId, _dh.Ink_Cartridge, _dh.Color_Cyan, supplyId, colorPages, serialDoc, supplyLevel)
 
         supplyId = pkt.Pdu.VbList(15).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
         supplyLevel = CInt(pkt.Pdu.VbList(16).Value.ToString())
@@ -195,7 +195,7 @@ Partial Public Class GetData
 
         _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalPages) & ResourceStrings.GetString(82438990) & supplyId & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
 
-        SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, infoText, profileName, deviceId, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyId, colorPages, serialDoc, supplyLevel)
+        SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, infoText, profileName, deviceId, _dh.Ink_Cartridge, _dh.Color_Magenta, supplyId, colorPages, serialDoc, supplyLevel)
 
         supplyId = pkt.Pdu.VbList(17).Value.ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
         supplyLevel = CInt(pkt.Pdu.VbList(18).Value.ToString())
@@ -204,7 +204,7 @@ Partial Public Class GetData
 
         _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalPages) & ResourceStrings.GetString(82438990) & supplyId & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
 
-        SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, infoText, profileName, deviceId, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyId, colorPages, serialDoc, supplyLevel)
+        SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, infoText, profileName, deviceId, _dh.Ink_Cartridge, _dh.Color_Yellow, supplyId, colorPages, serialDoc, supplyLevel)
 
         ' Waste ink is not in the batched PDU. It is read with two separate requests using the
         ' same host, community and version.
@@ -216,7 +216,7 @@ Partial Public Class GetData
 
         _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & CStr(totalPages) & ResourceStrings.GetString(82438990) & supplyId & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
 
-        SaveSupplyReading(_deviceName, _deviceSerial, dateStamp, infoText, profileName, deviceId, supplyType, supplyColor, supplyId, totalPages, serialDoc, supplyLevel)
+        SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, infoText, profileName, deviceId, supplyType, supplyColor, supplyId, totalPages, serialDoc, supplyLevel)
 
       Catch ex As Exception
 
@@ -242,7 +242,7 @@ Partial Public Class GetData
 
         ' If WriteXMLData throws, SaveDeviceStatus is skipped for this poll.
         WriteXMLData(hostAddress, community, versionText, profileName, infoText, deviceId, timestamp)
-        SaveDeviceStatus(_deviceName, _deviceSerial, timestamp, profileName, infoText, deviceId, extraText, locationText, statusText, hexText1, hexText2, hostAddress, nameText, fixedValue1, fixedValue2)
+        SaveInventoryReport(_deviceName, _deviceSerial, timestamp, profileName, infoText, deviceId, extraText, locationText, statusText, hexText1, hexText2, hostAddress, nameText, fixedValue1, fixedValue2)
 
       Catch ex As Exception
 

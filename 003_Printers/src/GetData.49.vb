@@ -118,7 +118,7 @@ Partial Public Class GetData
             ' this poll.
             Try
                 WriteXMLData(ip, community, version, recordKind, deviceType, deviceModel, sttm)
-                SaveDeviceReport(_deviceName, _deviceSerial, sttm, recordKind, deviceType, deviceModel, deviceInfo1, deviceInfo3, typeDescription, String.Empty, String.Empty, ip, deviceInfo2, reportCode, reportFlag)
+                SaveInventoryReport(_deviceName, _deviceSerial, sttm, recordKind, deviceType, deviceModel, deviceInfo1, deviceInfo3, typeDescription, String.Empty, String.Empty, ip, deviceInfo2, reportCode, reportFlag)
             Catch ex As Exception
                 ' The same resource frames the entry first and last, so each error block in the
                 ' log is bracketed.
@@ -183,13 +183,13 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sttm & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82436922) & totalCount)
 
             ' totalCount is passed twice, as in the sample reads of the colour reports.
-            ReadSupplyCounters(ip, community, version, deviceType, deviceModel, totalCount, totalCount)
+            WriteXMLData(ip, community, version, deviceType, deviceModel, totalCount, totalCount)
 
             ' Catches every exception, so a save failure is logged and the alert refresh still
             ' runs.
             Try
                 WriteXMLData(ip, community, version, recordKind, deviceType, deviceModel, sttm)
-                SaveDeviceReport(_deviceName, _deviceSerial, sttm, recordKind, deviceType, deviceModel, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, reportCode, reportFlag)
+                SaveInventoryReport(_deviceName, _deviceSerial, sttm, recordKind, deviceType, deviceModel, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, reportCode, reportFlag)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -312,7 +312,7 @@ Partial Public Class GetData
             ' A save failure is logged without stopping the alert refresh below.
             Try
                 WriteXMLData(ip, community, version, recordKind, deviceType, deviceModel, sttm)
-                SaveDeviceReport(_deviceName, _deviceSerial, sttm, recordKind, deviceType, deviceModel, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, reportCode, reportFlag)
+                SaveInventoryReport(_deviceName, _deviceSerial, sttm, recordKind, deviceType, deviceModel, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, reportCode, reportFlag)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -414,7 +414,7 @@ Partial Public Class GetData
             ' Catches every exception so the alert refresh still runs after a failed save.
             Try
                 WriteXMLData(ip, community, version, recordKind, deviceType, deviceModel, sttm)
-                SaveDeviceReport(_deviceName, _deviceSerial, sttm, recordKind, deviceType, deviceModel, deviceInfo1, deviceInfo3, typeDescription, String.Empty, String.Empty, ip, deviceInfo2, reportCode, reportFlag)
+                SaveInventoryReport(_deviceName, _deviceSerial, sttm, recordKind, deviceType, deviceModel, deviceInfo1, deviceInfo3, typeDescription, String.Empty, String.Empty, ip, deviceInfo2, reportCode, reportFlag)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -193,7 +193,7 @@ Partial Public Class GetData
             ' called.
             Try
                 WriteXMLData(hostAddress, community, versionText, Network_Name, Model_Name, Unit_SN, Data_Atual)
-                SaveDeviceInfo(_deviceName, _deviceSerial, Data_Atual, Network_Name, Model_Name, Unit_SN, Street_Address_Line1, Network_Printer_IP_Address, marcaprinter, Street_Address_Line2, Street_Address_Line3, hostAddress, Printer_Id, Contact, House_Number)
+                SaveInventoryReport(_deviceName, _deviceSerial, Data_Atual, Network_Name, Model_Name, Unit_SN, Street_Address_Line1, Network_Printer_IP_Address, marcaprinter, Street_Address_Line2, Street_Address_Line3, hostAddress, Printer_Id, Contact, House_Number)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -179,35 +179,35 @@ Partial Public Class GetData
                 colorInk = _dh.Color_Black
                 modelToner = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & formatDate & ResourceStrings.GetString(82438990) & NameInk & ResourceStrings.GetString(82438990) & quantityLevel & ResourceStrings.GetString(82438990) & descriptionInk & ResourceStrings.GetString(82438990) & serialToner & ResourceStrings.GetString(82438990) & modelToner & ResourceStrings.GetString(82438990) & supplyInk & ResourceStrings.GetString(82438990) & levelInk & ResourceStrings.GetString(82438990) & colorInk)
-                Send_Link(_deviceName, _deviceSerial, samplingDate, DescInk1, deviceType, NameInk, _dh.Ink_Cartridge, _dh.Color_Black, descriptionInk, quantityLevel, serialToner, levelInk)
+                SaveSupplyLevel(_deviceName, _deviceSerial, samplingDate, DescInk1, deviceType, NameInk, _dh.Ink_Cartridge, _dh.Color_Black, descriptionInk, quantityLevel, serialToner, levelInk)
 
                 descriptionInk = CallByName(CallByName(CallByName(ReturnSNMP, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 levelInk = CInt(CallByName(CallByName(CallByName(ReturnSNMP, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 colorInk = _dh.Color_Cyan
                 modelToner = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & formatDate & ResourceStrings.GetString(82438990) & NameInk & ResourceStrings.GetString(82438990) & quantityLevel & ResourceStrings.GetString(82438990) & descriptionInk & ResourceStrings.GetString(82438990) & serialToner & ResourceStrings.GetString(82438990) & modelToner & ResourceStrings.GetString(82438990) & supplyInk & ResourceStrings.GetString(82438990) & levelInk & ResourceStrings.GetString(82438990) & colorInk)
-                Send_Link(_deviceName, _deviceSerial, samplingDate, DescInk1, deviceType, NameInk, _dh.Ink_Cartridge, _dh.Color_Cyan, descriptionInk, porcentValue, serialToner, levelInk)
+                SaveSupplyLevel(_deviceName, _deviceSerial, samplingDate, DescInk1, deviceType, NameInk, _dh.Ink_Cartridge, _dh.Color_Cyan, descriptionInk, porcentValue, serialToner, levelInk)
 
                 descriptionInk = CallByName(CallByName(CallByName(ReturnSNMP, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 levelInk = CInt(CallByName(CallByName(CallByName(ReturnSNMP, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 colorInk = _dh.Color_Magenta
                 modelToner = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & formatDate & ResourceStrings.GetString(82438990) & NameInk & ResourceStrings.GetString(82438990) & quantityLevel & ResourceStrings.GetString(82438990) & descriptionInk & ResourceStrings.GetString(82438990) & serialToner & ResourceStrings.GetString(82438990) & modelToner & ResourceStrings.GetString(82438990) & supplyInk & ResourceStrings.GetString(82438990) & levelInk & ResourceStrings.GetString(82438990) & colorInk)
-                Send_Link(_deviceName, _deviceSerial, samplingDate, DescInk1, deviceType, NameInk, _dh.Ink_Cartridge, _dh.Color_Magenta, descriptionInk, porcentValue, serialToner, levelInk)
+                SaveSupplyLevel(_deviceName, _deviceSerial, samplingDate, DescInk1, deviceType, NameInk, _dh.Ink_Cartridge, _dh.Color_Magenta, descriptionInk, porcentValue, serialToner, levelInk)
 
                 descriptionInk = CallByName(CallByName(CallByName(ReturnSNMP, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 levelInk = CInt(CallByName(CallByName(CallByName(ReturnSNMP, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 colorInk = _dh.Color_Yellow
                 modelToner = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & formatDate & ResourceStrings.GetString(82438990) & NameInk & ResourceStrings.GetString(82438990) & quantityLevel & ResourceStrings.GetString(82438990) & descriptionInk & ResourceStrings.GetString(82438990) & serialToner & ResourceStrings.GetString(82438990) & modelToner & ResourceStrings.GetString(82438990) & supplyInk & ResourceStrings.GetString(82438990) & levelInk & ResourceStrings.GetString(82438990) & colorInk)
-                Send_Link(_deviceName, _deviceSerial, samplingDate, DescInk1, deviceType, NameInk, _dh.Ink_Cartridge, _dh.Color_Yellow, descriptionInk, porcentValue, serialToner, levelInk)
+                SaveSupplyLevel(_deviceName, _deviceSerial, samplingDate, DescInk1, deviceType, NameInk, _dh.Ink_Cartridge, _dh.Color_Yellow, descriptionInk, porcentValue, serialToner, levelInk)
 
                 descriptionInk = _dh.Waste_Ink
                 levelInk = QueryValueInt(tempMask, tempCommunity, tempSnmp, ResourceStrings.GetString(82336463))
                 colorInk = _dh.Color_Na
                 modelToner = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & formatDate & ResourceStrings.GetString(82438990) & NameInk & ResourceStrings.GetString(82438990) & quantityLevel & ResourceStrings.GetString(82438990) & descriptionInk & ResourceStrings.GetString(82438990) & serialToner & ResourceStrings.GetString(82438990) & modelToner & ResourceStrings.GetString(82438990) & _dh.Waste_Ink & ResourceStrings.GetString(82438990) & levelInk & ResourceStrings.GetString(82438990) & colorInk)
-                Send_Link(_deviceName, _deviceSerial, samplingDate, DescInk1, deviceType, NameInk, _dh.Waste_Ink, _dh.Color_Na, descriptionInk, quantityLevel, serialToner, levelInk)
+                SaveSupplyLevel(_deviceName, _deviceSerial, samplingDate, DescInk1, deviceType, NameInk, _dh.Waste_Ink, _dh.Color_Na, descriptionInk, quantityLevel, serialToner, levelInk)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82335931))
@@ -230,7 +230,7 @@ Partial Public Class GetData
                              , DescInk1 _
                              , NameInk _
                              , formatDate)
-                Send_XMLFile(_deviceName _
+                SaveInventoryReport(_deviceName _
                              , _deviceSerial _
                              , formatDate _
                              , deviceType _

@@ -182,7 +182,7 @@ Partial Public Class GetData
                 ' Field order here is name, serial, time, MAC, lifetime pages, remaining, Toner,
                 ' percent, TonerStr, maximum, colour.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataMensagem & ResourceStrings.GetString(82438990) & mac & ResourceStrings.GetString(82438990) & CStr(LifePages) & ResourceStrings.GetString(82438990) & Valor & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & C1_REMAINING_PERCENT & ResourceStrings.GetString(82438990) & TonerStr & ResourceStrings.GetString(82438990) & CStr(C1_MAXIMUM_CAPACITY) & ResourceStrings.GetString(82438990) & COLOR)
-                Call InsertConsumiveis(_deviceName, _deviceSerial, Data_Corrigida, Col, DeviceVersion, mac, _dh.Ink_Cartridge, _dh.Color_Black, Valor, LifePages, Toner, C1_MAXIMUM_CAPACITY)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, Data_Corrigida, Col, DeviceVersion, mac, _dh.Ink_Cartridge, _dh.Color_Black, Valor, LifePages, Toner, C1_MAXIMUM_CAPACITY)
 
                 Valor = res.Pdu.VbList(13).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty) 'C2 Remaing Cyan
                 ' C1_MAXIMUM_CAPACITY is reused for every colour and overwritten by each block.
@@ -190,21 +190,21 @@ Partial Public Class GetData
                 COLOR = _dh.Color_Cyan
                 C1_REMAINING_PERCENT = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataMensagem & ResourceStrings.GetString(82438990) & mac & ResourceStrings.GetString(82438990) & CStr(LifePages) & ResourceStrings.GetString(82438990) & Valor & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & C1_REMAINING_PERCENT & ResourceStrings.GetString(82438990) & TonerStr & ResourceStrings.GetString(82438990) & CStr(C1_MAXIMUM_CAPACITY) & ResourceStrings.GetString(82438990) & COLOR)
-                Call InsertConsumiveis(_deviceName, _deviceSerial, Data_Corrigida, Col, DeviceVersion, mac, _dh.Ink_Cartridge, _dh.Color_Cyan, Valor, LifeMonoPages, Toner, C1_MAXIMUM_CAPACITY)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, Data_Corrigida, Col, DeviceVersion, mac, _dh.Ink_Cartridge, _dh.Color_Cyan, Valor, LifeMonoPages, Toner, C1_MAXIMUM_CAPACITY)
 
                 Valor = res.Pdu.VbList(15).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty) 'C3 Remaing Magenta
                 C1_MAXIMUM_CAPACITY = CInt(res.Pdu.VbList(16).Value.ToString)
                 COLOR = _dh.Color_Magenta
                 C1_REMAINING_PERCENT = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataMensagem & ResourceStrings.GetString(82438990) & mac & ResourceStrings.GetString(82438990) & CStr(LifePages) & ResourceStrings.GetString(82438990) & Valor & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & C1_REMAINING_PERCENT & ResourceStrings.GetString(82438990) & TonerStr & ResourceStrings.GetString(82438990) & CStr(C1_MAXIMUM_CAPACITY) & ResourceStrings.GetString(82438990) & COLOR)
-                Call InsertConsumiveis(_deviceName, _deviceSerial, Data_Corrigida, Col, DeviceVersion, mac, _dh.Ink_Cartridge, _dh.Color_Magenta, Valor, LifeMonoPages, Toner, C1_MAXIMUM_CAPACITY)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, Data_Corrigida, Col, DeviceVersion, mac, _dh.Ink_Cartridge, _dh.Color_Magenta, Valor, LifeMonoPages, Toner, C1_MAXIMUM_CAPACITY)
 
                 Valor = res.Pdu.VbList(17).Value.ToString.Replace(ResourceStrings.GetString(82438990), String.Empty) 'C4 Remaing Yellow
                 C1_MAXIMUM_CAPACITY = CInt(res.Pdu.VbList(18).Value.ToString)
                 COLOR = _dh.Color_Yellow
                 C1_REMAINING_PERCENT = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataMensagem & ResourceStrings.GetString(82438990) & mac & ResourceStrings.GetString(82438990) & CStr(LifePages) & ResourceStrings.GetString(82438990) & Valor & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & C1_REMAINING_PERCENT & ResourceStrings.GetString(82438990) & TonerStr & ResourceStrings.GetString(82438990) & CStr(C1_MAXIMUM_CAPACITY) & ResourceStrings.GetString(82438990) & COLOR)
-                Call InsertConsumiveis(_deviceName, _deviceSerial, Data_Corrigida, Col, DeviceVersion, mac, _dh.Ink_Cartridge, _dh.Color_Yellow, Valor, LifeMonoPages, Toner, C1_MAXIMUM_CAPACITY)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, Data_Corrigida, Col, DeviceVersion, mac, _dh.Ink_Cartridge, _dh.Color_Yellow, Valor, LifeMonoPages, Toner, C1_MAXIMUM_CAPACITY)
 
             Catch ex As Exception
                 ' Each error entry is framed by the same marker line, and its middle lines are
@@ -233,7 +233,7 @@ Partial Public Class GetData
                 ' are logged under the same message.
                 Call WriteXMLData(IP, Comunidade, Versao, DeviceVersion, Col, mac, DataMensagem)
 
-                Call Clasificacao_AcumuladoRede(_deviceName, _deviceSerial, DataMensagem, DeviceVersion, Col, mac, gsTipoEquip, StatusStr, sTipoEquip, Texto1, Texto2, IP, Descricao, InfoExtra1, InfoExtra2)
+                Call SaveInventoryReport(_deviceName, _deviceSerial, DataMensagem, DeviceVersion, Col, mac, gsTipoEquip, StatusStr, sTipoEquip, Texto1, Texto2, IP, Descricao, InfoExtra1, InfoExtra2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -363,7 +363,7 @@ Partial Public Class GetData
 
                 WriteXMLData(p_Host_Name, p_SNMP_Comunidade, p_SNMP_Versao, SNMP_SoftVersion, SNMP_Manufacturer, SNMP_Status_Date, x_SNMP_Status_Date)
 
-                StoreResultData(_deviceName, _deviceSerial, x_SNMP_Status_Date, SNMP_SoftVersion, SNMP_Manufacturer, SNMP_Status_Date, SNMP_Status_Full, SNMP_Serial_Number, SNMP_ResultItem, CodeError, CodeList, p_Host_Name, SNMP_Model_Name, SNMP_ExtraValue1, SNMP_ExtraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, x_SNMP_Status_Date, SNMP_SoftVersion, SNMP_Manufacturer, SNMP_Status_Date, SNMP_Status_Full, SNMP_Serial_Number, SNMP_ResultItem, CodeError, CodeList, p_Host_Name, SNMP_Model_Name, SNMP_ExtraValue1, SNMP_ExtraValue2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

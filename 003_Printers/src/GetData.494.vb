@@ -179,7 +179,7 @@ Partial Public Class GetData
 
                 ' The detail line is added first, so it stays in _detailLines even if this write
                 ' fails.
-                GravaInventarioLeitura(_deviceName, _deviceSerial, readTime, deviceId, typeCode, macAddress, supplyType, colorName, tonerDescription, tonerSupply, supplyPart, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, deviceId, typeCode, macAddress, supplyType, colorName, tonerDescription, tonerSupply, supplyPart, tonerLevel)
 
             Catch ex As Exception
                 ' Each error entry is a blank line, message, address, exception text and a blank
@@ -201,7 +201,7 @@ Partial Public Class GetData
                 ' Both writes share one Try, so a failure in the XML write also skips the CSV
                 ' write.
                 Me.WriteXMLData(ipAddress, community, version, typeCode, deviceId, macAddress, readDate)
-                GravaInventarioGeralCSV(Me._deviceName, Me._deviceSerial, readDate, typeCode, deviceId, macAddress, model, description, statusText, decodedName, decodedInfo, ipAddress, identifier, startTag, insertTag)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, readDate, typeCode, deviceId, macAddress, model, description, statusText, decodedName, decodedInfo, ipAddress, identifier, startTag, insertTag)
 
             Catch ex As Exception
                 Me._errorLog.Add(String.Empty)

@@ -149,7 +149,7 @@ Partial Public Class GetData
                 tonerColor = _dh.Color_Black
                 tonerText2 = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & tonerId & ResourceStrings.GetString(82438990) & tonerText1 & ResourceStrings.GetString(82438990) & tonerText2 & ResourceStrings.GetString(82438990) & tonerName & ResourceStrings.GetString(82438990) & tonerLevel & ResourceStrings.GetString(82438990) & tonerColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateText, hostName, pr_serial_number_value, modelName, tonerName, tonerColor, tonerId, pageCount, tonerText1, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, hostName, pr_serial_number_value, modelName, tonerName, tonerColor, tonerId, pageCount, tonerText1, tonerLevel)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82340670) & host, ResourceStrings.GetString(82340654) & ex.Message)
             End Try
@@ -167,7 +167,7 @@ Partial Public Class GetData
                 drumColor = _dh.Color_Black
                 drumText2 = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & drumId & ResourceStrings.GetString(82438990) & drumText1 & ResourceStrings.GetString(82438990) & drumText2 & ResourceStrings.GetString(82438990) & drumName & ResourceStrings.GetString(82438990) & drumLevel & ResourceStrings.GetString(82438990) & drumColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateText, hostName, pr_serial_number_value, modelName, drumName, drumColor, drumId, pageCount, drumText1, drumLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, hostName, pr_serial_number_value, modelName, drumName, drumColor, drumId, pageCount, drumText1, drumLevel)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82340670) & host, ResourceStrings.GetString(82340609) & ex.Message)
@@ -187,7 +187,7 @@ Partial Public Class GetData
                 fuserColor = _dh.Color_Na
                 fuserText2 = String.Empty
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & fuserId & ResourceStrings.GetString(82438990) & fuserText1 & ResourceStrings.GetString(82438990) & fuserText2 & ResourceStrings.GetString(82438990) & fuserName & ResourceStrings.GetString(82438990) & fuserLevel & ResourceStrings.GetString(82438990) & fuserColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, dateText, hostName, pr_serial_number_value, modelName, fuserName, fuserColor, fuserId, pageCount, fuserText1, fuserLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, hostName, pr_serial_number_value, modelName, fuserName, fuserColor, fuserId, pageCount, fuserText1, fuserLevel)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82340670) & host, ResourceStrings.GetString(82341093) & ex.Message)
             End Try
@@ -199,7 +199,7 @@ Partial Public Class GetData
             ' poll.
             Try
                 WriteXMLData(host, community, versionText, pr_serial_number_value, hostName, modelName, timeStamp)
-                SaveDeviceStatus(_deviceName, _deviceSerial, timeStamp, pr_serial_number_value, hostName, modelName, lastReading, deviceDescription2, statusCode, decodedText1, decodedText2, host, deviceDescription, ending, fixedText)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, pr_serial_number_value, hostName, modelName, lastReading, deviceDescription2, statusCode, decodedText1, decodedText2, host, deviceDescription, ending, fixedText)
             Catch ex As Exception
                 ' The entry is framed by the same resource line before and after. Each line
                 ' gets its own DateTime.Now, not the poll's timeStamp.

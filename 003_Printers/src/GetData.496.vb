@@ -99,16 +99,16 @@ Partial Public Class GetData
 
             ' packet is typed Object, so each value is read by late-bound property name through
             ' CallByName.
-            model = CallByName(packet.Pdu.VbCol(0), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            model = CallByName(packet.Pdu.VbList(0), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
             ' The manufacturer comes from a fixed resource string, not from the device.
             manufacturer = ResourceStrings.GetString(82335435)
-            Dim infoText1 As String = CallByName(packet.Pdu.VbCol(1), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            Dim infoText2 As String = CallByName(packet.Pdu.VbCol(2), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            Dim infoText1 As String = CallByName(packet.Pdu.VbList(1), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            Dim infoText2 As String = CallByName(packet.Pdu.VbList(2), ResourceStrings.GetString(82414521), CallType.Get).ToString
             statusText = String.Empty
 
 
-            statusCode = CallByName(packet.Pdu.VbCol(3), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            statusCode = CallByName(packet.Pdu.VbList(3), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Select Case statusCode
 
                 Case ResourceStrings.GetString(82437027)
@@ -128,22 +128,22 @@ Partial Public Class GetData
             End Select
 
             'resultados
-            deviceId = CallByName(packet.Pdu.VbCol(4), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            Dim infoText3 As String = CallByName(packet.Pdu.VbCol(7), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            deviceId = CallByName(packet.Pdu.VbList(4), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            Dim infoText3 As String = CallByName(packet.Pdu.VbList(7), ResourceStrings.GetString(82414521), CallType.Get).ToString
             ' Every occurrence of a fixed resource string is stripped before the remaining text is
             ' decoded as hex.
-            Dim decodedText1 As String = HexToString(CallByName(packet.Pdu.VbCol(5), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim decodedText2 As String = HexToString(CallByName(packet.Pdu.VbCol(6), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim decodedText1 As String = HexToString(CallByName(packet.Pdu.VbList(5), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim decodedText2 As String = HexToString(CallByName(packet.Pdu.VbList(6), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             ' These conversions sit outside the inner Try. The outer handler catches only
             ' SnmpException, so a non-numeric counter value propagates to the caller.
-            pageCount = CType(CallByName(packet.Pdu.VbCol(14), ResourceStrings.GetString(82414521), CallType.Get).ToString, Integer)
-            Dim counter1 As Integer = CType(CallByName(packet.Pdu.VbCol(15), ResourceStrings.GetString(82414521), CallType.Get).ToString, Integer)
-            Dim counter2 As Integer = CType(CallByName(packet.Pdu.VbCol(16), ResourceStrings.GetString(82414521), CallType.Get).ToString, Integer)
+            pageCount = CType(CallByName(packet.Pdu.VbList(14), ResourceStrings.GetString(82414521), CallType.Get).ToString, Integer)
+            Dim counter1 As Integer = CType(CallByName(packet.Pdu.VbList(15), ResourceStrings.GetString(82414521), CallType.Get).ToString, Integer)
+            Dim counter2 As Integer = CType(CallByName(packet.Pdu.VbList(16), ResourceStrings.GetString(82414521), CallType.Get).ToString, Integer)
             ' counter3 reads index 18 and counter4 reads index 17. The report lines below emit
             ' them in that order.
-            Dim counter3 As Integer = CType(CallByName(packet.Pdu.VbCol(18), ResourceStrings.GetString(82414521), CallType.Get).ToString, Integer)
-            Dim counter4 As Integer = CType(CallByName(packet.Pdu.VbCol(17), ResourceStrings.GetString(82414521), CallType.Get).ToString, Integer)
+            Dim counter3 As Integer = CType(CallByName(packet.Pdu.VbList(18), ResourceStrings.GetString(82414521), CallType.Get).ToString, Integer)
+            Dim counter4 As Integer = CType(CallByName(packet.Pdu.VbList(17), ResourceStrings.GetString(82414521), CallType.Get).ToString, Integer)
             ' This is a separate SNMP query that always runs. Its value goes into the report even
             ' when it does not replace pageCount.
             queriedCount = QueryValueInt(printerAddress, community, versionText, ResourceStrings.GetString(82439498))
@@ -183,13 +183,13 @@ Partial Public Class GetData
                 ' supplyState and supplyNote stay empty for both toner and drum rows.
                 supplyType = _dh.Toner
 
-                supplyDescription = (CallByName(packet.Pdu.VbCol(8), ResourceStrings.GetString(82414521), CallType.Get).ToString)
+                supplyDescription = (CallByName(packet.Pdu.VbList(8), ResourceStrings.GetString(82414521), CallType.Get).ToString)
 
                 ' VB's / divides as Double, and the result is rounded into an Integer. For
                 ' example, a level of 1500 over a maximum of 6000 gives 0.25 × 100 = 25. A zero
                 ' maximum yields an infinite or NaN result, and converting that to Integer throws
                 ' into the Catch below, which skips the drum line.
-                supplyLevel = (CInt(CallByName(packet.Pdu.VbCol(9), ResourceStrings.GetString(82414521), CallType.Get).ToString)) / (CInt(CallByName(packet.Pdu.VbCol(10), ResourceStrings.GetString(82414521), CallType.Get).ToString)) * 100
+                supplyLevel = (CInt(CallByName(packet.Pdu.VbList(9), ResourceStrings.GetString(82414521), CallType.Get).ToString)) / (CInt(CallByName(packet.Pdu.VbList(10), ResourceStrings.GetString(82414521), CallType.Get).ToString)) * 100
 
                 supplyColor = _dh.Color_Black
                 supplyNote = String.Empty
@@ -202,9 +202,9 @@ Partial Public Class GetData
 
                 supplyType = _dh.Drum_Photoconductor
 
-                supplyDescription = (CallByName(packet.Pdu.VbCol(11), ResourceStrings.GetString(82414521), CallType.Get).ToString)
+                supplyDescription = (CallByName(packet.Pdu.VbList(11), ResourceStrings.GetString(82414521), CallType.Get).ToString)
 
-                supplyLevel = (CInt(CallByName(packet.Pdu.VbCol(12), ResourceStrings.GetString(82414521), CallType.Get).ToString)) / (CInt(CallByName(packet.Pdu.VbCol(13), ResourceStrings.GetString(82414521), CallType.Get).ToString)) * 100
+                supplyLevel = (CInt(CallByName(packet.Pdu.VbList(12), ResourceStrings.GetString(82414521), CallType.Get).ToString)) / (CInt(CallByName(packet.Pdu.VbList(13), ResourceStrings.GetString(82414521), CallType.Get).ToString)) * 100
 
                 supplyColor = _dh.Color_Black
                 supplyNote = String.Empty
@@ -230,7 +230,7 @@ Partial Public Class GetData
             ' If WriteXMLData throws, SaveDeviceInfo is skipped for this poll.
             Try
                 WriteXMLData(printerAddress, community, versionText, manufacturer, model, deviceId, timeStamp)
-                SaveDeviceInfo(_deviceName, _deviceSerial, timeStamp, manufacturer, model, deviceId, infoText3, infoText2, statusText, decodedText1, decodedText2, printerAddress, infoText1, presetText1, presetText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, manufacturer, model, deviceId, infoText3, infoText2, statusText, decodedText1, decodedText2, printerAddress, infoText1, presetText1, presetText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

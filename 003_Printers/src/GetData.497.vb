@@ -483,7 +483,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs before WriteData, so an exception in it also skips WriteData.
                 WriteXMLData(deviceaddress, com, snmp, versao, data, errback, dt_readdata)
 
-                WriteData(_deviceName, _deviceSerial, dt_readdata, versao, data, errback, value_text, read_result, xml_str_oper, oid_Count_Black, oid_Count_Color_Total, deviceaddress, str_oper, XMLModelo, XMLSerial)
+                SaveInventoryReport(_deviceName, _deviceSerial, dt_readdata, versao, data, errback, value_text, read_result, xml_str_oper, oid_Count_Black, oid_Count_Color_Total, deviceaddress, str_oper, XMLModelo, XMLSerial)
 
             Catch ex As Exception
                 ' Each error entry starts and ends with the same delimiter resource. Every entry

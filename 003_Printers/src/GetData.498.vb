@@ -210,7 +210,7 @@ Partial Public Class GetData
                 ' line stays in _detailLines while the CSV row is missing.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateActual & ResourceStrings.GetString(82438990) & DateStartSNMP & ResourceStrings.GetString(82438990) & MP_Total & ResourceStrings.GetString(82438990) & LifeTimeSevicePack_B & ResourceStrings.GetString(82438990) & NameSevicePack_B & ResourceStrings.GetString(82438990) & ValorMax_B & ResourceStrings.GetString(82438990) & Type_B & ResourceStrings.GetString(82438990) & ValorAtual_B & ResourceStrings.GetString(82438990) & PrinterColor_B)
 
-                WriteCSVData(_deviceName, _deviceSerial, SerialNumberSNMP, StatusSNMP, MP_BrandAndModel, DateStartSNMP, Type_B, PrinterColor_B, LifeTimeSevicePack_B, MP_Total, NameSevicePack_B, ValorAtual_B)
+                SaveSupplyLevel(_deviceName, _deviceSerial, SerialNumberSNMP, StatusSNMP, MP_BrandAndModel, DateStartSNMP, Type_B, PrinterColor_B, LifeTimeSevicePack_B, MP_Total, NameSevicePack_B, ValorAtual_B)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, ResourceStrings.GetString(82340654) + ex.Message)
@@ -234,7 +234,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateActual & ResourceStrings.GetString(82438990) & DateStartSNMP & ResourceStrings.GetString(82438990) & MP_Total & ResourceStrings.GetString(82438990) & LifeTimeSevicePack_P & ResourceStrings.GetString(82438990) & NameSevicePack_P & ResourceStrings.GetString(82438990) & ValorMax_P & ResourceStrings.GetString(82438990) & Type_P & ResourceStrings.GetString(82438990) & ValorAtual_P & ResourceStrings.GetString(82438990) & PrinterColor_P)
 
-                WriteCSVData(_deviceName, _deviceSerial, SerialNumberSNMP, StatusSNMP, MP_BrandAndModel, DateStartSNMP, Type_P, PrinterColor_P, LifeTimeSevicePack_P, MP_Total, NameSevicePack_P, ValorAtual_P)
+                SaveSupplyLevel(_deviceName, _deviceSerial, SerialNumberSNMP, StatusSNMP, MP_BrandAndModel, DateStartSNMP, Type_P, PrinterColor_P, LifeTimeSevicePack_P, MP_Total, NameSevicePack_P, ValorAtual_P)
 
 
             Catch ex As Exception
@@ -252,7 +252,7 @@ Partial Public Class GetData
                 ' records the failure.
                 WriteXMLData(IP, ReadCommunity, Version, MP_BrandAndModel, StatusSNMP, DateStartSNMP, DateActual)
 
-                WriteXML(_deviceName, _deviceSerial, DateActual, MP_BrandAndModel, StatusSNMP, DateStartSNMP, SerialNumber, NumPageIncr, SystemDescription, MP_BlackAndWhite, MP_Colored, IP, NumPage, SNMP_Serial_Read, SNMP_BrandAndModel_Old)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateActual, MP_BrandAndModel, StatusSNMP, DateStartSNMP, SerialNumber, NumPageIncr, SystemDescription, MP_BlackAndWhite, MP_Colored, IP, NumPage, SNMP_Serial_Read, SNMP_BrandAndModel_Old)
 
             Catch ex As Exception
                 ' Each error entry is framed by the same resource-string line at top and bottom,
@@ -435,7 +435,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateActual & ResourceStrings.GetString(82438990) & DateStartSNMP & ResourceStrings.GetString(82438990) & MP_Total & ResourceStrings.GetString(82438990) & LifeTimeSevicePack_B & ResourceStrings.GetString(82438990) & NameSevicePack_B & ResourceStrings.GetString(82438990) & ValorMax_B & ResourceStrings.GetString(82438990) & Type_B & ResourceStrings.GetString(82438990) & ValorAtual_B & ResourceStrings.GetString(82438990) & PrinterColor_B)
 
-                WriteCSVData(_deviceName, _deviceSerial, SerialNumberSNMP, StatusSNMP, MP_BrandAndModel, DateStartSNMP, Type_B, PrinterColor_B, LifeTimeSevicePack_B, MP_Total, NameSevicePack_B, ValorAtual_B)
+                SaveSupplyLevel(_deviceName, _deviceSerial, SerialNumberSNMP, StatusSNMP, MP_BrandAndModel, DateStartSNMP, Type_B, PrinterColor_B, LifeTimeSevicePack_B, MP_Total, NameSevicePack_B, ValorAtual_B)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, ResourceStrings.GetString(82340654) + ex.Message)
@@ -457,7 +457,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateActual & ResourceStrings.GetString(82438990) & DateStartSNMP & ResourceStrings.GetString(82438990) & MP_Total & ResourceStrings.GetString(82438990) & LifeTimeSevicePack_P & ResourceStrings.GetString(82438990) & NameSevicePack_P & ResourceStrings.GetString(82438990) & ValorMax_P & ResourceStrings.GetString(82438990) & Type_P & ResourceStrings.GetString(82438990) & ValorAtual_P & ResourceStrings.GetString(82438990) & PrinterColor_P)
 
-                WriteCSVData(_deviceName, _deviceSerial, SerialNumberSNMP, StatusSNMP, MP_BrandAndModel, DateStartSNMP, Type_P, PrinterColor_P, LifeTimeSevicePack_P, MP_Total, NameSevicePack_P, ValorAtual_P)
+                SaveSupplyLevel(_deviceName, _deviceSerial, SerialNumberSNMP, StatusSNMP, MP_BrandAndModel, DateStartSNMP, Type_P, PrinterColor_P, LifeTimeSevicePack_P, MP_Total, NameSevicePack_P, ValorAtual_P)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, ResourceStrings.GetString(82339606) + ex.Message)
@@ -470,7 +470,7 @@ Partial Public Class GetData
 
                 WriteXMLData(IP, ReadCommunity, Version, MP_BrandAndModel, StatusSNMP, DateStartSNMP, DateActual)
 
-                WriteXML(_deviceName, _deviceSerial, DateActual, MP_BrandAndModel, StatusSNMP, DateStartSNMP, SerialNumber, NumPageIncr, SystemDescription, MP_BlackAndWhite, MP_Colored, IP, NumPage, SNMP_Serial_Read, SNMP_BrandAndModel_Old)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateActual, MP_BrandAndModel, StatusSNMP, DateStartSNMP, SerialNumber, NumPageIncr, SystemDescription, MP_BlackAndWhite, MP_Colored, IP, NumPage, SNMP_Serial_Read, SNMP_BrandAndModel_Old)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -481,7 +481,7 @@ Partial Public Class GetData
 
                 WriteXMLData(deviceIp, community, versionName, extraInfo, hostName, serialText, dateText)
 
-                SaveDeviceInfo(_deviceName, _deviceSerial, dateText, extraInfo, hostName, serialText, infoValue, printerInfo, statusText, firstHexText, secondHexText, deviceIp, printerName, latitude, longitude)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, extraInfo, hostName, serialText, infoValue, printerInfo, statusText, firstHexText, secondHexText, deviceIp, printerName, latitude, longitude)
 
             Catch ex As Exception
                 ' The block layout is a frame line, three timestamped entries (message, IP,

@@ -100,7 +100,7 @@ Partial Public Class GetData
 
                 ' The report line is added before storing. If storing throws, the line stays in
                 ' _detailLines and the Catch still logs the failure.
-                StoreSupplyReading(_deviceName, _deviceSerial, timeStamp, printerName, hostName, serialNumber, supplyType, supplyColor, supplyDescription, deviceCounter, supplyPartNumber, levelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, printerName, hostName, serialNumber, supplyType, supplyColor, supplyDescription, deviceCounter, supplyPartNumber, levelPercent)
 
             Catch ex As Exception
 
@@ -129,7 +129,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & CStr(deviceCounter) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPartNumber & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(levelPercent) & ResourceStrings.GetString(82438990) & supplyColor)
 
-                StoreSupplyReading(_deviceName, _deviceSerial, timeStamp, printerName, hostName, serialNumber, supplyType, supplyColor, supplyDescription, deviceCounter, supplyPartNumber, levelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, printerName, hostName, serialNumber, supplyType, supplyColor, supplyDescription, deviceCounter, supplyPartNumber, levelPercent)
 
             Catch ex As Exception
 
@@ -154,7 +154,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & CStr(deviceCounter) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPartNumber & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(levelPercent) & ResourceStrings.GetString(82438990) & supplyColor)
 
-                StoreSupplyReading(_deviceName, _deviceSerial, timeStamp, printerName, hostName, serialNumber, supplyType, supplyColor, supplyDescription, deviceCounter, supplyPartNumber, levelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, printerName, hostName, serialNumber, supplyType, supplyColor, supplyDescription, deviceCounter, supplyPartNumber, levelPercent)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
@@ -251,7 +251,7 @@ Partial Public Class GetData
                 ' in one list.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & CStr(deviceCounter) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPartNumber & ResourceStrings.GetString(82438990) & supplySerial & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(levelPercent) & ResourceStrings.GetString(82438990) & supplyColor)
 
-                StoreSupplyReading(_deviceName, _deviceSerial, timeStamp, printerName, hostName, serialNumber, supplyType, supplyColor, supplyDescription, deviceCounter, supplyPartNumber, levelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, printerName, hostName, serialNumber, supplyType, supplyColor, supplyDescription, deviceCounter, supplyPartNumber, levelPercent)
 
             Catch ex As Exception
 

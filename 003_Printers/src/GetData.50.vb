@@ -144,7 +144,7 @@ Partial Public Class GetData
             ' the method goes on.
             Try
                 WriteXMLData(host, community, snmpVersion, dataSource, modelName, deviceId, timeStamp)
-                SaveDeviceSummary(_deviceName, _deviceSerial, timeStamp, dataSource, modelName, deviceId, descriptionText, contactText, statusText, String.Empty, String.Empty, host, locationText, reportKind, reportGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, dataSource, modelName, deviceId, descriptionText, contactText, statusText, String.Empty, String.Empty, host, locationText, reportKind, reportGroup)
             Catch ex As Exception
                 ' Each error block opens and closes with the same divider resource, and every
                 ' line in between starts with a fresh timestamp. The stamp is taken when the
@@ -236,7 +236,7 @@ Partial Public Class GetData
             ReadSnmpSample(host, community, snmpVersion, dateStamp, totalCount, totalCount, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), _dh.ADF_Maintenance_Kit, _dh.Color_Na, modelName, ResourceStrings.GetString(82390056), _deviceSerial, deviceId)
             Try
                 WriteXMLData(host, community, snmpVersion, dataSource, modelName, deviceId, timeStamp)
-                SaveDeviceSummary(_deviceName, _deviceSerial, timeStamp, dataSource, modelName, deviceId, descriptionText, contactText, statusText, String.Empty, String.Empty, host, locationText, reportKind, reportGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, dataSource, modelName, deviceId, descriptionText, contactText, statusText, String.Empty, String.Empty, host, locationText, reportKind, reportGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -291,12 +291,12 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82395018) & CStr(colorCount))
             ' totalCount is passed in both count positions. colorCount appears only on the
             ' report line.
-            StorePageCounts(host, community, snmpVersion, modelName, deviceId, totalCount, totalCount)
+            WriteXMLData(host, community, snmpVersion, modelName, deviceId, totalCount, totalCount)
             Try
                 WriteXMLData(host, community, snmpVersion, dataSource, modelName, deviceId, timeStamp)
                 ' The description, contact, status and location fields are saved empty because
                 ' this collector never reads them.
-                SaveDeviceSummary(_deviceName, _deviceSerial, timeStamp, dataSource, modelName, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, reportKind, reportGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, dataSource, modelName, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, reportKind, reportGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -382,7 +382,7 @@ Partial Public Class GetData
             ReadSnmpSample(host, community, snmpVersion, dateStamp, totalCount, totalCount, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.ADF_Maintenance_Kit, _dh.Color_Na, modelName, ResourceStrings.GetString(82390056), _deviceSerial, deviceId)
             Try
                 WriteXMLData(host, community, snmpVersion, dataSource, modelName, deviceId, timeStamp)
-                SaveDeviceSummary(_deviceName, _deviceSerial, timeStamp, dataSource, modelName, deviceId, descriptionText, contactText, statusText, String.Empty, String.Empty, host, locationText, reportKind, reportGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, dataSource, modelName, deviceId, descriptionText, contactText, statusText, String.Empty, String.Empty, host, locationText, reportKind, reportGroup)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -36,7 +36,7 @@ Partial Public Class GetData
             Dim versionText As String
             Dim modelName As String
             Dim typeCode As String
-            Dim targetAddress As IpAddress
+            Dim targetAddress As SnmpSharpNet.IpAddress
             Dim communityString As OctetString
             Dim target As UdpTarget
             Dim agentParams As AgentParameters
@@ -90,10 +90,10 @@ Partial Public Class GetData
             End If
 
             'Instantiate an IpAddress object from a string
-            targetAddress = New IpAddress(printerIp)
+            targetAddress = New SnmpSharpNet.IpAddress(printerIp)
 
             'Instantiate a UdpTarget class with the agents ip address
-            target = New UdpTarget(CType(targetAddress, IPAddress), 161,
+            target = New UdpTarget(CType(targetAddress, System.Net.IPAddress), 161,
                                                 2000,
                                                 1)
 
@@ -207,7 +207,7 @@ ResourceStrings.GetString(82442339))) * 100)
                 tonerField2 = String.Empty
 
                 _detailLines.Add(_deviceName + vbTab + _deviceSerial + vbTab + currentDate + vbTab + location + vbTab + CStr(pageCount) + vbTab + tonerLevel + vbTab + tonerField1 + vbTab + tonerField2 + vbTab + tonerType + vbTab + CStr(tonerPercent) + vbTab + tonerColor)
-                WriteXMLConsumables(_deviceName, _deviceSerial, currentDateTime, systemValue, serialOid, location, tonerType, tonerColor, tonerLevel, pageCount, tonerField1, tonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, currentDateTime, systemValue, serialOid, location, tonerType, tonerColor, tonerLevel, pageCount, tonerField1, tonerPercent)
             Catch exx As Exception
                 _logger.TraceLog("Verifica informações da impressora " + printerIp, "GetData-GetDeviceConsumableData - Toner - " + exx.Message)
             End Try
@@ -238,7 +238,7 @@ ResourceStrings.GetString(82442339))) * 100)
 
 
                 _detailLines.Add(_deviceName + vbTab + _deviceSerial + vbTab + currentDate + vbTab + location + vbTab + CStr(pageCount) + vbTab + drumLevel + vbTab + drumField1 + vbTab + drumField2 + vbTab + drumType + vbTab + CStr(drumPercent) + vbTab + drumColor)
-                WriteXMLConsumables(_deviceName, _deviceSerial, currentDateTime, systemValue, serialOid, location, drumType, drumColor, drumLevel, pageCount, drumField1, drumPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, currentDateTime, systemValue, serialOid, location, drumType, drumColor, drumLevel, pageCount, drumField1, drumPercent)
             Catch exx As Exception
                 _logger.TraceLog("Verifica informações da impressora " + printerIp, "GetData-GetDeviceConsumableData - DrumPhotoconductor - " + exx.Message)
             End Try
@@ -258,7 +258,7 @@ ResourceStrings.GetString(82442339))) * 100)
                 WriteXMLData(printerIp, community, versionName, serialOid, systemValue, location, currentDate)
 
 
-                WriteXMLSystem(_deviceName, _deviceSerial, currentDate, serialOid, systemValue, location, startDate,
+                SaveInventoryReport(_deviceName, _deviceSerial, currentDate, serialOid, systemValue, location, startDate,
                                         modelName, deviceType, decodedText1, decodedText2, printerIp, serialNumber, systemField1,
                                         systemField2)
             Catch exx As Exception

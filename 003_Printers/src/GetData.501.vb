@@ -216,7 +216,7 @@ Partial Public Class GetData
                                         name_LAST_OBJ_Type & ResourceStrings.GetString(82438990) & name_LAST_Percent & ResourceStrings.GetString(82438990) & name_LAST_Color)
 
                 'Registro do Monitoramento
-                RegistrySensorToMonitor(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
                                                   name_LAST_Color, name_TONER_Sensor, Impressões, name_LAST_Level, name_LAST_Percent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82343938) & printerIp, ResourceStrings.GetString(82340654) & ex.Message)
@@ -251,7 +251,7 @@ Partial Public Class GetData
                                         name_LAST_OBJ_Type & ResourceStrings.GetString(82438990) & name_LAST_Percent & ResourceStrings.GetString(82438990) & name_LAST_Color)
 
                 'Registro do Monitoramento
-                RegistrySensorToMonitor(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
                                                   name_LAST_Color, name_TONER_Sensor, Impressões_Cor, name_LAST_Level, name_LAST_Percent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82344437) & printerIp, ResourceStrings.GetString(82339699) & ex.Message)
@@ -286,7 +286,7 @@ Partial Public Class GetData
                                         name_LAST_OBJ_Type & ResourceStrings.GetString(82438990) & name_LAST_Percent & ResourceStrings.GetString(82438990) & name_LAST_Color)
 
                 'Registro do Monitoramento
-                RegistrySensorToMonitor(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
                                                   name_LAST_Color, name_TONER_Sensor, Impressões_Cor, name_LAST_Level, name_LAST_Percent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82343938) & printerIp, ResourceStrings.GetString(82339667) & ex.Message)
@@ -321,7 +321,7 @@ Partial Public Class GetData
                                         name_LAST_OBJ_Type & ResourceStrings.GetString(82438990) & name_LAST_Percent & ResourceStrings.GetString(82438990) & name_LAST_Color)
 
                 'Registro do Monitoramento
-                RegistrySensorToMonitor(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
                                                   name_LAST_Color, name_TONER_Sensor, Impressões_Cor, name_LAST_Level, name_LAST_Percent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82343938) & printerIp, ResourceStrings.GetString(82339636) & ex.Message)
@@ -358,7 +358,7 @@ Partial Public Class GetData
                                         name_LAST_OBJ_Type & ResourceStrings.GetString(82438990) & name_LAST_Percent & ResourceStrings.GetString(82438990) & name_LAST_Color)
 
                 'Registro do Monitoramento
-                RegistrySensorToMonitor(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
                                                   name_LAST_Color, name_TONER_Sensor, Impressões, name_LAST_Level, name_LAST_Percent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82343938) & printerIp, ResourceStrings.GetString(82339606) & ex.Message)
@@ -393,7 +393,7 @@ Partial Public Class GetData
                                         name_LAST_OBJ_Type & ResourceStrings.GetString(82438990) & name_LAST_Percent & ResourceStrings.GetString(82438990) & name_LAST_Color)
 
                 'Registro do Monitoramento
-                RegistrySensorToMonitor(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
                                                   name_LAST_Color, name_TONER_Sensor, Impressões_Cor, name_LAST_Level, name_LAST_Percent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82343938) & printerIp, ResourceStrings.GetString(82344182) & ex.Message)
@@ -428,7 +428,7 @@ Partial Public Class GetData
                                         name_LAST_OBJ_Type & ResourceStrings.GetString(82438990) & name_LAST_Percent & ResourceStrings.GetString(82438990) & name_LAST_Color)
 
                 'Registro do Monitoramento
-                RegistrySensorToMonitor(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
                                                   name_LAST_Color, name_TONER_Sensor, Impressões_Cor, name_LAST_Level, name_LAST_Percent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82343938) & printerIp, ResourceStrings.GetString(82344151) & ex.Message)
@@ -463,7 +463,7 @@ Partial Public Class GetData
                                         name_LAST_OBJ_Type & ResourceStrings.GetString(82438990) & name_LAST_Percent & ResourceStrings.GetString(82438990) & name_LAST_Color)
 
                 'Registro do Monitoramento
-                RegistrySensorToMonitor(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
                                                   name_LAST_Color, name_TONER_Sensor, Impressões_Cor, name_LAST_Level, name_LAST_Percent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82343938) & printerIp, ResourceStrings.GetString(82344105) & ex.Message)
@@ -495,7 +495,7 @@ Partial Public Class GetData
                                         name_LAST_OBJ_Type & ResourceStrings.GetString(82438990) & name_LAST_Percent & ResourceStrings.GetString(82438990) & name_LAST_Color)
 
                 'Registro do Monitoramento
-                RegistrySensorToMonitor(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
                                                   name_LAST_Color, name_TONER_Sensor, Impressões, name_LAST_Level, name_LAST_Percent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82343938) & printerIp, ResourceStrings.GetString(82344072) & ex.Message)
@@ -526,7 +526,7 @@ Partial Public Class GetData
                                         name_LAST_OBJ_Type & ResourceStrings.GetString(82438990) & name_LAST_Percent & ResourceStrings.GetString(82438990) & name_LAST_Color)
 
                 'Registro do Monitoramento
-                RegistrySensorToMonitor(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
+                SaveSupplyLevel(_deviceName, _deviceSerial, Status_Date, Device_Description, Device_Category, Status_Printer, name_LAST_OBJ_Type, _
                                                   name_LAST_Color, name_TONER_Sensor, Impressões, name_LAST_Level, name_LAST_Percent)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82343938) & printerIp, ResourceStrings.GetString(82341093) & ex.Message)
@@ -545,7 +545,7 @@ Partial Public Class GetData
                 WriteXMLData(printerIp, community, versionText, Device_Category, _
                                  Device_Description, Status_Printer, _
                                  System_Date)
-                RegistryDevice(_deviceName, _deviceSerial, System_Date, Device_Category, Device_Description, Status_Printer, _
+                SaveInventoryReport(_deviceName, _deviceSerial, System_Date, Device_Category, Device_Description, Status_Printer, _
                                Status_Local, deviceSN, Status_Description, _
                                Decoded_Info1, Decoded_Info2, printerIp, deviceModel, Domain, Servico)
             Catch ex As Exception

@@ -186,7 +186,7 @@ Partial Public Class GetData
 
                 ' If DoTransaction throws, the detail line above has already been added, so a
                 ' detail line can exist without its transaction.
-                DoTransaction(_deviceName, _deviceSerial, transactionDate, description, model, deviceId, Toner, tonerColor, Black, counter1, tonerInfo, tonerPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, transactionDate, description, model, deviceId, Toner, tonerColor, Black, counter1, tonerInfo, tonerPercent)
 
             Catch ex As Exception
 
@@ -216,7 +216,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & counter1 & ResourceStrings.GetString(82438990) & drumLevel & ResourceStrings.GetString(82438990) & drumInfo & ResourceStrings.GetString(82438990) & drumComment & ResourceStrings.GetString(82438990) & drumType & ResourceStrings.GetString(82438990) & drumPercent & ResourceStrings.GetString(82438990) & drumColor)
 
-                DoTransaction(_deviceName, _deviceSerial, transactionDate, description, model, deviceId, drumType, drumColor, drumLevel, counter1, drumInfo, drumPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, transactionDate, description, model, deviceId, drumType, drumColor, drumLevel, counter1, drumInfo, drumPercent)
 
             Catch ex As Exception
 
@@ -239,7 +239,7 @@ Partial Public Class GetData
 
                 ' Runs only if WriteXMLData returned normally; an exception there skips this write
                 ' and goes to the error log.
-                FileWrite(_deviceName, _deviceSerial, dateText, model, description, deviceId, extraValue, responseText2, statusText, decodedText1, decodedText2, ipAdd, responseText1, fileParam1, fileParam2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, model, description, deviceId, extraValue, responseText2, statusText, decodedText1, decodedText2, ipAdd, responseText1, fileParam1, fileParam2)
 
             Catch ex As Exception
 

@@ -164,7 +164,7 @@ Partial Public Class GetData
                 ' and insert. The cyan, magenta and yellow blocks carry secondCounter.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & detailDate & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyCategory & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                InsertOidFromMibs(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, totalCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, totalCounter, serialDoc, supplyLevel)
             Catch
             End Try
 
@@ -188,7 +188,7 @@ Partial Public Class GetData
                 ' must stay the same counter.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & detailDate & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & secondCounter & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyCategory & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                InsertOidFromMibs(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
             Catch
             End Try
 
@@ -210,7 +210,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & detailDate & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & secondCounter & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyCategory & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                InsertOidFromMibs(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
             Catch
             End Try
 
@@ -232,7 +232,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & detailDate & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & secondCounter & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyCategory & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                InsertOidFromMibs(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
             Catch
             End Try
 
@@ -254,7 +254,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & detailDate & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyCategory & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                InsertOidFromMibs(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, totalCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, totalCounter, serialDoc, supplyLevel)
             Catch
             End Try
 
@@ -276,7 +276,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & detailDate & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & secondCounter & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyCategory & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                InsertOidFromMibs(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
             Catch
             End Try
 
@@ -298,7 +298,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & detailDate & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & secondCounter & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyCategory & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                InsertOidFromMibs(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
             Catch
             End Try
 
@@ -320,7 +320,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & detailDate & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & secondCounter & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyCategory & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                InsertOidFromMibs(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, secondCounter, serialDoc, supplyLevel)
             Catch
             End Try
 
@@ -347,7 +347,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & detailDate & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyCategory & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                InsertOidFromMibs(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, totalCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, totalCounter, serialDoc, supplyLevel)
             Catch
             End Try
 
@@ -370,7 +370,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & detailDate & ResourceStrings.GetString(82438990) & deviceKey & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyCategory & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                InsertOidFromMibs(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, totalCounter, serialDoc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, detailDate, firstValue, fixedValue, deviceKey, supplyType, supplyColor, supplyValue, totalCounter, serialDoc, supplyLevel)
             Catch
             End Try
 
@@ -384,7 +384,7 @@ Partial Public Class GetData
                 'vamos criar o ficheiro XML com os dados obtidos por SNMP
                 WriteXMLData(ipAddress, community, versionName, fixedValue, firstValue, deviceKey, reportDate)
                 'e agora vamos inserir os dados obtidos na BD
-                SaveDeviceData(_deviceName, _deviceSerial, reportDate, fixedValue, firstValue, deviceKey, lastValue, thirdValue, statusText, hexValue1, hexValue2, ipAddress, secondValue, extraValue1, extraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, fixedValue, firstValue, deviceKey, lastValue, thirdValue, statusText, hexValue1, hexValue2, ipAddress, secondValue, extraValue1, extraValue2)
             Catch ex As Exception
                 ' The block is framed by the same marker line before and after. Each inner line is
                 ' stamped with the current time in the report date format. The lines are added to

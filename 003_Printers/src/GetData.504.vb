@@ -126,7 +126,7 @@ Partial Public Class GetData
                 ' The detail line is added before this call. If AcessoAprendizagem throws, the
                 ' line stays in _detailLines. htip goes into the detail line but is not passed
                 ' here.
-                AcessoAprendizagem(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, total, hser, hniv)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, total, hser, hniv)
             Catch
             End Try
             Try
@@ -145,7 +145,7 @@ Partial Public Class GetData
                 hniv = (QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82442715)) / QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82442745))) * 100
                 hcorh = _dh.Color_Cyan
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readingTime + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) + herr + ResourceStrings.GetString(82438990) + hser + ResourceStrings.GetString(82438990) + htip + ResourceStrings.GetString(82438990) + hcor + ResourceStrings.GetString(82438990) & hniv & ResourceStrings.GetString(82438990) + hcorh)
-                AcessoAprendizagem(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
             Catch
             End Try
             Try
@@ -162,7 +162,7 @@ Partial Public Class GetData
                 hniv = (QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82437894)) / QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82437924))) * 100
                 hcorh = _dh.Color_Magenta
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readingTime + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) + herr + ResourceStrings.GetString(82438990) + hser + ResourceStrings.GetString(82438990) + htip + ResourceStrings.GetString(82438990) + hcor + ResourceStrings.GetString(82438990) & hniv & ResourceStrings.GetString(82438990) + hcorh)
-                AcessoAprendizagem(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
             Catch
             End Try
             Try
@@ -179,7 +179,7 @@ Partial Public Class GetData
                 hniv = (QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82442856)) / QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82442902))) * 100
                 hcorh = _dh.Color_Yellow
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readingTime + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) + herr + ResourceStrings.GetString(82438990) + hser + ResourceStrings.GetString(82438990) + htip + ResourceStrings.GetString(82438990) + hcor + ResourceStrings.GetString(82438990) & hniv & ResourceStrings.GetString(82438990) + hcorh)
-                AcessoAprendizagem(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
             Catch
             End Try
             Try
@@ -199,7 +199,7 @@ Partial Public Class GetData
                 hniv = (QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82443236)) / QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82442754))) * 100
                 hcorh = _dh.Color_Black
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readingTime + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) & total & ResourceStrings.GetString(82438990) + herr + ResourceStrings.GetString(82438990) + hser + ResourceStrings.GetString(82438990) + htip + ResourceStrings.GetString(82438990) + hcor + ResourceStrings.GetString(82438990) & hniv & ResourceStrings.GetString(82438990) + hcorh)
-                AcessoAprendizagem(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, total, hser, hniv)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, total, hser, hniv)
             Catch
             End Try
             Try
@@ -216,7 +216,7 @@ Partial Public Class GetData
                 hniv = (QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82443088)) / QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82443134))) * 100
                 hcorh = _dh.Color_Cyan
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readingTime + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) + herr + ResourceStrings.GetString(82438990) + hser + ResourceStrings.GetString(82438990) + htip + ResourceStrings.GetString(82438990) + hcor + ResourceStrings.GetString(82438990) & hniv & ResourceStrings.GetString(82438990) + hcorh)
-                AcessoAprendizagem(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
             Catch
             End Try
             Try
@@ -233,7 +233,7 @@ Partial Public Class GetData
                 hniv = (QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82443468)) / QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82443498))) * 100
                 hcorh = _dh.Color_Magenta
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readingTime + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) + herr + ResourceStrings.GetString(82438990) + hser + ResourceStrings.GetString(82438990) + htip + ResourceStrings.GetString(82438990) + hcor + ResourceStrings.GetString(82438990) & hniv & ResourceStrings.GetString(82438990) + hcorh)
-                AcessoAprendizagem(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
             Catch
             End Try
             Try
@@ -250,7 +250,7 @@ Partial Public Class GetData
                 hniv = (QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82443320)) / QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82443366))) * 100
                 hcorh = _dh.Color_Yellow
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readingTime + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) + herr + ResourceStrings.GetString(82438990) + hser + ResourceStrings.GetString(82438990) + htip + ResourceStrings.GetString(82438990) + hcor + ResourceStrings.GetString(82438990) & hniv & ResourceStrings.GetString(82438990) + hcorh)
-                AcessoAprendizagem(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, colorCount, hser, hniv)
             Catch
             End Try
             Try
@@ -270,7 +270,7 @@ Partial Public Class GetData
                 hniv = 100 - (QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82443700)) / QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82443730))) * 100
                 hcorh = _dh.Color_Na
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readingTime + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) & total & ResourceStrings.GetString(82438990) + herr + ResourceStrings.GetString(82438990) + hser + ResourceStrings.GetString(82438990) + htip + ResourceStrings.GetString(82438990) + hcor + ResourceStrings.GetString(82438990) & hniv & ResourceStrings.GetString(82438990) + hcorh)
-                AcessoAprendizagem(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, total, hser, hniv)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, total, hser, hniv)
             Catch
             End Try
             Try
@@ -289,7 +289,7 @@ Partial Public Class GetData
                 hniv = 100 - ((QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82443557))) / QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82443584))) * 100
                 hcorh = _dh.Color_Na
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readingTime + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) & total & ResourceStrings.GetString(82438990) + herr + ResourceStrings.GetString(82438990) + hser + ResourceStrings.GetString(82438990) + htip + ResourceStrings.GetString(82438990) + hcor + ResourceStrings.GetString(82438990) & hniv & ResourceStrings.GetString(82438990) + hcorh)
-                AcessoAprendizagem(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, total, hser, hniv)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, total, hser, hniv)
             Catch
             End Try
             ' Alerts and events sit outside the per-consumable Try blocks. Only an
@@ -307,7 +307,7 @@ Partial Public Class GetData
                 WriteXMLData(host, community, snmpVersion, sourceName, firstValue, model, timeStamp)
                 ' fixedValue1 and fixedValue2 come from resource strings, not from the device,
                 ' and are passed through unchanged.
-                AcessoBilhetagem(_deviceName, _deviceSerial, timeStamp, sourceName, firstValue, model, network, thirdValue, statusText, serialDoc, systemDate, host, secondValue, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, sourceName, firstValue, model, network, thirdValue, statusText, serialDoc, systemDate, host, secondValue, fixedValue1, fixedValue2)
             Catch ex As Exception
                 ' Each failure writes five lines: a separator, a timestamped header, the host,
                 ' the exception message and a closing separator. GravaLogError then writes

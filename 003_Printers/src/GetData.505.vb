@@ -133,7 +133,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & estado & ResourceStrings.GetString(82380173) & queryvalueindexOtherColor2)
 
             ' Only the total and the second counter are stored here, not the first.
-            InsertData(hostAddress, community, versionName, nametoner, estado, numerolaserprint_IIcolor, taxa2)
+            WriteXMLData(hostAddress, community, versionName, nametoner, estado, numerolaserprint_IIcolor, taxa2)
 
             Alertas = GetDeviceAlerts(hostAddress, community, versionName)
 
@@ -143,7 +143,7 @@ Partial Public Class GetData
             ' reads have already run; if WriteXMLData fails, InsertPrinterHistory is skipped.
             Try
                 WriteXMLData(hostAddress, community, versionName, numeroSerie, nametoner, estado, dateTime)
-                InsertPrinterHistory(_deviceName, _deviceSerial, dateTime, numeroSerie, nametoner, estado, campoExtra, revisao, stringEstadoImpressora, AdministradoremServico, LocalizacaoUnidade, hostAddress, modelo, serialNum, macaddress)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateTime, numeroSerie, nametoner, estado, campoExtra, revisao, stringEstadoImpressora, AdministradoremServico, LocalizacaoUnidade, hostAddress, modelo, serialNum, macaddress)
             Catch ex As Exception
                 ' The error block is framed by the same marker line before and after, and
                 ' GravaLogError runs after the entries are added.

@@ -209,7 +209,7 @@ Partial Public Class GetData
 
                 ' The detail line is added before dl runs, so if dl throws, the line stays in
                 ' _detailLines even though the supply is skipped.
-                dl(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_Total, tonerSerialNumberDesc, tonerValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_Total, tonerSerialNumberDesc, tonerValue)
 
             Catch
 
@@ -246,7 +246,7 @@ Partial Public Class GetData
                 ' Colour supplies carry Spl_Max_40, the count from VbList(8), not the total.
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & reportDate & ";" & value & ";" & Spl_Max_40 & ";" & tonerTotalInk & ";" & tonerSerialNumberDesc & ";" & tonerSlot & ";" & tonerDesc & ";" & tonerValue & ";" & tonerColor)
 
-                dl(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
 
             Catch
 
@@ -282,7 +282,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & reportDate & ";" & value & ";" & Spl_Max_40 & ";" & tonerTotalInk & ";" & tonerSerialNumberDesc & ";" & tonerSlot & ";" & tonerDesc & ";" & tonerValue & ";" & tonerColor)
 
-                dl(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
 
             Catch
 
@@ -318,7 +318,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & reportDate & ";" & value & ";" & Spl_Max_40 & ";" & tonerTotalInk & ";" & tonerSerialNumberDesc & ";" & tonerSlot & ";" & tonerDesc & ";" & tonerValue & ";" & tonerColor)
 
-                dl(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
 
             Catch
 
@@ -354,7 +354,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & reportDate & ";" & value & ";" & Spl_Max_Total & ";" & tonerTotalInk & ";" & tonerSerialNumberDesc & ";" & tonerSlot & ";" & tonerDesc & ";" & tonerValue & ";" & tonerColor)
 
-                dl(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_Total, tonerSerialNumberDesc, tonerValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_Total, tonerSerialNumberDesc, tonerValue)
 
             Catch
 
@@ -390,7 +390,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & reportDate & ";" & value & ";" & Spl_Max_40 & ";" & tonerTotalInk & ";" & tonerSerialNumberDesc & ";" & tonerSlot & ";" & tonerDesc & ";" & tonerValue & ";" & tonerColor)
 
-                dl(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
 
             Catch
 
@@ -426,7 +426,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & reportDate & ";" & value & ";" & Spl_Max_40 & ";" & tonerTotalInk & ";" & tonerSerialNumberDesc & ";" & tonerSlot & ";" & tonerDesc & ";" & tonerValue & ";" & tonerColor)
 
-                dl(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
 
             Catch
 
@@ -462,7 +462,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & reportDate & ";" & value & ";" & Spl_Max_40 & ";" & tonerTotalInk & ";" & tonerSerialNumberDesc & ";" & tonerSlot & ";" & tonerDesc & ";" & tonerValue & ";" & tonerColor)
 
-                dl(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_40, tonerSerialNumberDesc, tonerValue)
 
             Catch
 
@@ -500,7 +500,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & reportDate & ";" & value & ";" & Spl_Max_Total & ";" & tonerTotalInk & ";" & tonerSerialNumberDesc & ";" & tonerSlot & ";" & tonerDesc & ";" & tonerValue & ";" & tonerColor)
 
-                dl(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_Total, tonerSerialNumberDesc, tonerValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_Total, tonerSerialNumberDesc, tonerValue)
 
             Catch
 
@@ -536,7 +536,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & reportDate & ";" & value & ";" & Spl_Max_Total & ";" & tonerTotalInk & ";" & tonerSerialNumberDesc & ";" & tonerSlot & ";" & tonerDesc & ";" & tonerValue & ";" & tonerColor)
 
-                dl(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_Total, tonerSerialNumberDesc, tonerValue)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_Total, tonerSerialNumberDesc, tonerValue)
 
             Catch
 
@@ -556,7 +556,7 @@ Partial Public Class GetData
 
                 WriteXMLData(deviceIp, community, snmpVersion, agentUptimeValue, agentSysDescrValue, value, datetime1)
 
-                dm(_deviceName, _deviceSerial, datetime1, agentUptimeValue, agentSysDescrValue, value, input9, input2, type, spl_Serial, spl_Desc, _
+                SaveInventoryReport(_deviceName, _deviceSerial, datetime1, agentUptimeValue, agentSysDescrValue, value, input9, input2, type, spl_Serial, spl_Desc, _
                     deviceIp, input1, agentSysDescr, agentUptime)
 
             Catch E As Exception

@@ -169,7 +169,7 @@ Partial Public Class GetData
                 ' supply serial, warranty, model, percentage, colour.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + TaskDateReport + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(PaperCount) + ResourceStrings.GetString(82438990) + Toner_Status + ResourceStrings.GetString(82438990) + Toner_NumSerie + ResourceStrings.GetString(82438990) + Toner_Garantia + ResourceStrings.GetString(82438990) + Toner_Modelo + ResourceStrings.GetString(82438990) + CStr(Toner_Restante) + ResourceStrings.GetString(82438990) + Toner_Cor)
 
-                SetSupplies(_deviceName, _deviceSerial, TaskHourReport, Modelo, UpTime, Serial, Toner_Modelo, Toner_Cor, Toner_Status, PaperCount, Toner_NumSerie, Toner_Restante)
+                SaveSupplyLevel(_deviceName, _deviceSerial, TaskHourReport, Modelo, UpTime, Serial, Toner_Modelo, Toner_Cor, Toner_Status, PaperCount, Toner_NumSerie, Toner_Restante)
 
             Catch ex As Exception
                 ' A supply failure is only traced, so the drum is still read.
@@ -199,7 +199,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + TaskDateReport + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(PaperCount) + ResourceStrings.GetString(82438990) + Fusor_Status + ResourceStrings.GetString(82438990) + Fusor_NumSerie + ResourceStrings.GetString(82438990) + Fusor_Garantia + ResourceStrings.GetString(82438990) + Fusor_Modelo + ResourceStrings.GetString(82438990) + CStr(Fusor_Restante) + ResourceStrings.GetString(82438990) + Fusor_Cor)
 
-                SetSupplies(_deviceName, _deviceSerial, TaskHourReport, Modelo, UpTime, Serial, Fusor_Modelo, Fusor_Cor, Fusor_Status, PaperCount, Fusor_NumSerie, Fusor_Restante)
+                SaveSupplyLevel(_deviceName, _deviceSerial, TaskHourReport, Modelo, UpTime, Serial, Fusor_Modelo, Fusor_Cor, Fusor_Status, PaperCount, Fusor_NumSerie, Fusor_Restante)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82344630) + ip, ResourceStrings.GetString(82339606) + ex.Message)
@@ -217,7 +217,7 @@ Partial Public Class GetData
                 ' The XML is written before PrepareData, so a failure here also skips PrepareData.
                 WriteXMLData(ip, community, version, UpTime, Modelo, Serial, TaskDateReport)
 
-                PrepareData(_deviceName, _deviceSerial, TaskDateReport, UpTime, Modelo, Serial, InfoDispositivo, InfoSistema, Status, TextoHex1, TextoHex2, ip, impressora, Modelo_Kyocera, Serial_Kyocera)
+                SaveInventoryReport(_deviceName, _deviceSerial, TaskDateReport, UpTime, Modelo, Serial, InfoDispositivo, InfoSistema, Status, TextoHex1, TextoHex2, ip, impressora, Modelo_Kyocera, Serial_Kyocera)
 
             Catch ex As Exception
                 ' The block starts and ends with a separator line, and each line inside carries
@@ -384,7 +384,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + TaskDateReport + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(PaperCount) + ResourceStrings.GetString(82438990) + Toner_Status + ResourceStrings.GetString(82438990) + Toner_NumSerie + ResourceStrings.GetString(82438990) + Toner_Garantia + ResourceStrings.GetString(82438990) + Toner_Modelo + ResourceStrings.GetString(82438990) + CStr(Toner_Restante) + ResourceStrings.GetString(82438990) + Toner_Cor)
 
-                SetSupplies(_deviceName, _deviceSerial, TaskHourReport, Modelo, UpTime, Serial, Toner_Modelo, Toner_Cor, Toner_Status, PaperCount, Toner_NumSerie, Toner_Restante)
+                SaveSupplyLevel(_deviceName, _deviceSerial, TaskHourReport, Modelo, UpTime, Serial, Toner_Modelo, Toner_Cor, Toner_Status, PaperCount, Toner_NumSerie, Toner_Restante)
 
             Catch ex As Exception
                 ' Traced only, so the drum is still polled.
@@ -414,7 +414,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + TaskDateReport + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + CStr(PaperCount) + ResourceStrings.GetString(82438990) + Fusor_Status + ResourceStrings.GetString(82438990) + Fusor_NumSerie + ResourceStrings.GetString(82438990) + Fusor_Garantia + ResourceStrings.GetString(82438990) + Fusor_Modelo + ResourceStrings.GetString(82438990) + CStr(Fusor_Restante) + ResourceStrings.GetString(82438990) + Fusor_Cor)
 
-                SetSupplies(_deviceName, _deviceSerial, TaskHourReport, Modelo, UpTime, Serial, Fusor_Modelo, Fusor_Cor, Fusor_Status, PaperCount, Fusor_NumSerie, Fusor_Restante)
+                SaveSupplyLevel(_deviceName, _deviceSerial, TaskHourReport, Modelo, UpTime, Serial, Fusor_Modelo, Fusor_Cor, Fusor_Status, PaperCount, Fusor_NumSerie, Fusor_Restante)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82344601) + ip, ResourceStrings.GetString(82339606) + ex.Message)
@@ -431,7 +431,7 @@ Partial Public Class GetData
                 ' A failure here also skips PrepareData.
                 WriteXMLData(ip, community, version, UpTime, Modelo, Serial, TaskDateReport)
 
-                PrepareData(_deviceName, _deviceSerial, TaskDateReport, UpTime, Modelo, Serial, InfoDispositivo, InfoSistema, Status, TextoHex1, TextoHex2, ip, impressora, Modelo_Padrao, Serial_Padrao)
+                SaveInventoryReport(_deviceName, _deviceSerial, TaskDateReport, UpTime, Modelo, Serial, InfoDispositivo, InfoSistema, Status, TextoHex1, TextoHex2, ip, impressora, Modelo_Padrao, Serial_Padrao)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -205,7 +205,7 @@ Partial Public Class GetData
 
                 ' GravaToner stores both toner and drum records. Only the supply fields differ
                 ' between the two calls.
-                GravaToner(_deviceName, _deviceSerial, data_hr, modelo, tipo_versao_snmp,
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_hr, modelo, tipo_versao_snmp,
                 impressora_id_semantico, toner_modelo, toner_describle_color,
                 toner_trademark, totalpages, toner_serial, toner_nivel)
 
@@ -236,7 +236,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data & ResourceStrings.GetString(82438990) & impressora_id_semantico & ResourceStrings.GetString(82438990) & CStr(totalpages) & ResourceStrings.GetString(82438990) & cilindro_trademark & ResourceStrings.GetString(82438990) & cilindro_serial & ResourceStrings.GetString(82438990) & cilindro_manufactdate & ResourceStrings.GetString(82438990) & cilindro_modelo & ResourceStrings.GetString(82438990) & CStr(cilindro_nivel) & ResourceStrings.GetString(82438990) & cilindro_describle_color)
 
-                GravaToner(_deviceName, _deviceSerial, data_hr, modelo, tipo_versao_snmp,
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_hr, modelo, tipo_versao_snmp,
                 impressora_id_semantico, cilindro_modelo, cilindro_describle_color,
                 cilindro_trademark, totalpages, cilindro_serial, cilindro_nivel)
 
@@ -256,7 +256,7 @@ Partial Public Class GetData
                 WriteXMLData(host, community, version, tipo_versao_snmp, modelo, impressora_id_semantico, data)
 
                 'Grava Base
-                GravaBase(_deviceName, _deviceSerial, data, tipo_versao_snmp, modelo, impressora_id_semantico, sysname, samsung_serial, codigo_descr, id_semantico, id_semantico_ext, host, descr, versao_snmp, impressora_tipo)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, tipo_versao_snmp, modelo, impressora_id_semantico, sysname, samsung_serial, codigo_descr, id_semantico, id_semantico_ext, host, descr, versao_snmp, impressora_tipo)
             Catch ex As Exception
 
                 'Gravando em LOG

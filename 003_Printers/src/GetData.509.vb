@@ -420,7 +420,7 @@ Partial Public Class GetData
             ' also skips SaveDeviceInfo. Both are logged under the same message.
             Try
                 WriteXMLData(dirIP, com, VSNMP, deviceType, deviceDescription, serialNumber, reportDate)
-                SaveDeviceInfo(_deviceName, _deviceSerial, reportDate, deviceType, deviceDescription, serialNumber, deviceLocation, deviceModel, statusText, decodedInfo1, decodedInfo2, dirIP, deviceName, extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceType, deviceDescription, serialNumber, deviceLocation, deviceModel, statusText, decodedInfo1, decodedInfo2, dirIP, deviceName, extraText1, extraText2)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82344573) & dirIP, ResourceStrings.GetString(82344531) & ex.Message)
             End Try

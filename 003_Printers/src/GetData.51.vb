@@ -99,7 +99,7 @@ Partial Public Class GetData
             ' is not run.
             Try
                 WriteXMLData(ipaddress, sComm, sPort, recordType, modelType, sysName, InicData)
-                SaveDeviceReport(_deviceName, _deviceSerial, InicData, recordType, modelType, sysName, descr1, descr3, statusText, String.Empty, String.Empty, ipaddress, descr2, strInfoA, strInfoB)
+                SaveInventoryReport(_deviceName, _deviceSerial, InicData, recordType, modelType, sysName, descr1, descr3, statusText, String.Empty, String.Empty, ipaddress, descr2, strInfoA, strInfoB)
             Catch ex As Exception
                 ' Each error entry is framed by the same marker line before and after, and every
                 ' message line carries a timestamp prefix. GravaLogError is called only after the
@@ -172,7 +172,7 @@ Partial Public Class GetData
                 WriteXMLData(ipaddress, sComm, sPort, recordType, modelType, sysName, InicData)
                 ' The descriptions and status are not read for this variant, so empty strings take
                 ' their places in the saved report.
-                SaveDeviceReport(_deviceName, _deviceSerial, InicData, recordType, modelType, sysName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipaddress, String.Empty, strInfoA, strInfoB)
+                SaveInventoryReport(_deviceName, _deviceSerial, InicData, recordType, modelType, sysName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipaddress, String.Empty, strInfoA, strInfoB)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -345,7 +345,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ipaddress, sComm, sPort, recordType, modelType, sysName, InicData)
-                SaveDeviceReport(_deviceName, _deviceSerial, InicData, recordType, modelType, sysName, descr1, descr3, statusText, String.Empty, String.Empty, ipaddress, descr2, strInfoA, strInfoB)
+                SaveInventoryReport(_deviceName, _deviceSerial, InicData, recordType, modelType, sysName, descr1, descr3, statusText, String.Empty, String.Empty, ipaddress, descr2, strInfoA, strInfoB)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -192,7 +192,7 @@ Partial Public Class GetData
                 ' The detail line is added before SaveSupplyReading. If the save throws, the line
                 ' stays in the list and only a trace is written.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + contadorTotal + ResourceStrings.GetString(82438990) + printerModel + ResourceStrings.GetString(82438990) + contadorTotalValue.ToString() + ResourceStrings.GetString(82438990) + tonerSerial + ResourceStrings.GetString(82438990) + tonerPartNumber + ResourceStrings.GetString(82438990) + tonerDescription + ResourceStrings.GetString(82438990) + tonerName + ResourceStrings.GetString(82438990) + tonerLevel.ToString() + ResourceStrings.GetString(82438990) + tonerColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, readingDate, description, deviceType, printerModel, tonerName, tonerColor, tonerSerial, contadorTotalValue, tonerPartNumber, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, description, deviceType, printerModel, tonerName, tonerColor, tonerSerial, contadorTotalValue, tonerPartNumber, tonerLevel)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82344449) + ipaddress, ResourceStrings.GetString(82340654) + ex.Message)
             End Try
@@ -212,7 +212,7 @@ Partial Public Class GetData
                 drumColor = _dh.Color_Black
                 drumDescription = String.Empty
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + contadorTotal + ResourceStrings.GetString(82438990) + printerModel + ResourceStrings.GetString(82438990) + contadorTotalValue.ToString() + ResourceStrings.GetString(82438990) + drumSerial + ResourceStrings.GetString(82438990) + drumPartNumber + ResourceStrings.GetString(82438990) + drumDescription + ResourceStrings.GetString(82438990) + drumName + ResourceStrings.GetString(82438990) + drumLevel.ToString() + ResourceStrings.GetString(82438990) + drumColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, readingDate, description, deviceType, printerModel, drumName, drumColor, drumSerial, contadorTotalValue, drumPartNumber, drumLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, description, deviceType, printerModel, drumName, drumColor, drumSerial, contadorTotalValue, drumPartNumber, drumLevel)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82344449) + ipaddress, ResourceStrings.GetString(82339606) + ex.Message)
             End Try
@@ -230,7 +230,7 @@ Partial Public Class GetData
             ' not undone.
             Try
                 WriteXMLData(ipaddress, community, snmpVersion, deviceType, description, printerModel, contadorTotal)
-                SaveDeviceReport(_deviceName, _deviceSerial, contadorTotal, deviceType, description, printerModel, printerSN, value2, statusText, decodedText1, decodedText2, ipaddress, value1, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, contadorTotal, deviceType, description, printerModel, printerSN, value2, statusText, decodedText1, decodedText2, ipaddress, value1, extraField1, extraField2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

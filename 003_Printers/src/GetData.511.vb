@@ -188,7 +188,7 @@ Partial Public Class GetData
 
                 ' Black toner is recorded against totalPages, while the cyan, magenta and yellow
                 ' supplies use colorPages.
-                RecordConsumableLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, totalPages, SourceAccess, RemnantLifePercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, totalPages, SourceAccess, RemnantLifePercent)
 
             Catch ex As Exception
 
@@ -218,7 +218,7 @@ Partial Public Class GetData
                 ' and the record.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeText & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorPages & ResourceStrings.GetString(82438990) & SourceProg & ResourceStrings.GetString(82438990) & SourceAccess & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & RemnantLifePercent & ResourceStrings.GetString(82438990) & Color)
 
-                RecordConsumableLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
 
             Catch ex As Exception
 
@@ -244,7 +244,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeText & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorPages & ResourceStrings.GetString(82438990) & SourceProg & ResourceStrings.GetString(82438990) & SourceAccess & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & RemnantLifePercent & ResourceStrings.GetString(82438990) & Color)
 
 
-                RecordConsumableLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
             Catch ex As Exception
 
             End Try
@@ -269,7 +269,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeText & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorPages & ResourceStrings.GetString(82438990) & SourceProg & ResourceStrings.GetString(82438990) & SourceAccess & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & RemnantLifePercent & ResourceStrings.GetString(82438990) & Color)
 
 
-                RecordConsumableLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
             Catch ex As Exception
 
             End Try
@@ -298,7 +298,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeText & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & SourceProg & ResourceStrings.GetString(82438990) & SourceAccess & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & RemnantLifePercent & ResourceStrings.GetString(82438990) & Color)
 
 
-                RecordConsumableLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, totalPages, SourceAccess, RemnantLifePercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, totalPages, SourceAccess, RemnantLifePercent)
 
             Catch ex As Exception
 
@@ -325,7 +325,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeText & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorPages & ResourceStrings.GetString(82438990) & SourceProg & ResourceStrings.GetString(82438990) & SourceAccess & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & RemnantLifePercent & ResourceStrings.GetString(82438990) & Color)
 
 
-                RecordConsumableLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
 
             Catch ex As Exception
 
@@ -352,7 +352,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeText & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorPages & ResourceStrings.GetString(82438990) & SourceProg & ResourceStrings.GetString(82438990) & SourceAccess & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & RemnantLifePercent & ResourceStrings.GetString(82438990) & Color)
 
-                RecordConsumableLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
             Catch ex As Exception
 
             End Try
@@ -377,7 +377,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeText & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorPages & ResourceStrings.GetString(82438990) & SourceProg & ResourceStrings.GetString(82438990) & SourceAccess & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & RemnantLifePercent & ResourceStrings.GetString(82438990) & Color)
 
-                RecordConsumableLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, colorPages, SourceAccess, RemnantLifePercent)
             Catch ex As Exception
 
             End Try
@@ -407,7 +407,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeText & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & SourceProg & ResourceStrings.GetString(82438990) & SourceAccess & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & RemnantLifePercent & ResourceStrings.GetString(82438990) & Color)
 
-                RecordConsumableLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, totalPages, SourceAccess, RemnantLifePercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, totalPages, SourceAccess, RemnantLifePercent)
             Catch ex As Exception
 
             End Try
@@ -434,7 +434,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeText & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & SourceProg & ResourceStrings.GetString(82438990) & SourceAccess & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & RemnantLifePercent & ResourceStrings.GetString(82438990) & Color)
 
-                RecordConsumableLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, totalPages, SourceAccess, RemnantLifePercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateTimeText, printerDescription, printerOid, location, Toner, Color, SourceProg, totalPages, SourceAccess, RemnantLifePercent)
             Catch ex As Exception
 
             End Try
@@ -449,7 +449,7 @@ Partial Public Class GetData
             ' this device.
             Try
                 WriteXMLData(ipAddress, community, version, printerOid, printerDescription, location, dateText)
-                SaveDeviceInfo(_deviceName, _deviceSerial, dateText, printerOid, printerDescription, location, counterText, printerModel, deviceStatus, HP_Toner_Name, HP_Sub_Area, ipAddress, HP_Serial_Doc, HP_Name, V3cv)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, printerOid, printerDescription, location, counterText, printerModel, deviceStatus, HP_Toner_Name, HP_Sub_Area, ipAddress, HP_Serial_Doc, HP_Name, V3cv)
             Catch ex As Exception
                 ' Each error entry is bracketed by the same delimiter string at both ends. Inside
                 ' are three timestamped lines, the last two holding the IP address and the

@@ -116,7 +116,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeC & ResourceStrings.GetString(82438990) & SecLevel & ResourceStrings.GetString(82443870) & Answer_Ty_Sum)
 
             'Detect Color
-            DetectColor(ip, community, SNMPVersion, Descr, SecLevel, Color_Options_Hold, Answer_Ty_Sum)
+            WriteXMLData(ip, community, SNMPVersion, Descr, SecLevel, Color_Options_Hold, Answer_Ty_Sum)
 
             'Get the Device Alerts from printer
             Alertas = GetDeviceAlerts(ip, community, SNMPVersion)
@@ -128,7 +128,7 @@ Partial Public Class GetData
             ' gathered in this poll are kept.
             Try
                 WriteXMLData(ip, community, SNMPVersion, Contact, Descr, SecLevel, DateTimeC)
-                WriteXMLAgent(_deviceName, _deviceSerial, DateTimeC, Contact, Descr, SecLevel, Color_Support, ProductName, snmpVer, Color_Type, Color_Level, ip, Location, Modo_Teste, Modo_Producao)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeC, Contact, Descr, SecLevel, Color_Support, ProductName, snmpVer, Color_Type, Color_Level, ip, Location, Modo_Teste, Modo_Producao)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -185,7 +185,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & dateTimeC & ResourceStrings.GetString(82438990) & sDescription & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & iCounter & ResourceStrings.GetString(82438990) & sValue & ResourceStrings.GetString(82438990) & sEmpty & ResourceStrings.GetString(82438990) & sExtra & ResourceStrings.GetString(82438990) & sType & ResourceStrings.GetString(82438990) & iLevel & ResourceStrings.GetString(82438990) & sColor)
                 ' Runs only after the detail line has been added, so a save is never recorded
                 ' without its line.
-                SaveSupplyDetail(_deviceName, dateTimeC, sDescription, deviceId, location, supplyName, sType, sColor, sValue, iCounter, sEmpty, iLevel)
+                SaveSupplyLevel(_deviceName, dateTimeC, sDescription, deviceId, location, supplyName, sType, sColor, sValue, iCounter, sEmpty, iLevel)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & deviceId & ResourceStrings.GetString(82413855) & supplyName, ResourceStrings.GetString(82438937) & sValue & ResourceStrings.GetString(82414465) & colorName)
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & deviceId & ResourceStrings.GetString(82413855) & supplyName, ResourceStrings.GetString(82439418) & deviceId & ResourceStrings.GetString(82414465) & supplyName)

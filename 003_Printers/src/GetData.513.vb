@@ -114,7 +114,7 @@ Partial Public Class GetData
             ' If WriteXMLData throws, RecordCounterReading is not reached, and neither is stored.
             Try
                 WriteXMLData(agentHost, community, versionName, readingType, firstValue, counterValue, timestamp)
-                RecordCounterReading(_deviceName, _deviceSerial, timestamp, readingType, firstValue, counterValue, emptyValue, thirdValue, statusText, decodedText1, decodedText2, agentHost, secondValue, defaultValue1, defaultValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, readingType, firstValue, counterValue, emptyValue, thirdValue, statusText, decodedText1, decodedText2, agentHost, secondValue, defaultValue1, defaultValue2)
             Catch ex As Exception
                 ' Each error entry starts and ends with the same resource line, so entries stay
                 ' apart in the log, and GravaLogError is called after the entry is complete.

@@ -134,7 +134,7 @@ Partial Public Class GetData
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
                 ' dl takes Date_info rather than Date_Sys, plus the input and probe addresses that
                 ' the detail line does not carry.
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Toner, _dh.Color_Cyan, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Toner, _dh.Color_Cyan, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'Toner - magenta
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -146,7 +146,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Toner, _dh.Color_Magenta, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Toner, _dh.Color_Magenta, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'Toner - amarelo
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 23), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -158,7 +158,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Toner, _dh.Color_Yellow, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Toner, _dh.Color_Yellow, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'Toner - preto
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 25), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -170,7 +170,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Toner, _dh.Color_Black, Toner_Info, Serial_Ordem, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Toner, _dh.Color_Black, Toner_Info, Serial_Ordem, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'drum - ciano
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 27), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -182,7 +182,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Drum_Photoconductor, _dh.Color_Cyan, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Drum_Photoconductor, _dh.Color_Cyan, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'drum - magenta
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 29), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -194,7 +194,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Drum_Photoconductor, _dh.Color_Magenta, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Drum_Photoconductor, _dh.Color_Magenta, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'drum - amarelo
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 31), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -206,7 +206,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Drum_Photoconductor, _dh.Color_Yellow, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Drum_Photoconductor, _dh.Color_Yellow, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'drum - preto
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 33), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -218,7 +218,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Drum_Photoconductor, _dh.Color_Black, Toner_Info, Serial_Ordem, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Drum_Photoconductor, _dh.Color_Black, Toner_Info, Serial_Ordem, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'Developer - Cyan
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 35), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -230,7 +230,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Developer, _dh.Color_Cyan, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Developer, _dh.Color_Cyan, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'Developer - Magenta
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 37), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -242,7 +242,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Developer, _dh.Color_Magenta, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Developer, _dh.Color_Magenta, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'Developer - Yellow
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 39), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -254,7 +254,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Developer, _dh.Color_Yellow, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Developer, _dh.Color_Yellow, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'Developer - black
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 41), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -266,7 +266,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Developer, _dh.Color_Black, Toner_Info, Serial_Ordem, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Developer, _dh.Color_Black, Toner_Info, Serial_Ordem, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 'Waste Toner
                 Toner_Info = CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 43), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -279,7 +279,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                dl(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Waste_Toner, _dh.Color_Na, Toner_Info, Serial_Ordem, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Waste_Toner, _dh.Color_Na, Toner_Info, Serial_Ordem, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 
                 ' This is reached only when all thirteen readings succeeded.
                 _logger.TraceLog(Ip_printer, ResourceStrings.GetString(82342128))

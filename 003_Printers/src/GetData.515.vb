@@ -60,9 +60,9 @@ Partial Public Class GetData
                     packet = New SnmpV3Packet
             End Select
 
-            Dim agentAddress As IpAddress = New IpAddress(host)
+            Dim agentAddress As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(host)
             ' Port 161 with a 2000 ms timeout and one retry.
-            Dim target As UdpTarget = New UdpTarget(CType(agentAddress, IPAddress), 161, 2000, 1)
+            Dim target As UdpTarget = New UdpTarget(CType(agentAddress, System.Net.IPAddress), 161, 2000, 1)
             Dim request As Pdu = New Pdu(PduType.Get)
             ' Every later read picks its value by position, so this order is fixed. The two
             ' identical entries are positions 4 and 5, and position 5 is never read. Removing
@@ -160,7 +160,7 @@ Partial Public Class GetData
                 Dim supplyColor As String = _dh.Color_Black
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & supplyEmpty1 & ResourceStrings.GetString(82438990) & supplyEmpty2 & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyReading(_deviceName, _deviceSerial, readingDate, description, vendor, deviceId, supplyType, supplyColor, supplyValue, totalPages, supplyEmpty1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, description, vendor, deviceId, supplyType, supplyColor, supplyValue, totalPages, supplyEmpty1, supplyLevel)
             Catch ex As Exception
                 ' Each error entry is framed by the same separator line and written out at once by
                 ' GravaLogError.
@@ -182,7 +182,7 @@ Partial Public Class GetData
                 ' The XML write runs first. If it throws, SaveDeviceDetails is skipped and only
                 ' the error is logged.
                 WriteXMLData(host, community, snmpVersion, vendor, description, deviceId, timestamp)
-                SaveDeviceDetails(_deviceName, _deviceSerial, timestamp, vendor, description, deviceId, emptyInfo, value2, statusText, hexValue6, hexValue7, host, value1, staticInfo1, staticInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, vendor, description, deviceId, emptyInfo, value2, statusText, hexValue6, hexValue7, host, value1, staticInfo1, staticInfo2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

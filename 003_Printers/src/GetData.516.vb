@@ -228,7 +228,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(host, community, protocolVersion, deviceModel, sysDescription, deviceId, currentDate)
-                SaveDeviceData(_deviceName, _deviceSerial, currentDate, deviceModel, sysDescription, deviceId, extraInfo, counterValue, statusText, firstHexValue, secondHexValue, host, sysObjectId, systemCode, operatorName)
+                SaveInventoryReport(_deviceName, _deviceSerial, currentDate, deviceModel, sysDescription, deviceId, extraInfo, counterValue, statusText, firstHexValue, secondHexValue, host, sysObjectId, systemCode, operatorName)
 
             Catch err As Exception
 

@@ -148,7 +148,7 @@ Partial Public Class GetData
                 ' The detail line field order is name, serial, timestamp, value4, value8,
                 ' description, part, extra, type, level, colour.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & value4 & ResourceStrings.GetString(82438990) & value8 & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                AddSupplyRecord(_deviceName, _deviceSerial, dateText, value0, defaultText, value4, supplyType, supplyColor, supplyDescription, value8, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, value0, defaultText, value4, supplyType, supplyColor, supplyDescription, value8, supplyPart, supplyLevel)
                 supplyDescription = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 supplyPart = String.Empty
                 supplyExtra = String.Empty
@@ -156,7 +156,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & value4 & ResourceStrings.GetString(82438990) & value8 & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                AddSupplyRecord(_deviceName, _deviceSerial, dateText, value0, defaultText, value4, supplyType, supplyColor, supplyDescription, value8, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, value0, defaultText, value4, supplyType, supplyColor, supplyDescription, value8, supplyPart, supplyLevel)
                 supplyDescription = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 supplyPart = String.Empty
                 supplyExtra = String.Empty
@@ -164,7 +164,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 supplyColor = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & value4 & ResourceStrings.GetString(82438990) & value8 & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                AddSupplyRecord(_deviceName, _deviceSerial, dateText, value0, defaultText, value4, supplyType, supplyColor, supplyDescription, value8, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, value0, defaultText, value4, supplyType, supplyColor, supplyDescription, value8, supplyPart, supplyLevel)
                 supplyDescription = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 supplyPart = String.Empty
                 supplyExtra = String.Empty
@@ -173,7 +173,7 @@ Partial Public Class GetData
                 ' The fuser is not tied to a toner colour, so it uses Color_Na instead of black.
                 supplyColor = _dh.Color_Na
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & value4 & ResourceStrings.GetString(82438990) & value8 & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                AddSupplyRecord(_deviceName, _deviceSerial, dateText, value0, defaultText, value4, supplyType, supplyColor, supplyDescription, value8, supplyPart, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateText, value0, defaultText, value4, supplyType, supplyColor, supplyDescription, value8, supplyPart, supplyLevel)
             Catch ex As Exception
                 ' Each error entry is framed by the same marker line before and after, and each
                 ' message is prefixed with the time it was logged. GravaLogError is then called to
@@ -193,7 +193,7 @@ Partial Public Class GetData
             ' If WriteXMLData throws, SaveDeviceReport is skipped for this poll.
             Try
                 WriteXMLData(host, community, versionText, defaultText, value0, value4, timestamp)
-                SaveDeviceReport(_deviceName, _deviceSerial, timestamp, defaultText, value0, value4, emptyText, value2, statusText, hexValue6, hexValue7, host, value1, fixedText1, fixedText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, defaultText, value0, value4, emptyText, value2, statusText, hexValue6, hexValue7, host, value1, fixedText1, fixedText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -239,7 +239,7 @@ Partial Public Class GetData
                 ' If WriteXMLData throws, SaveDeviceStatus is skipped for this poll and only the
                 ' message is logged.
                 WriteXMLData(deviceAddress, communityName, versionText, categoryText, firstValue, systemName, timeStamp)
-                SaveDeviceStatus(_deviceName, _deviceSerial, timeStamp, categoryText, firstValue, systemName, emptyValue, thirdValue, statusText, hexValue1, hexValue2, deviceAddress, secondValue, reportField1, reportField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, categoryText, firstValue, systemName, emptyValue, thirdValue, statusText, hexValue1, hexValue2, deviceAddress, secondValue, reportField1, reportField2)
 
             Catch ex As Exception
 

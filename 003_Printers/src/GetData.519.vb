@@ -179,7 +179,7 @@ Partial Public Class GetData
                 If supplyLevel.Equals(-3) Then supplyLevel = 1
 
                 _detailLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & timeStamp & vbTab & executableName & vbTab & allocationUnits & vbTab & supplyValue & vbTab & extraInfo1 & vbTab & extraInfo2 & vbTab & supplyType & vbTab & supplyLevel & vbTab & supplyColor)
-                dl(_deviceName, _deviceSerial, currentDate, systemDescription, manufacturer, executableName, supplyType, supplyColor, supplyValue, freeMemory, extraInfo1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, systemDescription, manufacturer, executableName, supplyType, supplyColor, supplyValue, freeMemory, extraInfo1, supplyLevel)
 
                 '' Toner Magenta
                 supplyValue = result.Pdu.VbList(14).Value.ToString
@@ -192,7 +192,7 @@ Partial Public Class GetData
                 If supplyLevel.Equals(-3) Then supplyLevel = 1
 
                 _detailLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & timeStamp & vbTab & executableName & vbTab & allocationUnits & vbTab & supplyValue & vbTab & extraInfo1 & vbTab & extraInfo2 & vbTab & supplyType & vbTab & supplyLevel & vbTab & supplyColor)
-                dl(_deviceName, _deviceSerial, currentDate, systemDescription, manufacturer, executableName, supplyType, supplyColor, supplyValue, freeMemory, extraInfo1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, systemDescription, manufacturer, executableName, supplyType, supplyColor, supplyValue, freeMemory, extraInfo1, supplyLevel)
 
                 '' Toner Amarelo
                 supplyValue = result.Pdu.VbList(16).Value.ToString
@@ -205,7 +205,7 @@ Partial Public Class GetData
                 If supplyLevel.Equals(-3) Then supplyLevel = 1
 
                 _detailLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & timeStamp & vbTab & executableName & vbTab & allocationUnits & vbTab & supplyValue & vbTab & extraInfo1 & vbTab & extraInfo2 & vbTab & supplyType & vbTab & supplyLevel & vbTab & supplyColor)
-                dl(_deviceName, _deviceSerial, currentDate, systemDescription, manufacturer, executableName, supplyType, supplyColor, supplyValue, freeMemory, extraInfo1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, systemDescription, manufacturer, executableName, supplyType, supplyColor, supplyValue, freeMemory, extraInfo1, supplyLevel)
 
                 '' Toner Preto
                 supplyValue = result.Pdu.VbList(18).Value.ToString
@@ -218,7 +218,7 @@ Partial Public Class GetData
                 If supplyLevel.Equals(-3) Then supplyLevel = 1
 
                 _detailLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & timeStamp & vbTab & executableName & vbTab & allocationUnits & vbTab & supplyValue & vbTab & extraInfo1 & vbTab & extraInfo2 & vbTab & supplyType & vbTab & supplyLevel & vbTab & supplyColor)
-                dl(_deviceName, _deviceSerial, currentDate, systemDescription, manufacturer, executableName, supplyType, supplyColor, supplyValue, freeMemory, extraInfo1, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, systemDescription, manufacturer, executableName, supplyType, supplyColor, supplyValue, freeMemory, extraInfo1, supplyLevel)
 
             Catch ex As Exception
 
@@ -243,7 +243,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(ip, comunidade, versao, manufacturer, systemDescription, executableName, timeStamp)
-                dm(_deviceName, _deviceSerial, timeStamp, manufacturer, systemDescription, executableName, emptyField, systemProcesses, storageType, storageText, storageDescription, ip, _
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, manufacturer, systemDescription, executableName, emptyField, systemProcesses, storageType, storageText, storageDescription, ip, _
                        systemUsers, oidSerialNumber, oidModel)
 
             Catch ex As Exception

@@ -145,7 +145,7 @@ Partial Public Class GetData
             ' rethrown, so alerts and events are still collected for this device.
             Try
                 WriteXMLData(DeviceAddress, strComunidade, strVersao, strUnidade, strTag, strModelo, strDataHora)
-                SaveDeviceInventory(_deviceName, _deviceSerial, strDataHora, strUnidade, strTag, strModelo, strInfo1, strInfo3, strStatus, String.Empty, String.Empty, DeviceAddress, strInfo2, strExtra1, strExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDataHora, strUnidade, strTag, strModelo, strInfo1, strInfo3, strStatus, String.Empty, String.Empty, DeviceAddress, strInfo2, strExtra1, strExtra2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -258,7 +258,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(DeviceAddress, strComunidade, strVersao, strUnidade, strTag, strModelo, strDataHora)
-                SaveDeviceInventory(_deviceName, _deviceSerial, strDataHora, strUnidade, strTag, strModelo, strInfo1, strInfo3, strStatus, String.Empty, String.Empty, DeviceAddress, strInfo2, strExtra1, strExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDataHora, strUnidade, strTag, strModelo, strInfo1, strInfo3, strStatus, String.Empty, String.Empty, DeviceAddress, strInfo2, strExtra1, strExtra2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -368,13 +368,13 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDataHora & ResourceStrings.GetString(82438990) & strModelo & ResourceStrings.GetString(82380196) & intDiferencaContador)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDataHora & ResourceStrings.GetString(82438990) & strModelo & ResourceStrings.GetString(82437485) & intFinal)
 
-            RecordPageCounters(DeviceAddress, strComunidade, strVersao, strTag, strModelo, intTotal, intDiferenca)
+            WriteXMLData(DeviceAddress, strComunidade, strVersao, strTag, strModelo, intTotal, intDiferenca)
 
             Try
                 WriteXMLData(DeviceAddress, strComunidade, strVersao, strUnidade, strTag, strModelo, strDataHora)
                 ' The info and status fields are saved empty because this path never reads
                 ' them.
-                SaveDeviceInventory(_deviceName, _deviceSerial, strDataHora, strUnidade, strTag, strModelo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, DeviceAddress, String.Empty, strExtra1, strExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, strDataHora, strUnidade, strTag, strModelo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, DeviceAddress, String.Empty, strExtra1, strExtra2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -148,7 +148,7 @@ Partial Public Class GetData
                 ' The detail line has eleven fields: name, serial, date, value4, counter8, supply
                 ' name, unit, extra, type, level and colour. Unit and extra are always empty here.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & value4 & ResourceStrings.GetString(82438990) & CStr(counter8) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyUnit & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & colorName)
-                dl(_deviceName, _deviceSerial, reportTime, value0, sourceText, value4, supplyType, colorName, supplyName, counter10, supplyUnit, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportTime, value0, sourceText, value4, supplyType, colorName, supplyName, counter10, supplyUnit, supplyLevel)
                 supplyName = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 supplyUnit = String.Empty
                 supplyExtra = String.Empty
@@ -159,7 +159,7 @@ Partial Public Class GetData
                     supplyLevel = 1
                 End If
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & value4 & ResourceStrings.GetString(82438990) & CStr(counter8) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyUnit & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & colorName)
-                dl(_deviceName, _deviceSerial, reportTime, value0, sourceText, value4, supplyType, colorName, supplyName, counter10, supplyUnit, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportTime, value0, sourceText, value4, supplyType, colorName, supplyName, counter10, supplyUnit, supplyLevel)
                 supplyName = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 supplyUnit = String.Empty
                 supplyExtra = String.Empty
@@ -170,7 +170,7 @@ Partial Public Class GetData
                     supplyLevel = 1
                 End If
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & value4 & ResourceStrings.GetString(82438990) & CStr(counter8) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyUnit & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & colorName)
-                dl(_deviceName, _deviceSerial, reportTime, value0, sourceText, value4, supplyType, colorName, supplyName, counter10, supplyUnit, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportTime, value0, sourceText, value4, supplyType, colorName, supplyName, counter10, supplyUnit, supplyLevel)
                 supplyName = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 supplyUnit = String.Empty
                 supplyExtra = String.Empty
@@ -181,7 +181,7 @@ Partial Public Class GetData
                     supplyLevel = 1
                 End If
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & value4 & ResourceStrings.GetString(82438990) & CStr(counter8) & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyUnit & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & colorName)
-                dl(_deviceName, _deviceSerial, reportTime, value0, sourceText, value4, supplyType, colorName, supplyName, counter8, supplyUnit, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, reportTime, value0, sourceText, value4, supplyType, colorName, supplyName, counter8, supplyUnit, supplyLevel)
             Catch Ex As Exception
                 ' The entry is framed by the same line at start and end, and each timestamp uses
                 ' the same format as reportDate.
@@ -198,7 +198,7 @@ Partial Public Class GetData
             ' WriteXMLData and dm share one handler, so if saving throws, dm is not called.
             Try
                 WriteXMLData(ipAddress, community, snmpVersion, sourceText, value0, value4, reportDate)
-                dm(_deviceName, _deviceSerial, reportDate, sourceText, value0, value4, emptyText, value2, statusText, hexValue6, hexValue7, ipAddress, value1, extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, sourceText, value0, value4, emptyText, value2, statusText, hexValue6, hexValue7, ipAddress, value1, extraText1, extraText2)
             Catch Ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -96,7 +96,7 @@ Partial Public Class GetData
             ' Commas in the two hex texts and the description are replaced with # only in this
             ' path. The monochrome and color paths save them unchanged. This path always passes
             ' String.Empty as the status, even though Estado is queried above.
-            SaveDeviceInventory(_deviceName, _deviceSerial, data, Vendor, Modelo, Serial, Tag, Detalhe, String.Empty, TextoHex1.Replace(","c, "#"c), TextoHex2.Replace(","c, "#"c), Ip, Descricao.Replace(","c, "#"c), Parametro1, Parametro2)
+            SaveInventoryReport(_deviceName, _deviceSerial, data, Vendor, Modelo, Serial, Tag, Detalhe, String.Empty, TextoHex1.Replace(","c, "#"c), TextoHex2.Replace(","c, "#"c), Ip, Descricao.Replace(","c, "#"c), Parametro1, Parametro2)
 
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82416009), ResourceStrings.GetString(82379631) & ex.Message)
@@ -205,7 +205,7 @@ Partial Public Class GetData
             ' throws, the inventory is not saved for this device.
             Try
                 WriteXMLData(Ip, Comunidade, Versao, Vendor, Modelo, Serial, data)
-                SaveDeviceInventory(_deviceName, _deviceSerial, data, Vendor, Modelo, Serial, Tag, Detalhe, Estado, TextoHex1, TextoHex2, Ip, Descricao, Parametro1, Parametro2)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, Vendor, Modelo, Serial, Tag, Detalhe, Estado, TextoHex1, TextoHex2, Ip, Descricao, Parametro1, Parametro2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -374,7 +374,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(Ip, Comunidade, Versao, Vendor, Modelo, Serial, data)
-                SaveDeviceInventory(_deviceName, _deviceSerial, data, Vendor, Modelo, Serial, Tag, Detalhe, Estado, TextoHex1, TextoHex2, Ip, Descricao, Parametro1, Parametro2)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, Vendor, Modelo, Serial, Tag, Detalhe, Estado, TextoHex1, TextoHex2, Ip, Descricao, Parametro1, Parametro2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

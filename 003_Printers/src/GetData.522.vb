@@ -104,7 +104,7 @@ Partial Public Class GetData
                 ' Field order in a detail line: name, serial, day, SNMP serial, total, supply
                 ' serial, two empty fields, title, level, colour.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & date_day & ResourceStrings.GetString(82438990) & OID_SerialNumber & ResourceStrings.GetString(82438990) & recebidos & ResourceStrings.GetString(82438990) & lv_serialc & ResourceStrings.GetString(82438990) & lv_qtdcyanc & ResourceStrings.GetString(82438990) & lv_topercyanc & ResourceStrings.GetString(82438990) & lv_TituloCyan & ResourceStrings.GetString(82438990) & C1 & ResourceStrings.GetString(82438990) & lv_Cor)
-                WriteSharedFile(_deviceName, _deviceSerial, date_hour, name_driver, name_file, OID_SerialNumber, lv_TituloCyan, lv_Cor, lv_serialc, recebidos, lv_qtdcyanc, C1)
+                SaveSupplyLevel(_deviceName, _deviceSerial, date_hour, name_driver, name_file, OID_SerialNumber, lv_TituloCyan, lv_Cor, lv_serialc, recebidos, lv_qtdcyanc, C1)
 
             Catch ex As Exception
 
@@ -130,7 +130,7 @@ Partial Public Class GetData
                 ' device record is not written.
                 WriteXMLData(ip, community, version, name_file, name_driver, OID_SerialNumber, date_day)
 
-                WriteSharedFile(_deviceName, _deviceSerial, date_day, name_file, name_driver, OID_SerialNumber, IpAddress, Modelo_,
+                SaveInventoryReport(_deviceName, _deviceSerial, date_day, name_file, name_driver, OID_SerialNumber, IpAddress, Modelo_,
                                 Marca_Externo, SubnetMask, Gateway, ip, Marca_, az, header)
 
             Catch ex As Exception
@@ -249,7 +249,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & date_day & ResourceStrings.GetString(82438990) & OID_SerialNumber & ResourceStrings.GetString(82438990) & recebidos & ResourceStrings.GetString(82438990) & lv_serialc & ResourceStrings.GetString(82438990) & lv_qtdcyanc & ResourceStrings.GetString(82438990) & lv_topercyanc & ResourceStrings.GetString(82438990) & lv_Titulo & ResourceStrings.GetString(82438990) & lv_toner_cyan & ResourceStrings.GetString(82438990) & lv_Color)
                 ' The supply record is stamped with date_hour, while the closing device record
                 ' uses date_day.
-                WriteSharedFile(_deviceName, _deviceSerial, date_hour, name_Driver, name_file, OID_SerialNumber, lv_Titulo, lv_Color, lv_serialc, Tentativa_Color, lv_qtdcyanc, lv_toner_cyan)
+                SaveSupplyLevel(_deviceName, _deviceSerial, date_hour, name_Driver, name_file, OID_SerialNumber, lv_Titulo, lv_Color, lv_serialc, Tentativa_Color, lv_qtdcyanc, lv_toner_cyan)
             Catch ex As Exception
             End Try
 
@@ -270,7 +270,7 @@ Partial Public Class GetData
                 lv_qtdmagentac = String.Empty
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & date_day & ResourceStrings.GetString(82438990) & OID_SerialNumber & ResourceStrings.GetString(82438990) & recebidos & ResourceStrings.GetString(82438990) & lv_serialm & ResourceStrings.GetString(82438990) & lv_qtdmagentac & ResourceStrings.GetString(82438990) & lv_topermagentac & ResourceStrings.GetString(82438990) & lv_Titulo & ResourceStrings.GetString(82438990) & lv_toner_magenta & ResourceStrings.GetString(82438990) & lv_Color)
-                WriteSharedFile(_deviceName, _deviceSerial, date_hour, name_Driver, name_file, OID_SerialNumber, lv_Titulo, lv_Color, lv_serialm, Tentativa_Color, lv_qtdmagentac, lv_toner_magenta)
+                SaveSupplyLevel(_deviceName, _deviceSerial, date_hour, name_Driver, name_file, OID_SerialNumber, lv_Titulo, lv_Color, lv_serialm, Tentativa_Color, lv_qtdmagentac, lv_toner_magenta)
             Catch ex As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -298,7 +298,7 @@ Partial Public Class GetData
                 lv_qtdyelowc = String.Empty
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & date_day & ResourceStrings.GetString(82438990) & OID_SerialNumber & ResourceStrings.GetString(82438990) & recebidos & ResourceStrings.GetString(82438990) & lv_serialy & ResourceStrings.GetString(82438990) & lv_qtdyelowc & ResourceStrings.GetString(82438990) & lv_toneryelowc & ResourceStrings.GetString(82438990) & lv_Titulo & ResourceStrings.GetString(82438990) & lv_toner_yelow & ResourceStrings.GetString(82438990) & lv_Color)
-                WriteSharedFile(_deviceName, _deviceSerial, date_hour, name_Driver, name_file, OID_SerialNumber, lv_Titulo, lv_Color, lv_serialy, Tentativa_Color, lv_qtdyelowc, lv_toner_yelow)
+                SaveSupplyLevel(_deviceName, _deviceSerial, date_hour, name_Driver, name_file, OID_SerialNumber, lv_Titulo, lv_Color, lv_serialy, Tentativa_Color, lv_qtdyelowc, lv_toner_yelow)
             Catch ex As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -328,7 +328,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & date_day & ResourceStrings.GetString(82438990) & OID_SerialNumber & ResourceStrings.GetString(82438990) & recebidos & ResourceStrings.GetString(82438990) & lv_serialk & ResourceStrings.GetString(82438990) & lv_qtdblackc & ResourceStrings.GetString(82438990) & lv_tonerblackc & ResourceStrings.GetString(82438990) & lv_Titulo & ResourceStrings.GetString(82438990) & lv_toner_black & ResourceStrings.GetString(82438990) & lv_Color)
                 ' The black record carries recebidos, while the cyan, magenta and yellow records
                 ' carry Tentativa_Color.
-                WriteSharedFile(_deviceName, _deviceSerial, date_hour, name_Driver, name_file, OID_SerialNumber, lv_Titulo, lv_Color, lv_serialk, recebidos, lv_qtdblackc, lv_toner_black)
+                SaveSupplyLevel(_deviceName, _deviceSerial, date_hour, name_Driver, name_file, OID_SerialNumber, lv_Titulo, lv_Color, lv_serialk, recebidos, lv_qtdblackc, lv_toner_black)
             Catch ex As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -349,7 +349,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(ip, community, version, name_file, name_Driver, OID_SerialNumber, date_day)
-                WriteSharedFile(_deviceName, _deviceSerial, date_day, name_file, name_Driver, OID_SerialNumber, IpAddress, Modelo_,
+                SaveInventoryReport(_deviceName, _deviceSerial, date_day, name_file, name_Driver, OID_SerialNumber, IpAddress, Modelo_,
                                 Marca_Externo, SubnetMask, Gateway, ip, Marca_, az, header)
             Catch ex As Exception
 
@@ -458,7 +458,7 @@ Partial Public Class GetData
                 lv_qtdc = String.Empty
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & date_day & ResourceStrings.GetString(82438990) & OID_SerialNumber & ResourceStrings.GetString(82438990) & recebidos & ResourceStrings.GetString(82438990) & lv_serial & ResourceStrings.GetString(82438990) & lv_qtdc & ResourceStrings.GetString(82438990) & lv_topercy & ResourceStrings.GetString(82438990) & lv_Titulo & ResourceStrings.GetString(82438990) & lv_toner & ResourceStrings.GetString(82438990) & lv_Cor)
-                WriteSharedFile(_deviceName, _deviceSerial, date_hour, name_driver, name_file, OID_SerialNumber, lv_Titulo, lv_Cor, lv_serial, recebidos, lv_qtdc, lv_toner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, date_hour, name_driver, name_file, OID_SerialNumber, lv_Titulo, lv_Cor, lv_serial, recebidos, lv_qtdc, lv_toner)
             Catch ex As Exception
             End Try
 
@@ -468,7 +468,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ip, community, version, name_file, name_driver, OID_SerialNumber, date_day)
-                WriteSharedFile(_deviceName, _deviceSerial, date_day, name_file, name_driver, OID_SerialNumber, IpAddress, Modelo_,
+                SaveInventoryReport(_deviceName, _deviceSerial, date_day, name_file, name_driver, OID_SerialNumber, IpAddress, Modelo_,
                                 Marca_Externo, SubnetMask, Gateway, ip, Marca_, az, Header)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -128,7 +128,7 @@ Partial Public Class GetData
                 ' description, code, note, type, level and colour. Code and note are always empty
                 ' here.
                 _detailLines.Add(_deviceName + ";" + _deviceSerial + ";" + readingDate + ";" + serialNumber + ";" + CStr(statusValue) + ";" + cyanDescription + ";" + cyanCode + ";" + cyanNote + ";" + cyanType + ";" + CStr(cyanLevel) + ";" + cyanColor)
-                WriteTonerReading(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, cyanType, cyanColor, cyanDescription, totalCount, cyanCode, cyanLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, cyanType, cyanColor, cyanDescription, totalCount, cyanCode, cyanLevel)
             Catch ex As Exception
             End Try
 
@@ -144,7 +144,7 @@ Partial Public Class GetData
                     magentaLevel = 1
                 End If
                 _detailLines.Add(_deviceName + ";" + _deviceSerial + ";" + readingDate + ";" + serialNumber + ";" + CStr(statusValue) + ";" + magentaDescription + ";" + magentaCode + ";" + magentaNote + ";" + magentaType + ";" + CStr(magentaLevel) + ";" + magentaColor)
-                WriteTonerReading(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, magentaType, magentaColor, magentaDescription, totalCount, magentaCode, magentaLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, magentaType, magentaColor, magentaDescription, totalCount, magentaCode, magentaLevel)
             Catch ex As Exception
                 ' Error block: a separator, a timestamped message, the printer IP and the
                 ' exception text, then a second separator. All five entries are added before
@@ -169,7 +169,7 @@ Partial Public Class GetData
                     yellowLevel = 1
                 End If
                 _detailLines.Add(_deviceName + ";" + _deviceSerial + ";" + readingDate + ";" + serialNumber + ";" + CStr(statusValue) + ";" + yellowDescription + ";" + yellowCode + ";" + yellowNote + ";" + yellowType + ";" + CStr(yellowLevel) + ";" + yellowColor)
-                WriteTonerReading(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, yellowType, yellowColor, yellowDescription, totalCount, yellowCode, yellowLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, yellowType, yellowColor, yellowDescription, totalCount, yellowCode, yellowLevel)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, "dd/MM/yyyy HH:mm") + ": Ocorreu um Erro Inesperado. Por Favor, informe para a Contoso a mensagem abaixo: ")
@@ -191,7 +191,7 @@ Partial Public Class GetData
                     blackLevel = 1
                 End If
                 _detailLines.Add(_deviceName + ";" + _deviceSerial + ";" + readingDate + ";" + serialNumber + ";" + CStr(statusValue) + ";" + blackDescription + ";" + blackCode + ";" + blackNote + ";" + blackType + ";" + CStr(blackLevel) + ";" + blackColor)
-                WriteTonerReading(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, blackType, blackColor, blackDescription, statusValue, blackCode, blackLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, blackType, blackColor, blackDescription, statusValue, blackCode, blackLevel)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, "dd/MM/yyyy HH:mm") + ": Ocorreu um Erro Inesperado. Por Favor, informe para a Contoso a mensagem abaixo: ")
@@ -210,7 +210,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs first. If it throws, WriteReadingsXml is skipped and a single
                 ' XML error entry is logged for both.
                 WriteXMLData(ipprt, snmpcm, snmpVer, deviceType, modelCode, serialNumber, readingDate)
-                WriteReadingsXml(_deviceName, _deviceSerial, readingDate, deviceType, modelCode, serialNumber, blankValue, modelInfo, printerStatus, printerName, mediaName, ipprt, deviceInfo, xmlVersion, baseVersion)
+                SaveInventoryReport(_deviceName, _deviceSerial, readingDate, deviceType, modelCode, serialNumber, blankValue, modelInfo, printerStatus, printerName, mediaName, ipprt, deviceInfo, xmlVersion, baseVersion)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, "dd/MM/yyyy HH:mm") + ": Ocorreu um erro durante o processamento do XML de Leituras. Mensagem:  ")
@@ -309,7 +309,7 @@ Partial Public Class GetData
                     blackLevel = 1
                 End If
                 _detailLines.Add(_deviceName + ";" + _deviceSerial + ";" + readingDate + ";" + serialNumber + ";" + CStr(statusValue) + ";" + blackDescription + ";" + blackCode + ";" + blackNote + ";" + blackType + ";" + CStr(blackLevel) + ";" + blackColor)
-                WriteTonerReading(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, blackType, blackColor, blackDescription, statusValue, blackCode, blackLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, blackType, blackColor, blackDescription, statusValue, blackCode, blackLevel)
             Catch ex As Exception
             End Try
 
@@ -321,7 +321,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ipprt, snmpcm, snmpVer, deviceType, modelCode, serialNumber, readingDate)
-                WriteReadingsXml(_deviceName, _deviceSerial, readingDate, deviceType, modelCode, serialNumber, blankValue, modelInfo, printerStatus, printerName, mediaName, ipprt, deviceInfo, xmlVersion, baseVersion)
+                SaveInventoryReport(_deviceName, _deviceSerial, readingDate, deviceType, modelCode, serialNumber, blankValue, modelInfo, printerStatus, printerName, mediaName, ipprt, deviceInfo, xmlVersion, baseVersion)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, "dd/MM/yyyy HH:mm") + ": Ocorreu um erro durante o processamento do XML de Leituras. Mensagem:  ")
@@ -426,7 +426,7 @@ Partial Public Class GetData
                     blackLevel = 1
                 End If
                 _detailLines.Add(_deviceName + ";" + _deviceSerial + ";" + readingDate + ";" + serialNumber + ";" + CStr(totalCount) + ";" + blackDescription + ";" + blackCode + ";" + blackNote + ";" + blackType + ";" + CStr(blackLevel) + ";" + blackColor)
-                WriteTonerReading(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, blackType, blackColor, blackDescription, totalCount, blackCode, blackLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingDay, modelCode, deviceType, serialNumber, blackType, blackColor, blackDescription, totalCount, blackCode, blackLevel)
             Catch ex As Exception
             End Try
 
@@ -436,7 +436,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ipprt, snmpcm, snmpVer, deviceType, modelCode, serialNumber, readingDate)
-                WriteReadingsXml(Me._deviceName, Me._deviceSerial, readingDate, deviceType, modelCode, serialNumber, blankValue, modelInfo, printerStatus, printerName, mediaName, ipprt, deviceInfo, xmlVersion, baseVersion)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, readingDate, deviceType, modelCode, serialNumber, blankValue, modelInfo, printerStatus, printerName, mediaName, ipprt, deviceInfo, xmlVersion, baseVersion)
             Catch ex As Exception
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))
                 Me._errorLog.Add(Format(Date.Now, "dd/MM/yyyy HH:mm") + ": Ocorreu um erro durante o processamento do XML de Leituras. Mensagem:  ")

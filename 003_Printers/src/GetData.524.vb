@@ -131,7 +131,7 @@ Partial Public Class GetData
                 ' info, note, type, level and colour, all joined by the same separator.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyInfo & ResourceStrings.GetString(82438990) & supplyNote & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, readingKey, sourceCode, groupCode, model, supplyType, supplyColor, supplyDescription, totalCount, supplyInfo, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingKey, sourceCode, groupCode, model, supplyType, supplyColor, supplyDescription, totalCount, supplyInfo, supplyLevel)
 
             Catch
 
@@ -149,7 +149,7 @@ Partial Public Class GetData
                 ' Both writes share one Try. If WriteXMLData throws, SaveDeviceReport is skipped
                 ' for this poll and only the error block is logged.
                 WriteXMLData(ip, community, version, groupCode, sourceCode, model, timestamp)
-                SaveDeviceReport(_deviceName, _deviceSerial, timestamp, groupCode, sourceCode, model, emptyText, description, status, decodedValue1, decodedValue2, ip, extraInfo, reportOption1, reportOption2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, groupCode, sourceCode, model, emptyText, description, status, decodedValue1, decodedValue2, ip, extraInfo, reportOption1, reportOption2)
 
             Catch ex As Exception
 
@@ -310,7 +310,7 @@ Partial Public Class GetData
                 ' receives combinedCount for this colour.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & cyanDescription & ResourceStrings.GetString(82438990) & cyanInfo & ResourceStrings.GetString(82438990) & cyanNote & ResourceStrings.GetString(82438990) & cyanType & ResourceStrings.GetString(82438990) & cyanLevel & ResourceStrings.GetString(82438990) & cyanColor)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, readingKey, sourceCode, groupCode, model, cyanType, cyanColor, cyanDescription, combinedCount, cyanInfo, cyanLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingKey, sourceCode, groupCode, model, cyanType, cyanColor, cyanDescription, combinedCount, cyanInfo, cyanLevel)
 
             Catch
 
@@ -333,7 +333,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & magentaDescription & ResourceStrings.GetString(82438990) & magentaInfo & ResourceStrings.GetString(82438990) & magentaNote & ResourceStrings.GetString(82438990) & magentaType & ResourceStrings.GetString(82438990) & magentaLevel & ResourceStrings.GetString(82438990) & magentaColor)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, readingKey, sourceCode, groupCode, model, magentaType, magentaColor, magentaDescription, combinedCount, magentaInfo, magentaLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingKey, sourceCode, groupCode, model, magentaType, magentaColor, magentaDescription, combinedCount, magentaInfo, magentaLevel)
 
             Catch ex As Exception
 
@@ -361,7 +361,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & yellowDescription & ResourceStrings.GetString(82438990) & yellowInfo & ResourceStrings.GetString(82438990) & yellowNote & ResourceStrings.GetString(82438990) & yellowType & ResourceStrings.GetString(82438990) & yellowLevel & ResourceStrings.GetString(82438990) & yellowColor)
 
-                SaveSupplyReading(_deviceName, _deviceSerial, readingKey, sourceCode, groupCode, model, yellowType, yellowColor, yellowDescription, combinedCount, yellowInfo, yellowLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingKey, sourceCode, groupCode, model, yellowType, yellowColor, yellowDescription, combinedCount, yellowInfo, yellowLevel)
 
             Catch ex As Exception
 
@@ -390,7 +390,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & blackDescription & ResourceStrings.GetString(82438990) & blackInfo & ResourceStrings.GetString(82438990) & blackNote & ResourceStrings.GetString(82438990) & blackType & ResourceStrings.GetString(82438990) & blackLevel & ResourceStrings.GetString(82438990) & blackColor)
 
                 ' Black is the only colour here saved with totalCount rather than combinedCount.
-                SaveSupplyReading(_deviceName, _deviceSerial, readingKey, sourceCode, groupCode, model, blackType, blackColor, blackDescription, totalCount, blackInfo, blackLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readingKey, sourceCode, groupCode, model, blackType, blackColor, blackDescription, totalCount, blackInfo, blackLevel)
 
             Catch ex As Exception
 
@@ -411,7 +411,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(ip, community, version, groupCode, sourceCode, model, timestamp)
-                SaveDeviceReport(_deviceName, _deviceSerial, timestamp, groupCode, sourceCode, model, emptyText, description, status, decodedValue1, decodedValue2, ip, extraInfo, reportOption1, reportOption2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, groupCode, sourceCode, model, emptyText, description, status, decodedValue1, decodedValue2, ip, extraInfo, reportOption1, reportOption2)
 
             Catch ex As Exception
 
@@ -550,7 +550,7 @@ Partial Public Class GetData
             ' In this mode the status argument is String.Empty. Commas in both decoded values and
             ' in extraInfo become '#' before saving, while the other two modes pass these values
             ' unchanged.
-            SaveDeviceReport(_deviceName, _deviceSerial, timestamp, groupCode, sourceCode, model, emptyText, description, String.Empty, decodedValue1.Replace(","c, "#"c), decodedValue2.Replace(","c, "#"c), ip, extraInfo.Replace(","c, "#"c), reportOption1, reportOption2)
+            SaveInventoryReport(_deviceName, _deviceSerial, timestamp, groupCode, sourceCode, model, emptyText, description, String.Empty, decodedValue1.Replace(","c, "#"c), decodedValue2.Replace(","c, "#"c), ip, extraInfo.Replace(","c, "#"c), reportOption1, reportOption2)
 
         Catch ex As SnmpSharpNet.SnmpException
 

@@ -128,7 +128,7 @@ Partial Public Class GetData
             ' Commas in the two decoded texts and in the location are replaced by "#" before
             ' saving, so those saved values contain no commas. The seventh and ninth text
             ' arguments are both empty.
-            SaveDeviceInfo(Me._deviceName, Me._deviceSerial, dateStamp, brandName, modelName, deviceId, emptyField, deviceDescription, String.Empty, decodedText1.Replace(",", "#"), decodedText2.Replace(",", "#"), ipAddress, deviceLocation.Replace(",", "#"), extraValue1, extraValue2)
+            SaveInventoryReport(Me._deviceName, Me._deviceSerial, dateStamp, brandName, modelName, deviceId, emptyField, deviceDescription, String.Empty, decodedText1.Replace(",", "#"), decodedText2.Replace(",", "#"), ipAddress, deviceLocation.Replace(",", "#"), extraValue1, extraValue2)
 
         Catch snmpEx As SnmpException
             ' Only SnmpException is handled here. It is logged with its message and the method
@@ -325,7 +325,7 @@ Partial Public Class GetData
             Me.WriteXMLData(ipAddress, community, snmpVersion, brandName, modelName, deviceId, dateStamp)
 
             ' Same comma-to-"#" replacement as the other variants before the record is saved.
-            Me.SaveDeviceInfo(Me._deviceName, Me._deviceSerial, dateStamp, brandName, modelName, deviceId, emptyField, deviceDescription, String.Empty, decodedText1.Replace(",", "#"), decodedText2.Replace(",", "#"), ipAddress, deviceLocation.Replace(",", "#"), extraValue1, extraValue2)
+            Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, dateStamp, brandName, modelName, deviceId, emptyField, deviceDescription, String.Empty, decodedText1.Replace(",", "#"), decodedText2.Replace(",", "#"), ipAddress, deviceLocation.Replace(",", "#"), extraValue1, extraValue2)
 
         Catch snmpEx As SnmpException
             ' Only SnmpException is logged here. Steps after the failing query, including the
@@ -430,7 +430,7 @@ Partial Public Class GetData
 
             ' Decoded texts and location have commas replaced by "#" before saving, as in the
             ' other variants.
-            Me.SaveDeviceInfo(Me._deviceName, Me._deviceSerial, dateStamp, brandName, modelName, deviceId, emptyField, deviceDescription, String.Empty, decodedText1.Replace(",", "#"), decodedText2.Replace(",", "#"), ipAddress, deviceLocation.Replace(",", "#"), extraValue1, extraValue2)
+            Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, dateStamp, brandName, modelName, deviceId, emptyField, deviceDescription, String.Empty, decodedText1.Replace(",", "#"), decodedText2.Replace(",", "#"), ipAddress, deviceLocation.Replace(",", "#"), extraValue1, extraValue2)
 
         Catch snmpEx As SnmpException
             ' The handler logs the message and returns, so no XML or saved record is produced for
@@ -543,7 +543,7 @@ Partial Public Class GetData
             Me.WriteXMLData(ipAddress, community, snmpVersion, brandName, modelName, deviceId, dateStamp)
 
             ' This is the last step of the pass and runs only if no SnmpException occurred above.
-            Me.SaveDeviceInfo(Me._deviceName, Me._deviceSerial, dateStamp, brandName, modelName, deviceId, emptyField, deviceDescription, String.Empty, decodedText1.Replace(",", "#"), decodedText2.Replace(",", "#"), ipAddress, deviceLocation.Replace(",", "#"), extraValue1, extraValue2)
+            Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, dateStamp, brandName, modelName, deviceId, emptyField, deviceDescription, String.Empty, decodedText1.Replace(",", "#"), decodedText2.Replace(",", "#"), ipAddress, deviceLocation.Replace(",", "#"), extraValue1, extraValue2)
 
         Catch snmpEx As SnmpException
             ' Only SnmpException is caught and logged. Any other exception leaves the method to

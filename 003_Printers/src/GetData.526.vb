@@ -147,7 +147,7 @@ Partial Public Class GetData
             WriteXMLData(DAddress, DCommunity, DPrivilege, deviceLabel, routineName, deviceModel, reportDate)
             ' Commas in the location and in the two decoded fields become '#'. For example, "Floor
             ' 2, Room 5" is stored as "Floor 2# Room 5". The contact string is passed as read.
-            SaveDeviceInventory(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
+            SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
 
         Catch myExcept As SnmpException
             'Get a simple exception message
@@ -246,7 +246,7 @@ Partial Public Class GetData
             WriteXMLData(DAddress, DCommunity, DPrivilege, deviceLabel, routineName, deviceModel, reportDate)
             ' Commas in the location and in the decoded fields become '#'. The contact is stored
             ' unchanged.
-            SaveDeviceInventory(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
+            SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
 
         Catch myExcept As SnmpException
             'Get a simple exception message
@@ -340,7 +340,7 @@ Partial Public Class GetData
             WriteXMLData(DAddress, DCommunity, DPrivilege, deviceLabel, routineName, deviceModel, reportDate)
             ' The commas-to-'#' replacement applies to the location and the two decoded fields
             ' only.
-            SaveDeviceInventory(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
+            SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
 
         Catch myExcept As SnmpException
             'Get a simple exception message
@@ -431,7 +431,7 @@ Partial Public Class GetData
             WriteXMLData(DAddress, DCommunity, DPrivilege, deviceLabel, routineName, deviceModel, reportDate)
             ' Location and decoded fields have commas changed to '#'. Contact, address and the
             ' fixed fields are passed as they are.
-            SaveDeviceInventory(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
+            SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
 
         Catch myExcept As SnmpException
             'Get a simple exception message

@@ -121,7 +121,7 @@ Partial Public Class GetData
             ' Commas in the device-supplied text fields are replaced with '#', so none of these
             ' values reaches SaveDeviceData containing a comma. The ninth argument is always empty
             ' here.
-            SaveDeviceData(_deviceName, _deviceSerial, readDate, fallbackValue, sourceKey, deviceModel, extraInfo, deviceId, String.Empty, hexText1.Replace(","c, "#"c), hexText2.Replace(","c, "#"c), ipAddress, systemInfo.Replace(","c, "#"c), placeholder1, placeholder2)
+            SaveInventoryReport(_deviceName, _deviceSerial, readDate, fallbackValue, sourceKey, deviceModel, extraInfo, deviceId, String.Empty, hexText1.Replace(","c, "#"c), hexText2.Replace(","c, "#"c), ipAddress, systemInfo.Replace(","c, "#"c), placeholder1, placeholder2)
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82430747), "Error al cargar datos:" & ex.Message)
         End Try
@@ -244,7 +244,7 @@ Partial Public Class GetData
             ' The XML snapshot and the save happen only after every query above has succeeded.
             WriteXMLData(ipAddress, community, snmpVersion, fallbackValue, sourceKey, deviceModel, readDate)
 
-            SaveDeviceData(_deviceName, _deviceSerial, readDate, fallbackValue, sourceKey, deviceModel, extraInfo, deviceId, String.Empty, hexText1.Replace(","c, "#"c), hexText2.Replace(","c, "#"c), ipAddress, systemInfo.Replace(","c, "#"c), placeholder1, placeholder2)
+            SaveInventoryReport(_deviceName, _deviceSerial, readDate, fallbackValue, sourceKey, deviceModel, extraInfo, deviceId, String.Empty, hexText1.Replace(","c, "#"c), hexText2.Replace(","c, "#"c), ipAddress, systemInfo.Replace(","c, "#"c), placeholder1, placeholder2)
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82430734), "Error al cargar datos:" & ex.Message)
         End Try
@@ -325,7 +325,7 @@ Partial Public Class GetData
 
             WriteXMLData(ipAddress, community, snmpVersion, fallbackValue, sourceKey, deviceModel, readDate)
 
-            SaveDeviceData(_deviceName, _deviceSerial, readDate, fallbackValue, sourceKey, deviceModel, extraInfo, deviceId, String.Empty, hexText1.Replace(","c, "#"c), hexText2.Replace(","c, "#"c), ipAddress, systemInfo.Replace(","c, "#"c), placeholder1, placeholder2)
+            SaveInventoryReport(_deviceName, _deviceSerial, readDate, fallbackValue, sourceKey, deviceModel, extraInfo, deviceId, String.Empty, hexText1.Replace(","c, "#"c), hexText2.Replace(","c, "#"c), ipAddress, systemInfo.Replace(","c, "#"c), placeholder1, placeholder2)
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82431221), "Error al cargar datos:" & ex.Message)
         End Try
@@ -435,7 +435,7 @@ Partial Public Class GetData
 
             WriteXMLData(ipAddress, community, snmpVersion, fallbackValue, sourceKey, deviceModel, readDate)
 
-            SaveDeviceData(_deviceName, _deviceSerial, readDate, fallbackValue, sourceKey, deviceModel, extraInfo, deviceId, String.Empty, hexText1.Replace(","c, "#"c), hexText2.Replace(","c, "#"c), ipAddress, systemInfo.Replace(","c, "#"c), placeholder1, placeholder2)
+            SaveInventoryReport(_deviceName, _deviceSerial, readDate, fallbackValue, sourceKey, deviceModel, extraInfo, deviceId, String.Empty, hexText1.Replace(","c, "#"c), hexText2.Replace(","c, "#"c), ipAddress, systemInfo.Replace(","c, "#"c), placeholder1, placeholder2)
         Catch ex As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82431192), "Error al cargar datos:" & ex.Message)
         End Try

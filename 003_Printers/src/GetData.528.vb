@@ -118,7 +118,7 @@ Partial Public Class GetData
             ' Device-supplied text (coments, rom, estadoprint) has its commas turned into '#'
             ' before being passed on. serial, PageCount and the fixed strings go through
             ' unchanged. Size and the ninth argument are always empty here.
-            Me.CreateXMLFile(Me._deviceName, Me._deviceSerial, reportDate, deviceType, Printname, serial, Size, PageCount, String.Empty, coments.Replace(","c, "#"c), rom.Replace(","c, "#"c), sIPAddress, estadoprint.Replace(","c, "#"c), Color_Usage, BW_Usage)
+            Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, reportDate, deviceType, Printname, serial, Size, PageCount, String.Empty, coments.Replace(","c, "#"c), rom.Replace(","c, "#"c), sIPAddress, estadoprint.Replace(","c, "#"c), Color_Usage, BW_Usage)
 
         Catch snmpEx As SnmpSharpNet.SnmpException
             ' Only the exception message is logged, and the run ends without writing XML for this
@@ -180,7 +180,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(sIPAddress, sCommunityRead, sCommunityWrite)
             Eventos = _deviceEvents.GetDeviceAlerts(sIPAddress, sCommunityRead, sCommunityWrite, serial, Me._deviceName, Me._deviceSerial, totalCount)
             Me.WriteXMLData(sIPAddress, sCommunityRead, sCommunityWrite, deviceType, Printname, serial, reportDate)
-            Me.CreateXMLFile(Me._deviceName, Me._deviceSerial, reportDate, deviceType, Printname, serial, Size, PageCount, String.Empty, coments.Replace(","c, "#"c), rom.Replace(","c, "#"c), sIPAddress, estadoprint.Replace(","c, "#"c), Color_Usage, BW_Usage)
+            Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, reportDate, deviceType, Printname, serial, Size, PageCount, String.Empty, coments.Replace(","c, "#"c), rom.Replace(","c, "#"c), sIPAddress, estadoprint.Replace(","c, "#"c), Color_Usage, BW_Usage)
 
         Catch snmpEx As SnmpSharpNet.SnmpException
             Me._logger.TraceLog(ResourceStrings.GetString(82431154), ResourceStrings.GetString(82379631) & snmpEx.Message)
@@ -257,7 +257,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(sIPAddress, sCommunityRead, sCommunityWrite)
             Eventos = _deviceEvents.GetDeviceAlerts(sIPAddress, sCommunityRead, sCommunityWrite, serial, Me._deviceName, Me._deviceSerial, totalCount)
             Me.WriteXMLData(sIPAddress, sCommunityRead, sCommunityWrite, deviceType, Printname, serial, reportDate)
-            Me.CreateXMLFile(Me._deviceName, Me._deviceSerial, reportDate, deviceType, Printname, serial, Size, PageCount, String.Empty, coments.Replace(","c, "#"c), rom.Replace(","c, "#"c), sIPAddress, estadoprint.Replace(","c, "#"c), Color_Usage, BW_Usage)
+            Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, reportDate, deviceType, Printname, serial, Size, PageCount, String.Empty, coments.Replace(","c, "#"c), rom.Replace(","c, "#"c), sIPAddress, estadoprint.Replace(","c, "#"c), Color_Usage, BW_Usage)
 
         Catch snmpEx As SnmpSharpNet.SnmpException
             Me._logger.TraceLog(ResourceStrings.GetString(82431129), ResourceStrings.GetString(82379631) & snmpEx.Message)
@@ -324,7 +324,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(sIPAddress, sCommunityRead, sCommunityWrite)
             Eventos = _deviceEvents.GetDeviceAlerts(sIPAddress, sCommunityRead, sCommunityWrite, serial, Me._deviceName, Me._deviceSerial, totalCount)
             Me.WriteXMLData(sIPAddress, sCommunityRead, sCommunityWrite, deviceType, Printname, serial, reportDate)
-            Me.CreateXMLFile(Me._deviceName, Me._deviceSerial, reportDate, deviceType, Printname, serial, Size, PageCount, String.Empty, coments.Replace(","c, "#"c), rom.Replace(","c, "#"c), sIPAddress, estadoprint.Replace(","c, "#"c), Color_Usage, BW_Usage)
+            Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, reportDate, deviceType, Printname, serial, Size, PageCount, String.Empty, coments.Replace(","c, "#"c), rom.Replace(","c, "#"c), sIPAddress, estadoprint.Replace(","c, "#"c), Color_Usage, BW_Usage)
 
         Catch snmpEx As SnmpSharpNet.SnmpException
             Me._logger.TraceLog(ResourceStrings.GetString(82431117), ResourceStrings.GetString(82379631) & snmpEx.Message)
@@ -392,7 +392,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(sIPAddress, sCommunityRead, sCommunityWrite)
             Eventos = _deviceEvents.GetDeviceAlerts(sIPAddress, sCommunityRead, sCommunityWrite, serial, Me._deviceName, Me._deviceSerial, totalCount)
             Me.WriteXMLData(sIPAddress, sCommunityRead, sCommunityWrite, deviceType, Printname, serial, reportDate)
-            Me.CreateXMLFile(Me._deviceName, Me._deviceSerial, reportDate, deviceType, Printname, serial, Size, PageCount, String.Empty, coments.Replace(","c, "#"c), rom.Replace(","c, "#"c), sIPAddress, estadoprint.Replace(","c, "#"c), Color_Usage, BW_Usage)
+            Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, reportDate, deviceType, Printname, serial, Size, PageCount, String.Empty, coments.Replace(","c, "#"c), rom.Replace(","c, "#"c), sIPAddress, estadoprint.Replace(","c, "#"c), Color_Usage, BW_Usage)
 
         Catch snmpEx As SnmpSharpNet.SnmpException
             Me._logger.TraceLog(ResourceStrings.GetString(82431058), ResourceStrings.GetString(82379631) & snmpEx.Message)

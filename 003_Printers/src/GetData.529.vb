@@ -99,7 +99,7 @@ Partial Public Class GetData
 
             ' Commas are changed to '#' only in displayName, macName and model. description is
             ' passed exactly as the device returned it.
-            InsertTBDevice(_deviceName, _deviceSerial, meterDate, defaultText, routineName, serialNumber, emptyText, description, String.Empty, displayName.Replace(","c, "#"c), macName.Replace(","c, "#"c), ipAddress, model.Replace(","c, "#"c), constPath, constFileName)
+            SaveInventoryReport(_deviceName, _deviceSerial, meterDate, defaultText, routineName, serialNumber, emptyText, description, String.Empty, displayName.Replace(","c, "#"c), macName.Replace(","c, "#"c), ipAddress, model.Replace(","c, "#"c), constPath, constFileName)
 
         Catch ex As SnmpSharpNet.SnmpException
             ' Only SnmpException is caught here. A failure partway through leaves the report lines
@@ -180,7 +180,7 @@ Partial Public Class GetData
             'Gravando os arquivos XML
             WriteXMLData(ipAddress, community, snmpVersion, defaultText, routineName, serialNumber, meterDate)
 
-            InsertTBDevice(_deviceName, _deviceSerial, meterDate, defaultText, routineName, serialNumber, emptyText, description, String.Empty, displayName.Replace(","c, "#"c), macName.Replace(","c, "#"c), ipAddress, model.Replace(","c, "#"c), constPath, constFileName)
+            SaveInventoryReport(_deviceName, _deviceSerial, meterDate, defaultText, routineName, serialNumber, emptyText, description, String.Empty, displayName.Replace(","c, "#"c), macName.Replace(","c, "#"c), ipAddress, model.Replace(","c, "#"c), constPath, constFileName)
 
         Catch ex As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82428274), ResourceStrings.GetString(82379631) + ex.Message)
@@ -286,7 +286,7 @@ Partial Public Class GetData
             'Gravando os arquivos XML
             WriteXMLData(ipAddress, community, snmpVersion, defaultText, routineName, serialNumber, meterDate)
 
-            InsertTBDevice(_deviceName, _deviceSerial, meterDate, defaultText, routineName, serialNumber, emptyText, description, String.Empty, displayName.Replace(","c, "#"c), macName.Replace(","c, "#"c), ipAddress, model.Replace(","c, "#"c), constPath, constFileName)
+            SaveInventoryReport(_deviceName, _deviceSerial, meterDate, defaultText, routineName, serialNumber, emptyText, description, String.Empty, displayName.Replace(","c, "#"c), macName.Replace(","c, "#"c), ipAddress, model.Replace(","c, "#"c), constPath, constFileName)
 
         Catch ex As SnmpSharpNet.SnmpException
             ' Only SnmpException is caught. An OverflowException from the sums above goes to the
@@ -385,7 +385,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + deviceSerial + ResourceStrings.GetString(82438990) + dateText + ResourceStrings.GetString(82438990) + serialNumber + ResourceStrings.GetString(82438990) + CStr(volume) + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82438990) + extraText + ResourceStrings.GetString(82438990) + emptyField + ResourceStrings.GetString(82438990) + typeText + ResourceStrings.GetString(82438990) + CStr(level) + ResourceStrings.GetString(82438990) + colorText)
                 ' The detail line is added before the record is saved. If InsertSupplyRecord
                 ' throws, the line stays in _detailLines and the Catch below only logs.
-                InsertSupplyRecord(_deviceName, deviceSerial, dateText, routineName, defaultText, serialNumber, typeText, colorText, supplyName, volume, extraText, level)
+                SaveSupplyLevel(_deviceName, deviceSerial, dateText, routineName, defaultText, serialNumber, typeText, colorText, supplyName, volume, extraText, level)
             Catch ex As Exception
                 ' All three trace entries share one key built from routine and serial number, so
                 ' they can be grouped for one failed supply.

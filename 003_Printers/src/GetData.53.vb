@@ -157,7 +157,7 @@ Partial Public Class GetData
                 ' Positions 7 to 11 and 13 are left empty. CollectSupplyReport fills those
                 ' positions with interface, status and address data. serial and contador
                 ' always go in the last two positions.
-                WriteDATABASEDoc(_deviceName, _deviceSerial, DateAndTime, PrinterXMLVersion, RetSerial, Modelo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, serial, contador)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateAndTime, PrinterXMLVersion, RetSerial, Modelo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, serial, contador)
 
             Catch ex As Exception
                 'ADDLOG
@@ -224,13 +224,13 @@ Partial Public Class GetData
             ' both of its page-count arguments.
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateAndTime & ResourceStrings.GetString(82438990) & Modelo & ResourceStrings.GetString(82436922) & Total_Pages_Printer)
             'TONER
-            ReadMonoSupplyLevels(ipAddress, community, version, RetSerial, Modelo, Total_Pages_Printer, Total_Pages_Printer)
+            WriteXMLData(ipAddress, community, version, RetSerial, Modelo, Total_Pages_Printer, Total_Pages_Printer)
 
             ' As in CollectFullReport, a write failure is logged and alerts are still
             ' collected.
             Try
                 WriteXMLData(ipAddress, community, version, PrinterXMLVersion, RetSerial, Modelo, DateAndTime)
-                WriteDATABASEDoc(_deviceName, _deviceSerial, DateAndTime, PrinterXMLVersion, RetSerial, Modelo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, serial, contador)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateAndTime, PrinterXMLVersion, RetSerial, Modelo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, serial, contador)
 
             Catch ex As Exception
                 'ADDLOG
@@ -309,7 +309,7 @@ Partial Public Class GetData
             ' A write failure is logged and does not stop the alert collection below.
             Try
                 WriteXMLData(ipAddress, community, version, PrinterXMLVersion, RetSerial, Modelo, DateAndTime)
-                WriteDATABASEDoc(_deviceName, _deviceSerial, DateAndTime, PrinterXMLVersion, RetSerial, Modelo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, serial, contador)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateAndTime, PrinterXMLVersion, RetSerial, Modelo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, serial, contador)
             Catch ex As Exception
                 'ADDLOG
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -458,7 +458,7 @@ Partial Public Class GetData
                 WriteXMLData(ipAddress, community, version, STATUSNOALERTS, RetSerial, Modelo, DateAndTime)
                 ' This is the only call that fills the interface description, physical
                 ' address, status text and IP address fields.
-                WriteDATABASEDoc(_deviceName, _deviceSerial, DateAndTime, STATUSNOALERTS, RetSerial, Modelo, IfDescMac, IfPhysAddress, DeviceStatusText, String.Empty, String.Empty, ipAddress, ipAddressMac, serial, contador)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateAndTime, STATUSNOALERTS, RetSerial, Modelo, IfDescMac, IfPhysAddress, DeviceStatusText, String.Empty, String.Empty, ipAddress, ipAddressMac, serial, contador)
             Catch ex As Exception
                 'ADDLOG
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -121,7 +121,7 @@ Partial Public Class GetData
                 ' even if that call throws.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & drumName & ResourceStrings.GetString(82438990) & drumSerial & ResourceStrings.GetString(82438990) & drumModel & ResourceStrings.GetString(82438990) & drumType & ResourceStrings.GetString(82438990) & drumLevel & ResourceStrings.GetString(82438990) & drumColor)
 
-                Call WsCartridge(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, drumType, drumColor, drumName, totalPages, drumSerial, drumLevel)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, drumType, drumColor, drumName, totalPages, drumSerial, drumLevel)
 
             Catch
 
@@ -141,7 +141,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & tonerName & ResourceStrings.GetString(82438990) & tonerSerial & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & tonerType & ResourceStrings.GetString(82438990) & tonerLevel & ResourceStrings.GetString(82438990) & tonerColor)
 
-                Call WsCartridge(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, tonerType, tonerColor, tonerName, totalPages, tonerSerial, tonerLevel)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, tonerType, tonerColor, tonerName, totalPages, tonerSerial, tonerLevel)
 
             Catch
 
@@ -161,7 +161,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & kitModel & ResourceStrings.GetString(82438990) & kitType & ResourceStrings.GetString(82438990) & kitLevel & ResourceStrings.GetString(82438990) & kitColor)
 
-                Call WsCartridge(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, kitType, kitColor, kitName, totalPages, kitSerial, kitLevel)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, kitType, kitColor, kitName, totalPages, kitSerial, kitLevel)
 
             Catch
 
@@ -182,7 +182,7 @@ Partial Public Class GetData
 
                 ' If WriteXMLData throws, EnterpriseCounters is skipped and the failure is logged
                 ' through the Catch below.
-                EnterpriseCounters(_deviceName, _deviceSerial, collectDate, manufacturer, model, deviceId, extraInfo, deviceDescription, modelName, statusText, panelText, ipAddress, systemName, routineName, routineStatus)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectDate, manufacturer, model, deviceId, extraInfo, deviceDescription, modelName, statusText, panelText, ipAddress, systemName, routineName, routineStatus)
 
             Catch ex As Exception
                 ' Each failure is written as a block: a framing line, a timestamped message, the
@@ -306,7 +306,7 @@ Partial Public Class GetData
                 'Grava dados XML
                 WriteXMLData(ipAddress, community, snmpVersion, manufacturer, model, deviceId, collectDate)
 
-                EnterpriseCounters(_deviceName, _deviceSerial, collectDate, manufacturer, model, deviceId, extraInfo, deviceDescription, modelName, statusText, panelText, ipAddress, systemName, routineName, routineStatus)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectDate, manufacturer, model, deviceId, extraInfo, deviceDescription, modelName, statusText, panelText, ipAddress, systemName, routineName, routineStatus)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -421,7 +421,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & tonerName & ResourceStrings.GetString(82438990) & tonerSerial & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & tonerType & ResourceStrings.GetString(82438990) & tonerLevel & ResourceStrings.GetString(82438990) & tonerColor)
 
-                Call WsCartridge(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, tonerType, tonerColor, tonerName, totalPages, tonerSerial, tonerLevel)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, tonerType, tonerColor, tonerName, totalPages, tonerSerial, tonerLevel)
 
             Catch
 
@@ -440,7 +440,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & cartridgeName & ResourceStrings.GetString(82438990) & cartridgeSerial & ResourceStrings.GetString(82438990) & cartridgeModel & ResourceStrings.GetString(82438990) & cartridgeType & ResourceStrings.GetString(82438990) & cartridgeLevel & ResourceStrings.GetString(82438990) & cartridgeColor)
 
-                Call WsCartridge(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, cartridgeType, cartridgeColor, cartridgeName, totalPages, cartridgeSerial, cartridgeLevel)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, cartridgeType, cartridgeColor, cartridgeName, totalPages, cartridgeSerial, cartridgeLevel)
 
             Catch
 
@@ -459,7 +459,7 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & kitModel & ResourceStrings.GetString(82438990) & kitType & ResourceStrings.GetString(82438990) & kitLevel & ResourceStrings.GetString(82438990) & kitColor)
 
-                Call WsCartridge(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, kitType, kitColor, kitName, totalPages, kitSerial, kitLevel)
+                Call SaveSupplyLevel(_deviceName, _deviceSerial, collectTime, model, manufacturer, deviceId, kitType, kitColor, kitName, totalPages, kitSerial, kitLevel)
 
             Catch
 
@@ -478,7 +478,7 @@ Partial Public Class GetData
                 'Grava dados XML
                 WriteXMLData(ipAddress, community, snmpVersion, manufacturer, model, deviceId, collectDate)
 
-                EnterpriseCounters(_deviceName, _deviceSerial, collectDate, manufacturer, model, deviceId, extraInfo, deviceDescription, modelName, statusText, panelText, ipAddress, systemName, routineName, routineStatus)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectDate, manufacturer, model, deviceId, extraInfo, deviceDescription, modelName, statusText, panelText, ipAddress, systemName, routineName, routineStatus)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -94,7 +94,7 @@ Partial Public Class GetData
                 ' dl throws.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & printerStatus & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & tonerDescription & ResourceStrings.GetString(82438990) & tonerPart & ResourceStrings.GetString(82438990) & tonerExtra & ResourceStrings.GetString(82438990) & tonerType & ResourceStrings.GetString(82438990) & tonerLevel & ResourceStrings.GetString(82438990) & tonerColor)
                 ' dl gets readTime while the detail line carries readDate.
-                dl(_deviceName, _deviceSerial, readTime, description, manufacturer, printerStatus, tonerType, tonerColor, tonerDescription, pageCount, tonerPart, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, description, manufacturer, printerStatus, tonerType, tonerColor, tonerDescription, pageCount, tonerPart, tonerLevel)
             Catch ex As Exception
             End Try
 
@@ -108,7 +108,7 @@ Partial Public Class GetData
                 secondTonerColor = _dh.Color_Black
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & printerStatus & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & secondTonerDescription & ResourceStrings.GetString(82438990) & secondTonerPart & ResourceStrings.GetString(82438990) & secondTonerExtra & ResourceStrings.GetString(82438990) & secondTonerType & ResourceStrings.GetString(82438990) & secondTonerLevel & ResourceStrings.GetString(82438990) & secondTonerColor)
-                dl(_deviceName, _deviceSerial, readTime, description, manufacturer, printerStatus, secondTonerType, secondTonerColor, secondTonerDescription, pageCount, secondTonerPart, secondTonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, description, manufacturer, printerStatus, secondTonerType, secondTonerColor, secondTonerDescription, pageCount, secondTonerPart, secondTonerLevel)
             Catch ex As Exception
             End Try
 
@@ -123,7 +123,7 @@ Partial Public Class GetData
                 kitColor = _dh.Color_Na
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & printerStatus & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & kitDescription & ResourceStrings.GetString(82438990) & kitPart & ResourceStrings.GetString(82438990) & kitExtra & ResourceStrings.GetString(82438990) & kitType & ResourceStrings.GetString(82438990) & kitLevel & ResourceStrings.GetString(82438990) & kitColor)
-                dl(_deviceName, _deviceSerial, readTime, description, manufacturer, printerStatus, kitType, kitColor, kitDescription, pageCount, kitPart, kitLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, description, manufacturer, printerStatus, kitType, kitColor, kitDescription, pageCount, kitPart, kitLevel)
             Catch ex As Exception
             End Try
 
@@ -135,7 +135,7 @@ Partial Public Class GetData
                 ' WriteXMLData and dm share one Try, so if WriteXMLData throws, dm is skipped and
                 ' the failure goes to the error log.
                 WriteXMLData(host, community, deviceAddress, manufacturer, description, printerStatus, readDate)
-                dm(_deviceName, _deviceSerial, readDate, manufacturer, description, printerStatus, serialNumber, model, deviceState, decodedValue1, decodedValue2, host, location, extraInfo1, extraInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, description, printerStatus, serialNumber, model, deviceState, decodedValue1, decodedValue2, host, location, extraInfo1, extraInfo2)
             Catch ex As Exception
                 ' Each failure is written as four entries: a separator, the event text with a
                 ' timestamp, the message, and a separator. GravaLogError runs after all four are
@@ -240,7 +240,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, community, deviceAddress, manufacturer, description, printerStatus, readDate)
-                dm(_deviceName, _deviceSerial, readDate, manufacturer, description, printerStatus, serialNumber, model, deviceState, decodedValue1, decodedValue2, host, location, extraInfo1, extraInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, description, printerStatus, serialNumber, model, deviceState, decodedValue1, decodedValue2, host, location, extraInfo1, extraInfo2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -344,7 +344,7 @@ Partial Public Class GetData
                 End If
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & printerStatus & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & tonerDescription & ResourceStrings.GetString(82438990) & tonerPart & ResourceStrings.GetString(82438990) & tonerExtra & ResourceStrings.GetString(82438990) & tonerType & ResourceStrings.GetString(82438990) & tonerLevel & ResourceStrings.GetString(82438990) & tonerColor)
-                dl(_deviceName, _deviceSerial, readTime, description, manufacturer, printerStatus, tonerType, tonerColor, tonerDescription, pageCount, tonerPart, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, description, manufacturer, printerStatus, tonerType, tonerColor, tonerDescription, pageCount, tonerPart, tonerLevel)
             Catch ex As Exception
             End Try
 
@@ -363,7 +363,7 @@ Partial Public Class GetData
                 End If
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & printerStatus & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & drumDescription & ResourceStrings.GetString(82438990) & drumPart & ResourceStrings.GetString(82438990) & drumExtra & ResourceStrings.GetString(82438990) & drumType & ResourceStrings.GetString(82438990) & drumLevel & ResourceStrings.GetString(82438990) & drumColor)
-                dl(_deviceName, _deviceSerial, readTime, description, manufacturer, printerStatus, drumType, drumColor, drumDescription, pageCount, drumPart, drumLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readTime, description, manufacturer, printerStatus, drumType, drumColor, drumDescription, pageCount, drumPart, drumLevel)
             Catch ex As Exception
             End Try
 
@@ -375,7 +375,7 @@ Partial Public Class GetData
                 ' If WriteXMLData throws, dm is skipped and only a trace entry is written.
                 WriteXMLData(host, community, deviceAddress, manufacturer, description, printerStatus, readDate)
 
-                dm(_deviceName, _deviceSerial, readDate, manufacturer, description, printerStatus, serialNumber, model, deviceState, decodedValue1, decodedValue2, host, location, extraInfo1, extraInfo2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, description, printerStatus, serialNumber, model, deviceState, decodedValue1, decodedValue2, host, location, extraInfo1, extraInfo2)
 
             Catch ex As Exception
 

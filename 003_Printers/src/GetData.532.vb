@@ -268,7 +268,7 @@ Partial Public Class GetData
       ' If the XML write fails, SaveDeviceRecord is skipped and only the message is logged.
       Try
         WriteXMLData(host, community, snmpVersion, protocolTag, modelTag, deviceId, timeStamp)
-        SaveDeviceRecord(_deviceName, _deviceSerial, timeStamp, protocolTag, modelTag, deviceId, extraText1, systemDescription, statusText, extraText2, extraText3, host, location, inventoryTag, inventoryGroup)
+        SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, protocolTag, modelTag, deviceId, extraText1, systemDescription, statusText, extraText2, extraText3, host, location, inventoryTag, inventoryGroup)
       Catch ex As Exception
         _logger.TraceLog(ResourceStrings.GetString(82430609), ResourceStrings.GetString(82544904) + ex.Message)
       End Try
@@ -348,7 +348,7 @@ Partial Public Class GetData
       ' If the XML write fails, the device record is not saved and the message is logged.
       Try
         WriteXMLData(host, community, snmpVersion, protocolTag, modelTag, deviceId, timeStamp)
-        SaveDeviceRecord(_deviceName, _deviceSerial, timeStamp, protocolTag, modelTag, deviceId, extraText1, systemDescription, statusText, extraText2, extraText3, host, location, inventoryTag, inventoryGroup)
+        SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, protocolTag, modelTag, deviceId, extraText1, systemDescription, statusText, extraText2, extraText3, host, location, inventoryTag, inventoryGroup)
       Catch ex As Exception
         _logger.TraceLog(ResourceStrings.GetString(82430488), ResourceStrings.GetString(82544904) + ex.Message)
       End Try

@@ -237,7 +237,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & CStr(totalCounter) & ResourceStrings.GetString(82438990) & tonerSerial & ResourceStrings.GetString(82438990) & tonerText & ResourceStrings.GetString(82438990) & tonerExtra & ResourceStrings.GetString(82438990) & tonerName & ResourceStrings.GetString(82438990) & CStr(tonerLevel) & ResourceStrings.GetString(82438990) & tonerColor)
                 ' dl takes its arguments in a different order from the detail line, with dateStamp
                 ' rather than dateText.
-                dl(_deviceName, _deviceSerial, dateStamp, sourceName, sourceType, model, tonerName, tonerColor, tonerSerial, totalCounter, tonerText, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, sourceName, sourceType, model, tonerName, tonerColor, tonerSerial, totalCounter, tonerText, tonerLevel)
             Catch ex As Exception
             End Try
 
@@ -253,7 +253,7 @@ Partial Public Class GetData
                     drumLevel = 1
                 End If
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & CStr(totalCounter) & ResourceStrings.GetString(82438990) & drumSerial & ResourceStrings.GetString(82438990) & drumText & ResourceStrings.GetString(82438990) & drumExtra & ResourceStrings.GetString(82438990) & drumName & ResourceStrings.GetString(82438990) & CStr(drumLevel) & ResourceStrings.GetString(82438990) & drumColor)
-                dl(_deviceName, _deviceSerial, dateStamp, sourceName, sourceType, model, drumName, drumColor, drumSerial, totalCounter, drumText, drumLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, sourceName, sourceType, model, drumName, drumColor, drumSerial, totalCounter, drumText, drumLevel)
             Catch ex As Exception
             End Try
 
@@ -266,7 +266,7 @@ Partial Public Class GetData
             ' only the message is logged.
             Try
                 WriteXMLData(ipAddress, community, snmpVersion, sourceType, sourceName, model, dateText)
-                dm(_deviceName, _deviceSerial, dateText, sourceType, sourceName, model, blank2, deviceInfo, statusText, blank3, blank4, ipAddress, blank1, extraValue1, extraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, sourceType, sourceName, model, blank2, deviceInfo, statusText, blank3, blank4, ipAddress, blank1, extraValue1, extraValue2)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82431466), ResourceStrings.GetString(82544904) & ex.Message)
             End Try

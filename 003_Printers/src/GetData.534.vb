@@ -306,7 +306,7 @@ Partial Public Class GetData
                 ' If SaveSupplyStatus throws, the detail line above has already been added and
                 ' stays in the list. The empty Catch lets the drum block run either way, and an
                 ' error in the toner reads skips only the toner line.
-                SaveSupplyStatus(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, tonerName, tonerColor, tonerDescription, totalCount, tonerExtra, tonerStatus)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, tonerName, tonerColor, tonerDescription, totalCount, tonerExtra, tonerStatus)
             Catch tonerEx As Exception
             End Try
 
@@ -324,7 +324,7 @@ Partial Public Class GetData
                                drumExtra & ResourceStrings.GetString(82438990) & drumNote & ResourceStrings.GetString(82438990) & drumName & ResourceStrings.GetString(82438990) & drumStatus & ResourceStrings.GetString(82438990) & drumColor)
 
                 ' As with toner, a failure in this block drops only the drum entry.
-                SaveSupplyStatus(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, drumName, drumColor, drumDescription, totalCount, drumExtra, drumStatus)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, drumName, drumColor, drumDescription, totalCount, drumExtra, drumStatus)
             Catch drumEx As Exception
             End Try
 
@@ -342,7 +342,7 @@ Partial Public Class GetData
                 ' WriteXMLData runs first. If it throws, SaveDeviceReport is skipped and only a
                 ' trace line is written.
                 WriteXMLData(ipAddress, community, snmpVersion, reportType, sourceName, modelName, reportDate)
-                SaveDeviceReport(_deviceName, _deviceSerial, reportDate, reportType, sourceName, modelName, extraField1, statusCode, statusText, extraField2, extraField3, ipAddress, commentText, alertFlag, alertCategory)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, reportType, sourceName, modelName, extraField1, statusCode, statusText, extraField2, extraField3, ipAddress, commentText, alertFlag, alertCategory)
             Catch fifthEx As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82428340), ResourceStrings.GetString(82544904) + fifthEx.Message)
             End Try
@@ -432,7 +432,7 @@ Partial Public Class GetData
                               tonerExtra & ResourceStrings.GetString(82438990) & tonerNote & ResourceStrings.GetString(82438990) & tonerName & ResourceStrings.GetString(82438990) & tonerStatus & ResourceStrings.GetString(82438990) & tonerColor)
                 ' The empty Catch means a toner failure drops only the toner entry, and the drum
                 ' block still runs.
-                SaveSupplyStatus(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, tonerName, tonerColor, tonerDescription, totalCount, tonerExtra, tonerStatus)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, tonerName, tonerColor, tonerDescription, totalCount, tonerExtra, tonerStatus)
             Catch tonerEx As Exception
             End Try
 
@@ -447,7 +447,7 @@ Partial Public Class GetData
                 If drumStatus.Equals(-3) Then drumStatus = 1
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & drumDescription & ResourceStrings.GetString(82438990) & _
                               drumExtra & ResourceStrings.GetString(82438990) & drumNote & ResourceStrings.GetString(82438990) & drumName & ResourceStrings.GetString(82438990) & drumStatus & ResourceStrings.GetString(82438990) & drumColor)
-                SaveSupplyStatus(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, drumName, drumColor, drumDescription, totalCount, drumExtra, drumStatus)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, drumName, drumColor, drumDescription, totalCount, drumExtra, drumStatus)
             Catch drumEx As Exception
             End Try
 
@@ -459,7 +459,7 @@ Partial Public Class GetData
             Try
                 ' If WriteXMLData throws, SaveDeviceReport is skipped.
                 WriteXMLData(ipAddress, community, snmpVersion, reportType, sourceName, modelName, reportDate)
-                SaveDeviceReport(_deviceName, _deviceSerial, reportDate, reportType, sourceName, modelName, extraField1, statusCode, statusText, extraField2, extraField3, ipAddress, commentText, alertFlag, alertCategory)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, reportType, sourceName, modelName, extraField1, statusCode, statusText, extraField2, extraField3, ipAddress, commentText, alertFlag, alertCategory)
             Catch fifthEx As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82430627), ResourceStrings.GetString(82544904) + fifthEx.Message)
             End Try
@@ -538,7 +538,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & tonerDescription & ResourceStrings.GetString(82438990) & _
                               tonerExtra & ResourceStrings.GetString(82438990) & tonerNote & ResourceStrings.GetString(82438990) & tonerName & ResourceStrings.GetString(82438990) & tonerStatus & ResourceStrings.GetString(82438990) & tonerColor)
                 ' A failure in this block is swallowed, so the drum block still runs.
-                SaveSupplyStatus(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, tonerName, tonerColor, tonerDescription, totalCount, tonerExtra, tonerStatus)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, tonerName, tonerColor, tonerDescription, totalCount, tonerExtra, tonerStatus)
             Catch tonerEx As Exception
             End Try
 
@@ -553,7 +553,7 @@ Partial Public Class GetData
                 If drumStatus.Equals(-3) Then drumStatus = 1
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & drumDescription & ResourceStrings.GetString(82438990) & _
                               drumExtra & ResourceStrings.GetString(82438990) & drumNote & ResourceStrings.GetString(82438990) & drumName & ResourceStrings.GetString(82438990) & drumStatus & ResourceStrings.GetString(82438990) & drumColor)
-                SaveSupplyStatus(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, drumName, drumColor, drumDescription, totalCount, drumExtra, drumStatus)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, drumName, drumColor, drumDescription, totalCount, drumExtra, drumStatus)
             Catch drumEx As Exception
             End Try
 
@@ -565,7 +565,7 @@ Partial Public Class GetData
             Try
                 ' If WriteXMLData throws, SaveDeviceReport is skipped.
                 WriteXMLData(ipAddress, community, snmpVersion, reportType, sourceName, modelName, reportDate)
-                SaveDeviceReport(_deviceName, _deviceSerial, reportDate, reportType, sourceName, modelName, extraField1, statusCode, statusText, extraField2, extraField3, ipAddress, commentText, alertFlag, alertCategory)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, reportType, sourceName, modelName, extraField1, statusCode, statusText, extraField2, extraField3, ipAddress, commentText, alertFlag, alertCategory)
             Catch fifthEx As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82434432), ResourceStrings.GetString(82544904) + fifthEx.Message)
             End Try

@@ -86,7 +86,7 @@ Partial Public Class GetData
                                  tonerDescripcion & ResourceStrings.GetString(82438990) & maxCantidadToner & ResourceStrings.GetString(82438990) & color)
                 ' The empty Catch below drops any failure. A failed read therefore leaves out both
                 ' the detail line and the log entry, and the rest of the poll carries on.
-                WriteLogToner(_deviceName, _deviceSerial, timesTamp, printer, serial, mac, tonerDescripcion, color, TonerNivelActual, toner, tonerSerial, maxCantidadToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timesTamp, printer, serial, mac, tonerDescripcion, color, TonerNivelActual, toner, tonerSerial, maxCantidadToner)
             Catch ex As Exception
             End Try
 
@@ -101,7 +101,7 @@ Partial Public Class GetData
                 WriteXMLData(address, community, modelo, serial, printer, mac, DateTimeData)
 
                 'Consumibles
-                WriteInsumosChartoData(_deviceName, _deviceSerial, DateTimeData, serial, printer, mac, attributes, printerType, typeCode, date_, extraData, address, data, reportSource, reportKind)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeData, serial, printer, mac, attributes, printerType, typeCode, date_, extraData, address, data, reportSource, reportKind)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82430488), ResourceStrings.GetString(82544904) & ex.Message)
@@ -177,7 +177,7 @@ Partial Public Class GetData
                                  toner & ResourceStrings.GetString(82438990) & TonerNivelActual & ResourceStrings.GetString(82438990) &
                                  tonerSerial & ResourceStrings.GetString(82438990) & TonerCapacidadMaxima & ResourceStrings.GetString(82438990) &
                                  tonerDescripcion & ResourceStrings.GetString(82438990) & maxCantidadToner & ResourceStrings.GetString(82438990) & color)
-                WriteLogToner(_deviceName, _deviceSerial, timesTamp, printer, serial, mac, tonerDescripcion, color, TonerNivelActual, toner, tonerSerial, maxCantidadToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timesTamp, printer, serial, mac, tonerDescripcion, color, TonerNivelActual, toner, tonerSerial, maxCantidadToner)
             Catch ex As Exception
             End Try
 
@@ -190,7 +190,7 @@ Partial Public Class GetData
                 WriteXMLData(address, community, modelo, serial, printer, mac, DateTimeData)
 
                 'Consumibles
-                WriteInsumosChartoData(_deviceName, _deviceSerial, DateTimeData, serial, printer, mac, attributes, printerType, typeCode, date_, extraData, address, data, reportSource, reportKind)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeData, serial, printer, mac, attributes, printerType, typeCode, date_, extraData, address, data, reportSource, reportKind)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82430488), ResourceStrings.GetString(82544904) & ex.Message)
@@ -495,7 +495,7 @@ Partial Public Class GetData
                                  tonerDescripcion & ResourceStrings.GetString(82438990) & maxCantidadToner & ResourceStrings.GetString(82438990) & color)
                 ' The counter passed to the log is the total after the fallback and the model
                 ' override, not the raw page value.
-                WriteLogToner(_deviceName, _deviceSerial, timesTamp, printer, serial, mac, tonerDescripcion, color, TonerNivelActual, cantidadTotal, tonerSerial, maxCantidadToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timesTamp, printer, serial, mac, tonerDescripcion, color, TonerNivelActual, cantidadTotal, tonerSerial, maxCantidadToner)
             Catch ex As Exception
             End Try
 
@@ -515,7 +515,7 @@ Partial Public Class GetData
                                  cantidadTotal & ResourceStrings.GetString(82438990) & drumNivelActual & ResourceStrings.GetString(82438990) &
                                  drumSerial & ResourceStrings.GetString(82438990) & drumCapacidadMaxima & ResourceStrings.GetString(82438990) &
                                  drumDescripcion & ResourceStrings.GetString(82438990) & maxCantidadDrum & ResourceStrings.GetString(82438990) & drumColor)
-                WriteLogToner(_deviceName, _deviceSerial, timesTamp, printer, serial, mac, drumDescripcion, drumColor, drumNivelActual, cantidadTotal, drumSerial, maxCantidadDrum)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timesTamp, printer, serial, mac, drumDescripcion, drumColor, drumNivelActual, cantidadTotal, drumSerial, maxCantidadDrum)
             Catch ex As Exception
             End Try
 
@@ -530,7 +530,7 @@ Partial Public Class GetData
                 WriteXMLData(address, community, modelo, serial, printer, mac, DateTimeData)
 
                 'Consumibles
-                WriteInsumosChartoData(_deviceName, _deviceSerial, DateTimeData, serial, printer, mac, attributes, printerType, typeCode, date_, extraData, address, data, reportSource, reportKind)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeData, serial, printer, mac, attributes, printerType, typeCode, date_, extraData, address, data, reportSource, reportKind)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82436080), ResourceStrings.GetString(82544904) & ex.Message)

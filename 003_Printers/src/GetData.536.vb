@@ -322,7 +322,7 @@ Partial Public Class GetData
             ' File writes have their own Try. A failure is logged and the method ends normally.
             Try
                 WriteXMLData(Endereco, Comunidade, VerSNMP, Sw, Fabricante, ipAddress, Hora)
-                UpdateMasterFileTable(_deviceName, _deviceSerial, Hora, Sw, Fabricante, ipAddress, Processamento, Telefone, Status, Conclusao, Pendency, Endereco, Tampa, Path_Folder, Path_File)
+                SaveInventoryReport(_deviceName, _deviceSerial, Hora, Sw, Fabricante, ipAddress, Processamento, Telefone, Status, Conclusao, Pendency, Endereco, Tampa, Path_Folder, Path_File)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82432458), ResourceStrings.GetString(82544904) & ex.Message)
             End Try
@@ -464,7 +464,7 @@ Partial Public Class GetData
             ' from either write skips the alert and event fetch.
             WriteXMLData(Endereco, Comunidade, VerSNMP, Sw, Modelo, ipAddress, Hora)
 
-            UpdateMasterFileTable(_deviceName, _deviceSerial, Hora, Sw, Modelo, ipAddress, Serie, telefone, StatusDescricao, SNAddress, Localizacao, Endereco, Tampa, Path_Folder, Path_File)
+            SaveInventoryReport(_deviceName, _deviceSerial, Hora, Sw, Modelo, ipAddress, Serie, telefone, StatusDescricao, SNAddress, Localizacao, Endereco, Tampa, Path_Folder, Path_File)
 
             Alertas = GetDeviceAlerts(Endereco, Comunidade, VerSNMP)
             Eventos = Me._deviceEvents.GetDeviceAlerts(Endereco, Comunidade, VerSNMP, ipAddress, _deviceName, _deviceSerial, ImprBW)

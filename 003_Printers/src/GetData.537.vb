@@ -38,7 +38,7 @@ Partial Public Class GetData
 
         ' GetSupplyTypeFuji returns Not_Installed for any type code it does not list. Unknown
         ' supply types therefore land in the Else branch, not in the Select below.
-        If SupplyType <> SupplyNames.Not_Installed Then
+        If SupplyType <> _dh.Not_Installed Then
             ' Na Fuji a recuperação do percentual de utilização o codificado somente para o cada tipo de suprimento
             If MarkerSupplyIndex.Equals(5) Then
                 If SupplyType.Equals(_dh.Waste_Toner) Then
@@ -286,10 +286,10 @@ Partial Public Class GetData
         Else
             ' The device description is discarded here, so reports show the Not_Installed name
             ' instead of whatever the printer returned.
-            Resposta.Type = SupplyNames.Not_Installed
+            Resposta.Type = _dh.Not_Installed
             Resposta.Level = 0
             Resposta.Color = _dh.Color_Na
-            Resposta.Description = SupplyNames.Not_Installed
+            Resposta.Description = _dh.Not_Installed
         End If
         Return Resposta
     End Function
@@ -298,7 +298,7 @@ Partial Public Class GetData
     ''' including a failed query, leaves the Not_Installed default.
     ''' </summary>
     Public Function GetSupplyTypeFuji(ByVal Endereco As String, ByVal Comunidade As String, ByVal VerSNMP As String, ByVal MarkerSupplyIndex As Integer) As String
-        Dim Resultado As String = SupplyNames.Not_Installed
+        Dim Resultado As String = _dh.Not_Installed
         'Recupera o Tipo de Suprimento
         Select Case QueryValueInt(Endereco, Comunidade, VerSNMP, "1.3.6.1.2.1.43.11.1.1.2.1." & MarkerSupplyIndex)
             Case 1
@@ -496,7 +496,7 @@ Partial Public Class GetData
                     SupplyColor)
 
         'Implanta as informações
-        Implanta_InfoSuprimento(_deviceName, _
+        SaveSupplyLevel(_deviceName, _
                                 _deviceSerial, _
                                 update, _
                                 Modelo, _
@@ -711,8 +711,8 @@ Partial Public Class GetData
                                  ByVal configuration As String, _
                                  ByVal DeviceName As String, _
                                  ByVal DeviceIP As String, _
-                                 ByVal ColumnInventorying As String, _
-                                 ByVal ColumnColorSplit As String)
+                                 Optional ByVal ColumnInventorying As String = "", _
+                                 Optional ByVal ColumnColorSplit As String = "")
 
         ' Cleared first so that a failure before Cypher runs leaves it empty instead of holding
         ' the previous device's data.

@@ -72,7 +72,7 @@ Partial Public Class GetData
                 ' The empty strings fill report fields that this collector does not read. The
                 ' other collectors pass Device_Text1, Device_Text3, Status_Text and Device_Text2
                 ' in those positions.
-                SaveReportData(_deviceName, _deviceSerial, now_hst, Max_Capa_Impr, Model, Device_Info, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, strPrinter_IP, String.Empty, Report_Tag, Report_Type)
+                SaveInventoryReport(_deviceName, _deviceSerial, now_hst, Max_Capa_Impr, Model, Device_Info, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, strPrinter_IP, String.Empty, Report_Tag, Report_Type)
             Catch ex As System.Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -191,7 +191,7 @@ Partial Public Class GetData
             ' alerts and events.
             Try
                 WriteXMLData(strPrinter_IP, strCommunity, intSNPorts, Max_Capa_Impr, Model, Device_Info, now_hst)
-                SaveReportData(_deviceName, _deviceSerial, now_hst, Max_Capa_Impr, Model, Device_Info, Device_Text1, Device_Text3, Status_Text, String.Empty, String.Empty, strPrinter_IP, Device_Text2, Report_Tag, Report_Type)
+                SaveInventoryReport(_deviceName, _deviceSerial, now_hst, Max_Capa_Impr, Model, Device_Info, Device_Text1, Device_Text3, Status_Text, String.Empty, String.Empty, strPrinter_IP, Device_Text2, Report_Tag, Report_Type)
             Catch ex As System.Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -245,7 +245,7 @@ Partial Public Class GetData
             ' method unlogged and skips alerts and events. A failed save also prevents the XML
             ' write.
             ReadInkLevels(strPrinter_IP, strCommunity, intSNPorts, Model, Device_Info, Total_Pages, Total_Pages)
-            SaveReportData(_deviceName, _deviceSerial, now_hst, Max_Capa_Impr, Model, Device_Info, Device_Text1, Device_Text3, String.Empty, String.Empty, String.Empty, strPrinter_IP, Device_Text2, Report_Tag, Report_Type)
+            SaveInventoryReport(_deviceName, _deviceSerial, now_hst, Max_Capa_Impr, Model, Device_Info, Device_Text1, Device_Text3, String.Empty, String.Empty, String.Empty, strPrinter_IP, Device_Text2, Report_Tag, Report_Type)
             WriteXMLData(strPrinter_IP, strCommunity, intSNPorts, Max_Capa_Impr, Model, Device_Info, now_hst)
             Alertas = GetDeviceAlerts(strPrinter_IP, strCommunity, intSNPorts)
             Eventos = _deviceEvents.GetDeviceAlerts(strPrinter_IP, strCommunity, intSNPorts, Device_Info, _deviceName, _deviceSerial, Total_Pages)
@@ -311,7 +311,7 @@ Partial Public Class GetData
             ' The save failure is logged and polling continues with alerts and events.
             Try
                 WriteXMLData(strPrinter_IP, strCommunity, intSNPorts, Max_Capa_Impr, Model, Device_Info, now_hst)
-                SaveReportData(_deviceName, _deviceSerial, now_hst, Max_Capa_Impr, Model, Device_Info, Device_Text1, Device_Text3, Status_Text, String.Empty, String.Empty, strPrinter_IP, Device_Text2, Report_Tag, Report_Type)
+                SaveInventoryReport(_deviceName, _deviceSerial, now_hst, Max_Capa_Impr, Model, Device_Info, Device_Text1, Device_Text3, Status_Text, String.Empty, String.Empty, strPrinter_IP, Device_Text2, Report_Tag, Report_Type)
             Catch ex As System.Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -403,7 +403,7 @@ Partial Public Class GetData
             ' the alert steps still run.
             Try
                 WriteXMLData(strPrinter_IP, strCommunity, intSNPorts, Max_Capa_Impr, Model, Device_Info, now_hst)
-                SaveReportData(_deviceName, _deviceSerial, now_hst, Max_Capa_Impr, Model, Device_Info, Device_Text1, Device_Text3, Status_Text, String.Empty, String.Empty, strPrinter_IP, Device_Text2, Report_Tag, Report_Type)
+                SaveInventoryReport(_deviceName, _deviceSerial, now_hst, Max_Capa_Impr, Model, Device_Info, Device_Text1, Device_Text3, Status_Text, String.Empty, String.Empty, strPrinter_IP, Device_Text2, Report_Tag, Report_Type)
 
             Catch ex As System.Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

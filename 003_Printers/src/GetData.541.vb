@@ -52,7 +52,7 @@ Partial Public Class GetData
                         ' timestamp, queue name, job count.
                         _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + counter1 + ";" & counter)
                         WriteXmlDataUSB(counter1, Port1, DriverName1, datee)
-                        GravaLog(_deviceName, _deviceSerial, datee, Port1, DriverName1, counter1, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
+                        SaveInventoryReport(_deviceName, _deviceSerial, datee, Port1, DriverName1, counter1, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                         'Exclui Chave de Contagem
 
                         Dim masterKey As RegistryKey
@@ -173,7 +173,7 @@ Partial Public Class GetData
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
-                GravaLog(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
+                SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
             End If
         Catch ex As Exception
@@ -200,7 +200,7 @@ Partial Public Class GetData
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
-                GravaLog(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
+                SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
             End If
         Catch ex As Exception
@@ -224,7 +224,7 @@ Partial Public Class GetData
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
-                GravaLog(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
+                SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
             End If
         Catch ex As Exception
@@ -249,7 +249,7 @@ Partial Public Class GetData
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
-                GravaLog(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
+                SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
             End If
         Catch ex As Exception
@@ -273,7 +273,7 @@ Partial Public Class GetData
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
-                GravaLog(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
+                SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
             End If
         Catch ex As Exception
@@ -297,7 +297,7 @@ Partial Public Class GetData
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
-                GravaLog(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
+                SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
             End If
         Catch ex As Exception
@@ -321,7 +321,7 @@ Partial Public Class GetData
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
-                GravaLog(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
+                SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
             End If
         Catch ex As Exception
@@ -345,7 +345,7 @@ Partial Public Class GetData
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
-                GravaLog(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
+                SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
             End If
         Catch ex As Exception
@@ -369,7 +369,7 @@ Partial Public Class GetData
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
-                GravaLog(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
+                SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
             End If
         Catch ex As Exception

@@ -54,7 +54,7 @@ Partial Public Class GetData
             _reportLines.Add(CStr(Me._deviceName) + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + dateprint3 + ResourceStrings.GetString(82438990) + PCopias3 + ResourceStrings.GetString(82436922) + CStr(printcopies3))
             ' The counter is saved before the XML is written. If SaveCounterReading throws,
             ' WriteXmlDataUSB does not run.
-            SaveCounterReading(Parceiro, Cliente, dateprint3, TonerCod, Timepr3Trated, PCopias3, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+            SaveInventoryReport(Parceiro, Cliente, dateprint3, TonerCod, Timepr3Trated, PCopias3, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
             WriteXmlDataUSB(PCopias3, TonerCod, Timepr3Trated, dateprint3)
         Catch ex As Exception
             Me._logger.TraceLog(ResourceStrings.GetString(82548457), ResourceStrings.GetString(82551328))
@@ -100,7 +100,7 @@ Partial Public Class GetData
             Pcopies2 = CInt(CallByName(CallByName(CallByName(PA2, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString())
             PModel2OID2 = ResourceStrings.GetString(82433432)
             _reportLines.Add(CStr(Me._deviceName) + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + dateprint2 + ResourceStrings.GetString(82438990) + Pages2 + ResourceStrings.GetString(82436922) + CStr(Pcopies2))
-            SaveCounterReading(Parceiro, Cliente, dateprint2, PModel2OID2, timeprint2, Pages2, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+            SaveInventoryReport(Parceiro, Cliente, dateprint2, PModel2OID2, timeprint2, Pages2, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
             WriteXmlDataUSB(Pages2, PModel2OID2, timeprint2, dateprint2)
             ' This inner Try keeps a toner failure from reaching the outer catch. The counter
             ' above has already been saved by then.
@@ -181,7 +181,7 @@ Partial Public Class GetData
             ' A save failure is logged, and the status and toner read below still runs.
             Try
 
-                SaveCounterReading(Parceiro, Cliente, dateprint, ResourceStrings.GetString(82433432), timeprint, Pages, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                SaveInventoryReport(Parceiro, Cliente, dateprint, ResourceStrings.GetString(82433432), timeprint, Pages, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                 WriteXmlDataUSB(Pages, ResourceStrings.GetString(82433432), timeprint, dateprint)
             Catch ex As Exception
                 Me._logger.TraceLog(ResourceStrings.GetString(82551695), ResourceStrings.GetString(82551626) + ex.Message)
@@ -298,7 +298,7 @@ Partial Public Class GetData
                     ' skipped but still emptied below.
                     If (PCopies > 0 And NrCopies <> String.Empty) Then
                         _reportLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + dateprint1 + ResourceStrings.GetString(82438990) + NrCopies + ResourceStrings.GetString(82436922) + CStr(PCopies))
-                        SaveCounterReading(Me._deviceName, Me._deviceSerial, dateprint1, ResourceStrings.GetString(82433432), timepr, NrCopies, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                        SaveInventoryReport(Me._deviceName, Me._deviceSerial, dateprint1, ResourceStrings.GetString(82433432), timepr, NrCopies, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                         WriteXmlDataUSB(NrCopies, ResourceStrings.GetString(82433432), timepr, dateprint1)
                     End If
 
@@ -351,7 +351,7 @@ Partial Public Class GetData
 
             _reportLines.Add(CStr(Me._deviceName) + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + dateprint3 + ResourceStrings.GetString(82438990) + PCopias3 + ResourceStrings.GetString(82436922) + CStr(printcopies3))
 
-            SaveCounterReading(Parceiro, Cliente, dateprint3, ResourceStrings.GetString(82433432), timepr3, PCopias3, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+            SaveInventoryReport(Parceiro, Cliente, dateprint3, ResourceStrings.GetString(82433432), timepr3, PCopias3, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
             WriteXmlDataUSB(PCopias3, ResourceStrings.GetString(82433432), timepr3, dateprint3)
             ' Toner is read only after the counters are saved. A failure there still reaches the
             ' catch below, but the saved counter stays.

@@ -86,7 +86,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ";" & _deviceSerial & ";" & Data & ";" & Code_A & ResourceStrings.GetString(82443894) & TonerLevel)
             _reportLines.Add(_deviceName & ";" & _deviceSerial & ";" & Data & ";" & Code_A & ResourceStrings.GetString(82443870) & MWApage_Total)
 
-            Salva_Leitura_dat(Parceiro, Cliente, Data, "B1", Code_B, Code_A, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+            SaveInventoryReport(Parceiro, Cliente, Data, "B1", Code_B, Code_A, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
             ' Runs inside this method's Try, so a failure to create the folder there is still
             ' caught and logged here.
             WriteXmlDataUSB(Code_A, "B1", Code_B, Data)

@@ -93,7 +93,7 @@ Partial Public Class GetData
                     ' and the counter.
                     _reportLines.Add(Parceiro & ";" & Cliente & ";" & strCurrentDate & ";" & CurrentUsage & ResourceStrings.GetString(82436922) & ModelColor)
                     ' Only the last two arguments differ between the four blocks.
-                    Insert_Data(Parceiro, Cliente, strCurrentDate, ResourceStrings.GetString(82391832), CurrentSerial, CurrentUsage, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82437233))
+                    SaveInventoryReport(Parceiro, Cliente, strCurrentDate, ResourceStrings.GetString(82391832), CurrentSerial, CurrentUsage, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82437233))
                     Try
                         _logger.TraceLog("[Brother_USB]", "Delete Authentication.ini")
                         ' If the delete fails, the reading has already been recorded, and the same
@@ -145,7 +145,7 @@ Partial Public Class GetData
                 If ((CurrentSerial <> String.Empty) And (CurrentUsage <> String.Empty)) Then
                     WriteXmlDataUSB(CurrentUsage, ResourceStrings.GetString(82391832), CurrentSerial, strCurrentDate)
                     _reportLines.Add(Parceiro & ";" & Cliente & ";" & strCurrentDate & ";" & CurrentUsage & ResourceStrings.GetString(82436922) & CurrentColorCounter)
-                    Insert_Data(Parceiro, Cliente, strCurrentDate, ResourceStrings.GetString(82391832), CurrentSerial, CurrentUsage, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
+                    SaveInventoryReport(Parceiro, Cliente, strCurrentDate, ResourceStrings.GetString(82391832), CurrentSerial, CurrentUsage, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
                     Try
                         ' The file is removed only after a successful record, so a file that fails
                         ' to parse stays for a later run.
@@ -193,7 +193,7 @@ Partial Public Class GetData
                 If ((CurrentSerial <> String.Empty) And (CurrentUsage <> String.Empty)) Then
                     WriteXmlDataUSB(CurrentUsage, ResourceStrings.GetString(82391832), CurrentSerial, strCurrentDate)
                     _reportLines.Add(Parceiro & ";" & Cliente & ";" & strCurrentDate & ";" & CurrentUsage & ResourceStrings.GetString(82436922) & CurrentColorCounter)
-                    Insert_Data(Parceiro, Cliente, strCurrentDate, ResourceStrings.GetString(82391832), CurrentSerial, CurrentUsage, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                    SaveInventoryReport(Parceiro, Cliente, strCurrentDate, ResourceStrings.GetString(82391832), CurrentSerial, CurrentUsage, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                     Try
                         File.Delete(My.Application.Info.DirectoryPath & "\BrotherStats.ini")
                     Catch ex As Exception
@@ -277,7 +277,7 @@ Partial Public Class GetData
                     _reportLines.Add(Parceiro & ";" & Cliente & ";" & strCurrentDate & ";" & CurrentUsage & ResourceStrings.GetString(82437526) & ExtraCounter2)
                     _reportLines.Add(Parceiro & ";" & Cliente & ";" & strCurrentDate & ";" & CurrentUsage & ResourceStrings.GetString(82437538) & ExtraCounter3)
                     _reportLines.Add(Parceiro & ";" & Cliente & ";" & strCurrentDate & ";" & CurrentUsage & ResourceStrings.GetString(82437499) & ExtraCounter1)
-                    Insert_Data(Parceiro, Cliente, strCurrentDate, ResourceStrings.GetString(82391832), CurrentSerial, CurrentUsage, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                    SaveInventoryReport(Parceiro, Cliente, strCurrentDate, ResourceStrings.GetString(82391832), CurrentSerial, CurrentUsage, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                     Try
                         File.Delete(My.Application.Info.DirectoryPath & "\BrotherStats.ini")
                     Catch ex As Exception
@@ -329,7 +329,7 @@ Partial Public Class GetData
                 If ((CurrentSerial <> String.Empty) And (CurrentUsage <> String.Empty)) Then
                     WriteXmlDataUSB(CurrentUsage, ResourceStrings.GetString(82391832), CurrentSerial, strCurrentDate)
                     _reportLines.Add(Parceiro & ";" & Cliente & ";" & strCurrentDate & ";" & CurrentUsage & ResourceStrings.GetString(82436922) & CurrentColorCounter)
-                    Insert_Data(Parceiro, Cliente, strCurrentDate, ResourceStrings.GetString(82391832), CurrentSerial, CurrentUsage, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
+                    SaveInventoryReport(Parceiro, Cliente, strCurrentDate, ResourceStrings.GetString(82391832), CurrentSerial, CurrentUsage, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
                     Try
                         File.Delete(My.Application.Info.DirectoryPath & "\Authentication.ini")
                     Catch ex As Exception

@@ -118,7 +118,7 @@ Partial Public Class GetData
                 If NumeroSerio <> String.Empty And ModeloImpressora <> String.Empty And TotalImprimido > 0 Then
                     WriteXmlDataUSB(ModeloImpressora, ResourceStrings.GetString(82391832), NumeroSerio, dtExec)
                     _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec + ResourceStrings.GetString(82438990) + ModeloImpressora + ResourceStrings.GetString(82436922) + CStr(TotalImprimido))
-                    WriteDatosComplementares(Parceiro, Cliente, dtExec, ResourceStrings.GetString(82391832), NumeroSerio, ModeloImpressora, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                    SaveInventoryReport(Parceiro, Cliente, dtExec, ResourceStrings.GetString(82391832), NumeroSerio, ModeloImpressora, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                     AddSupplyReadings(NumeroSerio, ModeloImpressora, TotalImprimido, zz, ipAdr)
                     Try
                         ' Deletion happens only after every output has been recorded. If it
@@ -224,7 +224,7 @@ Partial Public Class GetData
                 If NumeroSerio <> String.Empty And ModeloImpressora <> String.Empty And TotalImprimido > 0 Then
                     WriteXmlDataUSB(ModeloImpressora, ResourceStrings.GetString(82391832), NumeroSerio, dtExec)
                     _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec + ResourceStrings.GetString(82438990) + ModeloImpressora + ResourceStrings.GetString(82436922) + CStr(TotalImprimido))
-                    WriteDatosComplementares(Parceiro, Cliente, dtExec, ResourceStrings.GetString(82391832), NumeroSerio, ModeloImpressora, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                    SaveInventoryReport(Parceiro, Cliente, dtExec, ResourceStrings.GetString(82391832), NumeroSerio, ModeloImpressora, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                     AddSupplyReadings(NumeroSerio, ModeloImpressora, TotalImprimido, zz, ipAdr)
 
                     Try
@@ -288,7 +288,7 @@ Partial Public Class GetData
                     _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec + ResourceStrings.GetString(82438990) + usbPrinterReport.SerialNumber + ResourceStrings.GetString(82443894) + CStr(usbPrinterReport.MonochromePages))
                     _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec + ResourceStrings.GetString(82438990) + usbPrinterReport.SerialNumber + ResourceStrings.GetString(82437485) + CStr(usbPrinterReport.ScannedTotal))
                     WriteXmlDataUSB(usbPrinterReport.SerialNumber, ResourceStrings.GetString(82391832), usbPrinterReport.ModelName, dtExec)
-                    WriteDatosComplementares(Parceiro, Cliente, dtExec, ResourceStrings.GetString(82391832), usbPrinterReport.ModelName, usbPrinterReport.SerialNumber, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                    SaveInventoryReport(Parceiro, Cliente, dtExec, ResourceStrings.GetString(82391832), usbPrinterReport.ModelName, usbPrinterReport.SerialNumber, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                     Return
                 End If
 
@@ -298,7 +298,7 @@ Partial Public Class GetData
                     _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec + ResourceStrings.GetString(82438990) + usbPrinterReport.SerialNumber + ResourceStrings.GetString(82443894) + CStr(usbPrinterReport.MonochromePages))
                     _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec + ResourceStrings.GetString(82438990) + usbPrinterReport.SerialNumber + ResourceStrings.GetString(82437485) + CStr(usbPrinterReport.ScannedTotal))
                     WriteXmlDataUSB(usbPrinterReport.SerialNumber, ResourceStrings.GetString(82391832), usbPrinterReport.ModelName, dtExec)
-                    WriteDatosComplementares(Parceiro, Cliente, dtExec, ResourceStrings.GetString(82391832), usbPrinterReport.ModelName, usbPrinterReport.SerialNumber, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                    SaveInventoryReport(Parceiro, Cliente, dtExec, ResourceStrings.GetString(82391832), usbPrinterReport.ModelName, usbPrinterReport.SerialNumber, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                     Return
                 End If
             End If
@@ -477,7 +477,7 @@ Partial Public Class GetData
                     ' For this one serial the complementary data is not written, although its
                     ' report lines and XML were already recorded.
                     If NumeroSerio <> ResourceStrings.GetString(82558395) Then
-                        WriteDatosComplementares(Parceiro, Cliente, dtExec1, ResourceStrings.GetString(82391832), NumeroSerio, ModeloImpressora, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                        SaveInventoryReport(Parceiro, Cliente, dtExec1, ResourceStrings.GetString(82391832), NumeroSerio, ModeloImpressora, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                     End If
 
                 Next
@@ -553,7 +553,7 @@ Partial Public Class GetData
             _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec1 + ResourceStrings.GetString(82438990) + regexType + ResourceStrings.GetString(82443894) + CStr(regexColor))
             _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec1 + ResourceStrings.GetString(82438990) + regexType + ResourceStrings.GetString(82443870) + CStr(regexMono))
 
-            WriteDatosComplementares(Parceiro, Cliente, dtExec1, ResourceStrings.GetString(82391832), regexSerial, regexType, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
+            SaveInventoryReport(Parceiro, Cliente, dtExec1, ResourceStrings.GetString(82391832), regexSerial, regexType, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
             Try
                 ' The scan file is deleted only after the outputs are written, so a failed run
                 ' leaves it for the next call. Delete errors are ignored.

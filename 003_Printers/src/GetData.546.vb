@@ -51,7 +51,7 @@ Partial Public Class GetData
 
                 WriteXmlDataUSB(ResumoContadores.SerialNumber, "Contador_PB", ResumoContadores.ModelName, DateTimeQuery)
 
-                ReportEvent(Parceiro, Cliente, DateTimeQuery, "Contador_PB", ResumoContadores.ModelName, ResumoContadores.SerialNumber, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ";Leitura via Arquivo;0", String.Empty, "OK", "OK")
+                SaveInventoryReport(Parceiro, Cliente, DateTimeQuery, "Contador_PB", ResumoContadores.ModelName, ResumoContadores.SerialNumber, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ";Leitura via Arquivo;0", String.Empty, "OK", "OK")
             End If
         Catch
         End Try
@@ -97,7 +97,7 @@ Partial Public Class GetData
                 PowderPercent = _dh.Color_Black
 
                 _logger.TraceLog("PowderColorSoFt:", _deviceName & ";" & _deviceSerial & ";" & DateTimeQuery & ";" & SerialNumberReference & ";" & CounterPb & ";" & PartCode & ";" & SerialDoc & ";" & Marca & ";" & ItemName & ";" & PowderRemaining & ";" & PowderPercent)
-                SaveSupplyReading(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterPb, SerialDoc, PowderRemaining)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterPb, SerialDoc, PowderRemaining)
             Catch
             End Try
 
@@ -110,7 +110,7 @@ Partial Public Class GetData
                 PowderRemaining = CInt(Convert.ToInt32(Status.Substring(Status.IndexOf("17012291"), 20).Substring(15, 5).Replace(vbNullChar, String.Empty), 16) / 100)
 
                 _logger.TraceLog("PowderColorSoFt:", _deviceName & ";" & _deviceSerial & ";" & DateTimeQuery & ";" & SerialNumberReference & ";" & CounterPb & ";" & PartCode & ";" & SerialDoc & ";" & Marca & ";" & ItemName & ";" & PowderRemaining & ";" & PowderPercent)
-                SaveSupplyReading(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterPb, SerialDoc, PowderRemaining)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterPb, SerialDoc, PowderRemaining)
             Catch
             End Try
 
@@ -123,7 +123,7 @@ Partial Public Class GetData
                 PowderRemaining = CInt(Convert.ToInt32(Status.Substring(Status.IndexOf("17012269"), 20).Substring(15, 5).Replace(vbNullChar, String.Empty), 16) / 100)
 
                 _logger.TraceLog("PowderColorSoFt:", _deviceName & ";" & _deviceSerial & ";" & DateTimeQuery & ";" & SerialNumberReference & ";" & CounterPb & ";" & PartCode & ";" & SerialDoc & ";" & Marca & ";" & ItemName & ";" & PowderRemaining & ";" & PowderPercent)
-                SaveSupplyReading(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterPb, SerialDoc, PowderRemaining)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterPb, SerialDoc, PowderRemaining)
             Catch
             End Try
 
@@ -136,7 +136,7 @@ Partial Public Class GetData
                 PowderRemaining = CInt(Convert.ToInt32(Status.Substring(Status.IndexOf("17012248"), 20).Substring(15, 5).Replace(vbNullChar, String.Empty), 16) / 100)
 
                 _logger.TraceLog("PowderColorSoFt:", _deviceName & ";" & _deviceSerial & ";" & DateTimeQuery & ";" & SerialNumberReference & ";" & CounterPb & ";" & PartCode & ";" & SerialDoc & ";" & Marca & ";" & ItemName & ";" & PowderRemaining & ";" & PowderPercent)
-                SaveSupplyReading(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterPb, SerialDoc, PowderRemaining)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterPb, SerialDoc, PowderRemaining)
             Catch
             End Try
 
@@ -151,7 +151,7 @@ Partial Public Class GetData
                 PowderPercent = _dh.Color_Cyan
 
                 _logger.TraceLog("PowderColorSoFt:", _deviceName & ";" & _deviceSerial & ";" & DateTimeQuery & ";" & SerialNumberReference & ";" & CounterColor & ";" & PartCode & ";" & SerialDoc & ";" & Marca & ";" & ItemName & ";" & PowderRemaining & ";" & PowderPercent)
-                SaveSupplyReading(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterColor, SerialDoc, PowderRemaining)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterColor, SerialDoc, PowderRemaining)
             Catch
             End Try
 
@@ -164,7 +164,7 @@ Partial Public Class GetData
                 PowderPercent = _dh.Color_Magenta
 
                 _logger.TraceLog("PowderColorSoFt:", _deviceName & ";" & _deviceSerial & ";" & DateTimeQuery & ";" & SerialNumberReference & ";" & CounterColor & ";" & PartCode & ";" & SerialDoc & ";" & Marca & ";" & ItemName & ";" & PowderRemaining & ";" & PowderPercent)
-                SaveSupplyReading(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterColor, SerialDoc, PowderRemaining)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterColor, SerialDoc, PowderRemaining)
             Catch
             End Try
 
@@ -177,7 +177,7 @@ Partial Public Class GetData
                 PowderPercent = _dh.Color_Yellow
 
                 _logger.TraceLog("PowderColorSoFt:", _deviceName & ";" & _deviceSerial & ";" & DateTimeQuery & ";" & SerialNumberReference & ";" & CounterColor & ";" & PartCode & ";" & SerialDoc & ";" & Marca & ";" & ItemName & ";" & PowderRemaining & ";" & PowderPercent)
-                SaveSupplyReading(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterColor, SerialDoc, PowderRemaining)
+                SaveSupplyLevel(_deviceName, _deviceSerial, DateTimeQuery, ModelNameReference, LongSerial, SerialNumberReference, ItemName, PowderPercent, PartCode, CounterColor, SerialDoc, PowderRemaining)
             Catch
             End Try
 
@@ -328,24 +328,24 @@ Partial Public Class GetData
 
                     WriteXmlDataUSB(SerialNumber, PartCode, ModelName, DataQuery)
 
-                    ReportEvent(Parceiro, Cliente, DataQuery, PartCode, ModelName, SerialNumber, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ";Leitura via Arquivo;0", String.Empty, "OK", "OK")
+                    SaveInventoryReport(Parceiro, Cliente, DataQuery, PartCode, ModelName, SerialNumber, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ";Leitura via Arquivo;0", String.Empty, "OK", "OK")
 
                     ' A level or counter of 0, including one from a missing attribute, skips that
                     ' supply. The color toners are saved against PagesPreto as their counter.
                     If (TonerPreto > 0) And (CounterPb > 0) Then
-                        SaveSupplyReading(Parceiro, Cliente, DateTimeAuditoria, ModelName, PartCode, SerialNumber, _dh.Toner, _dh.Color_Black, "17012223", CounterPb, String.Empty, TonerPreto)
+                        SaveSupplyLevel(Parceiro, Cliente, DateTimeAuditoria, ModelName, PartCode, SerialNumber, _dh.Toner, _dh.Color_Black, "17012223", CounterPb, String.Empty, TonerPreto)
                     End If
 
                     If (TonerCyan > 0) And (PagesPreto > 0) Then
-                        SaveSupplyReading(Parceiro, Cliente, DateTimeAuditoria, ModelName, PartCode, SerialNumber, _dh.Toner, _dh.Color_Cyan, "17012173", PagesPreto, String.Empty, TonerCyan)
+                        SaveSupplyLevel(Parceiro, Cliente, DateTimeAuditoria, ModelName, PartCode, SerialNumber, _dh.Toner, _dh.Color_Cyan, "17012173", PagesPreto, String.Empty, TonerCyan)
                     End If
 
                     If (TonerMagenta > 0) And (PagesPreto > 0) Then
-                        SaveSupplyReading(Parceiro, Cliente, DateTimeAuditoria, ModelName, PartCode, SerialNumber, _dh.Toner, _dh.Color_Magenta, "17012151", PagesPreto, String.Empty, TonerMagenta)
+                        SaveSupplyLevel(Parceiro, Cliente, DateTimeAuditoria, ModelName, PartCode, SerialNumber, _dh.Toner, _dh.Color_Magenta, "17012151", PagesPreto, String.Empty, TonerMagenta)
                     End If
 
                     If (TonerYellow > 0) And (PagesPreto > 0) Then
-                        SaveSupplyReading(Parceiro, Cliente, DateTimeAuditoria, ModelName, PartCode, SerialNumber, _dh.Toner, _dh.Color_Yellow, "17012118", PagesPreto, String.Empty, TonerYellow)
+                        SaveSupplyLevel(Parceiro, Cliente, DateTimeAuditoria, ModelName, PartCode, SerialNumber, _dh.Toner, _dh.Color_Yellow, "17012118", PagesPreto, String.Empty, TonerYellow)
                     End If
 
                 Next

@@ -125,7 +125,7 @@ Partial Public Class GetData
             ' Device details and the XML file are written before the toner readings are taken. A
             ' failure in the toner part still leaves them recorded, and only SaveToDB2_3 is
             ' skipped.
-            SaveDeviceDetails(_deviceName, _deviceSerial, Data, DefaultComm, Modelo, Detalhe_Serial.Trim, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+            SaveInventoryReport(_deviceName, _deviceSerial, Data, DefaultComm, Modelo, Detalhe_Serial.Trim, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
             WriteXmlDataUSB(Detalhe_Serial.Trim, DefaultComm, Modelo, Data)
 
 
@@ -158,7 +158,7 @@ Partial Public Class GetData
             Dim Percent_Toner_Remaind As Integer = CInt((Page_MID_Color_Offset / Page_ULD_Color_Offset) * 100)
             _logger.TraceLog(ResourceStrings.GetString(82555392), ResourceStrings.GetString(82555683) & CStr(Percent_Toner_Remaind))
 
-            SaveToDB2_3(_deviceName, _deviceSerial, Hora, Modelo, DefaultComm, Detalhe_Serial.Trim, _dh.Toner, _dh.Color_Black, Toner_Black_Details, PageCount_Offset, Toner_Black_Offset, Percent_Toner_Remaind)
+            SaveSupplyLevel(_deviceName, _deviceSerial, Hora, Modelo, DefaultComm, Detalhe_Serial.Trim, _dh.Toner, _dh.Color_Black, Toner_Black_Details, PageCount_Offset, Toner_Black_Offset, Percent_Toner_Remaind)
 
             _logger.TraceLog(ResourceStrings.GetString(82555392), ResourceStrings.GetString(82555665))
         Catch ex As Exception
@@ -199,7 +199,7 @@ Partial Public Class GetData
             Dim Hora As String = Format(Date.Now, ResourceStrings.GetString(82413824))
 
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & Detalhe_Serial.Trim & ResourceStrings.GetString(82436922) & CStr(PageCount_Offset))
-            SaveDeviceDetails(_deviceName, _deviceSerial, Data, DefaultComm.Trim, Modelo, Detalhe_Serial.Trim, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+            SaveInventoryReport(_deviceName, _deviceSerial, Data, DefaultComm.Trim, Modelo, Detalhe_Serial.Trim, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
             WriteXmlDataUSB(Detalhe_Serial.Trim, DefaultComm, Modelo, Data)
 
 
@@ -229,7 +229,7 @@ Partial Public Class GetData
             Dim Percent_Toner_Remaind As Integer = CInt((Page_MID_Color_Offset / Page_ULD_Color_Offset) * 100)
             _logger.TraceLog(ResourceStrings.GetString(82555392), ResourceStrings.GetString(82555683) & CStr(Percent_Toner_Remaind))
 
-            SaveToDB2_3(_deviceName, _deviceSerial, Hora, Modelo, DefaultComm, Detalhe_Serial.Trim, _dh.Toner, _dh.Color_Black, Toner_Black_Details, PageCount_Offset, Toner_Black_Offset, Percent_Toner_Remaind)
+            SaveSupplyLevel(_deviceName, _deviceSerial, Hora, Modelo, DefaultComm, Detalhe_Serial.Trim, _dh.Toner, _dh.Color_Black, Toner_Black_Details, PageCount_Offset, Toner_Black_Offset, Percent_Toner_Remaind)
 
             _logger.TraceLog(ResourceStrings.GetString(82555392), ResourceStrings.GetString(82555665))
 
@@ -267,7 +267,7 @@ Partial Public Class GetData
 
             ' No toner data is read for this series; only the page count line is recorded.
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & Detalhe_Serial & ResourceStrings.GetString(82436922) & CStr(Pagecount_Offset))
-            SaveDeviceDetails(_deviceName, _deviceSerial, Data, DefaultComm, Modelo, Detalhe_Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+            SaveInventoryReport(_deviceName, _deviceSerial, Data, DefaultComm, Modelo, Detalhe_Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
             WriteXmlDataUSB(Detalhe_Serial, DefaultComm, Modelo, Data)
 
             _logger.TraceLog(ResourceStrings.GetString(82555802), ResourceStrings.GetString(82555761))
@@ -338,7 +338,7 @@ Partial Public Class GetData
                     _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & Detalhe_Serial & ResourceStrings.GetString(82396728) & CStr(Page_MID_Color_Offset))
 
                     'Salvando Arquivo XML
-                    SaveDeviceDetails(_deviceName, _deviceSerial, Data, DefaultComm, Modelo, Detalhe_Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                    SaveInventoryReport(_deviceName, _deviceSerial, Data, DefaultComm, Modelo, Detalhe_Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                     WriteXmlDataUSB(Detalhe_Serial, DefaultComm, Modelo, Data)
 
                     ' The file is deleted only after both saves succeed.
@@ -455,7 +455,7 @@ Partial Public Class GetData
 
         Dim DefaultComm As String = ResourceStrings.GetString(82412303)
 
-        ' These are cleared so that the empty checks after StartRead reflect only this address.
+        ' These are cleared so that the checks after StartRead reflect only this address.
         PJA_Modelo = String.Empty
         PJA_Serial = String.Empty
 
@@ -504,15 +504,15 @@ Partial Public Class GetData
 
                     ' The first read uses the per-address community, if a file exists for this
                     ' address. A second read with the default community follows only when both
-                    ' model and serial are still empty.
+                    ' model and serial are still unread ("PJA").
                     StartRead(Endereco, isEnderecoBase(Endereco, DefaultComm), ResourceStrings.GetString(82414568), False, User, Pwd)
 
 
-                    If PJA_Serial.Equals(String.Empty) And PJA_Modelo.Equals(String.Empty) Then
+                    If PJA_Serial.Equals("PJA") And PJA_Modelo.Equals("PJA") Then
 
                         StartRead(Endereco, DefaultComm, ResourceStrings.GetString(82414568), False, User, Pwd)
 
-                        If PJA_Modelo.Equals(String.Empty) And PJA_Serial.Equals(String.Empty) Then
+                        If PJA_Modelo.Equals("PJA") And PJA_Serial.Equals("PJA") Then
 
                             ' As a last resort, the result is built from a single queried value
                             ' plus a fixed second field.
@@ -595,7 +595,7 @@ Partial Public Class GetData
                 _logger.TraceLog(ResourceStrings.GetString(82556903), ResourceStrings.GetString(82561333))
                 ' Using disposes the client on every path, including a timeout that leaves the
                 ' connect still pending.
-                Using s As New Sockets.TcpClient
+                Using s As New System.Net.Sockets.TcpClient
                     _logger.TraceLog(ResourceStrings.GetString(82556903), ResourceStrings.GetString(82561289))
 
                     Dim Resultado As IAsyncResult = s.BeginConnect(Endereco, TcpPort, Nothing, Nothing)

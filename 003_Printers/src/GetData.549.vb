@@ -216,7 +216,7 @@ Partial Public Class GetData
     End Function
 
 
-    Function HexToASCII(ByVal hexString As String) As String
+    Function HexToString(ByVal hexString As String) As String
         Try
             ' The same separator stripping and upper-casing as IsHexadecimal, so both treat input
             ' alike. A Nothing input throws and returns the empty string.

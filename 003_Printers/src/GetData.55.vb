@@ -76,7 +76,7 @@ Partial Public Class GetData
             ' still fetched. If WriteXMLData throws, StoreDeviceRecord does not run.
             Try
                 WriteXMLData(ipAddress, community, snmpPort, source, printerType, modelName, logTime)
-                StoreDeviceRecord(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
+                SaveInventoryReport(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -169,7 +169,7 @@ Partial Public Class GetData
             ' logged and the alerts are still fetched.
             Try
                 WriteXMLData(ipAddress, community, snmpPort, source, printerType, modelName, logTime)
-                StoreDeviceRecord(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
+                SaveInventoryReport(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -311,7 +311,7 @@ Partial Public Class GetData
             ' above.
             Try
                 WriteXMLData(ipAddress, community, snmpPort, source, printerType, modelName, logTime)
-                StoreDeviceRecord(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
+                SaveInventoryReport(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -393,7 +393,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ipAddress, community, snmpPort, source, printerType, modelName, logTime)
-                StoreDeviceRecord(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
+                SaveInventoryReport(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -452,7 +452,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ipAddress, community, snmpPort, source, printerType, modelName, logTime)
-                StoreDeviceRecord(_deviceName, _deviceSerial, logTime, source, printerType, modelName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, vendor, family)
+                SaveInventoryReport(_deviceName, _deviceSerial, logTime, source, printerType, modelName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, vendor, family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

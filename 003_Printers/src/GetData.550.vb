@@ -432,7 +432,7 @@ Partial Public Class GetData
                                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & Leitura & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & Contador & ResourceStrings.GetString(82438990) & DataArray & ResourceStrings.GetString(82438990) & NumeroSerial & ResourceStrings.GetString(82438990) & SerialArray & ResourceStrings.GetString(82438990) & TipoSuprimento & ResourceStrings.GetString(82438990) & Perc & ResourceStrings.GetString(82438990) & Corr)
 
                                 'Registrando os dados do suprimento...
-                                LexmarkGetCounterData(Revenda, Cliente, Leitura, Modelo, ResourceStrings.GetString(82439669), DeviceSerial, TipoSuprimento, Corr, DataArray, Contador, NumeroSerial, Perc)
+                                SaveSupplyLevel(Revenda, Cliente, Leitura, Modelo, ResourceStrings.GetString(82439669), DeviceSerial, TipoSuprimento, Corr, DataArray, Contador, NumeroSerial, Perc)
 
                             End If
 

@@ -118,7 +118,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + nDateAux + ResourceStrings.GetString(82438990) + sCallerTraceLog + ResourceStrings.GetString(82438990) + CStr(j) + ResourceStrings.GetString(82438990) + objItem + ResourceStrings.GetString(82438990) + sTonerSerialNumber + ResourceStrings.GetString(82438990) + sTonerSNBarCodeSummary + ResourceStrings.GetString(82438990) + sPriman + ResourceStrings.GetString(82438990) + CStr(sTonerLevelPercent) + ResourceStrings.GetString(82438990) + sTonerManufacturerName)
                 ' This row is stored with nDateAux, while the device record uses nDate. It is
                 ' written only if the percent calculation and the detail line succeeded.
-                GravaTbDeviceData(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
 
             Catch ex As Exception
             End Try
@@ -140,7 +140,7 @@ Partial Public Class GetData
                 sTonerLevelPercent = CType(intCurrent / intmax * 100, Int32)
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + nDateAux + ResourceStrings.GetString(82438990) + sCallerTraceLog + ResourceStrings.GetString(82438990) + CStr(j) + ResourceStrings.GetString(82438990) + objItem + ResourceStrings.GetString(82438990) + sTonerSerialNumber + ResourceStrings.GetString(82438990) + sTonerSNBarCodeSummary + ResourceStrings.GetString(82438990) + sPriman + ResourceStrings.GetString(82438990) + CStr(sTonerLevelPercent) + ResourceStrings.GetString(82438990) + sTonerManufacturerName)
-                GravaTbDeviceData(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
 
             Catch ex As Exception
             End Try
@@ -162,7 +162,7 @@ Partial Public Class GetData
                 sTonerLevelPercent = CType(intCurrent / intmax * 100, Int32)
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + nDateAux + ResourceStrings.GetString(82438990) + sCallerTraceLog + ResourceStrings.GetString(82438990) + CStr(j) + ResourceStrings.GetString(82438990) + objItem + ResourceStrings.GetString(82438990) + sTonerSerialNumber + ResourceStrings.GetString(82438990) + sTonerSNBarCodeSummary + ResourceStrings.GetString(82438990) + sPriman + ResourceStrings.GetString(82438990) + CStr(sTonerLevelPercent) + ResourceStrings.GetString(82438990) + sTonerManufacturerName)
-                GravaTbDeviceData(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
 
             Catch ex As Exception
             End Try
@@ -184,7 +184,7 @@ Partial Public Class GetData
                 sTonerLevelPercent = CType(intCurrent / intmax * 100, Int32)
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + nDateAux + ResourceStrings.GetString(82438990) + sCallerTraceLog + ResourceStrings.GetString(82438990) + CStr(j) + ResourceStrings.GetString(82438990) + objItem + ResourceStrings.GetString(82438990) + sTonerSerialNumber + ResourceStrings.GetString(82438990) + sTonerSNBarCodeSummary + ResourceStrings.GetString(82438990) + sPriman + ResourceStrings.GetString(82438990) + CStr(sTonerLevelPercent) + ResourceStrings.GetString(82438990) + sTonerManufacturerName)
-                GravaTbDeviceData(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
 
             Catch ex As Exception
             End Try
@@ -206,7 +206,7 @@ Partial Public Class GetData
                 sTonerLevelPercent = CType(intCurrent / intmax * 100, Int32)
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + nDateAux + ResourceStrings.GetString(82438990) + sCallerTraceLog + ResourceStrings.GetString(82438990) + CStr(j) + ResourceStrings.GetString(82438990) + objItem + ResourceStrings.GetString(82438990) + sTonerSerialNumber + ResourceStrings.GetString(82438990) + sTonerSNBarCodeSummary + ResourceStrings.GetString(82438990) + sPriman + ResourceStrings.GetString(82438990) + CStr(sTonerLevelPercent) + ResourceStrings.GetString(82438990) + sTonerManufacturerName)
-                GravaTbDeviceData(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
 
             Catch ex As Exception
             End Try
@@ -228,7 +228,7 @@ Partial Public Class GetData
                 sTonerLevelPercent = CType(intCurrent / intmax * 100, Int32)
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + nDateAux + ResourceStrings.GetString(82438990) + sCallerTraceLog + ResourceStrings.GetString(82438990) + CStr(j) + ResourceStrings.GetString(82438990) + objItem + ResourceStrings.GetString(82438990) + sTonerSerialNumber + ResourceStrings.GetString(82438990) + sTonerSNBarCodeSummary + ResourceStrings.GetString(82438990) + sPriman + ResourceStrings.GetString(82438990) + CStr(sTonerLevelPercent) + ResourceStrings.GetString(82438990) + sTonerManufacturerName)
-                GravaTbDeviceData(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
 
             Catch ex As Exception
             End Try
@@ -252,7 +252,7 @@ Partial Public Class GetData
                 sTonerLevelPercent = CType(intCurrent / intmax * 100, Int32)
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + nDateAux + ResourceStrings.GetString(82438990) + sCallerTraceLog + ResourceStrings.GetString(82438990) + CStr(j) + ResourceStrings.GetString(82438990) + objItem + ResourceStrings.GetString(82438990) + sTonerSerialNumber + ResourceStrings.GetString(82438990) + sTonerSNBarCodeSummary + ResourceStrings.GetString(82438990) + sPriman + ResourceStrings.GetString(82438990) + CStr(sTonerLevelPercent) + ResourceStrings.GetString(82438990) + sTonerManufacturerName)
-                GravaTbDeviceData(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, nDateAux, sCallerMethod, ResourceStrings.GetString(82390056), sCallerTraceLog, sPriman, sTonerManufacturerName, objItem, j, sTonerSerialNumber, sTonerLevelPercent)
 
             Catch ex As Exception
             End Try
@@ -264,7 +264,7 @@ Partial Public Class GetData
                 ' failure in either one is logged here, and execution still continues to the
                 ' alert and event reads below.
                 WriteXMLData(sNetworkAddress, sCommunity, sSnmpVersion, sSnmpGetResult, sCallerMethod, sCallerTraceLog, nDate)
-                GravaTbDevice(_deviceName, _deviceSerial, nDate, sSnmpGetResult, sCallerMethod, sCallerTraceLog, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, sNetworkAddress, String.Empty, dtDevice, dtBarCode)
+                SaveInventoryReport(_deviceName, _deviceSerial, nDate, sSnmpGetResult, sCallerMethod, sCallerTraceLog, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, sNetworkAddress, String.Empty, dtDevice, dtBarCode)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -365,7 +365,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(sNetworkAddress, sCommunity, sSnmpVersion, sSnmpGetResult, sCallerMethod, sCallerTraceLog, nDate)
-                GravaTbDevice(_deviceName, _deviceSerial, nDate, sSnmpGetResult, sCallerMethod, sCallerTraceLog, nMachine, nManufacture, sServiceStatus, String.Empty, String.Empty, sNetworkAddress, nSerial, dtDevice, dtBarCode)
+                SaveInventoryReport(_deviceName, _deviceSerial, nDate, sSnmpGetResult, sCallerMethod, sCallerTraceLog, nMachine, nManufacture, sServiceStatus, String.Empty, String.Empty, sNetworkAddress, nSerial, dtDevice, dtBarCode)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -446,7 +446,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(sNetworkAddress, sCommunity, sSnmpVersion, sSnmpGetResult, sCallerMethod, sCallerTraceLog, nDate)
-                GravaTbDevice(_deviceName, _deviceSerial, nDate, sSnmpGetResult, sCallerMethod, sCallerTraceLog, nMachine, nManufacture, sServiceStatus, String.Empty, String.Empty, sNetworkAddress, nSerial, dtDevice, dtBarCode)
+                SaveInventoryReport(_deviceName, _deviceSerial, nDate, sSnmpGetResult, sCallerMethod, sCallerTraceLog, nMachine, nManufacture, sServiceStatus, String.Empty, String.Empty, sNetworkAddress, nSerial, dtDevice, dtBarCode)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -545,7 +545,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(sNetworkAddress, sCommunity, sSnmpVersion, sSnmpGetResult, sCallerMethod, sCallerTraceLog, nDate)
-                GravaTbDevice(_deviceName, _deviceSerial, nDate, sSnmpGetResult, sCallerMethod, sCallerTraceLog, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, sNetworkAddress, String.Empty, dtDevice, dtBarCode)
+                SaveInventoryReport(_deviceName, _deviceSerial, nDate, sSnmpGetResult, sCallerMethod, sCallerTraceLog, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, sNetworkAddress, String.Empty, dtDevice, dtBarCode)
 
                 Alertas = GetDeviceAlerts(sNetworkAddress, sCommunity, sSnmpVersion)
                 Eventos = _deviceEvents.GetDeviceAlerts(sNetworkAddress, sCommunity, sSnmpVersion, sCallerTraceLog, _deviceName, _deviceSerial, nTotalPages)

@@ -38,7 +38,7 @@ Partial Public Class GetData
             ' alerts and events.
             Try
                 WriteXMLData(ip, community, version, globalGeneric, UsageUnits, globalDeviceBrand, globalDeviceName)
-                SaveDeviceReport(_deviceName, _deviceSerial, globalDeviceName, globalGeneric, UsageUnits, globalDeviceBrand, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, globalTDIsystem, globalTDIglobalvar)
+                SaveInventoryReport(_deviceName, _deviceSerial, globalDeviceName, globalGeneric, UsageUnits, globalDeviceBrand, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, globalTDIsystem, globalTDIglobalvar)
             Catch ex As Exception
                 _errorLog.Add("-----------------------------")
                 ' This is a fixed marker line. The exception text follows on the next entry.
@@ -86,7 +86,7 @@ Partial Public Class GetData
             ReadSnmpSampleRounded(ip, community, version, TimeString, globalDeviceModelId, globalDeviceModelId, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, UsageUnits, ResourceStrings.GetString(82390056), _deviceSerial, globalDeviceBrand)
             Try
                 WriteXMLData(ip, community, version, globalGeneric, UsageUnits, globalDeviceBrand, globalDeviceName)
-                SaveDeviceReport(_deviceName, _deviceSerial, globalDeviceName, globalGeneric, UsageUnits, globalDeviceBrand, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, globalTDIsystem, globalTDIglobalvar)
+                SaveInventoryReport(_deviceName, _deviceSerial, globalDeviceName, globalGeneric, UsageUnits, globalDeviceBrand, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, globalTDIsystem, globalTDIglobalvar)
             Catch ex As Exception
                 _errorLog.Add("-----------------------------")
                 _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & " - XMLErrorTroubleShoot.Message")
@@ -126,7 +126,7 @@ Partial Public Class GetData
             ReadSnmpSampleRounded(ip, community, version, TimeString, globalDeviceModelId, globalDeviceModelId, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, UsageUnits, ResourceStrings.GetString(82390056), _deviceSerial, globalDeviceBrand)
             Try
                 WriteXMLData(ip, community, version, globalGeneric, UsageUnits, globalDeviceBrand, globalDeviceName)
-                SaveDeviceReport(_deviceName, _deviceSerial, globalDeviceName, globalGeneric, UsageUnits, globalDeviceBrand, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, globalTDIsystem, globalTDIglobalvar)
+                SaveInventoryReport(_deviceName, _deviceSerial, globalDeviceName, globalGeneric, UsageUnits, globalDeviceBrand, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, globalTDIsystem, globalTDIglobalvar)
             Catch ex As Exception
                 _errorLog.Add("-----------------------------")
                 _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & " - XMLErrorTroubleShoot.Message")
@@ -177,7 +177,7 @@ Partial Public Class GetData
             ReadSnmpSampleDirect(ip, community, version, TimeString, globalDeviceModelId, globalDeviceModelId, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Waste_Toner, _dh.Color_Na, UsageUnits, ResourceStrings.GetString(82390056), _deviceSerial, globalDeviceBrand)
             Try
                 WriteXMLData(ip, community, version, usageType, UsageUnits, globalDeviceBrand, globalDeviceName)
-                SaveDeviceReport(_deviceName, _deviceSerial, globalDeviceName, usageType, UsageUnits, globalDeviceBrand, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, globalTDIsystem, globalTDIglobalvar)
+                SaveInventoryReport(_deviceName, _deviceSerial, globalDeviceName, usageType, UsageUnits, globalDeviceBrand, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, globalTDIsystem, globalTDIglobalvar)
             Catch ex As Exception
                 _errorLog.Add("-----------------------------")
                 _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & " - XMLErrorTroubleShoot.Message")
@@ -302,7 +302,7 @@ Partial Public Class GetData
                 ' The 82390056 string fills the first of these two slots in every poll method.
                 ' Only the variable names are swapped here, not the values.
                 WriteXMLData(ip, community, version, usageUnits, globalTDIusageType, globalDeviceBrand, globalDeviceName)
-                SaveDeviceReport(_deviceName, _deviceSerial, globalDeviceName, usageUnits, globalTDIusageType, globalDeviceBrand, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, globalTDIsystem, globalTDIglobalvar)
+                SaveInventoryReport(_deviceName, _deviceSerial, globalDeviceName, usageUnits, globalTDIusageType, globalDeviceBrand, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, globalTDIsystem, globalTDIglobalvar)
             Catch ex As Exception
                 _errorLog.Add("-----------------------------")
                 _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & " - XMLErrorTroubleShoot.Message")
@@ -382,7 +382,7 @@ Partial Public Class GetData
                 WriteXMLData(ip, community, version, usageUnits, globalTDIusageType, globalDeviceBrand, globalDeviceName)
                 ' Arguments are positional. deviceDetail3 comes before printer_m_type, and
                 ' deviceDetail2 comes after ip, not in query order.
-                SaveDeviceReport(_deviceName, _deviceSerial, globalDeviceName, usageUnits, globalTDIusageType, globalDeviceBrand, deviceDetail1, deviceDetail3, printer_m_type, String.Empty, String.Empty, ip, deviceDetail2, globalTDIsystem, globalTDIglobalvar)
+                SaveInventoryReport(_deviceName, _deviceSerial, globalDeviceName, usageUnits, globalTDIusageType, globalDeviceBrand, deviceDetail1, deviceDetail3, printer_m_type, String.Empty, String.Empty, ip, deviceDetail2, globalTDIsystem, globalTDIglobalvar)
             Catch ex As Exception
                 _errorLog.Add("-----------------------------")
                 _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & " - XMLErrorTroubleShoot.Message")

@@ -133,7 +133,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & udtDate & ResourceStrings.GetString(82438990) & udtSerial & ResourceStrings.GetString(82380196) & udtTonerPctPrt)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & udtDate & ResourceStrings.GetString(82438990) & udtSerial & ResourceStrings.GetString(82437485) & udtTotalImpCopia)
 
-            gravaDadosImpressoraMono(udtHost, udtString, udtSnmpVerStr, udtDeviceType, udtSerial, udtTotalImp, udtTotalImpFrente)
+            WriteXMLData(udtHost, udtString, udtSnmpVerStr, udtDeviceType, udtSerial, udtTotalImp, udtTotalImpFrente)
 
             ' This inner Catch takes every exception type. That includes an SnmpException raised
             ' while WriteXMLData or InsertXMLToDataBase runs, so a failed write is logged here and
@@ -144,7 +144,7 @@ Partial Public Class GetData
                 ' Arguments 7 to 9 and 13 carry toner and color-count text in PollDeviceStatus4
                 ' and PollColorCounters. This routine passes String.Empty for them, as every
                 ' routine does for 10 and 11.
-                InsertXMLToDataBase(_deviceName, _deviceSerial, udtDate, udtTonerDescPrt, udtDeviceType, udtSerial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, udtHost, String.Empty, xModel, xDeviceSerial)
+                SaveInventoryReport(_deviceName, _deviceSerial, udtDate, udtTonerDescPrt, udtDeviceType, udtSerial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, udtHost, String.Empty, xModel, xDeviceSerial)
 
             Catch ex As Exception
                 ' Each failure writes a block framed by the same marker line at start and end.
@@ -276,7 +276,7 @@ Partial Public Class GetData
                 WriteXMLData(udtHost, udtString, udtSnmpVerStr, udtTonerDescPrt, udtDeviceType, udtSerial, udtDate)
                 ' The toner readings and udtCountCor go in as text with no conversion, and
                 ' udtCountCor may be empty when the Select Case above found no match.
-                InsertXMLToDataBase(_deviceName, _deviceSerial, udtDate, udtTonerDescPrt, udtDeviceType, udtSerial, udtTonerPrt, udtTonerPctPrt, udtCountCor, String.Empty, String.Empty, udtHost, udtTonerMaxPrt, xModel, xDeviceSerial)
+                SaveInventoryReport(_deviceName, _deviceSerial, udtDate, udtTonerDescPrt, udtDeviceType, udtSerial, udtTonerPrt, udtTonerPctPrt, udtCountCor, String.Empty, String.Empty, udtHost, udtTonerMaxPrt, xModel, xDeviceSerial)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -369,7 +369,7 @@ Partial Public Class GetData
             Try
                 'Sempre gera XML ( Registros )
                 WriteXMLData(udtHost, udtString, udtSnmpVerStr, udtTonerDescPrt, udtDeviceType, udtSerial, udtDate)
-                InsertXMLToDataBase(_deviceName, _deviceSerial, udtDate, udtTonerDescPrt, udtDeviceType, udtSerial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, udtHost, String.Empty, xModel, xDeviceSerial)
+                SaveInventoryReport(_deviceName, _deviceSerial, udtDate, udtTonerDescPrt, udtDeviceType, udtSerial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, udtHost, String.Empty, xModel, xDeviceSerial)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -454,7 +454,7 @@ Partial Public Class GetData
             Try
                 'Sempre gera XML ( Registros )
                 WriteXMLData(udtHost, udtString, udtSnmpVerStr, udtTonerDescPrt, udtDeviceType, udtSerial, udtDate)
-                InsertXMLToDataBase(_deviceName, _deviceSerial, udtDate, udtTonerDescPrt, udtDeviceType, udtSerial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, udtHost, String.Empty, xModel, xDeviceSerial)
+                SaveInventoryReport(_deviceName, _deviceSerial, udtDate, udtTonerDescPrt, udtDeviceType, udtSerial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, udtHost, String.Empty, xModel, xDeviceSerial)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -608,7 +608,7 @@ Partial Public Class GetData
             Try
                 'Sempre gera XML ( Registros )
                 WriteXMLData(udtHost, udtString, udtSnmpVerStr, udtTonerDescPrt, udtDeviceType, udtSerial, udtDate)
-                InsertXMLToDataBase(_deviceName, _deviceSerial, udtDate, udtTonerDescPrt, udtDeviceType, udtSerial, udtTonerPrt, udtTonerPctPrt, udtCountCor, String.Empty, String.Empty, udtHost, udtTonerMaxPrt, xModel, xDeviceSerial)
+                SaveInventoryReport(_deviceName, _deviceSerial, udtDate, udtTonerDescPrt, udtDeviceType, udtSerial, udtTonerPrt, udtTonerPctPrt, udtCountCor, String.Empty, String.Empty, udtHost, udtTonerMaxPrt, xModel, xDeviceSerial)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

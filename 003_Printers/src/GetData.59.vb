@@ -89,7 +89,7 @@ Partial Public Class GetData
             ' goes on. Alerts below are still gathered when the file write fails.
             Try
                 WriteXMLData(address, community, version, manufacturer, description, hostName, readDate)
-                SaveDeviceInventory(_deviceName, _deviceSerial, readDate, manufacturer, description, hostName, model, ipText, colorName, String.Empty, String.Empty, address, serialNumber, colorType, deviceKind)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, description, hostName, model, ipText, colorName, String.Empty, String.Empty, address, serialNumber, colorType, deviceKind)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -205,7 +205,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(address, community, version, manufacturer, description, hostName, readDate)
-                SaveDeviceInventory(_deviceName, _deviceSerial, readDate, manufacturer, description, hostName, model, ipText, colorName, String.Empty, String.Empty, address, serialNumber, colorType, deviceKind)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, description, hostName, model, ipText, colorName, String.Empty, String.Empty, address, serialNumber, colorType, deviceKind)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -237,8 +237,8 @@ Partial Public Class GetData
 
             ' CreateDirectory is needed before the writer below, which fails when the folder does
             ' not exist.
-            If Directory.Exists(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82391330)).Equals(False) Then
-                Directory.CreateDirectory(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82391330))
+            If Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82391330)).Equals(False) Then
+                Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82391330))
             End If
 
             Dim LastPage As String = String.Empty
@@ -262,7 +262,7 @@ Partial Public Class GetData
                 document.XmlResolver = Nothing
                 ' The file name is built from DeviceSerial alone, so two calls with the same
                 ' serial share one file.
-                document.Load(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82391788) & DeviceSerial & ResourceStrings.GetString(82414409))
+                document.Load(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82391788) & DeviceSerial & ResourceStrings.GetString(82414409))
 
                 ' If the file is missing or either node is absent, this throws. The handler logs
                 ' it and LastPage stays empty, so the rewritten file carries an empty last page.
@@ -274,7 +274,7 @@ Partial Public Class GetData
 
             ' This is the same path that was just read, so the old file is replaced in full. Only
             ' LastPage is carried over from it. With Nothing as encoding, the writer uses UTF-8.
-            Dim writer As New XmlTextWriter(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82391788) & DeviceSerial & ResourceStrings.GetString(82414409), Nothing)
+            Dim writer As New XmlTextWriter(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82391788) & DeviceSerial & ResourceStrings.GetString(82414409), Nothing)
             writer.WriteStartDocument()
             writer.Formatting = Formatting.Indented
             writer.WriteStartElement(ResourceStrings.GetString(82414402))
@@ -356,7 +356,7 @@ Partial Public Class GetData
                 ' Positional arguments map reply indexes 0, 1, 2, 4 and 3 to the inventory in that
                 ' order. The index list at the request must stay in step with this.
                 WriteXMLData(address, community, version, descriptionParts(0), CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString, CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString, readDate)
-                SaveDeviceInventory(_deviceName, _deviceSerial, readDate, descriptionParts(0), CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString, CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString, CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString, CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString, String.Empty, String.Empty, String.Empty, address, CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString, colorType, deviceKind)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, descriptionParts(0), CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString, CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString, CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString, CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString, String.Empty, String.Empty, String.Empty, address, CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString, colorType, deviceKind)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -174,7 +174,7 @@ Partial Public Class GetData
                 ' 35. A maxCapacity of zero produces Infinity or NaN, CInt throws
                 ' OverflowException, and the catch below handles it.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeNow & ResourceStrings.GetString(82438990) & sysObjectId & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & originalToner & ResourceStrings.GetString(82438990) & tonerCode & ResourceStrings.GetString(82438990) & tonerColor & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & CInt(currentLevel / maxCapacity * 100) & ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                AddTonerReading(_deviceName, _deviceSerial, timeStamp, sysDescr, modelName, sysObjectId, _dh.Toner, _dh.Color_Black, originalToner, totalCounter, tonerCode, CInt(currentLevel / maxCapacity * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, sysDescr, modelName, sysObjectId, _dh.Toner, _dh.Color_Black, originalToner, totalCounter, tonerCode, CInt(currentLevel / maxCapacity * 100))
 
                 ' Extra counters are processed only for this one exact device name. totalCounter
                 ' is passed for two arguments.
@@ -200,7 +200,7 @@ Partial Public Class GetData
                 WriteXMLData(address, community, versionCode, modelName, sysDescr, sysObjectId, timeNow)
 
                 ' Pagers Data File
-                WritePagersData(_deviceName, _deviceSerial, timeNow, modelName, sysDescr, sysObjectId, sysContact, extraInfo, colorDepth, deviceInfo, sysName, address, sysLocation, reportField1, reportField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeNow, modelName, sysDescr, sysObjectId, sysContact, extraInfo, colorDepth, deviceInfo, sysName, address, sysLocation, reportField1, reportField2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

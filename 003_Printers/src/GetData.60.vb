@@ -78,7 +78,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & tonerLevel & ResourceStrings.GetString(82438990) & color)
                 ' The detail line is added before the save. If the save throws, the empty Catch
                 ' leaves the line in place with no stored reading.
-                SaveSupplyReading(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, pageCount, partNumber, tonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, pageCount, partNumber, tonerLevel)
             Catch
             End Try
             Try
@@ -91,7 +91,7 @@ Partial Public Class GetData
                 ' Same parsing as toner, but from the drum marker.
                 drumLevel = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf(ResourceStrings.GetString(82392291)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & drumLevel & ResourceStrings.GetString(82438990) & color)
-                SaveSupplyReading(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, pageCount, partNumber, drumLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, pageCount, partNumber, drumLevel)
             Catch
             End Try
             Try
@@ -104,7 +104,7 @@ Partial Public Class GetData
                 ' Same parsing as toner, but from the laser marker.
                 laserLevel = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf(ResourceStrings.GetString(82392269)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & laserLevel & ResourceStrings.GetString(82438990) & color)
-                SaveSupplyReading(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, pageCount, partNumber, laserLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, pageCount, partNumber, laserLevel)
             Catch
             End Try
             Try
@@ -117,7 +117,7 @@ Partial Public Class GetData
                 ' Same parsing as toner, but from the fuser marker.
                 fuserLevel = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf(ResourceStrings.GetString(82392247)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & fuserLevel & ResourceStrings.GetString(82438990) & color)
-                SaveSupplyReading(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, pageCount, partNumber, fuserLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, pageCount, partNumber, fuserLevel)
             Catch
             End Try
         Catch ex As SnmpSharpNet.SnmpException
@@ -191,7 +191,7 @@ Partial Public Class GetData
                 level = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf(ResourceStrings.GetString(82392312)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100)
                 color = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & counter & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & level & ResourceStrings.GetString(82438990) & color)
-                SaveSupplyReading(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, counter, partNumber, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, counter, partNumber, level)
             Catch
             End Try
             Try
@@ -204,7 +204,7 @@ Partial Public Class GetData
                 ' before it is written, so a stale level is never saved.
                 level = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf(ResourceStrings.GetString(82392291)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & counter & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & level & ResourceStrings.GetString(82438990) & color)
-                SaveSupplyReading(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, counter, partNumber, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, counter, partNumber, level)
             Catch
             End Try
             Try
@@ -215,7 +215,7 @@ Partial Public Class GetData
                 description = String.Empty
                 level = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf(ResourceStrings.GetString(82392269)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & counter & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & level & ResourceStrings.GetString(82438990) & color)
-                SaveSupplyReading(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, counter, partNumber, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, counter, partNumber, level)
             Catch
             End Try
             Try
@@ -226,7 +226,7 @@ Partial Public Class GetData
                 description = String.Empty
                 level = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf(ResourceStrings.GetString(82392247)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82438990) & counter & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & level & ResourceStrings.GetString(82438990) & color)
-                SaveSupplyReading(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, counter, partNumber, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, readDate, deviceModel, extraInfo, deviceInfo, supplyName, color, supplyCode, counter, partNumber, level)
             Catch
             End Try
         Catch ex As SnmpSharpNet.SnmpException

@@ -245,7 +245,7 @@ Partial Public Class GetData
                 ' The values are passed in this order, not in varbind index order (value4 before
                 ' value6 before value5, and value3 near the end). Keep the order when editing
                 ' either signature.
-                SaveDeviceSnapshot(_deviceName, _deviceSerial, timestamp, deviceType, deviceInfo, deviceModel, value2, value4, statusText, value6, value5, ip, value3, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, deviceType, deviceInfo, deviceModel, value2, value4, statusText, value6, value5, ip, value3, fixedValue1, fixedValue2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -241,7 +241,7 @@ Partial Public Class GetData
                 ' Passing value6 before value5 keeps the same request OIDs in these argument
                 ' positions as in CollectPrinterStatus3, where those two Adds are in the opposite
                 ' order.
-                SaveDeviceReport(_deviceName, _deviceSerial, timestamp, firstValueParts(0), firstValueText, deviceInfo, value2, value4, statusText, value6, value5, ipAddress, value3, reportName, reportFile)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, firstValueParts(0), firstValueText, deviceInfo, value2, value4, statusText, value6, value5, ipAddress, value3, reportName, reportFile)
 
             Catch saveError As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -392,7 +392,7 @@ Partial Public Class GetData
                 ' firstValueParts(0) has in CollectPrinterData7.
                 WriteXMLData(ipAddress, community, version, supplyText, firstValue, deviceInfo, timestamp)
 
-                SaveDeviceReport(_deviceName, _deviceSerial, timestamp, supplyText, firstValue, deviceInfo, value2, value4, statusText, value5, value6, ipAddress, value3, reportName, reportFile)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, supplyText, firstValue, deviceInfo, value2, value4, statusText, value5, value6, ipAddress, value3, reportName, reportFile)
 
             Catch saveError As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -140,7 +140,7 @@ Partial Public Class GetData
 
                 WriteXMLData(hostAddress, community, version, reportType, value0, value1, collectDate)
 
-                SaveCollectedData(_deviceName, _deviceSerial, collectDate, reportType, value0, value1, value2, value4, networkType, value5, value6, hostAddress, value3, fixedField1, fixedField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectDate, reportType, value0, value1, value2, value4, networkType, value5, value6, hostAddress, value3, fixedField1, fixedField2)
 
             Catch exXML As Exception
                 ' This runs when WriteXMLData or SaveCollectedData throws. A failure in
@@ -300,7 +300,7 @@ Partial Public Class GetData
 
                 WriteXMLData(hostAddress, community, version, reportType, value0, value1, collectDate)
 
-                SaveCollectedData(_deviceName, _deviceSerial, collectDate, reportType, value0, value1, value2, value4, networkType, value5, value6, hostAddress, value3, fixedField1, fixedField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, collectDate, reportType, value0, value1, value2, value4, networkType, value5, value6, hostAddress, value3, fixedField1, fixedField2)
 
             Catch exXML As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -128,7 +128,7 @@ Partial Public Class GetData
                 level = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf("1.5."), 20).Substring(15, 5).Replace("-", String.Empty), 16) / 100)
                 color = _dh.Color_Black
                 _detailLines.Add(_deviceName + ";" + _deviceSerial + ";" + timestamp + ";" + value1 + ";" + CStr(totalCount) + ";" + supplyType + ";" + serialDoc + ";" + supplyCode + ";" + supplyName + ";" + CStr(level) + ";" + color)
-                dl(_deviceName, _deviceSerial, displayTime, value0, baseValue, value1, supplyName, color, supplyType, totalCount, serialDoc, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, displayTime, value0, baseValue, value1, supplyName, color, supplyType, totalCount, serialDoc, level)
 
                 supplyName = _dh.Drum_Photoconductor
                 supplyType = "Drum_Photoconductor"
@@ -137,7 +137,7 @@ Partial Public Class GetData
                 supplyCode = "0"
                 level = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf("1.11."), 20).Substring(15, 5).Replace("-", String.Empty), 16) / 100)
                 _detailLines.Add(_deviceName + ";" + _deviceSerial + ";" + timestamp + ";" + value1 + ";" + CStr(totalCount) + ";" + supplyType + ";" + serialDoc + ";" + supplyCode + ";" + supplyName + ";" + CStr(level) + ";" + color)
-                dl(_deviceName, _deviceSerial, displayTime, value0, baseValue, value1, supplyName, color, supplyType, totalCount, serialDoc, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, displayTime, value0, baseValue, value1, supplyName, color, supplyType, totalCount, serialDoc, level)
 
                 supplyName = _dh.Laser
                 supplyType = "Laser"
@@ -146,7 +146,7 @@ Partial Public Class GetData
                 supplyCode = "0"
                 level = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf("1.9."), 20).Substring(15, 5).Replace("-", String.Empty), 16) / 100)
                 _detailLines.Add(_deviceName + ";" + _deviceSerial + ";" + timestamp + ";" + value1 + ";" + CStr(totalCount) + ";" + supplyType + ";" + serialDoc + ";" + supplyCode + ";" + supplyName + ";" + CStr(level) + ";" + color)
-                dl(_deviceName, _deviceSerial, displayTime, value0, baseValue, value1, supplyName, color, supplyType, totalCount, serialDoc, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, displayTime, value0, baseValue, value1, supplyName, color, supplyType, totalCount, serialDoc, level)
 
                 supplyName = _dh.Fuser
                 supplyType = "Fuser"
@@ -155,7 +155,7 @@ Partial Public Class GetData
                 supplyCode = "0"
                 level = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf("1.7."), 20).Substring(15, 5).Replace("-", String.Empty), 16) / 100)
                 _detailLines.Add(_deviceName + ";" + _deviceSerial + ";" + timestamp + ";" + value1 + ";" + CStr(totalCount) + ";" + supplyType + ";" + serialDoc + ";" + supplyCode + ";" + supplyName + ";" + CStr(level) + ";" + color)
-                dl(_deviceName, _deviceSerial, displayTime, value0, baseValue, value1, supplyName, color, supplyType, totalCount, serialDoc, level)
+                SaveSupplyLevel(_deviceName, _deviceSerial, displayTime, value0, baseValue, value1, supplyName, color, supplyType, totalCount, serialDoc, level)
             Catch
             End Try
             Try
@@ -163,7 +163,7 @@ Partial Public Class GetData
                 ' is never called. The error is appended to _errorLog and flushed by
                 ' GravaLogError.
                 WriteXMLData(hostIp, community, versionText, baseValue, value0, value1, timestamp)
-                dm(_deviceName, _deviceSerial, timestamp, baseValue, value0, value1, value2, value4, statusText, value6, value5, hostIp, value3, codeList1, codeList2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, baseValue, value0, value1, value2, value4, statusText, value6, value5, hostIp, value3, codeList1, codeList2)
             Catch ex As Exception
                 _errorLog.Add("=========================================")
                 _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm") + " GRAVA POR ARQUIVO XML")

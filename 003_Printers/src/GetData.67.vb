@@ -181,7 +181,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(deviceIp, community, versionText, reportKey, value0, value1, reportDate)
-                SaveDeviceReadings(_deviceName, _deviceSerial, reportDate, reportKey, value0, value1, value2, value4, trayState, value6, value5, deviceIp, value3, sourceCode, modeCode)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, reportKey, value0, value1, value2, value4, trayState, value6, value5, deviceIp, value3, sourceCode, modeCode)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -48,7 +48,7 @@ Partial Public Class GetData
             End Select
 
             ' Port 161, 2000 ms timeout, 1 retry.
-            Dim target As New UdpTarget(New IpAddress(ipAddress), 161, 2000, 1)
+            Dim target As New UdpTarget(New SnmpSharpNet.IpAddress(ipAddress), 161, 2000, 1)
 
             'Make SNMP request
             request = New Pdu(PduType.Get)
@@ -150,7 +150,7 @@ Partial Public Class GetData
             ' ReadSupplyLevels and the alert reads are outside this block.
             Try
                 WriteXMLData(ipAddress, community, version, baseOid, description, model, timestamp)
-                SavePrinterStatus(_deviceName, _deviceSerial, timestamp, baseOid, description, model, value2, value4, PrinterStatus, value5, value6, ipAddress, value3, levelOid, counterOid)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, baseOid, description, model, value2, value4, PrinterStatus, value5, value6, ipAddress, value3, levelOid, counterOid)
             Catch ex As Exception
                 ' Blank entries bracket each error so that entries stay apart in the log.
                 _errorLog.Add("")

@@ -126,7 +126,7 @@ Partial Public Class GetData
             Me.Eventos = _deviceEvents.GetDeviceAlerts(ip, com, ver, cpyFile, Me._deviceName, Me._deviceSerial, count_black_white)
             Try
                 WriteXMLData(ip, com, ver, deviceProfile, descDevice, cpyFile, subject_CurrentDateTime)
-                gravaBanco(_deviceName, _deviceSerial, subject_CurrentDateTime, deviceProfile, descDevice, cpyFile, snmpValue2, snmpValue4, printer_status, snmpValue5, snmpValue6, ip, snmpValue3, oid_Model_Name, oid_Serial_Number)
+                SaveInventoryReport(_deviceName, _deviceSerial, subject_CurrentDateTime, deviceProfile, descDevice, cpyFile, snmpValue2, snmpValue4, printer_status, snmpValue5, snmpValue6, ip, snmpValue3, oid_Model_Name, oid_Serial_Number)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -257,7 +257,7 @@ Partial Public Class GetData
             Me.Eventos = _deviceEvents.GetDeviceAlerts(ip, com, ver, cpyFile, Me._deviceName, Me._deviceSerial, count_black_white)
             Try
                 WriteXMLData(ip, com, ver, deviceProfile, descDevice, cpyFile, subject_CurrentDateTime)
-                gravaBanco(_deviceName, _deviceSerial, subject_CurrentDateTime, deviceProfile, descDevice, cpyFile, snmpValue2, snmpValue4, printer_status, snmpValue5, snmpValue6, ip, snmpValue3, oid_Model_Name, oid_Serial_Number)
+                SaveInventoryReport(_deviceName, _deviceSerial, subject_CurrentDateTime, deviceProfile, descDevice, cpyFile, snmpValue2, snmpValue4, printer_status, snmpValue5, snmpValue6, ip, snmpValue3, oid_Model_Name, oid_Serial_Number)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

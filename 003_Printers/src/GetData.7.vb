@@ -197,7 +197,7 @@ Partial Public Class GetData
             ' match RecordDeviceInfo's parameters.
             Try
                 WriteXMLData(Printer, Community, Protocol, StatusText, ServDescr, DeviceModel, DateText)
-                RecordDeviceInfo(_deviceName, _deviceSerial, DateText, StatusText, ServDescr, DeviceModel, ServAddress, ServName, ServicesText, DetailText2, DetailText1, Printer, ServContact, ReadMethod, CounterType)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateText, StatusText, ServDescr, DeviceModel, ServAddress, ServName, ServicesText, DetailText2, DetailText1, Printer, ServContact, ReadMethod, CounterType)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -158,7 +158,7 @@ Partial Public Class GetData
 
         'Cria novo arquivo XML para equipamento
         WriteXMLData(IP, Community, snmpVersion, StatusExistentes, Versao, SerialNumber, data)
-        WriteDBData(_deviceName, _deviceSerial, data, StatusExistentes, Versao, SerialNumber, TotalImpressoNeg, TotalDigitalizado, Status, TotalCopias, TotalFax, IP, TotalImpressoCor, ServDesc, version)
+        SaveInventoryReport(_deviceName, _deviceSerial, data, StatusExistentes, Versao, SerialNumber, TotalImpressoNeg, TotalDigitalizado, Status, TotalCopias, TotalFax, IP, TotalImpressoCor, ServDesc, version)
 
       Catch ex As Exception
         _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -287,7 +287,7 @@ Partial Public Class GetData
 
         'Cria novo arquivo XML para equipamento
         WriteXMLData(IP, Community, snmpVersion, StatusExistentes, Versao, SerialNumber, data)
-        WriteDBData(_deviceName, _deviceSerial, data, StatusExistentes, Versao, SerialNumber, NumeroFuncoes, TotalImpressoNeg, Status, TotalPapel, TotalImpressoEsc, IP, TotalImpresso, DeviceHomologNumb, version)
+        SaveInventoryReport(_deviceName, _deviceSerial, data, StatusExistentes, Versao, SerialNumber, NumeroFuncoes, TotalImpressoNeg, Status, TotalPapel, TotalImpressoEsc, IP, TotalImpresso, DeviceHomologNumb, version)
 
       Catch ex As Exception
         _errorLog.Add(ResourceStrings.GetString(82438662))

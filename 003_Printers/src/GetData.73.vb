@@ -151,7 +151,7 @@ Partial Public Class GetData
                 WriteXMLData(deviceAddress, community, snmpVersion, recordCode, deviceName, ticks, reportDate)
                 ' The arguments are positional. PollDeviceStatus5 passes its values in the same
                 ' slots, with empty strings for status and two of the readings.
-                dm(_deviceName, _deviceSerial, reportDate, recordCode, deviceName, ticks, value2, value4, statusText, value6, value5, deviceAddress, value3, primaryGuid, secondaryGuid)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, recordCode, deviceName, ticks, value2, value4, statusText, value6, value5, deviceAddress, value3, primaryGuid, secondaryGuid)
 
             Catch ex As Exception
 
@@ -222,7 +222,7 @@ Partial Public Class GetData
                 WriteXMLData(deviceAddress, community, snmpVersion, "65535,0,0", deviceName, ticks, reportDate)
                 ' The empty strings fill the status slot and the two reading slots that
                 ' QueryDeviceSnmp4 supplies.
-                dm(_deviceName, _deviceSerial, reportDate, "65535,0,0", deviceName, ticks, macAddress, printerState, String.Empty, String.Empty, String.Empty, deviceAddress, systemInfo, primaryGuid, secondaryGuid)
+                SaveInventoryReport(_deviceName, _deviceSerial, reportDate, "65535,0,0", deviceName, ticks, macAddress, printerState, String.Empty, String.Empty, String.Empty, deviceAddress, systemInfo, primaryGuid, secondaryGuid)
 
             Catch ex As Exception
 

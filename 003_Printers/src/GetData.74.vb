@@ -191,10 +191,10 @@ Partial Public Class GetData
 
             'Pick-up Roller Kit
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data & ResourceStrings.GetString(82438990) & Info & ResourceStrings.GetString(82438990) & intColosso & ResourceStrings.GetString(82395930) & _dh.Pickup_Roller & ResourceStrings.GetString(82438990) & intToke & ResourceStrings.GetString(82438990) & _dh.Color_Na)
-            SaveMaintenanceItem(_deviceName, _deviceSerial, datahojeBR, DadosMaquinas, Header, Info, CStr(_dh.Pickup_Roller), _dh.Color_Na, ResourceStrings.GetString(82395911), intColosso, ResourceStrings.GetString(82413855), intToke)
+            SaveSupplyLevel(_deviceName, _deviceSerial, datahojeBR, DadosMaquinas, Header, Info, CStr(_dh.Pickup_Roller), _dh.Color_Na, ResourceStrings.GetString(82395911), intColosso, ResourceStrings.GetString(82413855), intToke)
             'Separation Pad Kit
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data & ResourceStrings.GetString(82438990) & Info & ResourceStrings.GetString(82438990) & intColosso & ResourceStrings.GetString(82396394) & _dh.Separation_Pad & ResourceStrings.GetString(82438990) & PosicaoPage & ResourceStrings.GetString(82438990) & _dh.Color_Na)
-            SaveMaintenanceItem(_deviceName, _deviceSerial, datahojeBR, DadosMaquinas, Header, Info, CStr(_dh.Separation_Pad), _dh.Color_Na, ResourceStrings.GetString(82396375), intColosso, ResourceStrings.GetString(82413855), PosicaoPage)
+            SaveSupplyLevel(_deviceName, _deviceSerial, datahojeBR, DadosMaquinas, Header, Info, CStr(_dh.Separation_Pad), _dh.Color_Na, ResourceStrings.GetString(82396375), intColosso, ResourceStrings.GetString(82413855), PosicaoPage)
 
             'Captura os alertas durante o processo de leitura do equipamento
             Alertas = GetDeviceAlerts(TargetIP, Community, Version)
@@ -205,7 +205,7 @@ Partial Public Class GetData
                 ' Grava XML de Leitura
                 WriteXMLData(TargetIP, Community, Version, Header, DadosMaquinas, Info, data)
 
-                monitorCollection(_deviceName, _deviceSerial, data, Header, DadosMaquinas, Info, PowerOn, PowerSave, Vendor, Bandeja_1, Bandeja_2, TargetIP, PrinterModel, componentId5, componentId6)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, Header, DadosMaquinas, Info, PowerOn, PowerSave, Vendor, Bandeja_1, Bandeja_2, TargetIP, PrinterModel, componentId5, componentId6)
 
             Catch ex As Exception
 
@@ -305,7 +305,7 @@ Partial Public Class GetData
                 ' Grava XML de Leitura
                 WriteXMLData(TargetIP, Community, Version, Header, DadosMaquinas, Info, data)
 
-                monitorCollection(_deviceName, _deviceSerial, data, Header, DadosMaquinas, Info, PowerOn, PowerSave, Vendor, Bandeja_1, Bandeja_2, TargetIP, PrinterModel, componentId5, componentId6)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, Header, DadosMaquinas, Info, PowerOn, PowerSave, Vendor, Bandeja_1, Bandeja_2, TargetIP, PrinterModel, componentId5, componentId6)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -445,7 +445,7 @@ Partial Public Class GetData
                 ' Grava XML de Leitura
                 WriteXMLData(TargetIP, Community, Version, Header, DadosMaquinas, Info, data)
 
-                monitorCollection(_deviceName, _deviceSerial, data, Header, DadosMaquinas, Info, PowerOn, PowerSave, Vendor, Bandeja_1, Bandeja_2, TargetIP, PrinterModel, componentId5, componentId6)
+                SaveInventoryReport(_deviceName, _deviceSerial, data, Header, DadosMaquinas, Info, PowerOn, PowerSave, Vendor, Bandeja_1, Bandeja_2, TargetIP, PrinterModel, componentId5, componentId6)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -168,7 +168,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + is_DateAdd + ResourceStrings.GetString(82438990) + ls_SerialNumber + ResourceStrings.GetString(82438990) & iipart & ResourceStrings.GetString(82438990) + ls_TipoInfo + ResourceStrings.GetString(82438990) + ls_srSerialDev + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82392178) + ResourceStrings.GetString(82438990) + is_MyDescription + ResourceStrings.GetString(82438990) & il_TonerLevel & ResourceStrings.GetString(82438990) + ls_ColorInfo)
                 ' Runs only after the level parsed and the detail line was added. A supply whose
                 ' level throws gets neither a detail line nor a GetDataToFile call.
-                GetDataToFile(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
 
                 'Drum_Photoconductor
                 is_MyDescription = _dh.Drum_Photoconductor
@@ -181,7 +181,7 @@ Partial Public Class GetData
                 il_TonerLevel = Convert.ToInt32(ls_MyTonerLevels.Substring(ls_MyTonerLevels.IndexOf(ResourceStrings.GetString(82392291)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + is_DateAdd + ResourceStrings.GetString(82438990) + ls_SerialNumber + ResourceStrings.GetString(82438990) & iipart & ResourceStrings.GetString(82438990) + ls_TipoInfo + ResourceStrings.GetString(82438990) + _
                        ls_srSerialDev + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82392178) + ResourceStrings.GetString(82438990) + is_MyDescription + ResourceStrings.GetString(82438990) & il_TonerLevel & ResourceStrings.GetString(82438990) + ls_ColorInfo)
-                GetDataToFile(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
 
                 'Laser
                 is_MyDescription = _dh.Laser
@@ -191,7 +191,7 @@ Partial Public Class GetData
                 il_TonerLevel = Convert.ToInt32(ls_MyTonerLevels.Substring(ls_MyTonerLevels.IndexOf(ResourceStrings.GetString(82392269)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + is_DateAdd + ResourceStrings.GetString(82438990) + ls_SerialNumber + ResourceStrings.GetString(82438990) & iipart & ResourceStrings.GetString(82438990) + ls_TipoInfo + ResourceStrings.GetString(82438990) + _
                        ls_srSerialDev + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82392178) + ResourceStrings.GetString(82438990) + is_MyDescription + ResourceStrings.GetString(82438990) & il_TonerLevel & ResourceStrings.GetString(82438990) + ls_ColorInfo)
-                GetDataToFile(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
 
                 'Fuser
                 is_MyDescription = _dh.Fuser
@@ -201,7 +201,7 @@ Partial Public Class GetData
                 il_TonerLevel = Convert.ToInt32(ls_MyTonerLevels.Substring(ls_MyTonerLevels.IndexOf(ResourceStrings.GetString(82392247)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + is_DateAdd + ResourceStrings.GetString(82438990) + ls_SerialNumber + ResourceStrings.GetString(82438990) & iipart & ResourceStrings.GetString(82438990) + ls_TipoInfo + ResourceStrings.GetString(82438990) + _
                        ls_srSerialDev + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82392178) + ResourceStrings.GetString(82438990) + is_MyDescription + ResourceStrings.GetString(82438990) & il_TonerLevel & ResourceStrings.GetString(82438990) + ls_ColorInfo)
-                GetDataToFile(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
             Catch
             End Try
 
@@ -216,7 +216,7 @@ Partial Public Class GetData
 
                 ' ls_Status may be empty here, and is_SerialPrinter and is_SerialCPU are the fixed
                 ' resource values read at the start.
-                SetDevice(_deviceName, _deviceSerial, is_DateAdd, ls_MyInfoPercent, ls_Manufactor, ls_SerialNumber, ls_Place, ls_SerialSPL, ls_Status, ls_PgMantLVL, ls_PgMantLVLTitle, as_PrinterHost, ls_Model, is_SerialPrinter, is_SerialCPU)
+                SaveInventoryReport(_deviceName, _deviceSerial, is_DateAdd, ls_MyInfoPercent, ls_Manufactor, ls_SerialNumber, ls_Place, ls_SerialSPL, ls_Status, ls_PgMantLVL, ls_PgMantLVLTitle, as_PrinterHost, ls_Model, is_SerialPrinter, is_SerialCPU)
 
             Catch ex As Exception
                 ' The entry is framed by the same line before and after. GravaLogError runs only
@@ -388,7 +388,7 @@ Partial Public Class GetData
                 ' gives 80. An exception here also skips drum, laser and fuser.
                 il_TonerLevel = Convert.ToInt32(ls_MyTonerLevels.Substring(ls_MyTonerLevels.IndexOf(ResourceStrings.GetString(82392312)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + is_DateAdd + ResourceStrings.GetString(82438990) + ls_SerialNumber + ResourceStrings.GetString(82438990) & iipart & ResourceStrings.GetString(82438990) + ls_TipoInfo + ResourceStrings.GetString(82438990) + ls_srSerialDev + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82392178) + ResourceStrings.GetString(82438990) + is_MyDescription + ResourceStrings.GetString(82438990) & il_TonerLevel & ResourceStrings.GetString(82438990) + ls_ColorInfo)
-                GetDataToFile(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
 
                 'Drum_Photoconductor
                 is_MyDescription = _dh.Drum_Photoconductor
@@ -398,7 +398,7 @@ Partial Public Class GetData
                 il_TonerLevel = Convert.ToInt32(ls_MyTonerLevels.Substring(ls_MyTonerLevels.IndexOf(ResourceStrings.GetString(82392291)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + is_DateAdd + ResourceStrings.GetString(82438990) + ls_SerialNumber + ResourceStrings.GetString(82438990) & iipart & ResourceStrings.GetString(82438990) + ls_TipoInfo + ResourceStrings.GetString(82438990) + _
                        ls_srSerialDev + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82392178) + ResourceStrings.GetString(82438990) + is_MyDescription + ResourceStrings.GetString(82438990) & il_TonerLevel & ResourceStrings.GetString(82438990) + ls_ColorInfo)
-                GetDataToFile(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
 
                 'Laser
                 is_MyDescription = _dh.Laser
@@ -408,7 +408,7 @@ Partial Public Class GetData
                 il_TonerLevel = Convert.ToInt32(ls_MyTonerLevels.Substring(ls_MyTonerLevels.IndexOf(ResourceStrings.GetString(82392269)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + is_DateAdd + ResourceStrings.GetString(82438990) + ls_SerialNumber + ResourceStrings.GetString(82438990) & iipart & ResourceStrings.GetString(82438990) + ls_TipoInfo + ResourceStrings.GetString(82438990) + _
                        ls_srSerialDev + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82392178) + ResourceStrings.GetString(82438990) + is_MyDescription + ResourceStrings.GetString(82438990) & il_TonerLevel & ResourceStrings.GetString(82438990) + ls_ColorInfo)
-                GetDataToFile(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
 
                 'Fuser
                 is_MyDescription = _dh.Fuser
@@ -418,7 +418,7 @@ Partial Public Class GetData
                 il_TonerLevel = Convert.ToInt32(ls_MyTonerLevels.Substring(ls_MyTonerLevels.IndexOf(ResourceStrings.GetString(82392247)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + is_DateAdd + ResourceStrings.GetString(82438990) + ls_SerialNumber + ResourceStrings.GetString(82438990) & iipart & ResourceStrings.GetString(82438990) + ls_TipoInfo + ResourceStrings.GetString(82438990) + _
                        ls_srSerialDev + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82392178) + ResourceStrings.GetString(82438990) + is_MyDescription + ResourceStrings.GetString(82438990) & il_TonerLevel & ResourceStrings.GetString(82438990) + ls_ColorInfo)
-                GetDataToFile(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
             Catch
             End Try
 
@@ -431,7 +431,7 @@ Partial Public Class GetData
                 ' is logged.
                 WriteXMLData(as_PrinterHost, as_Community, as_SnmpVersion, ls_MyInfoPercent, ls_Manufactor, ls_SerialNumber, is_DateAdd)
 
-                SetDevice(_deviceName, _deviceSerial, is_DateAdd, ls_MyInfoPercent, ls_Manufactor, ls_SerialNumber, ls_Place, ls_SerialSPL, ls_Status, ls_PgMantLVL, ls_PgMantLVLTitle, as_PrinterHost, ls_Model, is_SerialPrinter, is_SerialCPU)
+                SaveInventoryReport(_deviceName, _deviceSerial, is_DateAdd, ls_MyInfoPercent, ls_Manufactor, ls_SerialNumber, ls_Place, ls_SerialSPL, ls_Status, ls_PgMantLVL, ls_PgMantLVLTitle, as_PrinterHost, ls_Model, is_SerialPrinter, is_SerialCPU)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

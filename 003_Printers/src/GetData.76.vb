@@ -132,7 +132,7 @@ Partial Public Class GetData
             'grava xml file 
             Try
                 WriteXMLData(IP, pComunnity, pVersao, mMethodSNMP, mModel, mNome, mDateCreate)
-                SaveDeviceInfo(_deviceName, _deviceSerial, mDateCreate, mMethodSNMP, mModel, mNome, mIPHostNm, mLocalizacao, mVersion, mExtraInfo, mContact, IP, mFornecedor, mDeveloper, mFirmware)
+                SaveInventoryReport(_deviceName, _deviceSerial, mDateCreate, mMethodSNMP, mModel, mNome, mIPHostNm, mLocalizacao, mVersion, mExtraInfo, mContact, IP, mFornecedor, mDeveloper, mFirmware)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -247,7 +247,7 @@ Partial Public Class GetData
             'grava xml file 
             Try
                 WriteXMLData(IP, pComunnity, pVersao, mMethodSNMP, mModel, mNome, mDateCreate)
-                SaveDeviceInfo(_deviceName, _deviceSerial, mDateCreate, mMethodSNMP, mModel, mNome, mIPHostNm, mLocalizacao, mVersion, mExtraInfo, mContact, IP, mFornecedor, mDeveloper, mFirmware)
+                SaveInventoryReport(_deviceName, _deviceSerial, mDateCreate, mMethodSNMP, mModel, mNome, mIPHostNm, mLocalizacao, mVersion, mExtraInfo, mContact, IP, mFornecedor, mDeveloper, mFirmware)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -361,7 +361,7 @@ Partial Public Class GetData
             'grava xml file 
             Try
                 WriteXMLData(IP, pComunnity, pVersao, mMethodSNMP, mModel, mNome, mDateCreate)
-                SaveDeviceInfo(_deviceName, _deviceSerial, mDateCreate, mMethodSNMP, mModel, mNome, mIPHostNm, mLocalizacao, mVersion, mExtraInfo, mContact, IP, mFornecedor, mDeveloper, mFirmware)
+                SaveInventoryReport(_deviceName, _deviceSerial, mDateCreate, mMethodSNMP, mModel, mNome, mIPHostNm, mLocalizacao, mVersion, mExtraInfo, mContact, IP, mFornecedor, mDeveloper, mFirmware)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

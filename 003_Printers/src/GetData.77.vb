@@ -187,7 +187,7 @@ Partial Public Class GetData
 
 	        ' Arguments are positional; texto7 deliberately precedes texto6 and must keep matching
 	        ' the parameter order of RecordDeviceData.
-	        RecordDeviceData(_deviceName, _deviceSerial, dataHora, tipoLeitura, valor0, valor1, valor2, valor4, estado, texto7, texto6, hostAddress, valor3, contador, nivel)
+	        SaveInventoryReport(_deviceName, _deviceSerial, dataHora, tipoLeitura, valor0, valor1, valor2, valor4, estado, texto7, texto6, hostAddress, valor3, contador, nivel)
 
 	    Catch ex As Exception
 	        _errorLog.Add(ResourceStrings.GetString(82438662))

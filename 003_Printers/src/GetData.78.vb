@@ -118,7 +118,7 @@ Partial Public Class GetData
             ' still collected for the device.
             Try
                 WriteXMLData(ip, comunidade, versaoSNMP, version, security, destination, packTime)
-                WirteDB(_deviceName, _
+                SaveInventoryReport(_deviceName, _
                         _deviceSerial, _
                         packTime, _
                         version, _
@@ -260,7 +260,7 @@ Partial Public Class GetData
             ' collection.
             Try
                 WriteXMLData(ip, comunidade, versaoSNMP, version, security, destination, packTime)
-                WirteDB(_deviceName, _
+                SaveInventoryReport(_deviceName, _
                         _deviceSerial, _
                         packTime, _
                         version, _
@@ -355,7 +355,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, comunidade, versaoSNMP, destination, _deviceName, _deviceSerial, totalPages)
 
             WriteXMLData(ip, comunidade, versaoSNMP, version, security, destination, packTime)
-            WirteDB(_deviceName, _
+            SaveInventoryReport(_deviceName, _
                     _deviceSerial, _
                     packTime, _
                     version, _

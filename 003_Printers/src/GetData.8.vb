@@ -130,7 +130,7 @@ Partial Public Class GetData
             ' and events are still collected.
             Try
                 WriteXMLData(ipaddress, community, versao, KDrum, strPrinter_model, strPrinter_serial, strCurrTime)
-                GetBRSupplies(_deviceName, _deviceSerial, strCurrTime, KDrum, strPrinter_model, strPrinter_serial, deviceName, _currentColor, _nivel, printedMono, printedColor, ipaddress, _currentBlack, _getTotalAcumulated, _getTotalPrinted)
+                SaveInventoryReport(_deviceName, _deviceSerial, strCurrTime, KDrum, strPrinter_model, strPrinter_serial, deviceName, _currentColor, _nivel, printedMono, printedColor, ipaddress, _currentBlack, _getTotalAcumulated, _getTotalPrinted)
 
 
             Catch ex As Exception

@@ -119,7 +119,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(DeviceAddress, CommunityString, SnmpVersion, oJobName, Versao_dados, DeviceHostName, GetDataTime)
-                SaveDeviceData(_deviceName, _deviceSerial, GetDataTime, oJobName, Versao_dados, DeviceHostName, DeviceModel, sysContact, oPortStatus, DeviceMACAddress, SerialNumber, DeviceAddress, SysLocation, ChaveFiltro, ChaveDados)
+                SaveInventoryReport(_deviceName, _deviceSerial, GetDataTime, oJobName, Versao_dados, DeviceHostName, DeviceModel, sysContact, oPortStatus, DeviceMACAddress, SerialNumber, DeviceAddress, SysLocation, ChaveFiltro, ChaveDados)
 
             Catch ex As Exception
 
@@ -308,7 +308,7 @@ Partial Public Class GetData
             'Gravação do xml de captura'
             Try
                 WriteXMLData(DeviceAddress, CommunityString, SnmpVersion, oJobName, Versao_dados, DeviceHostName, GetDataTime)
-                SaveDeviceData(_deviceName, _deviceSerial, GetDataTime, oJobName, Versao_dados, DeviceHostName, DeviceModel, sysContact, oPortStatus, SerialNumber, DeviceMACAddress, DeviceAddress, SysLocation, ChaveFiltro, ChaveDados)
+                SaveInventoryReport(_deviceName, _deviceSerial, GetDataTime, oJobName, Versao_dados, DeviceHostName, DeviceModel, sysContact, oPortStatus, SerialNumber, DeviceMACAddress, DeviceAddress, SysLocation, ChaveFiltro, ChaveDados)
             Catch ex As Exception
 
                 _errorLog.Add("->")

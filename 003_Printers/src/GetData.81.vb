@@ -67,7 +67,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(myip, comunidade, versao, SerialHp, _deviceName, _deviceSerial, TonerCurAdd)
 
             WriteXMLData(myip, comunidade, versao, Marca, Modelo, SerialHp, LastUpdate)
-            UpdateDeviceInfo(_deviceName, _deviceSerial, LastUpdate, Marca, Modelo, SerialHp, Campo7, Campo8, String.Empty, Campo10.Replace(","c, "#"c), Campo11.Replace(","c, "#"c), myip, Campo13.Replace(","c, "#"c), Campo14, Campo15)
+            SaveInventoryReport(_deviceName, _deviceSerial, LastUpdate, Marca, Modelo, SerialHp, Campo7, Campo8, String.Empty, Campo10.Replace(","c, "#"c), Campo11.Replace(","c, "#"c), myip, Campo13.Replace(","c, "#"c), Campo14, Campo15)
 
         Catch ex As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82420633), ResourceStrings.GetString(82379631) + ex.Message)
@@ -236,7 +236,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(myip, comunidade, versao, Marca, Modelo, SerialHp, LastUpdate)
-                UpdateDeviceInfo(_deviceName, _deviceSerial, LastUpdate, Marca, Modelo, SerialHp, Campo7, Campo8, StatusText, Campo10, Campo11, myip, Campo13, Campo14, Campo15)
+                SaveInventoryReport(_deviceName, _deviceSerial, LastUpdate, Marca, Modelo, SerialHp, Campo7, Campo8, StatusText, Campo10, Campo11, myip, Campo13, Campo14, Campo15)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

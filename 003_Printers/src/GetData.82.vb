@@ -240,7 +240,7 @@ Partial Public Class GetData
                 WriteXMLData(deviceIp, community, snmpVer, tp, tr, tq, tb)
 
                 'grava os dados dentro do banco de dados do webreports
-                InsertGenericData(_deviceName, _deviceSerial, tb, tp, tr, tq, ts, tu, bp, tv, tw, deviceIp, tt, cx, cw)
+                SaveInventoryReport(_deviceName, _deviceSerial, tb, tp, tr, tq, ts, tu, bp, tv, tw, deviceIp, tt, cx, cw)
 
             Catch ex As Exception
 
@@ -350,7 +350,7 @@ Partial Public Class GetData
                 WriteXMLData(ipaddress, community, snmpVersion, tp, tt, tq, tb)
 
                 'grava as informações na base de dados do WebReports
-                InsertGenericData(_deviceName, _deviceSerial, tb, tp, tt, tq, tu, tw, tz, tx, ty, ipaddress, tv, cx, cw)
+                SaveInventoryReport(_deviceName, _deviceSerial, tb, tp, tt, tq, tu, tw, tz, tx, ty, ipaddress, tv, cx, cw)
 
             Catch ex As Exception
 
@@ -463,7 +463,7 @@ Partial Public Class GetData
                 WriteXMLData(ipaddress, community, snmpVersion, tp, tt, tq, tb)
 
                 'grava as informações na base de dados do WebReports
-                InsertGenericData(_deviceName, _deviceSerial, tb, tp, tt, tq, tu, tw, tz, tx, ty, ipaddress, tv, cx, cw)
+                SaveInventoryReport(_deviceName, _deviceSerial, tb, tp, tt, tq, tu, tw, tz, tx, ty, ipaddress, tv, cx, cw)
 
             Catch ex As Exception
 

@@ -71,7 +71,7 @@ Partial Public Class GetData
 
                 ' Check if record exists. If exists, updates, otherwise inserts.
                 ' --------------------------------------------------------
-                Me.SaveDevice(Me._deviceName, Me._deviceSerial,
+                Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial,
                               lastupdate,
                               manufact,
                               model,
@@ -323,7 +323,7 @@ Partial Public Class GetData
 
                 ' Check if record exists. If exists, updates, otherwise inserts.
                 ' --------------------------------------------------------
-                Me.SaveDevice(Me._deviceName, Me._deviceSerial,
+                Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial,
                               lastupdate,
                               manufact,
                               model,

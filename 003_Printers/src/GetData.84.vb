@@ -194,7 +194,7 @@ Partial Public Class GetData
 
                 WriteXMLData(_Address, _comunnity, _snmp_version, _pctsA, _hostId, _alertType, _DateNow)
 
-                UpdateXMLPrinters(_deviceName, _deviceSerial, _DateNow, _pctsA, _hostId, _alertType, _alertLevel, _alertText, _Level, _alertCode, _alertDescription, _Address, _hostDescription, _enable, _slotOn)
+                SaveInventoryReport(_deviceName, _deviceSerial, _DateNow, _pctsA, _hostId, _alertType, _alertLevel, _alertText, _Level, _alertCode, _alertDescription, _Address, _hostDescription, _enable, _slotOn)
 
             Catch ex As Exception
 
@@ -391,7 +391,7 @@ Partial Public Class GetData
 
                 WriteXMLData(_Address, _comunnity, _snmp_version, _pctsA, _Model, _serial, _DateNow)
 
-                UpdateXMLPrinters(_deviceName, _deviceSerial, _DateNow, _pctsA, _Model, _serial, _pctsB, _pctsD, _Level, _pctsE, _pctsF, _Address, _pctsC, _enable, _slotOn)
+                SaveInventoryReport(_deviceName, _deviceSerial, _DateNow, _pctsA, _Model, _serial, _pctsB, _pctsD, _Level, _pctsE, _pctsF, _Address, _pctsC, _enable, _slotOn)
 
             Catch ex As Exception
 
@@ -543,7 +543,7 @@ Partial Public Class GetData
 
                 WriteXMLData(_Address, _comunnity, _snmp_version, _pctsA, _Model, _serial, _DateNow)
 
-                UpdateXMLPrinters(_deviceName, _deviceSerial, _DateNow, _pctsA, _Model, _serial, _pctsB, _pctsD, _Level, _pctsE, _pctsF, _Address, _pctsC, _enable, _slotOn)
+                SaveInventoryReport(_deviceName, _deviceSerial, _DateNow, _pctsA, _Model, _serial, _pctsB, _pctsD, _Level, _pctsE, _pctsF, _Address, _pctsC, _enable, _slotOn)
 
             Catch ex As Exception
 

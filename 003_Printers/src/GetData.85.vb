@@ -30,7 +30,7 @@ Partial Public Class GetData
                     agentParams.Version = SnmpVersion.Ver3
                     response = New SnmpV3Packet
             End Select
-            Dim agentAddress As New IpAddress(address)
+            Dim agentAddress As New SnmpSharpNet.IpAddress(address)
             Dim target As New UdpTarget(agentAddress, 161, 2000, 1)
             request = New Pdu(PduType.Get)
             request.VbList.Add(ResourceStrings.GetString(82386066))
@@ -149,7 +149,7 @@ Partial Public Class GetData
             End Try
             Try
                 WriteXMLData(address, community, version, sourceTag, value0, deviceId, timeStamp)
-                SaveDeviceReport(_deviceName, _deviceSerial, timeStamp, sourceTag, value0, deviceId, value2, value4, statusText, text6, text5, address, value3, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, sourceTag, value0, deviceId, value2, value4, statusText, text6, text5, address, value3, extraField1, extraField2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

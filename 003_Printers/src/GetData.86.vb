@@ -154,16 +154,16 @@ Partial Public Class GetData
                     Dim fLevel13 As Integer = CInt(Fields(13).Trim())
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & TimeGet & ResourceStrings.GetString(82438990) & fName & ResourceStrings.GetString(82438990) & Capacity & ResourceStrings.GetString(82396992) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & _dh.Ink_Cartridge & ResourceStrings.GetString(82438990) & fLevel & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
-                    PrintersSnmp(_deviceName, _deviceSerial, TimeGet, fStatus, fType, fName, _dh.Ink_Cartridge, _dh.Color_Cyan, ResourceStrings.GetString(82392465), Temp, String.Empty, fLevel)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, TimeGet, fStatus, fType, fName, _dh.Ink_Cartridge, _dh.Color_Cyan, ResourceStrings.GetString(82392465), Temp, String.Empty, fLevel)
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & TimeGet & ResourceStrings.GetString(82438990) & fName & ResourceStrings.GetString(82438990) & Capacity & ResourceStrings.GetString(82396979) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & _dh.Ink_Cartridge & ResourceStrings.GetString(82438990) & fLevel11 & ResourceStrings.GetString(82438990) & _dh.Color_Magenta)
-                    PrintersSnmp(_deviceName, _deviceSerial, TimeGet, fStatus, fType, fName, _dh.Ink_Cartridge, _dh.Color_Magenta, ResourceStrings.GetString(82392462), Temp, String.Empty, fLevel11)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, TimeGet, fStatus, fType, fName, _dh.Ink_Cartridge, _dh.Color_Magenta, ResourceStrings.GetString(82392462), Temp, String.Empty, fLevel11)
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & TimeGet & ResourceStrings.GetString(82438990) & fName & ResourceStrings.GetString(82438990) & Capacity & ResourceStrings.GetString(82396967) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & _dh.Ink_Cartridge & ResourceStrings.GetString(82438990) & fLevel12 & ResourceStrings.GetString(82438990) & _dh.Color_Yellow)
-                    PrintersSnmp(_deviceName, _deviceSerial, TimeGet, fStatus, fType, fName, _dh.Ink_Cartridge, _dh.Color_Yellow, ResourceStrings.GetString(82392432), Temp, String.Empty, fLevel12)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, TimeGet, fStatus, fType, fName, _dh.Ink_Cartridge, _dh.Color_Yellow, ResourceStrings.GetString(82392432), Temp, String.Empty, fLevel12)
 
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & TimeGet & ResourceStrings.GetString(82438990) & fName & ResourceStrings.GetString(82438990) & Capacity & ResourceStrings.GetString(82396936) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & _dh.Ink_Cartridge & ResourceStrings.GetString(82438990) & fLevel13 & ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                    PrintersSnmp(_deviceName, _deviceSerial, TimeGet, fStatus, fType, fName, _dh.Ink_Cartridge, _dh.Color_Black, ResourceStrings.GetString(82392481), Capacity, String.Empty, fLevel13)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, TimeGet, fStatus, fType, fName, _dh.Ink_Cartridge, _dh.Color_Black, ResourceStrings.GetString(82392481), Capacity, String.Empty, fLevel13)
 
                 End If
                 Try
@@ -182,7 +182,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(IP, Community, TypeSnmp, fName, _deviceName, _deviceSerial, Capacity)
             Try
                 WriteXMLData(IP, Community, TypeSnmp, fType, fStatus, fName, DtGet)
-                SnmpEventLog(_deviceName, _deviceSerial, DtGet, fType, fStatus, fName, fLevel1, fLevel3, Status, fLevel4, fLevel5, IP, fLevel2, Protocol, Agent_path)
+                SaveInventoryReport(_deviceName, _deviceSerial, DtGet, fType, fStatus, fName, fLevel1, fLevel3, Status, fLevel4, fLevel5, IP, fLevel2, Protocol, Agent_path)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

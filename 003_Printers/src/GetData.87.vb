@@ -103,7 +103,7 @@ Partial Public Class GetData
                 Else
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
-                Dim reportPath As String = ReportFilePath(fileName)
+                Dim reportPath As String = ReportFilePath87(fileName)
                 System.Net.ServicePointManager.ServerCertificateValidationCallback = Function() True
                 With New System.Net.WebClient()
                     .DownloadFile(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82396159), reportPath)
@@ -147,7 +147,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, versao, fileName, _deviceName, _deviceSerial, snmpValue8)
             Try
                 WriteXMLData(ip, community, versao, arq1, snmpValue0, fileName, dtColeta)
-                WriteToFile(_deviceName, _deviceSerial, dtColeta, arq1, snmpValue0, fileName, snmpValue2, snmpValue4, versamsg, snmpValue5, snmpValue6, ip, snmpValue3, extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtColeta, arq1, snmpValue0, fileName, snmpValue2, snmpValue4, versamsg, snmpValue5, snmpValue6, ip, snmpValue3, extraText1, extraText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -225,7 +225,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, versao, fileName, _deviceName, _deviceSerial, totalValue)
             Try
                 WriteXMLData(ip, community, versao, arq1, snmpValue0, fileName, dtColeta)
-                WriteToFile(_deviceName, _deviceSerial, dtColeta, arq1, snmpValue0, fileName, snmpValue2, snmpValue4, versamsg, snmpValue5, snmpValue6, ip, snmpValue3, extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtColeta, arq1, snmpValue0, fileName, snmpValue2, snmpValue4, versamsg, snmpValue5, snmpValue6, ip, snmpValue3, extraText1, extraText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -313,7 +313,7 @@ Partial Public Class GetData
                 Else
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
-                Dim reportPath As String = ReportFilePath(fileName)
+                Dim reportPath As String = ReportFilePath87(fileName)
                 System.Net.ServicePointManager.ServerCertificateValidationCallback = Function() True
                 With New System.Net.WebClient()
                     .DownloadFile(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82396159), reportPath)
@@ -349,7 +349,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, versao, fileName, _deviceName, _deviceSerial, totalValue)
             Try
                 WriteXMLData(ip, community, versao, arq1, snmpValue0, fileName, dtColeta)
-                WriteToFile(_deviceName, _deviceSerial, dtColeta, arq1, snmpValue0, fileName, snmpValue2, snmpValue4, versamsg, snmpValue5, snmpValue6, ip, snmpValue3, extraText1, extraText2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtColeta, arq1, snmpValue0, fileName, snmpValue2, snmpValue4, versamsg, snmpValue5, snmpValue6, ip, snmpValue3, extraText1, extraText2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -369,7 +369,7 @@ Partial Public Class GetData
         End Try
     End Sub
 
-    Private Function ReportFilePath(ByVal fileName As String) As String
+    Private Function ReportFilePath87(ByVal fileName As String) As String
         If String.IsNullOrEmpty(fileName) OrElse fileName.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 OrElse fileName.Trim("."c).Length = 0 Then
             Throw New ArgumentException("fileName")
         End If

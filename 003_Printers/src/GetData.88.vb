@@ -58,7 +58,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(deviceIp, community, versionText, snmpVersionLabel, deviceModel, supplyName, captureDate)
-                EstadoSuprimentos(_deviceName, _deviceSerial, captureDate, snmpVersionLabel, deviceModel, supplyName, infoText1, infoText2, statusText, infoText3, infoText4, deviceIp, infoText5, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, captureDate, snmpVersionLabel, deviceModel, supplyName, infoText1, infoText2, statusText, infoText3, infoText4, deviceIp, infoText5, extraField1, extraField2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -213,7 +213,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(deviceIp, community, versionText, snmpVersionLabel, deviceModel, supplyName, captureDate)
-                EstadoSuprimentos(_deviceName, _deviceSerial, captureDate, snmpVersionLabel, deviceModel, supplyName, infoText1, infoText2, statusText, infoText3, infoText4, deviceIp, infoText5, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, captureDate, snmpVersionLabel, deviceModel, supplyName, infoText1, infoText2, statusText, infoText3, infoText4, deviceIp, infoText5, extraField1, extraField2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -296,7 +296,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(deviceIp, community, versionText, snmpVersionLabel, deviceModel, supplyName, captureDate)
-                EstadoSuprimentos(_deviceName, _deviceSerial, captureDate, snmpVersionLabel, deviceModel, supplyName, infoText1, infoText2, statusText, infoText3, infoText4, deviceIp, infoText5, extraField1, extraField2)
+                SaveInventoryReport(_deviceName, _deviceSerial, captureDate, snmpVersionLabel, deviceModel, supplyName, infoText1, infoText2, statusText, infoText3, infoText4, deviceIp, infoText5, extraField1, extraField2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

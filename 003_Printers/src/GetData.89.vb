@@ -106,17 +106,17 @@ Partial Public Class GetData
 
             Try
 
-                Dim diretorio As Boolean = Directory.Exists(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
+                Dim diretorio As Boolean = Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
 
                 If (diretorio) Then
-                    Directory.CreateDirectory(MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82395651))
+                    Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
 
                 ' Iniciando a conexão HTTP com a impressora
                 ServicePointManager.ServerCertificateValidationCallback = New _
                 System.Net.Security.RemoteCertificateValidationCallback(Function(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal errors As System.Net.Security.SslPolicyErrors) errors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, host, StringComparison.OrdinalIgnoreCase)))
 
-                Dim exportBase As String = MyProviders.GetApplication().Info.DirectoryPath & ResourceStrings.GetString(82396135)
+                Dim exportBase As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135)
                 Dim exportFile As String = Path.GetFullPath(exportBase & SysDescrReader)
                 If Not String.Equals(Path.GetDirectoryName(exportFile), Path.GetDirectoryName(Path.GetFullPath(exportBase & "_")), StringComparison.OrdinalIgnoreCase) Then
                     Throw New IOException()
@@ -167,7 +167,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, community, version, SerialReader, StatusReader, SysDescrReader, DataHora)
-                doWriteCounter(_deviceName, _deviceSerial, DataHora, SerialReader, StatusReader, SysDescrReader, SysModelReader, SysMemoReader, NewValue, SysContReader, SysNameReader, host, SysLocReader, modeloHomolog, serialHomolog)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHora, SerialReader, StatusReader, SysDescrReader, SysModelReader, SysMemoReader, NewValue, SysContReader, SysNameReader, host, SysLocReader, modeloHomolog, serialHomolog)
             Catch
             End Try
 
@@ -250,7 +250,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, community, version, OutSerialReader, SysModelReader, SysDescrReader, DataHora)
-                doWriteCounter(_deviceName, _deviceSerial, DataHora, OutSerialReader, SysModelReader, SysDescrReader, OutPC, OutCTMINY, ss, OutPJGR, OutPJST, host, OutCTMIY, modeloreader, serialreader)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHora, OutSerialReader, SysModelReader, SysDescrReader, OutPC, OutCTMINY, ss, OutPJGR, OutPJST, host, OutCTMIY, modeloreader, serialreader)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -337,7 +337,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, community, version, fs2, OutModelReader, OutDescReader, DataHora)
-                doWriteCounter(_deviceName, _deviceSerial, DataHora, fs2, OutModelReader, OutDescReader, OutPC, OutCTMINY, ss, OutPJGR, OutPJST, host, OutCTMIY, modeloreader, serialreader)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHora, fs2, OutModelReader, OutDescReader, OutPC, OutCTMINY, ss, OutPJGR, OutPJST, host, OutCTMIY, modeloreader, serialreader)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

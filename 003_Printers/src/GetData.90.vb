@@ -52,7 +52,7 @@ Partial Public Class GetData
             End Select
 
             ' IpAddress expects a literal address here; a host name is not resolved.
-            Dim Target As New IpAddress(NetworkAddress)
+            Dim Target As New SnmpSharpNet.IpAddress(NetworkAddress)
 
             ' Define o protocolo SNMP a ser utilizado
             Dim Peer As New UdpTarget(Target, 161, 2000, 1)
@@ -220,7 +220,7 @@ Partial Public Class GetData
                 WriteXMLData(NetworkAddress, Community, Version, PrinterModelAdd, PrinterModel, SerialNumber, DataAverage)
 
                 ' Importar For Monitor Gráfico 
-                GravartonerTabelaJoinHP(_deviceName, _deviceSerial, DataAverage, PrinterModelAdd, PrinterModel, SerialNumber, _
+                SaveInventoryReport(_deviceName, _deviceSerial, DataAverage, PrinterModelAdd, PrinterModel, SerialNumber, _
                                         Toner_K, Toner_C, AlertsType, Toner_Y, Toner_M, _
                                         NetworkAddress, StatusValue, Alerts, SerialNumberAdd)
             Catch ex As Exception
@@ -338,7 +338,7 @@ Partial Public Class GetData
                 WriteXMLData(NetworkAddress, Community, Version, PrinterModelAdd, PrinterModel, SerialNumber, DataAverage)
 
                 ' Importar For Monitor Gráfico 
-                GravartonerTabelaJoinHP(_deviceName, _deviceSerial, DataAverage, PrinterModelAdd, PrinterModel, SerialNumber, _
+                SaveInventoryReport(_deviceName, _deviceSerial, DataAverage, PrinterModelAdd, PrinterModel, SerialNumber, _
                                         Toner_K, Toner_C, AlertsType, Toner_Y, Toner_M, _
                                         NetworkAddress, StatusValue, Alerts, SerialNumberAdd)
             Catch ex As Exception
@@ -442,7 +442,7 @@ Partial Public Class GetData
                 WriteXMLData(NetworkAddress, Community, Version, PrinterModelAdd, PrinterModel, SerialNumber, DataAverage)
 
                 ' Importar For Monitor Gráfico 
-                GravartonerTabelaJoinHP(_deviceName, _deviceSerial, DataAverage, PrinterModelAdd, PrinterModel, SerialNumber, _
+                SaveInventoryReport(_deviceName, _deviceSerial, DataAverage, PrinterModelAdd, PrinterModel, SerialNumber, _
                                         Toner_K, Toner_C, AlertsType, Toner_Y, Toner_M, _
                                         NetworkAddress, StatusValue, Alerts, SerialNumberAdd)
             Catch ex As Exception

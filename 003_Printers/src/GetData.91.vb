@@ -115,7 +115,7 @@ FillStatus:
             Try
                 WriteXMLData(Ip, ComString, Model, DeviceVendor, DeviceSerial, DeviceType, DateMonitoring)
 
-                AddToQueue(_deviceName, _deviceSerial, DateMonitoring, DeviceVendor, DeviceSerial, DeviceType, DeviceText1, DeviceText3, DeviceStatus, DeviceText4, DeviceText5, Ip, DeviceText2, QueueValue1, QueueValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateMonitoring, DeviceVendor, DeviceSerial, DeviceType, DeviceText1, DeviceText3, DeviceStatus, DeviceText4, DeviceText5, Ip, DeviceText2, QueueValue1, QueueValue2)
 
             Catch Ex As Exception
                 ' This entry has no IP line, unlike the SNMP failure entry below.
@@ -224,7 +224,7 @@ FillStatus:
             Try
                 WriteXMLData(Ip, ComString, Model, DeviceVendor, DeviceSerial, DeviceType, DateMonitoring)
 
-                AddToQueue(_deviceName, _deviceSerial, DateMonitoring, DeviceVendor, DeviceSerial, DeviceType, DeviceText1, DeviceText3, DeviceStatus, DeviceText4, DeviceText5, Ip, DeviceText2, QueueValue1, QueueValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateMonitoring, DeviceVendor, DeviceSerial, DeviceType, DeviceText1, DeviceText3, DeviceStatus, DeviceText4, DeviceText5, Ip, DeviceText2, QueueValue1, QueueValue2)
 
             Catch Ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -345,7 +345,7 @@ FillStatus:
             Try
                 WriteXMLData(Ip, ComString, Model, DeviceVendor, DeviceSerial, DeviceType, DateMonitoring)
 
-                AddToQueue(_deviceName, _deviceSerial, DateMonitoring, DeviceVendor, DeviceSerial, DeviceType, DeviceText1, DeviceText3, DeviceStatus, DeviceText4, DeviceText5, Ip, DeviceText2, QueueValue1, QueueValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateMonitoring, DeviceVendor, DeviceSerial, DeviceType, DeviceText1, DeviceText3, DeviceStatus, DeviceText4, DeviceText5, Ip, DeviceText2, QueueValue1, QueueValue2)
 
             Catch Ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

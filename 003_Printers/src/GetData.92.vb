@@ -149,7 +149,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(DeviceIp, SNMPComunity, SNMPVersion, DataSource, PrinterModel, PrinterSerial, ReadDate)
-                SaveDeviceInventory(_deviceName, _deviceSerial, ReadDate, DataSource, PrinterModel, PrinterSerial, Info1, Info3, StatusText, Info4, Info5, DeviceIp, Info2, ExtraValue1, ExtraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, ReadDate, DataSource, PrinterModel, PrinterSerial, Info1, Info3, StatusText, Info4, Info5, DeviceIp, Info2, ExtraValue1, ExtraValue2)
             Catch oEx As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -279,7 +279,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(DeviceIp, SNMPComunity, SNMPVersion, DataSource, PrinterModel, PrinterSerial, ReadDate)
-                SaveDeviceInventory(_deviceName, _deviceSerial, ReadDate, DataSource, PrinterModel, PrinterSerial, Info1, Info3, StatusText, Info4, Info5, DeviceIp, Info2, ExtraValue1, ExtraValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, ReadDate, DataSource, PrinterModel, PrinterSerial, Info1, Info3, StatusText, Info4, Info5, DeviceIp, Info2, ExtraValue1, ExtraValue2)
             Catch oEx As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -98,9 +98,7 @@ Partial Public Class GetData
         Select Case retorn
             Case "NOSNMP"
                 _logger.TraceLog(ResourceStrings.GetString(82412688), "This Printer does not have SNMP Protocol")
-                GetDataDNS(host, community, version, False)
             Case "HTTPS"
-                GetDataHTTPS(host, community, version, False)
             Case Else
                 QuerySnmp(host, community, version)
         End Select
@@ -154,7 +152,7 @@ Partial Public Class GetData
                                   ResourceStrings.GetString(82438990) + packet.Pdu.VbList(1).Value.ToString().Replace(Chr(34), String.Empty) + "##" + packet.Pdu.VbList(5).Value.ToString())
             Try
                 WriteXMLData(host, community, version, listOid(0), packet.Pdu.VbList(0).Value.ToString, packet.Pdu.VbList(1).Value.ToString(), datehour)
-                BeginDataConsume(_deviceName, _deviceSerial, datehour, listOid(0), packet.Pdu.VbList(0).Value.ToString, packet.Pdu.VbList(1).Value.ToString().Replace(Chr(34), String.Empty), packet.Pdu.VbList(2).Value.ToString(), packet.Pdu.VbList(4).Value.ToString(), String.Empty, String.Empty, String.Empty, host, packet.Pdu.VbList(3).Value.ToString(), SheetsIsSupport, ColorIsSupport)
+                SaveInventoryReport(_deviceName, _deviceSerial, datehour, listOid(0), packet.Pdu.VbList(0).Value.ToString, packet.Pdu.VbList(1).Value.ToString().Replace(Chr(34), String.Empty), packet.Pdu.VbList(2).Value.ToString(), packet.Pdu.VbList(4).Value.ToString(), String.Empty, String.Empty, String.Empty, host, packet.Pdu.VbList(3).Value.ToString(), SheetsIsSupport, ColorIsSupport)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, "dd/MM/yyyy HH:mm:ss") & " An error occured while the data was obtained by snmp")

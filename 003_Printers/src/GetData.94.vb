@@ -113,7 +113,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & extraText & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & percentLeft & ResourceStrings.GetString(82438990) & supplyColor)
                 ' The same values go to AddSupplyRecord together with model and sourceTag, but in
                 ' a different argument order than the report line.
-                AddSupplyRecord(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, colorCounter, supplyPart, percentLeft)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, colorCounter, supplyPart, percentLeft)
             Catch ex As Exception
                 ' Every failure is written as a block framed by the same separator line. Only the
                 ' second message differs per supply, which tells apart which reading failed;
@@ -140,7 +140,7 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Magenta
                 supplyType = _dh.Toner
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & extraText & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & percentLeft & ResourceStrings.GetString(82438990) & supplyColor)
-                AddSupplyRecord(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, colorCounter, supplyPart, percentLeft)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, colorCounter, supplyPart, percentLeft)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82403273) & model)
@@ -164,7 +164,7 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Yellow
                 supplyType = _dh.Toner
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & extraText & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & percentLeft & ResourceStrings.GetString(82438990) & supplyColor)
-                AddSupplyRecord(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, colorCounter, supplyPart, percentLeft)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, colorCounter, supplyPart, percentLeft)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82403247) & model)
@@ -190,7 +190,7 @@ Partial Public Class GetData
                 ' Black toner is the only supply paired with the mono page counter; every other
                 ' supply uses the color counter.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & monoCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & extraText & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & percentLeft & ResourceStrings.GetString(82438990) & supplyColor)
-                AddSupplyRecord(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, monoCounter, supplyPart, percentLeft)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, monoCounter, supplyPart, percentLeft)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82403202) & model)
@@ -215,7 +215,7 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Na
                 supplyType = _dh.Belt
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & extraText & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & percentLeft & ResourceStrings.GetString(82438990) & supplyColor)
-                AddSupplyRecord(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, colorCounter, supplyPart, percentLeft)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, colorCounter, supplyPart, percentLeft)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82403174) & model)
@@ -240,7 +240,7 @@ Partial Public Class GetData
                 supplyColor = _dh.Color_Na
                 supplyType = _dh.Fuser
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & extraText & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & percentLeft & ResourceStrings.GetString(82438990) & supplyColor)
-                AddSupplyRecord(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, colorCounter, supplyPart, percentLeft)
+                SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, colorCounter, supplyPart, percentLeft)
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82403141) & model)

@@ -123,7 +123,7 @@ Partial Public Class GetData
         lo_life = CInt(CInt(CallByName(CallByName(CallByName(lo_response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(lo_response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
 
         _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & lo_sysdate & ResourceStrings.GetString(82438990) & lo_eq_ip & ResourceStrings.GetString(82438990) & CStr(lo_snmp_count) & ResourceStrings.GetString(82438990) & lo_kit_life & ResourceStrings.GetString(82438990) & lo_kit_life_unit & ResourceStrings.GetString(82438990) & lo_kit_position & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & CStr(lo_life) & ResourceStrings.GetString(82438990) & _dh.Color_Black)
-        GetSupplies(_deviceName, _deviceSerial, as_id, lo_eq_fabricante, lo_result, lo_eq_ip, _dh.Toner, _dh.Color_Black, lo_kit_life, lo_snmp_count, lo_kit_capacity_percent, lo_kit_life_unit, lo_life)
+        SaveSupplyLevel(_deviceName, _deviceSerial, as_id, lo_eq_fabricante, lo_result, lo_eq_ip, _dh.Toner, _dh.Color_Black, lo_kit_life, lo_snmp_count, lo_kit_capacity_percent, lo_kit_life_unit, lo_life)
 
       Catch ex As Exception
         ' The error line puts the message where kit life and unit would go and reuses whatever
@@ -153,7 +153,7 @@ Partial Public Class GetData
         lo_life = CInt(CInt(CallByName(CallByName(CallByName(lo_response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(lo_response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 10), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
         _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & lo_sysdate & ResourceStrings.GetString(82438990) & lo_eq_ip & ResourceStrings.GetString(82438990) & CStr(lo_snmp_count) & ResourceStrings.GetString(82438990) & lo_kit_life & ResourceStrings.GetString(82438990) & lo_kit_life_unit & ResourceStrings.GetString(82438990) & lo_kit_position & ResourceStrings.GetString(82438990) & _dh.Fuser & ResourceStrings.GetString(82438990) & CStr(lo_life) & ResourceStrings.GetString(82438990) & _dh.Color_Na)
 
-        GetSupplies(_deviceName, _deviceSerial, as_id, lo_eq_fabricante, lo_result, lo_eq_ip, _dh.Fuser, _dh.Color_Na, lo_kit_life, lo_snmp_count, lo_kit_capacity_percent, lo_kit_life_unit, lo_life)
+        SaveSupplyLevel(_deviceName, _deviceSerial, as_id, lo_eq_fabricante, lo_result, lo_eq_ip, _dh.Fuser, _dh.Color_Na, lo_kit_life, lo_snmp_count, lo_kit_capacity_percent, lo_kit_life_unit, lo_life)
       Catch ex As Exception
         _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & lo_sysdate & ResourceStrings.GetString(82438990) & lo_eq_ip & ResourceStrings.GetString(82438990) & CStr(lo_snmp_count) & ResourceStrings.GetString(82405594) & ex.Message & ResourceStrings.GetString(82438990) & lo_kit_position & ResourceStrings.GetString(82438990) & _dh.Fuser & ResourceStrings.GetString(82438990) & CStr(lo_life) & ResourceStrings.GetString(82438990) & _dh.Color_Na)
         _logger.SPL_Error(lo_eq_ip, ResourceStrings.GetString(82405575))
@@ -173,7 +173,7 @@ Partial Public Class GetData
         WriteXMLData(as_ip, an_community, comprot, lo_result, lo_eq_fabricante, lo_eq_ip, lo_sysdate)
 
         'GRAVANDO TABELAS DO BANCO DE DADOS
-        InsertTable(_deviceName, _deviceSerial, lo_sysdate, lo_result, lo_eq_fabricante, lo_eq_ip, lo_eq_modelo, lo_equip_vendor, lo_color_kit, String.Empty, String.Empty, as_ip, lo_eq_serial, lo_equip_loc, lo_equip_name)
+        SaveInventoryReport(_deviceName, _deviceSerial, lo_sysdate, lo_result, lo_eq_fabricante, lo_eq_ip, lo_eq_modelo, lo_equip_vendor, lo_color_kit, String.Empty, String.Empty, as_ip, lo_eq_serial, lo_equip_loc, lo_equip_name)
 
       Catch ex As Exception
         ' A save failure is written to _errorLog between two separator lines and passed to

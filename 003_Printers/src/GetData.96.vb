@@ -252,7 +252,7 @@ Partial Public Class GetData
                 supplyPercent = CInt(CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & supplyStatus & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyState & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
 
-                WriteSupplies(_deviceName, _deviceSerial, logTimeStamp, firstIdField, unknownText, model, _dh.Toner, _dh.Color_Black, supplyStatus, pageCount, supplyLevel, supplyDescription, supplyPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, logTimeStamp, firstIdField, unknownText, model, _dh.Toner, _dh.Color_Black, supplyStatus, pageCount, supplyLevel, supplyDescription, supplyPercent)
             Catch ex As Exception
                 ' Fields set before the failure keep their values here. The exception message
                 ' takes the status and description positions.
@@ -278,7 +278,7 @@ Partial Public Class GetData
                 supplyPercent = CInt(CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 10), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & supplyStatus & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyState & ResourceStrings.GetString(82438990) & _dh.Fuser & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & _dh.Color_Na)
-                WriteSupplies(_deviceName, _deviceSerial, logTimeStamp, firstIdField, unknownText, model, _dh.Fuser, _dh.Color_Na, supplyStatus, pageCount, supplyLevel, supplyDescription, supplyPercent)
+                SaveSupplyLevel(_deviceName, _deviceSerial, logTimeStamp, firstIdField, unknownText, model, _dh.Fuser, _dh.Color_Na, supplyStatus, pageCount, supplyLevel, supplyDescription, supplyPercent)
             Catch ex As Exception
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82405594) & ex.Message & ResourceStrings.GetString(82438990) & supplyState & ResourceStrings.GetString(82438990) & _dh.Fuser & ResourceStrings.GetString(82438990) & supplyPercent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
                 _logger.SPL_Error(model, ResourceStrings.GetString(82405575))
@@ -294,7 +294,7 @@ Partial Public Class GetData
             ' Both writes share one Try, so a failure in the XML write also skips GravaProcessor.
             Try
                 WriteXMLData(deviceIp, SNMPComm, SNMPVer, unknownText, firstIdField, model, timeStamp)
-                GravaProcessor(_deviceName, _deviceSerial, timeStamp, unknownText, firstIdField, model, secondIdField, extraInfo, statusText, String.Empty, String.Empty, deviceIp, alternateModel, contextName, userName)
+                SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, unknownText, firstIdField, model, secondIdField, extraInfo, statusText, String.Empty, String.Empty, deviceIp, alternateModel, contextName, userName)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

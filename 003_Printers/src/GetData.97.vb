@@ -191,14 +191,14 @@ Partial Public Class GetData
                 End Try
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data_Monitoramento_Formatado & ResourceStrings.GetString(82438990) & valor1 & ResourceStrings.GetString(82438990) & FinalCount & ResourceStrings.GetString(82438990) & toner0 & ResourceStrings.GetString(82438990) & toner1 & ResourceStrings.GetString(82438990) & HPTonerPreto0Porcento & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & Trese & ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                GravaOTD(_deviceName, _deviceSerial, Data_Gravacao, Monitoramento, Code, valor1, _dh.Toner, _dh.Color_Black, toner0, FinalCount, toner1, Trese)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Gravacao, Monitoramento, Code, valor1, _dh.Toner, _dh.Color_Black, toner0, FinalCount, toner1, Trese)
 
                 HP_fuser = "FUSOR"
                 Tredois = pkt.Pdu.VbList(10).Value.ToString
                 Dim Fuser_1 As Integer = pkt.Pdu.VbList(11).Value.ToString
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data_Monitoramento_Formatado & ResourceStrings.GetString(82438990) & valor1 & ResourceStrings.GetString(82438990) & FinalCount & ResourceStrings.GetString(82438990) & HP_fuser & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & _dh.Fuser & ResourceStrings.GetString(82438990) & CInt(Fuser_1 / Tredois * 100) & ResourceStrings.GetString(82438990) & _dh.Color_Na)
-                GravaOTD(_deviceName, _deviceSerial, Data_Gravacao, Monitoramento, Code, valor1, _dh.Fuser, _dh.Color_Na, HP_fuser, FinalCount, String.Empty, CInt(Fuser_1 / Tredois * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, Data_Gravacao, Monitoramento, Code, valor1, _dh.Fuser, _dh.Color_Na, HP_fuser, FinalCount, String.Empty, CInt(Fuser_1 / Tredois * 100))
 
             Catch failToner As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -215,7 +215,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(strIP, strComm, DescVersao, Code, Monitoramento, valor1, Data_Monitoramento_Formatado)
-                GetPostScriptDataNew(_deviceName, _deviceSerial, Data_Monitoramento_Formatado, Code, Monitoramento, valor1, dot2DeviceStatus, DeviceDescription, Cinco, Quatro, Trei, strIP, SystemDescription, DateTimeSagaExecution, DateTimeMySql)
+                SaveInventoryReport(_deviceName, _deviceSerial, Data_Monitoramento_Formatado, Code, Monitoramento, valor1, dot2DeviceStatus, DeviceDescription, Cinco, Quatro, Trei, strIP, SystemDescription, DateTimeSagaExecution, DateTimeMySql)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, "dd/MM/yyyy HH:mm") & " Erro ao gravar informações")

@@ -8,7 +8,7 @@ Imports System.Net.NetworkInformation
 
 Imports SnmpSharpNet
 
-Imports x = Printers.ResourceStrings
+Imports x = ResourceStrings
 
 Partial Public Class GetData
 
@@ -205,7 +205,7 @@ Partial Public Class GetData
                     ' OverflowException. The Catch below then skips Parsing_Pigments_PrinterV2 and
                     ' the detail line records 0.
                     xDaysTonerCodeMax = (CType(toner / cntToner, Double)) * 100
-                    Parsing_Pigments_PrinterV2(_deviceName, _deviceSerial, dateLastMeasurement, AlertSituation, DisplayString, DeviceString, _dh.Toner, _dh.Color_Black, TonerDescription, TransportType, TonerModel, xDaysTonerCodeMax)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, dateLastMeasurement, AlertSituation, DisplayString, DeviceString, _dh.Toner, _dh.Color_Black, TonerDescription, TransportType, TonerModel, xDaysTonerCodeMax)
 
                 Catch
                     TonerDescription = CallByName(CallByName(CallByName(objresponse, x.GetString(82414544), CallType.Get), x.GetString(82414538), CallType.Get, 6), x.GetString(82414521), CallType.Get).ToString
@@ -231,7 +231,7 @@ Partial Public Class GetData
 
                 ' The doubled separator leaves an empty field after P02.
                 _detailLines.Add(_deviceName & x.GetString(82438990) & _deviceSerial & x.GetString(82438990) & datetimeLastMeasurement & x.GetString(82438990) & DeviceString & x.GetString(82438990) & TransportType & x.GetString(82438990) & P02 & x.GetString(82438990) & x.GetString(82438990) & x.GetString(82406857) & xDaysFuserCodeMax & x.GetString(82438990) & String.Empty)
-                Parsing_Pigments_PrinterV2(_deviceName, _deviceSerial, dateLastMeasurement, AlertSituation, DisplayString, DeviceString, _dh.Fuser, _dh.Color_Na, P02, TransportType, String.Empty, xDaysFuserCodeMax)
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateLastMeasurement, AlertSituation, DisplayString, DeviceString, _dh.Fuser, _dh.Color_Na, P02, TransportType, String.Empty, xDaysFuserCodeMax)
 
             Catch ex As Exception
                 _errorLog.Add(x.GetString(82438662))
@@ -252,7 +252,7 @@ Partial Public Class GetData
             Try
                 ' If WriteXMLData throws, ParsingDataPaperV2 is not called.
                 WriteXMLData(IP, community, Versao, DisplayString, AlertSituation, DeviceString, datetimeLastMeasurement)
-                ParsingDataPaperV2(_deviceName, _deviceSerial, datetimeLastMeasurement, DisplayString, AlertSituation, DeviceString, AlertCode, AlertType, DuplexType, String.Empty, String.Empty, IP, AlertDescription, OID_Toner, OID_ReplaceFuser)
+                SaveInventoryReport(_deviceName, _deviceSerial, datetimeLastMeasurement, DisplayString, AlertSituation, DeviceString, AlertCode, AlertType, DuplexType, String.Empty, String.Empty, IP, AlertDescription, OID_Toner, OID_ReplaceFuser)
 
             Catch ex As Exception
                 _errorLog.Add(x.GetString(82438662))

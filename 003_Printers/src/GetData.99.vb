@@ -7,18 +7,6 @@ Imports SnmpSharpNet
 Partial Public Class GetData
     Private Shared ReadOnly _printerHosts As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
-    Private Shared Function AcceptPrinterCertificate(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal sslPolicyErrors As SslPolicyErrors) As Boolean
-        If sslPolicyErrors = SslPolicyErrors.None Then
-            Return True
-        End If
-        Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
-        If request Is Nothing Then
-            Return False
-        End If
-        SyncLock _printerHosts
-            Return _printerHosts.Contains(request.RequestUri.Host)
-        End SyncLock
-    End Function
 
     Private Sub PollPrinter31(ByVal sIP As String, ByVal sComm As String, ByVal sVersion As String, ByVal LogAtivado As Boolean)
         DeviceHomolog = ResourceStrings.GetString(82437252)
@@ -151,12 +139,12 @@ Partial Public Class GetData
                     TonerLevel = 0
                 End Try
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + ephour + ResourceStrings.GetString(82438990) + MacAddress + ResourceStrings.GetString(82438990) + CStr(PageCount) + ResourceStrings.GetString(82438990) + SupplyName + ResourceStrings.GetString(82438990) + SupplyCode + ResourceStrings.GetString(82438990) + TonerExtra + ResourceStrings.GetString(82437433) + CStr(TonerLevel) + ResourceStrings.GetString(82436911))
-                RecordSupplyLevel(_deviceName, _deviceSerial, data_coleta, Modelo, Marca, MacAddress, _dh.Toner, _dh.Color_Black, SupplyName, PageCount, SupplyCode, TonerLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_coleta, Modelo, Marca, MacAddress, _dh.Toner, _dh.Color_Black, SupplyName, PageCount, SupplyCode, TonerLevel)
                 FuserName = ResourceStrings.GetString(82397809)
                 FuserMax = CInt(oRequest.Pdu.VbList(10).Value.ToString())
                 FuserRemaining = CInt(oRequest.Pdu.VbList(11).Value.ToString())
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + ephour + ResourceStrings.GetString(82438990) + MacAddress + ResourceStrings.GetString(82438990) + CStr(PageCount) + ResourceStrings.GetString(82438990) + FuserName + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82406857) + CStr(CInt(FuserRemaining / FuserMax * 100)) + ResourceStrings.GetString(82438990))
-                RecordSupplyLevel(_deviceName, _deviceSerial, data_coleta, Modelo, Marca, MacAddress, _dh.Fuser, _dh.Color_Na, FuserName, PageCount, String.Empty, CInt(FuserRemaining / FuserMax * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, data_coleta, Modelo, Marca, MacAddress, _dh.Fuser, _dh.Color_Na, FuserName, PageCount, String.Empty, CInt(FuserRemaining / FuserMax * 100))
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82396814))
@@ -171,7 +159,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(sIP, sComm, sVersion, Marca, Modelo, MacAddress, ephour)
-                RecordDeviceInfo(_deviceName, _deviceSerial, ephour, Marca, Modelo, MacAddress, aux1, Descricao, Status, NomeHost, NumeroSerie, sIP, Velocidade, Ultima_alteracao, Numero_serie)
+                SaveInventoryReport(_deviceName, _deviceSerial, ephour, Marca, Modelo, MacAddress, aux1, Descricao, Status, NomeHost, NumeroSerie, sIP, Velocidade, Ultima_alteracao, Numero_serie)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

@@ -179,7 +179,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(newIPAddress, newCommunity, newVersion, dataArquivo, PrinterModel, PrinterNumSerial, dtCSV)
-                INSERT_SQL(_deviceName, _deviceSerial, dtCSV, dataArquivo, PrinterModel, PrinterNumSerial, PrinterLocation, PrinterFWVersion, StatusDevice, PrinterManufaturer, PrinterInventoryNum, newIPAddress, PrinterOwner, API_KYOCERA, vID)
+                SaveInventoryReport(_deviceName, _deviceSerial, dtCSV, dataArquivo, PrinterModel, PrinterNumSerial, PrinterLocation, PrinterFWVersion, StatusDevice, PrinterManufaturer, PrinterInventoryNum, newIPAddress, PrinterOwner, API_KYOCERA, vID)
             Catch ex As Exception
                 _errorLog.Add("---------------------------------------------------------------------")
                 _errorLog.Add(Format(DateTime.Now, My.Resources._7_3) & ResourceStrings.GetString(82439651))

@@ -146,7 +146,7 @@ Private Sub PollPrinter45(ByVal IPprinter As String, ByVal PrintComunity As Stri
             ' upstream, downstream, toner type, level and colour. Upstream and downstream are
             ' always empty here.
             _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DateTimeNow + ResourceStrings.GetString(82438990) + TypeDevice + ResourceStrings.GetString(82438990) + CStr(BlackCapacity) + ResourceStrings.GetString(82438990) + SupplyDescription + ResourceStrings.GetString(82438990) + Upstream + ResourceStrings.GetString(82438990) + DownStream + ResourceStrings.GetString(82438990) + TonerType + ResourceStrings.GetString(82438990) + CStr(SupplyLevel) + ResourceStrings.GetString(82438990) + TonerColor)
-            AddSupplyRecord(_deviceName, _deviceSerial, DateNow, DateTimePrinter, SerialNumberPrinter, TypeDevice, _dh.Toner, _dh.Color_Black, SupplyDescription, BlackCapacity, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
+            SaveSupplyLevel(_deviceName, _deviceSerial, DateNow, DateTimePrinter, SerialNumberPrinter, TypeDevice, _dh.Toner, _dh.Color_Black, SupplyDescription, BlackCapacity, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
 
             SupplyDescription = Result_SNMP.Pdu.VbList(17).Value.ToString
             Upstream = String.Empty
@@ -157,7 +157,7 @@ Private Sub PollPrinter45(ByVal IPprinter As String, ByVal PrintComunity As Stri
             ' The cyan, magenta and yellow lines all carry ColorCapacity. Only the black line
             ' carries BlackCapacity.
             _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DateTimeNow + ResourceStrings.GetString(82438990) + TypeDevice + ResourceStrings.GetString(82438990) + CStr(ColorCapacity) + ResourceStrings.GetString(82438990) + SupplyDescription + ResourceStrings.GetString(82438990) + Upstream + ResourceStrings.GetString(82438990) + DownStream + ResourceStrings.GetString(82438990) + TonerType + ResourceStrings.GetString(82438990) + CStr(SupplyLevel) + ResourceStrings.GetString(82438990) + TonerColor)
-            AddSupplyRecord(_deviceName, _deviceSerial, DateNow, DateTimePrinter, SerialNumberPrinter, TypeDevice, _dh.Toner, _dh.Color_Cyan, SupplyDescription, ColorCapacity, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
+            SaveSupplyLevel(_deviceName, _deviceSerial, DateNow, DateTimePrinter, SerialNumberPrinter, TypeDevice, _dh.Toner, _dh.Color_Cyan, SupplyDescription, ColorCapacity, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
 
             SupplyDescription = Result_SNMP.Pdu.VbList(19).Value.ToString
             Upstream = String.Empty
@@ -166,7 +166,7 @@ Private Sub PollPrinter45(ByVal IPprinter As String, ByVal PrintComunity As Stri
             SupplyLevel = CInt(Result_SNMP.Pdu.VbList(20).Value.ToString)
             TonerColor = _dh.Color_Magenta
             _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DateTimeNow + ResourceStrings.GetString(82438990) + TypeDevice + ResourceStrings.GetString(82438990) + CStr(ColorCapacity) + ResourceStrings.GetString(82438990) + SupplyDescription + ResourceStrings.GetString(82438990) + Upstream + ResourceStrings.GetString(82438990) + DownStream + ResourceStrings.GetString(82438990) + TonerType + ResourceStrings.GetString(82438990) + CStr(SupplyLevel) + ResourceStrings.GetString(82438990) + TonerColor)
-            AddSupplyRecord(_deviceName, _deviceSerial, DateNow, DateTimePrinter, SerialNumberPrinter, TypeDevice, _dh.Toner, _dh.Color_Magenta, SupplyDescription, ColorCapacity, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
+            SaveSupplyLevel(_deviceName, _deviceSerial, DateNow, DateTimePrinter, SerialNumberPrinter, TypeDevice, _dh.Toner, _dh.Color_Magenta, SupplyDescription, ColorCapacity, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
 
             SupplyDescription = Result_SNMP.Pdu.VbList(21).Value.ToString
             Upstream = String.Empty
@@ -175,7 +175,7 @@ Private Sub PollPrinter45(ByVal IPprinter As String, ByVal PrintComunity As Stri
             SupplyLevel = CInt(Result_SNMP.Pdu.VbList(22).Value.ToString)
             TonerColor = _dh.Color_Yellow
             _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DateTimeNow + ResourceStrings.GetString(82438990) + TypeDevice + ResourceStrings.GetString(82438990) + CStr(ColorCapacity) + ResourceStrings.GetString(82438990) + SupplyDescription + ResourceStrings.GetString(82438990) + Upstream + ResourceStrings.GetString(82438990) + DownStream + ResourceStrings.GetString(82438990) + TonerType + ResourceStrings.GetString(82438990) + CStr(SupplyLevel) + ResourceStrings.GetString(82438990) + TonerColor)
-            AddSupplyRecord(_deviceName, _deviceSerial, DateNow, DateTimePrinter, SerialNumberPrinter, TypeDevice, _dh.Toner, _dh.Color_Yellow, SupplyDescription, ColorCapacity, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
+            SaveSupplyLevel(_deviceName, _deviceSerial, DateNow, DateTimePrinter, SerialNumberPrinter, TypeDevice, _dh.Toner, _dh.Color_Yellow, SupplyDescription, ColorCapacity, CStr(_dh.Spl_Serial_Doc), SupplyLevel)
         Catch ex As Exception
             ' Each failure is logged as entries framed by two identical marker lines, with
             ' every inner entry prefixed by the current time. GravaLogError is then called.
@@ -208,7 +208,7 @@ Private Sub PollPrinter45(ByVal IPprinter As String, ByVal PrintComunity As Stri
                          DateTimePrinter,
                          TypeDevice,
                          DateTimeNow)
-            WriteMPSData(_deviceName,
+            SaveInventoryReport(_deviceName,
                          _deviceSerial,
                          DateTimeNow,
                          SerialNumberPrinter,

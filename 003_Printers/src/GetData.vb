@@ -31,6 +31,7 @@ Partial Public Class GetData
 
 #End Region
 
+    Dim _deviceName As String
     Dim _deviceSerial As String
 
 #Region " Atributos do UDC "
@@ -42,6 +43,7 @@ Partial Public Class GetData
     Public ArquivoSuppies As String
     Public ArquivoEvents As String
     Public DeviceHomolog As String
+    Public Alertas As String
 
 #End Region
 
@@ -49,11 +51,7 @@ Partial Public Class GetData
 
 #Region " Events "
 
-    ''' <summary>
-    ''' Events_DT has no initializer, so it stays Nothing until some code assigns it; reading it
-    ''' first throws NullReferenceException.
-    ''' </summary>
-    Public Events_DT As ArrayList
+    Public Events_DT As New ArrayList
 
 #End Region
 

@@ -3,15 +3,6 @@ Imports SnmpSharpNet
 Partial Public Class GetData
 
 #Region " Variaveis "
-    ''' <summary>
-    ''' The ArrayLists hold untyped strings. _errorLog is filled in separator-framed blocks by the
-    ''' catch handlers before GravaLogError runs.
-    ''' </summary>
-    Private _errorLog As ArrayList,
-            _reportLines As ArrayList,
-            _detailLines As ArrayList,
-            _deviceName As String,
-            _deviceSerial As String
 
 #End Region
 
@@ -171,7 +162,7 @@ Partial Public Class GetData
             ' _reportLines filled.
             Try
                 WriteXMLData(ip, comunit, ver, popManufacturer, popDeviceModel, value, dt)
-                GravaBanco(_deviceName, _deviceSerial, dt, popManufacturer, popDeviceModel, value, percent, popDeviceInfo, icpModel, model, serial, ip, popDeviceSerial, sNome, sIP)
+                SaveInventoryReport(_deviceName, _deviceSerial, dt, popManufacturer, popDeviceModel, value, percent, popDeviceInfo, icpModel, model, serial, ip, popDeviceSerial, sNome, sIP)
             Catch ex As Exception
                 ' Each error block is a separator, a timestamped message, timestamped details, and
                 ' a closing separator. GravaLogError then writes the accumulated lines.
@@ -381,7 +372,7 @@ Partial Public Class GetData
                 ' GravaBanco is positional and this call fills its slots with different data than
                 ' the call in PollConsumableLevels. Check its parameter list before reordering
                 ' either call.
-                GravaBanco(_deviceName, _deviceSerial, dt, popManufacturer, popDeviceModel, value, popDeviceSerial, popFirmVer, icpModel, iDeveloper, iDrum, ip, iToner, sNome, sIP)
+                SaveInventoryReport(_deviceName, _deviceSerial, dt, popManufacturer, popDeviceModel, value, popDeviceSerial, popFirmVer, icpModel, iDeveloper, iDrum, ip, iToner, sNome, sIP)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

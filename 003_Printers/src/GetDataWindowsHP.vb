@@ -38,7 +38,7 @@ Partial Public Class GetData
                 key.DeleteValue(ResourceStrings.GetString(82554521), False)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timenow & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82436922) & CStr(port))
                 ' The machine name with its suffix records which computer collected the reading.
-                UsbSendRelatorio(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), type, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                SaveInventoryReport(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), type, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                 ' The report is sent before the XML is written. If sending throws, no XML is
                 ' written.
                 WriteXmlDataUSB(model, ResourceStrings.GetString(82433432), type, timenow)
@@ -65,7 +65,7 @@ Partial Public Class GetData
                 Dim key As RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(ResourceStrings.GetString(82553992) & Fila & ResourceStrings.GetString(82554558), True)
                 key.DeleteValue(ResourceStrings.GetString(82554521), False)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timenow & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82436922) & CStr(port))
-                UsbSendRelatorio(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), type, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                SaveInventoryReport(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), type, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                 WriteXmlDataUSB(model, ResourceStrings.GetString(82433432), type, timenow)
             End If
         Catch ex As Exception
@@ -95,7 +95,7 @@ Partial Public Class GetData
                 Dim key As RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(ResourceStrings.GetString(82553992) & Fila & ResourceStrings.GetString(82554558), True)
                 key.DeleteValue(ResourceStrings.GetString(82554521), False)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timenow & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82436922) & CStr(port))
-                UsbSendRelatorio(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), color, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                SaveInventoryReport(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), color, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                 WriteXmlDataUSB(model, ResourceStrings.GetString(82433432), color, timenow)
             End If
         Catch ex As Exception
@@ -141,7 +141,7 @@ Partial Public Class GetData
                 ' Here the XML is written before the report is sent, the reverse of the other
                 ' readers.
                 WriteXmlDataUSB(usbInfo.SerialNumber, ResourceStrings.GetString(82433432), usbInfo.ModelName, _TimeNow)
-                UsbSendRelatorio(_deviceName, _deviceSerial, _TimeNow, ResourceStrings.GetString(82433432), usbInfo.ModelName, usbInfo.SerialNumber, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                SaveInventoryReport(_deviceName, _deviceSerial, _TimeNow, ResourceStrings.GetString(82433432), usbInfo.ModelName, usbInfo.SerialNumber, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                 ' This return keeps the registry read below from reporting the same printer a
                 ' second time.
                 Exit Sub
@@ -165,7 +165,7 @@ Partial Public Class GetData
                 Dim key As RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(ResourceStrings.GetString(82553992) & Fila & ResourceStrings.GetString(82554558), True)
                 key.DeleteValue(ResourceStrings.GetString(82554521), False)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timenow & ResourceStrings.GetString(82438990) & printerID & ResourceStrings.GetString(82436922) & CStr(port))
-                UsbSendRelatorio(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), model, printerID, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
+                SaveInventoryReport(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), model, printerID, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                 WriteXmlDataUSB(printerID, ResourceStrings.GetString(82433432), model, timenow)
             End If
         Catch ex As Exception
@@ -196,7 +196,7 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timenow & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82436922) & CStr(port))
                 ' The last argument uses a different resource from the other USB readers. Keep it
                 ' as it is when copying this block.
-                UsbSendRelatorio(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), type, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82437233))
+                SaveInventoryReport(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), type, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82437233))
                 WriteXmlDataUSB(model, ResourceStrings.GetString(82433432), type, timenow)
             End If
         Catch ex As Exception
@@ -269,7 +269,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataNow & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82443870) & CStr(pageColor))
             ' The partner and client arguments stand in the positions where the USB readers pass
             ' _deviceName and _deviceSerial.
-            UsbSendRelatorio(Parceiro, Cliente, dataNow, vHostName(0).ToUpper, hostName, modelName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
+            SaveInventoryReport(Parceiro, Cliente, dataNow, vHostName(0).ToUpper, hostName, modelName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
             WriteXmlDataUSB(modelName, vHostName(0).ToUpper, hostName, dataNow)
 
         Catch ex As Exception
@@ -337,7 +337,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataNow & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82436922) & CStr(hostAvailable))
             ' The report is sent here, before any supply value is read, so it does not depend on
             ' the supply values.
-            UsbSendRelatorio(Parceiro, Cliente, dataNow, hostBlack, hostName, modelName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
+            SaveInventoryReport(Parceiro, Cliente, dataNow, hostBlack, hostName, modelName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
             Dim strToner As String = String.Empty
             Dim strSupply As String = String.Empty
             Dim strCor As String = String.Empty
@@ -359,7 +359,7 @@ Partial Public Class GetData
                 iPorcentagem = CInt(CInt(CallByName(CallByName(CallByName(objPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(objPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
                 ' This runs only when every supply read above succeeds, so a partial supply record
                 ' is never added.
-                AddSingleSupplierInfo(_deviceName, Cliente, hora, hostName, strBrand, modelName, strCor, strColor, strToner, hostAvailable, strSupply, iPorcentagem)
+                SaveSupplyLevel(_deviceName, Cliente, hora, hostName, strBrand, modelName, strCor, strColor, strToner, hostAvailable, strSupply, iPorcentagem)
 
             Catch ex As Exception
                 ' The supply failure is written to the trace log only, tagged with the host and

@@ -118,7 +118,7 @@ Partial Public Class GetData
                 ' carries totalCount in the counter field.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & capacity & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
                 ' The same values go to SaveSupplyData, with fileDate in place of readDate.
-                SaveSupplyData(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Black, supplyName, totalCount, _dh.Spl_Serial_Doc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Black, supplyName, totalCount, _dh.Spl_Serial_Doc, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82351621))
                 partNumber = String.Empty
@@ -129,7 +129,7 @@ Partial Public Class GetData
                 ' From here on, the colour and waste-toner lines carry colorCount in the counter
                 ' field.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & capacity & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Cyan, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Cyan, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82352092))
                 partNumber = String.Empty
@@ -138,7 +138,7 @@ Partial Public Class GetData
                 supplyLevel = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82353005))
                 supplyColor = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & capacity & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Magenta, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Magenta, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82352055))
                 partNumber = String.Empty
@@ -147,7 +147,7 @@ Partial Public Class GetData
                 supplyLevel = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82352964))
                 supplyColor = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & capacity & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Yellow, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Yellow, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442279))
                 partNumber = String.Empty
@@ -158,7 +158,7 @@ Partial Public Class GetData
                 supplyLevel = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442715))
                 supplyColor = _dh.Color_Na
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & capacity & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Waste_Toner, _dh.Color_Na, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Waste_Toner, _dh.Color_Na, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
             Catch ex As Exception
                 ' Block layout is delimiter, context message, device address, exception message,
                 ' delimiter.
@@ -184,7 +184,7 @@ Partial Public Class GetData
                 ' block is logged.
                 WriteXMLData(ipAddress, community, snmpVersion, manufacturer, model, serialNumber, readDate)
 
-                SaveDeviceData(_deviceName, _deviceSerial, readDate, manufacturer, model, serialNumber, macAddress, sysName, stateText, hostName, firmware, ipAddress, sysDescription, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, model, serialNumber, macAddress, sysName, stateText, hostName, firmware, ipAddress, sysDescription, fixedValue1, fixedValue2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 ' This block has no address line, unlike the other two handlers.
@@ -295,7 +295,7 @@ Partial Public Class GetData
                 ' Black carries totalCount in the counter field, while the later supplies carry
                 ' colorCount.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & capacity & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Black, supplyName, totalCount, _dh.Spl_Serial_Doc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Black, supplyName, totalCount, _dh.Spl_Serial_Doc, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82351621))
                 partNumber = String.Empty
@@ -304,7 +304,7 @@ Partial Public Class GetData
                 supplyLevel = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82353042))
                 supplyColor = _dh.Color_Cyan
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & capacity & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Cyan, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Cyan, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82352092))
                 partNumber = String.Empty
@@ -313,7 +313,7 @@ Partial Public Class GetData
                 supplyLevel = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82353005))
                 supplyColor = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & capacity & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Magenta, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Magenta, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82352055))
                 partNumber = String.Empty
@@ -322,7 +322,7 @@ Partial Public Class GetData
                 supplyLevel = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82352964))
                 supplyColor = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & capacity & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Yellow, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Yellow, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442279))
                 partNumber = String.Empty
@@ -331,7 +331,7 @@ Partial Public Class GetData
                 supplyLevel = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442715))
                 supplyColor = _dh.Color_Na
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & colorCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & capacity & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                SaveSupplyData(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Waste_Toner, _dh.Color_Na, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
+                SaveSupplyLevel(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Waste_Toner, _dh.Color_Na, supplyName, colorCount, _dh.Spl_Serial_Doc, supplyLevel)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82352806))
@@ -352,7 +352,7 @@ Partial Public Class GetData
                 ' If WriteXMLData throws, SaveDeviceData is skipped.
                 WriteXMLData(ipAddress, community, snmpVersion, manufacturer, model, serialNumber, readDate)
 
-                SaveDeviceData(_deviceName, _deviceSerial, readDate, manufacturer, model, serialNumber, macAddress, sysName, stateText, hostName, firmware, ipAddress, sysDescription, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, model, serialNumber, macAddress, sysName, stateText, hostName, firmware, ipAddress, sysDescription, fixedValue1, fixedValue2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -150,7 +150,7 @@ Partial Public Class GetData
                 ' 6000 * 100 = 25, and 62.5 becomes 62. If Wmax01 is 0, the result is Infinity or
                 ' NaN, CInt throws OverflowException, and the handler below logs it.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datestr + ResourceStrings.GetString(82438990) + impressao + ResourceStrings.GetString(82438990) + CStr(inicio) + ResourceStrings.GetString(82438990) + Sztr01 + ResourceStrings.GetString(82438990) + Tnum01 + ResourceStrings.GetString(82438990) + alert + ResourceStrings.GetString(82437433) + CStr(CInt(Wnow01 / Wmax01 * 100)) + ResourceStrings.GetString(82436911))
-                WriteXMLData2(_deviceName, _deviceSerial, dateinfo, oidInicio, reading, impressao, _dh.Toner, _dh.Color_Black, Sztr01, inicio, Tnum01, CInt(Wnow01 / Wmax01 * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateinfo, oidInicio, reading, impressao, _dh.Toner, _dh.Color_Black, Sztr01, inicio, Tnum01, CInt(Wnow01 / Wmax01 * 100))
 
                 ' The fuser shares a Try with the toner, so any failure in the toner step also
                 ' skips the fuser line and record.
@@ -161,7 +161,7 @@ Partial Public Class GetData
                 ' Two adjacent separators leave the tray-number field empty, keeping the same
                 ' column count as the toner line.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datestr + ResourceStrings.GetString(82438990) + impressao + ResourceStrings.GetString(82438990) + CStr(inicio) + ResourceStrings.GetString(82438990) + Sztr02 + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82406857) + CStr(CInt(Wnow02 / Wmax02 * 100)) + ResourceStrings.GetString(82438990))
-                WriteXMLData2(_deviceName, _deviceSerial, dateinfo, oidInicio, reading, impressao, _dh.Fuser, _dh.Color_Na, Sztr02, inicio, String.Empty, CInt(Wnow02 / Wmax02 * 100))
+                SaveSupplyLevel(_deviceName, _deviceSerial, dateinfo, oidInicio, reading, impressao, _dh.Fuser, _dh.Color_Na, Sztr02, inicio, String.Empty, CInt(Wnow02 / Wmax02 * 100))
             Catch ex As Exception
                 ' Each entry is framed by the same delimiter line at start and end, and
                 ' GravaLogError runs only after the whole entry is added.
@@ -181,7 +181,7 @@ Partial Public Class GetData
             Try
                 ' If WriteXMLData throws, AtualizaEstados is skipped for this poll.
                 WriteXMLData(strIp, readcommunity, version, reading, oidInicio, impressao, datestr)
-                AtualizaEstados(_deviceName, _deviceSerial, datestr, reading, oidInicio, impressao, oidFinal, comando, status, hexInfo2, hexInfo1, strIp, OidStatus, resultado, NomeHost)
+                SaveInventoryReport(_deviceName, _deviceSerial, datestr, reading, oidInicio, impressao, oidFinal, comando, status, hexInfo2, hexInfo1, strIp, OidStatus, resultado, NomeHost)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))

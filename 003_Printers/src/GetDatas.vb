@@ -152,7 +152,7 @@ Partial Public Class GetData
 
                 ' The detail line is added before the record is stored. If AddInfo2Consum
                 ' fails, the detail line remains without a matching record.
-                AddInfo2Consum(_deviceName, _deviceSerial, Date1_1, MacAdd, SupplyDesc, Serial, TipoConsum, TipoCor, Capacidade, PagColor, PercDisp, PercToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date1_1, MacAdd, SupplyDesc, Serial, TipoConsum, TipoCor, Capacidade, PagColor, PercDisp, PercToner)
 
                 ' The shared variables are reset for each consumable so that no value from the
                 ' previous one is carried over.
@@ -168,7 +168,7 @@ Partial Public Class GetData
                 PercToner = Convert.ToInt32(ConsumData.Substring(ConsumData.IndexOf(ResourceStrings.GetString(82392291)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + Date1 + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + PagColor.ToString + ResourceStrings.GetString(82438990) + Capacidade + ResourceStrings.GetString(82438990) + PercDisp + ResourceStrings.GetString(82438990) + Current + ResourceStrings.GetString(82438990) + TipoConsum + ResourceStrings.GetString(82438990) + PercToner.ToString + ResourceStrings.GetString(82438990) + TipoCor)
 
-                AddInfo2Consum(_deviceName, _deviceSerial, Date1_1, MacAdd, SupplyDesc, Serial, TipoConsum, TipoCor, Capacidade, PagColor, PercDisp, PercToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date1_1, MacAdd, SupplyDesc, Serial, TipoConsum, TipoCor, Capacidade, PagColor, PercDisp, PercToner)
 
                 TipoConsum = _dh.Laser
                 Capacidade = ResourceStrings.GetString(82392282)
@@ -178,7 +178,7 @@ Partial Public Class GetData
                 PercToner = Convert.ToInt32(ConsumData.Substring(ConsumData.IndexOf(ResourceStrings.GetString(82392269)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + Date1 + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + PagColor.ToString + ResourceStrings.GetString(82438990) + Capacidade + ResourceStrings.GetString(82438990) + PercDisp + ResourceStrings.GetString(82438990) + Current + ResourceStrings.GetString(82438990) + TipoConsum + ResourceStrings.GetString(82438990) + PercToner.ToString + ResourceStrings.GetString(82438990) + TipoCor)
 
-                AddInfo2Consum(_deviceName, _deviceSerial, Date1_1, MacAdd, SupplyDesc, Serial, TipoConsum, TipoCor, Capacidade, PagColor, PercDisp, PercToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date1_1, MacAdd, SupplyDesc, Serial, TipoConsum, TipoCor, Capacidade, PagColor, PercDisp, PercToner)
 
                 TipoConsum = _dh.Fuser
                 Capacidade = ResourceStrings.GetString(82392260)
@@ -188,7 +188,7 @@ Partial Public Class GetData
                 PercToner = Convert.ToInt32(ConsumData.Substring(ConsumData.IndexOf(ResourceStrings.GetString(82392247)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + Date1 + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + PagColor.ToString + ResourceStrings.GetString(82438990) + Capacidade + ResourceStrings.GetString(82438990) + PercDisp + ResourceStrings.GetString(82438990) + Current + ResourceStrings.GetString(82438990) + TipoConsum + ResourceStrings.GetString(82438990) + PercToner.ToString + ResourceStrings.GetString(82438990) + TipoCor)
 
-                AddInfo2Consum(_deviceName, _deviceSerial, Date1_1, MacAdd, SupplyDesc, Serial, TipoConsum, TipoCor, Capacidade, PagColor, PercDisp, PercToner)
+                SaveSupplyLevel(_deviceName, _deviceSerial, Date1_1, MacAdd, SupplyDesc, Serial, TipoConsum, TipoCor, Capacidade, PagColor, PercDisp, PercToner)
 
             Catch ex As Exception
                 ' Each failure is logged as a block: a separator, a timestamped context
@@ -206,7 +206,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(ip, community, version, SupplyDesc, MacAdd, Serial, Date1)
 
-                AddInfo2Printers(_deviceName, _deviceSerial, Date1, SupplyDesc, MacAdd, Serial, AlertsLen, Alerts, Status, Bandejas, Interlock, ip, PagDup, printer_maxprintresolution, printer_availablepapersize)
+                SaveInventoryReport(_deviceName, _deviceSerial, Date1, SupplyDesc, MacAdd, Serial, AlertsLen, Alerts, Status, Bandejas, Interlock, ip, PagDup, printer_maxprintresolution, printer_availablepapersize)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

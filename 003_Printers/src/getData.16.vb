@@ -98,7 +98,7 @@ Partial Public Class GetData
             ' event collection below.
             Try
                 WriteXMLData(IP, DeviceSnmpVersion, Community, Color, DeviceSerial, Description, DateTimeHomologFormat)
-                InfoEpmBase(_deviceName, _deviceSerial, DateTimeHomologFormat, Color, DeviceSerial, Description, SystemName, SystemLocation, strEquipType, vSQLInstalacao, vSQLCorrentista, IP, DeviceInfo, FixedValue1, FixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, DateTimeHomologFormat, Color, DeviceSerial, Description, SystemName, SystemLocation, strEquipType, vSQLInstalacao, vSQLCorrentista, IP, DeviceInfo, FixedValue1, FixedValue2)
 
             Catch ex As Exception
                 ' Each error entry sits between two copies of the same delimiter line before

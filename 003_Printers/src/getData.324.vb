@@ -134,7 +134,7 @@ Partial Public Class GetData
                 WriteXMLData(end_ip, comunidade, versao, modeloArray(0), modeloFull, hpModel, objetotemp)
 
                 'Grava Base
-                GravaLeiturasPagesCounter(_deviceName, _deviceSerial, objetotemp, modeloArray(0), modeloFull, hpModel, hpInfo, serial, status, hexValue1, hexValue2, end_ip, modelName, defaultValue1, defaultValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, objetotemp, modeloArray(0), modeloFull, hpModel, hpInfo, serial, status, hexValue1, hexValue2, end_ip, modelName, defaultValue1, defaultValue2)
 
             Catch ex As Exception
 
@@ -268,7 +268,7 @@ Partial Public Class GetData
                 WriteXMLData(end_ip, comunidade, versao, manufacturer, modeloFull, modelo, objetotemp)
 
                 'Grava Base
-                GravaLeiturasPagesCounter(_deviceName, _deviceSerial, objetotemp, manufacturer, modeloFull, modelo, info, serial, status, extraValue1, extraValue2, end_ip, modelName, defaultValue1, defaultValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, objetotemp, manufacturer, modeloFull, modelo, info, serial, status, extraValue1, extraValue2, end_ip, modelName, defaultValue1, defaultValue2)
 
             Catch ex As Exception
 
@@ -391,7 +391,7 @@ Partial Public Class GetData
                 WriteXMLData(end_ip, comunidade, versao, modeloArray(0), modeloFull, hpModel, objetotemp)
 
                 'Grava Base
-                GravaLeiturasPagesCounter(_deviceName, _deviceSerial, objetotemp, modeloArray(0), modeloFull, hpModel, hpInfo, serial, status, hpcontpagesa3, hpcontpagesa4, end_ip, modelName, defaultValue1, defaultValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, objetotemp, modeloArray(0), modeloFull, hpModel, hpInfo, serial, status, hpcontpagesa3, hpcontpagesa4, end_ip, modelName, defaultValue1, defaultValue2)
 
             Catch ex As Exception
 

@@ -267,7 +267,7 @@ Partial Public Class GetData
             ' throws, StoreSNMPobtainedData is skipped for this poll.
             Try
                 WriteXMLData(as400IpAddress, as400Community, as400SnmpVersion, out7, out8, out1, InternalDateTime)
-                StoreSNMPobtainedData(_deviceName, _deviceSerial, InternalDateTime, out7, out8, out1, out9, out3, state, user, jobName, as400IpAddress, out6, as400Serial, remoteAdvisory)
+                SaveInventoryReport(_deviceName, _deviceSerial, InternalDateTime, out7, out8, out1, out9, out3, state, user, jobName, as400IpAddress, out6, as400Serial, remoteAdvisory)
             Catch ex As System.Exception
                 ' Each log block is framed by the same marker line before and after, and
                 ' GravaLogError is called only after the whole block has been added.

@@ -69,7 +69,7 @@ Partial Public Class GetData
                 ' collection of alerts and events. If WriteXMLData throws, StoreInventoryRecord is
                 ' skipped for this poll.
                 WriteXMLData(host, community, snmpVersion, category, manufacturer, model, dateText)
-                StoreInventoryRecord(_deviceName, _deviceSerial, dateText, category, manufacturer, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, collectorName, profileName)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, category, manufacturer, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, collectorName, profileName)
 
             Catch ex As Exception
                 ' This entry records only the exception message, not the host. The SNMP handler
@@ -182,7 +182,7 @@ Partial Public Class GetData
                 WriteXMLData(host, community, snmpVersion, category, manufacturer, model, dateText)
                 ' Unlike ReadTonerLevels2, this record carries the device id, firmware, state text
                 ' and description.
-                StoreInventoryRecord(_deviceName, _deviceSerial, dateText, category, manufacturer, model, deviceId, firmwareVersion, stateText, String.Empty, String.Empty, host, deviceDescription, collectorName, profileName)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, category, manufacturer, model, deviceId, firmwareVersion, stateText, String.Empty, String.Empty, host, deviceDescription, collectorName, profileName)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -282,7 +282,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, community, snmpVersion, category, manufacturer, model, dateText)
-                StoreInventoryRecord(_deviceName, _deviceSerial, dateText, category, manufacturer, model, deviceId, firmwareVersion, stateText, String.Empty, String.Empty, host, deviceDescription, collectorName, profileName)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, category, manufacturer, model, deviceId, firmwareVersion, stateText, String.Empty, String.Empty, host, deviceDescription, collectorName, profileName)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -379,7 +379,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(host, community, snmpVersion, category, manufacturer, model, dateText)
-                StoreInventoryRecord(_deviceName, _deviceSerial, dateText, category, manufacturer, model, deviceId, firmwareVersion, stateText, String.Empty, String.Empty, host, deviceDescription, collectorName, profileName)
+                SaveInventoryReport(_deviceName, _deviceSerial, dateText, category, manufacturer, model, deviceId, firmwareVersion, stateText, String.Empty, String.Empty, host, deviceDescription, collectorName, profileName)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

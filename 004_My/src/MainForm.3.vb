@@ -442,10 +442,10 @@ Partial Public NotInheritable Class MainForm
             Exit Sub
         End If
         Dim _exist_f_print_path As Boolean
-        _exist_f_print_path = IO.File.Exists(My.Application.Info.DirectoryPath & "\Config\" & GridView(0, _selectedRowIndex).Value)
+        _exist_f_print_path = IO.File.Exists(My.Application.Info.DirectoryPath & "\scheduledTool\" & GridView(0, _selectedRowIndex).Value)
         If _exist_f_print_path = True Then
             Try
-                System.IO.File.Delete(My.Application.Info.DirectoryPath & "\Config\" & GridView(0, _selectedRowIndex).Value)
+                System.IO.File.Delete(My.Application.Info.DirectoryPath & "\scheduledTool\" & GridView(0, _selectedRowIndex).Value)
             Catch ex As Exception
                 MsgBox("Error al eliminar archivo: " & ex.Message, MsgBoxStyle.Exclamation, "[L.A.S]")
             End Try
@@ -457,9 +457,9 @@ Partial Public NotInheritable Class MainForm
 
     Public Function DecryptString(plaintext As Object) As String
         ''clave unica 
-        Dim password As String = "ISB_2014"
+        Dim password As String = "<INVENTORY_KEY_PLACEHOLDER>"
         ''sal
-        Dim salt As Byte() = New Byte(12) {}
+        Dim salt As Byte() = Encoding.ASCII.GetBytes("<SALT_PLACEHOLDER>")
         ''cifrado
         Dim deriveBytes = New Rfc2898DeriveBytes(password, salt)
         Dim rjndl As New RijndaelManaged

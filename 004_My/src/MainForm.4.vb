@@ -71,7 +71,8 @@ Partial Public NotInheritable Class MainForm
     ''' Carga los archivos existentes
     ''' </summary>
     Private Sub RefreshFileList()
-        Dim myDirectory As New DirectoryInfo(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055820262))
+        Dim myDirectory As New DirectoryInfo(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055820262))
+        If Not myDirectory.Exists Then myDirectory.Create()
         Dim myFiles() As FileInfo = myDirectory.GetFiles() 'Arreglo de archivos
         Dim fileAct() As String 'Archivo que se esta leyendo actualmente
         Dim nomCorto As String
@@ -111,7 +112,7 @@ Partial Public NotInheritable Class MainForm
                 ' normalized it. Fewer than four parts throws inside the Try and is reported. A
                 ' file with the same address and number is replaced, since StreamWriter overwrites
                 ' by default.
-                Dim archivo As New StreamWriter(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055825744) & ips(0) & StringDecoder.GetString(1055820430) & ips(1) & StringDecoder.GetString(1055820430) & ips(2) & StringDecoder.GetString(1055820430) & ips(3) & StringDecoder.GetString(1055820430) & NumericUpDown17.Value & StringDecoder.GetString(1055825830))
+                Dim archivo As New StreamWriter(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055825744) & ips(0) & StringDecoder.GetString(1055820430) & ips(1) & StringDecoder.GetString(1055820430) & ips(2) & StringDecoder.GetString(1055820430) & ips(3) & StringDecoder.GetString(1055820430) & NumericUpDown17.Value & StringDecoder.GetString(1055825830))
                 archivo.Write(StringDecoder.GetString(1055825732))
                 archivo.Close()
                 archivo.Dispose()
@@ -142,9 +143,9 @@ Partial Public NotInheritable Class MainForm
             vbQuestion & vbYesNo, StringDecoder.GetString(1055821082)) = MsgBoxResult.Yes Then
             ' A file that is already gone is skipped without a message, and the grid is still
             ' reloaded.
-            If File.Exists(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055825744) & nomArchivo) Then
+            If File.Exists(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055825744) & nomArchivo) Then
                 Try
-                    File.Delete(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055825744) & nomArchivo)
+                    File.Delete(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055825744) & nomArchivo)
                 Catch fw As Exception
                     MsgBox(StringDecoder.GetString(1055825709) & fw.Message, MsgBoxStyle.Exclamation, StringDecoder.GetString(1055821082))
                 End Try
@@ -262,8 +263,15 @@ Partial Public NotInheritable Class MainForm
 
         ' The title change and disabled tabs cover the check, and they are undone only when the
         ' form stays open.
-        If DecryptString(_settings.ThirdText).Equals(True) Then
-            Shell(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055824003), AppWinStyle.NormalFocus)
+        ' PrinterName holds "True" encrypted when a restart is wanted; one that does not decrypt
+        ' means no restart.
+        Dim restart As Boolean
+        Try
+            restart = DecryptString(_settings.ThirdText) = "True"
+        Catch
+        End Try
+        If restart Then
+            Shell(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055824003), AppWinStyle.NormalFocus)
             Me.Close()
         End If
 
@@ -272,7 +280,7 @@ Partial Public NotInheritable Class MainForm
     End Sub
 
     Private Sub ShowReadme(ByVal sender As Object, ByVal e As System.EventArgs)
-        If File.Exists(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055820214)).Equals(True) Then
+        If File.Exists(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055820214)).Equals(True) Then
             Dim Paso As New HelpForm
             Paso.ShowDialog()
         End If
@@ -288,9 +296,9 @@ Partial Public NotInheritable Class MainForm
 
     Private Sub SelectTargetFolder(ByVal sender As Object, ByVal e As System.EventArgs)
         If CheckBox69.Checked = True Then
-            _eleventhText = LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055821513)
+            _eleventhText = My.Application.Info.DirectoryPath & StringDecoder.GetString(1055821513)
         Else
-            _eleventhText = LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055823936)
+            _eleventhText = My.Application.Info.DirectoryPath & StringDecoder.GetString(1055823936)
         End If
     End Sub
 
@@ -337,7 +345,7 @@ Partial Public NotInheritable Class MainForm
                     ' UseShellExecute is left at its default, which is True in .NET Framework.
                     procesoDos = New Process()
                     lblEstado.Text = StringDecoder.GetString(1055817975)
-                    Dim comando As String = StringDecoder.GetString(1055823916) & LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055824353)
+                    Dim comando As String = StringDecoder.GetString(1055823916) & My.Application.Info.DirectoryPath & StringDecoder.GetString(1055824353)
                     ' Wait is True, so the command finishes before the process steps start.
                     Shell(comando, AppWinStyle.Hide, True)
                     procesoDos.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
@@ -465,11 +473,11 @@ Partial Public NotInheritable Class MainForm
             Dim SUsers As XmlDocument
 
             ' Crear subdirectorio
-            If Directory.Exists(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055824825)).Equals(False) Then
-                Directory.CreateDirectory(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055824825))
+            If Directory.Exists(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055824825)).Equals(False) Then
+                Directory.CreateDirectory(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055824825))
             End If
 
-            Dim users() As String = Directory.GetFiles(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055824808), StringDecoder.GetString(1055824734)) 'arreglo de Archivos de configuracion
+            Dim users() As String = Directory.GetFiles(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055824808), StringDecoder.GetString(1055824734)) 'arreglo de Archivos de configuracion
 
             For i As Integer = 0 To users.Count - 1 'Iterador del arreglo
                 SUsers = New XmlDocument
@@ -546,7 +554,7 @@ Partial Public NotInheritable Class MainForm
     End Sub
 
     Private Sub OnSaveClick(ByVal sender As Object, ByVal e As System.EventArgs)
-        RefreshSettings()
+        LoadSettingsFile()
     End Sub
 
     ''' <summary>
@@ -559,13 +567,13 @@ Partial Public NotInheritable Class MainForm
             MsgBox(StringDecoder.GetString(1055824696), MsgBoxStyle.Information, StringDecoder.GetString(1055821082))
         Else
             Try
-                If Directory.Exists(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055823248)).Equals(False) Then
-                    Directory.CreateDirectory(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055823248))
+                If Directory.Exists(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055823248)).Equals(False) Then
+                    Directory.CreateDirectory(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055823248))
                 End If
                 Dim encriptador As New Cripto
                 ' A Nothing encoding makes XmlTextWriter write UTF-8, and an existing file is
                 ' replaced.
-                Dim xmlWriter As New XmlTextWriter(LoginInfo.Info.DirectoryPath & StringDecoder.GetString(1055823291), Nothing) 'Monbre del archivo a escribir
+                Dim xmlWriter As New XmlTextWriter(My.Application.Info.DirectoryPath & StringDecoder.GetString(1055823291), Nothing) 'Monbre del archivo a escribir
 
                 xmlWriter.WriteStartDocument()
                 ' Formatting is set before the first element is written, so the whole document is
@@ -584,12 +592,12 @@ Partial Public NotInheritable Class MainForm
                 xmlWriter.WriteEndElement()
                 xmlWriter.Close()
 
-                MsgBox(StringDecoder.GetString(1055823141) & PCName.Name & StringDecoder.GetString(1055823423), MsgBoxStyle.Information, StringDecoder.GetString(1055821082))
+                MsgBox(StringDecoder.GetString(1055823141) & My.Computer.Name & StringDecoder.GetString(1055823423), MsgBoxStyle.Information, StringDecoder.GetString(1055821082))
             Catch Ex As Exception
                 MsgBox(StringDecoder.GetString(1055819163) & Ex.Message, MsgBoxStyle.Critical, StringDecoder.GetString(1055821082))
             End Try
             ' Settings are reloaded after both success and failure.
-            RefreshSettings()
+            LoadSettingsFile()
         End If
     End Sub
 

@@ -457,12 +457,12 @@ Partial Public NotInheritable Class MainForm
 
     Public Sub SaveEntry(ByVal Subnet As String, ByVal ServerName As String, ByVal ServerType As String)
 
-        ' The file is named by Subnet with no extension added. ServerFiles is not among the
-        ' folders HandleLoad creates, so if it is missing, or Subnet holds characters not allowed
-        ' in a file name, the writer throws and the message below is shown.
+        ' The file is named by Subnet with no extension added, in the scheduledTool folder that
+        ' HandleLoad creates and LoadEntries reads. If Subnet holds characters not allowed in a
+        ' file name, the writer throws and the message below is shown.
         Try
             'Initializes a new instance of the XmlTextWriter class with Output file and Encoding
-            Dim writer As New XmlTextWriter(_configDirectory & "\ServerFiles\" & Subnet, Nothing)
+            Dim writer As New XmlTextWriter(_configDirectory & "\scheduledTool\" & Subnet, Nothing)
 
             'Start document
             writer.WriteStartDocument()
@@ -560,7 +560,7 @@ Partial Public NotInheritable Class MainForm
             Catch ex As Exception
 
                 ' Only files in the top scheduledTool folder get this fallback. An unreadable file
-                ' makes SaveEntry write a placeholder named after it into ServerFiles, while the
+                ' is replaced by a placeholder that SaveEntry writes under the same name, while the
                 ' other two loops skip bad files silently.
                 SaveEntry(Path.GetFileName(CStr(myArray(i))), "Invalid Xml file expected file format is Subnetmask.xml", String.Empty)
 

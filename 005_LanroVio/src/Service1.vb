@@ -406,6 +406,7 @@ Public Class Service1
                 Modelo = XML.SelectSingleNode("INFO").SelectSingleNode("MODELO").InnerText
                 Tipo = XML.SelectSingleNode("INFO").SelectSingleNode("COR").InnerText
                 Serial = XML.SelectSingleNode("INFO").SelectSingleNode("SERIAL").InnerText
+                Host = XML.SelectSingleNode("INFO").SelectSingleNode("HOST").InnerText
             Else
                 Dim Ips As New ArrayList
                 Ips.AddRange(Directory.GetFiles(My.Application.Info.DirectoryPath & _
@@ -431,8 +432,7 @@ Public Class Service1
             Return Endereco & "," & Modelo & "," & Tipo & "," & Serial & "," & Host
         Catch ex As Exception
             Log.TraceLog("LanroVio", "Falha ao procurar por endereço IP na base" & ex.Message)
-            ' This error result has only four fields.
-            Return "ERRO,ERRO,ERRO,ERRO"
+            Return "ERRO,ERRO,ERRO,ERRO,ERRO"
         End Try
     End Function
 
@@ -603,7 +603,7 @@ Public Class Service1
             ' the zip name is the total found at the start of the pass, not the number packed. For
             ' example, 250 files give names ending -250, -150 and -50, holding 100, 100 and 50
             ' files.
-            While Directory.GetFiles(My.Application.Info.DirectoryPath & "\PJA\Brother Direct Accounting\PrintJobs", "PJA_*").Count > 0
+            While Directory.GetFiles(My.Application.Info.DirectoryPath & "\PJA\PrintJobs", "PJA_BDA_*").Count > 0
 
                 ' The 100 ms pause between passes makes consecutive zip names differ in their
                 ' millisecond (fff) stamp.
@@ -619,16 +619,16 @@ Public Class Service1
 
                 Zipados.Clear()
 
-                Arquivos.AddRange(Directory.GetFiles(My.Application.Info.DirectoryPath & "\PJA\Brother Direct Accounting\PrintJobs", "PJA_*"))
+                Arquivos.AddRange(Directory.GetFiles(My.Application.Info.DirectoryPath & "\PJA\PrintJobs", "PJA_BDA_*"))
 
                 'Variável com o caminho de destino conforme o padrão de nomenclatura
 
-                Dim PathCompactar As String = My.Application.Info.DirectoryPath & "\PJA\Brother Direct Accounting\PrintJobs\" & _
-                                              Parceiro & "_" & Cliente & "_PJA-BDA_" & _
+                Dim PathCompactar As String = My.Application.Info.DirectoryPath & "\PJA\PrintJobs\" & _
+                                              (Parceiro & "_" & Cliente & "_PJA-BDA_" & _
                                               Format(Date.Now, "yyyyMMdd-HHmmssfff") & "-" & _
-                                              Arquivos.Count & ".zip"
+                                              Arquivos.Count & ".zip").ToUpper
 
-                Dim zip As New Ionic.Zip.ZipFile(PathCompactar.ToUpper)
+                Dim zip As New Ionic.Zip.ZipFile(PathCompactar)
 
                 'Conta a quantidade de arquivos
 
@@ -681,8 +681,7 @@ Public Class Service1
                 End If
 
                 ' The zip is built inside PrintJobs and moved to Envio only after its source files
-                ' are deleted. PathCompactar differs from the saved name only in letter case,
-                ' which Windows paths ignore.
+                ' are deleted.
                 Log.TraceLog("LanroVio", "Movendo o arquivo " & PathCompactar.ToUpper & " para a pasta de Envio")
 
                 'Joga para a pasta de envio

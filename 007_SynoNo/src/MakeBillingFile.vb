@@ -40,7 +40,7 @@ Public Class MakeBillingFile
                                        ByVal DeviceSerial As String, _
                                        ByVal DeviceAddress As String, _
                                        ByVal Resolution As String, _
-                                       ByVal SpoolCounter As Boolean) As Boolean
+                                       Optional ByVal SpoolCounter As Boolean = False) As Boolean
 
         ' The USB counter is raised before the record is written and outside the Try, so the count
         ' grows even when writing the record fails. IncrementoContadadorUSB catches its own
@@ -114,7 +114,7 @@ Public Class MakeBillingFile
             ' error is only logged and the function still returns True. Any .pja left behind also
             ' starts with "PJA_" and is zipped along with the .cpja files.
             Try
-                Cripto.EncryptFile(My.Application.Info.DirectoryPath & "\PJA\PrintJobs\" & JobName & ".pja", My.Application.Info.DirectoryPath & "\PJA\PrintJobs\" & JobName & ".cpja", "<ENCRYPTION_KEY>")
+                Printers.FileCrypto.EncryptFile(My.Application.Info.DirectoryPath & "\PJA\PrintJobs\" & JobName & ".pja", My.Application.Info.DirectoryPath & "\PJA\PrintJobs\" & JobName & ".cpja", "PjaCrypt")
                 IO.File.Delete(My.Application.Info.DirectoryPath & "\PJA\PrintJobs\" & JobName & ".pja")
             Catch ex As Exception
                 trace.TraceLog("TorneRoPjaLogService", "Falha ao criptografar ou excluir arquivo de billing pré-criptografia")

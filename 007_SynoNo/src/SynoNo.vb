@@ -244,18 +244,16 @@ Public Class SynoNo
                 ' Name is partner_customer_PJA_ + time to the millisecond + file count. For
                 ' example, 12 files end in "<17 time digits>12.zip".
                 Dim FileName As String = My.Application.Info.DirectoryPath & "\PJA\PrintJobs\" & _
-                    extras.GetPartner & "_" & _
+                    (extras.GetPartner & "_" & _
                     extras.GetCustomer("PJA") & "_" & _
                     "PJA_" & _
                     Format(DateTime.Now, "ddMMyyyyHHmmssfff") & _
-                    FileList.Count & ".zip"
+                    FileList.Count & ".zip").ToUpper
 
 
                 Log.TraceLog(My.Application.Info.AssemblyName, "Montando o arquivo " & FileName.ToUpper)
 
-                ' The upper-cased path and the FileName used by Move name the same file, because
-                ' Windows paths ignore case.
-                Dim Zipper As ZipFile = New ZipFile(FileName.ToUpper)
+                Dim Zipper As ZipFile = New ZipFile(FileName)
 
                 Dim i As Integer
 

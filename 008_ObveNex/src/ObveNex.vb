@@ -201,12 +201,12 @@ Partial Public Class ObveNex
         Trace.TraceLog("SamsungDirectAccounting", "Iniciando compactação de logs de bilhetagem...")
         Try
             ' Verifica se o diretório de bilhetagem existe e cria caso não
-            If Directory.Exists(My.Application.Info.DirectoryPath & "\PJA\Samsung Direct Accounting\PrintJobs").Equals(False) Then
-                Directory.CreateDirectory(My.Application.Info.DirectoryPath & "\PJA\Samsung Direct Accounting\PrintJobs")
+            If Directory.Exists(My.Application.Info.DirectoryPath & "\PJA\PrintJobs").Equals(False) Then
+                Directory.CreateDirectory(My.Application.Info.DirectoryPath & "\PJA\PrintJobs")
             End If
 
             'Verifica se há arquivos para realizar o zip
-            Do While Directory.GetFiles(My.Application.Info.DirectoryPath & "\PJA\Samsung Direct Accounting\PrintJobs", "SDA_*").Count > 0
+            Do While Directory.GetFiles(My.Application.Info.DirectoryPath & "\PJA\PrintJobs", "PJA_SDA_*").Count > 0
 
                 'Espera um segundo para realizar o processo de zip
                 Thread.Sleep(1000)
@@ -220,14 +220,14 @@ Partial Public Class ObveNex
                 arquivosZip.Clear()
 
                 ' Carrega arquivos do diretório na lista
-                arquivos.AddRange(Directory.GetFiles(My.Application.Info.DirectoryPath & "\PJA\Samsung Direct Accounting\PrintJobs", "SDA_*"))
+                arquivos.AddRange(Directory.GetFiles(My.Application.Info.DirectoryPath & "\PJA\PrintJobs", "PJA_SDA_*"))
 
                 ' Cria arquivo zip
-                Dim x_NameFileZip As String = My.Application.Info.DirectoryPath & "\PJA\Samsung Direct Accounting\PrintJobs\" & Parceiro & "_" & Cliente & "_PJA-SDA_" & Format(DateTime.Now, "yyyyMMdd-HHmmssfff") & "-" & arquivos.Count & ".zip"
+                Dim x_NameFileZip As String = My.Application.Info.DirectoryPath & "\PJA\PrintJobs\" & (Parceiro & "_" & Cliente & "_PJA-SDA_" & Format(DateTime.Now, "yyyyMMdd-HHmmssfff") & "-" & arquivos.Count & ".zip").ToUpper
                 ' The count in the name is every pending file, not the number zipped. With 250
                 ' pending, the zips are named ...-250, ...-150 and ...-50, holding 100, 100 and 50
                 ' files. The millisecond timestamp keeps consecutive passes from sharing a name.
-                Dim x_Zip As New Ionic.Zip.ZipFile(x_NameFileZip.ToUpper())
+                Dim x_Zip As New Ionic.Zip.ZipFile(x_NameFileZip)
 
                 ' Faz o loop nos arquivos capturados
                 For count = 0 To arquivos.Count - 1
@@ -264,8 +264,6 @@ Partial Public Class ObveNex
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath & "\Envio")
                 End If
                 Trace.TraceLog("SamsungDirectAccounting", "Movendo o arquivo " & x_NameFileZip.ToUpper() & " para a pasta de Envio")
-                ' The zip is saved under the upper-cased name but moved by the original string.
-                ' This works because Windows path lookups ignore case.
                 File.Move(x_NameFileZip, My.Application.Info.DirectoryPath & "\Envio\" & Path.GetFileName(x_NameFileZip))
             Loop
             Trace.TraceLog("SamsungDirectAccounting", "Compactação de logs de bilhetagem finalizada!")

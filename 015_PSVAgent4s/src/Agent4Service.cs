@@ -198,8 +198,8 @@ namespace PSVAgent4s
 
         void IpcSpPrint(string[] p, System.Collections.Generic.List<string> response)
         {
-            string address = p[0];
-            string authId = p[1];
+            string authId = p[0];
+            string address = p[1];
 
             string resp_txt = "Secure Print is not running";
             
@@ -207,7 +207,7 @@ namespace PSVAgent4s
 
             if (ProcessEvent != null)
             {
-                var r = ProcessEvent(PSVCore.Printing.AuthDevice.DeviceType.SecurePrint, address, authId);
+                var r = ProcessEvent(PSVCore.Printing.AuthDevice.DeviceType.SecurePrint, authId, address);
                 resp_txt = r.message;
             }
             else
@@ -320,14 +320,14 @@ namespace PSVAgent4s
                     if (Features.IsFeatureSupported("SD"))
                     {
                         _LastScheduledSendDataRun = DateTime.MinValue;
-                        StartThread(_ScheduledSendDataThread, ScheduledSendDataThread_Start, _LastScheduledSendDataRun, TimeSpan.FromMinutes(5));
+                        _ScheduledSendDataThread = StartThread(_ScheduledSendDataThread, ScheduledSendDataThread_Start, _LastScheduledSendDataRun, TimeSpan.FromMinutes(5));
                     }
 
                     if (Features.IsFeatureSupported("PP"))
                     {
                         _printFileMgr = new PSVCore.Printing.PrintFileManager();
                         _LastScheduledSpProcessingStarted = DateTime.MinValue;
-                        StartThread(_ScheduledSpProcesingThread, ScheduledSpProcessingThread_Start, _LastScheduledSpProcessingStarted, TimeSpan.FromMinutes(5));
+                        _ScheduledSpProcesingThread = StartThread(_ScheduledSpProcesingThread, ScheduledSpProcessingThread_Start, _LastScheduledSpProcessingStarted, TimeSpan.FromMinutes(5));
                     }
 
 
@@ -359,10 +359,10 @@ namespace PSVAgent4s
                 EnsureStartIpcListener();
                 
                 if (Features.IsFeatureSupported("SD"))
-                    StartThread(_ScheduledSendDataThread, ScheduledSendDataThread_Start, _LastScheduledSendDataRun, TimeSpan.FromMinutes(5));
+                    _ScheduledSendDataThread = StartThread(_ScheduledSendDataThread, ScheduledSendDataThread_Start, _LastScheduledSendDataRun, TimeSpan.FromMinutes(5));
 
                 if (Features.IsFeatureSupported("PP"))
-                    StartThread(_ScheduledSpProcesingThread, ScheduledSpProcessingThread_Start, _LastScheduledSpProcessingStarted, TimeSpan.FromMinutes(5));
+                    _ScheduledSpProcesingThread = StartThread(_ScheduledSpProcesingThread, ScheduledSpProcessingThread_Start, _LastScheduledSpProcessingStarted, TimeSpan.FromMinutes(5));
 
                 if (jlman != null) 
                     jlman.BeginStart();
@@ -433,9 +433,8 @@ namespace PSVAgent4s
         System.Threading.Thread _ScheduledSendDataThread;
         System.Threading.Thread _ScheduledSpProcesingThread;
 
-        bool StartThread(System.Threading.Thread thread, System.Threading.ThreadStart threadStart, DateTime lastThreadStartTime, TimeSpan maxRunTime)
+        System.Threading.Thread StartThread(System.Threading.Thread thread, System.Threading.ThreadStart threadStart, DateTime lastThreadStartTime, TimeSpan maxRunTime)
         {
-            bool started = false;
             TraceUtil.TryLog(() =>
                           {
                               if (thread == null || !thread.IsAlive || DateTime.Now.Subtract(lastThreadStartTime) > maxRunTime)
@@ -446,11 +445,10 @@ namespace PSVAgent4s
                                   thread = new System.Threading.Thread(threadStart);
                                   thread.IsBackground = true;
                                   thread.Start();
-                                  started = true;
                               }
                           });
 
-            return started;
+            return thread;
         }
 
         void ScheduledSendDataThread_Start()
@@ -490,8 +488,8 @@ namespace PSVAgent4s
         void RunPrintFileMgr()
         {
              // Delete Old Files (Not Printed)
-            uint pp_keep_files_minutes = PSVAgentConfig.Local.SpKeepFiles;
-            _printFileMgr.DeleteUnprintedFiles(60 * (int)pp_keep_files_minutes);
+            uint pp_keep_files_hours = PSVAgentConfig.Local.SpKeepFiles;
+            _printFileMgr.DeleteUnprintedFiles(3600 * (int)pp_keep_files_hours);
         }
 
         protected override void OnStop()

@@ -207,7 +207,7 @@ namespace PSVAgent4s
 		{
 			if (jlman != null)
 			{
-				UpdateJobLogsStatusXml(jlman.GetStatusXml().ToString());
+				UpdateJobLogsStatusXml(jlman.GetStatusXml().OuterXml);
 			}
 		}
 
@@ -445,7 +445,7 @@ namespace PSVAgent4s
 					w(" PJL Response: " + resp);
 					// Values of "?" are ignored. If several status entries come back, the last one
 					// wins.
-					foreach (var pr in PjlUtil.ParsePjlResponses(resp))
+					foreach (var pr in PjlUtil.GetPjlResponses(resp))
 					{
 						if (pr.Value == @"""?""") continue;
 
@@ -757,7 +757,7 @@ namespace PSVAgent4s
 
 				// The site name and web directory are quoted because they may contain spaces. The
 				// data folder is given relative to the web directory.
-				iis.StartInfo.Arguments = "\"iissite:Default Web Site\" " +
+				iis.StartInfo.Arguments = "\"/iissite:Default Web Site\" " +
 					"/virtdir:AuPrint \"/webdir:" + webDir + "\" \"/folder:..\\data\"";
 
 				iis.Start();

@@ -386,7 +386,7 @@ namespace PSVAgent4s
 
             if (parsePjl)
             {
-                foreach (PjlUtil.PjlResponse r in PjlUtil.ParsePjlResponses(pjlResponse))
+                foreach (PjlUtil.PjlResponse r in PjlUtil.GetPjlResponses(pjlResponse))
                 {
                     w("---------");
                     w("PJL:#" + r.PJL + "#");

@@ -325,7 +325,6 @@ namespace PSVAgent4s
         private bool bParsePjl;
         private Thread tUSB;
         private string usbport;
-        private string pjlRequest;
         private bool viewing;
         private bool parsePjl = true;
 

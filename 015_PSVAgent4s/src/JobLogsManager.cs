@@ -7,6 +7,7 @@ using System.Xml;
 
 using PSVCore;
 using WinIoLibNet;
+using PSVAgent = PSVCore.PSVAgent;
 
 namespace PSVAgent4s
 {
@@ -125,7 +126,7 @@ namespace PSVAgent4s
                     wd(p + " : " + dev.Model + " : " + dev.Manufacturer + " PJL:" + dev.HasPJL);
 
                     // Only devices that report both IsOKI and HasPJL are candidates at all.
-                    if (!dev.IsOKI || !dev.HasPJL)
+                    if (!dev.IsVELROTRO || !dev.HasPJL)
                         continue;
 
                     port.deviceModel = dev.Model;
@@ -173,7 +174,7 @@ namespace PSVAgent4s
             foreach (string p in WinIoLibNet.LocalPorts.Discover(WinIoLibNetPortType.Usb))
             {
                 DeviceID dev = new DeviceID(p);
-                if (dev.IsOKI && dev.HasPJL)
+                if (dev.IsVELROTRO && dev.HasPJL)
                     yield return dev;
             }
         }
@@ -285,7 +286,7 @@ namespace PSVAgent4s
                         if (port.type == WinIoLibNetPortType.UsbNetPrint)
                             jlm = dAddress2Monitor[port.portAddress];
                         else
-                            jlm = dAddress2Monitor[port.portAddress].State == PjlJobLogsMonitor.States.Error ? null : dAddress2Monitor[port.portAddress];
+                            jlm = dAddress2Monitor[port.portAddress].State == PjlJobLogsMonitor.States.NotRunning ? null : dAddress2Monitor[port.portAddress];
                     }
                     if (jlm == null)
                     {
@@ -551,7 +552,7 @@ namespace PSVAgent4s
 
         private string PropertiesFilePath()
         {
-            string LogDir = @"c:\oki";
+            string LogDir = PSVAgent.PSVAgentConfig.Local.InstallLocation;
             string LogFileName = LogDir + @"\Properties.txt";
             return LogFileName;
         }

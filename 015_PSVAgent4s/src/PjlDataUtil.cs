@@ -122,7 +122,7 @@ namespace PSVAgent4s
             string pjlRequest = PreparePjlRequest();
 
             // A failure on one USB device is logged and the loop carries on with the next device.
-            foreach (DeviceID deviceID in LocalPorts.DiscoverOkiPjlDevices(WinIoLibNetPortType.USB))
+            foreach (DeviceID deviceID in LocalPorts.GetPjlDevices((int)WinIoLibNetPortType.USB))
             {
                 try
                 {

@@ -1053,7 +1053,7 @@ namespace PSVAgent4s
                 string pjlResponse = comm.Read("@PJL ECHO");
                 if (!string.IsNullOrEmpty(pjlResponse))
                 {
-                    foreach (PjlUtil.PjlResponse pjl in PjlUtil.ParsePjlResponses(pjlResponse))
+                    foreach (PjlUtil.PjlResponse pjl in PjlUtil.GetPjlResponses(pjlResponse))
                     {
                         if (pjl.Command == "INQUIRE" &&
                             pjl.Name == "OKIUSBOFFLINERCV")
@@ -1199,7 +1199,7 @@ namespace PSVAgent4s
             jlman.UpdateStatus(this);
             StringBuilder sbJobLogs = null;
             bool bSendJobLogsData = PSVCore.PSVAgent.PSVAgentConfig.Local.InterfaceSendJobLogs;
-            foreach (PjlUtil.PjlResponse pjl1 in PjlUtil.ParsePjlResponses(pjlResponse))
+            foreach (PjlUtil.PjlResponse pjl1 in PjlUtil.GetPjlResponses(pjlResponse))
             {
                 if (pjl1.Command == "ECHO" &&
                     pjl1.Name.StartsWith("CALLBACK"))

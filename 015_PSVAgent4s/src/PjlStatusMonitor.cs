@@ -8,7 +8,7 @@ using PSVCore;
 using PSVCore.PSVAgent;
 using PSVCore.Windows;
 using WinIoLibNet;
-using WinIoLibNet.PjlUtil;
+using static WinIoLibNet.PjlUtil;
 
 namespace PSVAgent4s
 {
@@ -51,7 +51,7 @@ namespace PSVAgent4s
 
 		public static void FindUsbPorts()
 		{
-			foreach (DeviceID did in JobLogsManager.FindUsbVelrotroPjlDevices()) // no change if list empty...
+			foreach (DeviceID did in JobLogsManager.FindUsbOkiPjlDevices()) // no change if list empty...
 				SetDeviceModel(did.port, did.Model);
 		}
 

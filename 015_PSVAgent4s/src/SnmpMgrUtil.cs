@@ -6,7 +6,7 @@ using System.Text;
 using System.Threading;
 
 using PSVCore;
-using PSVCore.Printing.SpConfigXml;
+using static PSVCore.Printing.SpConfigXml;
 
 namespace PSVAgent4s
 {
@@ -108,7 +108,7 @@ namespace PSVAgent4s
 				w(" oid: " + r.oid + " value: " + r.value);
 
 				if (qResponses != null)
-					qResponses.Enqueue(r);
+					lock (qResponses) qResponses.Enqueue(r);
 			}
 		}
 
@@ -170,6 +170,7 @@ w("SNMP wait... " + sec);
 
 				// The whole queue is rebuilt into the result every second, so later replies for
 				// the same address and OID overwrite earlier ones.
+				lock (qResponses)
 				foreach (Response r in qResponses)
 				{
 					if (!qRet.ContainsKey(r.address))

@@ -172,7 +172,7 @@ namespace WinIoLibNet
                                 if (!WinIoLibPinvoke.IOLib_IsPrinterPaused(sPrinterName))
                                 {
                                     bool bSentOkay = WinIoLibPinvoke.IOLib_PausePrinter(sPrinterName);
-                                    nStatus = (bSentOkay ? WinIoLibNetFxStatus.Success : WinIoLibNetFxStatus.PausePrinterFailed);
+                                    nStatus = (bSentOkay ? WinIoLibNetFxStatus.Success : WinIoLibNetFxStatus.CouldNotPauseDevice);
                                     if (nStatus == WinIoLibNetFxStatus.Success)
                                     {
                                         listPausedPrinters.Add(sPrinterName);
@@ -233,7 +233,8 @@ namespace WinIoLibNet
         {
             const string sDelimiter = "<;>";
             IntPtr pDest = new IntPtr();
-            IntPtr pPortsCnt = Marshal.AllocHGlobal(4);
+            IntPtr pPortsCntAlloc = Marshal.AllocHGlobal(4);
+            IntPtr pPortsCnt = pPortsCntAlloc;
 
             // Any port type other than USB or LPT is not discovered and yields an empty array.
             bool bRet = portType == WinIoLibNetPortType.USB ? WinIoLibPinvoke.IOLib_Discovery_USB(sDelimiter, ref pDest, ref pPortsCnt)
@@ -243,7 +244,7 @@ namespace WinIoLibNet
             // reference, and not read from the memory it points to.
             int portsCnt = pPortsCnt.ToInt32();
 
-            Marshal.FreeHGlobal(pPortsCnt);
+            Marshal.FreeHGlobal(pPortsCntAlloc);
 
             if (bRet && portsCnt > 0)
             {

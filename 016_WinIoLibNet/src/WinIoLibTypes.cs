@@ -54,7 +54,8 @@ namespace WinIoLibNet
 		LPT,		// Parallel port
 		USB,		// USB port
 		TCP,		// Network port using mostly raw ports (9100 or LPR), but also supports IPP.
-		SNMP		// Network port not supported by this library
+		SNMP,		// Network port not supported by this library
+		RAW = USB, Usb = USB, Console = USB, Network = TCP, UsbNetPrint = TCP
 	}	
 
 	public partial class LocalPorts

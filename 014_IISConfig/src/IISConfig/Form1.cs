@@ -487,7 +487,14 @@ namespace IISConfig
         {
             ConfigWebSiteParameters parameters = (ConfigWebSiteParameters)fxParams;
 
-            ConfigureIISWebSite("localhost", parameters.site, parameters.virDir, parameters.targetDir, parameters.authType, parameters.dotNetVersionPrefix);
+            try
+            {
+                ConfigureIISWebSite("localhost", parameters.site, parameters.virDir, parameters.targetDir, parameters.authType, parameters.dotNetVersionPrefix);
+            }
+            catch (Exception exc)
+            {
+                ShowMessage(false, exc.Message);
+            }
             
             StopLongOperation();
         }

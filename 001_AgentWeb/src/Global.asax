@@ -1,0 +1,1 @@
+<%@ Application Inherits="AgentWeb.Global" Language="C#" %>

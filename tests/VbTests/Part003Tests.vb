@@ -1,0 +1,176 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Security.Cryptography
+Imports System.Xml
+Imports Printers
+
+''' <summary>
+''' 003_Printers through GetData, Debug and FileCrypto as 004, 007 and 010 call them, against the
+''' printer stand-in (snmpd on 127.0.0.1:161, started by stubs/snmpd/start.sh) and files beside the
+''' test host. Under the hidden-string stand-in the folders and XML names are "_" and digits.
+''' </summary>
+Public Class Part003Tests
+
+    ' GetData's My.Application.Info.DirectoryPath: the folder its own assembly runs from.
+    Private ReadOnly App As String = Path.GetDirectoryName(GetType(GetData).Assembly.Location)
+
+    Private Function ErrorLog() As String
+        Dim caminho = App & "\LogError\log_error.txt"
+        Return If(File.Exists(caminho), File.ReadAllText(caminho), "")
+    End Function
+
+    ' Reads a file written by GetData.Cypher (AES key and IV derived as Cypher derives them).
+    Private Shared Function Decifra(ByVal texto As String) As String
+        Dim pdb As New Rfc2898DeriveBytes("<INVENTORY_KEY_PLACEHOLDER>", Text.Encoding.ASCII.GetBytes("<SALT_PLACEHOLDER>"))
+        Dim aes As New RijndaelManaged With {.Key = pdb.GetBytes(16), .IV = pdb.GetBytes(16)}
+        Dim dados = Convert.FromBase64String(texto)
+        Return New Text.UnicodeEncoding().GetString(aes.CreateDecryptor().TransformFinalBlock(dados, 0, dados.Length))
+    End Function
+
+    <Fact>
+    Public Sub StartReadReachesThePrinterAndLeavesPjaWhenNoModelIsRead()
+        Dim leitura As New GetData
+        Dim antes = ErrorLog().Length
+
+        ' As 007's SnmpCom calls it. The printer's sysName (LP-100) is no model id, so PollDevice
+        ' hands it to its default reader, which marks DeviceHomolog and then fails on hidden OIDs.
+        leitura.StartRead("127.0.0.1", "public", "VER.2", False, "2D3L3T3", "2D3L3T3")
+        Assert.Equal("PJA", leitura.PJA_Modelo)
+        Assert.Equal("PJA", leitura.PJA_Serial)
+        Assert.Equal("_82439327", leitura.DeviceHomolog)
+        Assert.Equal("", leitura.ArquivoInventario)
+        Assert.Empty(leitura.CounterList)
+        Assert.NotNull(leitura.Eventos)
+        Assert.Contains("127.0.0.1", ErrorLog().Substring(antes))
+
+        ' Nothing answers on this address: the sysName read times out into PollDevice's log entry.
+        leitura.DeviceHomolog = Nothing
+        antes = ErrorLog().Length
+        leitura.StartRead("127.0.0.2", "public", "_82414568", False, "", "")
+        Assert.Equal("PJA", leitura.PJA_Modelo)
+        Assert.Null(leitura.DeviceHomolog)
+        Assert.Contains("127.0.0.2", ErrorLog().Substring(antes))
+    End Sub
+
+    <Fact>
+    Public Sub InfoLibraryListsTheSupportedModelsOnceAndSorted()
+        Dim leitura As New GetData
+        leitura.InfoLibrary()
+        leitura.InfoLibrary()
+        Dim modelos = leitura.ModelosValidados.Cast(Of String).ToList()
+        Assert.Contains("_82412928", modelos)
+        Assert.Equal(132, modelos.Count)
+        Assert.Equal(modelos.OrderBy(Function(m) m, StringComparer.CurrentCulture).ToList(), modelos)
+    End Sub
+
+    <Fact>
+    Public Sub SearchNewNetworkPrinterAnswersForALivePrinterAndNotForAnAddressWithoutPrintPort()
+        Dim leitura As New GetData
+        ' Search settings as 010 leaves them (ping 500 ms, port probe 150 ms) with the printer's
+        ' community, and the account file the search reads (G44).
+        leitura.CreateSearchConfigFile(True, 500, True, 150, True, 150, "public")
+        Dim conta As New XmlDocument
+        conta.LoadXml("<_82414402><_82414336>conta</_82414336><_82414846>chave</_82414846></_82414402>")
+        conta.Save(App & "_82561145")
+
+        Dim porta As TcpListener = Nothing
+        Try
+            Try
+                porta = New TcpListener(IPAddress.Loopback, 9100)
+                porta.Start()
+            Catch ex As SocketException
+                porta = Nothing ' the PJL printer stand-in already listens on 9100
+            End Try
+            ' The answer's format is a hidden string without placeholders.
+            Assert.Equal("_82561131", leitura.SearchNewNetworkPrinter("127.0.0.1"))
+            Assert.Equal("PJA", leitura.PJA_Modelo)
+            ' 127.0.0.2 answers ping but has neither 9100 nor 515 open.
+            Assert.Equal("", leitura.SearchNewNetworkPrinter("127.0.0.2"))
+        Finally
+            If porta IsNot Nothing Then porta.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TraceLogWritesOnlyWhileLogConfigExistsAndSplErrorAlways()
+        Dim registro As New Printers.Debug
+        Dim trace = App & "\Log\P003_Trace.log"
+        Dim erro = App & "\Log\ERR_SPL_P003SN.log"
+        File.Delete(trace)
+        File.Delete(erro)
+        File.Delete(App & "\LogConfig.ini")
+
+        registro.TraceLog("P003", "antes")
+        Assert.False(File.Exists(trace))
+        registro.SPL_Error("P003SN", "falha")
+        Assert.EndsWith("|falha", File.ReadAllLines(erro).Single())
+
+        File.WriteAllText(App & "\LogConfig.ini", "")
+        Try
+            registro.TraceLog("P003", "inicio")
+            registro.TraceLogExt("P003", "servico")
+            Dim linhas = File.ReadAllLines(trace)
+            Assert.Equal(2, linhas.Length)
+            Assert.EndsWith("|inicio", linhas(0))
+            Assert.EndsWith("|servico", linhas(1))
+        Finally
+            File.Delete(App & "\LogConfig.ini")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GetSnmpVersionFindsVersion2AndWritesTheProfileThatCarregaPerfilReads()
+        Dim leitura As New GetData
+        File.Delete(App & "_82561624")
+        Dim perfil As New SnmpConfig With {.DEVICE_ADDRESS = "127.0.0.1", .SNMP_PORT = "161", .SNMP_TIMEOUT = "1000", .SNMP_RETRY = "0"}
+
+        Assert.Equal(2, leitura.GetSnmpVersion(perfil, "public"))
+        Dim lido = leitura.CarregaPerfilSnmp(App & "_82561624", "127.0.0.1")
+        Assert.True(lido.PERFIL_OK)
+        Assert.Equal(2, lido.SNMP_VERSION)
+        Assert.Equal("public", lido.PERFIL)
+        Assert.Equal("161", lido.SNMP_PORT)
+    End Sub
+
+    <Fact>
+    Public Sub UsbCounterFromTheSpoolerRegistryIsSavedEncryptedAndTakenFromTheRegistry()
+        Dim leitura As New GetData
+        Dim fila = "P003Fila"
+        Dim chave = "HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Control\Print\Printers\" & fila
+        My.Computer.Registry.SetValue(chave & "\Ports", "USB001", 42)
+        My.Computer.Registry.SetValue(chave, "SerialNumber", "P003SN1")
+        If Directory.Exists(App & "\UOUpdates") Then
+            For Each antigo In Directory.GetFiles(App & "\UOUpdates", "__P003SN1_*.txt")
+                File.Delete(antigo)
+            Next
+        End If
+
+        leitura.USB_HPLaserJetProfessionalP1102w(fila)
+
+        Assert.Equal("HP LaserJet Pro P1102w", leitura.PJA_Modelo)
+        Assert.Equal("P003SN1", leitura.PJA_Serial)
+        Assert.Null(My.Computer.Registry.GetValue(chave & "\Ports", "USB001", Nothing))
+        Assert.Equal("Norvitor,HP LaserJet Pro P1102w,P003SN1,,,,,,", Decifra(leitura.ArquivoInventario))
+        Dim campos = Decifra(File.ReadAllText(Directory.GetFiles(App & "\UOUpdates", "__P003SN1_*.txt").Single())).Split(","c)
+        Assert.Equal(15, campos.Length)
+        Assert.Equal({"Norvitor", "HP LaserJet Pro P1102w", "P003SN1"}, campos.Skip(3).Take(3).ToArray())
+        Assert.Equal(My.Computer.Name & " 2", campos(11))
+    End Sub
+
+    <Fact>
+    Public Sub FileCryptoDecryptsWhatItEncrypted()
+        Dim pasta = Path.Combine(Path.GetTempPath(), "p003crypto")
+        Directory.CreateDirectory(pasta)
+        Dim claro = Path.Combine(pasta, "dados.pja")
+        Dim cifrado = Path.Combine(pasta, "dados.cpja")
+        Dim volta = Path.Combine(pasta, "volta.pja")
+        File.WriteAllText(claro, "linha 1" & vbCrLf & "linha 2")
+
+        FileCrypto.EncryptFile(claro, cifrado, "k3y-8chr")
+        Assert.NotEqual(File.ReadAllBytes(claro), File.ReadAllBytes(cifrado))
+        FileCrypto.DecryptFile(cifrado, volta, "k3y-8chr")
+        Assert.Equal("linha 1" & vbCrLf & "linha 2", File.ReadAllText(volta))
+    End Sub
+
+End Class
