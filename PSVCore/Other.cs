@@ -106,17 +106,20 @@ namespace OKIPSVInterface
 		static readonly Dictionary<string, FileStream> held = new Dictionary<string, FileStream>();
 
 		/// <summary>
-		/// False when another process holds the name (an exclusive lock file in the temp folder).
+		/// False when another process holds the name (a locked file in the temp folder).
 		/// </summary>
 		public static bool IsFirstInstance(string name, bool activateExisting)
 		{
+			var fs = new FileStream(Path.Combine(Path.GetTempPath(), name + ".lock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite);
 			try
 			{
-				held[name] = new FileStream(Path.Combine(Path.GetTempPath(), name + ".lock"), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None);
+				fs.Lock(0, 1);
+				held[name] = fs;
 				return true;
 			}
 			catch (IOException)
 			{
+				fs.Dispose();
 				return false;
 			}
 		}

@@ -125,7 +125,7 @@ namespace PSVAgent4s
                     DeviceID dev = new DeviceID(p);
                     wd(p + " : " + dev.Model + " : " + dev.Manufacturer + " PJL:" + dev.HasPJL);
 
-                    // Only devices that report both IsOKI and HasPJL are candidates at all.
+                    // Only devices that report both IsVELROTRO and HasPJL are candidates at all.
                     if (!dev.IsVELROTRO || !dev.HasPJL)
                         continue;
 
@@ -279,8 +279,8 @@ namespace PSVAgent4s
                     PjlJobLogsMonitor jlm = null;
                     //  already started?
                     bool bStartThread = false;
-                    // A network port's existing monitor is always reused, even in Error; a USB
-                    // monitor in Error is replaced by a fresh one so its thread is started again.
+                    // A network port's existing monitor is always reused, even when stopped; a USB
+                    // monitor that is NotRunning is replaced by a fresh one so its thread is started again.
                     if (dAddress2Monitor.ContainsKey(port.portAddress))
                     {
                         if (port.type == WinIoLibNetPortType.UsbNetPrint)

@@ -38,7 +38,7 @@ namespace IISConfig
                 properties = new PropertyCollection();
         }
 
-        public static string MetabaseFile
+        static string MetabaseFile
         {
             get { return Path.Combine(Environment.GetEnvironmentVariable("WINDIR") ?? "", "System32", "InetSrv", "MetaBase.xml"); }
         }

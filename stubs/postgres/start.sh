@@ -1,4 +1,4 @@
-#!/bin/sh
+#!/usr/bin/env bash
 # Starts Debian's PostgreSQL cluster (the database of 001/015, PsvDatabase through Npgsql) and makes the role and
 # database that the DbConnectionString setting's default names (psvagent / psvagent on 127.0.0.1:5432).
 # Idempotent; run as root; returns once the database answers.

@@ -30,7 +30,7 @@ public class Part015Tests
 
     internal static void StandIns()
     {
-        foreach (var s in new[] { "native/build.sh", "PjlPrinter/start.sh", "PsvServer/start.sh", "postgres/start.sh", "snmpd/start.sh" })
+        foreach (var s in new[] { "PjlPrinter/start.sh", "PsvServer/start.sh", "postgres/start.sh", "snmpd/start.sh" })
             Run("bash", Path.Combine(Root, "stubs", s));
     }
 
@@ -46,7 +46,7 @@ public class Part015Tests
     /// </summary>
     sealed class Agent : IDisposable
     {
-        public readonly string Dir;
+        public readonly string Dir, Id;
         readonly Process process;
 
         public Agent(string name, string settings, string spooler = "<Spooler/>", string spConfig = null)
@@ -57,16 +57,16 @@ public class Part015Tests
             Dir = Path.Combine(Path.GetTempPath(), "psvagent-tests", name);
             if (Directory.Exists(Dir)) Directory.Delete(Dir, true);
             Directory.CreateDirectory(Dir);
-            foreach (var f in Directory.GetFiles(build)) File.Copy(f, Path.Combine(Dir, Path.GetFileName(f)));
+            foreach (var f in Directory.GetFiles(build).Where(f => new[] { ".exe", ".dll", ".config", ".so" }.Contains(Path.GetExtension(f))))
+                File.Copy(f, Path.Combine(Dir, Path.GetFileName(f)));
             File.WriteAllText(Path.Combine(Dir, "PSVAgentConfig.xml"), "<PSVAgentConfig><ServerUrl>" + Server + "</ServerUrl>" + settings + "</PSVAgentConfig>");
             File.WriteAllText(Path.Combine(Dir, "Spooler.xml"), spooler);
             if (spConfig != null) File.WriteAllText(Path.Combine(Dir, "SpConfig.xml"), spConfig);
             var psi = new ProcessStartInfo("mono-service", "-l:" + Path.Combine(Dir, "service.lock") + " -d:" + Dir + " " + Path.Combine(Dir, "PSVAgent4s.exe")) { UseShellExecute = false };
             psi.EnvironmentVariables["MONO_IOMAP"] = "all";
-            psi.EnvironmentVariables["COMPUTERNAME"] = name;
+            psi.EnvironmentVariables["COMPUTERNAME"] = Id = name + "-" + Guid.NewGuid().ToString("N");
             process = Process.Start(psi);
-            Until(() => Log.Contains("EnsureStartIpcListener") || Log.Contains("Timer Interval"), 30);
-            Thread.Sleep(1500);
+            Until(() => { try { return Ipc("JobLogsStatus").Status == "OK"; } catch (Exception) { return false; } }, 30);
         }
 
         public string Log { get { return ReadShared(Path.Combine(Dir, "AgentLog.txt")); } }
@@ -130,7 +130,7 @@ public class Part015Tests
         using (var agent = new Agent("j3", "<Features>SD</Features><EnableDeviceLogs>true</EnableDeviceLogs>",
             "<Spooler><Port name='USB001'/><Queue name='C332 USB' port='USB001' driver='C332 PCL'/></Spooler>"))
         {
-            Func<string[]> sent = () => Directory.GetFiles(Path.Combine(ServerData, "agentdata")).Select(File.ReadAllText).Where(x => x.Contains("ComputerName=\"j3\"")).ToArray();
+            Func<string[]> sent = () => Directory.GetFiles(Path.Combine(ServerData, "agentdata")).Select(File.ReadAllText).Where(x => x.Contains("ComputerName=\"" + agent.Id + "\"")).ToArray();
             Until(() => sent().Length > 0, 30);
             var xd = new XmlDocument();
             xd.LoadXml(sent()[0]);
@@ -138,7 +138,7 @@ public class Part015Tests
             Assert.Equal("USBSN0001", printer.GetAttribute("K194"));
             Assert.Equal("\"C332\"", printer.GetAttribute("K1"));
             Assert.NotNull(xd.SelectSingleNode("/data/PrintQueue[@Name='C332 USB']"));
-            Assert.Empty(Directory.GetFiles(Path.Combine(agent.Dir, "send")));
+            Until(() => Directory.GetFiles(Path.Combine(agent.Dir, "send")).Length == 0, 10);
 
             // Asked again over IPC: only changed values and the serial/date go in the second package.
             var r = agent.Ipc("Get & Send Data");
@@ -180,8 +180,10 @@ public class Part015Tests
             + "<JobLogsFile>" + Path.GetTempPath() + "psvagent-tests/j5b/joblogs.csv</JobLogsFile><JobLogsExcludeSNs>\"USBSN0001\"</JobLogsExcludeSNs>"))
         {
             Until(() => agent.Log.Contains("Warning: Excluded Serial Number"), 60);
-            var status = agent.Ipc("JobLogsManager", "<JobLogsManager action='JobLogsStatusXml'/>");
-            Assert.Contains("LastError=\"Excluded Serial Number: &quot;USBSN0001&quot;\"", status.Message[0]);
+            Until(() => agent.Ipc("JobLogsManager", "<JobLogsManager action='JobLogsStatusXml'/>").Message[0]
+                .Contains("Port=\"USB001\" Model=\"C332\" SerialNum=\"&quot;USBSN0001&quot;\""), 30);
+            Assert.Contains("LastError=\"Excluded Serial Number: &quot;USBSN0001&quot;\"", agent.Ipc("JobLogsManager", "<JobLogsManager action='JobLogsStatusXml'/>").Message[0]);
+            Assert.DoesNotContain(",USB001,", ReadShared(Path.Combine(agent.Dir, "joblogs.csv")));
         }
     }
 

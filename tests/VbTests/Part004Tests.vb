@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Reflection
 Imports System.Windows.Forms
-Imports System.Xml
 
 ''' <summary>
 ''' 004_My (ScheduledTransfers) from its start (My.Application, main form MainForm), driven through
@@ -15,22 +14,33 @@ Public Class Part004Tests
 
     Public Sub New()
         If Directory.Exists(App & "/scheduledTool") Then Directory.Delete(App & "/scheduledTool", True)
-        For Each leftover In {App & "/DadosConexao.XML", App & "_1055823291"}
+        For Each leftover In {App & "/DadosConexao.XML", App & "_1055823291", App & "_1055820214"}
             File.Delete(leftover)
         Next
     End Sub
 
-    Private Function Start() As MainForm
+    ''' <summary>
+    ''' Starts the program, runs the job on its main form, then closes what the program left open
+    ''' (the program allows one instance at a time).
+    ''' </summary>
+    Private Sub Run(ByVal job As Action(Of MainForm))
         StartProgram(GetType(MainForm).Assembly)
-        Return WaitForm(Of MainForm)()
-    End Function
+        Dim main = WaitForm(Of MainForm)()
+        Try
+            job(main)
+        Finally
+            For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse().ToArray()
+                If f.GetType().Name = "MessageBoxForm" OrElse f.GetType().Assembly Is GetType(MainForm).Assembly Then f.Invoke(New Action(Sub() f.Close()))
+            Next
+        End Try
+    End Sub
 
-    ''' <summary>A control of MainForm (or another form) by the name the code gives it.</summary>
+    ''' <summary>A control of a form by the name the code gives it.</summary>
     Private Shared Function Field(Of T)(ByVal f As Form, ByVal name As String) As T
         Return CType(f.GetType().GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), T)
     End Function
 
-    ''' <summary>Raises a control's event through its On... method, on the form's thread, without waiting.</summary>
+    ''' <summary>Raises a control's event through its On... method on the form's thread, without waiting.</summary>
     Private Shared Sub Raise(ByVal f As Form, ByVal c As Control, ByVal onEvent As String, ByVal e As EventArgs)
         Dim method = c.GetType().GetMethod(onEvent, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing)
         f.BeginInvoke(New Action(Sub() method.Invoke(c, {e})))
@@ -40,9 +50,17 @@ Public Class Part004Tests
         f.BeginInvoke(New Action(Sub() Field(Of Button)(f, name).PerformClick()))
     End Sub
 
+    Private Shared Sub SetText(ByVal f As Form, ByVal name As String, ByVal text As String)
+        OnUi(f, Sub() Field(Of Control)(f, name).Text = text)
+    End Sub
+
+    Private Shared Function GetText(ByVal f As Form, ByVal name As String) As String
+        Return OnUi(f, Function() Field(Of Object)(f, name).Text)
+    End Function
+
     ''' <summary>Waits for the next message box, answers it and gives its text.</summary>
     Private Shared Function Answer(ByVal result As DialogResult) As String
-        For i As Integer = 1 To 400
+        For i As Integer = 1 To 600
             For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
                 If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
                     Dim text As String = CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
@@ -55,8 +73,9 @@ Public Class Part004Tests
         Throw New TimeoutException("no message box")
     End Function
 
-    Private Shared Function Rows(ByVal main As Form, ByVal grid As DataGridView) As List(Of String)
-        Return OnUi(main, Function() grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value))).ToList())
+    Private Shared Function Rows(ByVal f As Form, ByVal grid As String) As List(Of String)
+        Dim view = Field(Of DataGridView)(f, grid)
+        Return OnUi(f, Function() view.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value))).ToList())
     End Function
 
     Private Sub WriteServer(ByVal name As String, ByVal heartbeat As String)
@@ -65,16 +84,16 @@ Public Class Part004Tests
 
     <Fact>
     Public Sub StartOpensMainFormWhoseLoadPreparesFoldersRegistryAndScreen()
-        Dim main = Start()
-        Assert.True(Directory.Exists(App & "/scheduledTool/RemoteMailserver"))
-        Assert.Equal("1.41.4.2013", Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\TorneRo_ScheduledTransfers", "Version", Nothing))
-        Assert.StartsWith("Scheduled Transfers ( Beta Version: ", OnUi(main, Function() main.Text))
-        Assert.Equal(Environment.MachineName, OnUi(main, Function() Field(Of ToolStripStatusLabel)(main, "_statusLabel03").Text))
-        Assert.Equal("Known servers (0", OnUi(main, Function() Field(Of ToolStripStatusLabel)(main, "_statusMessageLabel").Text))
-        ' The two integrity tabs are removed; the default selection is item 20 of the list.
-        Assert.Equal(0, OnUi(main, Function() Field(Of TabControl)(main, "_subTabControl").TabCount))
-        Assert.Equal(20, OnUi(main, Function() Field(Of ComboBox)(main, "_comboBox01").SelectedIndex))
-        OnUi(main, Sub() main.Close())
+        Run(Sub(main)
+                Assert.True(Directory.Exists(App & "/scheduledTool/RemoteMailserver"))
+                Assert.Equal("1.41.4.2013", Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\TorneRo_ScheduledTransfers", "Version", Nothing))
+                Assert.StartsWith("Scheduled Transfers ( Beta Version: ", OnUi(main, Function() main.Text))
+                Assert.Equal(Environment.MachineName, GetText(main, "_statusLabel03"))
+                Assert.Equal("Known servers (0", GetText(main, "_statusMessageLabel"))
+                ' The two integrity tabs are gone, and the list selects its item 20.
+                Assert.Equal(0, OnUi(main, Function() Field(Of TabControl)(main, "_subTabControl").TabCount))
+                Assert.Equal(20, OnUi(main, Function() Field(Of ComboBox)(main, "_comboBox01").SelectedIndex))
+            End Sub)
     End Sub
 
     <Fact>
@@ -83,29 +102,247 @@ Public Class Part004Tests
         WriteServer("late", DateTime.Now.AddMinutes(-31).ToString())
         WriteServer("recent", DateTime.Now.AddMinutes(-30).ToString())
         WriteServer("undated", "no date")
-        Dim main = Start()
-        Dim grid = Field(Of DataGridView)(main, "GridView")
-        Dim colours = OnUi(main, Function() grid.Rows.Cast(Of DataGridViewRow).ToDictionary(Function(r) CStr(r.Cells(0).Value), Function(r) r.DefaultCellStyle.BackColor))
-        Assert.Equal(Drawing.Color.Tomato, colours("late"))
-        Assert.Equal(Drawing.Color.LightSkyBlue, colours("recent"))
-        Assert.Equal(Drawing.Color.LightGray, colours("undated"))
-        Assert.Equal("Known servers (3", OnUi(main, Function() Field(Of ToolStripStatusLabel)(main, "_statusMessageLabel").Text))
+        Run(Sub(main)
+                Dim grid = Field(Of DataGridView)(main, "GridView")
+                Dim colours = OnUi(main, Function() grid.Rows.Cast(Of DataGridViewRow).ToDictionary(Function(r) CStr(r.Cells(0).Value), Function(r) r.DefaultCellStyle.BackColor))
+                Assert.Equal(Drawing.Color.Tomato, colours("late"))
+                Assert.Equal(Drawing.Color.LightSkyBlue, colours("recent"))
+                Assert.Equal(Drawing.Color.LightGray, colours("undated"))
+                Assert.Equal("Known servers (3", GetText(main, "_statusMessageLabel"))
 
-        OnUi(main, Sub()
-                       Field(Of TextBox)(main, "_codeTextBox").Text = "10.0.0.9"
-                       Field(Of TextBox)(main, "_nameTextBox").Text = "srv9"
-                       Field(Of RadioButton)(main, "_firstOptionRadio").Checked = True
-                   End Sub)
-        Press(main, "_firstButton")
-        Assert.Contains("10.0.0.9|srv9|MPS||||", Rows(main, grid))
-        Assert.True(File.Exists(App & "/scheduledTool/10.0.0.9"))
+                SetText(main, "_codeTextBox", "10.0.0.9")
+                SetText(main, "_nameTextBox", "srv9")
+                OnUi(main, Sub() Field(Of RadioButton)(main, "_firstOptionRadio").Checked = True)
+                Press(main, "_firstButton")
+                Assert.Contains("10.0.0.9|srv9|MPS||||", Rows(main, "GridView"))
+                Assert.True(File.Exists(App & "/scheduledTool/10.0.0.9"))
 
-        Dim row = Rows(main, grid).IndexOf("10.0.0.9|srv9|MPS||||")
-        Raise(main, grid, "OnCellClick", New DataGridViewCellEventArgs(0, row))
-        Press(main, "_button04")
-        Assert.Equal("    Desea eliminar 10.0.0.9    ", Answer(DialogResult.Yes))
-        Assert.Equal(3, OnUi(main, Function() grid.Rows.Count))
-        Assert.False(File.Exists(App & "/scheduledTool/10.0.0.9"))
-        OnUi(main, Sub() main.Close())
+                Raise(main, grid, "OnCellClick", New DataGridViewCellEventArgs(0, Rows(main, "GridView").IndexOf("10.0.0.9|srv9|MPS||||")))
+                Press(main, "_button04")
+                Assert.Equal("    Desea eliminar 10.0.0.9    ", Answer(DialogResult.Yes))
+                Assert.Equal(3, Rows(main, "GridView").Count)
+                Assert.False(File.Exists(App & "/scheduledTool/10.0.0.9"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ServerEntryIsCheckedBeforeItIsSaved()
+        Run(Sub(main)
+                Press(main, "_firstButton")
+                Assert.Equal("Please enter subnet mask and try again.", Answer(DialogResult.OK))
+                Dim mask = Field(Of TextBox)(main, "_codeTextBox")
+                SetText(main, "_codeTextBox", " 010.1.2.3 ")
+                Raise(main, mask, "OnLeave", EventArgs.Empty)
+                Assert.Equal("10.1.2.3", GetText(main, "_codeTextBox"))
+                SetText(main, "_codeTextBox", "10.1.2.256")
+                Raise(main, mask, "OnLeave", EventArgs.Empty)
+                Assert.StartsWith("Invalid Ip address", Answer(DialogResult.OK))
+                Press(main, "_firstButton")
+                Assert.Equal("Please enter name of the server and try again.", Answer(DialogResult.OK))
+                Assert.Empty(Directory.GetFiles(App & "/scheduledTool"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ReadingThePrinterFillsInventoryCountersAndSupplies()
+        Run(Sub(main)
+                SetText(main, "_textBox11", "127.0.0.1")
+                SetText(main, "_textBox13", "public")
+                OnUi(main, Sub() Field(Of RadioButton)(main, "_optionRadio03").Checked = True)
+                Press(main, "_button03")
+                ' The title carries the reading mark while the read runs and gets it back after.
+                Assert.Equal("Scheduled Transfers ( Beta Version: 0.0.0.0 )", OnUi(main, Function() main.Text))
+                Assert.NotEqual("", GetText(main, "_textBox02"))
+                Assert.NotEqual("", GetText(main, "_textBox04"))
+                Assert.NotEmpty(Rows(main, "_grid02"))
+                Assert.NotEmpty(Rows(main, "_grid03"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsAreRefusedWithoutTheLicenceLabel()
+        Run(Sub(main)
+                Assert.Equal("", GetText(main, "DetailLabel7"))
+                Press(main, "_button05")
+                Assert.Equal("_1055819197", Answer(DialogResult.OK))
+                Assert.False(File.Exists(App & "_1055820214"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OptionsOpenTheDeviceDefaultsOnlyForTheFifthMode()
+        Run(Sub(main)
+                Press(main, "_button06")
+                Assert.Equal(0, OnUi(main, Function() Application.OpenForms.OfType(Of DevDefaultForm).Count()))
+                OnUi(main, Sub() Field(Of RadioButton)(main, "_optionRadio07").Checked = True)
+                Press(main, "_button06")
+                Dim options = WaitForm(Of DevDefaultForm)()
+                OnUi(options, Sub() options.Close())
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ServicesReadNotAvailableAndRepairNeedsItsLibrary()
+        Run(Sub(main)
+                For Each label In {"ModeDetailLabel1", "ModeDetailLabel3", "Label21", "Label65", "lb_ads_scl", "lb_lanman_tss"}
+                    Assert.Equal("No disponible", GetText(main, label))
+                Next
+                Assert.Equal("N/A", GetText(main, "ModeButton"))
+                Press(main, "ModeButton")
+                Assert.Equal("No se encontró libreria de acceso a servidor DPC.dll", Answer(DialogResult.OK))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub NetworkPrinterFilesAreCheckedWrittenAndListed()
+        Dim listFolder = App & "_1055820262"
+        Directory.CreateDirectory(listFolder)
+        File.WriteAllText(listFolder & "/10.0.0.7.3_1055825830", "")
+        Dim written = App & "_1055825744" & "192_1055820430168_10558204300_105582043010_10558204305_1055825830"
+        File.Delete(written)
+        Run(Sub(main)
+                Assert.Equal({"10_10558204300_10558204300_10558204307|10_10558204300_10558204300_10558204303_1055825830"}, Rows(main, "DataGridView20").ToArray())
+                Assert.False(OnUi(main, Function() Field(Of TextBox)(main, "txIP").Enabled))
+                OnUi(main, Sub() Field(Of CheckBox)(main, "CheckBox13").Checked = True)
+                Assert.True(OnUi(main, Function() Field(Of TextBox)(main, "txIP").Enabled))
+
+                SetText(main, "TextBox12", "24:00")
+                Raise(main, Field(Of TextBox)(main, "TextBox12"), "OnLeave", EventArgs.Empty)
+                Assert.Equal("_1055825820", Answer(DialogResult.OK))
+                SetText(main, "txIP", "192.168.0.256")
+                Raise(main, Field(Of TextBox)(main, "txIP"), "OnLeave", EventArgs.Empty)
+                Assert.Equal("_1055820434", Answer(DialogResult.OK))
+
+                SetText(main, "txIP", "192.168.0.10")
+                OnUi(main, Sub() Field(Of NumericUpDown)(main, "NumericUpDown17").Value = 5)
+                Press(main, "Button15")
+                Assert.Single(Rows(main, "DataGridView20"))
+                Assert.Equal("_1055825732", File.ReadAllText(written))
+            End Sub)
+        File.Delete(written)
+    End Sub
+
+    <Fact>
+    Public Sub ProxyTogglesEnableTheirControls()
+        Run(Sub(main)
+                Dim enabled = Function(name As String) OnUi(main, Function() Field(Of Control)(main, name).Enabled)
+                Assert.False(enabled("TextBox26"))
+                OnUi(main, Sub() Field(Of CheckBox)(main, "CheckBox27").Checked = True)
+                Assert.True(enabled("TextBox26") AndAlso enabled("CheckBox30"))
+                Assert.False(enabled("TextBox34"))
+                OnUi(main, Sub() Field(Of CheckBox)(main, "CheckBox30").Checked = True)
+                Assert.True(enabled("TextBox34") AndAlso enabled("TextBox31") AndAlso enabled("Button29"))
+                OnUi(main, Sub() Field(Of CheckBox)(main, "CheckBox27").Checked = False)
+                Assert.False(enabled("TextBox34") OrElse enabled("CheckBox30") OrElse enabled("TextBox26"))
+                OnUi(main, Sub() Field(Of CheckBox)(main, "chkUSB").Checked = True)
+                Assert.True(enabled("NumericUpDown10"))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub HelpOpensAndReadmeOnlyWithItsFile()
+        Run(Sub(main)
+                Press(main, "_button10")
+                Assert.Equal(0, OnUi(main, Function() Application.OpenForms.OfType(Of HelpForm).Count()))
+                Press(main, "_button07")
+                Dim help = WaitForm(Of HelpForm)()
+                OnUi(help, Sub() help.Close())
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AboutListsTheValidatedModelsAndTheLibraryVersion()
+        Run(Sub(main)
+                Press(main, "_button08")
+                Dim about = WaitForm(Of PrinterModelsForm)()
+                Assert.StartsWith("Versión Librería : ", GetText(about, "VersionLabel"))
+                Assert.NotEmpty(Rows(about, "ModelsGrid"))
+                OnUi(about, Sub() about.Close())
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CredentialsAreSavedOnlyWhenTheShareAcceptsThem()
+        Run(Sub(main)
+                Dim open = Function() As CredentialsForm
+                               Raise(main, Field(Of Button)(main, "_button11"), "OnMouseClick", New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+                               Return WaitForm(Of CredentialsForm)()
+                           End Function
+                Dim form = open()
+                SetText(form, "TxtSharePath", "\\127.0.0.1\docnet")
+                SetText(form, "TxtUser", "docnet")
+                SetText(form, "TxtPassword", "wrong")
+                Press(form, "BtnTest")
+                Assert.Equal("docnet: STATUS_LOGON_FAILURE", Answer(DialogResult.OK))
+                Assert.False(File.Exists(App & "/DadosConexao.XML"))
+
+                SetText(form, "TxtPassword", "docnet")
+                Press(form, "BtnTest")
+                Assert.Equal("Conexão realizada com sucesso.", Answer(DialogResult.OK))
+                OnUi(form, Sub() form.Close())
+
+                ' The next opening reads the saved file back.
+                form = open()
+                Assert.Equal({"\\127.0.0.1\docnet", "docnet", "docnet"}, {GetText(form, "TxtSharePath"), GetText(form, "TxtUser"), GetText(form, "TxtPassword")})
+                OnUi(form, Sub() form.Close())
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RestartStaysOpenWhenThePrinterNameAsksNone()
+        Run(Sub(main)
+                Press(main, "_button09")
+                Assert.Equal("_1055824063", OnUi(main, Function() main.Text))
+                Assert.True(OnUi(main, Function() main.Visible AndAlso Field(Of TabControl)(main, "MainTabControl").Enabled))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UninstallRunsNothingUnlessConfirmed()
+        Run(Sub(main)
+                Press(main, "btnDesinstalar")
+                Assert.Equal("_1055824203", Answer(DialogResult.No))
+                Assert.Equal("", GetText(main, "lblEstado"))
+                Assert.True(OnUi(main, Function() Field(Of Button)(main, "btnDesinstalar").Visible))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UsersAreSplitIntoActiveAndInactive()
+        Dim folder = App & "_1055824808"
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(folder & "/_1055824734", "<_1055824714><a>ana</a><b>admin</b><c>t</c><d>d</d><e>_1055824758</e><f>l</f><g>pw</g></_1055824714>")
+        Run(Sub(main)
+                Raise(main, Field(Of TabPage)(main, "_tabPage08"), "OnEnter", EventArgs.Empty)
+                Assert.Equal({"ana|pw|admin|t|d|l"}, Rows(main, "dgvUsers").ToArray())
+                Assert.Empty(Rows(main, "dgvDActiv"))
+                Assert.Equal("_10558247641_1055824656", GetText(main, "lNUsers"))
+                Assert.Equal("_10558246400_1055824656", GetText(main, "lBUsers"))
+            End Sub)
+        File.Delete(folder & "/_1055824734")
+    End Sub
+
+    <Fact>
+    Public Sub AdminFileNeedsSixFieldsAndKeepsPasswordsEncrypted()
+        Run(Sub(main)
+                Press(main, "_button13")
+                Assert.Equal("_1055824696", Answer(DialogResult.OK))
+                Assert.False(File.Exists(App & "_1055823291"))
+
+                For Each box In {"txLugar", "txCentro", "txEDO", "txStdPerm", "txSPass", "txSItems", "txSysPass"}
+                    SetText(main, box, box & "1")
+                Next
+                Press(main, "_button13")
+                Assert.Equal("_1055823141" & My.Computer.Name & "_1055823423", Answer(DialogResult.OK))
+                ' Then the settings are reloaded; none are saved here, so the reload reports it.
+                Assert.StartsWith("_1055819359", Answer(DialogResult.OK))
+            End Sub)
+        Dim doc As New Xml.XmlDocument()
+        doc.Load(App & "_1055823291")
+        Dim values = doc.SelectSingleNode("_1055821642").ChildNodes.Cast(Of Xml.XmlNode).Select(Function(n) n.InnerText).ToArray()
+        Assert.Equal({"txLugar1", "txCentro1", "txEDO1", "txStdPerm1"}, values.Take(4).ToArray())
+        Assert.Equal("txSItems1", values(5))
+        Assert.Equal("txSPass1", New Secret.Cripto().Decripta(My.Computer.Name, values(4)))
+        Assert.Equal("txSysPass1", New Secret.Cripto().Decripta(My.Computer.Name, values(6)))
     End Sub
 End Class
