@@ -3,34 +3,70 @@ Imports System.Reflection
 Imports System.Windows.Forms
 
 ''' <summary>
-''' 004_My (ScheduledTransfers) from its start (My.Application, main form MainForm), driven through
-''' the controls that MainForm's InitializeComponent creates and wires. The device read goes to the
-''' SNMP printer stand-in (stubs/snmpd/start.sh), the share test to the samba stand-in
-''' (stubs/samba/start.sh, \\127.0.0.1\docnet). Hidden strings read as "_" and their id.
+''' 004_My (ScheduledTransfers) started once from its own start (My.Application, which keeps one
+''' instance per user, main form MainForm), with the files its Load reads: three servers and one
+''' network printer file.
 ''' </summary>
-<Collection("WinForms programs")>
-Public Class Part004Tests
-    Private ReadOnly App As String = Path.GetDirectoryName(GetType(MainForm).Assembly.Location)
+Public Class ScheduledTransfersRun
+    Implements IDisposable
+    Public ReadOnly App As String = Path.GetDirectoryName(GetType(MainForm).Assembly.Location)
+    Public ReadOnly Main As MainForm
+    Public TitleAtStart As String
 
     Public Sub New()
         If Directory.Exists(App & "/scheduledTool") Then Directory.Delete(App & "/scheduledTool", True)
         For Each leftover In {App & "/DadosConexao.XML", App & "_1055823291", App & "_1055820214"}
             File.Delete(leftover)
         Next
+        Directory.CreateDirectory(App & "/scheduledTool")
+        WriteServer("late", DateTime.Now.AddMinutes(-31).ToString())
+        WriteServer("recent", DateTime.Now.AddMinutes(-30).ToString())
+        WriteServer("undated", "no date")
+        Directory.CreateDirectory(App & "_1055820262")
+        File.WriteAllText(App & "_1055820262/10.0.0.7.3_1055825830", "")
+        StartProgram(GetType(MainForm).Assembly)
+        Main = WaitForm(Of MainForm)()
+        ' The form shows before its Load has run; Load ends by setting the title.
+        For i As Integer = 1 To 100
+            TitleAtStart = OnUi(Main, Function() Main.Text)
+            If TitleAtStart <> "Scheduled Transfers" Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
     End Sub
 
-    ''' <summary>
-    ''' Starts the program, runs the job on its main form, then closes what the program left open
-    ''' (the program allows one instance at a time).
-    ''' </summary>
+    Private Sub WriteServer(ByVal name As String, ByVal heartbeat As String)
+        File.WriteAllText(App & "/scheduledTool/" & name, "<TorneRoPrinter><ServerName>" & name & "</ServerName><SubnetMask>m</SubnetMask><ServerType>MPS</ServerType><ServerCustomer/><LocalSPRPath/><LastRecievedRV/><Destination>" & heartbeat & "</Destination></TorneRoPrinter>")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        OnUi(Main, Sub() Main.Close())
+    End Sub
+End Class
+
+''' <summary>
+''' The jobs of 004_My, each driven through the controls that MainForm's InitializeComponent
+''' creates and wires. The device read goes to the SNMP printer stand-in (stubs/snmpd/start.sh),
+''' the share test to the samba stand-in (stubs/samba/start.sh, \\127.0.0.1\docnet). Hidden
+''' strings read as "_" and their id.
+''' </summary>
+<Collection("WinForms programs")>
+Public Class Part004Tests
+    Implements IClassFixture(Of ScheduledTransfersRun)
+    Private ReadOnly Program As ScheduledTransfersRun
+    Private ReadOnly App As String
+
+    Public Sub New(ByVal program As ScheduledTransfersRun)
+        Me.Program = program
+        App = program.App
+    End Sub
+
+    ''' <summary>Runs the job on the main form, then closes the dialogs it left open.</summary>
     Private Sub Run(ByVal job As Action(Of MainForm))
-        StartProgram(GetType(MainForm).Assembly)
-        Dim main = WaitForm(Of MainForm)()
         Try
-            job(main)
+            job(Program.Main)
         Finally
             For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse().ToArray()
-                If f.GetType().Name = "MessageBoxForm" OrElse f.GetType().Assembly Is GetType(MainForm).Assembly Then f.Invoke(New Action(Sub() f.Close()))
+                If f IsNot Program.Main AndAlso (f.GetType().Assembly Is GetType(Form).Assembly OrElse f.GetType().Assembly Is GetType(MainForm).Assembly) Then f.Invoke(New Action(Sub() f.Close()))
             Next
         End Try
     End Sub
@@ -46,8 +82,17 @@ Public Class Part004Tests
         f.BeginInvoke(New Action(Sub() method.Invoke(c, {e})))
     End Sub
 
+    ''' <summary>Clicks a button as a user does, on its tab, without waiting: the click may open a modal box.</summary>
     Private Shared Sub Press(ByVal f As Form, ByVal name As String)
-        f.BeginInvoke(New Action(Sub() Field(Of Button)(f, name).PerformClick()))
+        f.BeginInvoke(New Action(Sub()
+                                     Dim button = Field(Of Button)(f, name)
+                                     Dim page = button.Parent
+                                     While page IsNot Nothing
+                                         If TypeOf page Is TabPage Then CType(page.Parent, TabControl).SelectedTab = CType(page, TabPage)
+                                         page = page.Parent
+                                     End While
+                                     button.PerformClick()
+                                 End Sub))
     End Sub
 
     Private Shared Sub SetText(ByVal f As Form, ByVal name As String, ByVal text As String)
@@ -64,7 +109,12 @@ Public Class Part004Tests
             For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
                 If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
                     Dim text As String = CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
-                    f.Invoke(New Action(Sub() f.DialogResult = result))
+                    Dim buttons = CType(f.GetType().GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Button())
+                    f.Invoke(New Action(Sub() buttons.First(Function(b) b IsNot Nothing AndAlso b.Text.Replace("&", "") = result.ToString()).PerformClick()))
+                    ' The code goes on once the box is gone.
+                    While Application.OpenForms.Cast(Of Form).Contains(f)
+                        Threading.Thread.Sleep(20)
+                    End While
                     Return text
                 End If
             Next
@@ -78,18 +128,13 @@ Public Class Part004Tests
         Return OnUi(f, Function() view.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value))).ToList())
     End Function
 
-    Private Sub WriteServer(ByVal name As String, ByVal heartbeat As String)
-        File.WriteAllText(App & "/scheduledTool/" & name, "<TorneRoPrinter><ServerName>" & name & "</ServerName><SubnetMask>m</SubnetMask><ServerType>MPS</ServerType><ServerCustomer/><LocalSPRPath/><LastRecievedRV/><Destination>" & heartbeat & "</Destination></TorneRoPrinter>")
-    End Sub
-
     <Fact>
     Public Sub StartOpensMainFormWhoseLoadPreparesFoldersRegistryAndScreen()
         Run(Sub(main)
                 Assert.True(Directory.Exists(App & "/scheduledTool/RemoteMailserver"))
                 Assert.Equal("1.41.4.2013", Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\TorneRo_ScheduledTransfers", "Version", Nothing))
-                Assert.StartsWith("Scheduled Transfers ( Beta Version: ", OnUi(main, Function() main.Text))
+                Assert.StartsWith("Scheduled Transfers ( Beta Version: ", Program.TitleAtStart)
                 Assert.Equal(Environment.MachineName, GetText(main, "_statusLabel03"))
-                Assert.Equal("Known servers (0", GetText(main, "_statusMessageLabel"))
                 ' The two integrity tabs are gone, and the list selects its item 20.
                 Assert.Equal(0, OnUi(main, Function() Field(Of TabControl)(main, "_subTabControl").TabCount))
                 Assert.Equal(20, OnUi(main, Function() Field(Of ComboBox)(main, "_comboBox01").SelectedIndex))
@@ -98,10 +143,6 @@ Public Class Part004Tests
 
     <Fact>
     Public Sub ServersAreListedColouredByHeartbeatSavedAndDeleted()
-        Directory.CreateDirectory(App & "/scheduledTool")
-        WriteServer("late", DateTime.Now.AddMinutes(-31).ToString())
-        WriteServer("recent", DateTime.Now.AddMinutes(-30).ToString())
-        WriteServer("undated", "no date")
         Run(Sub(main)
                 Dim grid = Field(Of DataGridView)(main, "GridView")
                 Dim colours = OnUi(main, Function() grid.Rows.Cast(Of DataGridViewRow).ToDictionary(Function(r) CStr(r.Cells(0).Value), Function(r) r.DefaultCellStyle.BackColor))
@@ -109,6 +150,7 @@ Public Class Part004Tests
                 Assert.Equal(Drawing.Color.LightSkyBlue, colours("recent"))
                 Assert.Equal(Drawing.Color.LightGray, colours("undated"))
                 Assert.Equal("Known servers (3", GetText(main, "_statusMessageLabel"))
+                Dim listed = Rows(main, "GridView").Count
 
                 SetText(main, "_codeTextBox", "10.0.0.9")
                 SetText(main, "_nameTextBox", "srv9")
@@ -120,7 +162,8 @@ Public Class Part004Tests
                 Raise(main, grid, "OnCellClick", New DataGridViewCellEventArgs(0, Rows(main, "GridView").IndexOf("10.0.0.9|srv9|MPS||||")))
                 Press(main, "_button04")
                 Assert.Equal("    Desea eliminar 10.0.0.9    ", Answer(DialogResult.Yes))
-                Assert.Equal(3, Rows(main, "GridView").Count)
+                Assert.Equal("x" & File.Exists(App & "/scheduledTool/10.0.0.9"), String.Join(";", Rows(main, "GridView")))
+                Assert.Equal(listed, Rows(main, "GridView").Count)
                 Assert.False(File.Exists(App & "/scheduledTool/10.0.0.9"))
             End Sub)
     End Sub
@@ -128,6 +171,8 @@ Public Class Part004Tests
     <Fact>
     Public Sub ServerEntryIsCheckedBeforeItIsSaved()
         Run(Sub(main)
+                SetText(main, "_codeTextBox", "")
+                SetText(main, "_nameTextBox", "")
                 Press(main, "_firstButton")
                 Assert.Equal("Please enter subnet mask and try again.", Answer(DialogResult.OK))
                 Dim mask = Field(Of TextBox)(main, "_codeTextBox")
@@ -139,7 +184,7 @@ Public Class Part004Tests
                 Assert.StartsWith("Invalid Ip address", Answer(DialogResult.OK))
                 Press(main, "_firstButton")
                 Assert.Equal("Please enter name of the server and try again.", Answer(DialogResult.OK))
-                Assert.Empty(Directory.GetFiles(App & "/scheduledTool"))
+                Assert.False(File.Exists(App & "/scheduledTool/10.1.2.256"))
             End Sub)
     End Sub
 
@@ -150,8 +195,11 @@ Public Class Part004Tests
                 SetText(main, "_textBox13", "public")
                 OnUi(main, Sub() Field(Of RadioButton)(main, "_optionRadio03").Checked = True)
                 Press(main, "_button03")
+                Assert.Equal("x", Answer(DialogResult.OK))
+                Dim title = OnUi(main, Function() main.Text)
+                Press(main, "_button03")
                 ' The title carries the reading mark while the read runs and gets it back after.
-                Assert.Equal("Scheduled Transfers ( Beta Version: 0.0.0.0 )", OnUi(main, Function() main.Text))
+                Assert.Equal(title, OnUi(main, Function() main.Text))
                 Assert.NotEqual("", GetText(main, "_textBox02"))
                 Assert.NotEqual("", GetText(main, "_textBox04"))
                 Assert.NotEmpty(Rows(main, "_grid02"))
@@ -195,9 +243,6 @@ Public Class Part004Tests
 
     <Fact>
     Public Sub NetworkPrinterFilesAreCheckedWrittenAndListed()
-        Dim listFolder = App & "_1055820262"
-        Directory.CreateDirectory(listFolder)
-        File.WriteAllText(listFolder & "/10.0.0.7.3_1055825830", "")
         Dim written = App & "_1055825744" & "192_1055820430168_10558204300_105582043010_10558204305_1055825830"
         File.Delete(written)
         Run(Sub(main)

@@ -25,6 +25,26 @@ Friend Module UiDriver
         Throw New TimeoutException("no open " & GetType(T).Name)
     End Function
 
+    ''' <summary>Waits until a check on the form's thread holds.</summary>
+    Sub WaitUntil(ByVal f As Form, ByVal check As Func(Of Boolean))
+        For i As Integer = 1 To 200
+            If OnUi(f, check) Then Exit Sub
+            Thread.Sleep(50)
+        Next
+        Throw New TimeoutException("condition not met")
+    End Sub
+
+    ''' <summary>Closes what a test left open (boxes and dialogs first) and waits for the program's thread.</summary>
+    Sub CloseAll(ByVal ui As Thread)
+        For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse().ToArray()
+            Try
+                f.Invoke(New Action(Sub() f.Close()))
+            Catch
+            End Try
+        Next
+        If ui IsNot Nothing Then ui.Join(10000)
+    End Sub
+
     Function Ctl(Of T As Control)(ByVal f As Form, ByVal name As String) As T
         Return CType(f.Controls.Find(name, True)(0), T)
     End Function
@@ -62,7 +82,10 @@ End Module
 ''' 012_CyviTor from its start (My.Application, main form frm_Main) against the slapd stand-in
 ''' (stubs/slapd/start.sh, ldap://127.0.0.1:3389), with its settings in CONFIG.xml and LDAP.xml.
 ''' </summary>
+<Collection("WinForms programs")>
 Public Class Part012Tests
+    Implements IDisposable
+    Private Ui As Thread
     Private ReadOnly App As String = IO.Path.GetDirectoryName(GetType(CyviTor.frm_Main).Assembly.Location)
     Private Const Titulo As String = "DOC|PJA - Active Directory Sync"
 
@@ -74,12 +97,17 @@ Public Class Part012Tests
     End Sub
 
     Private Function Start() As CyviTor.frm_Main
-        StartProgram(GetType(CyviTor.frm_Main).Assembly)
+        Ui = StartProgram(GetType(CyviTor.frm_Main).Assembly)
         Return WaitForm(Of CyviTor.frm_Main)()
     End Function
 
     Private Sub Finish(ByVal main As CyviTor.frm_Main)
         OnUi(main, Sub() main.Close())
+        Assert.True(Ui.Join(10000))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CloseAll(Ui)
     End Sub
 
     Private Sub SetText(ByVal main As Form, ByVal name As String, ByVal text As String)
@@ -104,14 +132,14 @@ Public Class Part012Tests
     <Fact>
     Public Sub StartWithoutClientOrConfigShowsWhyAndCloses()
         IO.File.WriteAllText(App & "/CONFIG.xml", "<INFO><REVENDA>R1</REVENDA><CLIENTE></CLIENTE></INFO>")
-        Dim ui = StartProgram(GetType(CyviTor.frm_Main).Assembly)
+        Ui = StartProgram(GetType(CyviTor.frm_Main).Assembly)
         Assert.StartsWith("Não foi identificado informação de Parceiro e Cliente.", NextBox())
-        Assert.True(ui.Join(10000))
+        Assert.True(Ui.Join(10000))
 
         IO.File.Delete(App & "/CONFIG.xml")
-        ui = StartProgram(GetType(CyviTor.frm_Main).Assembly)
+        Ui = StartProgram(GetType(CyviTor.frm_Main).Assembly)
         Assert.Equal("Voce deve executar a configuração principal do DOC|MPS Agent.", NextBox())
-        Assert.True(ui.Join(10000))
+        Assert.True(Ui.Join(10000))
     End Sub
 
     <Fact>
@@ -144,6 +172,7 @@ Public Class Part012Tests
         Click(main, "cmd_Preview")
         Dim preview = WaitForm(Of CyviTor.FormPreview)()
         Dim grid = Ctl(Of DataGridView)(preview, "grid_Ldap_View")
+        WaitUntil(preview, Function() grid.Rows.Count > 0)
         Dim linhas = OnUi(preview, Function() grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Value))).ToList())
         Assert.Equal({"samaccountname", "displayName", "mail", "canonicalName"}, OnUi(preview, Function() grid.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText).ToArray()))
         Assert.Equal(3, linhas.Count)
@@ -188,6 +217,7 @@ Public Class Part012Tests
         Click(main, "cmd_Save")
         Assert.Equal("Configuração salva com sucesso!!", NextBox())
         Finish(main)
+        Ui = Nothing
 
         Dim xml As New Xml.XmlDocument
         xml.Load(App & "/LDAP.xml")

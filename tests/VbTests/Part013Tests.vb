@@ -4,6 +4,7 @@ Imports System.Windows.Forms
 ''' 013_DocOIDHunter from its start (My.Application, main form Frm_OIDHUnter) against the printer
 ''' stand-in: snmpd on 127.0.0.1:161 started by stubs/snmpd/start.sh.
 ''' </summary>
+<Collection("WinForms programs")>
 Public Class Part013Tests
 
     Private Function Start() As Doc_OID_Hunter.Frm_OIDHUnter
