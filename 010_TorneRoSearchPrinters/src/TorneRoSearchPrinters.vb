@@ -401,9 +401,9 @@ Public Class TorneRoSearchPrinters
             Dim DateMount As String = Format(DateTime.Now, "yyyy-MM-dd HH:mm")
 
             Dim LogWrite As New Debug
-            ' The header row is passed only when BASEFULL.csv does not exist yet, so it is not
-            ' repeated on later runs.
-            If IO.File.Exists(My.Application.Info.DirectoryPath & "\Logs\SearchPrinters\BASEFULL.csv").Equals(False) Then
+            ' The header row is passed only when the trace file Log\BASEFULL_Trace.log does not exist
+            ' yet, so it is not repeated on later runs.
+            If IO.File.Exists(My.Application.Info.DirectoryPath & "\Log\BASEFULL_Trace.log").Equals(False) Then
                 LogWrite.TraceLog("BASEFULL", "ID;ENDERECO;PING;RETORNO")
             End If
 

@@ -915,7 +915,7 @@ namespace PSVAgent4s
             this.txtSpDelayMs.Name = "txtSpDelayMs";
             this.txtSpDelayMs.Location = new System.Drawing.Point(636, 6);
             this.txtSpDelayMs.Size = new System.Drawing.Size(50, 20);
-            this.txtSpDelayMs.Text = "10";
+            this.txtSpDelayMs.Text = "100";
             // btnSpFindPrintDevices
             this.btnSpFindPrintDevices.Name = "btnSpFindPrintDevices";
             this.btnSpFindPrintDevices.Location = new System.Drawing.Point(6, 32);

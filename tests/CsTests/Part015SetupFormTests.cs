@@ -1,5 +1,4 @@
 using System;
-using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
@@ -51,28 +50,34 @@ public class Part015SetupFormTests
     /// <summary>The service of the same install folder, under mono-service, answering IPC.</summary>
     sealed class Service : IDisposable
     {
-        readonly string dir;
-        readonly Process process;
+        readonly string lockFile;
 
         public Service(string dir, string computerName = null)
         {
-            this.dir = dir;
-            var psi = new ProcessStartInfo("mono-service", "-l:" + Path.Combine(dir, "service.lock") + " -d:" + dir + " " + Path.Combine(dir, "PSVAgent4s.exe")) { UseShellExecute = false };
+            lockFile = Path.Combine(dir, "service.lock");
+            // An agent still stopping (another test's) holds the IPC port until it is gone.
+            Part015Tests.Until(() => !Directory.GetDirectories("/proc").Any(p => { try { return File.ReadAllText(p + "/cmdline").Contains("PSVAgent4s.exe"); } catch (Exception) { return false; } }), 30);
+            var psi = new ProcessStartInfo("mono-service", "-l:" + lockFile + " -d:" + dir + " " + Path.Combine(dir, "PSVAgent4s.exe")) { UseShellExecute = false };
             psi.EnvironmentVariables["MONO_IOMAP"] = "all";
             if (computerName != null) psi.EnvironmentVariables["COMPUTERNAME"] = computerName;
-            process = Process.Start(psi);
-            Part015Tests.Until(() => { try { return Ipc("JobLogsStatus").Status == "OK"; } catch (Exception) { return false; } }, 30);
+            Process.Start(psi).WaitForExit(10000);
+            try
+            {
+                Part015Tests.Until(() => { try { return PSVCore2.Remoting.IpcSender.SendMessage("PSVAgent4s", "JobLogsStatus", null, null, TimeSpan.FromSeconds(10)).Status == "OK"; } catch (Exception) { return false; } }, 30);
+            }
+            catch (Exception)
+            {
+                Dispose();
+                throw;
+            }
         }
 
-        public PSVCore2.Remoting.IpcMessageResponse Ipc(string action, params string[] message)
-        {
-            return PSVCore2.Remoting.IpcSender.SendMessage("PSVAgent4s", action, message, null, TimeSpan.FromSeconds(60));
-        }
-
+        /// <summary>Stops it as the service manager does (SIGTERM) and waits until it is gone, with its IPC port.</summary>
         public void Dispose()
         {
-            Process.Start("kill", "-TERM " + File.ReadAllText(Path.Combine(dir, "service.lock")).Trim()).WaitForExit();
-            if (!process.WaitForExit(15000)) process.Kill();
+            string pid = File.ReadAllText(lockFile).Trim();
+            Process.Start("kill", "-TERM " + pid).WaitForExit();
+            Part015Tests.Until(() => !Directory.Exists("/proc/" + pid), 30);
         }
     }
 
@@ -86,14 +91,34 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J9_J10_Start_ServiceTab_StatusStartStopShowAndArchiveLog()
+    public void J9_Start_ShowsSettings_TabsByFeatureAndDebug_StsForcesQueueStatus()
+    {
+        using (var form = Open("j9", "<Features>SD</Features><Interval>15</Interval><ServerUrl>http://127.0.0.1:8090</ServerUrl>"))
+        {
+            Assert.Equal(new[] { "tabService", "tabOptions", "tabAbout" }, form.Tabs());
+            Assert.Equal("15", form.Text("txtInterval"));
+            Assert.Equal("http://127.0.0.1:8090", form.Text("txtURL"));
+            Assert.Equal("USB Agent Setup", form.Text("TitleLabel"));
+            Assert.EndsWith("  USB", form.Text("lblVersion"));
+        }
+        using (var form = Open("j9b", AllFeatures))
+        {
+            Assert.Equal(new[] { "tabService", "tabOptions", "tabStatus", "tabJobLogs", "tabInterface", "tabSecurePrint", "tabPrintQueues", "tabDatabase",
+                "tabAbout", "tabPJL", "tabSNMP", "tabWinJobLogs", "tabFeatures", "tabUsers", "tabWeb" }, form.Tabs());
+            Assert.Equal("Print Agent Setup", form.Text("TitleLabel"));
+            Assert.Contains("<StatusWin32>true</StatusWin32>", Read(Path.Combine(form.Dir, "PSVAgentConfig.xml")));
+            // The restart's failure is logged in the setup log.
+            Assert.Contains("The method or operation is not implemented.", Read(Path.Combine(form.Dir, "AgentSetupLog.txt")));
+        }
+    }
+
+    [Fact]
+    public void J10_ServiceTab_StatusStartStopShowAndArchiveLog()
     {
         using (var form = Open("j10", AllFeatures))
         {
-            // Loaded: settings shown, all tabs there, the service controller's error path taken.
-            Assert.Equal("Print Agent Setup", form.Text("TitleLabel"));
+            // The service controller's error path.
             Assert.Equal("Not available: The method or operation is not implemented.", form.Text("lblServiceStatus"));
-            Assert.Contains("AgentSetupLog.txt", string.Join(",", Directory.GetFiles(form.Dir)));
 
             form.Click("btnServiceStart");
             Assert.Contains("Starting Windows Service...\r\nError: The method or operation is not implemented.", form.Output);
@@ -285,6 +310,30 @@ public class Part015SetupFormTests
     }
 
     [Fact]
+    public void J7_J14_InterfaceTab_InFormListenerServesTheFormsJobLogs()
+    {
+        string dir = Install("j14l", AllFeatures + "<JobLogsModels>C332</JobLogsModels><JobLogsIntervalSeconds>300</JobLogsIntervalSeconds><JobLogsFile>"
+            + Path.Combine(Path.GetTempPath(), "psvagent-tests", "form-j14l", "joblogs.csv") + "</JobLogsFile>",
+            "<Spooler><Port name='USB001'/><Queue name='C332 USB' port='USB001' driver='C332 PCL'/></Spooler>");
+        using (var form = Open(dir))
+        {
+            form.SetText("txtInterfaceHttpListenUrl", "http://127.0.0.1:8095/form/");
+            form.Click("btnInterfaceListenHttpTest");
+            Assert.EndsWith("Must start Job Logs Monitoring\r\n", form.Output);
+
+            form.Click("btnJobLogsStart");
+            form.Click("btnInterfaceListenHttpTest");
+            Assert.Contains("HTTP Listener started at: http://127.0.0.1:8095/form/", form.Output);
+            Assert.Equal("Stop", form.Text("btnInterfaceListenHttpTest"));
+            using (var wc = new System.Net.WebClient())
+                Until(form, () => { try { return wc.DownloadString("http://127.0.0.1:8095/form/").Contains("USB001,C332"); } catch (System.Net.WebException) { return false; } }, 60);
+            form.Click("btnInterfaceListenHttpTest");
+            Assert.Contains("HTTP Listener stopped.", form.Output);
+            form.Click("btnJobLogsStop");
+        }
+    }
+
+    [Fact]
     public void J15_SecurePrintTab_FindPrintersAndReaders_AssignTestViewRestore()
     {
         var reader = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 2101);
@@ -414,7 +463,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J19_PjlTab_DiscoveryDeviceIdViewAndConsole()
+    public void J19_PjlAndWinJobLogsTabs_DiscoveryDeviceIdViewConsoleAndEvents()
     {
         using (var form = Open("j19", AllFeatures))
         {
@@ -435,6 +484,9 @@ public class Part015SetupFormTests
             Until(form, () => form.Output.Contains("name:#ID#\r\nvalue:#\"C332\"#"), 30);
             form.Click("btnPjlClose");
             Assert.Contains("PJL Close: USB001", form.Output);
+
+            form.Click("btnWinJobLogs_List");
+            Assert.EndsWith("Windows Print Events\r\n", form.Output);
         }
     }
 
@@ -459,6 +511,27 @@ public class Part015SetupFormTests
             form.Click("cmdSendTrap");
             Until(form, () => form.Output.Contains("Received SNMP trap value: 1.3.6.1.4.1.2001.9.1 = paper out"), 10);
             Assert.Contains("Received SNMP trap from: 127.0.0.1 TrapOID: 1.2.3.4.5.6.7", form.Output);
+        }
+    }
+
+    [Fact]
+    public void J17_UsersTab_DirectoryUsersReadThenImported()
+    {
+        Process.Start("bash", Path.Combine(Part015Tests.Root, "stubs", "slapd", "start.sh")).WaitForExit();
+        using (var form = Open("j17ad", AllFeatures + "<LdapPath>LDAP://127.0.0.1:3389/ou=Users,dc=example,dc=com</LdapPath>"))
+        {
+            form.SetText("txtUsersSearch", "souza");
+            form.ClickAndAnswer("btnUsersDirectory", "Yes");
+            Until(form, () => form.Output.Contains("=== Completed Read Users from Active Directory Total: "), 60);
+            Assert.Contains(". msouza : Maria Souza : Active :  : msouza@example.com .", form.Output);
+            Assert.Contains(" Match: 1", form.Output);
+
+            form.Check("chkUsersImport", true);
+            form.ClickAndAnswer("btnUsersDirectory", "Yes");
+            Until(form, () => form.Output.Contains("=== Completed Read and Import  Users from Active Directory"), 60);
+            Assert.Contains(" ==> ", form.Output);
+            form.Click("btnDbDirUserInfo");
+            Assert.Equal(1, form.GridRows("dgvUsers"));
         }
     }
 }
@@ -521,6 +594,8 @@ public class Part015SetupForm : MarshalByRefObject, IDisposable
 
     public string Output { get { return Text("txtW"); } }
 
+    public string[] Tabs() { return OnUi(() => ((TabControl)Field("tabPages")).TabPages.Cast<TabPage>().Select(t => t.Name).ToArray()); }
+
     public string Text(string name) { return OnUi(() => ((Control)Field(name)).Text); }
 
     public void SetText(string name, string text) { OnUi(() => Reach(name).Text = text); }
@@ -543,6 +618,15 @@ public class Part015SetupForm : MarshalByRefObject, IDisposable
     public void Select(string name, int index) { OnUi(() => ((ListBox)Reach(name)).SelectedIndex = index); }
 
     public int GridRows(string name) { return OnUi(() => ((DataGridView)Field(name)).Rows.Cast<DataGridViewRow>().Count(r => !r.IsNewRow)); }
+
+    /// <summary>Clicks a button whose handler asks first, and answers the message box.</summary>
+    public void ClickAndAnswer(string name, string answer)
+    {
+        OnUi(() => form.BeginInvoke(new Action(() => Click(name))));
+        Form box = null;
+        Until(() => (box = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f != form && f.InvokeRequired)) != null, 10);
+        box.Invoke(new Action(() => box.Controls.OfType<Button>().Single(b => b.Text.Replace("&", "") == answer).PerformClick()));
+    }
 
     /// <summary>Clicks, and returns once the handler has returned.</summary>
     public void Click(string name)

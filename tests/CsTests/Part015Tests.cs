@@ -47,7 +47,6 @@ public class Part015Tests
     sealed class Agent : IDisposable
     {
         public readonly string Dir, Id;
-        readonly Process process;
 
         public Agent(string name, string settings, string spooler = "<Spooler/>", string spConfig = null)
         {
@@ -65,7 +64,7 @@ public class Part015Tests
             var psi = new ProcessStartInfo("mono-service", "-l:" + Path.Combine(Dir, "service.lock") + " -d:" + Dir + " " + Path.Combine(Dir, "PSVAgent4s.exe")) { UseShellExecute = false };
             psi.EnvironmentVariables["MONO_IOMAP"] = "all";
             psi.EnvironmentVariables["COMPUTERNAME"] = Id = name + "-" + Guid.NewGuid().ToString("N");
-            process = Process.Start(psi);
+            Process.Start(psi).WaitForExit(10000);
             Until(() => { try { return Ipc("JobLogsStatus").Status == "OK"; } catch (Exception) { return false; } }, 30);
         }
 
@@ -78,8 +77,10 @@ public class Part015Tests
 
         public void Dispose()
         {
-            Run("kill", "-TERM " + File.ReadAllText(Path.Combine(Dir, "service.lock")).Trim());
-            if (!process.WaitForExit(15000)) process.Kill();
+            // mono-service detaches: wait until the agent itself is gone, with its IPC port.
+            string pid = File.ReadAllText(Path.Combine(Dir, "service.lock")).Trim();
+            Run("kill", "-TERM " + pid);
+            Until(() => !Directory.Exists("/proc/" + pid), 30);
         }
     }
 

@@ -66,10 +66,16 @@ Public Class Part004Tests
             job(Program.Main)
         Finally
             For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse().ToArray()
-                If f IsNot Program.Main AndAlso (f.GetType().Assembly Is GetType(Form).Assembly OrElse f.GetType().Assembly Is GetType(MainForm).Assembly) Then f.Invoke(New Action(Sub() f.Close()))
+                If f IsNot Program.Main AndAlso Ours(f) Then f.Invoke(New Action(Sub() f.Close()))
             Next
         End Try
     End Sub
+
+    ''' <summary>True for a form of this program: one made on its thread (other programs may run beside it).</summary>
+    Private Function Ours(ByVal f As Form) As Boolean
+        Dim creator = GetType(Control).GetField("creator_thread", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Return creator.GetValue(f) Is creator.GetValue(Program.Main)
+    End Function
 
     ''' <summary>A control of a form by the name the code gives it.</summary>
     Private Shared Function Field(Of T)(ByVal f As Form, ByVal name As String) As T
@@ -104,17 +110,18 @@ Public Class Part004Tests
     End Function
 
     ''' <summary>Waits for the next message box, answers it and gives its text.</summary>
-    Private Shared Function Answer(ByVal result As DialogResult) As String
+    Private Function Answer(ByVal result As DialogResult) As String
         For i As Integer = 1 To 600
             For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible Then
+                If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible AndAlso Ours(f) Then
                     Dim text As String = CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
                     Dim buttons = CType(f.GetType().GetField("buttons", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), Button())
                     f.Invoke(New Action(Sub() buttons.First(Function(b) b IsNot Nothing AndAlso b.Text.Replace("&", "") = result.ToString()).PerformClick()))
-                    ' The code goes on once the box is gone.
+                    ' The code goes on once the box is gone and its modal loop has ended.
                     While Application.OpenForms.Cast(Of Form).Contains(f)
                         Threading.Thread.Sleep(20)
                     End While
+                    Threading.Thread.Sleep(300)
                     Return text
                 End If
             Next
@@ -162,9 +169,21 @@ Public Class Part004Tests
                 Raise(main, grid, "OnCellClick", New DataGridViewCellEventArgs(0, Rows(main, "GridView").IndexOf("10.0.0.9|srv9|MPS||||")))
                 Press(main, "_button04")
                 Assert.Equal("    Desea eliminar 10.0.0.9    ", Answer(DialogResult.Yes))
-                Assert.Equal("x" & File.Exists(App & "/scheduledTool/10.0.0.9"), String.Join(";", Rows(main, "GridView")))
                 Assert.Equal(listed, Rows(main, "GridView").Count)
                 Assert.False(File.Exists(App & "/scheduledTool/10.0.0.9"))
+
+                ' A server file that appears later is listed on the refresh timer's next tick.
+                File.Copy(App & "/scheduledTool/late", App & "/scheduledTool/ticked")
+                Dim timer = Field(Of Timer)(main, "RefreshTimer")
+                OnUi(main, Sub() GetType(Timer).GetMethod("OnTick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(timer, {EventArgs.Empty}))
+                File.Delete(App & "/scheduledTool/ticked")
+                Assert.Equal(listed + 1, Rows(main, "GridView").Count)
+
+                ' The server list window carries the licence label, empty here.
+                Press(main, "_secondButton")
+                Dim list = WaitForm(Of InfoForm)()
+                Assert.Equal("", OnUi(list, Function() list.GetListServersMenuItem().Text))
+                OnUi(list, Sub() list.Close())
             End Sub)
     End Sub
 
@@ -191,12 +210,18 @@ Public Class Part004Tests
     <Fact>
     Public Sub ReadingThePrinterFillsInventoryCountersAndSupplies()
         Run(Sub(main)
+                Dim title = OnUi(main, Function() main.Text)
+                SetText(main, "_textBox11", "")
+                Press(main, "_button03")
+                Assert.Equal("_1055820470", Answer(DialogResult.OK))
                 SetText(main, "_textBox11", "127.0.0.1")
+                SetText(main, "_textBox13", "")
+                Press(main, "_button03")
+                Assert.Equal("_1055820355", Answer(DialogResult.OK))
+                Assert.Equal(title, OnUi(main, Function() main.Text))
+
                 SetText(main, "_textBox13", "public")
                 OnUi(main, Sub() Field(Of RadioButton)(main, "_optionRadio03").Checked = True)
-                Press(main, "_button03")
-                Assert.Equal("x", Answer(DialogResult.OK))
-                Dim title = OnUi(main, Function() main.Text)
                 Press(main, "_button03")
                 ' The title carries the reading mark while the read runs and gets it back after.
                 Assert.Equal(title, OnUi(main, Function() main.Text))

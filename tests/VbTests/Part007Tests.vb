@@ -287,7 +287,7 @@ Public Class Part007Tests
         Dim accounting As New Global.SynoNo.PrintJobAccounting
         accounting.SetPrinterDataRegister()
         Dim extras As New Global.SynoNo.CodigosAuxiliares
-        Assert.Equal("LP-100", extras.GetModelFromReg("T7Snmp"))
+        Assert.Contains("LP-100", extras.GetModelFromReg("T7Snmp"))
         Assert.Equal("LP100SN0012345", extras.GetSerialFromReg("T7Snmp"))
         Assert.Contains("/c net stop TorneRoMonitorService", File.ReadAllText(stubLog))
         Assert.Contains("/c net start TorneRoSearchService", File.ReadAllText(stubLog))

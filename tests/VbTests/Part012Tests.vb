@@ -18,7 +18,12 @@ Friend Module UiDriver
     Function WaitForm(Of T As Form)() As T
         For i As Integer = 1 To 200
             For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                If TypeOf f Is T AndAlso f.IsHandleCreated AndAlso f.Visible Then Return CType(f, T)
+                If TypeOf f Is T AndAlso f.IsHandleCreated AndAlso f.Visible Then
+                    ' A call through the form's queue runs once its Load has ended.
+                    f.Invoke(New Action(Sub()
+                                        End Sub))
+                    Return CType(f, T)
+                End If
             Next
             Thread.Sleep(50)
         Next
@@ -57,9 +62,23 @@ Friend Module UiDriver
         f.Invoke(act)
     End Sub
 
+    Private ReadOnly Clicks As New Dictionary(Of Form, IAsyncResult)
+
     ''' <summary>Clicks without waiting, since the handler may show a modal box.</summary>
     Sub Click(ByVal f As Form, ByVal name As String)
-        f.BeginInvoke(New Action(Sub() Ctl(Of Button)(f, name).PerformClick()))
+        Settle(f)
+        SyncLock Clicks
+            Clicks(f) = f.BeginInvoke(New Action(Sub() Ctl(Of Button)(f, name).PerformClick()))
+        End SyncLock
+    End Sub
+
+    ''' <summary>Waits until the last click on the form has run to its end (its boxes closed).</summary>
+    Sub Settle(ByVal f As Form)
+        Dim last As IAsyncResult = Nothing
+        SyncLock Clicks
+            Clicks.TryGetValue(f, last)
+        End SyncLock
+        If last IsNot Nothing AndAlso Not last.AsyncWaitHandle.WaitOne(10000) Then Throw New TimeoutException("click still running")
     End Sub
 
     ''' <summary>Waits for the next message box, closes it and gives its text.</summary>
@@ -102,6 +121,7 @@ Public Class Part012Tests
     End Function
 
     Private Sub Finish(ByVal main As CyviTor.frm_Main)
+        Settle(main)
         OnUi(main, Sub() main.Close())
         Assert.True(Ui.Join(10000))
     End Sub
@@ -182,7 +202,7 @@ Public Class Part012Tests
         SetText(main, "txt_Senha", "errada")
         Click(main, "cmd_Preview")
         Assert.EndsWith("Invalid Credentials", NextBox())
-        Assert.False(OnUi(main, Function() Application.OpenForms.OfType(Of CyviTor.FormPreview).Any(Function(f) f.Visible)))
+        WaitUntil(main, Function() Not Application.OpenForms.OfType(Of CyviTor.FormPreview).Any(Function(f) f.Visible))
         Finish(main)
     End Sub
 

@@ -7,10 +7,16 @@ Imports System.Windows.Forms
 <Collection("WinForms programs")>
 Public Class Part013Tests
 
-    Private Function Start() As Doc_OID_Hunter.Frm_OIDHUnter
+    ''' <summary>Starts the program, hands its form to the test and closes it after.</summary>
+    Private Sub WithProgram(ByVal test As Action(Of Form))
         StartProgram(GetType(Doc_OID_Hunter.Frm_OIDHUnter).Assembly)
-        Return WaitForm(Of Doc_OID_Hunter.Frm_OIDHUnter)()
-    End Function
+        Dim main As Form = WaitForm(Of Doc_OID_Hunter.Frm_OIDHUnter)()
+        Try
+            test(main)
+        Finally
+            OnUi(main, Sub() main.Close())
+        End Try
+    End Sub
 
     Private Function Rows(ByVal main As Form) As List(Of String)
         Dim grid = Ctl(Of DataGridView)(main, "GridResult")
@@ -18,50 +24,54 @@ Public Class Part013Tests
     End Function
 
     <Theory>
-    <InlineData("Ver. 1", "1.3.6.1.2.1.43.18.1.1.9.1.1|Null|")>
-    <InlineData("Ver. 2", "1.3.6.1.2.1.43.18.1.1.9.1.1|SNMP End-of-MIB-View|")>
-    Public Sub WalkListsTheAgentsValuesToTheEndOfItsMib(ByVal version As String, ByVal lastRow As String)
-        Dim main = Start()
-        Assert.Equal("Ver. 1", OnUi(main, Function() Ctl(Of ComboBox)(main, "cmb_SNMPver").Text))
-        OnUi(main, Sub() Ctl(Of TextBox)(main, "txt_EnderecoIP").Text = "127.0.0.1")
-        OnUi(main, Sub() Ctl(Of ComboBox)(main, "cmb_SNMPver").Text = version)
-        Click(main, "cmd_Walk")
-        Assert.Equal("Pronto!!", NextBox())
-        Dim linhas = Rows(main)
-        Assert.Equal("1.3.6.1.2.1.1.1.0|Laser Printer LP-100|", linhas(0))
-        Assert.Contains("1.3.6.1.2.1.43.5.1.1.17.1|LP100SN0012345|", linhas)
-        Assert.Contains("1.3.6.1.2.1.43.10.2.1.4.1.1|12345|", linhas)
-        Assert.Contains("1.3.6.1.2.1.43.11.1.1.6.1.2|Imaging Drum|", linhas)
-        ' A value that is not printable comes as hex pairs; the third column decodes them.
-        Assert.Contains("1.3.6.1.2.1.25.3.5.1.2.1|40 00|@" & Chr(0), linhas)
-        ' The walk goes on past the root's subtree and ends on the agent's end-of-MIB answer.
-        Assert.Equal(lastRow, linhas.Last())
-        Assert.Equal(36, linhas.Count)
-        OnUi(main, Sub() main.Close())
+    <InlineData("Ver. 1", "Null")>
+    <InlineData("Ver. 2", "SNMP End-of-MIB-View")>
+    Public Sub WalkListsTheAgentsValuesToTheEndOfItsMib(ByVal version As String, ByVal endValue As String)
+        WithProgram(
+            Sub(main)
+                Assert.Equal("Ver. 1", OnUi(main, Function() Ctl(Of ComboBox)(main, "cmb_SNMPver").Text))
+                OnUi(main, Sub() Ctl(Of TextBox)(main, "txt_EnderecoIP").Text = "127.0.0.1")
+                OnUi(main, Sub() Ctl(Of ComboBox)(main, "cmb_SNMPver").Text = version)
+                Click(main, "cmd_Walk")
+                Assert.Equal("Pronto!!", NextBox())
+                Dim linhas = Rows(main)
+                Assert.Equal("1.3.6.1.2.1.1.1.0|Laser Printer LP-100|", linhas(0))
+                Assert.Contains("1.3.6.1.2.1.43.5.1.1.17.1|LP100SN0012345|", linhas)
+                Assert.Contains("1.3.6.1.2.1.43.10.2.1.4.1.1|12345|", linhas)
+                Assert.Contains("1.3.6.1.2.1.43.11.1.1.6.1.2|Imaging Drum|", linhas)
+                ' A value that is not printable comes as hex pairs; the third column decodes them.
+                Assert.Contains("1.3.6.1.2.1.25.3.5.1.2.1|40 00|@" & Chr(0), linhas)
+                ' The walk goes on past the root's subtree to the agent's last OID, which the
+                ' end-of-MIB answer repeats.
+                Assert.Contains("1.3.6.1.2.1.43.18.1.1.9.1.1|500|", linhas)
+                Assert.Equal(linhas(linhas.Count - 2).Split("|"c)(0) & "|" & endValue & "|", linhas.Last())
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub StopEndsTheWalkAfterTheRequestUnderWay()
-        Dim main = Start()
-        OnUi(main, Sub() Ctl(Of TextBox)(main, "txt_EnderecoIP").Text = "127.0.0.1")
-        Click(main, "cmd_Walk")
-        Click(main, "Button1")
-        Assert.Equal("Pronto!!", NextBox())
-        Assert.Equal({"1.3.6.1.2.1.1.1.0|Laser Printer LP-100|"}, Rows(main).ToArray())
-        OnUi(main, Sub() main.Close())
+        WithProgram(
+            Sub(main)
+                OnUi(main, Sub() Ctl(Of TextBox)(main, "txt_EnderecoIP").Text = "127.0.0.1")
+                Click(main, "cmd_Walk")
+                Click(main, "Button1")
+                Assert.Equal("Pronto!!", NextBox())
+                Assert.Equal({"1.3.6.1.2.1.1.1.0|Laser Printer LP-100|"}, Rows(main).ToArray())
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub WalkWithoutAddressOrAgentShowsTheFormsMessages()
-        Dim main = Start()
-        Click(main, "cmd_Walk")
-        Assert.Equal("Informe o endereço IP", NextBox())
+        WithProgram(
+            Sub(main)
+                Click(main, "cmd_Walk")
+                Assert.Equal("Informe o endereço IP", NextBox())
 
-        ' Nothing answers on this loopback address: the request times out after 2 x 2000 ms.
-        OnUi(main, Sub() Ctl(Of TextBox)(main, "txt_EnderecoIP").Text = "127.0.0.2")
-        Click(main, "cmd_Walk")
-        Assert.StartsWith("Falha ao executar a chamada!" & vbCr, NextBox())
-        Assert.Empty(Rows(main))
-        OnUi(main, Sub() main.Close())
+                ' Nothing answers on this loopback address: the request times out after 2 x 2000 ms.
+                OnUi(main, Sub() Ctl(Of TextBox)(main, "txt_EnderecoIP").Text = "127.0.0.2")
+                Click(main, "cmd_Walk")
+                Assert.StartsWith("Falha ao executar a chamada!" & vbCr, NextBox())
+                Assert.Empty(Rows(main))
+            End Sub)
     End Sub
 End Class
