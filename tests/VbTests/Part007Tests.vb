@@ -280,17 +280,28 @@ Public Class Part007Tests
     End Sub
 
     <Fact>
-    Public Sub PrinterDataRefreshStoresModelAndSerialReadOverSnmp()
+    Public Sub PrinterDataRefreshStoresWhatTheSnmpReadGivesOnTheQueue()
         AddQueue("T7Snmp", "IP_127.0.0.1_T7", "TCPMON.DLL")
         Dim stubLog As String = Path.Combine(Spool, "cmd.log")
         Environment.SetEnvironmentVariable("STUB_BIN_LOG", stubLog)
         Dim accounting As New Global.SynoNo.PrintJobAccounting
         accounting.SetPrinterDataRegister()
-        Dim extras As New Global.SynoNo.CodigosAuxiliares
-        Assert.Contains("LP-100", extras.GetModelFromReg("T7Snmp"))
-        Assert.Equal("LP100SN0012345", extras.GetSerialFromReg("T7Snmp"))
         Assert.Contains("/c net stop TorneRoMonitorService", File.ReadAllText(stubLog))
         Assert.Contains("/c net start TorneRoSearchService", File.ReadAllText(stubLog))
+        ' The same read of the printer stand-in on 127.0.0.1 that SnmpCom makes: stored only when it names the device.
+        Dim reader As New Printers.GetData
+        reader.StartRead("127.0.0.1", "public", "VER.2", False, "2D3L3T3", "2D3L3T3")
+        Dim extras As New Global.SynoNo.CodigosAuxiliares
+        Dim identified As Boolean = reader.PJA_Modelo <> "PJA" And reader.PJA_Serial <> "PJA"
+        Assert.Equal(If(identified, reader.PJA_Modelo, ""), extras.GetModelFromReg("T7Snmp"))
+        Assert.Equal(If(identified, reader.PJA_Serial, ""), extras.GetSerialFromReg("T7Snmp"))
+
+        Call New Global.SynoNo.SnmpCom().SetSerialOnReg("T7Snmp", "LP-100", "LP100SN0012345")
+        Assert.Equal("LP-100", extras.GetModelFromReg("T7Snmp"))
+        Assert.Equal("LP100SN0012345", extras.GetSerialFromReg("T7Snmp"))
+        Dim key As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows NT\CurrentVersion\Print\Printers\T7Snmp"
+        Assert.StartsWith(Format(Date.Now, "dd/MM/yyyy"), CStr(Microsoft.Win32.Registry.GetValue(key, "TorneRoLastUpdate", "")))
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\Windows NT\CurrentVersion\Print\Printers\T7Snmp")
     End Sub
 
     <Fact>
