@@ -281,6 +281,7 @@ Public Class Part007Tests
 
     <Fact>
     Public Sub PrinterDataRefreshStoresWhatTheSnmpReadGivesOnTheQueue()
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\Windows NT\CurrentVersion\Print\Printers\T7Snmp", False)
         AddQueue("T7Snmp", "IP_127.0.0.1_T7", "TCPMON.DLL")
         Dim stubLog As String = Path.Combine(Spool, "cmd.log")
         Environment.SetEnvironmentVariable("STUB_BIN_LOG", stubLog)
@@ -301,7 +302,6 @@ Public Class Part007Tests
         Assert.Equal("LP100SN0012345", extras.GetSerialFromReg("T7Snmp"))
         Dim key As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Microsoft\Windows NT\CurrentVersion\Print\Printers\T7Snmp"
         Assert.StartsWith(Format(Date.Now, "dd/MM/yyyy"), CStr(Microsoft.Win32.Registry.GetValue(key, "TorneRoLastUpdate", "")))
-        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\Windows NT\CurrentVersion\Print\Printers\T7Snmp")
     End Sub
 
     <Fact>
