@@ -218,7 +218,7 @@ Partial NotInheritable Class MainForm
         Me._label05.Text = "Periodic wait time"
         Me._checkBox01.Text = "Check at startup"
         Me._checkBox01.AutoSize = True
-        Me._eighthGroup.Height = 150
+        Me._eighthGroup.Height = 190
         Me._eighthGroup.Controls.Add(flow({Me._label04, Me._textBox01, Me._label05, Me._countUpDown, Me._checkBox01}))
         Me._codeLabel.Text = "Subnet mask"
         Me._nameLabel.Text = "Server name"

@@ -213,6 +213,7 @@ Public Class Part012Tests
         SetText(main, "txt_AtribCC", "departmentNumber")
         Click(main, "cmd_ExecNow")
         Dim texto = NextBox().Split(Chr(13))
+        IO.File.WriteAllText("/tmp/h8msg.txt", String.Join(vbLf, texto))
         Assert.Equal({"Arquivo de usuários gerado com sucesso!", "Usuários: 3"}, texto.Take(2).ToArray())
         Assert.EndsWith("R1_C1_USERS.csv", texto(2))
         Dim linhas = IO.File.ReadAllLines(texto(2))

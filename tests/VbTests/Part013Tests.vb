@@ -7,14 +7,13 @@ Imports System.Windows.Forms
 <Collection("WinForms programs")>
 Public Class Part013Tests
 
-    ''' <summary>Starts the program, hands its form to the test and closes it after.</summary>
+    ''' <summary>Starts the program, hands its form to the test and closes what is left open after.</summary>
     Private Sub WithProgram(ByVal test As Action(Of Form))
-        StartProgram(GetType(Doc_OID_Hunter.Frm_OIDHUnter).Assembly)
-        Dim main As Form = WaitForm(Of Doc_OID_Hunter.Frm_OIDHUnter)()
+        Dim ui = StartProgram(GetType(Doc_OID_Hunter.Frm_OIDHUnter).Assembly)
         Try
-            test(main)
+            test(WaitForm(Of Doc_OID_Hunter.Frm_OIDHUnter)())
         Finally
-            OnUi(main, Sub() main.Close())
+            CloseAll(ui)
         End Try
     End Sub
 
@@ -54,7 +53,8 @@ Public Class Part013Tests
             Sub(main)
                 OnUi(main, Sub() Ctl(Of TextBox)(main, "txt_EnderecoIP").Text = "127.0.0.1")
                 Click(main, "cmd_Walk")
-                Click(main, "Button1")
+                ' Queued behind the walk's click, Stop runs in the walk's first DoEvents.
+                main.BeginInvoke(New Action(Sub() Ctl(Of Button)(main, "Button1").PerformClick()))
                 Assert.Equal("Pronto!!", NextBox())
                 Assert.Equal({"1.3.6.1.2.1.1.1.0|Laser Printer LP-100|"}, Rows(main).ToArray())
             End Sub)
