@@ -67,7 +67,7 @@ Public Class PjaLdapClass
             End Using
             Return "Arquivo de usuários gerado com sucesso!" & Chr(13) & "Usuários: " & Tabela.Rows.Count & Chr(13) & Arquivo
         Catch ex As Exception
-            Return "Falha ao gerar arquivo de usuários!" & Chr(13) & ex.ToString
+            Return "Falha ao gerar arquivo de usuários!" & Chr(13) & ex.Message
         End Try
     End Function
 

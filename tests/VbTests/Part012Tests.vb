@@ -39,13 +39,15 @@ Friend Module UiDriver
         Throw New TimeoutException("condition not met")
     End Sub
 
-    ''' <summary>Closes what a test left open (boxes and dialogs first) and waits for the program's thread.</summary>
-    Sub CloseAll(ByVal ui As Thread)
+    ''' <summary>Closes what a test left open (of one program, when given; message boxes first) and waits for its thread.</summary>
+    Sub CloseAll(ByVal ui As Thread, Optional ByVal program As Assembly = Nothing)
         For Each f As Form In Application.OpenForms.Cast(Of Form).Reverse().ToArray()
-            Try
-                f.Invoke(New Action(Sub() f.Close()))
-            Catch
-            End Try
+            If program Is Nothing OrElse f.GetType().Assembly Is program OrElse f.GetType().Name = "MessageBoxForm" Then
+                Try
+                    f.Invoke(New Action(Sub() f.Close()))
+                Catch
+                End Try
+            End If
         Next
         If ui IsNot Nothing Then ui.Join(10000)
     End Sub
@@ -127,7 +129,7 @@ Public Class Part012Tests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        CloseAll(Ui)
+        CloseAll(Ui, GetType(CyviTor.frm_Main).Assembly)
     End Sub
 
     Private Sub SetText(ByVal main As Form, ByVal name As String, ByVal text As String)
@@ -213,7 +215,6 @@ Public Class Part012Tests
         SetText(main, "txt_AtribCC", "departmentNumber")
         Click(main, "cmd_ExecNow")
         Dim texto = NextBox().Split(Chr(13))
-        IO.File.WriteAllText("/tmp/h8msg.txt", String.Join(vbLf, texto))
         Assert.Equal({"Arquivo de usuários gerado com sucesso!", "Usuários: 3"}, texto.Take(2).ToArray())
         Assert.EndsWith("R1_C1_USERS.csv", texto(2))
         Dim linhas = IO.File.ReadAllLines(texto(2))
