@@ -4,6 +4,7 @@
    /tmp/pjlprinter/usb-ports.conf) as "PORTNAME host port IEEE-1284-ID". A port's bytes go over one TCP
    connection per port name. Status values are WinIoLibNetFxStatus: 0 Fail, 1 Success. No spooler queue
    uses these ports, so none is paused. */
+#include <errno.h>
 #include <netdb.h>
 #include <poll.h>
 #include <pthread.h>
@@ -113,11 +114,16 @@ int IOLib_ReadPort(const char *path, int type, unsigned char *buf, unsigned int 
     if (fd < 0) return ST_FAIL;
     {
         struct pollfd pf = { fd, POLLIN, 0 };
-        int r = poll(&pf, 1, (int)waitMs);
+        int r;
+        /* A signal (Mono's GC stops threads with one) interrupts the wait; it is no port error. */
+        while ((r = poll(&pf, 1, (int)waitMs)) < 0 && errno == EINTR)
+            ;
         if (r == 0) return ST_SUCCESS;
         if (r > 0) {
-            ssize_t n = recv(fd, buf, size, 0);
+            /* Another thread reading the same port may have taken the bytes since the wait: then none are read. */
+            ssize_t n = recv(fd, buf, size, MSG_DONTWAIT);
             if (n > 0) { *pnRead = (int32_t)n; st = ST_SUCCESS; }
+            else if (n < 0 && (errno == EAGAIN || errno == EWOULDBLOCK || errno == EINTR)) st = ST_SUCCESS;
         }
     }
     if (st == ST_FAIL) {

@@ -223,7 +223,8 @@ public class Part015SetupFormTests
     [Fact]
     public void J13_JobLogsTab_ApplyStatusViewWatch_StopLoggingTurnsTheDeviceOff()
     {
-        string dir = Install("j13", AllFeatures + "<JobLogsModels>C332</JobLogsModels><JobLogsIntervalSeconds>300</JobLogsIntervalSeconds><JobLogsFile>" + Path.Combine(Path.GetTempPath(), "psvagent-tests", "form-j13", "service.csv") + "</JobLogsFile>",
+        // JL alone: with SD on, the send-data thread reads USB001 beside the job-logs monitor and can take its answers.
+        string dir = Install("j13", "<Features>JL</Features><DEBUG>true</DEBUG><JobLogsModels>C332</JobLogsModels><JobLogsIntervalSeconds>300</JobLogsIntervalSeconds><JobLogsFile>" + Path.Combine(Path.GetTempPath(), "psvagent-tests", "form-j13", "service.csv") + "</JobLogsFile>",
             "<Spooler><Port name='USB001'/><Queue name='C332 USB' port='USB001' driver='C332 PCL'/></Spooler>");
         string csv = Path.Combine(dir, "joblogs.csv");
         using (var service = new Service(dir))
