@@ -168,7 +168,8 @@ Partial Public Class GetData
       If valor01.StartsWith(ResourceStrings.GetString(82358429)) Then valor01 = ResourceStrings.GetString(82358429)
       If valor01.StartsWith(ResourceStrings.GetString(82358404)) Then valor01 = ResourceStrings.GetString(82358404)
       ' Here too the stored string differs from the tested prefix. The stored one is what the
-      ' CollectDeviceReport6 case matches, and the tested identifier appears in no case.
+      ' 82358358 case matches (its reader is in no file, so it runs nothing), and the tested
+      ' identifier appears in no case.
       If valor01.StartsWith(ResourceStrings.GetString(82358373)) Then valor01 = ResourceStrings.GetString(82358358)
       If valor01.StartsWith(ResourceStrings.GetString(82358329)) Then valor01 = ResourceStrings.GetString(82358329)
       If valor01.StartsWith(ResourceStrings.GetString(82358304)) Then valor01 = ResourceStrings.GetString(82358304)
@@ -238,10 +239,10 @@ Partial Public Class GetData
 
       ' Each case compares the whole normalized value for equality, and Select Case runs only the
       ' first case that matches. A value that matches no case runs no routine and logs no error;
-      ' the trace entry just above is the only record of it. The cases for QueryModelData,
-      ' QueryDevice17, PollDevice106, PollDevice107, PollModelData and QueryPrinterStatus10 use
-      ' strings that no StartsWith line assigns. They match only when the text before the first
-      ' semicolon is exactly that string.
+      ' the trace entry just above is the only record of it. The cases 82360286 and 82360175
+      ' (whose readers are in no file, so they run nothing), QueryDevice17, PollDevice106,
+      ' PollDevice107 and QueryPrinterStatus10 use strings that no StartsWith line assigns. They
+      ' match only when the text before the first semicolon is exactly that string.
       Select Case valor01
 
         Case ResourceStrings.GetString(82361237)

@@ -19,18 +19,18 @@ public class Part016Tests
     }
 
     [Fact]
-    public void J1_DiscoveryFindsUsbDeviceAndItsId_UnknownPortHasNone() { Library.J1(); }
+    public void DiscoveryFindsUsbDeviceAndItsId_UnknownPortHasNone() { Library.Discovery(); }
 
     [Fact]
-    public void J2_WriteReadOverTcpAndLocalPort_WriteToMissingPortFails() { Library.J2(); }
+    public void WriteReadOverTcpAndLocalPort_WriteToMissingPortFails() { Library.WriteRead(); }
 
     [Fact]
-    public void J3_ParsesStatusJobEndAndJobLogs_TextThatIsNoPjlGivesNothing() { Library.J3(); }
+    public void ParsesStatusJobEndAndJobLogs_TextThatIsNoPjlGivesNothing() { Library.Parsing(); }
 }
 
 public class Part016Library : MarshalByRefObject
 {
-    public void J1()
+    public void Discovery()
     {
         Assert.Contains("USB001", LocalPorts.Discover(WinIoLibNetPortType.USB));
         var d = LocalPorts.GetPjlDevices((int)WinIoLibNetPortType.USB).Single(x => x.port == "USB001");
@@ -43,7 +43,7 @@ public class Part016Library : MarshalByRefObject
         Assert.False(LocalPorts.CanPingDevice("USB009"));
     }
 
-    public void J2()
+    public void WriteRead()
     {
         using (var net = new PJLcomm("127.0.0.1"))
         {
@@ -64,7 +64,7 @@ public class Part016Library : MarshalByRefObject
             Assert.Throws<ApplicationException>(() => missing.Write("@PJL INFO ID"));
     }
 
-    public void J3()
+    public void Parsing()
     {
         var r = PjlUtil.GetPjlResponses("\u001b%-12345X@PJL USTATUS DEVICE\r\nCODE=40021\r\nDISPLAY=\"COVER OPEN\"\r\nONLINE=FALSE\r\n\f"
             + "@PJL USTATUS JOB\r\nEND\r\nNAME=\"a\"\r\n\f@PJL OKIJOBACCOUNTLOGUPLOAD LOGNUM=ALL\r\nLogId=4\tPartId=1\tJobStartTime=2026/01/02 03:04:05\tPageDetail=A4,Simplex,2\r\n\f").ToList();

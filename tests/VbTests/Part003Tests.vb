@@ -68,7 +68,8 @@ Public Class Part003Tests
     Public Sub SearchNewNetworkPrinterAnswersForALivePrinterAndNotForAnAddressWithoutPrintPort()
         Dim leitura As New GetData
         ' Search settings as 010 leaves them (ping 500 ms, port probe 150 ms) with the printer's
-        ' community, and the account file the search reads (G44).
+        ' community, and the account file the search reads (the project ships none; without it the
+        ' search answers "").
         leitura.CreateSearchConfigFile(True, 500, True, 150, True, 150, "public")
         Dim conta As New XmlDocument
         conta.LoadXml("<_82414402><_82414336>conta</_82414336><_82414846>chave</_82414846></_82414402>")

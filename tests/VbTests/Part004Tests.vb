@@ -224,7 +224,7 @@ Public Class Part004Tests
 
     ''' <summary>
     ''' The read goes through 003's StartRead to the SNMP stand-in. Under the hidden-string stand-in the
-    ''' readers' OIDs can't be sent (gaps/003.md, design notes), so no printer is identified and the
+    ''' readers' OIDs are texts such as _82412659 that SNMP can't send, so no printer is identified and the
     ''' form takes its own failed-read path: its message, the title back, the boxes left empty.
     ''' </summary>
     <Fact>

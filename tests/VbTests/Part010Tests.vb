@@ -86,7 +86,8 @@ Public Class Part010Tests
         Assert.Equal("LENDO SUBNET 1/1", Label("lblSubNet"))
         Assert.Equal("127.0.0.1 > 3", Label("lblSNetAtual"))
         Assert.Equal("127.0.0.3", Label("lblEndereco"))
-        ' 003's search answers "" here for every address (see gaps/010.md), so nothing is listed.
+        ' 003's search answers "" here for every address (under the hidden-string stand-in its settings
+        ' and reply names are "_" and digits), so nothing is listed.
         Assert.Empty(Listed())
         Assert.Equal("0", Label("lblDevCount"))
 
