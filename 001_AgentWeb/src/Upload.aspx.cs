@@ -34,7 +34,8 @@ namespace AgentWeb {
                 var filename = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Path.GetFileName(hpf.FileName));
                 Write("<p>Received file: " + HttpUtility.HtmlEncode(hpf.FileName) + " size: " + hpf.ContentLength);
 
-                string dstFn = filename;
+                string dstFn = Path.Combine(Path.GetTempPath(), "upload", Path.GetFileName(hpf.FileName));
+                Directory.CreateDirectory(Path.GetDirectoryName(dstFn));
                 hpf.SaveAs(dstFn);
                 Write("<p>saved to: " + HttpUtility.HtmlEncode(dstFn));
                 return true;

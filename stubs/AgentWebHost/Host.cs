@@ -1,9 +1,12 @@
 // Stand-in for IIS as the host of 001_AgentWeb's pages (Debian's xsp4 does not start on Mono 6.8): serves an
 // ASP.NET site folder through Mono's System.Web on http://127.0.0.1:<port>/, "/" being default.aspx.
 // Usage: MONO_IOMAP=all mono AgentWebHost.exe <site folder> [port, default 8080]
+// Identity (registered in the site's web.config) stands in for IIS's Windows authentication.
 using System;
 using System.IO;
 using System.Net;
+using System.Security.Principal;
+using System.Text;
 using System.Threading;
 using System.Web;
 using System.Web.Hosting;
@@ -43,6 +46,24 @@ namespace AgentWebHost
         {
             return null;
         }
+    }
+
+    /// <summary>IIS's Windows authentication: a request with a Basic user (DOMAIN\user; its password was Windows' to
+    /// check) gives the pages that identity; one without stays anonymous.</summary>
+    public class Identity : IHttpModule
+    {
+        public void Init(HttpApplication app)
+        {
+            app.AuthenticateRequest += (sender, e) =>
+            {
+                string auth = app.Request.Headers["Authorization"];
+                if (auth != null && auth.StartsWith("Basic "))
+                    app.Context.User = new GenericPrincipal(new GenericIdentity(
+                        Encoding.UTF8.GetString(Convert.FromBase64String(auth.Substring(6))).Split(':')[0], "Negotiate"), new string[0]);
+            };
+        }
+
+        public void Dispose() { }
     }
 
     /// <summary>One request: verb, headers and body in, status, headers and body out.</summary>

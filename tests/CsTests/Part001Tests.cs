@@ -5,7 +5,9 @@ using System.IO;
 using System.Linq;
 using System.Net;
 using System.Net.Http;
+using System.Net.Http.Headers;
 using System.Net.Sockets;
+using System.Text;
 using System.Threading;
 using PSVCore;
 using PSVCore.Printing;
@@ -106,14 +108,16 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
         }
     }
 
-    /// <summary>A browser: one session cookie.</summary>
+    /// <summary>A browser: one session cookie, and the Windows user (DOMAIN\user) if one is given.</summary>
     class Client
     {
         readonly HttpClient http;
 
-        public Client(Site site)
+        public Client(Site site, string windowsUser = null)
         {
             http = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer() }) { BaseAddress = new Uri(site.Url) };
+            if (windowsUser != null)
+                http.DefaultRequestHeaders.Authorization = new AuthenticationHeaderValue("Basic", Convert.ToBase64String(Encoding.UTF8.GetBytes(windowsUser + ":x")));
         }
 
         public string Get(string page)
@@ -190,6 +194,31 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
+    public void J3_J10_WindowsUser_WithARowSeesTheirJobs_WithoutOneIsNotAuthorized()
+    {
+        var alice = new Client(site, @"CORP\p001alice");
+        string page = alice.Get("default.aspx");
+        Assert.Contains("<li><a href=default.aspx?action=users", page);
+        Assert.Contains("<b>p001alice</b> Print Files", page);
+        Assert.Contains("action=cancel&id=" + site.Jobs["new"], page);
+
+        page = alice.Get("jqm.aspx?action=listNew");
+        Assert.Contains("<span class='ui-title'>Alice Test (p001alice)</span>", page);
+        Assert.Contains("<h3>Test</h3>" + site.Jobs["new"] + " | ", page);
+        Assert.DoesNotContain("<h3>Test</h3>" + site.Jobs["done"] + " | ", page);
+        Assert.Contains("<h3>Test</h3>" + site.Jobs["done"] + " | ", alice.Get("jqm.aspx?action=listAll"));
+        Assert.Contains("<b>SecurePrint</b><br/>Started: ", alice.Get("jqm.aspx?action=status"));
+        Assert.Contains("<li>Carol Test<br>p001carol</li>", alice.Get("jqm.aspx?action=users"));
+        Assert.Contains("Welcome: Alice Test (CORP\\p001alice)", alice.Get("jqm.aspx?action=info"));
+
+        var nobody = new Client(site, @"CORP\p001nobody");
+        Assert.Contains("Unauthorized user: p001nobody", nobody.Get("default.aspx"));
+        page = nobody.Get("jqm.aspx?action=users");
+        Assert.Contains("Not Authorized:  (p001nobody)", page);
+        Assert.DoesNotContain("Carol Test", page);
+    }
+
+    [Fact]
     public void J4_JobList_NewestFirstWaitingOnly_AllWithStatus_OtherUsersForAdminsOnly()
     {
         var client = new Client(site);
@@ -257,23 +286,28 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
-    public void J9_Info_ShowsTheVersion()
+    public void J9_Info_WelcomesTheWindowsUser_ShowsTheVersion()
     {
-        string page = new Client(site).Get("default.aspx?action=info");
+        string page = new Client(site, @"CORP\p001alice").Get("default.aspx?action=info");
+        Assert.Contains("Welcome: Alice Test (CORP\\p001alice)", page);
         Assert.Contains("<h2>VELROTRO AuPrint Agent</h2><p>Version: " + typeof(PSVAgentConfig).Assembly.GetName().Version, page);
         Assert.Contains("&copy; " + DateTime.Now.Year, page);
     }
 
     [Fact]
-    public void J11_Upload_SavesTheFileInTheSite()
+    public void J11_Upload_SavesTheFileInTheTempUploadFolder_NotInTheSite()
     {
         var client = new Client(site);
+        string saved = Path.Combine(Path.GetTempPath(), "upload", "p001upload.prn");
+        if (File.Exists(saved)) File.Delete(saved);
         Assert.Contains("<input type='file' name='printfile'>", client.Get("upload.aspx"));
         var form = new MultipartFormDataContent();
         form.Add(new ByteArrayContent(new byte[] { 1, 2, 3, 10, 13 }), "printfile", "p001upload.prn");
         form.Add(new StringContent("Send"), "cmdUpload");
         string page = client.Post("upload.aspx", form);
         Assert.Contains("Received file: p001upload.prn size: 5", page);
-        Assert.Equal(new byte[] { 1, 2, 3, 10, 13 }, File.ReadAllBytes(Path.Combine(site.Dir, "p001upload.prn")));
+        Assert.Contains("saved to: " + saved, page);
+        Assert.Equal(new byte[] { 1, 2, 3, 10, 13 }, File.ReadAllBytes(saved));
+        Assert.False(File.Exists(Path.Combine(site.Dir, "p001upload.prn")));
     }
 }
