@@ -259,7 +259,7 @@ namespace PSVCore.Printing
 							line = line.Trim();
 							if (line.Length == 0) continue;
 							w(AuthDevice.Name(type) + " @ " + host + " read: " + line);
-							AuthResult r = ProcessEvent != null ? ProcessEvent(type, line, host) : null;
+							AuthResult r = ProcessEvent != null ? ProcessEvent(type, line, address) : null;
 							byte[] answer = Encoding.ASCII.GetBytes((r != null ? r.message : "") + "\r\n");
 							stream.Write(answer, 0, answer.Length);
 						}

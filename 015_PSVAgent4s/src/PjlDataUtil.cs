@@ -75,7 +75,7 @@ namespace PSVAgent4s
                     if (SendXml(url, xd))
                     {
                         if (sentFolderExists)
-                            File.Move(xmlfile, xmlfile.Replace("\\send\\", "\\sent\\"));
+                            File.Move(xmlfile, folder.Replace("\\send", "\\sent") + @"\" + Path.GetFileName(xmlfile));
                         else
                             File.Delete(xmlfile);
                     }

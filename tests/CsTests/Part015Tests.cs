@@ -141,10 +141,14 @@ public class Part015Tests
             Assert.NotNull(xd.SelectSingleNode("/data/PrintQueue[@Name='C332 USB']"));
             Until(() => Directory.GetFiles(Path.Combine(agent.Dir, "send")).Length == 0, 10);
 
-            // Asked again over IPC: only changed values and the serial/date go in the second package.
-            var r = agent.Ipc("Get & Send Data");
-            Assert.Equal("OK", r.Status);
-            Until(() => sent().Length > 1, 30);
+            // Asked again over IPC: only changed values and the serial/date go in the second package; with a
+            // "sent" folder each package is kept there and posted once.
+            Directory.CreateDirectory(Path.Combine(agent.Dir, "sent"));
+            Assert.Equal("OK", agent.Ipc("Get & Send Data").Status);
+            Assert.Equal("OK", agent.Ipc("Get & Send Data").Status);
+            Assert.Equal(2, Directory.GetFiles(Path.Combine(agent.Dir, "sent"), "*.xml").Length);
+            Assert.Empty(Directory.GetFiles(Path.Combine(agent.Dir, "send")));
+            Assert.Equal(3, sent().Length);
         }
         using (var agent = new Agent("j3b", "<Features>SD</Features><ServerUrl></ServerUrl>"))
         {
@@ -225,13 +229,17 @@ public class Part015Tests
     }
 
     [Fact]
-    public void J8_SecurePrint_HeldJobIsListedPrintedAndCanceled_UnknownUserPrintsNothing()
+    public void J8_SecurePrint_HeldJobIsListedPrintedAndCanceled_UnknownUserPrintsNothing_CardReadPrints()
     {
         string user = "u" + Guid.NewGuid().ToString("N").Substring(0, 8);
         string spConfig = "<SpConfig><PrintListener address='127.0.0.1' port='9210' protocol='hold' model='C332' actions='hold'/>"
-            + "<PrintDevice address='127.0.0.1' model='C332' macAddress=''/></SpConfig>";
+            + "<PrintDevice address='127.0.0.1' model='C332' macAddress=''/><CardReader address='127.0.0.1:9211' printDeviceAddresses='127.0.0.1'/></SpConfig>";
         PSVCore.EditionOption.Current = new PSVCore.PSVAgent.PSVAgentEditionOption();
         PSVCore.PSVAgent.AgentDB.CreateOrUpdateDb();
+        using (var db = PSVCore.EditionOption.NewPsvDatabase())
+            PSVCore.Printing.DirUserInfo.Db.Save(db, new PSVCore.Printing.DirUserInfo { UserName = user, CardId = "card-" + user });
+        var reader = new TcpListener(IPAddress.Loopback, 9211);
+        reader.Start();
         using (var agent = new Agent("j8", "<Features>PP</Features><SpKeepFiles>24</SpKeepFiles>", "<Spooler/>", spConfig))
         {
             Until(() => agent.Log.Contains("SP listening: 127.0.0.1:9210"), 30);
@@ -253,6 +261,19 @@ public class Part015Tests
 
             Assert.Equal("0 job(s) printed to 127.0.0.1", agent.Ipc("SecurePrintPrint", "nobody-" + user, "127.0.0.1").Message[0]);
             Assert.Contains("127.0.0.1, C332", agent.Ipc("SecurePrintAddresses").Message);
+
+            // A card read at the reader configured as ip:port prints the user's job to that reader's printer.
+            Print(9210, user, "j8c", 1);
+            Until(() => agent.Ipc("SpListPrintJobs").Message[0].Contains(user), 30);
+            Until(() => reader.Pending(), 30);
+            using (var c = reader.AcceptTcpClient())
+            {
+                byte[] card = Encoding.ASCII.GetBytes("card-" + user + "\r\n");
+                c.GetStream().Write(card, 0, card.Length);
+                c.GetStream().ReadTimeout = 30000;
+                Assert.Equal("1 job(s) printed to 127.0.0.1", new StreamReader(c.GetStream()).ReadLine());
+            }
+            reader.Stop();
         }
     }
 }
