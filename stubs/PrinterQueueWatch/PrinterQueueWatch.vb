@@ -414,7 +414,8 @@ End Class
 
 ''' <summary>
 ''' Watches the queues given to AddPrinter: every job file that appears there afterwards raises
-''' JobAdded once, on a thread of its own, as the spooler's notifications arrive apart from the caller.
+''' JobAdded once, on a thread of its own, as the spooler's notifications arrive apart from the caller;
+''' one queue's jobs are raised one after another, as the spooler delivers them.
 ''' </summary>
 Public Class PrinterMonitorComponent
     Inherits Component
@@ -423,6 +424,7 @@ Public Class PrinterMonitorComponent
     Public Event JobAdded As PrintJobEventHandler
 
     Private ReadOnly _watched As New Dictionary(Of String, HashSet(Of String))
+    Private ReadOnly _queueLocks As New Dictionary(Of String, Object)
     Private _poll As Timer
     Private _monitorPrinterChangeEvent As Boolean = True
 
@@ -439,6 +441,7 @@ Public Class PrinterMonitorComponent
         SyncLock _watched
             If _watched.ContainsKey(DeviceName) Then Return
             _watched(DeviceName) = New HashSet(Of String)(Files(Path.Combine("jobs", DeviceName)))
+            If Not _queueLocks.ContainsKey(DeviceName) Then _queueLocks(DeviceName) = New Object
             If _poll Is Nothing Then _poll = New Timer(AddressOf Poll, Nothing, 250, 250)
         End SyncLock
     End Sub
@@ -455,11 +458,16 @@ Public Class PrinterMonitorComponent
         SyncLock _watched
             For Each queue As String In New List(Of String)(_watched.Keys)
                 Dim current As New HashSet(Of String)(Files(Path.Combine("jobs", queue)))
-                For Each file As String In current
+                For Each file As String In New List(Of String)(current)
                     If Not _watched(queue).Contains(file) Then
                         Try
                             Dim args As New PrintJobEventArgs(New PrintJob(file, queue))
-                            Dim notify As New Thread(Sub() RaiseEvent JobAdded(Me, args))
+                            Dim queueLock As Object = _queueLocks(queue)
+                            Dim notify As New Thread(Sub()
+                                                         SyncLock queueLock
+                                                             RaiseEvent JobAdded(Me, args)
+                                                         End SyncLock
+                                                     End Sub)
                             notify.IsBackground = True
                             notify.Start()
                         Catch ex As Exception

@@ -150,12 +150,20 @@ Public Class Part007Tests
             Assert.Equal("YES", QueueRecord("T7Net", "MONITORADA"))
             Assert.Equal("NO", QueueRecord("T7Lpt", "MONITORADA"))
 
+            ' A malformed job is skipped; two jobs dropped together are both billed.
+            Dim folder As String = Path.Combine(App(), "PJA", "PrintJobs")
+            DropJob("T7Net", 10, "<Document>")
             Dim job As String = DropJob("T7Net", 11, "<Document>report.pdf</Document><Printed>true</Printed><TotalPages>3</TotalPages><PagesPrinted>3</PagesPrinted><Copies>2</Copies><JobSize>2048</JobSize>")
-            Assert.True(WaitFor(Function() Zips("REV01_CLI01_PJA_*.ZIP").Length > 0, 20))
-            Dim billed = ZipRecords(Zips("REV01_CLI01_PJA_*.ZIP")(0))
-            Assert.Equal(1, billed.Count)
-            Dim name As String = billed.Keys(0)
-            Assert.StartsWith("PJA_WINSPOOL_REV01_CLI01_T7NET11", name)
+            Dim other As String = DropJob("T7Net", 12, "<Document>memo.pdf</Document><Printed>true</Printed><TotalPages>1</TotalPages>")
+            Assert.True(WaitFor(Function() Not File.Exists(job) AndAlso Not File.Exists(other) AndAlso Directory.GetFiles(folder).Length = 0, 20))
+            Dim billed As New Dictionary(Of String, XmlDocument)
+            For Each zip As String In Zips("REV01_CLI01_PJA_*.ZIP")
+                For Each entry In ZipRecords(zip)
+                    billed(entry.Key) = entry.Value
+                Next
+            Next
+            Assert.Equal(2, billed.Count)
+            Dim name As String = billed.Keys.Single(Function(k) k.StartsWith("PJA_WINSPOOL_REV01_CLI01_T7NET11"))
             Assert.EndsWith(".cpja", name)
             Dim record As XmlDocument = billed(name)
             Assert.Equal("6", Field(record, "MONOPAGES"))
@@ -164,9 +172,7 @@ Public Class Part007Tests
             Assert.Equal("PC01", Field(record, "HOSTPRINTQUEUE"))
             Assert.Equal("127.0.0.1", Field(record, "DEVICEADDRESS"))
             Assert.Equal("2026-12-14 10:00:00", Field(record, "TIMESUBMITTED"))
-            Assert.False(File.Exists(job))
             Assert.True(KeepOf("T7Net"))
-            Assert.Empty(Directory.GetFiles(Path.Combine(App(), "PJA", "PrintJobs")))
 
             ' The next monitor pass rewrites the queue record without device data and keeps what the job recorded.
             Dim written As Date = File.GetLastWriteTime(Path.Combine(App(), "PJA", "Queue", "T7Net.xml"))
@@ -282,6 +288,7 @@ Public Class Part007Tests
     <Fact>
     Public Sub PrinterDataRefreshStoresWhatTheSnmpReadGivesOnTheQueue()
         Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft\Windows NT\CurrentVersion\Print\Printers\T7Snmp", False)
+        File.Delete(Path.Combine(App(), "Log", "SetPrinterDataRegister_Trace.log"))
         AddQueue("T7Snmp", "IP_127.0.0.1_T7", "TCPMON.DLL")
         Dim stubLog As String = Path.Combine(Spool, "cmd.log")
         Environment.SetEnvironmentVariable("STUB_BIN_LOG", stubLog)
@@ -289,13 +296,11 @@ Public Class Part007Tests
         accounting.SetPrinterDataRegister()
         Assert.Contains("/c net stop TorneRoMonitorService", File.ReadAllText(stubLog))
         Assert.Contains("/c net start TorneRoSearchService", File.ReadAllText(stubLog))
-        ' The same read of the printer stand-in on 127.0.0.1 that SnmpCom makes: stored only when it names the device.
-        Dim reader As New Printers.GetData
-        reader.StartRead("127.0.0.1", "public", "VER.2", False, "2D3L3T3", "2D3L3T3")
+        ' Under the hidden-string stand-in the read of 127.0.0.1 names no device, so nothing is stored.
+        Assert.Contains("Não foi possivel capturar dados do equipamento fisico da fila T7Snmp", TraceOf("SetPrinterDataRegister"))
         Dim extras As New Global.SynoNo.CodigosAuxiliares
-        Dim identified As Boolean = reader.PJA_Modelo <> "PJA" And reader.PJA_Serial <> "PJA"
-        Assert.Equal(If(identified, reader.PJA_Modelo, ""), extras.GetModelFromReg("T7Snmp"))
-        Assert.Equal(If(identified, reader.PJA_Serial, ""), extras.GetSerialFromReg("T7Snmp"))
+        Assert.Equal("", extras.GetModelFromReg("T7Snmp"))
+        Assert.Equal("", extras.GetSerialFromReg("T7Snmp"))
 
         Call New Global.SynoNo.SnmpCom().SetSerialOnReg("T7Snmp", "LP-100", "LP100SN0012345")
         Assert.Equal("LP-100", extras.GetModelFromReg("T7Snmp"))
