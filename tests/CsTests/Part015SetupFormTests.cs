@@ -24,8 +24,11 @@ public class Part015SetupFormTests
         string dir = Path.Combine(Path.GetTempPath(), "psvagent-tests", "form-" + name);
         if (Directory.Exists(dir)) Directory.Delete(dir, true);
         Directory.CreateDirectory(dir);
-        foreach (var f in Directory.GetFiles(build))
-            File.Copy(f, Path.Combine(dir, Path.GetFileName(f)));
+        foreach (var f in Directory.GetFiles(build, "*", SearchOption.AllDirectories))
+        {
+            Directory.CreateDirectory(Path.GetDirectoryName(dir + f.Substring(build.Length)));
+            File.Copy(f, dir + f.Substring(build.Length));
+        }
         File.Copy(typeof(Part015SetupForm).Assembly.Location, Path.Combine(dir, Path.GetFileName(typeof(Part015SetupForm).Assembly.Location)));
         File.WriteAllText(Path.Combine(dir, "PSVAgentConfig.xml"), "<PSVAgentConfig>" + settings + "</PSVAgentConfig>");
         File.WriteAllText(Path.Combine(dir, "Spooler.xml"), spooler);
@@ -512,6 +515,18 @@ public class Part015SetupFormTests
             form.Click("cmdSendTrap");
             Until(form, () => form.Output.Contains("Received SNMP trap value: 1.3.6.1.4.1.2001.9.1 = paper out"), 10);
             Assert.Contains("Received SNMP trap from: 127.0.0.1 TrapOID: 1.2.3.4.5.6.7", form.Output);
+        }
+    }
+
+    [Fact]
+    public void J18_WebTab_WebConfigIIS_StartsIISToolOfTheInstallFolder()
+    {
+        using (var form = Open("j18", AllFeatures))
+        {
+            // IIS\IISTool.exe is started with no word on the form (else "Error: Cannot find the specified file").
+            string shown = form.Output;
+            form.Click("btnWebConfigIIS");
+            Assert.Equal(shown, form.Output);
         }
     }
 
