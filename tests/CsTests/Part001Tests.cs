@@ -167,7 +167,7 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
-    public void J1_J2_StartAndLogin_WelcomesTheUserWithTheirJobs_LogoutEndsIt()
+    public void StartAndLogin_WelcomesTheUserWithTheirJobs_LogoutEndsIt()
     {
         var client = new Client(site);
         Assert.Contains("<h3>Login</h3>", client.Get(""));
@@ -183,7 +183,7 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
-    public void J2_WrongAccountIdOrInactiveUser_LoginFails()
+    public void WrongAccountIdOrInactiveUser_LoginFails()
     {
         var client = new Client(site);
         string page = client.Login("p001alice", "4321");
@@ -194,7 +194,7 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
-    public void J3_J10_WindowsUser_WithARowSeesTheirJobs_WithoutOneIsNotAuthorized()
+    public void WindowsUser_WithARowSeesTheirJobs_WithoutOneIsNotAuthorized()
     {
         var alice = new Client(site, @"CORP\p001alice");
         string page = alice.Get("default.aspx");
@@ -219,7 +219,7 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
-    public void J4_JobList_NewestFirstWaitingOnly_AllWithStatus_OtherUsersForAdminsOnly()
+    public void JobList_NewestFirstWaitingOnly_AllWithStatus_OtherUsersForAdminsOnly()
     {
         var client = new Client(site);
         client.Login("p001alice");
@@ -244,7 +244,7 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
-    public void J5_Cancel_TakesTheJobOffTheNewList()
+    public void Cancel_TakesTheJobOffTheNewList()
     {
         var client = new Client(site);
         client.Login("p001alice");
@@ -256,7 +256,7 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
-    public void J6_PrintForm_ListsThePrinters_PrintSendsTheJobsThroughTheService()
+    public void PrintForm_ListsThePrinters_PrintSendsTheJobsThroughTheService()
     {
         var client = new Client(site);
         client.Login("p001carol");
@@ -269,7 +269,7 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
-    public void J7_Status_ShowsTheServiceStatus()
+    public void Status_ShowsTheServiceStatus()
     {
         string page = new Client(site).Get("default.aspx?action=status");
         Assert.Contains("<h3>Service Status</h3>", page);
@@ -277,7 +277,7 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
-    public void J8_Users_ListedByLetterWithoutHiddenOnes()
+    public void Users_ListedByLetterWithoutHiddenOnes()
     {
         string page = new Client(site).Get("default.aspx?action=users");
         Assert.Contains("<li data-role=list-divider>P</li>", page);
@@ -286,7 +286,7 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
-    public void J9_Info_WelcomesTheWindowsUser_ShowsTheVersion()
+    public void Info_WelcomesTheWindowsUser_ShowsTheVersion()
     {
         string page = new Client(site, @"CORP\p001alice").Get("default.aspx?action=info");
         Assert.Contains("Welcome: Alice Test (CORP\\p001alice)", page);
@@ -295,7 +295,7 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
-    public void J11_Upload_SavesTheFileInTheTempUploadFolder_NotInTheSite()
+    public void Upload_SavesTheFileInTheTempUploadFolder_NotInTheSite()
     {
         var client = new Client(site);
         string saved = Path.Combine(Path.GetTempPath(), "upload", "p001upload.prn");

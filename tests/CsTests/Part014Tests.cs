@@ -21,19 +21,19 @@ public class Part014Tests
         .CreateInstanceAndUnwrap(typeof(Part014Tool).Assembly.FullName, typeof(Part014Tool).FullName);
 
     [Fact]
-    public void J1_StartShowsStatusAndSites_CommandLineFillsTheFields() { Tool.Run(nameof(J1_StartShowsStatusAndSites_CommandLineFillsTheFields)); }
+    public void StartShowsStatusAndSites_CommandLineFillsTheFields() { Tool.Run(nameof(StartShowsStatusAndSites_CommandLineFillsTheFields)); }
 
     [Fact]
-    public void J2_ConfigureIIS_InstallsAndReloads() { Tool.Run(nameof(J2_ConfigureIIS_InstallsAndReloads)); }
+    public void ConfigureIIS_InstallsAndReloads() { Tool.Run(nameof(ConfigureIIS_InstallsAndReloads)); }
 
     [Fact]
-    public void J3_ConfigureWebSite_CreatesVirtualDirectoryGrantsFoldersAndStartsSite() { Tool.Run(nameof(J3_ConfigureWebSite_CreatesVirtualDirectoryGrantsFoldersAndStartsSite)); }
+    public void ConfigureWebSite_CreatesVirtualDirectoryGrantsFoldersAndStartsSite() { Tool.Run(nameof(ConfigureWebSite_CreatesVirtualDirectoryGrantsFoldersAndStartsSite)); }
 
     [Fact]
-    public void J3_BlankFieldsOrMissingDotNet_ShowTheMessage() { Tool.Run(nameof(J3_BlankFieldsOrMissingDotNet_ShowTheMessage)); }
+    public void BlankFieldsOrMissingDotNet_ShowTheMessage() { Tool.Run(nameof(BlankFieldsOrMissingDotNet_ShowTheMessage)); }
 
     [Fact]
-    public void J4_Browse_PutsTheChosenFolderInTheWebDir() { Tool.Run(nameof(J4_Browse_PutsTheChosenFolderInTheWebDir)); }
+    public void Browse_PutsTheChosenFolderInTheWebDir() { Tool.Run(nameof(Browse_PutsTheChosenFolderInTheWebDir)); }
 }
 
 public class Part014Tool : MarshalByRefObject
@@ -139,7 +139,7 @@ public class Part014Tool : MarshalByRefObject
         return doc.DocumentElement.ChildNodes.OfType<XmlElement>().Single(e => e.GetAttribute("Location") == location);
     }
 
-    public void J1_StartShowsStatusAndSites_CommandLineFillsTheFields()
+    public void StartShowsStatusAndSites_CommandLineFillsTheFields()
     {
         SetIIS(true);
         File.WriteAllText(Metabase, File.ReadAllText(Metabase).Replace("</MetaBase>",
@@ -161,7 +161,7 @@ public class Part014Tool : MarshalByRefObject
         }
     }
 
-    public void J2_ConfigureIIS_InstallsAndReloads()
+    public void ConfigureIIS_InstallsAndReloads()
     {
         SetIIS(false);
         using (var form = Start())
@@ -179,7 +179,7 @@ public class Part014Tool : MarshalByRefObject
         }
     }
 
-    public void J3_ConfigureWebSite_CreatesVirtualDirectoryGrantsFoldersAndStartsSite()
+    public void ConfigureWebSite_CreatesVirtualDirectoryGrantsFoldersAndStartsSite()
     {
         SetIIS(true);
         string folder = AppDomain.CurrentDomain.BaseDirectory + "Part014Folder";
@@ -212,7 +212,7 @@ public class Part014Tool : MarshalByRefObject
         }
     }
 
-    public void J3_BlankFieldsOrMissingDotNet_ShowTheMessage()
+    public void BlankFieldsOrMissingDotNet_ShowTheMessage()
     {
         SetIIS(true);
         using (var form = Start())
@@ -238,7 +238,7 @@ public class Part014Tool : MarshalByRefObject
         }
     }
 
-    public void J4_Browse_PutsTheChosenFolderInTheWebDir()
+    public void Browse_PutsTheChosenFolderInTheWebDir()
     {
         SetIIS(true);
         using (var form = Start())

@@ -94,7 +94,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J9_Start_ShowsSettings_TabsByFeatureAndDebug_StsForcesQueueStatus()
+    public void Start_ShowsSettings_TabsByFeatureAndDebug_StsForcesQueueStatus()
     {
         using (var form = Open("j9", "<Features>SD</Features><Interval>15</Interval><ServerUrl>http://127.0.0.1:8090</ServerUrl>"))
         {
@@ -116,7 +116,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J10_ServiceTab_StatusStartStopShowAndArchiveLog()
+    public void ServiceTab_StatusStartStopShowAndArchiveLog()
     {
         using (var form = Open("j10", AllFeatures))
         {
@@ -141,7 +141,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J11_OptionsTab_SaveRejectsBadIntervalThenSaves_TestUrlSavesOnlyOnOK()
+    public void OptionsTab_SaveRejectsBadIntervalThenSaves_TestUrlSavesOnlyOnOK()
     {
         using (var form = Open("j11", AllFeatures + "<Interval>5</Interval>"))
         {
@@ -175,7 +175,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J3_J11_OptionsTab_SendDataThroughTheService_UsersAndPrintDevicesFromServer()
+    public void OptionsTab_SendDataThroughTheService_UsersAndPrintDevicesFromServer()
     {
         string id = "form-j11b-" + Guid.NewGuid().ToString("N");
         string dir = Install("j11b", AllFeatures + "<ServerUrl>http://127.0.0.1:8090</ServerUrl><EnableDeviceLogs>true</EnableDeviceLogs>",
@@ -203,7 +203,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J12_StatusTab_UsbStatusSetsQueueStatus_SaveOptionsWritesLogMarkerOnce()
+    public void StatusTab_UsbStatusSetsQueueStatus_SaveOptionsWritesLogMarkerOnce()
     {
         using (var form = Open("j12", AllFeatures, "<Spooler><Port name='USB001'/><Queue name='C332 USB' port='USB001' driver='C332 PCL'/></Spooler>"))
         {
@@ -224,7 +224,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J13_JobLogsTab_ApplyStatusViewWatch_StopLoggingTurnsTheDeviceOff()
+    public void JobLogsTab_ApplyStatusViewWatch_StopLoggingTurnsTheDeviceOff()
     {
         // JL alone: with SD on, the send-data thread reads USB001 beside the job-logs monitor and can take its answers.
         string dir = Install("j13", "<Features>JL</Features><DEBUG>true</DEBUG><JobLogsModels>C332</JobLogsModels><JobLogsIntervalSeconds>300</JobLogsIntervalSeconds><JobLogsFile>" + Path.Combine(Path.GetTempPath(), "psvagent-tests", "form-j13", "service.csv") + "</JobLogsFile>",
@@ -280,7 +280,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J14_InterfaceTab_SaveRejectsBadUrl_TestPostAndTcp()
+    public void InterfaceTab_SaveRejectsBadUrl_TestPostAndTcp()
     {
         using (var form = Open("j14", AllFeatures))
         {
@@ -314,7 +314,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J7_J14_InterfaceTab_InFormListenerServesTheFormsJobLogs()
+    public void InterfaceTab_InFormListenerServesTheFormsJobLogs()
     {
         string dir = Install("j14l", AllFeatures + "<JobLogsModels>C332</JobLogsModels><JobLogsIntervalSeconds>300</JobLogsIntervalSeconds><JobLogsFile>"
             + Path.Combine(Path.GetTempPath(), "psvagent-tests", "form-j14l", "joblogs.csv") + "</JobLogsFile>",
@@ -338,7 +338,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J15_SecurePrintTab_FindPrintersAndReaders_AssignTestViewRestore()
+    public void SecurePrintTab_FindPrintersAndReaders_AssignTestViewRestore()
     {
         var reader = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 2101);
         reader.Start();
@@ -396,7 +396,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J15_J16_SecurePrintStatusFromTheService_PrintQueueMadeWithListener()
+    public void SecurePrintStatusFromTheService_PrintQueueMadeWithListener()
     {
         string dir = Install("j16", AllFeatures, "<Spooler><Driver name='C332 PCL6 (x64)'/></Spooler>",
             "<SpConfig><PrintDevice address='127.0.0.1' model='C332' macAddress='00-11-22-33-44-55'/></SpConfig>");
@@ -424,7 +424,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J17_DatabaseAndUsersTabs_GridsSearch_CardIdSaved()
+    public void DatabaseAndUsersTabs_GridsSearch_CardIdSaved()
     {
         string user = "j17" + Guid.NewGuid().ToString("N").Substring(0, 8);
         using (var form = Open("j17", AllFeatures))
@@ -467,7 +467,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J19_PjlAndWinJobLogsTabs_DiscoveryDeviceIdViewConsoleAndEvents()
+    public void PjlAndWinJobLogsTabs_DiscoveryDeviceIdViewConsoleAndEvents()
     {
         using (var form = Open("j19", AllFeatures))
         {
@@ -495,7 +495,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J19_SnmpTab_GetWalkAndTrapRoundTrip()
+    public void SnmpTab_GetWalkAndTrapRoundTrip()
     {
         using (var form = Open("j19s", AllFeatures))
         {
@@ -519,7 +519,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J18_WebTab_WebConfigIIS_StartsIISToolOfTheInstallFolder()
+    public void WebTab_WebConfigIIS_StartsIISToolOfTheInstallFolder()
     {
         using (var form = Open("j18", AllFeatures))
         {
@@ -531,7 +531,7 @@ public class Part015SetupFormTests
     }
 
     [Fact]
-    public void J17_UsersTab_DirectoryUsersReadThenImported()
+    public void UsersTab_DirectoryUsersReadThenImported()
     {
         Process.Start("bash", Path.Combine(Part015Tests.Root, "stubs", "slapd", "start.sh")).WaitForExit();
         using (var form = Open("j17ad", AllFeatures + "<LdapPath>LDAP://127.0.0.1:3389/ou=Users,dc=example,dc=com</LdapPath>"))

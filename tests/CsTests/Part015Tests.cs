@@ -108,7 +108,7 @@ public class Part015Tests
     }
 
     [Fact]
-    public void J1_J4_ServiceStartsLogsAndAnswersIpc_UnknownActionFails()
+    public void ServiceStartsLogsAndAnswersIpc_UnknownActionFails()
     {
         using (var agent = new Agent("j1", "<JobLogsFile>/tmp/j1.csv</JobLogsFile>"))
         {
@@ -126,7 +126,7 @@ public class Part015Tests
     }
 
     [Fact]
-    public void J3_SendData_PostsUsbPrinterValuesToServer_WithoutServerUrlTheFileStays()
+    public void SendData_PostsUsbPrinterValuesToServer_WithoutServerUrlTheFileStays()
     {
         using (var agent = new Agent("j3", "<Features>SD</Features><EnableDeviceLogs>true</EnableDeviceLogs>",
             "<Spooler><Port name='USB001'/><Queue name='C332 USB' port='USB001' driver='C332 PCL'/></Spooler>"))
@@ -158,7 +158,7 @@ public class Part015Tests
     }
 
     [Fact]
-    public void J5_JobLogs_PrintedJobBecomesCsvRowAndPost_ExcludedSerialIsNotMonitored()
+    public void JobLogs_PrintedJobBecomesCsvRowAndPost_ExcludedSerialIsNotMonitored()
     {
         string job = "j5-" + Guid.NewGuid().ToString("N");
         using (var agent = new Agent("j5", "<Features>JL</Features><JobLogsModels>C332</JobLogsModels><JobLogsIntervalSeconds>300</JobLogsIntervalSeconds>"
@@ -193,7 +193,7 @@ public class Part015Tests
     }
 
     [Fact]
-    public void J6_StatusMonitor_PrinterStatusGoesToQueueAndLog_OtherPortsQueueUntouched()
+    public void StatusMonitor_PrinterStatusGoesToQueueAndLog_OtherPortsQueueUntouched()
     {
         using (var agent = new Agent("j6", "<Features>STS</Features><StatusWin32>true</StatusWin32><StatusLogFile>" + Path.GetTempPath() + "psvagent-tests/j6/status.log</StatusLogFile>",
             "<Spooler><Port name='USB001'/><Port name='LPT1'/><Queue name='C332 USB' port='USB001' driver='C332 PCL'/><Queue name='Old LPT' port='LPT1' driver='X'/></Spooler>"))
@@ -211,7 +211,7 @@ public class Part015Tests
     }
 
     [Fact]
-    public void J7_HttpListener_ListsPortsAndValues_UnknownPortHasNoValues()
+    public void HttpListener_ListsPortsAndValues_UnknownPortHasNoValues()
     {
         using (var agent = new Agent("j7", "<Features>STS</Features><StatusWin32>true</StatusWin32><InterfaceEnableListenHttp>true</InterfaceEnableListenHttp>"
             + "<InterfaceHttpListenUrl>http://127.0.0.1:8091/joblogs/</InterfaceHttpListenUrl>",
@@ -229,7 +229,7 @@ public class Part015Tests
     }
 
     [Fact]
-    public void J8_SecurePrint_HeldJobIsListedPrintedAndCanceled_UnknownUserPrintsNothing_CardReadPrints()
+    public void SecurePrint_HeldJobIsListedPrintedAndCanceled_UnknownUserPrintsNothing_CardReadPrints()
     {
         string user = "u" + Guid.NewGuid().ToString("N").Substring(0, 8);
         string spConfig = "<SpConfig><PrintListener address='127.0.0.1' port='9210' protocol='hold' model='C332' actions='hold'/>"
