@@ -161,6 +161,11 @@ public class Part015Tests
     public void JobLogs_PrintedJobBecomesCsvRowAndPost_ExcludedSerialIsNotMonitored()
     {
         string job = "j5-" + Guid.NewGuid().ToString("N");
+        // The device's log starts empty: the agent deletes all logs after its start-up upload, and a job printed
+        // between the two would be lost with them.
+        byte[] delete = Encoding.ASCII.GetBytes("@PJL OKIJOBACCOUNTLOGDELETE LOGNUM=ALL\r\n");
+        using (var c = new TcpClient("127.0.0.1", 9101))
+            c.GetStream().Write(delete, 0, delete.Length);
         using (var agent = new Agent("j5", "<Features>JL</Features><JobLogsModels>C332</JobLogsModels><JobLogsIntervalSeconds>300</JobLogsIntervalSeconds>"
             + "<JobLogsFile>" + Path.GetTempPath() + "psvagent-tests/j5/joblogs.csv</JobLogsFile><ServerID>7</ServerID>"
             + "<InterfaceSendJobLogs>true</InterfaceSendJobLogs><InterfaceHttpPostUrl>" + Server + "/joblogs</InterfaceHttpPostUrl>"))
