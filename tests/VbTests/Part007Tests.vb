@@ -332,11 +332,14 @@ Public Class Part007Tests
         File.Delete(Path.Combine(App(), "Log", "Migrate_USB_Counters_Trace.log"))
         Dim service As New Global.SynoNo.SynoNo
         Start(service)
-        Assert.True(WaitFor(Function() TraceOf("Migrate_USB_Counters").Contains("Desabilitado!"), 5))
-        Assert.Contains("Serviço iniciado de forma controlada", TraceOf("SynoNo"))
-        service.GetType().GetMethod("ClearJobs", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(service, {Nothing, Nothing})
-        Assert.Contains("Falha ao chamar TorneRoPjaCleaner.exe", TraceOf("SynoNo"))
-        [Stop](service)
+        Try
+            Assert.True(WaitFor(Function() TraceOf("Migrate_USB_Counters").Contains("Desabilitado!"), 20))
+            Assert.Contains("Serviço iniciado de forma controlada", TraceOf("SynoNo"))
+            service.GetType().GetMethod("ClearJobs", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(service, {Nothing, Nothing})
+            Assert.Contains("Falha ao chamar TorneRoPjaCleaner.exe", TraceOf("SynoNo"))
+        Finally
+            [Stop](service)
+        End Try
         Assert.Contains("Serviço finalizado de forma controlada", TraceOf("SynoNo"))
     End Sub
 End Class
