@@ -753,7 +753,7 @@ namespace PSVAgent4s
 
 			using (Process iis = new Process())
 			{
-				iis.StartInfo.FileName = instDir + @"IIS\IISTool.exe";
+				iis.StartInfo.FileName = Path.Combine(instDir, "IIS", "IISTool.exe");
 
 				// The site name and web directory are quoted because they may contain spaces. The
 				// data folder is given relative to the web directory.

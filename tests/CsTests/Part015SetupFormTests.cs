@@ -523,10 +523,13 @@ public class Part015SetupFormTests
     {
         using (var form = Open("j18", AllFeatures))
         {
-            // IIS\IISTool.exe is started with no word on the form (else "Error: Cannot find the specified file").
-            string shown = form.Output;
+            // IIS/IISTool.exe of the install folder is started and keeps running (its window open), not ended at once.
+            string exe = form.Dir + "/IIS/IISTool.exe";
             form.Click("btnWebConfigIIS");
-            Assert.Equal(shown, form.Output);
+            Thread.Sleep(5000);
+            var tool = Directory.GetDirectories("/proc").Where(p => { try { return File.ReadAllText(p + "/cmdline").Contains(exe); } catch (Exception) { return false; } }).ToList();
+            foreach (var p in tool) Process.Start("kill", Path.GetFileName(p)).WaitForExit();
+            Assert.NotEmpty(tool);
         }
     }
 
