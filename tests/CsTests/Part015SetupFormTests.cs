@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
@@ -59,7 +60,7 @@ public class Part015SetupFormTests
         {
             lockFile = Path.Combine(dir, "service.lock");
             // An agent still stopping (another test's) holds the IPC port until it is gone.
-            Part015Tests.Until(() => !Directory.GetDirectories("/proc").Any(p => { try { return File.ReadAllText(p + "/cmdline").Contains("PSVAgent4s.exe"); } catch (Exception) { return false; } }), 30);
+            Part015Tests.Until(() => !Processes("PSVAgent4s.exe").Any(), 30);
             var psi = new ProcessStartInfo("mono-service", "-l:" + lockFile + " -d:" + dir + " " + Path.Combine(dir, "PSVAgent4s.exe")) { UseShellExecute = false };
             psi.EnvironmentVariables["MONO_IOMAP"] = "all";
             if (computerName != null) psi.EnvironmentVariables["COMPUTERNAME"] = computerName;
@@ -85,6 +86,13 @@ public class Part015SetupFormTests
     }
 
     static string Read(string file) { return Part015Tests.ReadShared(file); }
+
+    /// <summary>The ids of the running processes whose command line holds the given text.</summary>
+    static List<string> Processes(string commandLinePart)
+    {
+        return Directory.GetDirectories("/proc").Where(p => { try { return File.ReadAllText(p + "/cmdline").Contains(commandLinePart); } catch (Exception) { return false; } })
+            .Select(Path.GetFileName).ToList();
+    }
 
     static void Until(Part015SetupForm form, Func<bool> done, int seconds)
     {
@@ -527,8 +535,8 @@ public class Part015SetupFormTests
             string exe = form.Dir + "/IIS/IISTool.exe";
             form.Click("btnWebConfigIIS");
             Thread.Sleep(5000);
-            var tool = Directory.GetDirectories("/proc").Where(p => { try { return File.ReadAllText(p + "/cmdline").Contains(exe); } catch (Exception) { return false; } }).ToList();
-            foreach (var p in tool) Process.Start("kill", Path.GetFileName(p)).WaitForExit();
+            var tool = Processes(exe);
+            foreach (var pid in tool) Process.Start("kill", pid).WaitForExit();
             Assert.NotEmpty(tool);
         }
     }
