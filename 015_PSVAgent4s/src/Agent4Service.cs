@@ -634,6 +634,7 @@ namespace PSVAgent4s
             if (!JobLogsManager.IsConfigured())
                 return "Not Configured";
 
+            if (jlman != null) jlman.BeginStoping();
             CreateJobLogsManager();
             jlman.BeginStart();
             return "Starting...";
