@@ -461,6 +461,7 @@ namespace PSVAgent4s
 
         private void btnPjlVars_Click(object sender, EventArgs e)
         {
+            if (!PjlConnected()) return;
             pjlRequest = PjlVars.Request(PjlVars.Names("\r\n"), "\r\n");
             // The ECHO line with the current time marks the end of this request in the response.
             pjlRequest += "@PJL ECHO " + DateTime.Now;

@@ -489,6 +489,8 @@ public class Part015SetupFormTests
             form.Click("btnPrinterView");
             Until(form, () => form.Items("lvPrinterData").Any(i => i.Contains("USBSN0001")), 30);
 
+            form.Click("btnPjlVars");
+            Assert.Contains("PJL Not Connected!", form.Output);
             form.Click("btnPjlConnect");
             Assert.Contains("PJL Connect: USB001", form.Output);
             form.SetText("txtPjlRequest", "@PJL INFO ID");
