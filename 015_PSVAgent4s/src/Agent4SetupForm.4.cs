@@ -197,9 +197,8 @@ namespace PSVAgent4s
                   }
                   else
                   {
-                    // Status alone changing does not trigger a write; it is saved only alongside a
-                    // name, group or email change.
-                    if(dui.Name!=adu.DisplayName || dui.UserGroups != userGroups || dui.Email != adu.Email)
+                    // A change of name, groups, email or status triggers a write of all of them.
+                    if(dui.Name!=adu.DisplayName || dui.UserGroups != userGroups || dui.Email != adu.Email || dui.Status != status)
                     {
                       dui.Name = adu.DisplayName;
                       dui.UserGroups = userGroups;
