@@ -665,12 +665,12 @@ namespace PSVAgent4s
                 // TryCatch then handles the exception.
                 try
                 {
-                    c.Enabled = false;
+                    ChangeControlEnabled(c, false);
                     SendIpcMessage("Get & Send Data", btnSendData);
                 }
                 finally
                 {
-                    c.Enabled = true;
+                    ChangeControlEnabled(c, true);
                 }
             });
         }
