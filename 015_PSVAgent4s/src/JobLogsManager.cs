@@ -442,9 +442,10 @@ namespace PSVAgent4s
             string sn = jlm.SerialNum;
             jlm.StopJobsLogging();
             jlm.State = PjlJobLogsMonitor.States.Excluded;
-            // Adds the serial with value 1 to the in-memory exclusion set; a null serial would
-            // make this throw.
-            ExcludedSNs[sn] = 1;
+            // Adds the serial with value 1 to the in-memory exclusion set; a serial not yet read
+            // is not added.
+            if (sn != null)
+                ExcludedSNs[sn] = 1;
             return sn;
         }
 
@@ -563,6 +564,7 @@ namespace PSVAgent4s
             // interval.
             if (dAddress2Monitor != null)
                 Stoping();
+            dAddress2Monitor = new Dictionary<string, PjlJobLogsMonitor>();
             StartThread();
         }
 

@@ -182,6 +182,12 @@ public class Part015Tests
             Assert.Contains(",A4;Simplex;3,", row);
             Until(() => Directory.GetFiles(Path.Combine(ServerData, "posts")).Any(f => File.ReadAllText(f).Contains(job)), 30);
 
+            // Applied settings restart monitoring: the printer is read again and a later job is logged too.
+            agent.Ipc("JobLogsApply");
+            Until(() => { int i = agent.Log.LastIndexOf("Stop Jobs Logs: Done"); return i >= 0 && agent.Log.IndexOf("Read: USB001", i) > 0; }, 60);
+            Print(9101, "bob", job + "-2", 1);
+            Until(() => ReadShared(csv).Contains(job + "-2"), 60);
+
             var status = agent.Ipc("JobLogsManager", "<JobLogsManager action='JobLogsStatusXml'/>");
             Assert.Contains("Port=\"USB001\"", status.Message[0]);
             agent.Ipc("JobLogsStop");
