@@ -275,9 +275,9 @@ namespace PSVAgent4s
                 dJobLogId2Dt = new Dictionary<string, DateTime>();
             }
 
-            // JobStartTime is part of the key, and if it is missing the lookup throws
-            // KeyNotFoundException; only LogId and PartId are checked above.
-            string id = jobLog["LogId"] + "." + jobLog["PartId"] + "." + jobLog["JobStartTime"];
+            // JobStartTime is part of the key when present; if it is missing that part of the key
+            // is left empty, since only LogId and PartId are required above.
+            string id = jobLog["LogId"] + "." + jobLog["PartId"] + "." + (bHasJobStartTime ? jobLog["JobStartTime"] : "");
 
             if (dJobLogId2Dt.ContainsKey(id))
             {
@@ -490,11 +490,9 @@ namespace PSVAgent4s
                     }
                     catch (Exception ex)
                     {
-                        // pjlComm is assigned only inside the monitor methods, so an exception
-                        // thrown before it is created makes this handler throw
-                        // NullReferenceException, which the outer catch logs and which ends the
-                        // thread.
-                        if (pjlComm.portType != WinIoLibNetPortType.Network ||
+                        // pjlComm is assigned only inside the monitor methods and may not exist
+                        // yet, so the port type is taken from monPort.
+                        if (monPort.type != WinIoLibNetPortType.Network ||
                             jlman.bReportNetDeviceStatus)
                         {
                             jlman.UpdateDeviceStatus(Address, model, "FALSE", ex.Message, "-100");
@@ -895,6 +893,7 @@ namespace PSVAgent4s
         }
 
         object _PjlEcho2CalbackLock = new object();
+        int _PjlCallbackSeq;
         Dictionary<string, PjlCallback> _PjlEcho2Callback;
         private Dictionary<string, PjlCallback> PjlEcho2Callback
         {
@@ -910,10 +909,9 @@ namespace PSVAgent4s
 
         public void PjlRequestWithCallback(string pjlRequest, PjlReceivedDelegate callback, object context)
         {
-            // The echo text doubles as the lookup key, so two requests made within the same
-            // DateTime.Now text share a key and the later one replaces the earlier in the
-            // dictionary.
-            string ts = pjlEchoCallback + DateTime.Now;
+            // The echo text doubles as the lookup key, so a sequence number is appended to keep
+            // requests made within the same DateTime.Now text apart in the dictionary.
+            string ts = pjlEchoCallback + DateTime.Now + " " + Interlocked.Increment(ref _PjlCallbackSeq);
             PjlCallback callbackInfo = new PjlCallback
             {
                 pjlEcho = ts,
@@ -961,6 +959,10 @@ namespace PSVAgent4s
 
         private void MonitorLocalPrinter()
         {
+            if (pjlComm != null)
+            {
+                pjlComm.Dispose();
+            }
             pjlComm = new PJLcomm(Address);
             // The one-second read timeout together with the sleep below keeps the local loop
             // polling about every two seconds.
@@ -1204,7 +1206,7 @@ namespace PSVAgent4s
                 if (pjl1.Command == "ECHO" &&
                     pjl1.Name.StartsWith("CALLBACK"))
                 {
-                    // The echoed name is rebuilt into the same "@PJL ECHO CALLBACK <time>" key
+                    // The echoed name is rebuilt into the same "@PJL ECHO CALLBACK <time> <n>" key
                     // that PjlRequestWithCallback stored, so only an exact text match fires the
                     // callback.
                     CallPjlCallback("@PJL ECHO " + pjl1.Name);
