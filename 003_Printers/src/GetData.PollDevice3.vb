@@ -25,8 +25,8 @@ Partial Public Class GetData
 			Dim aPages_Lifetime_OID As String = "1.3.6.1.2.1.43.10.2.1.4.1.1"
 			Dim Ifpagecount As String = "1.3.6.1.2.1.43.11"
 
-			Dim aDateTime As String = CStr(Format(Date.Now, "yyyy-MM-dd HH:mm:ss"))
-			Dim oid_ref As String = CStr(Format(Date.Now, "yyyy-MM-dd"))
+			Dim aDateTime As String = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
+			Dim oid_ref As String = Format(Date.Now, "yyyy-MM-dd")
 
 			' Clears the lines from the previous poll so they are not reported again for this
 			' device.

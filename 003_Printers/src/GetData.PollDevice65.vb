@@ -217,9 +217,9 @@ Partial Public Class GetData
                 ' A failed web status page is logged, and the method still goes on to read the
                 ' supplies.
                 _errorLog.Add(ResourceStrings.GetString(82438662))
-                _errorLog.Add(CStr(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82406319)))
-                _errorLog.Add(CStr(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ipAddress))
-                _errorLog.Add(CStr(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82406319))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ipAddress)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 GravaLogError()
 
@@ -314,9 +314,9 @@ Partial Public Class GetData
             Catch ex As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))
-                _errorLog.Add(CStr(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651)))
-                _errorLog.Add(CStr(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ipAddress))
-                _errorLog.Add(CStr(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ipAddress)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 GravaLogError()
 
@@ -325,9 +325,9 @@ Partial Public Class GetData
         Catch ex As SnmpException
 
             _errorLog.Add(ResourceStrings.GetString(82438662))
-            _errorLog.Add(CStr(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82406319)))
-            _errorLog.Add(CStr(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ipAddress))
-            _errorLog.Add(CStr(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message))
+            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82406319))
+            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ipAddress)
+            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
             GravaLogError()
 
