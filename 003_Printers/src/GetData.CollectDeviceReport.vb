@@ -7,11 +7,11 @@ Partial Public Class GetData
 
 
     ''' <summary>
-    ''' Collects the page count and supply levels for one printer and stores them. a is placed in
-    ''' the status-page URL and passed to PrinteVarsToDBNew. b and c are passed unchanged, together
-    ''' with a, to every SNMP query and to both alert calls.
+    ''' Collects the page count and supply levels for one printer and stores them. ipAddress is
+    ''' placed in the status-page URL and passed to PrinteVarsToDBNew. community and version are
+    ''' passed unchanged, together with ipAddress, to every SNMP query and to both alert calls.
     ''' </summary>
-    Private Sub CollectDeviceReport(ByVal a As String, ByVal b As String, ByVal c As String)
+    Private Sub CollectDeviceReport(ByVal ipAddress As String, ByVal community As String, ByVal version As String)
 
         Try
 
@@ -40,7 +40,7 @@ Partial Public Class GetData
 
             ' An SnmpException here ends the method before any line is written, leaving both lists
             ' empty.
-            s = QueryValueText(a, b, c, ResourceStrings.GetString(82387537))
+            s = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82387537))
             mnumpaginas = 0
             x = 0
 
@@ -49,7 +49,7 @@ Partial Public Class GetData
             ' The late-bound member is called with a carriage return as its one argument, and its
             ' result must be a String array or the cast throws. That exception is not an
             ' SnmpException, so it leaves this method.
-            Dim myreply As String() = CType(CallByName(Web_Request(ResourceStrings.GetString(82381403) & a & ResourceStrings.GetString(82387510), ResourceStrings.GetString(82387472)), ResourceStrings.GetString(82381822), CallType.Get, ControlChars.Cr), String())
+            Dim myreply As String() = CType(CallByName(Web_Request(ResourceStrings.GetString(82381403) & ipAddress & ResourceStrings.GetString(82387510), ResourceStrings.GetString(82387472)), ResourceStrings.GetString(82381822), CallType.Get, ControlChars.Cr), String())
 
             For i As Integer = 0 To myreply.Count - 1
                 _logger.TraceLog(s, ResourceStrings.GetString(82387461) & CStr(i) & ResourceStrings.GetString(82387955) & CStr(myreply(i)))
@@ -90,7 +90,7 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82442369))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442369))
                 ' Always empty, like mvalor30t, but kept so every detail line has the same number
                 ' and order of columns.
                 mvalor4 = String.Empty
@@ -100,8 +100,8 @@ Partial Public Class GetData
 
                 ' Both readings must convert to Integer. A reply that does not convert throws
                 ' here, and the supply is skipped with nothing written.
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82442339))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82442309))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442339))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442309))
                 ' `/` gives a Double, so a zero capacity yields Infinity or NaN and CInt throws.
                 ' The empty Catch then drops this supply's detail line and its stored row. CInt
                 ' rounds half to even: 30 of 120 gives 25, and 1 of 8 gives 12.5, which becomes
@@ -131,14 +131,14 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82442279))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442279))
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Magenta
                 mvalor6 = _dh.Ink_Cartridge
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82442745))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82442715))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442745))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442715))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -159,14 +159,14 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82437954))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82437954))
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Yellow
                 mvalor6 = _dh.Ink_Cartridge
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82437924))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82437894))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82437924))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82437894))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -187,14 +187,14 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82442932))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442932))
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Black_MB1
                 mvalor6 = _dh.Ink_Cartridge
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82442902))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82442856))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442902))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442856))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -215,14 +215,14 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82442826))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442826))
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Black_MB2
                 mvalor6 = _dh.Ink_Cartridge
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82442754))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82443236))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442754))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443236))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -243,14 +243,14 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82443206))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443206))
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Black
                 mvalor6 = _dh.Ink_Cartridge
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82443134))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82443088))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443134))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443088))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -271,7 +271,7 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82443058))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443058))
                 mvalor4 = String.Empty
                 ' The waste-ink reading uses the same percentage formula as the cartridges, with
                 ' Color_Na in place of a color.
@@ -279,8 +279,8 @@ Partial Public Class GetData
                 mvalor6 = _dh.Waste_Ink
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82443498))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82443468))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443498))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443468))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -294,8 +294,8 @@ Partial Public Class GetData
             Try
                 ' The XML write and the summary row share one handler, so a failure in
                 ' WriteXMLData also skips PrinteVarsToDBNew.
-                WriteXMLData(a, b, c, mtipo, y, s, mdt)
-                SaveInventoryReport(_deviceName, _deviceSerial, mdt, mtipo, y, s, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, a, String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
+                WriteXMLData(ipAddress, community, version, mtipo, y, s, mdt)
+                SaveInventoryReport(_deviceName, _deviceSerial, mdt, mtipo, y, s, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
             Catch ex As Exception
                 ' Each entry is framed by the same separator line before and after, and
                 ' GravaLogError is called right after the block.
@@ -308,13 +308,13 @@ Partial Public Class GetData
 
             ' This runs only when no exception left the steps above. On failure these public
             ' fields still hold the previous collection's results.
-            Alertas = GetDeviceAlerts(a, b, c)
-            Eventos = _deviceEvents.GetDeviceAlerts(a, b, c, s, _deviceName, _deviceSerial, mnumpaginas)
+            Alertas = GetDeviceAlerts(ipAddress, community, version)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, s, _deviceName, _deviceSerial, mnumpaginas)
 
         Catch ex As SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82390052))
-            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & a)
+            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ipAddress)
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
             GravaLogError()
@@ -330,7 +330,7 @@ Partial Public Class GetData
     ''' Follows the same steps as CollectDeviceReport; only the y value and the opening trace entry
     ''' differ. A change to one method should be made to the other as well.
     ''' </summary>
-    Private Sub CollectDeviceReportLogged(ByVal a As String, ByVal b As String, ByVal c As String)
+    Private Sub CollectDeviceReportLogged(ByVal ipAddress As String, ByVal community As String, ByVal version As String)
 
         Try
 
@@ -353,7 +353,7 @@ Partial Public Class GetData
 
             y = ResourceStrings.GetString(82387919)
 
-            s = QueryValueText(a, b, c, ResourceStrings.GetString(82387537))
+            s = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82387537))
             mnumpaginas = 0
             x = 0
 
@@ -364,7 +364,7 @@ Partial Public Class GetData
             mtipo = ResourceStrings.GetString(82390056)
             ' The same cast rule applies as in CollectDeviceReport: a result that is not a String
             ' array throws, and the exception leaves this method.
-            Dim myreply As String() = CType(CallByName(Web_Request(ResourceStrings.GetString(82381403) & a & ResourceStrings.GetString(82387510), ResourceStrings.GetString(82387472)), ResourceStrings.GetString(82381822), CallType.Get, ControlChars.Cr), String())
+            Dim myreply As String() = CType(CallByName(Web_Request(ResourceStrings.GetString(82381403) & ipAddress & ResourceStrings.GetString(82387510), ResourceStrings.GetString(82387472)), ResourceStrings.GetString(82381822), CallType.Get, ControlChars.Cr), String())
 
             For i As Integer = 0 To myreply.Count - 1
                 _logger.TraceLog(s, ResourceStrings.GetString(82387461) & CStr(i) & ResourceStrings.GetString(82387955) & CStr(myreply(i)))
@@ -403,7 +403,7 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82442369))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442369))
                 ' Always empty, but kept so detail lines have a fixed column layout.
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Cyan
@@ -412,8 +412,8 @@ Partial Public Class GetData
 
                 ' Both readings must convert to Integer, or the supply is skipped with nothing
                 ' written.
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82442339))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82442309))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442339))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442309))
                 ' A zero capacity makes CInt throw and skips this supply. Halves round to even, so
                 ' 12.5 becomes 12.
                 z = CInt((mvalor31 / mvalor30) * 100)
@@ -436,14 +436,14 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82442279))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442279))
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Magenta
                 mvalor6 = _dh.Ink_Cartridge
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82442745))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82442715))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442745))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442715))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -464,14 +464,14 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82437954))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82437954))
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Yellow
                 mvalor6 = _dh.Ink_Cartridge
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82437924))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82437894))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82437924))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82437894))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -492,14 +492,14 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82442932))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442932))
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Black_MB1
                 mvalor6 = _dh.Ink_Cartridge
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82442902))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82442856))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442902))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442856))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -520,14 +520,14 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82442826))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442826))
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Black_MB2
                 mvalor6 = _dh.Ink_Cartridge
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82442754))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82443236))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442754))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443236))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -548,14 +548,14 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82443206))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443206))
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Black
                 mvalor6 = _dh.Ink_Cartridge
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82443134))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82443088))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443134))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443088))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -576,7 +576,7 @@ Partial Public Class GetData
                 Dim mvalor30t As String
                 Dim mvalor31 As Integer
 
-                mcarvalue = QueryValueText(a, b, c, ResourceStrings.GetString(82443058))
+                mcarvalue = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443058))
                 mvalor4 = String.Empty
                 mvalor5 = _dh.Color_Na
                 ' The waste-ink level uses the cartridge formula, with Color_Na in place of a
@@ -584,8 +584,8 @@ Partial Public Class GetData
                 mvalor6 = _dh.Waste_Ink
                 mvalor30t = String.Empty
 
-                mvalor30 = QueryValueText(a, b, c, ResourceStrings.GetString(82443498))
-                mvalor31 = QueryValueText(a, b, c, ResourceStrings.GetString(82443468))
+                mvalor30 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443498))
+                mvalor31 = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82443468))
                 z = CInt((mvalor31 / mvalor30) * 100)
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mds & ResourceStrings.GetString(82438990) & s & ResourceStrings.GetString(82438990) & mnumpaginas & ResourceStrings.GetString(82438990) & mcarvalue & ResourceStrings.GetString(82438990) & mvalor4 & ResourceStrings.GetString(82438990) & mvalor30t & ResourceStrings.GetString(82438990) & mvalor6 & ResourceStrings.GetString(82438990) & z & ResourceStrings.GetString(82438990) & mvalor5)
@@ -599,8 +599,8 @@ Partial Public Class GetData
             Try
                 ' A failure in WriteXMLData also skips PrinteVarsToDBNew, because both share this
                 ' handler.
-                WriteXMLData(a, b, c, mtipo, y, s, mdt)
-                SaveInventoryReport(_deviceName, _deviceSerial, mdt, mtipo, y, s, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, a, String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
+                WriteXMLData(ipAddress, community, version, mtipo, y, s, mdt)
+                SaveInventoryReport(_deviceName, _deviceSerial, mdt, mtipo, y, s, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -611,13 +611,13 @@ Partial Public Class GetData
 
             ' Reached only when nothing above left the method. Otherwise Alertas and Eventos keep
             ' their previous values.
-            Alertas = GetDeviceAlerts(a, b, c)
-            Eventos = _deviceEvents.GetDeviceAlerts(a, b, c, s, _deviceName, _deviceSerial, mnumpaginas)
+            Alertas = GetDeviceAlerts(ipAddress, community, version)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, s, _deviceName, _deviceSerial, mnumpaginas)
 
         Catch ex As SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82390052))
-            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & a)
+            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ipAddress)
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
             GravaLogError()

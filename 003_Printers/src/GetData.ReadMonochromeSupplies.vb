@@ -6,7 +6,7 @@ Partial Public Class GetData
     ''' counters, report lines, toner and drum levels, alerts and events, then the XML data and the
     ''' stored record. Any step that throws stops the later steps.
     ''' </summary>
-    Private Sub ReadMonochromeSupplies(ByVal dlonge As String, ByVal dumaq As String, ByVal dstmp As String, ByVal bResp As Boolean)
+    Private Sub ReadMonochromeSupplies(ByVal ipAddress As String, ByVal community As String, ByVal version As String, ByVal bResp As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82361972), ResourceStrings.GetString(82379739))
             DeviceHomolog = ResourceStrings.GetString(82437252)
@@ -21,16 +21,16 @@ Partial Public Class GetData
             Dim s_Function As String
             Dim sDeviceType As String = ResourceStrings.GetString(82364652)
             Dim sHomolog As String = ResourceStrings.GetString(82361972)
-            bModelo = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82390088))
+            bModelo = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82390088))
             Dim sDatatmp As String
             Dim iPartial, iDifference As Integer
-            Dim bSerial As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82439233))
-            Dim sSystem As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82442456))
+            Dim bSerial As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82439233))
+            Dim sSystem As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442456))
             ' This separator string is removed before HexToString decodes the reply. bData on the
             ' next line is read the same way.
-            Dim bChip As String = HexToString(QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim bData As String = HexToString(QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim DataHora() As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
+            Dim bChip As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim bData As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim DataHora() As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' Commas become semicolons before the split, so both count as separators. For "a,b;c"
             ' the split gives three parts, and the second, "b", is kept. If the reply has no
             ' separator, DataHora(1) throws IndexOutOfRangeException. That is not an
@@ -46,14 +46,14 @@ Partial Public Class GetData
             Dim sExtra1 As String = ResourceStrings.GetString(82439336)
             Dim sExtra2 As String = ResourceStrings.GetString(82437233)
             _logger.TraceLog(ResourceStrings.GetString(82361972), ResourceStrings.GetString(82379703))
-            iTotal = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365557))
-            Dim iCount1 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82369225))
-            Dim iCount2 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365965))
+            iTotal = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365557))
+            Dim iCount1 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82369225))
+            Dim iCount2 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365965))
             ' Two counters are added together. VB checks Integer overflow unless that check is
             ' turned off for the project, so a sum above 2,147,483,647 throws OverflowException,
             ' which is not an SnmpException.
-            Dim iCount3 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82369499)) + QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82369449))
-            iPartial = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82366089))
+            Dim iCount3 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82369499)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82369449))
+            iPartial = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82366089))
             iDifference = 0
             ' iDifference stays 0 unless the upper-cased device name equals this resource string.
             ' Only then is it total minus partial, e.g. 1500 - 400 = 1100. The result is not
@@ -63,7 +63,7 @@ Partial Public Class GetData
                 iDifference = iTotal - iPartial
             End If
             _logger.TraceLog(ResourceStrings.GetString(82361972), ResourceStrings.GetString(82379679))
-            s_Function = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82442432))
+            s_Function = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442432))
 
             Select Case s_Function
                 Case ResourceStrings.GetString(82437027), ResourceStrings.GetString(82437019)
@@ -84,23 +84,23 @@ Partial Public Class GetData
 
             ' On this path the page total is passed for both counter arguments. The colour readers
             ' pass iCount2 as the second one.
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iTotal, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iTotal, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iTotal, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iTotal, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
             ' Alertas and Eventos are only assigned here. If a read fails before this point, they
             ' still hold the values from the previous device.
-            Alertas = GetDeviceAlerts(dlonge, dumaq, dstmp)
-            Eventos = _deviceEvents.GetDeviceAlerts(dlonge, dumaq, dstmp, bModelo, _deviceName, _deviceSerial, iTotal)
+            Alertas = GetDeviceAlerts(ipAddress, community, version)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, bModelo, _deviceName, _deviceSerial, iTotal)
 
             ' WriteXMLData runs first, so if it throws, new_GravaLogVetores never runs and the
             ' record is not stored. Neither call is wrapped here, and only an SnmpException from
             ' them would be caught below.
-            WriteXMLData(dlonge, dumaq, dstmp, sDeviceType, sHomolog, bModelo, sDataLeitura)
+            WriteXMLData(ipAddress, community, version, sDeviceType, sHomolog, bModelo, sDataLeitura)
 
             ' Commas in the chip, data and serial values become '#' before saving, so none of
             ' these three puts a comma into the record. sSystem and the model go unchanged. iddjhj
             ' cannot hold a comma or semicolon because it came from that split. The ninth argument
             ' is always empty.
-            SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+            SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
         Catch ex As SnmpSharpNet.SnmpException
             ' Only SnmpException is handled. Index, overflow and save exceptions reach the caller.
             ' Any report lines already added stay in _reportLines.
@@ -113,7 +113,7 @@ Partial Public Class GetData
     ''' magenta and yellow. It also polls fuser, waste toner, transfer belt, second bias transfer
     ''' roll and fan filter. The save steps have their own handler.
     ''' </summary>
-    Private Sub ReadColorSupplies(ByVal dlonge As String, ByVal dumaq As String, ByVal dstmp As String, ByVal bResp As Boolean)
+    Private Sub ReadColorSupplies(ByVal ipAddress As String, ByVal community As String, ByVal version As String, ByVal bResp As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82361936), ResourceStrings.GetString(82379739))
             DeviceHomolog = ResourceStrings.GetString(82437252)
@@ -123,14 +123,14 @@ Partial Public Class GetData
             Dim bModelo As String
             Dim sDeviceType As String = ResourceStrings.GetString(82364652)
             Dim sHomolog As String = ResourceStrings.GetString(82361936)
-            bModelo = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82390088))
+            bModelo = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82390088))
             Dim iTotal, iCount2 As Integer
             Dim sDatatmp, sDataLeitura, s_Function As String
-            Dim bSerial As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82439233))
-            Dim sSystem As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82442456))
-            Dim bChip As String = HexToString(QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim bData As String = HexToString(QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim DataHora() As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
+            Dim bSerial As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82439233))
+            Dim sSystem As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442456))
+            Dim bChip As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim bData As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim DataHora() As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' Same rule as the other readers: the reply must have a comma or semicolon. Otherwise
             ' DataHora(1) throws an exception the SnmpException handler does not catch.
             Dim iddjhj As String = DataHora(1)
@@ -139,18 +139,18 @@ Partial Public Class GetData
             Dim sExtra1 As String = ResourceStrings.GetString(82443000)
             Dim sExtra2 As String = ResourceStrings.GetString(82439333)
             _logger.TraceLog(ResourceStrings.GetString(82361936), ResourceStrings.GetString(82379703))
-            iTotal = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365557))
-            Dim iCount1 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365784))
-            iCount2 = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365748))
-            Dim iCount3 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82366089))
-            Dim iCount4 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82366001))
-            Dim iCount5 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82366053))
-            Dim iCount6 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82439498))
+            iTotal = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365557))
+            Dim iCount1 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365784))
+            iCount2 = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365748))
+            Dim iCount3 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82366089))
+            Dim iCount4 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82366001))
+            Dim iCount5 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82366053))
+            Dim iCount6 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82439498))
             ' Sum of two counters. An overflow here throws OverflowException, which the
             ' SnmpException handler does not catch.
-            Dim iCount7 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365696)) + QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82366175))
+            Dim iCount7 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365696)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82366175))
             _logger.TraceLog(ResourceStrings.GetString(82361936), ResourceStrings.GetString(82379679))
-            s_Function = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82442432))
+            s_Function = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442432))
 
             Select Case s_Function
                 Case ResourceStrings.GetString(82437027), ResourceStrings.GetString(82437019)
@@ -172,32 +172,32 @@ Partial Public Class GetData
 
             ' Here the page total and iCount2 are passed separately, and every supply poll in this
             ' method gets the same pair.
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Drum_Photoconductor, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Cyan, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Magenta, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Yellow, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Fuser, _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Waste_Toner, _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Drum_Photoconductor, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Cyan, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Magenta, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Yellow, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Fuser, _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Waste_Toner, _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
             ' CStr turns these members into text for the parameter that the other calls fill with
             ' _dh.Toner and similar members.
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), CStr(_dh.Xerox_Transfer_Belt), _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), CStr(_dh.Xerox_Second_Bias_Transfer_Roll), _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82410169), ResourceStrings.GetString(82410138), ResourceStrings.GetString(82410111), CStr(_dh.Xerox_Fan_Filter), _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            Alertas = GetDeviceAlerts(dlonge, dumaq, dstmp)
-            Eventos = _deviceEvents.GetDeviceAlerts(dlonge, dumaq, dstmp, bModelo, _deviceName, _deviceSerial, iTotal)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), CStr(_dh.Xerox_Transfer_Belt), _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), CStr(_dh.Xerox_Second_Bias_Transfer_Roll), _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82410169), ResourceStrings.GetString(82410138), ResourceStrings.GetString(82410111), CStr(_dh.Xerox_Fan_Filter), _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            Alertas = GetDeviceAlerts(ipAddress, community, version)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, bModelo, _deviceName, _deviceSerial, iTotal)
 
             ' The save steps have their own handler. A failure while writing is logged to
             ' _errorLog and flushed with GravaLogError, and the method then returns normally.
             ' Alertas, Eventos and the report lines are already set by this point and stay set.
             Try
-                WriteXMLData(dlonge, dumaq, dstmp, sDeviceType, sHomolog, bModelo, sDataLeitura)
+                WriteXMLData(ipAddress, community, version, sDeviceType, sHomolog, bModelo, sDataLeitura)
                 ' Commas in bChip, bData and bSerial become '#', as in the monochrome readers. The
                 ' ninth argument is always empty.
-                SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
             Catch exLog As Exception
                 ' Each save failure adds four lines. The same resource line opens and closes the
                 ' block, with two timestamped lines between them. Each timestamp reads the clock
@@ -218,7 +218,7 @@ Partial Public Class GetData
     ''' difference line. Apart from that, it follows the same flow and save handling as
     ''' ReadMonochromeSupplies.
     ''' </summary>
-    Private Sub ReadBasicSupplies(ByVal dlonge As String, ByVal dumaq As String, ByVal dstmp As String, ByVal bResp As Boolean)
+    Private Sub ReadBasicSupplies(ByVal ipAddress As String, ByVal community As String, ByVal version As String, ByVal bResp As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82361917), ResourceStrings.GetString(82379739))
             DeviceHomolog = ResourceStrings.GetString(82437252)
@@ -230,13 +230,13 @@ Partial Public Class GetData
             Dim s_Function As String
             Dim sDeviceType As String = ResourceStrings.GetString(82364652)
             Dim sHomolog As String = ResourceStrings.GetString(82361917)
-            bModelo = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82390088))
+            bModelo = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82390088))
             Dim sDatatmp As String
-            Dim bSerial As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82439233))
-            Dim sSystem As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82442456))
-            Dim bChip As String = HexToString(QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim bData As String = HexToString(QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim DataHora() As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
+            Dim bSerial As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82439233))
+            Dim sSystem As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442456))
+            Dim bChip As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim bData As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim DataHora() As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' The reply must have at least two fields split by comma or semicolon. With one field,
             ' DataHora(1) throws outside the handled exception type.
             Dim iddjhj As String = DataHora(1)
@@ -245,13 +245,13 @@ Partial Public Class GetData
             Dim sExtra1 As String = ResourceStrings.GetString(82439336)
             Dim sExtra2 As String = ResourceStrings.GetString(82437233)
             _logger.TraceLog(ResourceStrings.GetString(82361917), ResourceStrings.GetString(82379703))
-            iTotal = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365557))
-            Dim iCount1 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82362566))
-            Dim iCount2 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365965))
+            iTotal = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365557))
+            Dim iCount1 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82362566))
+            Dim iCount2 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365965))
             ' Sum of two counters, under the same overflow rule as the other readers.
-            Dim iCount3 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82370551)) + QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82370499))
+            Dim iCount3 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82370551)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82370499))
             _logger.TraceLog(ResourceStrings.GetString(82361917), ResourceStrings.GetString(82379679))
-            s_Function = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82442432))
+            s_Function = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442432))
 
             Select Case s_Function
                 Case ResourceStrings.GetString(82437027), ResourceStrings.GetString(82437019)
@@ -265,16 +265,16 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sDataLeitura & ResourceStrings.GetString(82438990) & bModelo & ResourceStrings.GetString(82396728) & CStr(iCount3))
             _logger.TraceLog(ResourceStrings.GetString(82361917), ResourceStrings.GetString(82379655))
 
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iTotal, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iTotal, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Drum_Photoconductor, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            Alertas = GetDeviceAlerts(dlonge, dumaq, dstmp)
-            Eventos = _deviceEvents.GetDeviceAlerts(dlonge, dumaq, dstmp, bModelo, _deviceName, _deviceSerial, iTotal)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iTotal, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iTotal, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Drum_Photoconductor, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            Alertas = GetDeviceAlerts(ipAddress, community, version)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, bModelo, _deviceName, _deviceSerial, iTotal)
 
             ' A failure in WriteXMLData skips new_GravaLogVetores. Neither call is wrapped, and
             ' any exception except SnmpException passes to the caller.
-            WriteXMLData(dlonge, dumaq, dstmp, sDeviceType, sHomolog, bModelo, sDataLeitura)
+            WriteXMLData(ipAddress, community, version, sDeviceType, sHomolog, bModelo, sDataLeitura)
 
-            SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+            SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
         Catch ex As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361917), ResourceStrings.GetString(82379631) & ex.Message)
         End Try
@@ -285,7 +285,7 @@ Partial Public Class GetData
     ''' makes the same supply polls as ReadColorSupplies except the fan filter, and has the same
     ''' separate handler around the save steps.
     ''' </summary>
-    Private Sub ReadExtendedCounters(ByVal dlonge As String, ByVal dumaq As String, ByVal dstmp As String, ByVal bResp As Boolean)
+    Private Sub ReadExtendedCounters(ByVal ipAddress As String, ByVal community As String, ByVal version As String, ByVal bResp As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82361881), ResourceStrings.GetString(82379739))
             DeviceHomolog = ResourceStrings.GetString(82437252)
@@ -295,14 +295,14 @@ Partial Public Class GetData
             Dim bModelo, sDataLeitura As String
             Dim sDeviceType As String = ResourceStrings.GetString(82364652)
             Dim sHomolog As String = ResourceStrings.GetString(82361881)
-            bModelo = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82390088))
+            bModelo = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82390088))
             Dim iTotal, iCount2 As Integer
             Dim sDatatmp, s_Function As String
-            Dim bSerial As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82439233))
-            Dim sSystem As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82442456))
-            Dim bChip As String = HexToString(QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim bData As String = HexToString(QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim DataHora() As String = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
+            Dim bSerial As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82439233))
+            Dim sSystem As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442456))
+            Dim bChip As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim bData As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim DataHora() As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' DataHora(1) needs a second field after a comma or semicolon. Without one, the
             ' IndexOutOfRangeException leaves this method unhandled.
             Dim iddjhj As String = DataHora(1)
@@ -311,23 +311,23 @@ Partial Public Class GetData
             Dim sExtra1 As String = ResourceStrings.GetString(82443000)
             Dim sExtra2 As String = ResourceStrings.GetString(82439333)
             _logger.TraceLog(ResourceStrings.GetString(82361881), ResourceStrings.GetString(82379703))
-            iTotal = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365557))
-            Dim iCount1 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365784))
-            iCount2 = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365748))
+            iTotal = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365557))
+            Dim iCount1 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365784))
+            iCount2 = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365748))
             ' iCount3, iCount4 and iCount12 are each the sum of two counters. An Integer overflow
             ' in any of them leaves the method unhandled.
-            Dim iCount3 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365965)) + QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82366438))
-            Dim iCount4 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82363674)) + QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82364150))
-            Dim iCount5 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82366089))
-            Dim iCount6 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82366001))
-            Dim iCount7 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82366053))
-            Dim iCount8 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82439498))
-            Dim iCount9 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365938))
-            Dim iCount10 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365889))
-            Dim iCount11 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365852))
-            Dim iCount12 As Integer = QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82365696)) + QueryValueInt(dlonge, dumaq, dstmp, ResourceStrings.GetString(82366175))
+            Dim iCount3 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365965)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82366438))
+            Dim iCount4 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82363674)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82364150))
+            Dim iCount5 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82366089))
+            Dim iCount6 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82366001))
+            Dim iCount7 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82366053))
+            Dim iCount8 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82439498))
+            Dim iCount9 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365938))
+            Dim iCount10 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365889))
+            Dim iCount11 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365852))
+            Dim iCount12 As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82365696)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82366175))
             _logger.TraceLog(ResourceStrings.GetString(82361881), ResourceStrings.GetString(82379679))
-            s_Function = QueryValueText(dlonge, dumaq, dstmp, ResourceStrings.GetString(82442432))
+            s_Function = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82442432))
 
             Select Case s_Function
                 Case ResourceStrings.GetString(82437027), ResourceStrings.GetString(82437019)
@@ -351,26 +351,26 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sDataLeitura & ResourceStrings.GetString(82438990) & bModelo & ResourceStrings.GetString(82437485) & CStr(iCount12))
             _logger.TraceLog(ResourceStrings.GetString(82361881), ResourceStrings.GetString(82379655))
 
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Drum_Photoconductor, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Cyan, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Magenta, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Yellow, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Fuser, _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Waste_Toner, _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), CStr(_dh.Xerox_Transfer_Belt), _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            PollPrinterStatus(dlonge, dumaq, dstmp, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), CStr(_dh.Xerox_Second_Bias_Transfer_Roll), _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
-            Alertas = GetDeviceAlerts(dlonge, dumaq, dstmp)
-            Eventos = _deviceEvents.GetDeviceAlerts(dlonge, dumaq, dstmp, bModelo, _deviceName, _deviceSerial, iTotal)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Drum_Photoconductor, _dh.Color_Black, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Cyan, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Magenta, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Yellow, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Fuser, _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Waste_Toner, _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), CStr(_dh.Xerox_Transfer_Belt), _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            PollPrinterStatus(ipAddress, community, version, sDatatmp, iTotal, iCount2, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), CStr(_dh.Xerox_Second_Bias_Transfer_Roll), _dh.Color_Na, sHomolog, sDeviceType, _deviceSerial, bModelo)
+            Alertas = GetDeviceAlerts(ipAddress, community, version)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, bModelo, _deviceName, _deviceSerial, iTotal)
 
             ' Save failures are caught here, as in ReadColorSupplies. The outer handler only sees
             ' SnmpException from the queries.
             Try
-                WriteXMLData(dlonge, dumaq, dstmp, sDeviceType, sHomolog, bModelo, sDataLeitura)
-                SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), dlonge, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+                WriteXMLData(ipAddress, community, version, sDeviceType, sHomolog, bModelo, sDataLeitura)
+                SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
             Catch exLog As Exception
                 ' Same four-line block as in ReadColorSupplies, then GravaLogError is called.
                 _errorLog.Add(ResourceStrings.GetString(82438662))
