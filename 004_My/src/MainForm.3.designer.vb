@@ -1,4 +1,0 @@
-Partial Public NotInheritable Class MainForm
-    Inherits System.Windows.Forms.Form
-
-End Class
