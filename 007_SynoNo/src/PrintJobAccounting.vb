@@ -370,7 +370,7 @@ Public Class PrintJobAccounting
                                 'Verifica se o job impresso já está a mais de 24 minutos na fila para execução de limpeza
                                 If DateDiff(DateInterval.Minute, jobTime, timeNow) > 24 Then
 
-                                    Log.TraceLog("ClearPrintJobs", p.PrinterName & " | " & "PrintJob '" & CType(collectionItem, System.Management.ManagementObject)("Document") & " com ID '" & CType(collectionItem, System.Management.ManagementObject)("JobId") & "' será limpo agora")
+                                    Log.TraceLog("ClearPrintJobs", p.PrinterName & " | " & "PrintJob '" & collectionItem("Document") & " com ID '" & collectionItem("JobId") & "' será limpo agora")
 
                                     'Definição técnica do dispositivo
                                     Dim monitor As String = ""
@@ -397,21 +397,21 @@ Public Class PrintJobAccounting
                                         Dim partner As String = extras.GetPartner
                                         Dim customer As String = extras.GetCustomer(p.PrinterName)
                                         Dim equipmentId As Integer = 1
-                                        Dim jobDocument As String = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).Document.Trim
+                                        Dim jobDocument As String = p.PrintJobs.ItemByJobId(collectionItem("JobId")).Document.Trim
                                         Dim precoDevice As Integer = 1
-                                        Dim totalPages As Integer = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).TotalPages
-                                        Dim printedPages As Integer = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).PagesPrinted
-                                        Dim copies As Integer = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).Copies
-                                        Dim color As Boolean = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).Color
-                                        Dim jobId As Integer = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).JobId
-                                        Dim jobSize As Integer = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).JobSize
-                                        Dim machineName As String = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).MachineName.Replace("\", "")
-                                        Dim paperKind As String = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).PaperKind.ToString
-                                        Dim driverName As String = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).DriverName
-                                        Dim printeName As String = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).PrinterName
-                                        Dim resolutionX As Integer = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).PrinterResolutionX
-                                        Dim dataHora As String = Format(p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).Submitted, "yyyy-MM-dd HH:mm:ss")
-                                        Dim owner As String = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).UserName
+                                        Dim totalPages As Integer = p.PrintJobs.ItemByJobId(collectionItem("JobId")).TotalPages
+                                        Dim printedPages As Integer = p.PrintJobs.ItemByJobId(collectionItem("JobId")).PagesPrinted
+                                        Dim copies As Integer = p.PrintJobs.ItemByJobId(collectionItem("JobId")).Copies
+                                        Dim color As Boolean = p.PrintJobs.ItemByJobId(collectionItem("JobId")).Color
+                                        Dim jobId As Integer = p.PrintJobs.ItemByJobId(collectionItem("JobId")).JobId
+                                        Dim jobSize As Integer = p.PrintJobs.ItemByJobId(collectionItem("JobId")).JobSize
+                                        Dim machineName As String = p.PrintJobs.ItemByJobId(collectionItem("JobId")).MachineName.Replace("\", "")
+                                        Dim paperKind As String = p.PrintJobs.ItemByJobId(collectionItem("JobId")).PaperKind.ToString
+                                        Dim driverName As String = p.PrintJobs.ItemByJobId(collectionItem("JobId")).DriverName
+                                        Dim printeName As String = p.PrintJobs.ItemByJobId(collectionItem("JobId")).PrinterName
+                                        Dim resolutionX As Integer = p.PrintJobs.ItemByJobId(collectionItem("JobId")).PrinterResolutionX
+                                        Dim dataHora As String = Format(p.PrintJobs.ItemByJobId(collectionItem("JobId")).Submitted, "yyyy-MM-dd HH:mm:ss")
+                                        Dim owner As String = p.PrintJobs.ItemByJobId(collectionItem("JobId")).UserName
                                         Dim portaName As String = p.PortName
                                         Dim nomeServer As String = My.Computer.Name
                                         Dim SODescription As String = My.Computer.Info.OSFullName
@@ -421,7 +421,7 @@ Public Class PrintJobAccounting
 
                                         Log.TraceLog("ClearPrintJobs", "Revenda: " & partner)
                                         Log.TraceLog("ClearPrintJobs", "Cliente: " & customer)
-                                        Log.TraceLog("ClearPrintJobs", "Owner: " & p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).UserName)
+                                        Log.TraceLog("ClearPrintJobs", "Owner: " & p.PrintJobs.ItemByJobId(collectionItem("JobId")).UserName)
 
                                         Dim pagesColorTotal As Integer = 0
                                         Dim pagesBWTotal As Integer = 0
@@ -464,7 +464,7 @@ Public Class PrintJobAccounting
                                             End If
                                             pagesJobTotal = pagesBWTotal
                                         End If
-                                        Log.TraceLog("ClearPrintJobs", "Original: " & p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).TotalPages)
+                                        Log.TraceLog("ClearPrintJobs", "Original: " & p.PrintJobs.ItemByJobId(collectionItem("JobId")).TotalPages)
                                         Log.TraceLog("ClearPrintJobs", "Copias: " & copies)
 
                                         'Definição técnica do dispositivo
@@ -477,8 +477,8 @@ Public Class PrintJobAccounting
                                             'Recuperando dados do dispositivo fisico via SNMP (se falhar busca extras registro)
                                             deviceAddress = snmpGet.GetIpFromPort(p.PortName)
 
-                                            deviceModel = extras.GetModelFromReg(p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).PrinterName)
-                                            deviceSerial = extras.GetSerialFromReg(p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).PrinterName)
+                                            deviceModel = extras.GetModelFromReg(p.PrintJobs.ItemByJobId(collectionItem("JobId")).PrinterName)
+                                            deviceSerial = extras.GetSerialFromReg(p.PrintJobs.ItemByJobId(collectionItem("JobId")).PrinterName)
 
                                             If deviceModel.Trim.Equals("") Then
                                                 deviceModel = driverName
@@ -487,13 +487,13 @@ Public Class PrintJobAccounting
                                             ' This serial check does not trim, so a serial made
                                             ' only of spaces is kept as it is.
                                             If deviceSerial.Equals("") Then
-                                                deviceSerial = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).PrinterName.Replace(" ", "") & My.Computer.Name.Replace(" ", "")
+                                                deviceSerial = p.PrintJobs.ItemByJobId(collectionItem("JobId")).PrinterName.Replace(" ", "") & My.Computer.Name.Replace(" ", "")
                                             End If
 
                                             Log.TraceLog("ClearPrintJobs", "Model: " & deviceModel)
                                             Log.TraceLog("ClearPrintJobs", "Serial: " & deviceSerial)
 
-                                            extras.Create_Data_Queue(p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).PrinterName, deviceModel, deviceSerial, deviceAddress, "YES", True, dataHora, p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).DataType)
+                                            extras.Create_Data_Queue(p.PrintJobs.ItemByJobId(collectionItem("JobId")).PrinterName, deviceModel, deviceSerial, deviceAddress, "YES", True, dataHora, p.PrintJobs.ItemByJobId(collectionItem("JobId")).DataType)
                                         End If
 
                                         Dim isVirtualPrint As Boolean = False
@@ -501,30 +501,30 @@ Public Class PrintJobAccounting
                                             If monitor.ToUpper.Equals("DYNAMIC PRINT MONITOR") Or p.PortName.ToUpper.StartsWith("DOT4") Then
                                                 isVirtualPrint = True
                                             End If
-                                            deviceModel = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).DriverName
+                                            deviceModel = p.PrintJobs.ItemByJobId(collectionItem("JobId")).DriverName
                                             Log.TraceLog("ClearPrintJobs", "DeviceModel: " & deviceModel)
 
-                                            deviceSerial = extras.GetSerialFromReg(p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).PrinterName)
+                                            deviceSerial = extras.GetSerialFromReg(p.PrintJobs.ItemByJobId(collectionItem("JobId")).PrinterName)
                                             If deviceSerial.Trim.Equals("") Then
-                                                deviceSerial = p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).PrinterName.Replace(" ", "") & My.Computer.Name.Replace(" ", "")
+                                                deviceSerial = p.PrintJobs.ItemByJobId(collectionItem("JobId")).PrinterName.Replace(" ", "") & My.Computer.Name.Replace(" ", "")
                                             End If
                                             Log.TraceLog("ClearPrintJobs", "DeviceSerial: " & deviceSerial)
 
                                             deviceAddress = My.Computer.Name.Replace(" ", "") & "_" & p.PortName
                                             Log.TraceLog("ClearPrintJobs", "DeviceAddress: " & deviceAddress)
 
-                                            extras.Create_Data_Queue(p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).PrinterName, deviceModel, deviceSerial, deviceAddress, "YES", True, dataHora, p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).DataType)
+                                            extras.Create_Data_Queue(p.PrintJobs.ItemByJobId(collectionItem("JobId")).PrinterName, deviceModel, deviceSerial, deviceAddress, "YES", True, dataHora, p.PrintJobs.ItemByJobId(collectionItem("JobId")).DataType)
                                         End If
 
                                         pJob.CreateBillingFiles(partner, customer, clientType, equipmentId, nomeServer, serverIp, SODescription, machineName, owner, serverDomain, tipoOp, jobId, jobDocument, pagesColorTotal, pagesBWTotal, totalPages, pagesJobTotal, copies, paperKind, jobSize, pagesColorDefine, precoDevice, dataHora, printeName, driverName, portaName, deviceModel, deviceSerial, deviceAddress, resolutionX, isVirtualPrint)
 
                                         ' Deleting after billing keeps the next sweep from billing
                                         ' the same job again.
-                                        p.PrintJobs.ItemByJobId(CType(collectionItem, System.Management.ManagementObject)("JobId")).Delete()
+                                        p.PrintJobs.ItemByJobId(collectionItem("JobId")).Delete()
                                     End If
 
                                 Else
-                                    Log.TraceLog("ClearPrintJobs", p.PrinterName & " | " & "PrintJob '" & CType(collectionItem, System.Management.ManagementObject)("Document") & " com ID '" & CType(collectionItem, System.Management.ManagementObject)("JobId") & "' não será limpo agora")
+                                    Log.TraceLog("ClearPrintJobs", p.PrinterName & " | " & "PrintJob '" & collectionItem("Document") & " com ID '" & collectionItem("JobId") & "' não será limpo agora")
                                 End If
 
                             collectionItem.Dispose()
