@@ -123,16 +123,16 @@ Public Class Service1
                 Dim Breaker As String() = System.IO.Path.GetFileNameWithoutExtension(ImportData1(i)).Split(".")
 
                 Dim Info() As String = GetInfo(Breaker(0)).Split(",")
-                Dim Modelo As String = Info(0)
-                Dim Serial As String = Info(1)
-                Dim Host As String = Info(2)
-                Dim Endereco As String = Info(3).Trim
-                Dim Tipo As String = Info(4).Trim
+                Dim Endereco As String = Info(0)
+                Dim Modelo As String = Info(1)
+                Dim Tipo As String = Info(2)
+                Dim Serial As String = Info(3).Trim
+                Dim Host As String = Info(4).Trim
 
                 ' The device record in Base is rewritten only when the lookup gave a usable
-                ' address.
-                If Not Endereco = "ERRO" And Not Endereco = "-" Then
-                    AtualizarXML(Serial, Endereco, Tipo, Modelo, Host, Format(Date.Now, "yyyy-MM-dd HH:mm:ss"))
+                ' serial.
+                If Not Serial = "ERRO" And Not Serial = "-" Then
+                    AtualizarXML(Modelo, Serial, Host, Endereco, Tipo, Format(Date.Now, "yyyy-MM-dd HH:mm:ss"))
                 End If
 
                 If Not Info(0).Equals("ERRO") Then
@@ -235,18 +235,18 @@ Public Class Service1
                                     If PrintedPages > 0 Then
 
                                         If ColorPages > 0 Then
-                                            ' Example: 10 printed, 3 colour gives 7 mono. Host is
+                                            ' Example: 10 printed, 3 colour gives 7 mono. Tipo is
                                             ' reused as the colour flag passed on: "s" when any
                                             ' colour page exists, "n" otherwise.
                                             MonoPages = PrintedPages - ColorPages
-                                            Host = "s"
+                                            Tipo = "s"
                                         Else
                                             MonoPages = PrintedPages
-                                            Host = "n"
+                                            Tipo = "n"
                                         End If
 
                                         WriteFile.CreateBillingFiles(Parceiro, Cliente, "BDA", 2, My.Computer.Name, ServerAddress, My.Computer.Info.OSFullName, "-", DeviceDescription, Dominio, Stype, _
-                                                                        JobNumber, User, ColorPages, MonoPages, PrintedPages, PrintedPages, 1, "-", 0, Host, 1, Jobdate, "-", "-", "-", Serial, Endereco, Modelo, 0)
+                                                                        JobNumber, User, ColorPages, MonoPages, PrintedPages, PrintedPages, 1, "-", 0, Tipo, 1, Jobdate, "-", "-", "-", Modelo, Serial, Endereco, 0)
                                     End If
 
                                 Catch ex As Exception
@@ -307,10 +307,10 @@ Public Class Service1
                 ' The lookup key here already carries ".xml", and GetInfo appends ".xml" again for
                 ' the direct file check.
                 Dim Info() As String = GetInfo(ArquivoSemExtensao & ".xml").Split(",")
-                Dim Modelo As String = Info(0)
-                Dim Serial As String = Info(1)
-                Dim Host As String = Info(2)
-                Dim Endereco As String = Info(3).Trim
+                Dim Endereco As String = Info(0)
+                Dim Modelo As String = Info(1)
+                Dim Tipo As String = Info(2)
+                Dim Serial As String = Info(3).Trim
                 If Not Info(0).Equals("ERRO") Then
                     'Apaga os dados do arraylist linhas ao iniciar um outro arquivo
                     linhas.Clear()
@@ -358,11 +358,11 @@ Public Class Service1
                             If PrintedPages > 0 Then
                                 MonoPages = PrintedPages - ColorPages
                                 If ColorPages > 0 Then
-                                    Host = "s"
+                                    Tipo = "s"
                                 Else
-                                    Host = "n"
+                                    Tipo = "n"
                                 End If
-                                WriteFile.CreateBillingFiles(Parceiro, Cliente, "BDA", 2, My.Computer.Name, ServerAddress, My.Computer.Info.OSFullName, "-", DeviceDescription, Dominio, Stype, JobNumber, User, ColorPages, MonoPages, PrintedPages, PrintedPages, 1, "-", 0, Host, 1, Jobdate, "-", "-", "-", Serial, Endereco, Modelo, 0)
+                                WriteFile.CreateBillingFiles(Parceiro, Cliente, "BDA", 2, My.Computer.Name, ServerAddress, My.Computer.Info.OSFullName, "-", DeviceDescription, Dominio, Stype, JobNumber, User, ColorPages, MonoPages, PrintedPages, PrintedPages, 1, "-", 0, Tipo, 1, Jobdate, "-", "-", "-", Modelo, Serial, Endereco, 0)
                             End If
                         Catch ex As Exception
                             Log.TraceLog("LanroVio", "Falha ao ler linha. " & ex.Message & " - " & ex.StackTrace)
