@@ -4,7 +4,7 @@ Imports System.Xml
 Partial Public NotInheritable Class MainForm
     Inherits Form
 
-    Private Sub ResetDetailGrid2()
+    Private Sub ResetSupplyGrid()
         GetDataGridView40().Rows.Clear()
         ' The supply grid must have at least five columns, matching the five values added per row
         ' in ReadInventory.
@@ -15,9 +15,9 @@ Partial Public NotInheritable Class MainForm
         GetDataGridView40().Columns(4).HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
     End Sub
 
-    Private Sub ResetCounterGrid()
+    Private Sub ResetFileListGrid()
         GetDataGridView20().Rows.Clear()
-        ' The counter grid must have at least two columns.
+        ' The file list grid must have at least two columns.
         GetDataGridView20().Columns(0).HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
         GetDataGridView20().Columns(1).HeaderCell.Style.Alignment = DataGridViewContentAlignment.MiddleCenter
     End Sub
@@ -35,8 +35,8 @@ Partial Public NotInheritable Class MainForm
 
         vvtextoOriTitulo = Me.Text
         Me.Text += StringDecoder.GetString(1055820668)
-        ResetDetailGrid()
-        ResetDetailGrid2()
+        ResetCounterGrid()
+        ResetSupplyGrid()
         'Limpando caixas de informações para nova pesquisa
 
         GetDetailTextBox9().Text = String.Empty

@@ -276,9 +276,9 @@ Partial Public NotInheritable Class MainForm
         'Bind list on server tab
 
         RefreshGridState()
-        ResetDetailGrid()
-        ResetDetailGrid2()
         ResetCounterGrid()
+        ResetSupplyGrid()
+        ResetFileListGrid()
         RefreshFileList()
         LoadEntries()
         RefreshServiceStatus()
@@ -713,7 +713,7 @@ Partial Public NotInheritable Class MainForm
 
     End Sub
 
-    Private Sub ResetDetailGrid()
+    Private Sub ResetCounterGrid()
 
         GetDetailGrid().Rows.Clear()
 
