@@ -80,7 +80,7 @@ Partial Public NotInheritable Class MainForm
         'Crear el iterador para leer los archivos
         DataGridView20.Rows.Clear()
         For i As Integer = 0 To myFiles.Count - 1
-            Dim busqueda As FileInfo = CType(myFiles(i), FileInfo)
+            Dim busqueda As FileInfo = myFiles(i)
             If busqueda.Name.EndsWith(StringDecoder.GetString(1055825830)) Then
                 fileAct = busqueda.Name.Split("."c) 'Dividir los elementos de nombre de archivo
                 ' Every file that passes the ending check needs at least five dot-separated name
