@@ -156,7 +156,7 @@ Partial Public NotInheritable Class MainForm
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055820591), KeyTB().Text)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818969), GetDetailLabel1().Text)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818952), GetDetailLabel7().Text)
-            UpdateWriter.WriteElementString(StringDecoder.GetString(1055820196), _settings.FirstText)
+            UpdateWriter.WriteElementString(StringDecoder.GetString(1055820196), _settings.OutputFolder)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818998), _periodOption)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818983), DevicePoolUpDown().Value)
             ' Flags are saved as the text 1 or 0, and integers as their decimal text.
@@ -320,7 +320,7 @@ Partial Public NotInheritable Class MainForm
             GetDetailLabel7().Text = AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(3).InnerText
             SenderTB().Text = AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(4).InnerText
             ' The name comes from _settings, not from child 4, which fills SenderTB.
-            _configuredName = _settings.FirstText
+            _configuredName = _settings.OutputFolder
 
             If GetDetailLabel3().Text.Equals(StringDecoder.GetString(1055819501)) Or GetDetailLabel3().Text.Equals(StringDecoder.GetString(1055819423)) Then
                 GetModeTextBox().Enabled = True

@@ -267,7 +267,7 @@ Partial Public NotInheritable Class MainForm
         ' means no restart.
         Dim restart As Boolean
         Try
-            restart = DecryptString(_settings.ThirdText) = "True"
+            restart = DecryptString(_settings.PrinterName) = "True"
         Catch
         End Try
         If restart Then

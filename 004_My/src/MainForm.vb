@@ -102,14 +102,14 @@ Partial Public NotInheritable Class MainForm
 
             ' All four nodes must exist. A missing one makes SelectSingleNode return Nothing, the
             ' chained call throws, and the catch ends the application.
-            _settings.ThirdText = xmlSoftware.SelectSingleNode("TorneRoPrinter").SelectSingleNode("PrinterName").InnerText
+            _settings.PrinterName = xmlSoftware.SelectSingleNode("TorneRoPrinter").SelectSingleNode("PrinterName").InnerText
 
-            _settings.FirstText = xmlSoftware.SelectSingleNode("TorneRoPrinter").SelectSingleNode("OutputFolder").InnerText
+            _settings.OutputFolder = xmlSoftware.SelectSingleNode("TorneRoPrinter").SelectSingleNode("OutputFolder").InnerText
 
-            _settings.SecondText = xmlSoftware.SelectSingleNode("TorneRoPrinter").SelectSingleNode("RegKey").InnerText
-            _settings.FourthText = xmlSoftware.SelectSingleNode("TorneRoPrinter").SelectSingleNode("FileSuffix").InnerText
+            _settings.RegKey = xmlSoftware.SelectSingleNode("TorneRoPrinter").SelectSingleNode("RegKey").InnerText
+            _settings.FileSuffix = xmlSoftware.SelectSingleNode("TorneRoPrinter").SelectSingleNode("FileSuffix").InnerText
 
-            GetSettingTextBox().Text = _settings.FirstText
+            GetSettingTextBox().Text = _settings.OutputFolder
 
         Catch ex As Exception
 
@@ -121,7 +121,7 @@ Partial Public NotInheritable Class MainForm
 
         _cachedValueOne = String.Empty
         _draftSecond = String.Empty
-        _configuredName = _settings.FirstText
+        _configuredName = _settings.OutputFolder
 
         'name correction 28092012
         If File.Exists(My.Application.Info.DirectoryPath & "\XmlUpload.vbs").Equals(True) And File.Exists(My.Application.Info.DirectoryPath & "\XMLUpload.vbs").Equals(False) Then

@@ -1,9 +1,9 @@
 ''' <summary>
-''' Plain container for four unrelated strings; each stays Nothing until assigned.
+''' The four values HandleLoad reads from scheduledTools.xml; each stays Nothing until assigned.
 ''' </summary>
 Public Class TextHolder
-    Public Property FirstText() As String
-    Public Property SecondText() As String
-    Public Property ThirdText() As String
-    Public Property FourthText() As String
+    Public Property OutputFolder() As String
+    Public Property RegKey() As String
+    Public Property PrinterName() As String
+    Public Property FileSuffix() As String
 End Class
