@@ -13,7 +13,7 @@ Public Class frm_Main
     Dim Parceiro As String = ""
     Dim Cliente As String = ""
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles cmd_TestConn.Click
+    Private Sub cmd_TestConn_Click(sender As Object, e As EventArgs) Handles cmd_TestConn.Click
         Dim usuario As String = ""
 
         ' The same checks run in the same order in all four handlers. Domain is optional; server,
