@@ -15,7 +15,7 @@ Public Class TorneRoSearchPrinters
     Dim DefaultCommunity As String
 
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub TorneRoSearchPrinters_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim NOME_MUTEX As String = "SINGLE_INSTANCE_APP_MUTEX"
         Dim APP_MUTEX As New Mutex(False, NOME_MUTEX)
         ' WaitOne(0) does not block. It returns False when another process already owns the named
