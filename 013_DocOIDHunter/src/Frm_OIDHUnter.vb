@@ -6,7 +6,7 @@ Public Class Frm_OIDHUnter
 
     Private StopSNMP As Boolean
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Frm_OIDHUnter_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         FormataGrid()
         ' Index 0 is "Ver. 1", the first item added by the designer.
         cmb_SNMPver.SelectedIndex = 0
