@@ -51,11 +51,11 @@ Public Class Cripto
         Return output
     End Function
     Public Sub moveBytes(fonte As Stream, destino As Stream)
-        Dim shit(2048) As Byte
-        Dim len As Integer = fonte.Read(shit, 0, shit.Length - 1)
+        Dim buffer(2048) As Byte
+        Dim len As Integer = fonte.Read(buffer, 0, buffer.Length - 1)
         Do While (len <> 0)
-            destino.Write(shit, 0, len)
-            len = fonte.Read(shit, 0, shit.Length - 1)
+            destino.Write(buffer, 0, len)
+            len = fonte.Read(buffer, 0, buffer.Length - 1)
         Loop
     End Sub
 End Class
