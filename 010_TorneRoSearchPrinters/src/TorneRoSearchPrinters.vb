@@ -269,11 +269,10 @@ Public Class TorneRoSearchPrinters
 
                         Dim SerialString As String = Me.Consulta.SearchNewNetworkPrinter(NetSub & "." & CONT2)
                         If Not SerialString = "" Then
-                            Dim valor As String = SerialString
                             ' The expected reply looks like "[model];[serial]". The lazy groups
                             ' stop at the first closing bracket of each field.
                             Dim padrao As String = "\[(?<Modelo>.*?)\];\[(?<Serial>.*?)\]"
-                            Dim correspondencia As Match = Regex.Match(valor, padrao)
+                            Dim correspondencia As Match = Regex.Match(SerialString, padrao)
 
                             If correspondencia.Success Then
                                 Dim Modelo As String = correspondencia.Groups("Modelo").Value
@@ -345,9 +344,8 @@ Public Class TorneRoSearchPrinters
 
                 Dim SerialString As String = Me.Consulta.SearchNewNetworkPrinter(NetSub & "." & i)
                 If Not SerialString = "" Then
-                    Dim valor As String = SerialString
                     Dim padrao As String = "\[(?<Modelo>.*?)\];\[(?<Serial>.*?)\]"
-                    Dim correspondencia As Match = Regex.Match(valor, padrao)
+                    Dim correspondencia As Match = Regex.Match(SerialString, padrao)
 
                     If correspondencia.Success Then
                         Dim Modelo As String = correspondencia.Groups("Modelo").Value
@@ -416,9 +414,8 @@ Public Class TorneRoSearchPrinters
 
                 Dim SerialString As String = Me.Consulta.SearchNewNetworkPrinter(NetSub)
                 If Not SerialString = "" Then
-                    Dim valor As String = SerialString
                     Dim padrao As String = "\[(?<Modelo>.*?)\];\[(?<Serial>.*?)\]"
-                    Dim correspondencia As Match = Regex.Match(valor, padrao)
+                    Dim correspondencia As Match = Regex.Match(SerialString, padrao)
 
                     If correspondencia.Success Then
                         Dim Modelo As String = correspondencia.Groups("Modelo").Value
