@@ -325,7 +325,7 @@ Public Class TorneRoSearchPrinters
 
 
         Try
-            Dim MaskSplit As String() = IP.ToString.Split(".")
+            Dim MaskSplit As String() = IP.Split(".")
 
             Dim NetSub = MaskSplit(0) & "." & MaskSplit(1) & "." & MaskSplit(2)
             ' If the selected name does not have five parts, or they are not numeric, the scan is
