@@ -103,10 +103,10 @@ Public Class Frm_OIDHUnter
             ' A timeout or send failure raises an exception that ends the walk at the Catch below.
             invokeResult = target.Request(reqPdu, AgentParams)
 
-            Dim loop1 As String
-            ' loop1 starts as Nothing, which VB compares as an empty string, so the loop always
+            Dim lastValue As String
+            ' lastValue starts as Nothing, which VB compares as an empty string, so the loop always
             ' runs at least once. It ends only on a "Null" value, on end of MIB view, or on Stop.
-            While loop1 <> "FIM"
+            While lastValue <> "FIM"
                 'Para continuar a execução do sistema após cada Varbind
                 Application.DoEvents()
 
@@ -129,12 +129,12 @@ Public Class Frm_OIDHUnter
 
                 ' The OID is saved here because the VbList is cleared before the next GetNext is
                 ' built from it.
-                Dim loop2 As String = invokeResult.Pdu.VbList.Item(0).Oid.ToString
-                loop1 = invokeResult.Pdu.VbList.Item(0).Value.ToString()
+                Dim lastOid As String = invokeResult.Pdu.VbList.Item(0).Oid.ToString
+                lastValue = invokeResult.Pdu.VbList.Item(0).Value.ToString()
 
-                If loop1 = "Null" Then
+                If lastValue = "Null" Then
 
-                    loop1 = "FIM"
+                    lastValue = "FIM"
 
                 End If
 
@@ -143,16 +143,16 @@ Public Class Frm_OIDHUnter
                 'Então neste caso o laço deve parar com a condição de que se o último varbind deu mensagem de erro de BUG
                 'na estrutura da MIB, o laço não deve voltar a consultar a mesma MIB com o último OID que deu erro.
                 'Isso provoca um ciclo infinito
-                If loop1 = "SNMP End-of-MIB-View" Then
+                If lastValue = "SNMP End-of-MIB-View" Then
                     ' This compares against the library's text for an end-of-MIB-view value.
-                    loop1 = "FIM"
+                    lastValue = "FIM"
                 End If
 
                 'COndição para interromper o protesso
                 If Me.StopSNMP.Equals(True) Then
                     ' Stop is checked once per pass, so the request already under way still
                     ' completes.
-                    loop1 = "FIM"
+                    lastValue = "FIM"
                 End If
 
                 ' clear varbinds
@@ -160,7 +160,7 @@ Public Class Frm_OIDHUnter
 
                 ' assign last oid for next loop
                 reqPdu = New Pdu(PduType.GetNext)
-                reqPdu.VbList.Add(loop2)
+                reqPdu.VbList.Add(lastOid)
 
                 ' re-request with new oid
                 invokeResult = target.Request(reqPdu, AgentParams)
