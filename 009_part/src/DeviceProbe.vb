@@ -1,12 +1,12 @@
 Partial Module DeviceProbe
     ''' <summary>
-    ''' State is shared by all routines in this module. be and bf hold the name and count between
+    ''' State is shared by all routines in this module. probedName and probedCount hold the name and count between
     ''' calls, and bg, bh and bi are passed unchanged to every record write.
     ''' </summary>
-    Private ba As ErrorLogger
+    Private errorLog As ErrorLogger
     Private bb() As Char, bc() As Char
-    Private be As String
-    Private bf As Integer, bg As Integer, bh As Integer, bi As Integer
+    Private probedName As String
+    Private probedCount As Integer, bg As Integer, bh As Integer, bi As Integer
 
     Sub ScanDeviceLines(ByVal deviceKey As String, ByVal deviceName As String)
         Console.ForegroundColor = ConsoleColor.White
@@ -29,21 +29,21 @@ Partial Module DeviceProbe
             ' yields its own piece, including empty ones.
             For Each niStr As String In NPPDbStr.Split(bb)
                 Console.WriteLine(niStr)
-                ' be is not cleared in this method. When no line matches, the record stores the
+                ' probedName is not cleared in this method. When no line matches, the record stores the
                 ' value left by the previous call.
                 If niStr.Contains(StringTable.av(65062328)) Then
                     niStrArr = niStr.Split("=")
                     ' A matching line without "=" makes index 1 throw. The outer Catch then logs
                     ' the error, and no record is written for this device.
-                    be = niStrArr(1).Trim
+                    probedName = niStrArr(1).Trim
                     Console.ForegroundColor = ConsoleColor.White
                     Console.Write(StringTable.av(65061153))
                     Console.ForegroundColor = ConsoleColor.Cyan
-                    Console.WriteLine(be)
+                    Console.WriteLine(probedName)
                 End If
             Next
 
-            ' bf is not cleared before this wait. A positive count left by an earlier call ends
+            ' probedCount is not cleared before this wait. A positive count left by an earlier call ends
             ' the wait on the first pass.
             For iii = 0 To 10
                 Try
@@ -51,17 +51,17 @@ Partial Module DeviceProbe
                         Console.Write(poStr)
                         Try
                             ' Non-numeric pieces throw and are ignored. Only pieces that parse
-                            ' update bf, and a later parse overwrites an earlier one.
-                            bf = CInt(poStr)
+                            ' update probedCount, and a later parse overwrites an earlier one.
+                            probedCount = CInt(poStr)
                             Console.Write(StringTable.av(65061151) & poStr)
                         Catch
                         End Try
                     Next
                 Catch
                 End Try
-                ' Only a count above zero counts as success. When every pass fails, bf keeps
+                ' Only a count above zero counts as success. When every pass fails, probedCount keeps
                 ' whatever it held before and is still written.
-                If bf > 0 Then
+                If probedCount > 0 Then
                     Exit For
                 End If
                 Threading.Thread.Sleep(1000)
@@ -74,13 +74,13 @@ Partial Module DeviceProbe
             Console.ForegroundColor = ConsoleColor.White
 
             '写库操作
-            bk(StringTable.av(65061017), deviceName, be, bf, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65061017), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
             ' Errors are logged and not rethrown, so the caller carries on with the next device.
             ' The record write above is skipped.
-            ba.ak(StringTable.av(65061484), StringTable.av(65061131) & ex.Message)
+            errorLog.ak(StringTable.av(65061484), StringTable.av(65061131) & ex.Message)
         End Try
     End Sub
 
@@ -94,9 +94,9 @@ Partial Module DeviceProbe
             Dim VolumeName As String
             Dim poStrArr As String()
             Dim niStrArr As String()
-            be = String.Empty
-            ' bf is not reset here, so a positive count from a previous device passes the check
-            ' below immediately. be is cleared above so that a stale name cannot end the second
+            probedName = String.Empty
+            ' probedCount is not reset here, so a positive count from a previous device passes the check
+            ' below immediately. probedName is cleared above so that a stale name cannot end the second
             ' wait early.
             For ii = 0 To 10
                 Try
@@ -109,9 +109,9 @@ Partial Module DeviceProbe
                                 ' The count is read from the line after the matching one. A match
                                 ' on the last line indexes past the array, and the inner Catch
                                 ' skips it.
-                                bf = CInt(poStrArr(i + 1))
-                                Console.WriteLine(StringTable.av(65061151) & bf)
-                                ' This exits only the line scan. The bf check below decides
+                                probedCount = CInt(poStrArr(i + 1))
+                                Console.WriteLine(StringTable.av(65061151) & probedCount)
+                                ' This exits only the line scan. The probedCount check below decides
                                 ' whether to query again.
                                 Exit For
                             Catch
@@ -121,7 +121,7 @@ Partial Module DeviceProbe
                     Next
                 Catch
                 End Try
-                If bf > 0 Then
+                If probedCount > 0 Then
                     Exit For
                 End If
                 Threading.Thread.Sleep(1000)
@@ -137,11 +137,11 @@ Partial Module DeviceProbe
                         If poStr.StartsWith(StringTable.av(65061583)) Then
                             Try
                                 niStrArr = poStr.Split("=")
-                                be = niStrArr(1).ToString.Replace(StringTable.av(65062344), String.Empty).Trim
+                                probedName = niStrArr(1).ToString.Replace(StringTable.av(65062344), String.Empty).Trim
                                 ' An empty value does not end the scan, so a later matching line
                                 ' can still supply the name.
-                                If be <> String.Empty Then
-                                    Console.WriteLine(StringTable.av(65061348) + be)
+                                If probedName <> String.Empty Then
+                                    Console.WriteLine(StringTable.av(65061348) + probedName)
                                     Exit For
                                 End If
                             Catch
@@ -151,9 +151,9 @@ Partial Module DeviceProbe
                     Next
                 Catch
                 End Try
-                ' When all passes fail, be stays empty and the record is written with an empty
+                ' When all passes fail, probedName stays empty and the record is written with an empty
                 ' name.
-                If be <> String.Empty Then
+                If probedName <> String.Empty Then
                     Exit For
                 End If
                 Threading.Thread.Sleep(1000)
@@ -163,10 +163,10 @@ Partial Module DeviceProbe
             VolumeName = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65064029), deviceName, be, bf, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65064029), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
             Console.WriteLine()
         Catch ex As Exception
-            ba.ak(StringTable.av(65061484), StringTable.av(65061330) & ex.Message)
+            errorLog.ak(StringTable.av(65061484), StringTable.av(65061330) & ex.Message)
         End Try
     End Sub
 
@@ -181,15 +181,15 @@ Partial Module DeviceProbe
             Dim poStrArr As String()
             Dim niStrArr As String()
             ' Same steps as WaitForNameField, with a different error prefix in the log.
-            be = String.Empty
+            probedName = String.Empty
             For ii = 0 To 10
                 Try
                     poStrArr = bk(deviceKey, New [String](bc) & StringTable.av(65067935) & New [String](bb) & StringTable.av(65067512) & New [String](bb) & New [String](bc) & StringTable.av(65067125)).Split(vbCr)
                     For i = 0 To poStrArr.Count - 1
                         If poStrArr(i).Contains(StringTable.av(65067512)) Then
                             Try
-                                bf = CInt(poStrArr(i + 1))
-                                Console.WriteLine(StringTable.av(65061151) & bf)
+                                probedCount = CInt(poStrArr(i + 1))
+                                Console.WriteLine(StringTable.av(65061151) & probedCount)
                                 Exit For
                             Catch
                             End Try
@@ -198,7 +198,7 @@ Partial Module DeviceProbe
                     Next
                 Catch
                 End Try
-                If bf > 0 Then
+                If probedCount > 0 Then
                     Exit For
                 End If
                 Threading.Thread.Sleep(1000)
@@ -211,9 +211,9 @@ Partial Module DeviceProbe
                         If poStr.StartsWith(StringTable.av(65061583)) Then
                             Try
                                 niStrArr = poStr.Split("=")
-                                be = niStrArr(1).ToString.Replace(StringTable.av(65062344), String.Empty).Trim
-                                If be <> String.Empty Then
-                                    Console.WriteLine(StringTable.av(65061348) + be)
+                                probedName = niStrArr(1).ToString.Replace(StringTable.av(65062344), String.Empty).Trim
+                                If probedName <> String.Empty Then
+                                    Console.WriteLine(StringTable.av(65061348) + probedName)
                                     Exit For
                                 End If
                             Catch
@@ -223,7 +223,7 @@ Partial Module DeviceProbe
                     Next
                 Catch
                 End Try
-                If be <> String.Empty Then
+                If probedName <> String.Empty Then
                     Exit For
                 End If
                 Threading.Thread.Sleep(1000)
@@ -233,10 +233,10 @@ Partial Module DeviceProbe
             VolumeName = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65064029), deviceName, be, bf, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65064029), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
             Console.WriteLine()
         Catch ex As Exception
-            ba.ak(StringTable.av(65061484), StringTable.av(65061301) & ex.Message)
+            errorLog.ak(StringTable.av(65061484), StringTable.av(65061301) & ex.Message)
         End Try
     End Sub
 
@@ -251,15 +251,15 @@ Partial Module DeviceProbe
             Dim poStrArr As String()
             Dim niStrArr As String()
             ' Same steps as WaitForNameField, and it logs the same error text.
-            be = String.Empty
+            probedName = String.Empty
             For ii = 0 To 10
                 Try
                     poStrArr = bk(deviceKey, New [String](bc) & StringTable.av(65067935) & New [String](bb) & StringTable.av(65067512) & New [String](bb) & New [String](bc) & StringTable.av(65067125)).Split(vbCr)
                     For i = 0 To poStrArr.Count - 1
                         If poStrArr(i).Contains(StringTable.av(65067512)) Then
                             Try
-                                bf = CInt(poStrArr(i + 1))
-                                Console.WriteLine(StringTable.av(65061151) & bf)
+                                probedCount = CInt(poStrArr(i + 1))
+                                Console.WriteLine(StringTable.av(65061151) & probedCount)
                                 Exit For
                             Catch
 
@@ -269,7 +269,7 @@ Partial Module DeviceProbe
                     Next
                 Catch
                 End Try
-                If bf > 0 Then
+                If probedCount > 0 Then
                     Exit For
                 End If
                 Threading.Thread.Sleep(1000)
@@ -282,9 +282,9 @@ Partial Module DeviceProbe
                         If poStr.StartsWith(StringTable.av(65061583)) Then
                             Try
                                 niStrArr = poStr.Split("=")
-                                be = niStrArr(1).ToString.Replace(StringTable.av(65062344), String.Empty).Trim
-                                If be <> String.Empty Then
-                                    Console.WriteLine(StringTable.av(65061348) + be)
+                                probedName = niStrArr(1).ToString.Replace(StringTable.av(65062344), String.Empty).Trim
+                                If probedName <> String.Empty Then
+                                    Console.WriteLine(StringTable.av(65061348) + probedName)
                                     Exit For
                                 End If
                             Catch
@@ -294,7 +294,7 @@ Partial Module DeviceProbe
                     Next
                 Catch
                 End Try
-                If be <> String.Empty Then
+                If probedName <> String.Empty Then
                     Exit For
                 End If
                 Threading.Thread.Sleep(1000)
@@ -305,11 +305,11 @@ Partial Module DeviceProbe
             Console.ForegroundColor = ConsoleColor.White
 
             '写库操作
-            bk(StringTable.av(65064029), deviceName, be, bf, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65064029), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
-            ba.ak(StringTable.av(65061484), StringTable.av(65061330) & ex.Message)
+            errorLog.ak(StringTable.av(65061484), StringTable.av(65061330) & ex.Message)
         End Try
     End Sub
 
@@ -332,7 +332,7 @@ Partial Module DeviceProbe
             niStrArr = oRegistry.Split("\")
             ' The registry value must contain at least three backslash-separated parts. Otherwise
             ' this throws, the method logs the error and skips the record write.
-            be = niStrArr(2)
+            probedName = niStrArr(2)
 
             For T = 0 To 10
                 Try
@@ -346,17 +346,17 @@ Partial Module DeviceProbe
                             ' This is an implicit string-to-Integer conversion. Text that is not
                             ' numeric throws, and the surrounding Try abandons the rest of this
                             ' pass.
-                            bf = niStrArr(1).Trim
+                            probedCount = niStrArr(1).Trim
                             ' Setting T to 11 ends the loop once this pass finishes, because the
                             ' increment below and the loop's own step both push it past 10. The
                             ' one-second sleep still runs once before the loop exits.
                             T = 11
                         End If
                         Try
-                            ' Every line that parses as a whole number overwrites bf, so the last
+                            ' Every line that parses as a whole number overwrites probedCount, so the last
                             ' numeric line wins. The loop also ends here even when that number is
                             ' zero.
-                            bf = CInt(niStr)
+                            probedCount = CInt(niStr)
                             T = 11
                         Catch
 
@@ -380,19 +380,19 @@ Partial Module DeviceProbe
             Console.ForegroundColor = ConsoleColor.White
             Console.Write(StringTable.av(65062284))
             Console.ForegroundColor = ConsoleColor.Cyan
-            Console.WriteLine(be)
+            Console.WriteLine(probedName)
             Console.ForegroundColor = ConsoleColor.White
             Console.Write(StringTable.av(65061499))
             Console.ForegroundColor = ConsoleColor.Cyan
-            Console.WriteLine(bf)
+            Console.WriteLine(probedCount)
             Console.ForegroundColor = ConsoleColor.White
 
             '写库操作
-            bk(StringTable.av(65065168), deviceName, be, bf, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
-            ba.ak(StringTable.av(65061484), deviceName + StringTable.av(65061093) & ex.Message)
+            errorLog.ak(StringTable.av(65061484), deviceName + StringTable.av(65061093) & ex.Message)
         End Try
     End Sub
 
@@ -414,14 +414,14 @@ Partial Module DeviceProbe
 
             oRegistry = oRegistry.Replace(StringTable.av(65062344), String.Empty).Replace(StringTable.av(65062336), String.Empty)
             niStrArr = oRegistry.Split("\")
-            be = niStrArr(2)
+            probedName = niStrArr(2)
 
-            ' be is taken from the third path segment. Only a value that starts with the prefix is
+            ' probedName is taken from the third path segment. Only a value that starts with the prefix is
             ' shortened.
-            If be.StartsWith(StringTable.av(65076841)) Then
+            If probedName.StartsWith(StringTable.av(65076841)) Then
                 ' This drops the first two characters, for example "ABxyz" becomes "xyz". A value
                 ' shorter than two characters throws and ends in the log.
-                be = be.Substring(2, be.Length - 2)
+                probedName = probedName.Substring(2, probedName.Length - 2)
             End If
 
             For T = 0 To 10
@@ -432,8 +432,8 @@ Partial Module DeviceProbe
                         ' index and is ignored.
                         If poStrArr(i).Contains(StringTable.av(65067512)) Then
                             Try
-                                bf = CInt(poStrArr(i + 1))
-                                Console.WriteLine(StringTable.av(65061151) & CStr(bf))
+                                probedCount = CInt(poStrArr(i + 1))
+                                Console.WriteLine(StringTable.av(65061151) & CStr(probedCount))
                                 Exit For
                             Catch
 
@@ -443,7 +443,7 @@ Partial Module DeviceProbe
                     Next
                 Catch
                 End Try
-                If bf > 0 Then
+                If probedCount > 0 Then
                     Exit For
                 End If
                 Threading.Thread.Sleep(1000)
@@ -452,11 +452,11 @@ Partial Module DeviceProbe
             VolumeName = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65065168), deviceName, be, bf, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
-            ba.ak(StringTable.av(65061484), StringTable.av(65076834) & ex.Message)
+            errorLog.ak(StringTable.av(65061484), StringTable.av(65076834) & ex.Message)
         End Try
     End Sub
 
@@ -469,17 +469,17 @@ Partial Module DeviceProbe
         Try
             Dim VolumeName As String
             Dim poStrArr As String()
-            ' be is emptied and never set in this method, so the record always carries an empty
+            ' probedName is emptied and never set in this method, so the record always carries an empty
             ' name.
-            be = String.Empty
+            probedName = String.Empty
             For ii = 0 To 10
                 Try
                     poStrArr = bk(deviceKey, New [String](bc) & StringTable.av(65067935) & New [String](bb) & StringTable.av(65067512) & New [String](bb) & New [String](bc) & StringTable.av(65067125)).Split(vbCr)
                     For i = 0 To poStrArr.Count - 1
                         If poStrArr(i).Contains(StringTable.av(65067512)) Then
                             Try
-                                bf = CInt(poStrArr(i + 1))
-                                Console.WriteLine(StringTable.av(65061151) & bf)
+                                probedCount = CInt(poStrArr(i + 1))
+                                Console.WriteLine(StringTable.av(65061151) & probedCount)
                                 Exit For
                             Catch
                             End Try
@@ -488,21 +488,21 @@ Partial Module DeviceProbe
                     Next
                 Catch
                 End Try
-                If bf > 0 Then
+                If probedCount > 0 Then
                     Exit For
                 End If
                 Threading.Thread.Sleep(1000)
                 ii += 1
             Next
-            ' The record is written even when no positive count was found. In that case bf keeps
+            ' The record is written even when no positive count was found. In that case probedCount keeps
             ' its earlier value.
             VolumeName = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65065168), deviceName, be, bf, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
             Console.WriteLine()
         Catch ex As Exception
-            ba.ak(StringTable.av(65061484), StringTable.av(65076834) & ex.Message)
+            errorLog.ak(StringTable.av(65061484), StringTable.av(65076834) & ex.Message)
         End Try
     End Sub
 
@@ -517,15 +517,15 @@ Partial Module DeviceProbe
             Dim poStrArr As String()
             ' This routine behaves the same as ProbeCountOnly. Only the text of the logged error
             ' differs.
-            be = String.Empty
+            probedName = String.Empty
             For ii = 0 To 10
                 Try
                     poStrArr = bk(deviceKey, New [String](bc) & StringTable.av(65067935) & New [String](bb) & StringTable.av(65067512) & New [String](bb) & New [String](bc) & StringTable.av(65067125)).Split(vbCr)
                     For i = 0 To poStrArr.Count - 1
                         If poStrArr(i).Contains(StringTable.av(65067512)) Then
                             Try
-                                bf = CInt(poStrArr(i + 1))
-                                Console.WriteLine(StringTable.av(65061151) & bf)
+                                probedCount = CInt(poStrArr(i + 1))
+                                Console.WriteLine(StringTable.av(65061151) & probedCount)
                                 Exit For
                             Catch
                             End Try
@@ -534,7 +534,7 @@ Partial Module DeviceProbe
                     Next
                 Catch
                 End Try
-                If bf > 0 Then
+                If probedCount > 0 Then
                     Exit For
                 End If
                 Threading.Thread.Sleep(1000)
@@ -544,11 +544,11 @@ Partial Module DeviceProbe
             VolumeName = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65065168), deviceName, be, bf, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
-            ba.ak(StringTable.av(65061484), StringTable.av(65076793) & ex.Message)
+            errorLog.ak(StringTable.av(65061484), StringTable.av(65076793) & ex.Message)
         End Try
     End Sub
 
@@ -562,15 +562,15 @@ Partial Module DeviceProbe
             Dim VolumeName As String
             Dim poStrArr As String()
             ' Same steps as ProbeCountWithError, and it logs the same error text.
-            be = String.Empty
+            probedName = String.Empty
             For ii = 0 To 10
                 Try
                     poStrArr = bk(deviceKey, New [String](bc) & StringTable.av(65067935) & New [String](bb) & StringTable.av(65067512) & New [String](bb) & New [String](bc) & StringTable.av(65067125)).Split(vbCr)
                     For i = 0 To poStrArr.Count - 1
                         If poStrArr(i).Contains(StringTable.av(65067512)) Then
                             Try
-                                bf = CInt(poStrArr(i + 1))
-                                Console.WriteLine(StringTable.av(65061151) & bf)
+                                probedCount = CInt(poStrArr(i + 1))
+                                Console.WriteLine(StringTable.av(65061151) & probedCount)
                                 Exit For
                             Catch
                             End Try
@@ -579,7 +579,7 @@ Partial Module DeviceProbe
                     Next
                 Catch
                 End Try
-                If bf > 0 Then
+                If probedCount > 0 Then
                     Exit For
                 End If
                 Threading.Thread.Sleep(1000)
@@ -589,11 +589,11 @@ Partial Module DeviceProbe
             VolumeName = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65065168), deviceName, be, bf, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
-            ba.ak(StringTable.av(65061484), StringTable.av(65076793) & ex.Message)
+            errorLog.ak(StringTable.av(65061484), StringTable.av(65076793) & ex.Message)
         End Try
     End Sub
 
