@@ -16,7 +16,7 @@ Partial Module DeviceProbe
         Console.WriteLine(deviceName)
 
         Try
-            Dim VolumeName As String
+            Dim ReadTime As String
             Dim NPPDbStr As String
             Dim niStrArr As String()
             ' The reply is read once. Unlike the count below, it is not retried.
@@ -70,11 +70,11 @@ Partial Module DeviceProbe
 
             ' The timestamp is taken after the retries, so it records when the wait ended rather
             ' than when probing started.
-            VolumeName = Format(Date.Now, StringTable.av(65065206))
+            ReadTime = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
 
             '写库操作
-            bk(StringTable.av(65061017), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65061017), deviceName, probedName, probedCount, bg, bh, bi, ReadTime, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
@@ -91,7 +91,7 @@ Partial Module DeviceProbe
         Console.WriteLine(deviceName)
 
         Try
-            Dim VolumeName As String
+            Dim ReadTime As String
             Dim poStrArr As String()
             Dim niStrArr As String()
             probedName = String.Empty
@@ -160,10 +160,10 @@ Partial Module DeviceProbe
                 xxx += 1
             Next
 
-            VolumeName = Format(Date.Now, StringTable.av(65065206))
+            ReadTime = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65064029), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65064029), deviceName, probedName, probedCount, bg, bh, bi, ReadTime, deviceKey)
             Console.WriteLine()
         Catch ex As Exception
             errorLog.ak(StringTable.av(65061484), StringTable.av(65061330) & ex.Message)
@@ -177,7 +177,7 @@ Partial Module DeviceProbe
         Console.WriteLine(deviceName)
 
         Try
-            Dim VolumeName As String
+            Dim ReadTime As String
             Dim poStrArr As String()
             Dim niStrArr As String()
             ' Same steps as WaitForNameField, with a different error prefix in the log.
@@ -230,10 +230,10 @@ Partial Module DeviceProbe
                 xxx += 1
             Next
 
-            VolumeName = Format(Date.Now, StringTable.av(65065206))
+            ReadTime = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65064029), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65064029), deviceName, probedName, probedCount, bg, bh, bi, ReadTime, deviceKey)
             Console.WriteLine()
         Catch ex As Exception
             errorLog.ak(StringTable.av(65061484), StringTable.av(65061301) & ex.Message)
@@ -247,7 +247,7 @@ Partial Module DeviceProbe
         Console.WriteLine(deviceName)
 
         Try
-            Dim VolumeName As String
+            Dim ReadTime As String
             Dim poStrArr As String()
             Dim niStrArr As String()
             ' Same steps as WaitForNameField, and it logs the same error text.
@@ -301,11 +301,11 @@ Partial Module DeviceProbe
                 xxx += 1
             Next
 
-            VolumeName = Format(Date.Now, StringTable.av(65065206))
+            ReadTime = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
 
             '写库操作
-            bk(StringTable.av(65064029), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65064029), deviceName, probedName, probedCount, bg, bh, bi, ReadTime, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
@@ -317,7 +317,7 @@ Partial Module DeviceProbe
         Console.WriteLine(StringTable.av(65061258) + deviceName)
 
         Try
-            Dim VolumeName As String
+            Dim ReadTime As String
             Dim oRegistry As String
             Dim NPPDbStr As String
             Dim niStrArr As String()
@@ -371,7 +371,7 @@ Partial Module DeviceProbe
                 Threading.Thread.Sleep(1000)
 
             Next
-            VolumeName = Format(Date.Now, StringTable.av(65065206))
+            ReadTime = Format(Date.Now, StringTable.av(65065206))
             Console.WriteLine()
             Console.ForegroundColor = ConsoleColor.White
             Console.Write(StringTable.av(65062301))
@@ -388,7 +388,7 @@ Partial Module DeviceProbe
             Console.ForegroundColor = ConsoleColor.White
 
             '写库操作
-            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, ReadTime, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
@@ -403,7 +403,7 @@ Partial Module DeviceProbe
         Console.WriteLine(deviceName)
 
         Try
-            Dim VolumeName As String
+            Dim ReadTime As String
             Dim oRegistry As String
             Dim poStrArr As String()
             Dim niStrArr As String()
@@ -449,10 +449,10 @@ Partial Module DeviceProbe
                 Threading.Thread.Sleep(1000)
                 T += 1
             Next
-            VolumeName = Format(Date.Now, StringTable.av(65065206))
+            ReadTime = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, ReadTime, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
@@ -467,7 +467,7 @@ Partial Module DeviceProbe
         Console.WriteLine(deviceName)
 
         Try
-            Dim VolumeName As String
+            Dim ReadTime As String
             Dim poStrArr As String()
             ' probedName is emptied and never set in this method, so the record always carries an empty
             ' name.
@@ -496,10 +496,10 @@ Partial Module DeviceProbe
             Next
             ' The record is written even when no positive count was found. In that case probedCount keeps
             ' its earlier value.
-            VolumeName = Format(Date.Now, StringTable.av(65065206))
+            ReadTime = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, ReadTime, deviceKey)
             Console.WriteLine()
         Catch ex As Exception
             errorLog.ak(StringTable.av(65061484), StringTable.av(65076834) & ex.Message)
@@ -513,7 +513,7 @@ Partial Module DeviceProbe
         Console.WriteLine(deviceName)
 
         Try
-            Dim VolumeName As String
+            Dim ReadTime As String
             Dim poStrArr As String()
             ' This routine behaves the same as ProbeCountOnly. Only the text of the logged error
             ' differs.
@@ -541,10 +541,10 @@ Partial Module DeviceProbe
                 ii += 1
             Next
 
-            VolumeName = Format(Date.Now, StringTable.av(65065206))
+            ReadTime = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, ReadTime, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
@@ -559,7 +559,7 @@ Partial Module DeviceProbe
         Console.WriteLine(deviceName)
 
         Try
-            Dim VolumeName As String
+            Dim ReadTime As String
             Dim poStrArr As String()
             ' Same steps as ProbeCountWithError, and it logs the same error text.
             probedName = String.Empty
@@ -586,10 +586,10 @@ Partial Module DeviceProbe
                 ii += 1
             Next
 
-            VolumeName = Format(Date.Now, StringTable.av(65065206))
+            ReadTime = Format(Date.Now, StringTable.av(65065206))
             Console.ForegroundColor = ConsoleColor.White
             '写库操作
-            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, VolumeName, deviceKey)
+            bk(StringTable.av(65065168), deviceName, probedName, probedCount, bg, bh, bi, ReadTime, deviceKey)
 
             Console.WriteLine()
         Catch ex As Exception
