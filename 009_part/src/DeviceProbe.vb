@@ -137,7 +137,7 @@ Partial Module DeviceProbe
                         If poStr.StartsWith(StringTable.av(65061583)) Then
                             Try
                                 niStrArr = poStr.Split("=")
-                                probedName = niStrArr(1).ToString.Replace(StringTable.av(65062344), String.Empty).Trim
+                                probedName = niStrArr(1).Replace(StringTable.av(65062344), String.Empty).Trim
                                 ' An empty value does not end the scan, so a later matching line
                                 ' can still supply the name.
                                 If probedName <> String.Empty Then
@@ -211,7 +211,7 @@ Partial Module DeviceProbe
                         If poStr.StartsWith(StringTable.av(65061583)) Then
                             Try
                                 niStrArr = poStr.Split("=")
-                                probedName = niStrArr(1).ToString.Replace(StringTable.av(65062344), String.Empty).Trim
+                                probedName = niStrArr(1).Replace(StringTable.av(65062344), String.Empty).Trim
                                 If probedName <> String.Empty Then
                                     Console.WriteLine(StringTable.av(65061348) + probedName)
                                     Exit For
@@ -282,7 +282,7 @@ Partial Module DeviceProbe
                         If poStr.StartsWith(StringTable.av(65061583)) Then
                             Try
                                 niStrArr = poStr.Split("=")
-                                probedName = niStrArr(1).ToString.Replace(StringTable.av(65062344), String.Empty).Trim
+                                probedName = niStrArr(1).Replace(StringTable.av(65062344), String.Empty).Trim
                                 If probedName <> String.Empty Then
                                     Console.WriteLine(StringTable.av(65061348) + probedName)
                                     Exit For
@@ -433,7 +433,7 @@ Partial Module DeviceProbe
                         If poStrArr(i).Contains(StringTable.av(65067512)) Then
                             Try
                                 probedCount = CInt(poStrArr(i + 1))
-                                Console.WriteLine(StringTable.av(65061151) & CStr(probedCount))
+                                Console.WriteLine(StringTable.av(65061151) & probedCount)
                                 Exit For
                             Catch
 
