@@ -140,7 +140,7 @@ namespace PSVAgent4s
                 // fails validation.
                 PSVAgentConfig.Local.InterfaceSendUsbStatus = bSendUsbStatus; w("USB Status: Saved.");
             },
-            true, (Control)btnInterfaceSendHttpTest);
+            true, btnInterfaceSendHttpTest);
         }
 
         private void btnInterfaceSendTcpTest_Click(object sender, EventArgs e)
@@ -160,7 +160,7 @@ namespace PSVAgent4s
                 if (SaveInterfaceTcp(ip, port)) { w("TCP Address: Saved."); w("Port: Saved."); }
                 else w("TCP Address and Port: Not Saved - format error.");
             },
-            true, (Control)btnInterfaceSendHttpTest);
+            true, btnInterfaceSendHttpTest);
         }
 
         private void SaveHttpOptions()

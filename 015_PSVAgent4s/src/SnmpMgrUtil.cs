@@ -278,7 +278,7 @@ w("SNMP wait... " + sec);
 				StringBuilder tmpStr = new StringBuilder();
 				for (int j = 0; j <= 5; j++)
 				{
-					intValue = (int)macaddress[j];
+					intValue = macaddress[j];
 					if (intValue < 16)
 						tmpStr.Append("0");
 					tmpStr.Append(String.Format("{0:X}", intValue));
