@@ -122,9 +122,7 @@ namespace AgentWeb
 		protected string GetDirUserNameFromDb(string username) {
 			pdb.DotSql.Select.Fld("Name").From.Tbl("DirUserInfo").Where.Fld("Username").EQ.Val(username).GetReader();
 			if (!pdb.Read()) return null;
-			string u = pdb.ReadStrE("Name");
-			
-			return u;
+			return pdb.ReadStrE("Name");
 		}
 
 		public class DirUserInfo {

@@ -180,9 +180,7 @@ namespace AgentWeb
 		}
 
 		private string GetWindowsUsername() {
-			System.Security.Principal.IIdentity identity = HttpContext.Current.User.Identity;
-			string username = identity.Name;
-			return username;
+			return HttpContext.Current.User.Identity.Name;
 		}
 
 		protected string GetLoginUsername()
@@ -207,8 +205,7 @@ namespace AgentWeb
 			// logout
 			if (Query("action") == "logout") Session["username"] = null;
 			else {
-				object usernameObj = Session["username"];
-				username = usernameObj == null ? null : (string)usernameObj;
+				username = (string)Session["username"];
 			}
 
 			if (!string.IsNullOrEmpty(username)) {
