@@ -115,9 +115,7 @@ namespace WinIoLibNet
 		{
 			// Records are separated by the literal marker <nl>; empty pieces between consecutive
 			// markers are skipped.
-			string[] xx = Regex.Split(job, "<nl>");
-
-			foreach (string line in xx)
+			foreach (string line in Regex.Split(job, "<nl>"))
 			{
 				if (string.IsNullOrEmpty(line))
 					continue;
