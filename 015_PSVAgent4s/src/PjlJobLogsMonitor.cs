@@ -1271,11 +1271,10 @@ namespace PSVAgent4s
                     if (monPort.type == WinIoLibNetPortType.Console &&
                         JobLogsManager.IsStatusMonitoringEnabled())
                     {
-                        PSVCore.PsvCoreBase.NoArgDelegate pmss = new PSVCore.PsvCoreBase.NoArgDelegate(() =>
+                        PSVCore.TraceUtil.TryLog(() =>
                             {
                                 PjlStatusMonitor.ProcessPjlStatus(monPort.portAddress, pjl1);
                             });
-                        PSVCore.TraceUtil.TryLog(pmss);
                     }
                     SaveNameValue("_Status_Codes", string.Join(";", pjl1.Status.Codes.ToArray()));
                     SaveNameValue("_Status_Displays", string.Join(";", pjl1.Status.Displays.ToArray()));
