@@ -154,7 +154,7 @@ namespace PSVAgent4s
                 // Port 9100 is the raw printing port, so the test sends a PJL INFO ID request
                 // wrapped in UEL escapes that a printer will answer. Any other port gets a minimal
                 // XML body.
-                string post = (iport == 9100) ? "\u001B%-12345X@PJL INFO ID\r\n\u001B%-12345X" : "<PSVAgent/>";
+                string post = (iport == PJLcomm.TcpPort) ? "\u001B%-12345X@PJL INFO ID\r\n\u001B%-12345X" : "<PSVAgent/>";
                 string s = Interface.SendTcp(post, ip, iport);
                 w("Response: " + s);
                 if (SaveInterfaceTcp(ip, port)) { w("TCP Address: Saved."); w("Port: Saved."); }
