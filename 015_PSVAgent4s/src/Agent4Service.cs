@@ -621,8 +621,7 @@ namespace PSVAgent4s
                 addresses.Add(dev.address);
 
             var snmpDev = SnmpMgrUtil.PollPrintDevices(addresses, 0);
-            var pdInfo = new PSVCore.Printing.SPPrintDeviceInfo(snmpDev);
-            return pdInfo;
+            return new PSVCore.Printing.SPPrintDeviceInfo(snmpDev);
         }
         #endregion
 

@@ -555,8 +555,7 @@ namespace PSVAgent4s
         // Returns true if its time to get the job logs
         bool JobLogIntervalHasExpired()
         {
-            bool b = RemainingJobLogInterval <= 0;
-            return b;
+            return RemainingJobLogInterval <= 0;
         }
 
         #region network printer thread
@@ -566,8 +565,7 @@ namespace PSVAgent4s
             {
                 // The remaining time is clamped at zero; with the interval at 300 s and the last
                 // request 320 s ago, it returns 0, so the interval has expired.
-                int n = Math.Max((int)PSVCore.PSVAgent.PSVAgentConfig.Local.JobLogsIntervalSeconds - (int)(DateTime.Now.Subtract(dtLastJobsRequested).TotalSeconds), 0);
-                return n;
+                return Math.Max((int)PSVCore.PSVAgent.PSVAgentConfig.Local.JobLogsIntervalSeconds - (int)(DateTime.Now.Subtract(dtLastJobsRequested).TotalSeconds), 0);
             }
         }
 
