@@ -279,7 +279,7 @@ namespace PSVAgent4s
                     PjlJobLogsMonitor jlm = null;
                     //  already started?
                     bool bStartThread = false;
-                    // A network port's existing monitor is always reused, even when stopped; a USB
+                    // A USB port's existing monitor is always reused, even when stopped; a network
                     // monitor that is NotRunning is replaced by a fresh one so its thread is started again.
                     if (dAddress2Monitor.ContainsKey(port.portAddress))
                     {
