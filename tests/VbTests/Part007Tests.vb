@@ -74,7 +74,12 @@ Public Module PjaServiceHost
 
     Public Function TraceOf(ByVal title As String) As String
         Dim file As String = Path.Combine(App(), "Log", title & "_Trace.log")
-        If IO.File.Exists(file) Then Return IO.File.ReadAllText(file)
+        ' Shared for writing: a read that held the file alone would make the service's append of that moment fail.
+        If IO.File.Exists(file) Then
+            Using reader As New StreamReader(New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite Or FileShare.Delete))
+                Return reader.ReadToEnd()
+            End Using
+        End If
         Return ""
     End Function
 End Module
