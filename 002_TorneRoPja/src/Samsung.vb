@@ -97,7 +97,7 @@ Public Class Samsung
     End Sub
     Public Sub GetFileAccounting(ByVal Endereco As String, ByVal Share As String, ByVal Server As String, ByVal Domain As String, ByVal User As String, ByVal Senha As String)
 
-        Dim HttpAddress As String = "http://" + Endereco + "/sws.application/systemLog/logconfigurationManualBackup.sws?protocolValue=smb&serverAddrValue=" + Server + "&serverPortValue=139&anonymousValue=false&loginNameValue=" + User + "&passwordValue=" + Senha + "&domainValue=" + Domain + "&pathValue=" + Share
+        Dim HttpAddress As String = "http://" + Endereco + "/sws.application/systemLog/logconfigurationManualBackup.sws?protocolValue=smb&serverAddrValue=" + Uri.EscapeDataString(Server) + "&serverPortValue=139&anonymousValue=false&loginNameValue=" + Uri.EscapeDataString(User) + "&passwordValue=" + Uri.EscapeDataString(Senha) + "&domainValue=" + Uri.EscapeDataString(Domain) + "&pathValue=" + Uri.EscapeDataString(Share)
 
         ' Send the request
         Try
