@@ -54,7 +54,7 @@ Partial Public Class GetData
 			Dim oPdu As Pdu = New Pdu(PduType.Get)
 
 			' The reads below pick values by position in VbList, so these OIDs must stay in this
-			' order. Inserting or removing one shifts every index from 0 to 11.
+			' order. Inserting or removing one shifts every index from 0 to 12.
 			oPdu.VbList.Add("1.3.6.1.2.1.1.5.0")           'model
 			oPdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.1")
 			oPdu.VbList.Add("1.3.6.1.2.1.43.10.2.1.10.1.1")
@@ -71,10 +71,15 @@ Partial Public Class GetData
 			oPdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.9") 'Magenta Level
 			oPdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.11") 'Cyan Level
 			oPdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.10") 'Yellow Level
+			oPdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.10") 'Yellow Max Capacity
 
 
 			'Printer Info
-			snmpPacket = oTarget.Request(oPdu, AgentParameter)
+			Try
+				snmpPacket = oTarget.Request(oPdu, AgentParameter)
+			Finally
+				oTarget.Close()
+			End Try
 			' The indices match the order in which the OIDs were added to oPdu above.
 			PDUResponse = snmpPacket.Pdu.VbList(0).Value.ToString()
 			controller = snmpPacket.Pdu.VbList(1).Value.ToString()
@@ -141,9 +146,10 @@ Partial Public Class GetData
 				' on CR is empty, it is fetched again with GET. A reply with fewer than two lines
 				' throws here, so none of the six counter lines below are added.
 				Dim resultado_linhas() As String = Web_Request("http://" & ip & "/hp/device/this.LCDispatcher?nav=hp.Usage", "POST").Split(ControlChars.Cr)
-				Dim linha() As String
+				Dim linha() As String = resultado_linhas
 				If (resultado_linhas(1).ToLower.Equals(String.Empty)) Then
 					linha = Web_Request("http://" & ip & "/hp/device/this.LCDispatcher?nav=hp.Usage", "GET").Split(ControlChars.Cr)
+				End If
 					Dim linha_pos As Integer = 0
 					' Each counter is the number found a fixed number of lines after its label (1
 					' or 5), once the table markup is stripped. A label that is never found leaves
@@ -216,7 +222,6 @@ Partial Public Class GetData
 							End Try
 						End If
 					Next
-				End If
 
 				' These six lines are added only if the page fetch and parsing above did not
 				' throw. The label-to-counter pairing is fixed here.
@@ -246,7 +251,7 @@ Partial Public Class GetData
 				' The percentage is level divided by capacity. For example, 37 / 150 * 100 =
 				' 24.67, and CInt rounds that to 25. A zero capacity gives Infinity or NaN, CInt
 				' throws, and the reading is logged as unsupported.
-				Dim mTones As Integer = CInt(snmpPacket.Pdu.VbList(10).Value.ToString())
+				Dim mTones As Integer = CInt(snmpPacket.Pdu.VbList(12).Value.ToString())
 				Dim mLevel As Integer = CInt(snmpPacket.Pdu.VbList(11).Value.ToString())
 
 				_detailLines.Add(_deviceName & "§" & _deviceSerial & "§" & _
