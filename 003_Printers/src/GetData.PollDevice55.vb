@@ -98,7 +98,11 @@ Partial Public Class GetData
             vList.VbList.Add(ResourceStrings.GetString(82436163))
             _logger.TraceLog(ResourceStrings.GetString(82406824), ResourceStrings.GetString(82406735))
             'Make SNMP request
-            result = target.Request(vList, param)
+            Try
+                result = target.Request(vList, param)
+            Finally
+                target.Close()
+            End Try
             _logger.TraceLog(ResourceStrings.GetString(82406824), ResourceStrings.GetString(82406708))
             ' namePrinter is a fixed label, not a value read from the device.
             namePrinter = ResourceStrings.GetString(82402837)
