@@ -10,6 +10,7 @@ Partial Public Class GetData
     ''' level, so other failures outside the inner Try blocks leave the method.
     ''' </summary>
     Private Sub PollDevice57(ByVal ip As String, ByVal community As String, ByVal versionName As String, ByVal flag As Boolean)
+        Dim target As UdpTarget = Nothing
         Try
             Dim communityString As New OctetString(community)
             Dim agentParams As New AgentParameters(communityString)
@@ -44,7 +45,7 @@ Partial Public Class GetData
 
             Dim ipAddr As New IpAddress(ip)
             ' Standard SNMP port 161, 2000 ms timeout, one retry.
-            Dim target As New UdpTarget(CType(ipAddr, System.Net.IPAddress), 161, 2000, 1)
+            target = New UdpTarget(CType(ipAddr, System.Net.IPAddress), 161, 2000, 1)
 
             'PDU Request
             pduOutput = New Pdu(PduType.Get)
@@ -172,7 +173,7 @@ Partial Public Class GetData
                     _logger.TraceLog(ResourceStrings.GetString(82403441) & ip, ResourceStrings.GetString(82403332) & YE)
                     _logger.TraceLog(ResourceStrings.GetString(82403441) & ip, ResourceStrings.GetString(82403828) & DM)
                 Catch ex2 As Exception
-                    _logger.TraceLog(ResourceStrings.GetString(82403441) & ip, ResourceStrings.GetString(82403752) & ex.Message)
+                    _logger.TraceLog(ResourceStrings.GetString(82403441) & ip, ResourceStrings.GetString(82403752) & ex2.Message)
                 End Try
             End Try
 
@@ -272,6 +273,8 @@ Partial Public Class GetData
             _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
             GravaLogError()
+        Finally
+            If target IsNot Nothing Then target.Close()
         End Try
     End Sub
 
