@@ -101,7 +101,11 @@ Partial Public Class GetData
             response.VbList.Add(ResourceStrings.GetString(82436187)) ' 16
             response.VbList.Add(ResourceStrings.GetString(82436163))
             response.VbList.Add(ResourceStrings.GetString(82436139))
-            result = target.Request(response, aparam)
+            Try
+                result = target.Request(response, aparam)
+            Finally
+                target.Close()
+            End Try
             ' status is never reassigned below. Every insert_default call, the XML write and
             ' the printer update all get this same value.
             Dim status As String = ResourceStrings.GetString(82402837)
@@ -305,7 +309,7 @@ Partial Public Class GetData
                     End Try
 
                 Catch ex1 As Exception
-                    _logger.TraceLog(printer_ip, ex.Message)
+                    _logger.TraceLog(printer_ip, ex1.Message)
                 End Try
 
             End Try
