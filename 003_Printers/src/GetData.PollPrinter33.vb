@@ -98,7 +98,11 @@ Partial Public Class GetData
 
             ' The reply packet replaces the packet built in the Select Case. From that block only
             ' param.Version is still used.
-            data = target_impresora_BDT.Request(reply, param)
+            Try
+                data = target_impresora_BDT.Request(reply, param)
+            Finally
+                target_impresora_BDT.Close()
+            End Try
 
             Firmware_Version = ResourceStrings.GetString(82402837)
             ' data is typed Object, so members are reached late-bound through CallByName. The
