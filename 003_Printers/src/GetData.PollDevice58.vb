@@ -116,7 +116,11 @@ Partial Public Class GetData
             response.VbList.Add(ResourceStrings.GetString(82402605))
             response.VbList.Add(ResourceStrings.GetString(82398855))
 
-            response2 = target.Request(response, agentparam)
+            Try
+                response2 = target.Request(response, agentparam)
+            Finally
+                target.Close()
+            End Try
 
             ' E finalmente recebemos a resposta ! Ou dá timeout e entra no catch
             ind = ResourceStrings.GetString(82402837)
