@@ -115,7 +115,11 @@ Partial Public Class GetData
             ' packet is replaced by the response here. Everything below reads it by position, so
             ' adding, removing or reordering an Add shifts every index that is read. A request
             ' failure raised as SnmpException goes to the outer Catch.
-            packet = target.Request(pdu, param)
+            Try
+                packet = target.Request(pdu, param)
+            Finally
+                target.Close()
+            End Try
 
             Device_Xml = ResourceStrings.GetString(82402837)
             ' Index 1 of the split needs a ';' in the value. Without one, IndexOutOfRangeException
