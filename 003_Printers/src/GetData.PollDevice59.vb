@@ -79,6 +79,7 @@ Partial Public Class GetData
 
             ' Port 161, 2000 ms timeout, one retry per request.
             Dim target As New UdpTarget(CType(ipadd, System.Net.IPAddress), 161, 2000, 1)
+            Try
             Dim pdu As New Pdu(PduType.Get)
 
             ' The order of these adds fixes the VbList indexes read below, so a new OID must go at
@@ -93,6 +94,9 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436163))
 
             response = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim Endereco_MAC As String
             Dim name As String = ResourceStrings.GetString(82402837)
