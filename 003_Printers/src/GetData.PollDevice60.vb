@@ -34,6 +34,7 @@ Partial Public Class GetData
         Dim supplyCounter As Integer
         Dim descrParts As String()
         Dim supplyParts As String()
+        Dim target As UdpTarget = Nothing
 
         Try
             Dim communityString As OctetString = New OctetString(community)
@@ -66,7 +67,7 @@ Partial Public Class GetData
 
             Dim agentIp As New IpAddress(address)
             ' Port 161, 2000 ms timeout, one retry.
-            Dim target As New UdpTarget(agentIp, 161, 2000, 1)
+            target = New UdpTarget(agentIp, 161, 2000, 1)
             requestPdu = New Pdu(PduType.Get)
 
             ' The position of each Add here is the index read back below (0 to 13), so inserting,
@@ -314,6 +315,8 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440085) & address)
             _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440053) & ex.Message)
             _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82440169))
+        Finally
+            If target IsNot Nothing Then target.Close()
         End Try
 
     End Sub
