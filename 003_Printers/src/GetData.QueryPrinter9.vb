@@ -105,7 +105,11 @@ Partial Public Class GetData
 
       ' Response is typed Object, so every member access below is late-bound. A missing Pdu or
       ' index only fails at run time.
-      response = target.Request(requestPdu, agentParams)
+      Try
+        response = target.Request(requestPdu, agentParams)
+      Finally
+        target.Close()
+      End Try
 
       Dim profileName As String = ResourceStrings.GetString(82402837)
       ' The first value must hold at least one ';'. Otherwise nameParts(1) throws
@@ -233,9 +237,9 @@ Partial Public Class GetData
 
         '' Drum
         RecordDeviceMetrics(ipAddress, community, versionText, readDate, totalPages, faxSent, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), ResourceStrings.GetString(82399807), _dh.Drum_Photoconductor, _dh.Color_Cyan, printerName, profileName, _deviceSerial, description)
-        RecordDeviceMetrics(ipAddress, community, versionText, readDate, totalPages, faxSent, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), ResourceStrings.GetString(82400161), _dh.Drum_Photoconductor, _dh.Color_Cyan, printerName, profileName, _deviceSerial, description)
-        RecordDeviceMetrics(ipAddress, community, versionText, readDate, totalPages, faxSent, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), ResourceStrings.GetString(82400019), _dh.Drum_Photoconductor, _dh.Color_Cyan, printerName, profileName, _deviceSerial, description)
-        RecordDeviceMetrics(ipAddress, community, versionText, readDate, totalPages, faxSent, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), ResourceStrings.GetString(82400389), _dh.Drum_Photoconductor, _dh.Color_Cyan, printerName, profileName, _deviceSerial, description)
+        RecordDeviceMetrics(ipAddress, community, versionText, readDate, totalPages, faxSent, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), ResourceStrings.GetString(82400161), _dh.Drum_Photoconductor, _dh.Color_Magenta, printerName, profileName, _deviceSerial, description)
+        RecordDeviceMetrics(ipAddress, community, versionText, readDate, totalPages, faxSent, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), ResourceStrings.GetString(82400019), _dh.Drum_Photoconductor, _dh.Color_Yellow, printerName, profileName, _deviceSerial, description)
+        RecordDeviceMetrics(ipAddress, community, versionText, readDate, totalPages, faxSent, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), ResourceStrings.GetString(82400389), _dh.Drum_Photoconductor, _dh.Color_Black, printerName, profileName, _deviceSerial, description)
 
         '' Developer
         RecordDeviceMetrics(ipAddress, community, versionText, readDate, totalPages, faxSent, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), ResourceStrings.GetString(82410231), _dh.Developer, _dh.Color_Cyan, printerName, profileName, _deviceSerial, description)
