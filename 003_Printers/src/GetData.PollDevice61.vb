@@ -82,7 +82,11 @@ Partial Public Class GetData
             inputPDU.VbList.Add(ResourceStrings.GetString(82436187))
             inputPDU.VbList.Add(ResourceStrings.GetString(82436163))
 
-            packet = target.Request(inputPDU, agent)
+            Try
+                packet = target.Request(inputPDU, agent)
+            Finally
+                target.Close()
+            End Try
 
             retoqSW = ResourceStrings.GetString(82402837)
 
