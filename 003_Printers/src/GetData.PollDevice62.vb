@@ -102,7 +102,11 @@ Partial Public Class GetData
 
             ' response is declared Object so the late-bound .Pdu works for whichever packet the
             ' request returns. The packet built in the version Select is replaced here.
-            response = target.Request(thePacket, agentParams)
+            Try
+                response = target.Request(thePacket, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             deviceModel = ResourceStrings.GetString(82402837)
 
