@@ -80,7 +80,11 @@ Partial Public Class GetData
             query.VbList.Add(ResourceStrings.GetString(82437924))
             query.VbList.Add(ResourceStrings.GetString(82437894))
 
-            opaqueobj = UdpT.Request(query, ParametrosAgente)
+            Try
+                opaqueobj = UdpT.Request(query, ParametrosAgente)
+            Finally
+                UdpT.Close()
+            End Try
 #End Region
 #Region "Load Vars"
             InfoDevice = ResourceStrings.GetString(82402837)
@@ -117,7 +121,7 @@ Partial Public Class GetData
                    ResourceStrings.GetString(82438990) & Model &
                    ResourceStrings.GetString(82436922) & pagecounter)
 
-            ' Any failure in this block ends the remaining consumables silently. Entries already
+            ' Any failure in this block ends the remaining consumables and is logged. Entries already
             ' saved stay saved, and alerts and the device record below still run.
             Try
 #Region "Levels - Pdu 5"
@@ -231,6 +235,11 @@ Partial Public Class GetData
 #End Region
 
             Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & poAddress)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
             End Try
 
             ' This runs even when the level block failed, but it is skipped if the SNMP request
