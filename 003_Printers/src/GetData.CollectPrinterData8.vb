@@ -79,7 +79,11 @@ Partial Public Class GetData
 
             ' Pacote is declared As Object, so Pdu.VbList is bound late and a member error only
             ' shows up at runtime.
-            Pacote = Target.Request(Pdu, agent)
+            Try
+                Pacote = Target.Request(Pdu, agent)
+            Finally
+                Target.Close()
+            End Try
 
 
             Dim NameConsumer As String = ResourceStrings.GetString(82402837)
