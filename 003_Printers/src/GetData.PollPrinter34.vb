@@ -112,7 +112,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436139))
 
             ' Result is late-bound (Object), so .Pdu and .VbList are resolved at run time.
-            Result = target.Request(pdu, aparam)
+            Try
+                Result = target.Request(pdu, aparam)
+            Finally
+                target.Close()
+            End Try
 
             DeviceDescription = ResourceStrings.GetString(82402837)
 
@@ -197,7 +201,6 @@ Partial Public Class GetData
                 ' goes to the error log below.
                 SupplyParts = Result.Pdu.VbList(6).Value.ToString().Replace(ResourceStrings.GetString(82402819), ResourceStrings.GetString(82403324)).Split("@"c)
                 SupplyName = SupplyParts(0).Trim()
-                SupplySerial = SupplyParts(1).Trim()
                 Capacity = CInt(Result.Pdu.VbList(7).Value.ToString())
                 Level = CInt(Result.Pdu.VbList(8).Value.ToString())
                 SupplyNote = String.Empty
