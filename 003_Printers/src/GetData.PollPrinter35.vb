@@ -56,7 +56,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82443290))
             request.VbList.Add(ResourceStrings.GetString(82443730))
             request.VbList.Add(ResourceStrings.GetString(82443700))
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             deviceType = ResourceStrings.GetString(82402837)
             ' The value at index 0 must contain at least one ';', because element 1 is read
             ' next. An IndexOutOfRangeException is not an SnmpException, so it escapes this
@@ -81,16 +85,16 @@ Partial Public Class GetData
                 Case ResourceStrings.GetString(82437003) : statusText = ResourceStrings.GetString(82436958)
                 Case ResourceStrings.GetString(82436995) : statusText = ResourceStrings.GetString(82436943)
             End Select
-            ' The counters are reset to 0 here, so the report lines and the colour decision
-            ' rely only on the web counters. The SNMP total read above is replaced, and any
-            ' web failure reports zero.
+            ' The web counters start at 0 and the SNMP total read above is kept unless the
+            ' web page supplies its own total. The report lines are only written when every
+            ' web counter was read.
             colorCount = 0
-            totalCount = 0
+            Dim webCountersRead As Boolean = False
             copyCount = 0 : otherCount = 0 : printCount = 0
             Try
                 ' The web counters are read from fixed positions in the page text, split at
                 ' carriage returns, so a change in the page layout silently moves every
-                ' counter. Any failure here is swallowed, and the counters assigned before the
+                ' counter. Any failure here is logged, and the counters assigned before the
                 ' failure are kept. For example, a non-numeric entry at position 34 keeps
                 ' total, colour and print but leaves other and copy at 0.
                 webCounters = CallByName(Web_Request(ResourceStrings.GetString(82381403) & ipAddress & ResourceStrings.GetString(82409849), ResourceStrings.GetString(82407357)), ResourceStrings.GetString(82381822), CallType.Get, ControlChars.Cr)
@@ -101,16 +105,20 @@ Partial Public Class GetData
                 ' 38.
                 otherCount = CInt(webCounters(34)) + CInt(webCounters(38))
                 copyCount = CInt(webCounters(25))
-            Catch
+                webCountersRead = True
+            Catch ex As Exception
+                _logger.SPL_Error(hostName, ex.Message)
             End Try
             ' All five report lines share the same prefix of name, serial, date and host. Only
             ' the label and the counter differ, in the order total, print, colour, copy,
             ' other.
+            If webCountersRead Then
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82436922) & CStr(totalCount))
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82443894) & CStr(printCount))
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82443870) & CStr(colorCount))
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82390642) & CStr(copyCount))
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82437485) & CStr(otherCount))
+            End If
             ' A colour count of zero, including the zero left by a failed web read, takes the
             ' monochrome path, which only writes trace messages.
             Dim hasColor As Boolean = colorCount > 0
@@ -137,7 +145,7 @@ Partial Public Class GetData
                     ' values are not clamped.
                     supplyPercent = CInt(CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 10), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
                     supplyType = ResourceStrings.GetString(82392178)
-                    ' Every supply reading records the web total page count as its counter,
+                    ' Every supply reading records the total page count as its counter,
                     ' and supplyCode is always empty.
                     supplyCounter = totalCount
                     supplyColor = _dh.Color_Na
@@ -195,7 +203,8 @@ Partial Public Class GetData
                 _logger.SPL_Error(hostName, ResourceStrings.GetString(82409526) & ex.Message)
             End Try
             ' Alerts and events are gathered even when some or all supply readings failed.
-            ' Events receive the web total, which is 0 when the page could not be read.
+            ' Events receive the total page count, which is the SNMP total when the page
+            ' could not supply one.
             Alertas = GetDeviceAlerts(ipAddress, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, hostName, _deviceName, _deviceSerial, totalCount)
             Try
