@@ -119,7 +119,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82410707))
 
             ' The packets made in the Select are replaced by the reply here.
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             vendorName = ResourceStrings.GetString(82402837)
             ' response is Object, so its members are reached by name at run time. A wrong member
