@@ -82,7 +82,11 @@ Partial Public Class GetData
 
             ' An unanswered request throws SnmpException to the outer handler, so no alerts or XML
             ' are produced for that device.
-            result = target.Request(pdu, param)
+            Try
+                result = target.Request(pdu, param)
+            Finally
+                target.Close()
+            End Try
 
             Dim a_teste As String
             a_teste = "b"
