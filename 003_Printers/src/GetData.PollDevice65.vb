@@ -95,7 +95,11 @@ Partial Public Class GetData
             ' The packets created in the Select are replaced here by the reply. Option Strict Off
             ' lets response.Pdu bind late. VbList indexes follow the order of the six OIDs added
             ' above.
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             brandName = ResourceStrings.GetString(82402837)
 
