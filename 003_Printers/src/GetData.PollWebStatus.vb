@@ -211,9 +211,15 @@ Partial Public Class GetData
 
             Catch ex As Exception
 
-                ' This failure is only traced. Nothing is added to _errorLog and GravaLogError is
-                ' not called, unlike in PollSnmpStatus.
+                ' This failure is traced and also written to _errorLog through GravaLogError, as
+                ' in PollSnmpStatus.
                 _logger.TraceLog(ResourceStrings.GetString(82412688), ResourceStrings.GetString(82381909) + ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82404860))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + hostAddress)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
 
             End Try
 
@@ -293,7 +299,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82436187))
             request.VbList.Add(ResourceStrings.GetString(82436163))
 
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             manufacturer = ResourceStrings.GetString(82402837)
 
