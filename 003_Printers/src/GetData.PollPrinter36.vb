@@ -61,6 +61,7 @@ Partial Public Class GetData
             Dim agentIp As New IpAddress(address)
             ' Port 161, a 2000 ms timeout and one retry per request.
             Dim target As New UdpTarget(CType(agentIp, System.Net.IPAddress), 161, 2000, 1)
+            Try
 
             requestPdu = New Pdu(PduType.Get)
 
@@ -77,6 +78,9 @@ Partial Public Class GetData
 
             '* ENVIAR PACOTE
             response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' The values below are read from the response by position (0 to 5), so they must stay
             ' in the same order as the VbList.Add calls above.
