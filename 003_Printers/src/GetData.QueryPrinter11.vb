@@ -63,7 +63,7 @@ Partial Public Class GetData
             Dim saddress As New IpAddress(ip)
             ' Port 161 is the standard SNMP agent port. The request uses a 2000 ms timeout and one
             ' retry.
-            Dim Target As New UdpTarget(saddress, 161, 2000, 1)
+            Using Target As New UdpTarget(saddress, 161, 2000, 1)
             TNPacket = New Pdu(PduType.Get)
 
             ' The order of these fifteen OIDs fixes the response indexes 0 to 14 read below.
@@ -84,6 +84,7 @@ Partial Public Class GetData
             TNPacket.VbList.Add(ResourceStrings.GetString(82399398))
             TNPacket.VbList.Add(ResourceStrings.GetString(82399447))
             TNResponse = Target.Request(TNPacket, AgentParam)
+            End Using
 
             zPrintName = ResourceStrings.GetString(82402837)
             ' The first value must contain a ';'. Otherwise strs(1) throws
@@ -207,13 +208,14 @@ Partial Public Class GetData
             End Select
 
             Dim saddress As New IpAddress(ip)
-            Dim Target As New UdpTarget(saddress, 161, 2000, 1)
+            Using Target As New UdpTarget(saddress, 161, 2000, 1)
             TNPacket = New Pdu(PduType.Get)
             ' Add order sets the response indexes: 0 is description, 1 is maximum, 2 is level.
             TNPacket.VbList.Add(oidDesc)
             TNPacket.VbList.Add(oidMax)
             TNPacket.VbList.Add(oidLevel)
             TNResponse = Target.Request(TNPacket, AgentParam)
+            End Using
 
             ' Or does not short-circuit, so all three Equals calls run. pColorDesc must not be
             ' Nothing, because the resulting exception is outside the inner Try.

@@ -3,6 +3,7 @@ Imports System.Net
 Imports System.Net.Sockets
 
 Public Class UdpTarget
+    Implements IDisposable
     Private ReadOnly _endPoint As IPEndPoint
     Private ReadOnly _timeout As Integer
     Private ReadOnly _retries As Integer
@@ -120,6 +121,10 @@ Public Class UdpTarget
             _socket.Close()
             _socket = Nothing
         End If
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Close()
     End Sub
 
     Private Shared Function NextId() As Integer
