@@ -46,7 +46,11 @@ Partial Public Class [GetData]
             oPdu.VbList.Add(ResourceStrings.GetString(82439184))
             oPdu.VbList.Add(ResourceStrings.GetString(82391884))
 
-            Result = oUdptarget.Request(oPdu, oAgentparam)
+            Try
+                Result = oUdptarget.Request(oPdu, oAgentparam)
+            Finally
+                oUdptarget.Close()
+            End Try
 
             Vendor = Result.Pdu.VbList(0).Value.ToString
             Model = Result.Pdu.VbList(1).Value.ToString
@@ -79,21 +83,22 @@ Partial Public Class [GetData]
                 ' removes the filler string, reads the rest as hex and divides by 100. For
                 ' example, "2710" is 10000 and gives 100. "00FA" is 250, which gives 2.5, and CInt
                 ' rounds that to the even 2. If the marker is missing (IndexOf returns -1) or
-                ' fewer than 20 characters follow it, this throws, and the empty Catch skips the
-                ' toner row.
+                ' fewer than 20 characters follow it, this throws, and the Catch traces it and
+                ' skips the toner row.
                 Supply_Level = CInt(Convert.ToInt32(Supplies_Data.Substring(Supplies_Data.IndexOf(ResourceStrings.GetString(82392312)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100)
                 Supply_Color = _dh.Color_Black
 
                 ' The line has eleven semicolon-separated fields in a fixed order, and a value
                 ' containing a semicolon would shift every later field. The line is added before
-                ' SaveSupplyLevel, so if the save throws, the empty Catch leaves the line in
-                ' _detailLines with no saved row.
+                ' SaveSupplyLevel, so if the save throws, the Catch traces the error and leaves
+                ' the line in _detailLines with no saved row.
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & Stamp & ";" _
                           & Model & ";" & copias & ";" & Supply_Desc_part_number & ";" & Supply_Part_Ref & ";" & Supply_part_number & ";" _
                           & Supply_Name & ";" & Supply_Level & ";" & Supply_Color)
                 SaveSupplyLevel(_deviceName, _deviceSerial, Stamp, Vendor, Family, Model, Supply_Name, Supply_Color, _
                                 Supply_Desc_part_number, copias, Supply_Part_Ref, Supply_Level)
-            Catch
+            Catch ex As Exception
+                _logger.TraceLog(ResourceStrings.GetString(82438982) & Vendor & ResourceStrings.GetString(82413855) & Model, ex.Message)
             End Try
 
             Try
@@ -111,7 +116,8 @@ Partial Public Class [GetData]
                           & Supply_Name & ";" & Supply_Level & ";" & Supply_Color)
                 SaveSupplyLevel(_deviceName, _deviceSerial, Stamp, Vendor, Family, Model, Supply_Name, Supply_Color, _
                                 Supply_Desc_part_number, copias, Supply_Part_Ref, Supply_Level)
-            Catch
+            Catch ex As Exception
+                _logger.TraceLog(ResourceStrings.GetString(82438982) & Vendor & ResourceStrings.GetString(82413855) & Model, ex.Message)
             End Try
 
             Try
@@ -127,7 +133,8 @@ Partial Public Class [GetData]
                           & Supply_Name & ";" & Supply_Level & ";" & Supply_Color)
                 SaveSupplyLevel(_deviceName, _deviceSerial, Stamp, Vendor, Family, Model, Supply_Name, Supply_Color, _
                                 Supply_Desc_part_number, copias, Supply_Part_Ref, Supply_Level)
-            Catch
+            Catch ex As Exception
+                _logger.TraceLog(ResourceStrings.GetString(82438982) & Vendor & ResourceStrings.GetString(82413855) & Model, ex.Message)
             End Try
 
             Try
@@ -143,7 +150,8 @@ Partial Public Class [GetData]
                           & Supply_Name & ";" & Supply_Level & ";" & Supply_Color)
                 SaveSupplyLevel(_deviceName, _deviceSerial, Stamp, Vendor, Family, Model, Supply_Name, Supply_Color, _
                                 Supply_Desc_part_number, copias, Supply_Part_Ref, Supply_Level)
-            Catch
+            Catch ex As Exception
+                _logger.TraceLog(ResourceStrings.GetString(82438982) & Vendor & ResourceStrings.GetString(82413855) & Model, ex.Message)
             End Try
 
         Catch ex As SnmpException
@@ -202,7 +210,11 @@ Partial Public Class [GetData]
             oPdu.VbList.Add(strOID_Element)
             oPdu.VbList.Add(strOID_Level)
 
-            Result = oUdptarget.Request(oPdu, oAgentparam)
+            Try
+                Result = oUdptarget.Request(oPdu, oAgentparam)
+            Finally
+                oUdptarget.Close()
+            End Try
 
             ' Black, black K2 and N/A supplies report the black page counter, and every other
             ' color reports the color counter. strColor must not be Nothing, because this line is
@@ -292,7 +304,11 @@ Partial Public Class [GetData]
             oPdu.VbList.Add(strOID_Element)
             oPdu.VbList.Add(strOID_Level)
 
-            Result = oUdptarget.Request(oPdu, oAgentparam)
+            Try
+                Result = oUdptarget.Request(oPdu, oAgentparam)
+            Finally
+                oUdptarget.Close()
+            End Try
 
             If strColor.Equals(_dh.Color_Black) Or strColor.Equals(_dh.Color_Black_K2) Or strColor.Equals(_dh.Color_Na) Then
                 Counter = intCounterBlack
@@ -378,7 +394,11 @@ Partial Public Class [GetData]
             oPdu.VbList.Add(strOID_Element)
             oPdu.VbList.Add(strOID_Level)
 
-            Result = oUdptarget.Request(oPdu, oAgentparam)
+            Try
+                Result = oUdptarget.Request(oPdu, oAgentparam)
+            Finally
+                oUdptarget.Close()
+            End Try
 
             If strColor.Equals(_dh.Color_Black) Or strColor.Equals(_dh.Color_Black_K2) Or strColor.Equals(_dh.Color_Na) Then
                 Counter = intCounterBlack
