@@ -49,7 +49,7 @@ Partial Public Class GetData
             Dim agent As New SnmpSharpNet.IpAddress(DeviceIP)
             ' Port 161 with a 2000 ms timeout and one retry. A device that does not answer raises
             ' SnmpException, which is only logged.
-            Dim target As New UdpTarget(agent, 161, 2000, 1)
+            Using target As New UdpTarget(agent, 161, 2000, 1)
             pdu = New Pdu(PduType.Get)
 
             ' The response keeps request order, so index 0 is the toner value, 1 the maximum and 2
@@ -59,6 +59,7 @@ Partial Public Class GetData
             pdu.VbList.Add(ObjId_Level)
 
             paramsVersion = target.Request(pdu, param)
+            End Using
 
             ' Or evaluates all three Equals calls. A Nothing Color throws NullReferenceException,
             ' which the SnmpException handler does not catch, so it reaches the caller.
@@ -133,7 +134,7 @@ Partial Public Class GetData
             End Select
 
             Dim agent As New SnmpSharpNet.IpAddress(DeviceIP)
-            Dim target As New UdpTarget(agent, 161, 2000, 1)
+            Using target As New UdpTarget(agent, 161, 2000, 1)
             pdu = New Pdu(PduType.Get)
 
             pdu.VbList.Add(ObjId_Toner)
@@ -141,6 +142,7 @@ Partial Public Class GetData
             pdu.VbList.Add(ObjId_Level)
 
             paramsVersion = target.Request(pdu, param)
+            End Using
 
             If Color.Equals(_dh.Color_Black) Or Color.Equals(_dh.Color_Black_K2) Or Color.Equals(_dh.Color_Na) Then
                 colInt = Pos_IN
@@ -209,7 +211,7 @@ Partial Public Class GetData
             End Select
 
             Dim agent As New SnmpSharpNet.IpAddress(DeviceIP)
-            Dim target As New UdpTarget(agent, 161, 2000, 1)
+            Using target As New UdpTarget(agent, 161, 2000, 1)
             pdu = New Pdu(PduType.Get)
 
             ' Response indices follow this order: 0 model, 1 colour, 2 and 3 readings, 4 status
@@ -224,6 +226,7 @@ Partial Public Class GetData
             pdu.VbList.Add(Res.GetString(82436163))
 
             paramsVersion = target.Request(pdu, param)
+            End Using
 
             ' DeviceSeria is a fixed resource string, not a value read from the device.
             DeviceSeria = Res.GetString(82408263)
