@@ -58,12 +58,13 @@ Partial Public Class GetData
             Dim peerIP As New IpAddress(IP)
             ' Port 161 is the standard SNMP agent port. Each request waits 2000 ms and is
             ' retried once.
-            Dim target As New UdpTarget(CType(peerIP, System.Net.IPAddress), 161, 2000, 1)
+            Using target As New UdpTarget(CType(peerIP, System.Net.IPAddress), 161, 2000, 1)
             Dim requestPDU As New Pdu(PduType.Get)
             ' This request carries an empty PDU and its reply is discarded. It runs before the
             ' per-value queries, so a library SnmpException raised here goes straight to the
             ' outer handler.
             target.Request(requestPDU, param)
+            End Using
 
             SystemDescr = QueryValueText(IP, COMUNIDADE, VERSAO_SNMP, ResourceStrings.GetString(82386066))
             MANUFACTURER = ResourceStrings.GetString(82408263)
@@ -73,7 +74,7 @@ Partial Public Class GetData
 
             ' DETERMINA O STATUS
             StatusEquipamento = String.Empty
-            StatusCode = QueryValueText(IP, COMUNIDADE, VERSAO_SNMP, ResourceStrings.GetString(82442456))
+            StatusCode = QueryValueText(IP, COMUNIDADE, VERSAO_SNMP, ResourceStrings.GetString(82436139))
             ' If StatusCode matches none of the five codes, StatusEquipamento stays empty and
             ' an empty status is saved.
             Select Case StatusCode
@@ -189,7 +190,7 @@ Partial Public Class GetData
             ' Prepare the peer address from the user input
             ' Our user will enter it as a string, but we need it as a IPAddress
             Dim peerIP As New IpAddress(IP)
-            Dim target As New UdpTarget(CType(peerIP, System.Net.IPAddress), 161, 2000, 1)
+            Using target As New UdpTarget(CType(peerIP, System.Net.IPAddress), 161, 2000, 1)
             requestPDU = New Pdu(PduType.Get)
             ' Order matters here: each OID's position in VbList is the index read back below
             ' (0 SystemDescr, 1 TAG_ASSET, 2 SystemName, 3 SERIAL, 4 StatusCode, 5 PrintTOT, 6
@@ -207,6 +208,7 @@ Partial Public Class GetData
             ' above is replaced by this reply, so only param.Version from that block has any
             ' effect.
             reply = target.Request(requestPDU, param)
+            End Using
 
             MANUFACTURER = ResourceStrings.GetString(82408263)
             ' reply is typed Object, so each field is reached through late-bound CallByName.
