@@ -80,7 +80,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82436187))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
 
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             deviceType = ResourceStrings.GetString(82408263)
 
