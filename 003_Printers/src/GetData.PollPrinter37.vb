@@ -12,11 +12,11 @@ Partial Public Class GetData
         ' Only SnmpException is caught at this level, so any other exception raised before the
         ' write step (a failed cast, an overflow, a missing varbind) goes to the caller and is not
         ' added to _errorLog.
+        Dim target As UdpTarget = Nothing
         Try
 
             Dim rw As AgentParameters                                               ' Setando parametros do SNMP
             Dim enterprise As OctetString
-            Dim target As UdpTarget
             Dim v3Msg As Pdu
             Dim rawp3 As Object
             Dim serie As String
@@ -217,6 +217,8 @@ Partial Public Class GetData
             _errorLog.Add(ResourceStrings.GetString(82438662))
             GravaLogError()
 
+        Finally
+            If target IsNot Nothing Then target.Close()
         End Try
 
     End Sub
