@@ -77,7 +77,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add("1.3.6.1.4.1.18334.1.1.1.5.7.2.2.1.5.1.1.14.1.1.17")
             requestPdu.VbList.Add("1.3.6.1.4.1.18334.1.1.1.5.7.2.2.1.5.1.1.14.1.1.10")
             requestPdu.VbList.Add("1.3.6.1.4.1.18334.1.1.1.5.7.2.2.1.5.1.1.14.1.1.8")
-            pkt = target.Request(requestPdu, agentParams)
+            Try
+                pkt = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' This holds the same OID text as secondOid. Both are passed separately to dm.
             Dim statusDescription As String = "1.3.6.1.4.1.18334.1.1.1.5.7.2.2.1.5.1.1.14.2.1.3"
             ' The VbList indexes follow the order of the Adds above (0 is ...14.1.1.11, 1 is .12,
