@@ -143,7 +143,7 @@ Partial Public Class GetData
                 black_percent = CInt(supply_level / supply_capacity * 100)
 
                 'Get Toner Levels in %
-                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & black_percent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & black_percent & ResourceStrings.GetString(82438990) & _dh.Color_Black)
 
                 ' Black toner is recorded against the total page counter, while the three
                 ' colour toners use the colour counter.
@@ -213,7 +213,7 @@ Partial Public Class GetData
                 ' Level 2000 of capacity 8000 gives 25.
                 magenta_percent = CInt(supply_level / supply_capacity * 100)
 
-                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_color & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & magenta_percent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_color & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & magenta_percent & ResourceStrings.GetString(82438990) & _dh.Color_Magenta)
 
                 ' The write happens only after the detail line has been added. If the write
                 ' throws, the detail line stays in the list even though the Catch logs a
@@ -247,7 +247,7 @@ Partial Public Class GetData
                 ' Level 0 gives 0 percent. Only a capacity of 0 leads to the overflow path.
                 yellow_percent = CInt(supply_level / supply_capacity * 100)
 
-                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_color & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & yellow_percent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_color & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & yellow_percent & ResourceStrings.GetString(82438990) & _dh.Color_Yellow)
 
                 SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_color, supply_part_number, yellow_percent)
 
@@ -281,7 +281,7 @@ Partial Public Class GetData
                 ' A level above capacity is not capped. Level 120 of capacity 100 gives 120.
                 transfer_percent = CInt(supply_level / supply_capacity * 100)
 
-                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & transfer_percent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & transfer_percent & ResourceStrings.GetString(82438990) & _dh.Color_Na)
 
                 ' Transfer unit, image transfer kit, maintenance kit and waste toner all use
                 ' the total page counter.
@@ -313,7 +313,7 @@ Partial Public Class GetData
                 supply_level = CInt(QueryValueText(ipAddress, snmpCommunity, snmpVersion, ResourceStrings.GetString(82437066)))
                 image_transfer_kit_percent = CInt(supply_level / supply_capacity * 100)
 
-                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & image_transfer_kit_percent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & image_transfer_kit_percent & ResourceStrings.GetString(82438990) & _dh.Color_Na)
 
                 SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, image_transfer_kit_percent)
 
@@ -345,7 +345,7 @@ Partial Public Class GetData
                 ' CInt throw, and the block logs and moves on.
                 maintenance_kit_percent = CInt(supply_level / supply_capacity * 100)
 
-                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & maintenance_kit_percent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & maintenance_kit_percent & ResourceStrings.GetString(82438990) & _dh.Color_Na)
 
                 SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, maintenance_kit_percent)
 
@@ -377,7 +377,7 @@ Partial Public Class GetData
                 ' alerts below.
                 waste_toner_percent = CInt(supply_level / supply_capacity * 100)
 
-                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & waste_toner_percent & ResourceStrings.GetString(82438990) & _dh.Color_Cyan)
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hora_cadastro & ResourceStrings.GetString(82438990) & device_identifier & ResourceStrings.GetString(82438990) & counter_total_all & ResourceStrings.GetString(82438990) & supply_description & ResourceStrings.GetString(82438990) & supply_part_number & ResourceStrings.GetString(82438990) & supply_serial & ResourceStrings.GetString(82438990) & supply_type & ResourceStrings.GetString(82438990) & waste_toner_percent & ResourceStrings.GetString(82438990) & _dh.Color_Na)
 
                 SaveSupplyLevel(_deviceName, _deviceSerial, hora_cadastro, device_model, device_manufactor, device_identifier, supply_type, supply_color, supply_description, counter_total_all, supply_part_number, waste_toner_percent)
 
