@@ -97,7 +97,11 @@ Partial Public Class GetData
             pkt.VbList.Add(ResourceStrings.GetString(82436163))
             ' From here on, snmp holds the response returned by Request, and all reads below go
             ' through that object.
-            snmp = target.Request(pkt, parameters)
+            Try
+                snmp = target.Request(pkt, parameters)
+            Finally
+                target.Close()
+            End Try
 
             org = ResourceStrings.GetString(82408263)
 
