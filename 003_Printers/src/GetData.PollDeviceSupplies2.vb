@@ -95,7 +95,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
 
             '* Send request and retrieve the response
-            result = target.Request(requestPdu, agentParams)
+            Try
+                result = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' mName is a fixed resource string, not a device value, and mModel stays empty. Both
             ' are passed on unchanged.
@@ -305,7 +309,11 @@ Partial Public Class GetData
 
 
             '* Send request and retrieve the response
-            result = target.Request(requestPdu, agentParams)
+            Try
+                result = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim mName As String = ResourceStrings.GetString(82408263)
             Dim mSerie As String = result.Pdu.VbList(0).Value.ToString
