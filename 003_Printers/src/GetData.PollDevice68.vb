@@ -73,7 +73,11 @@ Partial Public Class GetData
                 .VbList.Add(ResourceStrings.GetString(82436163))
 
                 'Make an SNMP request
-                dPacoteRecebido = dTarget.Request(dOIDs, dAgentParameters)
+                Try
+                    dPacoteRecebido = dTarget.Request(dOIDs, dAgentParameters)
+                Finally
+                    dTarget.Close()
+                End Try
             End With
 
             ' The device name comes from resources, not from the response.
