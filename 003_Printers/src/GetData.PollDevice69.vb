@@ -87,7 +87,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436163))
 
             ' Make SNMP request
-            protocolVersion = target.Request(pdu, agentParams)
+            Try
+                protocolVersion = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' The system name comes from a fixed resource string, not from the device.
             Dim strSysName As String = ResourceStrings.GetString(82408263)
@@ -283,7 +287,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436163))
 
             ' Make SNMP request
-            protocolVersion = target.Request(pdu, agentParams)
+            Try
+                protocolVersion = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim strSysName As String = ResourceStrings.GetString(82408263)
             Dim strSysDescr As String = CallByName(CallByName(CallByName(protocolVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
