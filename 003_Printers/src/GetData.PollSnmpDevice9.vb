@@ -56,6 +56,7 @@ Partial Public Class GetData
             Dim peer As New SnmpSharpNet.IpAddress(ipAddress)
             ' Port 161 is the standard SNMP agent port; 2000 ms timeout with one retry.
             Dim target As New UdpTarget(CType(peer, System.Net.IPAddress), 161, 2000, 1)
+            Try
             Dim pdu As New Pdu(PduType.[Get])
 
             ' The order of these eight entries is relied on below, where replies are read by
@@ -74,6 +75,9 @@ Partial Public Class GetData
             ' aParam.Version; a version string matching none of the cases leaves Version at its
             ' default.
             result = target.Request(pdu, CType(aParam, IAgentParameters))
+            Finally
+                target.Close()
+            End Try
 
             ' snDevice is a fixed resource string, not a value read from the device.
             Dim snDevice As String = ResourceStrings.GetString(82408263)
