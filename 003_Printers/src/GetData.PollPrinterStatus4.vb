@@ -96,7 +96,11 @@ Partial Public Class GetData
 
             ' A request failure raised as SnmpException goes to the outer Catch before anything is
             ' recorded.
-            resultado = target1.Request(pduConsulta, parametros)
+            Try
+                resultado = target1.Request(pduConsulta, parametros)
+            Finally
+                target1.Close()
+            End Try
 
             oidBase = ResourceStrings.GetString(82408263)
 
