@@ -85,7 +85,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82436187))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
 
-            pkt = target.Request(requestPdu, param2)
+            Try
+                pkt = target.Request(requestPdu, param2)
+            Finally
+                target.Close()
+            End Try
 
             strLinhaDetail = ResourceStrings.GetString(82408263)
 
