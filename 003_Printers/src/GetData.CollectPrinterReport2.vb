@@ -75,7 +75,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82408234))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436187))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
-            result = target.Request(requestPdu, param)
+            Try
+                result = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
             ' The manufacturer is a fixed string, not a value read from the device.
             manufacturer = ResourceStrings.GetString(82408263)
             ' The index passed to the middle CallByName (0 to 7) is a position that matches the
@@ -227,7 +231,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82408234))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436187))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
-            result = target.Request(requestPdu, param)
+            Try
+                result = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
             manufacturer = ResourceStrings.GetString(82408263)
             ' Indexes 0 to 7 follow the order of the Add calls above. Keep the two in step.
             description = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
