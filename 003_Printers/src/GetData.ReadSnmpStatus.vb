@@ -72,7 +72,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436163))
 
             'Make SNMP request
-            CPacket = target.Request(pdu, Credential)
+            Try
+                CPacket = target.Request(pdu, Credential)
+            Finally
+                target.Close()
+            End Try
 
             Dim Icao1 As String = ResourceStrings.GetString(82408263)
             ' CPacket is typed As Object, so Pdu and VbList are resolved at run time. This
@@ -360,7 +364,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82390088))
 
             'Make SNMP request
-            result = target.Request(pdu, Credential)
+            Try
+                result = target.Request(pdu, Credential)
+            Finally
+                target.Close()
+            End Try
 
             Dim IcaoV As String = result.Pdu.VbList(0).Value.ToString()
 
