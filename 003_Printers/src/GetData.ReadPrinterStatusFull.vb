@@ -72,7 +72,11 @@ Partial Public Class GetData
             ' The call blocks until a reply arrives or the timeout and single retry run out.
             ' SnmpSharpNet raises SnmpException when no reply comes, and the outer handler catches
             ' it.
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             resultStatus = ResourceStrings.GetString(82408263)
             ' The number after CallType.Get picks a variable binding by position, and SNMP returns
@@ -268,7 +272,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82439498))
             request.VbList.Add(ResourceStrings.GetString(82390088))
 
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' These are positional reads like in ReadPrinterStatusFull, but the request order here
             ' is different. statusValue comes from position 3, totalCounter from position 4 and
