@@ -88,7 +88,11 @@ Partial Public Class GetData
             SnmpPacket.VbList.Add(ResourceStrings.GetString(82436163))
 
             ' Enviar o GET request
-            pktReceive = PrinterTarget.Request(SnmpPacket, oAgentParam)
+            Try
+                pktReceive = PrinterTarget.Request(SnmpPacket, oAgentParam)
+            Finally
+                PrinterTarget.Close()
+            End Try
 
             Dim Mrc As String = ResourceStrings.GetString(82408263)
             Dim Mdl As String = pktReceive.Pdu.VbList(0).Value.ToString
@@ -269,7 +273,11 @@ Partial Public Class GetData
             SnmpPacket.VbList.Add(ResourceStrings.GetString(82390088))
 
             ' Enviar o GET request
-            pktReceive = PrinterTarget.Request(SnmpPacket, oAgentParam)
+            Try
+                pktReceive = PrinterTarget.Request(SnmpPacket, oAgentParam)
+            Finally
+                PrinterTarget.Close()
+            End Try
 
             Dim Mdl As String = pktReceive.Pdu.VbList(0).Value.ToString
             Dim Mrc As String = ResourceStrings.GetString(82408263)
