@@ -85,7 +85,11 @@ Partial Public Class GetData
             ' SnmpPacketVersion is declared as Object, so the .Pdu.VbList accesses below are
             ' late-bound and resolved at run time. A wrong member name fails only when this code
             ' runs.
-            SnmpPacketVersion = target.Request(requestPdu, parameters)
+            Try
+                SnmpPacketVersion = target.Request(requestPdu, parameters)
+            Finally
+                target.Close()
+            End Try
 
             'the result is placed in another pdu Result and can be viewed with foreach or for
             deviceLabel = ResourceStrings.GetString(82408263) 'DEVICE
@@ -302,7 +306,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82408234))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436187))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
-            SnmpPacketVersion = target.Request(requestPdu, parameters)
+            Try
+                SnmpPacketVersion = target.Request(requestPdu, parameters)
+            Finally
+                target.Close()
+            End Try
 
             'the result is placed in another pdu Result and can be viewed with foreach or for
             deviceLabel = ResourceStrings.GetString(82408263) 'DEVICE
