@@ -140,6 +140,8 @@ Partial Public Class GetData
     ''' </summary>
     Private Sub ProcessSnmpDevice(ByVal _Name As String, ByVal _Community As String, ByVal _Version As String, ByVal _Registro As Boolean)
 
+        Dim _peer As UdpTarget = Nothing
+
         Try
 
             Dim _Modelo As String,
@@ -191,7 +193,7 @@ Partial Public Class GetData
 
             ' Port 161 with a 2000 ms timeout and 1 retry. An unreachable device takes up to two
             ' sends, about 4 s, before the request fails.
-            Dim _peer As UdpTarget = New UdpTarget(target, 161, 2000, 1)
+            _peer = New UdpTarget(target, 161, 2000, 1)
 
             _PDU = New Pdu(PduType.Get)
 
@@ -404,6 +406,10 @@ Partial Public Class GetData
             _errorLog.Add(ResourceStrings.GetString(82438662))
 
             GravaLogError()
+
+        Finally
+
+            If _peer IsNot Nothing Then _peer.Close()
 
         End Try
 
