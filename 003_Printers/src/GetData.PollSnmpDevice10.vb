@@ -105,7 +105,11 @@ Partial Public Class GetData
 
             ' The request goes to UDP port 161 with a 2000 ms timeout and one retry. A printer
             ' that does not answer ends in an SnmpException, handled by the outer Catch.
-            objPack = deviceSNMP.Request(pdu, printPrivacy)
+            Try
+                objPack = deviceSNMP.Request(pdu, printPrivacy)
+            Finally
+                deviceSNMP.Close()
+            End Try
 
             deviceName = objPack.VbList.Item(0).Value.ToString
 
