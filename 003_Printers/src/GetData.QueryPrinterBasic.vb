@@ -79,7 +79,11 @@ Partial Public Class GetData
             Pdu.VbList.Add(ResourceStrings.GetString(82390088))
 
             ' Make SNMP request
-            Req = Target.Request(Pdu, AgentParam)
+            Try
+                Req = Target.Request(Pdu, AgentParam)
+            Finally
+                Target.Close()
+            End Try
 
             ' Req is typed Object, so the reply is read late-bound through CallByName: a property
             ' of the packet, then the indexed entry, then its value as text. A missing entry or
@@ -275,7 +279,11 @@ Partial Public Class GetData
             Pdu.VbList.Add(ResourceStrings.GetString(82390088))
 
             ' Make SNMP request
-            Req = Target.Request(Pdu, AgentParam)
+            Try
+                Req = Target.Request(Pdu, AgentParam)
+            Finally
+                Target.Close()
+            End Try
 
             deviceName = CallByName(CallByName(CallByName(Req, ResourceStrings.GetString(82414544), CallType.Get),
                                                ResourceStrings.GetString(82414538), CallType.Get, 0),
