@@ -59,7 +59,11 @@ Partial Public Class GetData
          ' The reply replaces the packet object built in the Select above, so only the Version
          ' chosen there affects the request. Result is late-bound, so the VbList reads below are
          ' resolved at run time.
-         result = target.Request(pdu, aParamV1)
+         Try
+            result = target.Request(pdu, aParamV1)
+         Finally
+            target.Close()
+         End Try
          ' Reply indexes follow the order of the VbList.Add calls above. Inserting, removing or
          ' reordering an Add shifts every index read here and below.
          sysUptimeSamsungV1 = result.Pdu.VbList(0).Value.ToString()
@@ -186,7 +190,11 @@ Partial Public Class GetData
          pdu.VbList.Add(ResourceStrings.GetString(82436187))
          pdu.VbList.Add(ResourceStrings.GetString(82436163))
          ' Make SNMP request
-         result = target.Request(pdu, aParam)
+         Try
+            result = target.Request(pdu, aParam)
+         Finally
+            target.Close()
+         End Try
 
          jobPages = ResourceStrings.GetString(82408263)
          jobQueued = ResourceStrings.GetString(82413024)
