@@ -88,7 +88,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82436187))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
 
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             '-----------------------------------------------------------------
 
             deviceType = ResourceStrings.GetString(82408263)
@@ -466,7 +470,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439498))
             requestPdu.VbList.Add(ResourceStrings.GetString(82390088))
 
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             '-----------------------------------------------------------------
 
             modelName = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
