@@ -88,7 +88,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436187))
             pdu.VbList.Add(ResourceStrings.GetString(82436163))
 
-            result = snmpAgent.Request(pdu, param)
+            Try
+                result = snmpAgent.Request(pdu, param)
+            Finally
+                snmpAgent.Close()
+            End Try
 
             ' serialNumber is a fixed resource value, not a reply from the device. The
             ' device's own serial travels as _deviceSerial.
@@ -297,7 +301,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436187))
             pdu.VbList.Add(ResourceStrings.GetString(82436163))
 
-            result = snmpagent.Request(pdu, parameters)
+            Try
+                result = snmpagent.Request(pdu, parameters)
+            Finally
+                snmpagent.Close()
+            End Try
 
             serie = ResourceStrings.GetString(82408263)
             info2 = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
