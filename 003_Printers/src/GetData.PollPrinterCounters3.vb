@@ -118,7 +118,11 @@ Partial Public Class GetData
             ' The packet created in the Select Case is replaced by the response object. result is
             ' typed Object, so result.Pdu is resolved late at run time. An SnmpException raised by
             ' the request goes to the outer Catch, which logs it with strip.
-            result = target.Request(pduBusca, objVersao)
+            Try
+                result = target.Request(pduBusca, objVersao)
+            Finally
+                target.Close()
+            End Try
 
             ' The manufacturer comes from a resource string and is not read from the device. All
             ' shown code passes it unchanged to GetInfoLog and the inventory writers.
