@@ -15,6 +15,7 @@ Partial Public Class GetData
     ''' instead.
     ''' </summary>
     Private Sub PollDevice72(ByVal hostAddress As String, ByVal community As String, ByVal versionName As String, ByVal flag As Boolean)
+        Dim target As UdpTarget = Nothing
         Try
             ' Set before any network work, so it holds this value even when the poll fails.
             DeviceHomolog = ResourceStrings.GetString(82437252)
@@ -65,7 +66,7 @@ Partial Public Class GetData
             End Select
             Dim agentAddress As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(hostAddress)
             ' Port 161, a 2000 ms timeout and 1 retry.
-            Dim target As UdpTarget = New UdpTarget(CType(agentAddress, System.Net.IPAddress), 161, 2000, 1)
+            target = New UdpTarget(CType(agentAddress, System.Net.IPAddress), 161, 2000, 1)
             request = New Pdu(PduType.Get)
             ' Each position below is read back by index further down, so inserting or removing
             ' an entry shifts every later index. The string added here and at index 12 is the
@@ -164,7 +165,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82437485) & CStr(extraCounter3))
 
             ' The five supplies are handled in order: cyan, magenta, yellow, black, then waste
-            ' toner. Any exception skips the rest without logging anything. Readings already
+            ' toner. Any exception skips the rest and is written to the error log. Readings already
             ' saved stay saved.
             Try
                 supplyDescription = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString().Trim()
@@ -231,6 +232,11 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & CStr(totalPages) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(supplyLevel) & ResourceStrings.GetString(82438990) & supplyColor)
                 SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceInfo, sourceName, serialNumber, supplyType, supplyColor, supplyDescription, supplyPages, supplyPart, supplyLevel)
             Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & hostAddress)
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                Call GravaLogError()
             End Try
 
             ' These run even if the supply block failed. Their exceptions are not caught here
@@ -270,6 +276,8 @@ Partial Public Class GetData
             _errorLog.Add(ResourceStrings.GetString(82438662))
             Call GravaLogError()
 
+        Finally
+            If target IsNot Nothing Then target.Close()
         End Try
 
     End Sub
