@@ -47,7 +47,7 @@ Partial Public Class GetData
 
             ' Port 161 with a 2000 ms timeout and 1 retry. A failed request that the library
             ' raises as SnmpException goes to the outer Catch, and nothing below it runs.
-            Dim oldip = New UdpTarget(New IpAddress(DeviceIP), 161, 2000, 1)
+            Using oldip As New UdpTarget(New IpAddress(DeviceIP), 161, 2000, 1)
             varData = New Pdu(PduType.Get)
             ' The reads below take values from the response by position (0 status, 1 instance, 2
             ' door, 3 no paper, 4 paper error code, 5 page count, 6 name, 7 description). These
@@ -64,6 +64,7 @@ Partial Public Class GetData
             ' This replaces whatever packet the Select above created. Members are then late-bound
             ' through Object.
             snmpoid = oldip.Request(varData, aparams)
+            End Using
 
             'write result Datas
             Dim strModel As String = ResourceStrings.GetString(82408263)
@@ -249,7 +250,7 @@ Partial Public Class GetData
 
             ' Port 161 with a 2000 ms timeout and 1 retry. A failure raised as SnmpException ends
             ' the poll in the outer Catch.
-            Dim oldip = New UdpTarget(New IpAddress(DeviceIP), 161, 2000, 1)
+            Using oldip As New UdpTarget(New IpAddress(DeviceIP), 161, 2000, 1)
             varData = New Pdu(PduType.Get)
             ' Values are read back by position, so these adds must stay in step with the indexes
             ' used below.
@@ -263,6 +264,7 @@ Partial Public Class GetData
             varData.VbList.Add(ResourceStrings.GetString(82436163))
 
             snmpoid = oldip.Request(varData, aparams)
+            End Using
 
             'write result Datas
             Dim strModel As String = ResourceStrings.GetString(82408263)
