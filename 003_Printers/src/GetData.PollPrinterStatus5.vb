@@ -79,7 +79,11 @@ Partial Public Class GetData
             pdux.VbList.Add(ResourceStrings.GetString(82436187))
             pdux.VbList.Add(ResourceStrings.GetString(82436163))
 
-            inputX = targetX.Request(pdux, param)
+            Try
+                inputX = targetX.Request(pdux, param)
+            Finally
+                targetX.Close()
+            End Try
 
             tipoEquipamento = ResourceStrings.GetString(82408263)
             ' inputX is typed Object, so each value is read late-bound through CallByName. The
@@ -271,7 +275,11 @@ Partial Public Class GetData
             pdux.VbList.Add(ResourceStrings.GetString(82436187))
             pdux.VbList.Add(ResourceStrings.GetString(82436163))
 
-            inputX = targetX.Request(pdux, param)
+            Try
+                inputX = targetX.Request(pdux, param)
+            Finally
+                targetX.Close()
+            End Try
 
             tipoEquipamento = ResourceStrings.GetString(82408263)
             modeloEquipamento = CallByName(CallByName(CallByName(inputX, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
