@@ -31,8 +31,8 @@ Partial Public Class GetData
             Dim detailText1 As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82408655))
             Dim detailText2 As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82442456))
             deviceId = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82390088))
-            Dim detailText3 As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82436187))
-            Dim detailText4 As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82436163))
+            Dim detailText4 As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82436187))
+            Dim detailText3 As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82436163))
             Dim detailText5 As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82349264))
             statusText = String.Empty
             statusCode = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82442432))
@@ -176,7 +176,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82436163))
 
             'Execute SNMP GET with supplied parameters
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             manufacturer = ResourceStrings.GetString(82408263)
             ' The response is late-bound through CallByName with resource-held member names and
