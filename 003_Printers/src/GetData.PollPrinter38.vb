@@ -14,6 +14,7 @@ Partial Public Class GetData
 	''' instead of being thrown.
 	''' </summary>
 	Private Sub PollPrinter38(ByVal ip As String, ByVal comunidadename As String, ByVal versao As String, ByVal monochrome As Boolean)
+		Dim paraSnmp As UdpTarget = Nothing
 		Try
 			Dim PPC As Pdu
 
@@ -52,7 +53,7 @@ Partial Public Class GetData
 			Dim ip1 As New IpAddress(ip)
 			' UdpTarget uses port 161 (the standard SNMP agent port), a 2000 ms timeout and 1
 			' retry.
-			Dim paraSnmp As New UdpTarget(ip1, 161, 2000, 1)
+			paraSnmp = New UdpTarget(ip1, 161, 2000, 1)
 
 			'PDU to hold the request values
 			PPC = New Pdu(PduType.Get)
@@ -179,6 +180,10 @@ Partial Public Class GetData
 			_errorLog.Add(ResourceStrings.GetString(82438662))
 
 			GravaLogError()
+		Finally
+			If paraSnmp IsNot Nothing Then
+				paraSnmp.Close()
+			End If
 		End Try
 	End Sub
 
