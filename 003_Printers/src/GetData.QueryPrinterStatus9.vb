@@ -67,7 +67,11 @@ Partial Public Class GetData
 
             'Chamada do SNMP GET
             'Resultado gravado no packet
-            packet = target.Request(pdu, agentParams)
+            Try
+                packet = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             sourceTag = ResourceStrings.GetString(82408263)
 
