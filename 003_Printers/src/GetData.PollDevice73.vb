@@ -73,7 +73,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436187))
             pdu.VbList.Add(ResourceStrings.GetString(82436163))
 
-            Packet = target.Request(pdu, param)
+            Try
+                Packet = target.Request(pdu, param)
+            Finally
+                target.Close()
+            End Try
 
             DeviceClass = ResourceStrings.GetString(82408263)
             ' The VbList indices follow the order of the Add calls above. Reordering those Adds
