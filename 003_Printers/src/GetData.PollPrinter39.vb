@@ -92,7 +92,11 @@ Partial Public Class GetData
             ' The reply is read by position: 0-7 identity, status and total; 10 counter; 13-24
             ' cyan, magenta, yellow and black as name, maximum, current. Reordering or inserting
             ' keys above shifts every index read below.
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim reportType As String = ResourceStrings.GetString(82349226)
             Dim deviceId As String = packet.Pdu.VbList(0).Value.ToString
@@ -159,7 +163,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82437538) & groupCountB)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82437485) & singleCount)
 
-            ' Any failure in this block, such as a zero maximum, silently ends it. Supplies
+            ' Any failure in this block, such as a zero maximum, is logged and ends it. Supplies
             ' already added and saved stay; the remaining ones are skipped, and alerts and the
             ' device report still run.
             Try
@@ -233,7 +237,13 @@ Partial Public Class GetData
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyExtra & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
                 SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, deviceId, reportType, serialNumber, supplyType, supplyColor, supplyName, supplyCounter, supplyPart, supplyLevel)
-            Catch
+            Catch ex As Exception
+
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & host)
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
 
             End Try
 
