@@ -199,7 +199,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82442902))
             pdu.VbList.Add(ResourceStrings.GetString(82442856))
 
-            packet = target.Request(pdu, oidParams)
+            Try
+                packet = target.Request(pdu, oidParams)
+            Finally
+                target.Close()
+            End Try
 
             manufacturer = ResourceStrings.GetString(82349226)
             ' Each reply value is read through late-bound member access, using its position in the
@@ -247,7 +251,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & updateDate & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82379870) & CStr(copyCounter))
 
             ' A failure on any supply ends this block. Supplies already added and saved stay. The
-            ' rest are skipped, and nothing is written to the error log.
+            ' rest are skipped, and the failure is written to the error log.
             Try
 
                 '-- Toner Cyan
@@ -317,6 +321,12 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, updateTime, model, manufacturer, deviceSerial, supplyType, supplyColor, tonerID, supplyCounter, infoOid, tonerLevel)
 
             Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ipaddress)
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+
+                GravaLogError()
             End Try
 
             ' Runs after the supply block even when that block failed.
