@@ -59,7 +59,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82436187))
             request.VbList.Add(ResourceStrings.GetString(82436163))
 
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim seriesCode As String = ResourceStrings.GetString(82408263)
 
