@@ -66,7 +66,11 @@ Partial Public Class GetData
             t_Pdu.VbList.Add(ResourceStrings.GetString(82439498))
             t_Pdu.VbList.Add(ResourceStrings.GetString(82390088))
 
-            _obj = t_Target.Request(t_Pdu, t_SNMPparam)
+            Try
+                _obj = t_Target.Request(t_Pdu, t_SNMPparam)
+            Finally
+                t_Target.Close()
+            End Try
 
             ' Late binding walks the reply through its list of bindings, takes the entry at the
             ' given index, and reads its value. This keeps the code the same whichever packet type
