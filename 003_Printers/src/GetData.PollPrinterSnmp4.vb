@@ -91,7 +91,11 @@ Partial Public Class GetData
 
             ' The packet object created in the Select above is replaced by whatever Request
             ' returns. Only the Version set on the agent parameters carries over from that Select.
-            response = target.Request(pdu, aparamsTming)
+            Try
+                response = target.Request(pdu, aparamsTming)
+            Finally
+                target.Close()
+            End Try
 
             deviceType = ResourceStrings.GetString(82408263)
             deviceDescription = response.Pdu.VbList(0).Value.ToString
