@@ -54,7 +54,7 @@ Partial Public Class GetData
             ' and dm; sqlDate goes only to the supply history calls.
             timeStamp = Format(DateTime.Now, "yyyy/MM/dd HH:mm:ss")
 
-            sqlDate = Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss")
+            sqlDate = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
 
 
             ' Limpando contadores e colors de Debug no log
@@ -101,7 +101,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82436163))
 
             ' Make SNMP request
-            result = target.Request(request, agentParams)
+            Try
+                result = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             oidAddress = ResourceStrings.GetString(82408263)
             ' Indexes into VbList follow the order the OIDs were added above: 0 is the counter, 1
             ' the descriptor, 2 the serial, 3 the model, 4 the status code, 5 the page total, 6
@@ -294,7 +298,7 @@ Partial Public Class GetData
 
             'Deixa em um formato que possa ser utilizado no XML e Banco de Dados
             timeStamp = Format(DateTime.Now, "yyyy/MM/dd HH:mm:ss")
-            sqlDate = Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss")
+            sqlDate = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
             Dim sourceSystem As String = _
                 "UHJpbnRlcnM="
             Dim sourceModule As String = _
