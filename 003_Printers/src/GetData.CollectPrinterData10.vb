@@ -66,7 +66,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82390088))
 
             ' Make SNMP request
-            response = target.Request(requestPdu, agent)
+            Try
+                response = target.Request(requestPdu, agent)
+            Finally
+                target.Close()
+            End Try
 
             ' Each CallByName chain reads one variable binding of the response by position through
             ' late binding. A wrong member name or a missing entry fails only at run time. Such
@@ -217,7 +221,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
 
             ' Make SNMP request
-            response = target.Request(requestPdu, agent)
+            Try
+                response = target.Request(requestPdu, agent)
+            Finally
+                target.Close()
+            End Try
 
             PrinterModel = ResourceStrings.GetString(82408263)
             SerialNumber = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
