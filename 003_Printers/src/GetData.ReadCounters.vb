@@ -65,7 +65,11 @@ Partial Public Class GetData
 
             ' The response lists its values in request order, so the VbList indices read below
             ' depend on the order of the Add calls above.
-            result = target.Request(request, param)
+            Try
+                result = target.Request(request, param)
+            Finally
+                target.Close()
+            End Try
             description = result.Pdu.VbList(0).Value.ToString()
             brand = ResourceStrings.GetString(82408263)
             Dim firstValue As String = result.Pdu.VbList(1).Value.ToString()
@@ -186,7 +190,11 @@ Partial Public Class GetData
             request.VbList.Add(oidMaxCapacity)
             request.VbList.Add(oidLevel)
 
-            result = target.Request(request, param)
+            Try
+                result = target.Request(request, param)
+            Finally
+                target.Close()
+            End Try
 
             ' Black, black K2 and N/A supplies take the black count, and every other color
             ' takes the color count.
@@ -215,12 +223,13 @@ Partial Public Class GetData
                 maxCapacity = CInt(result.Pdu.VbList(1).Value.ToString())
 
                 ' When level equals maximum, the raw reading is kept and only capped at 100,
-                ' so 250 of 250 gives 100 but 80 of 80 gives 80. Other pairs are scaled to a
-                ' percentage.
+                ' as the toner calls pass one OID for both. From two OIDs, a positive reading
+                ' equal to the maximum is full, so 80 of 80 gives 100. Other pairs are scaled
+                ' to a percentage.
                 Dim sameValue As Boolean = level.Equals(maxCapacity)
                 If sameValue Then
                     level = level
-                    Dim overHundred As Boolean = level > 100
+                    Dim overHundred As Boolean = level > 100 Or (level > 0 And Not oidLevel.Equals(oidMaxCapacity))
                     If overHundred Then
                         level = 100
                     End If
@@ -374,7 +383,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82439209))
             request.VbList.Add(ResourceStrings.GetString(82439184))
 
-            result = target.Request(request, param)
+            Try
+                result = target.Request(request, param)
+            Finally
+                target.Close()
+            End Try
 
             ' Split always returns at least one element, so descriptionWords(0) exists even
             ' for an empty description. The first word is passed where ReadCounters passes the
