@@ -79,7 +79,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(".1.3.6.1.4.1.2385.1.1.2.1.5.1.15.157")
 
             'SNMP get
-            snmpPacket = target.Request(requestPdu, agentParams) 'GET response packet
+            Try
+                snmpPacket = target.Request(requestPdu, agentParams) 'GET response packet
+            Finally
+                target.Close()
+            End Try
             ' Values are read by position in the response. Any non-SNMP exception here is not
             ' caught in this method.
             deviceId = snmpPacket.Pdu.VbList(0).Value.ToString
