@@ -14,6 +14,7 @@ Partial Public Class GetData
 
 
     Private Sub PollDevice77(address As String, community As String, version As String, flag As Boolean)
+        Dim target As UdpTarget = Nothing
         Try
             Dim response As Object
 
@@ -67,7 +68,6 @@ Partial Public Class GetData
 
 
             Dim deviceAddress As New SnmpSharpNet.IpAddress(address)
-            Dim target As UdpTarget
             ' The target uses the standard SNMP agent port 161, a 2000 ms timeout and one retry.
             target = New UdpTarget(deviceAddress, 161, 2000, 1)
 
@@ -244,6 +244,10 @@ Partial Public Class GetData
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
             GravaLogError()
+        Finally
+            If target IsNot Nothing Then
+                target.Close()
+            End If
         End Try
 
 
