@@ -95,7 +95,11 @@ Partial Public Class GetData
             inOID.VbList.Add(ResourceStrings.GetString(82439906))
 
             ' Make SNMP request
-            data = target.Request(inOID, paramsV23)
+            Try
+                data = target.Request(inOID, paramsV23)
+            Finally
+                target.Close()
+            End Try
 
             Serieimpressora = data.Pdu.VbList(0).Value.ToString
             NomeImpressora = ResourceStrings.GetString(82433409)
@@ -174,8 +178,11 @@ Partial Public Class GetData
                 Linhas.Clear()
                 Niveis.Clear()
                 Cliente = New WebClient
-                Linhas.AddRange(Cliente.DownloadString(ResourceStrings.GetString(82381403) + wIP + ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
-                Cliente.Dispose()
+                Try
+                    Linhas.AddRange(Cliente.DownloadString(ResourceStrings.GetString(82381403) + wIP + ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
+                Finally
+                    Cliente.Dispose()
+                End Try
                 For Each Linha In Linhas
                     If Linha.ToString.ToLower.StartsWith(ResourceStrings.GetString(82347987)) Then
                         Dim Campos() As String = Linha.ToString.ToLower.Replace(ResourceStrings.GetString(82347966), ResourceStrings.GetString(82414465)).Split("|"c)
