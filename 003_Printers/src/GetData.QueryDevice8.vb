@@ -46,15 +46,19 @@ Partial Public Class GetData
             p.VbList.Add(".1.3.6.1.2.1.43.5.1.1.17.1")
             p.VbList.Add(".1.3.6.1.2.1.25.2.1.3.1")
             p.VbList.Add(".1.3.6.1.2.1.43.9.2.1.4.1")
-            p.VbList.Add(".1.3.6.1.2.1.1.6")
-            p.VbList.Add(".1.3.6.1.2.1.1.5")
+            p.VbList.Add(".1.3.6.1.2.1.1.6.0")
+            p.VbList.Add(".1.3.6.1.2.1.1.5.0")
             p.VbList.Add(".1.3.6.1.2.1.2.2.1.2.1")
             p.VbList.Add(".1.3.6.1.4.1.1536.1.1.6.3.10.3.1.10")
             p.VbList.Add(".1.3.6.1.4.1.1536.1.1.6.3.10.3.1.12")
             p.VbList.Add(".1.3.6.1.4.1.1536.1.1.6.3.10.3.1.13")
             p.VbList.Add(".1.3.6.1.4.1.1536.1.1.6.3.10.3.1.14")
 
-            response = target.Request(p, param)
+            Try
+                response = target.Request(p, param)
+            Finally
+                target.Close()
+            End Try
 
             Dim hrDeviceDescr As String = response.Pdu.VbList(0).Value.ToString
             Dim hrDeviceClass As String = ""
@@ -122,8 +126,8 @@ Partial Public Class GetData
 
             Try
 
-                ' Trust all certificates
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As System.Net.Security.SslPolicyErrors) True
+                ' Trust the certificate of this device; validate all other hosts normally
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As System.Net.Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(CType(sender, HttpWebRequest).RequestUri.Host, _IP, StringComparison.OrdinalIgnoreCase))
 
                 Dim thresholdList As New ArrayList
                 Dim levelList As New ArrayList
