@@ -74,7 +74,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439805))
             ' result is declared Object and is read only through CallByName. From here on it holds
             ' the reply returned by Request, whichever SNMP version was chosen.
-            result = target.Request(requestPdu, agentParams)
+            Try
+                result = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Every reading is fetched late-bound with CallByName: a property of the reply, then
             ' its indexed member at position n, then that entry's value as text. Position n is the
             ' nth OID added above, so inserting, removing or reordering any VbList.Add shifts
@@ -211,7 +215,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82346378))
             requestPdu.VbList.Add(ResourceStrings.GetString(82347778))
             requestPdu.VbList.Add(ResourceStrings.GetString(82352349))
-            result = target.Request(requestPdu, agentParams)
+            Try
+                result = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Same late-bound read as in QueryDeviceFull, but this request has 13 OIDs and all of
             ' them are read. Indices 0 to 8 match the full query, 9 and 10 are the supply, and 11
             ' and 12 are the printed and copied counters.
