@@ -17,6 +17,7 @@ Partial Public Class GetData
           ByVal ipAddress As String, ByVal communityName As String, ByVal communityVersion As String, ThreadThrowExcetion As Boolean)
 
         Dim PagDiferenca As Integer
+        Dim objTarget As UdpTarget = Nothing
 
         Try
             Dim objResponse As Pdu
@@ -81,7 +82,7 @@ Partial Public Class GetData
 
             Dim objIpAddress As New IpAddress(ipAddress)
             ' Port 161, a 2000 ms timeout and 1 retry.
-            Dim objTarget As New UdpTarget(objIpAddress, 161, 2000, 1)
+            objTarget = New UdpTarget(objIpAddress, 161, 2000, 1)
 
 
             'Obtendo resposta da requisição SNMP das impressoras
@@ -289,6 +290,8 @@ Partial Public Class GetData
             _errorLog.Add(ResourceStrings.GetString(82438662))
             GravaLogError()
 
+        Finally
+            If objTarget IsNot Nothing Then objTarget.Close()
         End Try
 
     End Sub
