@@ -63,7 +63,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82439731))
             pdu.VbList.Add(ResourceStrings.GetString(82439700))
 
-            result = target.Request(pdu, agent)
+            Try
+                result = target.Request(pdu, agent)
+            Finally
+                target.Close()
+            End Try
             Dim DeviceSN = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Dim ModeloNome = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Dim strWebMPCNet = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -228,9 +232,15 @@ Partial Public Class GetData
 
     Public Function RequestDadosWeb(ByVal pstrURL As String) As String
         Try
+            Dim previousCallback As System.Net.Security.RemoteCertificateValidationCallback = ServicePointManager.ServerCertificateValidationCallback
             ServicePointManager.ServerCertificateValidationCallback = Function() True
             Dim client As New WebClient()
-            Dim strResult As String = client.DownloadString(pstrURL)
+            Dim strResult As String
+            Try
+                strResult = client.DownloadString(pstrURL)
+            Finally
+                ServicePointManager.ServerCertificateValidationCallback = previousCallback
+            End Try
             Return strResult
         Catch ex As Exception
             Return String.Empty
