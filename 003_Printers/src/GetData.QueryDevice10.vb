@@ -90,7 +90,11 @@ Partial Public Class GetData
 
             ' A timeout or protocol failure here raises SnmpException, which skips every remaining
             ' step for this device.
-            objResponse = target.Request(objPdu, aparam)
+            Try
+                objResponse = target.Request(objPdu, aparam)
+            Finally
+                target.Close()
+            End Try
 
             strName = objResponse.Pdu.VbList(0).Value.ToString()
             strDate = ResourceStrings.GetString(82433409)
