@@ -73,6 +73,7 @@ Partial Public Class GetData
             Dim ipaddress As IpAddress = New IpAddress(ip)
             ' Port 161 is the standard SNMP agent port. The timeout is 2000 ms with 1 retry.
             Dim target As UdpTarget = New UdpTarget(CType(ipaddress, System.Net.IPAddress), 161, 2000, 1)
+            Try
 
 
             Dim pdu As Pdu = New Pdu(PduType.Get)
@@ -204,6 +205,9 @@ Partial Public Class GetData
                 _errorLog.Add(Format(Date.Now, "MM/dd/yyyy") & ResourceStrings.GetString(82413964) & ex.Message)
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 GravaLogError()
+            End Try
+            Finally
+                target.Close()
             End Try
         Catch ex As SnmpSharpNet.SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
