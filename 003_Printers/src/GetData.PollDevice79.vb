@@ -72,7 +72,11 @@ Partial Public Class GetData
             ' ls is replaced by the response packet here. Because it is declared As Object, the
             ' reads below go through CallByName. Each chain gets the variable list, takes the item
             ' at the given index, reads its value and turns it into text.
-            ls = target.Request(requestPdu, param)
+            Try
+                ls = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
             Dim fabric As String = CallByName(CallByName(CallByName(ls, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim maquina_desc As String = ResourceStrings.GetString(82433409)
             Dim modelo As String = CallByName(CallByName(CallByName(ls, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
