@@ -81,7 +81,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82350570))
             pdu.VbList.Add(ResourceStrings.GetString(82398882))
             pdu.VbList.Add(ResourceStrings.GetString(82350532))
-            result = target.Request(pdu, agentParams)
+            Try
+                result = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' The reads below follow one late-bound path on the response to the varbind at a given
             ' index and convert its value to text. Option Strict Off is what allows this on an
