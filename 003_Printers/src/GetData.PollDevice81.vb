@@ -13,6 +13,7 @@ Imports SnmpSharpNet
 Partial Public Class GetData
 
 	Private Sub PollDevice81(ByVal hostAddress As String, ByVal community As String, ByVal version As String, ByVal colorDevice As Boolean)
+		Dim target As UdpTarget = Nothing
 		Try
 			Dim communityName As OctetString = New OctetString(community)
 			Dim agentParams As AgentParameters = New AgentParameters(communityName)
@@ -43,7 +44,7 @@ Partial Public Class GetData
 			End Select
 			Dim agentAddress As New SnmpSharpNet.IpAddress(hostAddress)
 			' The target uses port 161, a 2000 ms timeout and 1 retry.
-			Dim target As New UdpTarget(CType(agentAddress, System.Net.IPAddress), 161, 2000, 1)
+			target = New UdpTarget(CType(agentAddress, System.Net.IPAddress), 161, 2000, 1)
 			Dim pdu As Pdu = New Pdu(PduType.Get)
 			' Each value read below through VbList(n) depends on the order of these Add calls.
 			' Inserting, removing or reordering an OID shifts every later index.
@@ -195,6 +196,8 @@ Partial Public Class GetData
 			_errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
 			_errorLog.Add(ResourceStrings.GetString(82438662))
 			GravaLogError()
+		Finally
+			If target IsNot Nothing Then target.Close()
 		End Try
 
 	End Sub
