@@ -109,7 +109,11 @@ Partial Public Class GetData
             ' Request blocks until the agent answers or the retries run out. A timeout
             ' surfaces as an SnmpException, which is handled by the outer Catch. The response
             ' replaces whatever packet the version Select created.
-            newPacket = agent.Request(requestPdu, deviceParameters)
+            Try
+                newPacket = agent.Request(requestPdu, deviceParameters)
+            Finally
+                agent.Close()
+            End Try
 
             ' Option Strict Off is what allows this late-bound CallByName chain on an Object.
             ' Only the integer passed to the middle call changes from one read to the next,
