@@ -12,6 +12,7 @@ Partial Public Class GetData
         ' Declared outside the inner Try so the supply block can read it. If the counter block
         ' fails before the subtraction, it stays 0 and the three colour detail lines carry 0.
         Dim TotPageMonoCount As Integer
+        Dim Target As UdpTarget = Nothing
 
         Try
 
@@ -59,7 +60,7 @@ Partial Public Class GetData
             'create ip address object
             Dim ipa As IpAddress = New IpAddress(Device_IP)
             'create new target
-            Dim Target As UdpTarget = New UdpTarget(CType(ipa, System.Net.IPAddress), 161, 2000, 1)
+            Target = New UdpTarget(CType(ipa, System.Net.IPAddress), 161, 2000, 1)
             request = New Pdu(PduType.Get)
             'add oid string
             request.VbList.Add(ResourceStrings.GetString(82412720))
@@ -263,6 +264,12 @@ Partial Public Class GetData
             _errorLog.Add(ResourceStrings.GetString(82438662))
 
             GravaLogError()
+
+        Finally
+
+            If Target IsNot Nothing Then
+                Target.Close()
+            End If
 
         End Try
 
