@@ -92,7 +92,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82351887))
 
             'Enviando a requisição
-            result = oTarget.Request(requestPdu, oAgentparam)
+            Try
+                result = oTarget.Request(requestPdu, oAgentparam)
+            Finally
+                oTarget.Close()
+            End Try
 
             ' Each value is read late-bound by index from the reply list. The index must match the
             ' position of its OID in the request.
