@@ -65,6 +65,7 @@ Partial Public Class GetData
             Dim ip As New SnmpSharpNet.IpAddress(RedeData)
             ' Port 161, a 2000 ms timeout and 1 retry.
             Dim ipUdpTarget As New SnmpSharpNet.UdpTarget(ip, 161, 2000, 1)
+            Try
             reqPDU = New SnmpSharpNet.Pdu(PduType.Get)
 
             ' The order of these eleven entries fixes the indexes read below, 0 to 10. Adding,
@@ -82,6 +83,9 @@ Partial Public Class GetData
             reqPDU.VbList.Add(ResourceStrings.GetString(82346378))
 
             objResult = ipUdpTarget.Request(reqPDU, time)
+            Finally
+                ipUdpTarget.Close()
+            End Try
 
             ' Late-bound read of the value of reply entry 0. Entries 1 to 10 are read the same
             ' way. A reply with fewer entries throws here.
