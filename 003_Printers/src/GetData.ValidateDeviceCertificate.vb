@@ -32,7 +32,9 @@ Partial Public Class GetData
             Dim oClientURL As WebClient
             oClientURL = New WebClient
 
-            sData = oClientURL.DownloadString(Url).ToLower
+            Using oClientURL
+                sData = oClientURL.DownloadString(Url).ToLower
+            End Using
 
             Dim LineDataLexmark As ArrayList = New ArrayList
             LineDataLexmark.Clear()
@@ -226,6 +228,7 @@ Partial Public Class GetData
             Dim ipResult = New SnmpSharpNet.IpAddress(prn2ip)
             ' IP SNMP COMUNITY GET
             Dim target = New UdpTarget(CType(ipResult, System.Net.IPAddress), 161, 2000, 1)
+            Try
 
             ' Área de trabalho PDU
             requestPdu = New Pdu(PduType.Get)
@@ -236,6 +239,9 @@ Partial Public Class GetData
 
             'Faça solicitação SNMP
             resVb = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
             Dim BLACK As Integer
             If clrColor.Equals(_dh.Color_Black) Or clrColor.Equals(_dh.Color_Black_K2) Or clrColor.Equals(_dh.Color_Na) Then
                 BLACK = NServer
