@@ -69,6 +69,8 @@ Partial Public Class GetData
             ' The target is built with port 161, a 2000 ms timeout and 1 retry.
             Dim target As UdpTarget = New UdpTarget(targetAddress, 161, 2000, 1)
 
+            Try
+
             pdu = New SnmpSharpNet.Pdu(SnmpSharpNet.PduType.Get)
 
             ' The order of these 25 entries fixes the index read below for each value. Adding,
@@ -101,6 +103,10 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82353134))
 
             response = target.Request(pdu, agentParams)
+
+            Finally
+                target.Close()
+            End Try
 
             ' The member names come from resource strings and are resolved at run time. A wrong
             ' name raises MissingMemberException, which the outer handler does not catch because
