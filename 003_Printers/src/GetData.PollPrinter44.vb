@@ -62,7 +62,11 @@ Partial Public Class GetData
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.2")
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.2")
             ' packet is declared As Object, so the member access below is late-bound.
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             Dim deviceDescription As String = packet.VbList(0).Value.ToString
             Dim initialCount As String = "0"
             Dim systemDescription As String = packet.VbList(1).Value.ToString
