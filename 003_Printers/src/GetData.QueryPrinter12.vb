@@ -52,6 +52,7 @@ Partial Public Class GetData
             ' Standard SNMP agent port 161, a 2000 ms timeout and 1 retry, so an unreachable
             ' printer can hold the poll for about 4 seconds.
             Dim target As New UdpTarget(CType(ipadress, System.Net.IPAddress), 161, 2000, 1)
+            Try
 
             pduRequest = New Pdu(PduType.Get)
 
@@ -74,6 +75,9 @@ Partial Public Class GetData
             ' The response replaces the packet object created in the version switch. All reads
             ' below are late-bound through CallByName on this result.
             result = target.Request(pduRequest, param)
+            Finally
+                target.Close()
+            End Try
 
             sysdescr = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
