@@ -74,7 +74,11 @@ Partial Public Class GetData
 
             ' SNMP_Version is replaced here by the response packet. VbList(n) below follows the
             ' order of the Add calls above, so indices 0 to 12 depend on that order.
-            SNMP_Version = SNMP_Target.Request(SNMP_Pdu, SNMP_Params)
+            Try
+                SNMP_Version = SNMP_Target.Request(SNMP_Pdu, SNMP_Params)
+            Finally
+                SNMP_Target.Close()
+            End Try
 
             'Armazenando as informacoes
             Dim Printer_Status As String = SNMP_Version.Pdu.VbList(0).Value.ToString
@@ -249,7 +253,11 @@ Partial Public Class GetData
             SNMP_Pdu.VbList.Add(ResourceStrings.GetString(82439209))
             SNMP_Pdu.VbList.Add(ResourceStrings.GetString(82439184))
 
-            SNMP_Version = SNMP_Target.Request(SNMP_Pdu, SNMP_Params)
+            Try
+                SNMP_Version = SNMP_Target.Request(SNMP_Pdu, SNMP_Params)
+            Finally
+                SNMP_Target.Close()
+            End Try
 
             'Armazenando as informacoes
             Dim Printer_Firmware As String() = SNMP_Version.Pdu.VbList(0).Value.ToString.Split(" "c)
