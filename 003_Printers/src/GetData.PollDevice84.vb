@@ -16,6 +16,8 @@ ByVal communityName As String, _
 ByVal snmpVersion As String, _
 ByVal flag As Boolean)
 
+        Dim target As SnmpSharpNet.UdpTarget = Nothing
+
         Try
 
             Dim result As Object
@@ -77,7 +79,7 @@ ByVal flag As Boolean)
             Dim agent As New SnmpSharpNet.IpAddress(hostAddress)
 
             ' SNMP port 161, a 2000 ms timeout and 1 retry.
-            Dim target As New SnmpSharpNet.UdpTarget(CType(agent, System.Net.IPAddress), 161, 2000, 1)
+            target = New SnmpSharpNet.UdpTarget(CType(agent, System.Net.IPAddress), 161, 2000, 1)
 
 
             pdu = New SnmpSharpNet.Pdu(SnmpSharpNet.PduType.Get)
@@ -232,6 +234,12 @@ ByVal flag As Boolean)
 
             _logger.TraceLog(hostAddress, ResourceStrings.GetString(82357053))
             _logger.TraceLog(hostAddress, ex.Message)
+
+        Finally
+
+            If target IsNot Nothing Then
+                target.Close()
+            End If
 
         End Try
 
