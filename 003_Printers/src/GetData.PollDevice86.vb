@@ -88,7 +88,11 @@ Partial Public Class GetData
             'Make SNMP request
             'our SNMP method that get the datas of figures
 
-            result = target.Request(pdu, param)
+            Try
+                result = target.Request(pdu, param)
+            Finally
+                target.Close()
+            End Try
 
             ' result is declared As Object, so Pdu and VbList are resolved at run time. Their
             ' index and member access only fail when this line runs.
