@@ -113,7 +113,11 @@ Partial Public Class GetData
             obj_Pdu.VbList.Add(ResourceStrings.GetString(82439906))
 
             ' Envio do pacote preparado
-            obj_Packet = Target.Request(obj_Pdu, Ip_Modem_AgentParameters)
+            Try
+                obj_Packet = Target.Request(obj_Pdu, Ip_Modem_AgentParameters)
+            Finally
+                Target.Close()
+            End Try
 
 
             '--- OBTENÇÃO DE INFORMAÇÕES DO DISPOSITIVO
@@ -217,8 +221,11 @@ Partial Public Class GetData
                 consumablesHighDutyPercent.Clear()
 
                 Client = New WebClient()
-                consumablesHigh.AddRange(Client.DownloadString(ResourceStrings.GetString(82381403) & Ip_Disp & ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
-                Client.Dispose()
+                Try
+                    consumablesHigh.AddRange(Client.DownloadString(ResourceStrings.GetString(82381403) & Ip_Disp & ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
+                Finally
+                    Client.Dispose()
+                End Try
 
                 For Each itemConsumable In consumablesHigh
                     Dim percentConsumablesHigh As String()
