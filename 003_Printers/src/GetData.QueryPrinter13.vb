@@ -11,6 +11,7 @@ Partial Public Class GetData
     ''' </summary>
     Private Sub QueryPrinter13(ByVal ip As String, ByVal Community As String, ByVal SnmpVersion As String, ByVal otimizado As Boolean)
 
+        Dim censusTarget As SnmpSharpNet.UdpTarget = Nothing
         Try
             Dim Result As Object
             Dim pdu As SnmpSharpNet.Pdu
@@ -52,7 +53,7 @@ Partial Public Class GetData
 
             Dim targetIP As SnmpSharpNet.IpAddress = New IpAddress(ip)
             ' Port 161, a 2000 ms timeout and 1 retry.
-            Dim censusTarget As SnmpSharpNet.UdpTarget = New UdpTarget(targetIP, 161, 2000, 1)
+            censusTarget = New UdpTarget(targetIP, 161, 2000, 1)
 
             pdu = New Pdu(PduType.Get)
 
@@ -244,6 +245,10 @@ Partial Public Class GetData
             _errorLog.Add(Format(Date.Now, "yyyy/MM/dd HH:mm:ss") & " error= " & ex.Message)
             _errorLog.Add("---")
             GravaLogError()
+        Finally
+            If censusTarget IsNot Nothing Then
+                censusTarget.Close()
+            End If
         End Try
 
 
