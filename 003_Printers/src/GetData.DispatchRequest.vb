@@ -80,15 +80,19 @@ Partial Public Class GetData
             ' Port 161 is the standard SNMP agent port. With a 2000 ms timeout and 1 retry, an
             ' unreachable printer waits about 4 seconds before failing.
             Dim ua As New UdpTarget(CType(ipa, System.Net.IPAddress), 161, 2000, 1)
-            ' Pdu class used for all requests
-            Dim pdu = New Pdu(PduType.Get)
-            pdu.VbList.Add(oid)
-            ' Make a request
-            result = ua.Request(pdu, snmpParam)
-            ' result is declared As Object, so Pdu and VbList are resolved by late binding at
-            ' run time. Only the first variable binding is read, which matches the single OID
-            ' added above.
-            QueryValueText = result.Pdu.VbList(0).Value.ToString
+            Try
+                ' Pdu class used for all requests
+                Dim pdu = New Pdu(PduType.Get)
+                pdu.VbList.Add(oid)
+                ' Make a request
+                result = ua.Request(pdu, snmpParam)
+                ' result is declared As Object, so Pdu and VbList are resolved by late binding at
+                ' run time. Only the first variable binding is read, which matches the single OID
+                ' added above.
+                QueryValueText = result.Pdu.VbList(0).Value.ToString
+            Finally
+                ua.Close()
+            End Try
         Catch exception As SnmpException
             ' Only SnmpException is caught here; any other exception reaches the caller. A
             ' device value that is itself the text "Error" looks the same as this failure
@@ -128,11 +132,15 @@ Partial Public Class GetData
             'Udp Agent
             Dim ipa = New IpAddress(ipAddress)
             Dim ua As New UdpTarget(CType(ipa, System.Net.IPAddress), 161, 2000, 1)
-            ' Pdu class used for all requests
-            Dim pdu = New Pdu(PduType.Get)
-            pdu.VbList.Add(oid)
-            ' Make a request
-            result = ua.Request(pdu, snmpParam)
+            Try
+                ' Pdu class used for all requests
+                Dim pdu = New Pdu(PduType.Get)
+                pdu.VbList.Add(oid)
+                ' Make a request
+                result = ua.Request(pdu, snmpParam)
+            Finally
+                ua.Close()
+            End Try
             Try
                 ' CInt rounds fractional text to the nearest even integer, so "2.5" gives 2
                 ' and "3.5" gives 4. Text that is not numeric or is outside the Int32 range
@@ -179,11 +187,15 @@ Partial Public Class GetData
             'Udp Agent
             Dim ipa = New IpAddress(ipAddress)
             Dim ua As New UdpTarget(CType(ipa, System.Net.IPAddress), 161, 2000, 1)
-            ' Pdu class used for all requests
-            Dim pdu = New Pdu(PduType.Get)
-            pdu.VbList.Add(oid)
-            ' Make a request
-            result = ua.Request(pdu, snmpParam)
+            Try
+                ' Pdu class used for all requests
+                Dim pdu = New Pdu(PduType.Get)
+                pdu.VbList.Add(oid)
+                ' Make a request
+                result = ua.Request(pdu, snmpParam)
+            Finally
+                ua.Close()
+            End Try
             ' Passing the value through CInt normalises the text, so "007" becomes "7". Unlike
             ' in QueryValueInt, a non-numeric value throws a cast exception that the
             ' SnmpException handler does not catch.
@@ -224,14 +236,18 @@ Partial Public Class GetData
             'Udp Agent
             Dim ipa = New IpAddress(ipAddress)
             Dim ua As New UdpTarget(CType(ipa, System.Net.IPAddress), 161, 2000, 1)
-            ' Pdu class used for all requests
-            Dim pdu = New Pdu(PduType.GetNext)
-            ' GetNext answers with the first variable whose OID comes after this one. The
-            ' value read therefore belongs to the next OID, not to oid itself.
-            pdu.VbList.Add(oid)
-            ' Make a request
-            result = ua.Request(pdu, snmpParam)
-            SendSetRequest = result.Pdu.VbList(0).Value.ToString
+            Try
+                ' Pdu class used for all requests
+                Dim pdu = New Pdu(PduType.GetNext)
+                ' GetNext answers with the first variable whose OID comes after this one. The
+                ' value read therefore belongs to the next OID, not to oid itself.
+                pdu.VbList.Add(oid)
+                ' Make a request
+                result = ua.Request(pdu, snmpParam)
+                SendSetRequest = result.Pdu.VbList(0).Value.ToString
+            Finally
+                ua.Close()
+            End Try
         Catch exception As SnmpException
             _logger.TraceLog(3, exception.Message)
             SendSetRequest = "Error"
