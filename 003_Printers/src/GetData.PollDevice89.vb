@@ -53,6 +53,7 @@ Partial Public Class GetData
             Dim ip_ As New SnmpSharpNet.IpAddress(ipPrinter)
             ' Port 161, 2000 ms timeout and one retry.
             Dim target_ As New SnmpSharpNet.UdpTarget(ip_, 161, 2000, 1)
+            Try
             Dim pdu_ As New SnmpSharpNet.Pdu(SnmpSharpNet.PduType.Get)
 
             ' The order of these seven OIDs fixes the VbList indexes read below. Index 0 is split
@@ -142,6 +143,10 @@ Partial Public Class GetData
             Catch ex2 As Exception
                 Call Me._logger.TraceLog(ipPrinter, ResourceStrings.GetString(82357094))
                 Call Me._logger.TraceLog(ipPrinter, ex2.Message)
+            End Try
+
+            Finally
+                target_.Close()
             End Try
 
         Catch ex As SnmpSharpNet.SnmpException
