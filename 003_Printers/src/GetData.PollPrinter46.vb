@@ -114,7 +114,11 @@ Partial Public Class GetData
             pduReq.VbList.Add(ResourceStrings.GetString(82353080))
 
             '* Obter RESULT
-            result = target.Request(pduReq, param)
+            Try
+                result = target.Request(pduReq, param)
+            Finally
+                target.Close()
+            End Try
 
             '* Result 1 -> Serial
             sSerial_Numb = result.Pdu.VbList(0).Value.ToString()
