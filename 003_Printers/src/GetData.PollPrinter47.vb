@@ -77,7 +77,11 @@ Partial Public Class GetData
 
 
             'Make SNMP request
-            response = target.Request(request, parameters)
+            Try
+                response = target.Request(request, parameters)
+            Finally
+                target.Close()
+            End Try
 
 
             ' response is declared As Object, so these Pdu reads are late-bound and need Option
