@@ -107,7 +107,11 @@ Partial Public Class GetData
 
             '*****************************************************************
             'Requesting for SNMP device
-            Resposta = Target.Request(Req, Agent_Parameter)
+            Try
+                Resposta = Target.Request(Req, Agent_Parameter)
+            Finally
+                Target.Close()
+            End Try
 
             'SNMP Version
             SNMPv = CallByName(CallByName(CallByName(Resposta, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
