@@ -113,7 +113,11 @@ Partial Public Class GetData
 
             ' A timeout or agent error raises SnmpException, which jumps to the outer Catch. The
             ' reports then stay empty for this device, because they were cleared above.
-            result = target.Request(req, aparam)
+            Try
+                result = target.Request(req, aparam)
+            Finally
+                target.Close()
+            End Try
 
             'Command response processing
 
