@@ -21,7 +21,7 @@ Partial Public Class GetData
     ''' <summary>
     ''' Sends a single SNMP Get for all the OIDs below and reads the answers by position: VbList
     ''' item n is the (n+1)th OID added, so reordering or inserting an Add shifts every later index.
-    ''' Only SnmpException is caught at this level; a CInt or indexing failure on items 0 to 8, 11
+    ''' Only SnmpException is caught at this level; a CInt or indexing failure on items 0 to 7, 11
     ''' or 12 goes to the caller.
     ''' </summary>
     Private Sub PollDevice93(ByVal printerIp As String, ByVal community As String, ByVal snmpVer As String, ByVal flag As Boolean)
@@ -114,7 +114,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add("1.3.6.1.4.1.11.2.3.9.1.1.7.1.2")
 
             ' Faz Requisição e grava objeto packet retornado
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Extrai Valores
             interfaceName = packet.VbList.Item(0).Value.ToString
@@ -151,7 +155,7 @@ Partial Public Class GetData
             hexValue6 = HexToString(packet.VbList.Item(6).Value.ToString.Replace("0x", String.Empty))
             hexValue7 = HexToString(packet.VbList.Item(7).Value.ToString.Replace("0x", String.Empty))
             ' CInt throws on a non-numeric reply, and that exception is not an SnmpException.
-            pageCount = CInt(packet.VbList.Item(8).Value.ToString)
+            pageCount = CInt(packet.VbList.Item(3).Value.ToString)
             counter11 = CInt(packet.VbList.Item(11).Value.ToString)
             counter12 = CInt(packet.VbList.Item(12).Value.ToString)
             _reportLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & currentDate & vbTab & description & vbTab & "Contador Total" & vbTab & CStr(pageCount))
