@@ -92,7 +92,11 @@ Partial Public Class GetData
 
             ' The packet assigned in the version switch is replaced here by the reply object. The
             ' reads below are late-bound through CallByName because of Option Strict Off.
-            _Response = target.Request(_Result, agentParams)
+            Try
+                _Response = target.Request(_Result, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Each read takes the variable binding at a fixed position in the response, and that
             ' position follows the order of the VbList.Add calls above (0 to 16). Inserting,
