@@ -61,7 +61,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82442369))
             pdu.VbList.Add(ResourceStrings.GetString(82346378))
 
-            packet = target.Request(pdu, param)
+            Try
+                packet = target.Request(pdu, param)
+            Finally
+                target.Close()
+            End Try
 
             ips = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             aly = ResourceStrings.GetString(82433409)
