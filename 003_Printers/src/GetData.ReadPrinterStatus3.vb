@@ -89,7 +89,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82353134))
             request.VbList.Add(ResourceStrings.GetString(82353080))
 
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Value 0 of the reply's variable list, read late-bound through CallByName. Every
             ' CallByName chain below follows the same pattern with only the index changing, so a
