@@ -57,7 +57,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82352558))
             requestPdu.VbList.Add(ResourceStrings.GetString(82442369))
             requestPdu.VbList.Add(ResourceStrings.GetString(82346378))
-            result = target.Request(requestPdu, agentParams)
+            Try
+                result = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             modelName = result.Pdu.VbList(0).Value.ToString()
             manufacturer = ResourceStrings.GetString(82433409)
             Dim oidValue1 As String = result.Pdu.VbList(1).Value.ToString()
@@ -88,7 +92,7 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82437538) & secondCounter)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82437526) & firstCounter)
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslErrors As System.Net.Security.SslPolicyErrors) True
+                    ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslErrors As System.Net.Security.SslPolicyErrors) sslErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(CType(sender, HttpWebRequest).RequestUri.Host, address.Trim(), StringComparison.OrdinalIgnoreCase))
                     Dim client As WebClient = New WebClient()
                     pageContent = client.DownloadString(ResourceStrings.GetString(82381403) & address & ResourceStrings.GetString(82354785))
                     lines = pageContent.Split(vbCr)
@@ -105,7 +109,8 @@ Partial Public Class GetData
                     Next
 
                     _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82437485) & webCounter)
-                Catch
+                Catch webEx As Exception
+                    _logger.TraceLog(deviceId, webEx.Message)
                 End Try
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
