@@ -64,7 +64,11 @@ Partial Public Class GetData
             request.VbList.Add("1.3.6.1.4.1.236.11.5.1.1.1.9.0") ' Alertas
             request.VbList.Add("1.3.6.1.4.1.236.11.5.1.1.1.2.0") ' Serial
 
-            result = target.Request(request, parameters)
+            Try
+                result = target.Request(request, parameters)
+            Finally
+                target.Close()
+            End Try
 
             Dim description As String = result.Pdu.VbList(0).Value.ToString
             Dim printerName As String = ""
@@ -96,7 +100,7 @@ Partial Public Class GetData
             ' The format is name;serial;time;tonerMax|pageCount, with a pipe before the count.
             _reportLines.Add(_deviceName & ";" & _deviceSerial & ";" & timeStamp & ";" & tonerMax & "|" & pageCount)
 
-            ' A failure in this block, such as a non-numeric serial in CInt, skips WriteData. It
+            ' A failure in this block skips WriteData. It
             ' is logged, and the alerts, events and table writes below still run.
             Try
                 Dim alertValue As String = result.Pdu.VbList(11).Value.ToString
@@ -106,7 +110,7 @@ Partial Public Class GetData
 
                 'Novo conceito encontrado através da OID 1.3.6.1.4.1.236.11.5.1.1.1.2.0
                 'na MIB CNPRINTR-MIB-V1SMIv2.mib, há uma tabela com todos os serial number dos equipamentos
-                Dim serialValue As Int32 = CInt(result.Pdu.VbList(12).Value.ToString)
+                Dim serialValue As String = result.Pdu.VbList(12).Value.ToString
                 Dim colorBlack As String = _dh.Color_Black
 
                 ' blank1 and blank2 keep their two empty fields so that later fields stay at fixed
