@@ -48,7 +48,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82346378))
             ' response is a late-bound Object, so the same CallByName chain reads the v1, v2 and
             ' v3 packet types alike.
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Values are read back by position in the response list, so each Add above fixes an
             ' index. Index 0 is the description, 1 the contact, 5 the MIB type, and 12 and 13 the
             ' supply entry. Removing or reordering any entry before 13, the repeated one included,
