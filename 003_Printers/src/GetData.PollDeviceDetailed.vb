@@ -84,8 +84,11 @@ Partial Public Class GetData
                 supplyRows.Clear()
                 supplyLevels.Clear()
                 pageClient = New WebClient
-                supplyRows.AddRange(pageClient.DownloadString(ResourceStrings.GetString(82381403) + deviceAddress + ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
-                pageClient.Dispose()
+                Try
+                    supplyRows.AddRange(pageClient.DownloadString(ResourceStrings.GetString(82381403) + deviceAddress + ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
+                Finally
+                    pageClient.Dispose()
+                End Try
                 For Each item In supplyRows
                     If (item.ToString.ToLower.StartsWith(ResourceStrings.GetString(82347987))) Then
                         Dim parts As String() = item.ToString.ToLower.Replace(ResourceStrings.GetString(82347966), ResourceStrings.GetString(82414465)).Split("|"c)
