@@ -11,6 +11,7 @@ Partial Public Class GetData
     Private Sub PollSnmpDevice12(ByVal host As String, ByVal community As String, ByVal versionName As String, ByVal enabled As Boolean)
         'Carregar os OIDs necessários para cada impressora
         Dim counterDifference As Integer
+        Dim target As UdpTarget = Nothing
 
         Try
             Dim response As Object
@@ -59,7 +60,7 @@ Partial Public Class GetData
             Dim agentAddress As IpAddress = New IpAddress(host)
             ' Agent port 161, 2000 ms timeout and 1 retry. A device that never answers raises
             ' SnmpException, which is logged by the outer Catch.
-            Dim target As UdpTarget = New UdpTarget(CType(agentAddress, System.Net.IPAddress), 161, 2000, 1)
+            target = New UdpTarget(CType(agentAddress, System.Net.IPAddress), 161, 2000, 1)
             request = New Pdu(PduType.Get)
             ' Values are read back below by position, so this order must not change. Index 0 is
             ' device info, 3 is the status code, 4 is the device id, 8 is the total counter and 9
@@ -234,6 +235,8 @@ Partial Public Class GetData
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
             Me.GravaLogError()
+        Finally
+            If target IsNot Nothing Then target.Close()
         End Try
     End Sub
 End Class
