@@ -61,7 +61,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82442369))
             requestPdu.VbList.Add(ResourceStrings.GetString(82346378))
 
-            result = target.Request(requestPdu, agentParams)
+            Try
+                result = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim value0 As String
             Dim referenceText As String
