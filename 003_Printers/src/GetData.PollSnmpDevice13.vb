@@ -71,7 +71,11 @@ Partial Public Class GetData
 
             ' The reply replaces the packet created above. Only aParams.Version carries the chosen
             ' version into the request.
-            result = target.Request(request, aParams)
+            Try
+                result = target.Request(request, aParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim device_description As String = result.Pdu.VbList(0).Value.ToString()
             Dim manufacturer As String = ResourceStrings.GetString(82433409)
