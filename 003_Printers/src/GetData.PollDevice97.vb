@@ -127,7 +127,11 @@ Partial Public Class GetData
 
             ' The reply's bindings keep the order in which they were added, so index 0 is the
             ' serial number and index 12 is the calibration date.
-            response = target.Request(pdu, agentParams)
+            Try
+                response = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Late-bound reads go through the reply's binding list to the indexed item and then to
             ' its value. Only modelName comes from a fixed resource rather than the device.
