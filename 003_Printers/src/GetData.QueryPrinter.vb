@@ -53,7 +53,11 @@ Partial Public Class GetData
             ' exception is raised here, before any QueryValueText call or dispatch. Its reply
             ' replaces the packet object created in the version Select, so only the Version set on
             ' ObjAgent carries forward from there.
-            objResult = objTrgt.Request(objPdu, ObjAgent)
+            Try
+                objResult = objTrgt.Request(objPdu, ObjAgent)
+            Finally
+                objTrgt.Close()
+            End Try
 
             strVendor = objResult.Pdu.VbList(0).Value.ToString
 
@@ -261,8 +265,8 @@ Partial Public Class GetData
             ' the device ends up in Case Else. Several labels lead to the same routine, and each
             ' routine takes the same three arguments that QueryPrinter received.
             Select Case strVendor
-                ' The labels at 218, 220, 222, 224, 226, 228, 232, 244, 250, 252, 260, 262, 270
-                ' and 482 are not the target of any mapping line above. They match only when no
+                ' The labels at 218, 220, 222, 224, 226, 228, 232, 244, 250, 252, 260, 262 and 270
+                ' are not the target of any mapping line above. They match only when no
                 ' mapping line changed the value and the queried text already equals the label
                 ' exactly.
                 Case ResourceStrings.GetString(82389276)
@@ -529,7 +533,7 @@ Partial Public Class GetData
                     PollAllSupplies(strIPAddr, strSnmpCommunity, strVersions)
                 Case ResourceStrings.GetString(82389459)
                     PollInkCartridges(strIPAddr, strSnmpCommunity, strVersions)
-                Case ResourceStrings.GetString(82389508)
+                Case ResourceStrings.GetString(82389444)
                     PollDeviceCounters3(strIPAddr, strSnmpCommunity, strVersions)
                 Case ResourceStrings.GetString(82389422)
                     PollDeviceStatus4(strIPAddr, strSnmpCommunity, strVersions)
