@@ -86,7 +86,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82353134))
             pdu.VbList.Add(ResourceStrings.GetString(82353080))
             pdu.VbList.Add(ResourceStrings.GetString(82353327))
-            packet = target.Request(pdu, agentParams)
+            Try
+                packet = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' The packet is held as Object, so these reads are late-bound. The integer passed with
             ' the middle member chooses the variable binding by its position in the request, and
