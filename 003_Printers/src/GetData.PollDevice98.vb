@@ -11,6 +11,8 @@ Partial Public Class GetData
 #Region "Coleta de Dados"
     Private Sub PollDevice98(ByVal strHost As String, ByVal strCommunity As String, ByVal nversao As String, ByVal alertafidelity As Boolean)
 
+        Dim target As UdpTarget = Nothing
+
         Try
 
             Dim rs As Object
@@ -47,7 +49,7 @@ Partial Public Class GetData
 
             ' Port 161 with a 2000 ms timeout and one retry; SnmpSharpNet raises an SnmpException
             ' when no reply arrives, which the outer handler logs.
-            Dim target As New UdpTarget(ia, 161, 2000, 1)
+            target = New UdpTarget(ia, 161, 2000, 1)
             Dim pdu As New Pdu(PduType.Get)
 
             ' Reply values are read back by position (0 to 12), so adding, removing or reordering
@@ -177,6 +179,9 @@ Partial Public Class GetData
             _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
             GravaLogError()
+
+        Finally
+            If target IsNot Nothing Then target.Close()
 
         End Try
 
