@@ -94,7 +94,11 @@ Partial Public Class GetData
             '---------------------------------------------
             'Issue request
             '---------------------------------------------
-            result = target.Request(requestPdu, par)
+            Try
+                result = target.Request(requestPdu, par)
+            Finally
+                target.Close()
+            End Try
 
             ' With Option Strict Off, result is an Object and Pdu.VbList is resolved at run time.
             bb = result.Pdu.VbList(0).Value.ToString()
