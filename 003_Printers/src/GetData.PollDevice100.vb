@@ -70,7 +70,11 @@ Partial Public Class GetData
             rep.VbList.Add(ResourceStrings.GetString(82439468))
             rep.VbList.Add(ResourceStrings.GetString(82439906))
 
-            obj = target.Request(rep, aparam)
+            Try
+                obj = target.Request(rep, aparam)
+            Finally
+                target.Close()
+            End Try
 
             status = CallByName(CallByName(CallByName(obj, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             message = ResourceStrings.GetString(82433409)
@@ -157,8 +161,11 @@ Partial Public Class GetData
                 pageLines.Clear()
                 partLevels.Clear()
                 client = New WebClient
-                pageLines.AddRange(client.DownloadString(ResourceStrings.GetString(82381403) & _ip & ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
-                client.Dispose()
+                Try
+                    pageLines.AddRange(client.DownloadString(ResourceStrings.GetString(82381403) & _ip & ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
+                Finally
+                    client.Dispose()
+                End Try
                 For Each item In pageLines
                     If item.ToString.ToLower.StartsWith(ResourceStrings.GetString(82347987)) Then
                         Dim values As String() = item.ToString.ToLower.Replace(ResourceStrings.GetString(82347966), ResourceStrings.GetString(82414465)).Split("|"c)
