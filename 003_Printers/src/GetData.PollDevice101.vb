@@ -88,7 +88,11 @@ Partial Public Class GetData
             RequestPdu.VbList.Add(ResourceStrings.GetString(82346378))
 
             'Perform SNMP Get
-            SnmpV1v2 = Target.Request(RequestPdu, AgentParams)
+            Try
+                SnmpV1v2 = Target.Request(RequestPdu, AgentParams)
+            Finally
+                Target.Close()
+            End Try
             ' Indices 0 to 10 follow the order in which the OIDs were added to the request, so
             ' adding, removing or reordering an OID shifts every index read below.
             ErrorCode = SnmpV1v2.VbList.Item(0).Value.ToString
