@@ -56,7 +56,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439468))
             requestPdu.VbList.Add(ResourceStrings.GetString(82346378))
 
-            snmpResult = target.Request(requestPdu, agentParams)
+            Try
+                snmpResult = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Each value is read by its position in the response list, so indexes 0 to 12 must
             ' stay in the same order as the VbList.Add calls above. The result is held as Object,
             ' so the properties are reached late-bound through CallByName.
@@ -104,7 +108,6 @@ Partial Public Class GetData
                 Dim lines() As String = CType(CallByName(Web_Request2(ResourceStrings.GetString(82381403) & deviceIp & ResourceStrings.GetString(82346555), ResourceStrings.GetString(82346521)), ResourceStrings.GetString(82356832), CallType.Get, ControlChars.Cr), String())
                 For i As Integer = 0 To lines.Count - 1
                     _logger.TraceLog(ResourceStrings.GetString(82430430), lines(i))
-                    i += 1
                 Next
                 ' Assigning the trimmed text to an Integer converts it implicitly. A page with
                 ' fewer than 11 lines, or a non-numeric line, throws into the Catch below. Any
@@ -128,7 +131,6 @@ Partial Public Class GetData
                 Dim lines() As String = CType(CallByName(Web_Request2(ResourceStrings.GetString(82389888) & deviceIp & ResourceStrings.GetString(82346555), ResourceStrings.GetString(82346521)), ResourceStrings.GetString(82356832), CallType.Get, ControlChars.Cr), String())
                 For i As Integer = 0 To lines.Count - 1
                     _logger.TraceLog(ResourceStrings.GetString(82430430), lines(i))
-                    i += 1
                 Next
                 Dim lineValue10 As Integer = lines(10).Trim
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & formattedNow & ResourceStrings.GetString(82438990) & value4 & ResourceStrings.GetString(82437499) & lineValue10)
@@ -239,7 +241,11 @@ Partial Public Class GetData
 
             ' The response to this batched Get is not kept; each value below is requested again by
             ' its own OID.
-            target.Request(requestPdu, agentParams)
+            Try
+                target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim value0 As String = QueryValueText(deviceIp, communityName, versionText, ResourceStrings.GetString(82386066))
             Dim fixedText As String = ResourceStrings.GetString(82433409)
