@@ -96,7 +96,11 @@ Partial Public Class GetData
 
             ' Blocks until the agent replies or the retries run out. The returned packet
             ' replaces the one created in the version Select.
-            result = target.Request(pdu, param)
+            Try
+                result = target.Request(pdu, param)
+            Finally
+                target.Close()
+            End Try
 
             ' The response is held as Object, so each value is reached by late binding. The
             ' integer argument is the binding's position in the request list above.
@@ -181,7 +185,6 @@ Partial Public Class GetData
                 Dim count_color, count_mono As Integer
                 For rec = 0 To xmlRaw.Count - 1
                     _logger.TraceLog(ResourceStrings.GetString(82430517), xmlRaw(rec))
-                    rec += 1
                 Next
 
                 ' CInt throws on a blank or non-numeric line. That also ends this block, so no
