@@ -156,17 +156,17 @@ Partial Public Class GetData
                     statusText = ResourceStrings.GetString(82436943)
             End Select
 
-            ' Counters start at zero so a failed web read still reports numbers. Fields are read
-            ' in order, so a failure partway keeps the ones already set. For example, if field 64
-            ' fails, page, color and mono keep their values while combined and extra stay 0.
+            ' The web counters start at zero and the SNMP page count read above is kept unless the
+            ' web page supplies its own. Fields are read in order, so a failure partway keeps the
+            ' ones already set, and the report lines are only written when every field was read.
             colorCounter = 0
-            pageCounter = 0
+            Dim webFieldsRead As Boolean = False
             extraCounter = 0
             combinedCounter = 0
             monoCounter = 0
             Try
                 ' The web page is split on carriage returns and read by fixed field position. Any
-                ' error here is swallowed.
+                ' error here is logged.
                 webFields = CType(CallByName(Web_Request(ResourceStrings.GetString(82381403) & hostAddress & ResourceStrings.GetString(82409849), ResourceStrings.GetString(82407357)), ResourceStrings.GetString(82381822), CallType.Get, ControlChars.Cr), String())
                 pageCounter = CInt(webFields(30))
                 colorCounter = CInt(webFields(20))
@@ -175,16 +175,20 @@ Partial Public Class GetData
                 ' 300 in field 68 give 1500.
                 combinedCounter = CInt(webFields(64)) + CInt(webFields(68))
                 extraCounter = CInt(webFields(25))
-            Catch
+                webFieldsRead = True
+            Catch ex As Exception
+                _logger.SPL_Error(deviceInfo, ex.Message)
             End Try
 
             ' The five report lines share one prefix (name, serial, date, device info). The suffix
             ' text labels which counter follows.
+            If webFieldsRead Then
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateStamp & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82436922) & pageCounter)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateStamp & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82443894) & monoCounter)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateStamp & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82443870) & colorCounter)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateStamp & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82390642) & extraCounter)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateStamp & ResourceStrings.GetString(82438990) & deviceInfo & ResourceStrings.GetString(82437485) & combinedCounter)
+            End If
 
             ' colorCounter comes from web field 20. A failed or zero read skips supplies, alerts
             ' and the maintenance kit, and only writes a trace block instead.
@@ -220,7 +224,7 @@ Partial Public Class GetData
                     ' gives Infinity or NaN, and CInt throws, which skips this supply.
                     supplyPercent = CInt(CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 10), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                     supplyUnit = ResourceStrings.GetString(82392178)
-                    ' The supply counter is the web page counter, not the SNMP value at index 5.
+                    ' The supply counter is the page counter, from the web page or else the SNMP value at index 5.
                     supplyCounter = pageCounter
                     supplyColor = _dh.Color_Na
                     supplyName = _dh.Fuser
