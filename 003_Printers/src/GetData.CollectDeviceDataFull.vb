@@ -129,7 +129,7 @@ Partial Public Class GetData
             ' events are still collected after a failed save.
             Try
                 WriteXMLData(address, community, version, manufacturer, model, serialNumber, timestamp)
-                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, model, serialNumber, description, uptime, statusText, location, contact, address, deviceId, reserved1, reserved2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, model, serialNumber, description, uptime, statusText, contact, location, address, deviceId, reserved1, reserved2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateAndTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -233,7 +233,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(address, community, version, manufacturer, model, serialNumber, timestamp)
-                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, model, serialNumber, description, uptime, statusText, location, contact, address, deviceId, reserved1, reserved2)
+                SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, model, serialNumber, description, uptime, statusText, contact, location, address, deviceId, reserved1, reserved2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateAndTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
