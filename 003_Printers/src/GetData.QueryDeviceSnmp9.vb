@@ -245,7 +245,7 @@ Partial Public Class GetData
             ' QueryDeviceSnmp9 the alerts come first.
             Try
                 WriteXMLData(Ip, Comunidade, Versao, obj_C, Modelo, Serial, DataHora)
-                SaveInventoryReport(_deviceName, _deviceSerial, DataHora, obj_C, Modelo, Serial, Adicional, MacAddress, Estado, DataAtivacao, InfoExtra, Ip, Nome, TraySTR, TrayMOD)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHora, obj_C, Modelo, Serial, Adicional, MacAddress, Estado, InfoExtra, DataAtivacao, Ip, Nome, TraySTR, TrayMOD)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -336,7 +336,7 @@ Partial Public Class GetData
             QueryTonerLevels(Ip, Comunidade, Versao, DataAtual, ConsumoTotal, ConsumoTotal, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, Modelo, obj_C, _deviceSerial, Serial)
             Try
                 WriteXMLData(Ip, Comunidade, Versao, obj_C, Modelo, Serial, DataHora)
-                SaveInventoryReport(_deviceName, _deviceSerial, DataHora, obj_C, Modelo, Serial, Adicional, MacAddress, Estado, DataAtivacao, InfoExtra, Ip, Nome, TraySTR, TrayMOD)
+                SaveInventoryReport(_deviceName, _deviceSerial, DataHora, obj_C, Modelo, Serial, Adicional, MacAddress, Estado, InfoExtra, DataAtivacao, Ip, Nome, TraySTR, TrayMOD)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
