@@ -294,7 +294,7 @@ Partial Public Class GetData
 
                 ' Fonts, network tag and location are stored as queried, without the comma-to-'#'
                 ' replacement the toner readers apply.
-                SaveInventoryReport(_deviceName, _deviceSerial, TimeStamp, Device_CurrentWorkingMode, Device_Version, Device_SerialNumber, Device_VersionInt, Device_Model, Device_ErrorText, Device_NetworkTag, Device_Fonts, IP_ADDRESS, Device_Location, Device_Type, Device_Family)
+                SaveInventoryReport(_deviceName, _deviceSerial, TimeStamp, Device_CurrentWorkingMode, Device_Version, Device_SerialNumber, Device_VersionInt, Device_Model, Device_ErrorText, Device_Fonts, Device_NetworkTag, IP_ADDRESS, Device_Location, Device_Type, Device_Family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
