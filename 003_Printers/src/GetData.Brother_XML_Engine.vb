@@ -30,7 +30,7 @@ Partial Public Class GetData
         Try
             ' Taken once, so all four lines, the saved data and the event share the same
             ' timestamp.
-            DateTimeQuery = Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss")
+            DateTimeQuery = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
             ResumoContadores = LerResumoXmlBrother(String.Format("{0}\ReportsNetwork\ReportsNetwork.Xml", My.Application.Info.DirectoryPath))
 
             ' A Nothing summary means no lines, no saved data and no event for this call. Each
@@ -73,7 +73,7 @@ Partial Public Class GetData
             Dim PowderPercent, DateTimeQuery, Marca As String
             Dim LongSerial As String = "Contador_PB"
 
-            DateTimeQuery = Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss")
+            DateTimeQuery = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
             ' Swapping one character for another keeps the length, so the fixed offsets used below
             ' still line up.
             Status = Status.Replace(","c, " "c)
@@ -233,8 +233,8 @@ Partial Public Class GetData
                 XmlResult.Load(FilesInDir.Item(Index))
 
                 ' The current time is the fallback when the file has no usable approx_time_utc.
-                DataQuery = Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss")
-                DateTimeAuditoria = Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss")
+                DataQuery = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
+                DateTimeAuditoria = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
 
                 ' This path matches only the root element, so at most one node is read.
                 Dim NodeCollection As XmlNodeList = XmlResult.SelectNodes("/raw_data")
@@ -245,8 +245,8 @@ Partial Public Class GetData
                         ''*************** Leitor de data .xml - OK ****************
                         DataRegistryXml = CDate(Node.Attributes.GetNamedItem("approx_time_utc").Value)
                         ' If the date fails to parse, the current time set above is kept.
-                        DataQuery = Format(DataRegistryXml, "yyyy-MM-dd hh:mm:ss")
-                        DateTimeAuditoria = Format(DataRegistryXml, "yyyy-MM-dd hh:mm:ss")
+                        DataQuery = Format(DataRegistryXml, "yyyy-MM-dd HH:mm:ss")
+                        DateTimeAuditoria = Format(DataRegistryXml, "yyyy-MM-dd HH:mm:ss")
                     Catch ex As Exception
                         _logger.TraceLog("TonerLabel_Reader:", "Error:" & ex.Message)
                     End Try
