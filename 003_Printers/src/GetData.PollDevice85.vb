@@ -60,7 +60,7 @@ Partial Public Class GetData
             Dim ethernetProtocolOid As String = "1.3.6.1.2.1.2.2.1.5.1"
 
             'Time Tick
-            timeStamp = Format(System.DateTime.Now, "dd/MM/yyyy:hh:mm:ss")
+            timeStamp = Format(System.DateTime.Now, "dd/MM/yyyy:HH:mm:ss")
 
             'Data
             dateText = Format(System.DateTime.Now, "yyyy/MM/dd")
