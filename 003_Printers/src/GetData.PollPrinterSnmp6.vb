@@ -19,7 +19,7 @@ Partial Public Class GetData
 
             Dim levelOid As String = "1.3.6.1.2.1.43.11.1.1.6"
             Dim capacityOid As String = "1.3.6.1.2.1.43.11.1.1.8"
-            Dim timeStamp As String = Format(DateTime.Now, "MM/dd/yyyy hh:mm:ss")
+            Dim timeStamp As String = Format(DateTime.Now, "MM/dd/yyyy HH:mm:ss")
             Dim dateStamp As String = Format(DateTime.Now, "MM/dd/yyyy")
 
             _reportLines.Clear()
@@ -177,7 +177,7 @@ Partial Public Class GetData
 
             Dim levelOid As String = "1.3.6.1.2.1.43.11.1.1.6"
             Dim capacityOid As String = "1.3.6.1.2.1.43.11.1.1.8"
-            Dim timeStamp As String = Format(DateTime.Now, "MM/dd/yyyy hh:mm:ss")
+            Dim timeStamp As String = Format(DateTime.Now, "MM/dd/yyyy HH:mm:ss")
             Dim dateStamp As String = Format(DateTime.Now, "MM/dd/yyyy")
 
             _reportLines.Clear()
