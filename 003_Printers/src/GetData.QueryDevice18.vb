@@ -28,8 +28,7 @@ Partial Public Class GetData
             Dim cadenaSnmpFabricante As String = "1.3.6.1.2.1.1.2.0"
             Dim cadenaSnmpSerial As String = "1.3.6.1.4.1.2385.3.1.4.21.1.10.1.1"
             ' One timestamp is shared by every report line, the XML and the save for this call.
-            ' "hh" is a 12-hour clock with no AM/PM marker, so 01:00 and 13:00 both print as 01.
-            Dim fecha = Format(DateTime.Now(), "yyyy-MM-dd hh:mm:ss")
+            Dim fecha = Format(DateTime.Now(), "yyyy-MM-dd HH:mm:ss")
             ' Both lists must already exist. Clearing them makes each call's lines belong to this
             ' device only.
             _detailLines.Clear()
