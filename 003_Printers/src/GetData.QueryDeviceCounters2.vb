@@ -26,7 +26,7 @@ Partial Public Class GetData
             Dim _currentBlack As String
             Dim _currentColor As String
 
-            Dim strCurrTime As String = Format(Date.Now, "yyyy-MM-dd hh:mm:ss")
+            Dim strCurrTime As String = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
 
             ' Emptied so each poll reports only this device.
             _reportLines.Clear()
