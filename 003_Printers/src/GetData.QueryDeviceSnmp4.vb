@@ -30,7 +30,7 @@ Partial Public Class GetData
             Dim secondaryGuid As String = "{b3b787ec-c006-4691-80a8-c8bdfff39426}"
             ' One timestamp is taken per poll so that every line written in this call carries the
             ' same time.
-            reportDate = Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss")
+            reportDate = Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss")
 
             ' Cleared first so lines from the previously polled device do not carry over.
             _reportLines.Clear()
@@ -202,7 +202,7 @@ Partial Public Class GetData
             Dim primaryGuid As String = "{b28635e6-fdd2-40bd-b418-615ba27d8b89}"
             Dim secondaryGuid As String = "{b3b787ec-c006-4691-80a8-c8bdfff39426}"
 
-            reportDate = Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss")
+            reportDate = Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss")
             _reportLines.Clear()
             deviceName = QueryValueText(deviceAddress, community, snmpVersion, ".1.3.6.1.2.1.1.5.0") 'Nome do Dispositivo
             ticks = QueryValueText(deviceAddress, community, snmpVersion, ".1.3.6.1.2.1.1.3.0") 'TICKS TS
