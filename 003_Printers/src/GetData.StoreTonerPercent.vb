@@ -31,7 +31,7 @@ Partial Public Class GetData
             Dim OID_SupplieClass As String = ResourceStrings.GetString(82439333)
 
             ' Get current time
-            startTime = Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss")
+            startTime = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
 
             ' Only the summary list is reset on each poll; _detailLines keeps growing across
             ' calls.
