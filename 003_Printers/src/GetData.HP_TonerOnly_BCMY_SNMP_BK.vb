@@ -55,7 +55,7 @@ Partial Public Class GetData
             ' 3 and 4 feed the percentage, so reordering or inserting OIDs shifts every read
             ' below.
             pdu = New Pdu(PduType.Get)
-            pdu.VbList.Add("1.3.6.1.2.1.1.5")
+            pdu.VbList.Add("1.3.6.1.2.1.1.5.0")
             pdu.VbList.Add("1.3.6.1.2.1.43.5.1.1.16.1")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.6.1.1")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.1")
@@ -147,7 +147,7 @@ Partial Public Class GetData
             Dim target As New UdpTarget(peer, 161, 2000, 1)
 
             pdu = New Pdu(PduType.Get)
-            pdu.VbList.Add("1.3.6.1.2.1.1.5")
+            pdu.VbList.Add("1.3.6.1.2.1.1.5.0")
             pdu.VbList.Add("1.3.6.1.2.1.43.5.1.1.16.3")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.6.1.3")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.1")
@@ -224,7 +224,7 @@ Partial Public Class GetData
             Dim target As New UdpTarget(peer, 161, 2000, 1)
 
             pdu = New Pdu(PduType.Get)
-            pdu.VbList.Add("1.3.6.1.2.1.1.5")
+            pdu.VbList.Add("1.3.6.1.2.1.1.5.0")
             pdu.VbList.Add("1.3.6.1.2.1.43.5.1.1.16.6")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.6.1.6")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.1")
