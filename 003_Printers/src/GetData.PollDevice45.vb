@@ -52,10 +52,10 @@ Partial Public Class GetData
 
             'Make SNMP request
             request = New Pdu(PduType.Get)
-            request.VbList.Add("1.3.6.1.2.1.1.1")
+            request.VbList.Add("1.3.6.1.2.1.1.1.0")
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.4.1")
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.6.1.1")
-            request.VbList.Add("1.3.6.1.2.1.1.6")
+            request.VbList.Add("1.3.6.1.2.1.1.6.0")
             request.VbList.Add("1.3.6.1.2.1.25.3.5.1.1.1")
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.6.1.2")
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.6.1.3")
