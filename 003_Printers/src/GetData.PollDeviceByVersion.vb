@@ -72,7 +72,7 @@ Partial Public Class GetData
 
             deviceCode = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.43.5.1.1.3.1")
             deviceType = "Printer" 'Tipo do Dispositivo
-            Dim location As String = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.1.6") 'Nome Localizacao
+            Dim location As String = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.1.6.0") 'Nome Localizacao
             Dim modelName As String = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.47.1.1.1.1.12") 'Nome Comercializacao
             statusText = String.Empty
             statusCode = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.25.3.5.1.1") 'Status Impressora
@@ -236,7 +236,7 @@ Partial Public Class GetData
 
             deviceCode = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.43.5.1.1.3.1")
             deviceType = "Printer" 'Tipo do Dispositivo
-            Dim location As String = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.1.6") 'Nome Localizacao
+            Dim location As String = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.1.6.0") 'Nome Localizacao
             Dim modelName As String = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.47.1.1.1.1.12") 'Nome Comercializacao
             statusText = String.Empty
             statusCode = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.25.3.5.1.1") 'Status Impressora
@@ -379,7 +379,7 @@ Partial Public Class GetData
 
             deviceCode = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.43.5.1.1.3.1")
             deviceType = "Printer" 'Tipo do Dispositivo
-            Dim location As String = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.1.6") 'Nome Localizacao
+            Dim location As String = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.1.6.0") 'Nome Localizacao
             Dim modelName As String = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.47.1.1.1.1.12") 'Nome Comercializacao
             statusText = String.Empty
             statusCode = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.25.3.5.1.1") 'Status Impressora
