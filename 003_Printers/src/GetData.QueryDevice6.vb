@@ -89,10 +89,10 @@ Partial Public Class GetData
 
             requestPdu = New Pdu(PduType.Get)
 
-            requestPdu.VbList.Add("1.3.6.1.2.1.1.1")         '' Descrição da Sistema
+            requestPdu.VbList.Add("1.3.6.1.2.1.1.1.0")       '' Descrição da Sistema
             requestPdu.VbList.Add("1.2.6.1.4.1.11.1.3.1.1")
-            requestPdu.VbList.Add("1.3.6.1.2.1.25.1.5")      '' Número de Usuários do Sistema
-            requestPdu.VbList.Add("1.3.6.1.2.1.25.1.6")      '' Número de Processos do Sistema
+            requestPdu.VbList.Add("1.3.6.1.2.1.25.1.5.0")    '' Número de Usuários do Sistema
+            requestPdu.VbList.Add("1.3.6.1.2.1.25.1.6.0")    '' Número de Processos do Sistema
             requestPdu.VbList.Add("1.3.6.1.2.1.25.4.2.1.2")  '' Nome do Executável
             requestPdu.VbList.Add("1.3.6.1.2.1.25.4.2.1.2")  '' Nome do Executável
             requestPdu.VbList.Add("1.3.6.1.2.1.25.2.3.1.2")  '' Tipo de Armazenamento
