@@ -362,12 +362,12 @@ Partial Public Class GetData
                 ' the wrong fields.
                 level = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 capacity = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString())
-                ' Equal readings skip the division and are only capped at 100. So 0 of 0 stays 0
-                ' instead of reaching 0/0, 250 of 250 becomes 100, and equal negative values pass
-                ' through unchanged.
+                ' Equal readings skip the division. A positive one is a full supply and becomes
+                ' 100, so 80 of 80 and 250 of 250 both give 100. 0 of 0 stays 0 instead of
+                ' reaching 0/0, and equal negative values pass through unchanged.
                 If level.Equals(capacity) Then
                     level = level
-                    If level > 100 Then
+                    If level > 0 Then
                         level = 100
                     End If
                 Else
