@@ -249,7 +249,7 @@ Partial Public Class GetData
         Try
 
             ' Workaround  
-            Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, sslPolicyErrors) True
+            Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
 
             Dim wc As Net.WebClient = New Net.WebClient()
 
