@@ -136,7 +136,7 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = Function() True
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, TargetIP)
 
                 Dim sheetBase As String = Path.GetFullPath(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135))
                 Dim sheetPath As String = Path.GetFullPath(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135) + Info)
