@@ -166,7 +166,7 @@ Partial Public Class GetData
                     Throw New IOException()
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = Function() True
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, myip)
 
                 Dim client As New WebClient()
                 client.DownloadFile(ResourceStrings.GetString(82381403) + myip + ResourceStrings.GetString(82396159), reportPath)
