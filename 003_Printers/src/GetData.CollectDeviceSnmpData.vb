@@ -104,7 +104,7 @@ Partial Public Class GetData
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
                 Dim reportPath As String = ReportFilePath87(fileName)
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function() True
+                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip)
                 With New System.Net.WebClient()
                     .DownloadFile(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82396159), reportPath)
                     .Dispose()
@@ -314,7 +314,7 @@ Partial Public Class GetData
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
                 Dim reportPath As String = ReportFilePath87(fileName)
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function() True
+                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip)
                 With New System.Net.WebClient()
                     .DownloadFile(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82396159), reportPath)
                     .Dispose()
