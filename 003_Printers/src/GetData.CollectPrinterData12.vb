@@ -113,7 +113,7 @@ Partial Public Class GetData
                 Dim nContadorAux2 As Integer = 0
                 Dim toner As Integer
 
-                Dim certPolicy As RemoteCertificateValidationCallback = Function() True
+                Dim certPolicy As RemoteCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP)
 
                 ServicePointManager.ServerCertificateValidationCallback = certPolicy
 
