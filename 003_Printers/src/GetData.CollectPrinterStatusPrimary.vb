@@ -77,7 +77,7 @@ Partial Public Class GetData
                 Dim TotalImpressions As Integer = 0
                 Dim MonoImpressions As Integer = 0
                 Dim ColorImpressions As Integer = 0
-                ServicePointManager.ServerCertificateValidationCallback = Function() True
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, iIPAddress)
                 Dim client As WebClient = New WebClient()
                 Dim xmlContent As String = client.DownloadString(ResourceStrings.GetString(82381403) & iIPAddress & ResourceStrings.GetString(82370850))
                 client.Dispose()
@@ -185,7 +185,7 @@ Partial Public Class GetData
                 Dim TotalImpressions As Integer = 0
                 Dim MonoImpressions As Integer = 0
                 Dim ColorImpressions As Integer = 0
-                ServicePointManager.ServerCertificateValidationCallback = Function() True
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, iIPAddress)
                 Dim client As WebClient = New WebClient()
                 Dim xmlContent As String = client.DownloadString(ResourceStrings.GetString(82381403) & iIPAddress & ResourceStrings.GetString(82370850))
                 client.Dispose()
