@@ -106,7 +106,7 @@ Partial Public Class GetData
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, sslPolicyErrors) True
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip)
 
                 Dim arquivoLocal As String = GetDownloadFilePath(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135), Filename)
 
@@ -278,7 +278,7 @@ Partial Public Class GetData
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, sslPolicyErrors) True
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip)
 
                 Dim arquivoLocal As String = GetDownloadFilePath(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135), Filename)
 
