@@ -321,7 +321,7 @@ Partial Public Class GetData
 
                 _logger.TraceLog(ResourceStrings.GetString(82378301) & deviceAddress, ResourceStrings.GetString(82437027))
 
-                ServicePointManager.ServerCertificateValidationCallback = Function() True
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, deviceAddress)
 
                 cliente = New WebClient()
                 conteudo = cliente.DownloadString(ResourceStrings.GetString(82381403) & deviceAddress & ResourceStrings.GetString(82370850))
