@@ -18,10 +18,7 @@ Partial Public Class GetData
     Private Function DownloadLines(ByVal url As String) As ArrayList
 
         Try
-            System.Net.ServicePointManager.ServerCertificateValidationCallback =
-                Function()
-                    Return True
-                End Function
+            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
             Dim json As String
             Dim wc As WebClient = New WebClient()
             Dim myList As ArrayList
