@@ -82,7 +82,7 @@ Partial Public Class GetData
                 'WEB
                 '----------------------------------------------------
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) True
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP_Address)
 
                 Dim objClient As New WebClient()
 
