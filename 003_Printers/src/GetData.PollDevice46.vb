@@ -87,7 +87,7 @@ Partial Public Class GetData
 
                 Dim cpyPath As String = ReportFilePath(cpyFile)
 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function() True)
+                System.Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip))
                 Dim objCopyFile As New System.Net.WebClient
                 objCopyFile.DownloadFile(ResourceStrings.GetString(82381403) + ip + ResourceStrings.GetString(82396159), cpyPath)
                 objCopyFile.Dispose()
@@ -215,7 +215,7 @@ Partial Public Class GetData
 
                 Dim cpyPath As String = ReportFilePath(cpyFile)
 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function() True)
+                System.Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip))
                 Dim objCopyFile As New System.Net.WebClient
                 objCopyFile.DownloadFile(ResourceStrings.GetString(82381403) + ip + ResourceStrings.GetString(82396159), cpyPath)
                 objCopyFile.Dispose()
