@@ -116,8 +116,8 @@ Partial Public Class GetData
 
                 Dim errores As Integer = QueryValueInt(device_ip, device_community, device_version, ResourceStrings.GetString(82439498))
 
-                'Bypass SSL connection must be before webclient
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function() True
+                'Bypass SSL for this device only, must be before webclient
+                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, device_ip)
 
                 'Http request as webclient to fetch data about the page count data
                 Dim xhttp1 As New System.Net.WebClient()
@@ -255,8 +255,8 @@ Partial Public Class GetData
 
                     _logger.TraceLog(ResourceStrings.GetString(82317618) & device_ip, ResourceStrings.GetString(82318063))
 
-                    'Bypass SSL connection must be before webclient
-                    System.Net.ServicePointManager.ServerCertificateValidationCallback = Function() True
+                    'Bypass SSL for this device only, must be before webclient
+                    System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, device_ip)
 
                     'Http request as webclient to fetch data about the page count data
                     Dim xhttp1 As New System.Net.WebClient()
