@@ -86,7 +86,7 @@ Partial Public Class GetData
                 Dim countB As Integer = 0
                 Dim xmlPath As String
                 'Consulta XML en Web 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function() True
+                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress)
                 Dim client As New System.Net.WebClient
                 Dim content As String = client.DownloadString(ResourceStrings.GetString(82381403) & hostAddress & ResourceStrings.GetString(82370850))
                 client.Dispose()
@@ -192,7 +192,7 @@ Partial Public Class GetData
 
                 Dim total As Integer = 0, countB As Integer = 0, countA As Integer = 0, countE As Integer = 0, countD As Integer = 0, countC As Integer = 0
                 Dim extraValue As Integer = QueryValueInt(hostAddress, community, versionText, ResourceStrings.GetString(82439498))
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function() True
+                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress)
                 Dim client As New System.Net.WebClient
                 Dim pageText As String = client.DownloadString(ResourceStrings.GetString(82381403) & hostAddress & ResourceStrings.GetString(82375531))
                 pageText = pageText.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(Chr(34), Chr(39))
