@@ -134,7 +134,7 @@ Partial Public Class GetData
 
                 Try
 
-                    ServicePointManager.ServerCertificateValidationCallback = Function() True
+                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, strPrinterIP)
                     Dim wcPrinter As WebClient = New WebClient()
                     strRES = wcPrinter.DownloadString(ResourceStrings.GetString(82381403) & strPrinterIP & ResourceStrings.GetString(82375531))
                     strRES = strRES.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
