@@ -104,7 +104,7 @@ Partial Public Class GetData
 				groupTwoThird = 0
 				groupThreeValue = 0
 				groupFourValue = 0
-				ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function() True)
+				ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, address))
 
 				client = New WebClient()
 				content = client.DownloadString(ResourceStrings.GetString(82381403) & address & ResourceStrings.GetString(82370850))
