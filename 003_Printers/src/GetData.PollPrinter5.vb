@@ -152,7 +152,7 @@ Partial Public Class GetData
                 TotalPrintFax = 0
 
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = New Security.RemoteCertificateValidationCallback(Function() True)
+                    ServicePointManager.ServerCertificateValidationCallback = New Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, pPrinterIP))
                     Dim webClient As New WebClient()
                     webResponse = webClient.DownloadString(ResourceStrings.GetString(82381403) + pPrinterIP + ResourceStrings.GetString(82375531))
                     webResponse = webResponse.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
