@@ -139,7 +139,7 @@ Partial Public Class GetData
 
                 ' Codigo para validar certificado - Inicio
 
-                ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function() True)
+                ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP))
 
                 ' Codigo para validar certificado - Fim
 
@@ -272,7 +272,7 @@ Partial Public Class GetData
 
                 ' Codigo para validar certificado - Inicio
 
-                ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function() True)
+                ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP))
 
                 ' Codigo para validar certificado - Fim
 
