@@ -132,7 +132,7 @@ Partial Public Class GetData
 
             Try
 
-                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) True)
+                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, printerIp))
 
                 counterArray1 = CType(CallByName(Web_Request(ResourceStrings.GetString(82389888) & printerIp & ResourceStrings.GetString(82375531), ResourceStrings.GetString(82376466)), ResourceStrings.GetString(82356832), CallType.Get, ControlChars.Cr), String())
                 httpValue = counterArray1(1).Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -183,7 +183,7 @@ Partial Public Class GetData
 
             If connect.Equals(True) Then
 
-                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) True)
+                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, printerIp))
 
                 Try
 
