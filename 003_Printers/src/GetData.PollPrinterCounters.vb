@@ -124,7 +124,7 @@ Partial Public Class GetData
                 Try
 
                     System.Net.ServicePointManager.ServerCertificateValidationCallback =
-                    New System.Net.Security.RemoteCertificateValidationCallback(Function() True)
+                    New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip))
                     Dim myclientsddc As New System.Net.WebClient()
                     pstringascii = myclientsddc.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82375531))
 
