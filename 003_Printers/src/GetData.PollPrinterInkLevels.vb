@@ -94,10 +94,7 @@ Partial Public Class GetData
                 Dim FourthGroupValue As Integer = 0
                 Dim ChildValue As Integer
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors)
-                                                                              Dim acceptAll As New Func(Of Boolean)(Function() True)
-                                                                              Return acceptAll.Invoke()
-                                                                          End Function
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) AcceptsDeviceCertificate(sender, policyErrors, Mcip)
                 Dim MyClient As New WebClient
                 Dim Response As String = MyClient.DownloadString(ResourceStrings.GetString(82381403) & Mcip & ResourceStrings.GetString(82370850))
                 MyClient.Dispose()
