@@ -283,7 +283,7 @@ Partial Public Class GetData
                 contadorSoma = 0
                 contadorExtra2 = 0
 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function() True
+                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, sIP)
 
                 webClient = New WebClient()
                 xmlResposta = webClient.DownloadString(ResourceStrings.GetString(82381403) & sIP & ResourceStrings.GetString(82370850))
