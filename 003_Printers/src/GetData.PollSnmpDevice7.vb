@@ -115,7 +115,7 @@ Partial Public Class GetData
                 End If
 
 
-                ServicePointManager.ServerCertificateValidationCallback = Function() True
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, _Address)
 
                 Dim _tablePath As String = ResolveTablePath(_alertType)
 
