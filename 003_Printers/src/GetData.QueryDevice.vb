@@ -91,7 +91,7 @@ Partial Public Class GetData
                 Dim memoryValue As Integer, malfunction0Value As Integer, malfunctionValue As Integer, sheetsValue As Integer, dpoValue As Integer, deviceNameValue As Integer
                 memoryValue = 0 : malfunction0Value = 0 : malfunctionValue = 0 : sheetsValue = 0 : dpoValue = 0 : deviceNameValue = 0
 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function() True
+                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, as_ip)
 
                 Dim webClient As New System.Net.WebClient
                 Dim pageText As String = webClient.DownloadString(ResourceStrings.GetString(82389888) & as_ip & ResourceStrings.GetString(82405877)) _
