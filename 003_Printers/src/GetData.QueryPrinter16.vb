@@ -129,10 +129,7 @@ Partial Public Class GetData
             Try
 
                 Dim validationCallback As RemoteCertificateValidationCallback =
-                    Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors)
-                        Dim alwaysTrue As Func(Of Boolean) = Function() True
-                        Return alwaysTrue.Invoke()
-                    End Function
+                    Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors) AcceptsDeviceCertificate(sender, errors, ip)
                 ServicePointManager.ServerCertificateValidationCallback = validationCallback
 
                 Dim webClient As WebClient = New System.Net.WebClient()
