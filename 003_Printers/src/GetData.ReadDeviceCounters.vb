@@ -90,7 +90,7 @@ Partial Public Class GetData
                 XintCounterCopyTwoSides = 0
                 XintCounterCopyColor = 0
 
-                ServicePointManager.ServerCertificateValidationCallback = Function() True
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, XstrDeviceIP)
 
                 'Consulta a url para pegar o contador atualizado.
                 Dim xstrRequest As WebClient = New WebClient
@@ -324,7 +324,7 @@ Partial Public Class GetData
 
                 _logger.TraceLog(ResourceStrings.GetString(82320391) & XstrDeviceIP, ResourceStrings.GetString(82318063))
 
-                ServicePointManager.ServerCertificateValidationCallback = Function() True
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, XstrDeviceIP)
 
                 'Consulta a url para pegar o contador atualizado.
                 Dim xstrRequest As WebClient
