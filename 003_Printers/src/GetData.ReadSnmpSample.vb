@@ -156,7 +156,7 @@ Partial Public Class GetData
             Dim textoCounter As String = String.Empty
             Dim textoPagina As String
 
-            ServicePointManager.ServerCertificateValidationCallback = Function() True
+            ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, Endereco)
             request = WebRequest.Create("https://" & Endereco & "/UI/Pages/Device/System/DevicePowerSettingPage.html")
             '  Configurações para evitar redirecionamento
             request.MaximumAutomaticRedirections = 4
@@ -254,7 +254,7 @@ Partial Public Class GetData
             Dim textoCounter As String = String.Empty
             Dim textoPagina As String
 
-            ServicePointManager.ServerCertificateValidationCallback = Function() True
+            ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, Endereco)
             request = WebRequest.Create("https://" & Endereco & "/UI/Pages/AdvancedSettings/Maintenance/RemoteUI/ContactMessage.info.html")
             '  Configurações para evitar redirecionamento
             request.MaximumAutomaticRedirections = 4
