@@ -475,7 +475,7 @@ Partial Public Class GetData
                 ContadorTotal = 0
 
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = Function() True
+                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IPAddress)
                     webHttps = New WebClient()
                     PaginaHttps = webHttps.DownloadString(ResourceStrings.GetString(82389888) & IPAddress & ResourceStrings.GetString(82375531))
                     webHttps.Dispose()
@@ -493,7 +493,7 @@ Partial Public Class GetData
                         End If
                     Next
                 Catch httpsEx As Exception
-                    ServicePointManager.ServerCertificateValidationCallback = Function() True
+                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IPAddress)
                     webHttp = New WebClient()
                     PaginaHttp = webHttp.DownloadString(ResourceStrings.GetString(82381403) & IPAddress & ResourceStrings.GetString(82375531))
                     webHttp.Dispose()
