@@ -16,7 +16,7 @@ Partial Public Class GetData
         Try
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Ssl3 Or System.Net.SecurityProtocolType.Tls
 
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = (Function() (True))
+            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
 
             Dim MyWebClient As New System.Net.WebClient
 
@@ -60,7 +60,7 @@ Partial Public Class GetData
 
         Try
 
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = (Function() (True))
+            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
 
             Dim MyWebClient As New System.Net.WebClient
 
@@ -95,7 +95,7 @@ Partial Public Class GetData
 
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Ssl3 Or System.Net.SecurityProtocolType.Tls
 
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = (Function() (True))
+            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
 
             Dim MyWebClient As New System.Net.WebClient
 
@@ -118,7 +118,7 @@ Partial Public Class GetData
         Dim parametro As String
 
         Try
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = (Function() (True))
+            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
             Dim MyWebClient As New System.Net.WebClient
 
             Dim pageHtml As String = MyWebClient.DownloadString(url)
@@ -158,7 +158,7 @@ Partial Public Class GetData
         Dim parametro As String
 
         Try
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = (Function() (True))
+            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
             Dim MyWebClient As New System.Net.WebClient
 
             Dim pageHtml As String = MyWebClient.DownloadString(url)
@@ -196,7 +196,7 @@ Partial Public Class GetData
 
         Dim parametro As String
         Try
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = (Function() (True))
+            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
             Dim MyWebClient As New System.Net.WebClient
 
             Dim pageHtml As String = MyWebClient.DownloadString(url)
@@ -234,7 +234,7 @@ Partial Public Class GetData
 
         Dim parametro As String
         Try
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = (Function() (True))
+            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
             Dim MyWebClient As New System.Net.WebClient
 
             Dim pageHtml As String = MyWebClient.DownloadString(url)
