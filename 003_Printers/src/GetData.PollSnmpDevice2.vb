@@ -205,7 +205,6 @@ Partial Public Class GetData
 
                 For x = 0 To lines.Count - 1
                     _logger.TraceLog(ResourceStrings.GetString(82430517), lines(x))
-                    x += 1
                 Next
 
                 Dim webCounter1 As Integer = lines(10).Trim
