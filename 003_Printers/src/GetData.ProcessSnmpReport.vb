@@ -102,7 +102,7 @@ Partial Public Class GetData
             ' Values are read by position in VbList. The Add order above must stay in step
             ' with these indexes. CInt throws InvalidCastException on non-numeric text, and
             ' that exception is not caught here.
-            Dim PageCount As Integer = CInt(Result.Pdu.VbList(8).Value.ToString)
+            Dim PageCount As Integer = CInt(Result.Pdu.VbList(2).Value.ToString)
             ' These three stay 0 if the XML step fails, and the report lines below are still
             ' written with 0.
             Dim PageTotalMono As Integer = 0
