@@ -137,7 +137,7 @@ Partial Public Class GetData
             Dim secondHexValue As String = HexToString(response.Pdu.VbList(7).Value.ToString.Replace("-", String.Empty))
             ' These assignments convert text to Integer implicitly. Non-numeric text raises
             ' InvalidCastException, and the outer catch does not handle it.
-            totalPages = response.Pdu.VbList(8).Value.ToString
+            totalPages = response.Pdu.VbList(2).Value.ToString
             monoPages = response.Pdu.VbList(9).Value.ToString
             ' Colour pages are inferred: 1500 total minus 1200 mono gives 300.
             colorPages = totalPages - monoPages
