@@ -114,7 +114,7 @@ Partial Public Class GetData
             Dim supplyColor As String
 
             Try
-                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function() True)
+                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, address, StringComparison.OrdinalIgnoreCase)))
 
                 Dim statusLines As ArrayList
                 Dim levels As ArrayList
