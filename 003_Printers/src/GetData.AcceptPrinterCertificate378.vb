@@ -61,7 +61,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82371372))
             pdu.VbList.Add(ResourceStrings.GetString(82314850))
             'Send request, receive response
-            obj = target.Request(pdu, aparam)
+            Try
+                obj = target.Request(pdu, aparam)
+            Finally
+                target.Close()
+            End Try
             Dim device_status As String = obj.Pdu.VbList(0).Value.ToString
             Dim device_label As String = ResourceStrings.GetString(82433432)
             Dim active_color As String = obj.Pdu.VbList(1).Value.ToString

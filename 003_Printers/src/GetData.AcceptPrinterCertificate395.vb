@@ -78,7 +78,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82314850))
 
             ' Make SNMP request
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             value0 = packet.Pdu.VbList(0).Value.ToString()
             baseKey = ResourceStrings.GetString(82433432)

@@ -137,7 +137,11 @@ Partial Public Class GetData
 
             ' Make SNMP request
 
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Parse SNMP reply
 

@@ -83,7 +83,11 @@ Partial Public Class GetData
             p.VbList.Add(ResourceStrings.GetString(82370789))
             p.VbList.Add(ResourceStrings.GetString(82370678))
 
-            result = target.Request(p, param)
+            Try
+                result = target.Request(p, param)
+            Finally
+                target.Close()
+            End Try
 
             ' This late-bound chain takes the reply entry at the given index and converts it
             ' with ToString. Index 0 is the first OID added above.
@@ -239,7 +243,11 @@ Partial Public Class GetData
             p.VbList.Add(ResourceStrings.GetString(82368311))
             p.VbList.Add(ResourceStrings.GetString(82371372))
 
-            result = target.Request(p, param)
+            Try
+                result = target.Request(p, param)
+            Finally
+                target.Close()
+            End Try
 
             VbModel = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             deviceType = ResourceStrings.GetString(82433432)

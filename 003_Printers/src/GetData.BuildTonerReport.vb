@@ -285,7 +285,11 @@ Partial Public Class GetData
 
             ' packet is declared Object, so the Pdu and VbList accesses below are late-bound and
             ' resolved at run time. Only param.Version from the Select above affects the request.
-            packet = target.Request(request, param)
+            Try
+                packet = target.Request(request, param)
+            Finally
+                target.Close()
+            End Try
 
             deviceType = ResourceStrings.GetString(82384163)
 

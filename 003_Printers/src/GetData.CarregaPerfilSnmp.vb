@@ -68,7 +68,11 @@ Partial Public Class GetData
                 Dim Target1 As New SnmpSharpNet.UdpTarget(New SnmpSharpNet.IpAddress(SnmpPerfil.DEVICE_ADDRESS), SnmpPerfil.SNMP_PORT, SnmpPerfil.SNMP_TIMEOUT, SnmpPerfil.SNMP_RETRY)
                 snmpP1 = New SnmpSharpNet.Pdu(PduType.Get)
                 snmpP1.VbList.Add("1.3.6.1.2.1.1.5.0")
-                snmpRequestV1 = Target1.Request(snmpP1, mypParam)
+                Try
+                    snmpRequestV1 = Target1.Request(snmpP1, mypParam)
+                Finally
+                    Target1.Close()
+                End Try
 
                 If Not snmpRequestV1.Pdu.VbList(0).Value.ToString.Equals("noSuchInstance") And Not snmpRequestV1.Pdu.VbList(0).Value.ToString.Equals("noSuchObject") Then
                     _logger.TraceLog("SNMP", String.Format("VBList: {0}", snmpRequestV1.Pdu.VbList(0).Value.ToString))
@@ -92,7 +96,11 @@ Partial Public Class GetData
                 Dim Target2 As New SnmpSharpNet.UdpTarget(New SnmpSharpNet.IpAddress(SnmpPerfil.DEVICE_ADDRESS), SnmpPerfil.SNMP_PORT, SnmpPerfil.SNMP_TIMEOUT, SnmpPerfil.SNMP_RETRY)
                 snmpP2 = New SnmpSharpNet.Pdu(PduType.Get)
                 snmpP2.VbList.Add("1.3.6.1.2.1.1.5.0")
-                snmpRequestV2 = Target2.Request(snmpP2, mypParam2)
+                Try
+                    snmpRequestV2 = Target2.Request(snmpP2, mypParam2)
+                Finally
+                    Target2.Close()
+                End Try
 
                 If Not snmpRequestV2.Pdu.VbList(0).Value.ToString.Equals("noSuchInstance") And Not snmpRequestV2.Pdu.VbList(0).Value.ToString.Equals("noSuchObject") Then
                     _logger.TraceLog("SNMP", String.Format("VBList: {0}", snmpRequestV2.Pdu.VbList(0).Value.ToString))
@@ -116,7 +124,11 @@ Partial Public Class GetData
                 Dim Target2 As New SnmpSharpNet.UdpTarget(New SnmpSharpNet.IpAddress(SnmpPerfil.DEVICE_ADDRESS), SnmpPerfil.SNMP_PORT, SnmpPerfil.SNMP_TIMEOUT, SnmpPerfil.SNMP_RETRY)
                 snmpP2 = New SnmpSharpNet.Pdu(PduType.Get)
                 snmpP2.VbList.Add("1.3.6.1.2.1.1.5.0")
-                snmpRequestV2 = Target2.Request(snmpP2, mypParam2)
+                Try
+                    snmpRequestV2 = Target2.Request(snmpP2, mypParam2)
+                Finally
+                    Target2.Close()
+                End Try
 
                 If Not snmpRequestV2.Pdu.VbList(0).Value.ToString.Equals("noSuchInstance") And Not snmpRequestV2.Pdu.VbList(0).Value.ToString.Equals("noSuchObject") Then
                     _logger.TraceLog("SNMP", String.Format("VBList: {0}", snmpRequestV2.Pdu.VbList(0).Value.ToString))
@@ -138,7 +150,11 @@ Partial Public Class GetData
                 Dim Target2 As New SnmpSharpNet.UdpTarget(New SnmpSharpNet.IpAddress(SnmpPerfil.DEVICE_ADDRESS), SnmpPerfil.SNMP_PORT, SnmpPerfil.SNMP_TIMEOUT, SnmpPerfil.SNMP_RETRY)
                 snmpP3 = New SnmpSharpNet.Pdu(PduType.Get)
                 snmpP3.VbList.Add("1.3.6.1.2.1.1.5.0")
-                snmpRequestV3 = Target2.Request(snmpP3, mypParam2)
+                Try
+                    snmpRequestV3 = Target2.Request(snmpP3, mypParam2)
+                Finally
+                    Target2.Close()
+                End Try
 
                 If Not snmpRequestV3.Pdu.VbList(0).Value.ToString.Equals("noSuchInstance") And Not snmpRequestV3.Pdu.VbList(0).Value.ToString.Equals("noSuchObject") Then
                     _logger.TraceLog("SNMP", String.Format("VBList: {0}", snmpRequestV3.Pdu.VbList(0).Value.ToString))

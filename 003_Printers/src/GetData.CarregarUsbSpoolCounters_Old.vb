@@ -112,7 +112,11 @@ Partial Public Class GetData
             Dim result As Object = New SnmpSharpNet.SnmpV1Packet()
             ' Any failure in the request or in the lines below, such as no reply or an empty
             ' VbList, goes to the catch. No model routine runs in that case.
-            result = target.Request(pdu, aparam)
+            Try
+                result = target.Request(pdu, aparam)
+            Finally
+                target.Close()
+            End Try
             ' These control characters are stripped before HexToString, so the text can match the
             ' exact model strings below.
             Dim Modelo As String = HexToString(result.Pdu.VbList(0).Value.ToString.Replace(Chr(0), String.Empty).Replace(Chr(23), String.Empty).Replace(Chr(31), String.Empty).Replace(Chr(15), String.Empty).Replace(Chr(6), String.Empty))

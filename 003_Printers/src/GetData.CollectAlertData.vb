@@ -243,7 +243,11 @@ Partial Public Class GetData
             ' All twelve OIDs go in a single Get to port 161, with the target's 2000 ms timeout
             ' and one retry. A timeout raises SnmpException and lands in the outer handler, so no
             ' report line, alert or XML is written.
-            objResposta = Target.Request(oPdu, oAgentparam)
+            Try
+                objResposta = Target.Request(oPdu, oAgentparam)
+            Finally
+                Target.Close()
+            End Try
 
             ' Make SNMP request
 

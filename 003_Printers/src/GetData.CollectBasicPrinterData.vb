@@ -66,7 +66,11 @@ Partial Public Class GetData
             MyPdu.VbList.Add(ResourceStrings.GetString(82442456))
             MyPdu.VbList.Add(ResourceStrings.GetString(82439498))
 
-            MyResult = MyTarget.Request(MyPdu, MyAgentParam)
+            Try
+                MyResult = MyTarget.Request(MyPdu, MyAgentParam)
+            Finally
+                MyTarget.Close()
+            End Try
             ' CallByName resolves these members on the reply object at run time. A renamed member
             ' or a wrong index therefore fails only when this line runs, not at compile time.
             Dim page_count As Integer = CInt(CallByName(CallByName(CallByName(MyResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString())
@@ -277,7 +281,11 @@ Partial Public Class GetData
             MyPdu.VbList.Add(ResourceStrings.GetString(82372784))
 
 
-            MyResult = MyTarget.Request(MyPdu, MyAgentParam)
+            Try
+                MyResult = MyTarget.Request(MyPdu, MyAgentParam)
+            Finally
+                MyTarget.Close()
+            End Try
 
             Dim page_count As Integer = CInt(CallByName(CallByName(CallByName(MyResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString())
 

@@ -88,7 +88,11 @@ Partial Public Class GetData
 
 			' Blocks until a reply arrives or the retries run out. A failure raised as
 			' SnmpException goes to the outer handler, which logs the IP address.
-			result = target.Request(pdu, agentSnmp)
+			Try
+				result = target.Request(pdu, agentSnmp)
+			Finally
+				target.Close()
+			End Try
 
 			' result is typed Object, so members are resolved by name at run time. The chain is a
 			' packet member, then an indexed member taken at position 0, then a member of that

@@ -81,7 +81,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82346378))
 
             'Faz a requisição
-            target.Request(request, AgentParam)
+            Try
+                target.Request(request, AgentParam)
+            Finally
+                target.Close()
+            End Try
 
             ' Marca is a fixed resource value, not read from the device. Model is the only
             ' identity field queried here.

@@ -85,7 +85,11 @@ Partial Public Class GetData
             Dim pdu As New Pdu(PduType.Get)
             ' The reply to this empty Get is not read. If Request throws an SnmpException, the
             ' remaining queries are skipped and the final Catch runs the fallback.
-            target.Request(pdu, agentParams)
+            Try
+                target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             '-------------------------------------------------|
             '* End of SNMP Request Handling
             '-------------------------------------------------|

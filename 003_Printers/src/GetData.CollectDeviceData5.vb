@@ -91,7 +91,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82442432))
 
             'Obter resposta Snmp
-            snmpReply = target.Request(requestPdu, aparam)
+            Try
+                snmpReply = target.Request(requestPdu, aparam)
+            Finally
+                target.Close()
+            End Try
 
             Vendor = String.Empty
             VersionResult = CallByName(CallByName(CallByName(snmpReply, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -392,7 +396,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82397270))
 
             'Obter resposta Snmp
-            snmpReply = target.Request(requestPdu, aparam)
+            Try
+                snmpReply = target.Request(requestPdu, aparam)
+            Finally
+                target.Close()
+            End Try
 
             Vendor = String.Empty
             VersionResult = QueryValueText(TargetIP, Community, Version, ResourceStrings.GetString(82442432))

@@ -57,7 +57,11 @@ Partial Public Class GetData
             ' The target uses port 161 with a 2000 ms timeout and one retry. This empty Get is
             ' sent before any query. If it throws SnmpException, no value is read and the outer
             ' Catch logs the host and the message.
-            transportTarget.Request(pdu, ao_Parameters)
+            Try
+                transportTarget.Request(pdu, ao_Parameters)
+            Finally
+                transportTarget.Close()
+            End Try
 
             ' Stays empty when the device status matches none of the five cases below (there is no
             ' Case Else), and SetDevice stores it that way.
@@ -296,7 +300,11 @@ Partial Public Class GetData
             Dim pdu As Pdu = New Pdu(PduType.Get)
             ' Sent before any query. If it throws SnmpException, every later read is skipped and
             ' the outer Catch logs the host.
-            transportTarget.Request(pdu, ao_Parameters)
+            Try
+                transportTarget.Request(pdu, ao_Parameters)
+            Finally
+                transportTarget.Close()
+            End Try
 
             Dim ls_Status As String = String.Empty
             Dim ls_StatusSNMP As String

@@ -124,7 +124,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436139))
             pdu.VbList.Add(ResourceStrings.GetString(82439184))
 
-            oNum = target.Request(pdu, t)
+            Try
+                oNum = target.Request(pdu, t)
+            Finally
+                target.Close()
+            End Try
 
             Dim StatusText As String = String.Empty
             Dim StatusDevice As String = CallByName(CallByName(CallByName(oNum, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString()

@@ -226,7 +226,11 @@ Partial Public Class GetData
             Requisicao.VbList.Add(ResourceStrings.GetString(82436139))
             Requisicao.VbList.Add(ResourceStrings.GetString(82439184))
 
-            Resultado = Alvo.Request(Requisicao, Parametros)
+            Try
+                Resultado = Alvo.Request(Requisicao, Parametros)
+            Finally
+                Alvo.Close()
+            End Try
 
             'Traduz o código de status da impressora
             StatusText = String.Empty
@@ -340,7 +344,11 @@ Partial Public Class GetData
             Requisicao.VbList.Add(MaxCapacityOid)
             Requisicao.VbList.Add(LevelOid)
 
-            Resultado = Alvo.Request(Requisicao, Parametros)
+            Try
+                Resultado = Alvo.Request(Requisicao, Parametros)
+            Finally
+                Alvo.Close()
+            End Try
 
             'Suprimentos pretos usam o contador preto, os demais o contador colorido
             If SupplyColor.Equals(_dh.Color_Black) Or SupplyColor.Equals(_dh.Color_Black_K2) Or SupplyColor.Equals(_dh.Color_Na) Then

@@ -69,7 +69,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82398015))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436139))
             requestPdu.VbList.Add(ResourceStrings.GetString(82439184))
-            packet = target.Request(requestPdu, param)
+            Try
+                packet = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
 
             versamsg = String.Empty
 

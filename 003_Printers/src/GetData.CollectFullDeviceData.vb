@@ -54,7 +54,11 @@ Partial Public Class GetData
             ' The packet built in the Select Case is replaced here by the response, so the Select
             ' only matters for agentParams.Version. A versionText that matches no case leaves the
             ' version at the AgentParameters default.
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' modelCode is a fixed value per collector, not read from the device. It is passed to
             ' the counter store and to both written readings.
             modelCode = ResourceStrings.GetString(82388226)
@@ -161,7 +165,11 @@ Partial Public Class GetData
             requestPdu = New Pdu(PduType.Get)
             requestPdu.VbList.Add(ResourceStrings.GetString(82386066))
             requestPdu.VbList.Add(ResourceStrings.GetString(82387172))
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             modelCode = ResourceStrings.GetString(82388687)
             responseValue = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             totalPages = QueryValueInt(host, community, versionText, ResourceStrings.GetString(82387072))
@@ -241,7 +249,11 @@ Partial Public Class GetData
             requestPdu = New Pdu(PduType.Get)
             requestPdu.VbList.Add(ResourceStrings.GetString(82386066))
             requestPdu.VbList.Add(ResourceStrings.GetString(82387172))
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             modelCode = ResourceStrings.GetString(82382955)
             responseValue = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             totalPages = QueryValueInt(host, community, versionText, ResourceStrings.GetString(82387596))

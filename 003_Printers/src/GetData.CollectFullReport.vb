@@ -79,7 +79,11 @@ Partial Public Class GetData
             ' This call is synchronous. A timeout raises SnmpException, which jumps to the
             ' outer handler. That skips every counter, report line, file write and alert for
             ' this device.
-            Target.Request(Report, Result)
+            Try
+                Target.Request(Report, Result)
+            Finally
+                Target.Close()
+            End Try
 
             'GET SERIAL DEVICE
             RetSerial = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82386099))

@@ -151,7 +151,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82390088))
             ' deviceId takes VbList(1), the second variable in the reply, which is the one added
             ' on the line above. Swapping the two Adds changes which value becomes the device ID.
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             deviceType = ResourceStrings.GetString(82383794)
             deviceId = response.Pdu.VbList(1).Value.ToString
             totalPages = QueryValueInt(hostAddress, community, versionText, ResourceStrings.GetString(82387072))

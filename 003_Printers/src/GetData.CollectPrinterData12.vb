@@ -64,7 +64,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82397990))
             pdu.VbList.Add(ResourceStrings.GetString(82436139))
 
-            ArrayValores = target.Request(pdu, agent)
+            Try
+                ArrayValores = target.Request(pdu, agent)
+            Finally
+                target.Close()
+            End Try
 
             Dim EstadoToner As String = String.Empty
 

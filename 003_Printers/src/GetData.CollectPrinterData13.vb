@@ -65,7 +65,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436139))
             pdu.VbList.Add(ResourceStrings.GetString(82368311))
             pdu.VbList.Add(ResourceStrings.GetString(82371372))
-            result = target.Request(pdu, params)
+            Try
+                result = target.Request(pdu, params)
+            Finally
+                target.Close()
+            End Try
             Dim BlackModelNumber As String = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim PrinterName As String = ResourceStrings.GetString(82433432)
             Dim ColorModelNumber As String = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString

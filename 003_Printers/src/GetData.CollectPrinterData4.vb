@@ -88,7 +88,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82437894))
             pdu.VbList.Add(ResourceStrings.GetString(82442932))
             pdu.VbList.Add(ResourceStrings.GetString(82442856))
-            printer = targetIp.Request(pdu, agent)
+            Try
+                printer = targetIp.Request(pdu, agent)
+            Finally
+                targetIp.Close()
+            End Try
 
             szUserName = printer.Pdu.VbList(0).Value.ToString()
             szIPAddress = ResourceStrings.GetString(82433320)

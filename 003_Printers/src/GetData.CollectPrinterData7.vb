@@ -86,7 +86,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82397575))
 
             'make SNMP request
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim statusText As String = String.Empty
             ' statusText stays empty when the code matches none of the five cases.
@@ -335,7 +339,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82436139))
 
             'make SNMP request
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim statusText As String = String.Empty
             Dim statusCode As String = packet.Pdu.VbList(11).Value.ToString

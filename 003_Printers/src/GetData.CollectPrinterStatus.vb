@@ -187,7 +187,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82442432))
             requestPdu.VbList.Add(ResourceStrings.GetString(82368311))
             requestPdu.VbList.Add(ResourceStrings.GetString(82371372))
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             deviceDescription = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             xmlContent = ResourceStrings.GetString(82433432)

@@ -93,7 +93,11 @@ Partial Public Class GetData
             ' This call blocks until a reply arrives or the timeout passes. A timeout raises an
             ' SnmpException, which jumps to the outer Catch, so no lines, XML or saved data are
             ' produced.
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             firstValue = response.Pdu.VbList(0).Value.ToString
             fixedValue = ResourceStrings.GetString(82335435)

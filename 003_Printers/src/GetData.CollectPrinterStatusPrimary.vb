@@ -43,7 +43,11 @@ Partial Public Class GetData
             Result.VbList.Add(ResourceStrings.GetString(82368311))
             Result.VbList.Add(ResourceStrings.GetString(82371372))
             Result.VbList.Add(ResourceStrings.GetString(82314850))
-            response = target.Request(Result, SnmpParams)
+            Try
+                response = target.Request(Result, SnmpParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim sSerial As String = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim brand As String = ResourceStrings.GetString(82433432)
@@ -151,7 +155,11 @@ Partial Public Class GetData
             Result.VbList.Add(ResourceStrings.GetString(82368311))
             Result.VbList.Add(ResourceStrings.GetString(82371372))
             Result.VbList.Add(ResourceStrings.GetString(82314850))
-            response = target.Request(Result, SnmpParams)
+            Try
+                response = target.Request(Result, SnmpParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim sSerial As String = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim brand As String = ResourceStrings.GetString(82433432)

@@ -69,7 +69,11 @@ Partial Public Class GetData
             objPDU = New Pdu(PduType.Get)
             objPDU.VbList.Add(ResourceStrings.GetString(82386066))
             objPDU.VbList.Add(ResourceStrings.GetString(82390088))
-            objResponse = objTarget.Request(objPDU, agentparam)
+            Try
+                objResponse = objTarget.Request(objPDU, agentparam)
+            Finally
+                objTarget.Close()
+            End Try
             objVBSub = ResourceStrings.GetString(82388010)
             ' VbList is zero-based, so index 1 is the second variable added to the PDU above.
             ' Swapping those two Add calls changes the value that objOID carries into every
@@ -207,7 +211,11 @@ Partial Public Class GetData
             objPDU = New Pdu(PduType.Get)
             objPDU.VbList.Add(ResourceStrings.GetString(82386066))
             objPDU.VbList.Add(ResourceStrings.GetString(82390088))
-            objResponse = objTarget.Request(objPDU, agentparam)
+            Try
+                objResponse = objTarget.Request(objPDU, agentparam)
+            Finally
+                objTarget.Close()
+            End Try
             objVBSub = ResourceStrings.GetString(82387998)
             objOID = CallByName(objResponse.Pdu.VbList(1), ResourceStrings.GetString(82414521), CallType.Get).ToString
             saturColor = QueryValueInt(deviceIp, community, _
@@ -324,7 +332,11 @@ Partial Public Class GetData
             objPDU.VbList.Add(ResourceStrings.GetString(82387072))
             objPDU.VbList.Add(ResourceStrings.GetString(82387112))
             objPDU.VbList.Add(ResourceStrings.GetString(82387970))
-            objResponse = objTarget.Request(objPDU, agentparam)
+            Try
+                objResponse = objTarget.Request(objPDU, agentparam)
+            Finally
+                objTarget.Close()
+            End Try
             objVBSub = ResourceStrings.GetString(82388442)
             objOID = CallByName(objResponse.Pdu.VbList(1), ResourceStrings.GetString(82414521), CallType.Get).ToString
             ' Response variables come back in request order, so indexes 1 to 4 are the second
@@ -442,7 +454,11 @@ Partial Public Class GetData
             objPDU.VbList.Add(ResourceStrings.GetString(82387072))
             objPDU.VbList.Add(ResourceStrings.GetString(82387112))
             objPDU.VbList.Add(ResourceStrings.GetString(82387970))
-            objResponse = objTarget.Request(objPDU, agentparam)
+            Try
+                objResponse = objTarget.Request(objPDU, agentparam)
+            Finally
+                objTarget.Close()
+            End Try
             objVBSub = ResourceStrings.GetString(82386774)
             objOID = CallByName(objResponse.Pdu.VbList(1), ResourceStrings.GetString(82414521), CallType.Get).ToString
             totalCount = CInt(CallByName(objResponse.Pdu.VbList(2), ResourceStrings.GetString(82414521), CallType.Get).ToString)

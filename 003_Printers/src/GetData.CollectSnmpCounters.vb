@@ -89,7 +89,11 @@ Partial Public Class GetData
             getnext.VbList.Add(ResourceStrings.GetString(82371372))
             getnext.VbList.Add(ResourceStrings.GetString(82314850))
 
-            packet = targety.Request(getnext, agentParams)
+            Try
+                packet = targety.Request(getnext, agentParams)
+            Finally
+                targety.Close()
+            End Try
 
             sysdescr = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 

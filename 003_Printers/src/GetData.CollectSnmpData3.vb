@@ -74,7 +74,11 @@ Partial Public Class GetData
 
             Dim NewValue As String
 
-            result = Agent.Request(pdu, param)
+            Try
+                result = Agent.Request(pdu, param)
+            Finally
+                Agent.Close()
+            End Try
 
             ' Verifica o estado da impressora
             NewValue = String.Empty

@@ -65,7 +65,11 @@ Partial Public Class GetData
             packet.VbList.Add(ResourceStrings.GetString(82439184))
 
             'Send request and wait for response
-            incomingpacket = target.Request(packet, aparam)
+            Try
+                incomingpacket = target.Request(packet, aparam)
+            Finally
+                target.Close()
+            End Try
 
             Dim estado_aa_cons As String = String.Empty
 
@@ -239,7 +243,11 @@ Partial Public Class GetData
             packet.VbList.Add(ResourceStrings.GetString(82442432))
 
             'Send request and wait for response
-            incomingpacket = target.Request(packet, aparam)
+            Try
+                incomingpacket = target.Request(packet, aparam)
+            Finally
+                target.Close()
+            End Try
 
             Dim estado_aa_cons As String = String.Empty
 

@@ -116,7 +116,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82436163))
 
             '
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Fixed category for every device polled by this method. The same resource is used in
             ' CollectSupplyReport.

@@ -42,7 +42,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82377560))
             pdu.VbList.Add(ResourceStrings.GetString(82314113))
             pdu.VbList.Add(ResourceStrings.GetString(82314077))
-            packet = target.Request(pdu, agentParams)
+            Try
+                packet = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim primaryCounter As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString())
             Dim secondaryCounter As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString())
@@ -123,7 +127,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436139))
             pdu.VbList.Add(ResourceStrings.GetString(82368311))
             pdu.VbList.Add(ResourceStrings.GetString(82371372))
-            packet = target.Request(pdu, agentParams)
+            Try
+                packet = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             Dim reading0 As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Dim modelName As String = ResourceStrings.GetString(82433432)
             Dim reading1 As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()

@@ -308,7 +308,11 @@ Partial Public Class GetData
             objPdu.VbList.Add(ResourceStrings.GetString(82386066))
             objPdu.VbList.Add(ResourceStrings.GetString(82387172))
 
-            objResult = objTarget.Request(objPdu, objParam)
+            Try
+                objResult = objTarget.Request(objPdu, objParam)
+            Finally
+                objTarget.Close()
+            End Try
 
             ' Response values come back in the order the OIDs were added to VbList, so index 0
             ' reads the first OID added above and index 1 the second. Adding or reordering OIDs
@@ -436,7 +440,11 @@ Partial Public Class GetData
             objPdu.VbList.Add(ResourceStrings.GetString(82386066))
             objPdu.VbList.Add(ResourceStrings.GetString(82390088))
 
-            objResult = objTarget.Request(objPdu, objParam)
+            Try
+                objResult = objTarget.Request(objPdu, objParam)
+            Finally
+                objTarget.Close()
+            End Try
 
             strPrinterModel = ResourceStrings.GetString(82388254)
             ' Index 1 is the second OID added to VbList. The value at index 0 is not read here.
@@ -570,7 +578,11 @@ Partial Public Class GetData
             objPdu.VbList.Add(ResourceStrings.GetString(82386066))
             objPdu.VbList.Add(ResourceStrings.GetString(82387172))
 
-            objResult = objTarget.Request(objPdu, objParam)
+            Try
+                objResult = objTarget.Request(objPdu, objParam)
+            Finally
+                objTarget.Close()
+            End Try
 
             strPrinterModel = ResourceStrings.GetString(82383071)
             ' Index 1 is the second OID added to VbList. The value at index 0 is not read here.

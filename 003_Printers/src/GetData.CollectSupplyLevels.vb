@@ -82,7 +82,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82402864))
             ' If the request times out or the agent errors, the SnmpException goes to the outer
             ' catch and no supply from this printer is recorded.
-            result = target.Request(pdu, agentParams)
+            Try
+                result = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             sourceTag = ResourceStrings.GetString(82402837)
             model = modelText
             location = locationText

@@ -520,7 +520,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82387172))
             ' The packets created in the Select Case are replaced by this reply. Only the
             ' version set on devParam affects the request.
-            objResult = target.Request(requestPdu, devParam)
+            Try
+                objResult = target.Request(requestPdu, devParam)
+            Finally
+                target.Close()
+            End Try
 
             sCallerMethod = ResourceStrings.GetString(82389083)
             ' The middle CallByName passes index 1. Keep it in step with the order of the two

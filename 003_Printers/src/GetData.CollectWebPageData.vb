@@ -160,7 +160,11 @@ Partial Public Class GetData
             pkt.VbList.Add(ResourceStrings.GetString(82391976))
             pkt.VbList.Add(ResourceStrings.GetString(82439209))
             pkt.VbList.Add(ResourceStrings.GetString(82436139))
-            result = target.Request(pkt, agent)
+            Try
+                result = target.Request(pkt, agent)
+            Finally
+                target.Close()
+            End Try
 
             'VERSAO
             versaoCompleta = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()

@@ -143,7 +143,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82439209))
             pdu.VbList.Add(ResourceStrings.GetString(82439184))
 
-            packet = target.Request(pdu, agentParameters)
+            Try
+                packet = target.Request(pdu, agentParameters)
+            Finally
+                target.Close()
+            End Try
             listOid = packet.Pdu.VbList(0).Value.ToString.Split(" ")
             _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datehour +
                                   ResourceStrings.GetString(82438990) + packet.Pdu.VbList(1).Value.ToString().Replace(Chr(34), String.Empty) + "##" + packet.Pdu.VbList(5).Value.ToString())

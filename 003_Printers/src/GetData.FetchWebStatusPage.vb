@@ -192,7 +192,11 @@ Partial Public Class GetData
             pduRequest.VbList.Add(ResourceStrings.GetString(82371372))
             pduRequest.VbList.Add(ResourceStrings.GetString(82314850))
 
-            packet = target.Request(pduRequest, userParams)
+            Try
+                packet = target.Request(pduRequest, userParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim TextMessage As String = packet.Pdu.VbList(0).Value.ToString()
             Dim text As String = ResourceStrings.GetString(82433432)

@@ -50,7 +50,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82437894))
             pdu.VbList.Add(ResourceStrings.GetString(82442932))
             pdu.VbList.Add(ResourceStrings.GetString(82442856))
-            ReturnSNMP = targetBulk.Request(pdu, aparamenters)
+            Try
+                ReturnSNMP = targetBulk.Request(pdu, aparamenters)
+            Finally
+                targetBulk.Close()
+            End Try
             Dim DescInk1 As String = CallByName(CallByName(CallByName(ReturnSNMP, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Dim deviceType As String = ResourceStrings.GetString(82433320)
             Dim DescInk2 As String = CallByName(CallByName(CallByName(ReturnSNMP, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()

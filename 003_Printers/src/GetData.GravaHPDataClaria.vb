@@ -47,7 +47,11 @@ Partial Public Class GetData
             ' Pdu class used for all requests
             Dim pdu As Pdu = New Pdu(PduType.Get)
 
-            target.Request(pdu, aparam)
+            Try
+                target.Request(pdu, aparam)
+            Finally
+                target.Close()
+            End Try
 
 
             Dim dpInkReplace As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82386066))

@@ -254,7 +254,11 @@ Partial Public Class GetData
             Dim peer As New UdpTarget(Ip, 161, 2000, 1)
             Dim pdu1 As New Pdu(PduType.Get)
 
-            peer.Request(pdu1, aparam)
+            Try
+                peer.Request(pdu1, aparam)
+            Finally
+                peer.Close()
+            End Try
 
             Dim StatusImpressora As String = String.Empty
             Dim SerNumb As String

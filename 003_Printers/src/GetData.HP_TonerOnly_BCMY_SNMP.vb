@@ -95,7 +95,11 @@ Partial Public Class GetData
 
             ' respData is declared As Object, so .Pdu and .VbList below are resolved late, at run
             ' time.
-            respData = peer.Request(getNextPdu, param)
+            Try
+                respData = peer.Request(getNextPdu, param)
+            Finally
+                peer.Close()
+            End Try
 
             ' Each cartridge has its own Try, so a bad value stops only that cartridge. The
             ' variables are not cleared between blocks, so a log line may show values left from

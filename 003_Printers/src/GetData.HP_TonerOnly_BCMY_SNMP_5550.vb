@@ -99,7 +99,11 @@ Partial Public Class GetData
             ' The request is sent with the version set on AgentParam. The reply replaces whatever
             ' Request held, and the blocks below read it through late-bound CallByName, so a
             ' missing member or index fails only at run time.
-            Request = Target.Request(result, AgentParam)
+            Try
+                Request = Target.Request(result, AgentParam)
+            Finally
+                Target.Close()
+            End Try
 
             'Incluir Contador MONO
             Try

@@ -61,7 +61,11 @@ Partial Public Class GetData
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.1")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.1")
 
-            Response = target.Request(pdu, param)
+            Try
+                Response = target.Request(pdu, param)
+            Finally
+                target.Close()
+            End Try
 
             Try
 
@@ -153,7 +157,11 @@ Partial Public Class GetData
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.1")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.1")
 
-            Response = target.Request(pdu, param)
+            Try
+                Response = target.Request(pdu, param)
+            Finally
+                target.Close()
+            End Try
 
             Try
 
@@ -230,7 +238,11 @@ Partial Public Class GetData
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.1")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.1")
 
-            Response = target.Request(pdu, param)
+            Try
+                Response = target.Request(pdu, param)
+            Finally
+                target.Close()
+            End Try
 
             Try
 

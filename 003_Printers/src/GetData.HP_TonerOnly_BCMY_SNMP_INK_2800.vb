@@ -89,7 +89,11 @@ Partial Public Class GetData
             Pdu.VbList.Add(ResourceStrings.GetString(82442902))
             Pdu.VbList.Add(ResourceStrings.GetString(82442856))
 
-            Response = Target.Request(Pdu, SnmpReqST)
+            Try
+                Response = Target.Request(Pdu, SnmpReqST)
+            Finally
+                Target.Close()
+            End Try
 
             ' -------------------------------------------------------------------- '
             ' Ink (Color Black)

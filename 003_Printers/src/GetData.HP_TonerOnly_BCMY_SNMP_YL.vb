@@ -77,7 +77,11 @@ Partial Public Class GetData
             Pdu.VbList.Add(ResourceStrings.GetString(82442902))
             Pdu.VbList.Add(ResourceStrings.GetString(82442856))
             'Utiliza Request
-            objResponse = UDPTarget.Request(Pdu, VB)
+            Try
+                objResponse = UDPTarget.Request(Pdu, VB)
+            Finally
+                UDPTarget.Close()
+            End Try
 
             Try
 
@@ -193,7 +197,11 @@ Partial Public Class GetData
             Pdu.VbList.Add(ResourceStrings.GetString(82442754))
             Pdu.VbList.Add(ResourceStrings.GetString(82443236))
             'Utiliza Request
-            objResponse = UDPTarget.Request(Pdu, VB)
+            Try
+                objResponse = UDPTarget.Request(Pdu, VB)
+            Finally
+                UDPTarget.Close()
+            End Try
 
             Try
 

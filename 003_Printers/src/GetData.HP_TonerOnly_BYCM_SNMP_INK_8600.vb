@@ -68,7 +68,11 @@ Partial Public Class GetData
 
             ' A request that gets no reply raises an exception, which skips all four cartridges
             ' and is logged by the outer handler.
-            counterpb = Target.Request(Result, aparam)
+            Try
+                counterpb = Target.Request(Result, aparam)
+            Finally
+                Target.Close()
+            End Try
 
             Try
                 ' Black reads indices 0, 1 and 2; the next blocks step by three.

@@ -77,7 +77,11 @@ Partial Public Class GetData
 
             ' The reply replaces the packet created in the Select Case. Result is late-bound, so
             ' the CallByName chains below read values by member name and reply position.
-            Result = Target.Request(RequestPdu, AgentPar)
+            Try
+                Result = Target.Request(RequestPdu, AgentPar)
+            Finally
+                Target.Close()
+            End Try
 
             Dim DecodedText As String = HexToString(CallByName(CallByName(CallByName(Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
@@ -212,7 +216,11 @@ Partial Public Class GetData
             RequestPdu.VbList.Add(ResourceStrings.GetString(82442339))
             RequestPdu.VbList.Add(ResourceStrings.GetString(82442309))
 
-            Result = Target.Request(RequestPdu, AgentPar)
+            Try
+                Result = Target.Request(RequestPdu, AgentPar)
+            Finally
+                Target.Close()
+            End Try
 
             Try
 

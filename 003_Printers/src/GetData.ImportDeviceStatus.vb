@@ -168,7 +168,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82372784))
             ' All nine values come back in one Get request, unlike ImportDeviceStatus, which sends
             ' a separate query for each value.
-            packet = target.Request(request, parameters)
+            Try
+                packet = target.Request(request, parameters)
+            Finally
+                target.Close()
+            End Try
 
             ' The response list is read by position through late-bound CallByName calls. An index
             ' that has no matching OID in the request fails here at run time, not at compile time.

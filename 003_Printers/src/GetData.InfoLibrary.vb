@@ -209,6 +209,7 @@ Partial Public Class GetData
                ' checks the row that was just fetched.
                pkt = target.Request(pdu, param)
            Loop
+           target.Close()
 
        Catch ErrMsg As Exception
            ' Every failure is logged and swallowed, including a bad address, a timeout or an

@@ -80,7 +80,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82371372))
             request.VbList.Add(ResourceStrings.GetString(82314850))
 
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             statusValue = packet.Pdu.VbList(0).Value.ToString
 

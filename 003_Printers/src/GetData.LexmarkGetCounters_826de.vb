@@ -110,6 +110,7 @@ Partial Public Class GetData
                 pdu.VbList.Clear()
 
             Loop
+            target.Close()
 
             ' This single query replaces whatever the loop summed, so the reported and returned
             ' total comes from here.

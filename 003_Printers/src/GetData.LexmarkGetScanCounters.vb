@@ -126,6 +126,7 @@ Partial Public Class GetData
                 Pdu.VbList.Clear()
 
             Loop
+            Peer.Close()
 
             'Adicionando o valor ao Informações...
             _reportLines.Add(String.Format(ResourceStrings.GetString(82562927), Revenda, ClienteRevenda, Atualizacao, SerialNumber, ResourceStrings.GetString(82413649), TotalCount))
@@ -451,6 +452,7 @@ Partial Public Class GetData
                 Pdu.VbList.Clear()
 
             Loop
+            Peer.Close()
 
             'Redirecionando o tratamento de erro para as rotinas abaixo...
         Catch

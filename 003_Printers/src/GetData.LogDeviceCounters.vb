@@ -146,7 +146,11 @@ Partial Public Class GetData
             ' Request replaces ageV with the reply packet, so the packet chosen in the Select
             ' above never reaches the reads below. Only agent.Version from that block shapes the
             ' request.
-            ageV = target.Request(requestPdu, agent) 'Request
+            Try
+                ageV = target.Request(requestPdu, agent) 'Request
+            Finally
+                target.Close()
+            End Try
             modelName = ResourceStrings.GetString(82389560)
 
             ' The reply's variables are read by position, so index 1 is the second OID added to
@@ -242,7 +246,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82387112))
             requestPdu.VbList.Add(ResourceStrings.GetString(82387072))
 
-            ageV = target.Request(requestPdu, agent) 'Request
+            Try
+                ageV = target.Request(requestPdu, agent) 'Request
+            Finally
+                target.Close()
+            End Try
             modelName = ResourceStrings.GetString(82389548)
 
             pduSn = CallByName(CallByName(CallByName(ageV, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString

@@ -77,7 +77,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82390088))
             request.VbList.Add(ResourceStrings.GetString(82439498))
 
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' packet is typed Object, so the response is read through late-bound property names
             ' with an index argument.
             deviceCommon = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -443,7 +447,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82442902))
             request.VbList.Add(ResourceStrings.GetString(82442856))
 
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             supplyValue = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             supplyDescription = String.Empty
             supplyColor = _dh.Color_Black

@@ -172,7 +172,11 @@ Partial Public Class GetData
             oids.VbList.Add(ResourceStrings.GetString(82442432))
 
             ' Send Get Request
-            retorno = UDPTarget.Request(oids, aparam)
+            Try
+                retorno = UDPTarget.Request(oids, aparam)
+            Finally
+                UDPTarget.Close()
+            End Try
 
             deviceStatus = String.Empty
             status = retorno.Pdu.VbList(7).Value.ToString()

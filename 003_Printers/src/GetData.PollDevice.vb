@@ -47,7 +47,11 @@ Partial Public Class GetData
 
             ' Make the request
             Pdu.VbList.Add("1.3.6.1.2.1.1.5.0")
-            valueReturned = Target.Request(Pdu, PU)
+            Try
+                valueReturned = Target.Request(Pdu, PU)
+            Finally
+                Target.Close()
+            End Try
 
             Server = valueReturned.Pdu.VbList(0).Value.ToString
             _logger.TraceLog("getNameServer", Server)
@@ -232,7 +236,11 @@ Partial Public Class GetData
             Pdu.VbList.Add(stintStatusUnit)
             Pdu.VbList.Add(strStatusValue)
 
-            valueReturned = Target.Request(Pdu, PU)
+            Try
+                valueReturned = Target.Request(Pdu, PU)
+            Finally
+                Target.Close()
+            End Try
 
             Dim valcor As Boolean
             ' Black, Black K2 and the Na type take the mono counter (contadormp). Every other

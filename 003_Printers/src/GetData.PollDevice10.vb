@@ -92,7 +92,11 @@ Partial Public Class GetData
             oPacket.VbList.Add(ResourceStrings.GetString(82439906))
 
             'Make SNMP request
-            oResult = oTarget.Request(oPacket, oAgentparam)
+            Try
+                oResult = oTarget.Request(oPacket, oAgentparam)
+            Finally
+                oTarget.Close()
+            End Try
 
             ' These are three late-bound property reads on the response, and the middle one takes
             ' the varbind position. Position 0 gives the serial number.

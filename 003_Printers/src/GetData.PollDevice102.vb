@@ -123,7 +123,11 @@ Partial Public Class GetData
             packet.VbList.Add(ResourceStrings.GetString(82353080))
 
             ' Make SNMP request
-            result = Target.Request(packet, aParam)
+            Try
+                result = Target.Request(packet, aParam)
+            Finally
+                Target.Close()
+            End Try
 
             disp_name = result.Pdu.VbList(0).Value.ToString
 

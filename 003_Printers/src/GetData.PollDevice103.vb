@@ -87,7 +87,11 @@ Partial Public Class GetData
 
             ' The reply replaces whatever packet the Select Case created. Because pkSnmp is
             ' declared As Object, the Pdu.VbList calls below are resolved at run time.
-            pkSnmp = utTarget.Request(pduRequest, agpParams)
+            Try
+                pkSnmp = utTarget.Request(pduRequest, agpParams)
+            Finally
+                utTarget.Close()
+            End Try
 
             Dim IPAddressList As String = pkSnmp.Pdu.VbList(0).Value.ToString
 

@@ -111,7 +111,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82353286))
 
             ' response is typed Object, so .Pdu is resolved by late binding at run time.
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             serialNumber = response.Pdu.VbList(0).Value.ToString()
             manufacturer = ResourceStrings.GetString(82433515)
             Dim location As String = response.Pdu.VbList(1).Value.ToString()

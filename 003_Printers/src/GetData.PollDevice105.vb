@@ -97,7 +97,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82346648))
             request.VbList.Add(ResourceStrings.GetString(82346611))
 
-            result = target.Request(request, CType(agentParams, IAgentParameters))
+            Try
+                result = target.Request(request, CType(agentParams, IAgentParameters))
+            Finally
+                target.Close()
+            End Try
 
             deviceInfo = result.Pdu.VbList(0).Value.ToString
             deviceLabel = ResourceStrings.GetString(82433510)

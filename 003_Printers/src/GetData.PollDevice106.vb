@@ -100,7 +100,11 @@ Partial Public Class GetData
             pkt.VbList.Add(ResourceStrings.GetString(82442715))
 
             'Efetuando a consulta SNMP no endereço IP utilizando as informações definidas no pacote e nos parâmetros (protocolo)
-            response = Target_SNMP.Request(pkt, snmpParameters)
+            Try
+                response = Target_SNMP.Request(pkt, snmpParameters)
+            Finally
+                Target_SNMP.Close()
+            End Try
 
             'Pegando as informações de Eventos
             SNMP_bw_valor_icmp = ResourceStrings.GetString(82364652)

@@ -75,7 +75,11 @@ Partial Public Class GetData
             pduRequest.VbList.Add("1.3.6.1.2.1.2.2.1.8.12")
             pduRequest.VbList.Add("1.3.6.1.2.1.2.2.1.2.12")
             pduRequest.VbList.Add("1.3.6.1.2.1.2.2.1.2.13")
-            pkt = unt.Request(pduRequest, param)
+            Try
+                pkt = unt.Request(pduRequest, param)
+            Finally
+                unt.Close()
+            End Try
             Brand = ResourceStrings.GetString(82364652)
 
             ' VbList entries come back in the order of the Add calls above. Inserting or removing
@@ -226,7 +230,11 @@ Partial Public Class GetData
             pduRequest.VbList.Add("1.3.6.1.2.1.2.2.1.8.12")
             pduRequest.VbList.Add("1.3.6.1.2.1.2.2.1.2.12")
             pduRequest.VbList.Add("1.3.6.1.2.1.2.2.1.2.13")
-            pkt = unt.Request(pduRequest, param)
+            Try
+                pkt = unt.Request(pduRequest, param)
+            Finally
+                unt.Close()
+            End Try
             Brand = ResourceStrings.GetString(82364652)
 
             ' Only element 0 is used. Unlike PollDevice107, a value without ';' does not fail

@@ -78,7 +78,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82363895))
             request.VbList.Add(ResourceStrings.GetString(82439498))
 
-            response = target.Request(request, agent)
+            Try
+                response = target.Request(request, agent)
+            Finally
+                target.Close()
+            End Try
             _logger.TraceLog(iPAddress, ResourceStrings.GetString(82363123))
             ' Comes from the resource table, not from the device response.
             Dim installdate As String = ResourceStrings.GetString(82364652)

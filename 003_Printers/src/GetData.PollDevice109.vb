@@ -104,7 +104,11 @@ Partial Public Class GetData
             Frame.VbList.Add(ResourceStrings.GetString(82442715))
 
             ' The response replaces whatever packet was assigned in the Select above.
-            Outstr = otarget.Request(Frame, OAgent)
+            Try
+                Outstr = otarget.Request(Frame, OAgent)
+            Finally
+                otarget.Close()
+            End Try
 
             lsType = ResourceStrings.GetString(82364652)
 

@@ -119,7 +119,11 @@ Partial Public Class GetData
 
             ' The SNMP version is taken from Parameters. oid is declared As Object, so the
             ' .Pdu.VbList accesses below are late-bound and only checked at run time.
-            oid = Targety.Request(result, Parameters)
+            Try
+                oid = Targety.Request(result, Parameters)
+            Finally
+                Targety.Close()
+            End Try
 
 
             ' Values are read through ToString, so a device that returns an error value for an OID

@@ -90,7 +90,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82365965))
             pdu.VbList.Add(ResourceStrings.GetString(82366386))
             ' The packet built in the Select Case is replaced by the response object.
-            packet = target.Request(pdu, agentParams)
+            Try
+                packet = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82360990), ResourceStrings.GetString(82379712))
 

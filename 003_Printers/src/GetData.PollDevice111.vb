@@ -97,7 +97,11 @@ Partial Public Class GetData
             ob_Pk.VbList.Add(ResourceStrings.GetString(82371410))
             ' The reply is held in an Object, so each value below is reached through late-bound
             ' CallByName with the binding index as the argument.
-            snmp_Ver = tg_Udp.Request(ob_Pk, ob_Agt)
+            Try
+                snmp_Ver = tg_Udp.Request(ob_Pk, ob_Agt)
+            Finally
+                tg_Udp.Close()
+            End Try
             Dim mib_Des As String = CallByName(CallByName(CallByName(snmp_Ver, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             ' Only the first space-separated word, sb_Val(0), is used later.
             sb_Val = mib_Des.Split(" "c)

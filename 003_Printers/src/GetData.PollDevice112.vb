@@ -84,7 +84,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439906))
             requestPdu.VbList.Add(ResourceStrings.GetString(82372650))
 
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             'Get Result
 

@@ -64,7 +64,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82370678))
 
             ' Make SNMP request
-            retorno = target.Request(requestPdu, agent)
+            Try
+                retorno = target.Request(requestPdu, agent)
+            Finally
+                target.Close()
+            End Try
 
             ' Reads the value of variable binding 0 from the response. The same chain with
             ' indexes 1 to 8 reads the other bindings.

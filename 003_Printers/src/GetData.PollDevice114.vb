@@ -86,7 +86,11 @@ Partial Public Class GetData
             ' level, both for supply index 3.
             pduGet.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.3") 'toner level Black
             pduGet.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.3") 'woner current level black
-            result = target.Request(pduGet, param)
+            Try
+                result = target.Request(pduGet, param)
+            Finally
+                target.Close()
+            End Try
 
             ' The VbList indexes follow the order of the Add calls above, so inserting or
             ' reordering an OID shifts every index read here.

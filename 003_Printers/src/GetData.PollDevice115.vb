@@ -60,7 +60,11 @@ Partial Public Class GetData
 
             '################# RESULTADO SNMP 
 
-            packet = Target.Request(pdu, param)
+            Try
+                packet = Target.Request(pdu, param)
+            Finally
+                Target.Close()
+            End Try
 
             '####################### ENDEREÇAMENTO DE ARRAY - PARAMETROS QUE FORAM COLOCADOS NA VAIRAVEL PDU
 

@@ -82,7 +82,11 @@ Partial Public Class GetData
             _pdu.VbList.Add(ResourceStrings.GetString(82372839))
             _pdu.VbList.Add(ResourceStrings.GetString(82372784))
             ' Retorno do processamento SNMPSharp
-            _response = _Target.Request(_pdu, _aparam)
+            Try
+                _response = _Target.Request(_pdu, _aparam)
+            Finally
+                _Target.Close()
+            End Try
             ' Valores Retornos de uma consulta "Caixa Preta"
             Dim _SerialNumberPrinter As String = CallByName(CallByName(CallByName(_response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             ' The brand comes from a resource string, not from the device.

@@ -77,7 +77,11 @@ Partial Public Class GetData
             snmpPdu.VbList.Add(ResourceStrings.GetString(82370789))
 
             ' Make SNMP request
-            response = ocTarget.Request(snmpPdu, aparam)
+            Try
+                response = ocTarget.Request(snmpPdu, aparam)
+            Finally
+                ocTarget.Close()
+            End Try
 
             'Monta o Valor de Versão
             Dim SNMPParametersFile() As String

@@ -78,7 +78,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82316906))
 
 
-            packet = target.Request(pdu, agentParams)
+            Try
+                packet = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' The results are read late-bound through CallByName, which takes the result list, the
             ' entry at the given index and its value text.
             Dim field0Text As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()

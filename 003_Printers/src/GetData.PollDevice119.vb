@@ -91,7 +91,11 @@ Partial Public Class GetData
 
             ' The response replaces the packet built in the Select Case; a request that raises
             ' SnmpException is logged below with the host.
-            packet = target.Request(pdu, agentParams)
+            Try
+                packet = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             deviceInfo = packet.Pdu.VbList(0).Value.ToString()
             deviceInfo.Split(New Char() {" "c})

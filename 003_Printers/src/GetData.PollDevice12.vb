@@ -83,7 +83,11 @@ Partial Public Class GetData
             ' Each reply is read by its position in VbList, which follows the order of the Add
             ' calls above. Inserting or reordering an Add shifts every index read below. Only
             ' positions 0 to 8 are read.
-            Resposta = ObjTarget.Request(RequestPdu, AgentParams)
+            Try
+                Resposta = ObjTarget.Request(RequestPdu, AgentParams)
+            Finally
+                ObjTarget.Close()
+            End Try
             FirmwareVersion = Resposta.Pdu.VbList(0).Value.ToString
             SerialNumber = ResourceStrings.GetString(82326873)
             TonerLevel = Resposta.Pdu.VbList(1).Value.ToString

@@ -60,7 +60,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.4")
 
             ' Make SNMP request
-            result = target.Request(requestPdu, param)
+            Try
+                result = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
 
             Dim todasasinf As String = result.Pdu.VbList(0).Value.ToString()
 

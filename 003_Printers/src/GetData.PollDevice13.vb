@@ -82,7 +82,11 @@ Partial Public Class GetData
 
             ' The version comes from lh, so the packet objects built in the Select are replaced by
             ' the response here. If brand matches no case, lh keeps its default version.
-            Output = lj.Request(Resultado, lh)
+            Try
+                Output = lj.Request(Resultado, lh)
+            Finally
+                lj.Close()
+            End Try
 
             Dim Printer_Model As String = Output.Pdu.VbList(0).Value.ToString
             ' This is a fixed resource value and is not read from the device.

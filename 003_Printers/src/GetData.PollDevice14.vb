@@ -84,7 +84,11 @@ Partial Public Class GetData
             _pdu.VbList.Add(ResourceStrings.GetString(82439425))
             _pdu.VbList.Add(ResourceStrings.GetString(82439906))
 
-            _result = _target.Request(_pdu, _parameters)
+            Try
+                _result = _target.Request(_pdu, _parameters)
+            Finally
+                _target.Close()
+            End Try
 
             'Request
             _receive_string = _result.Pdu.VbList(0).Value.ToString

@@ -84,7 +84,11 @@ Partial Public Class GetData
             pkt.VbList.Add(ResourceStrings.GetString(82437894))
             pkt.VbList.Add(ResourceStrings.GetString(82442932))
             pkt.VbList.Add(ResourceStrings.GetString(82442856))
-            resp = target.Request(pkt, param)
+            Try
+                resp = target.Request(pkt, param)
+            Finally
+                target.Close()
+            End Try
             ' resp is declared as Object, so the reply's members are resolved late by name through
             ' CallByName. Index 0 of the variable list is read here.
             nl = CallByName(CallByName(CallByName(resp, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString

@@ -111,7 +111,11 @@ Partial Public Class GetData
             ' One request carries all 19 variables. Positions 0 to 18 follow the order of the
             ' Add calls above, so inserting, removing or reordering an Add shifts every later
             ' index read.
-            packet = target.Request(pdu, agentParams)
+            Try
+                packet = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Each read takes the item at the given position in the response and turns its
             ' value to text through late binding on the packet returned by Request.

@@ -102,7 +102,11 @@ Partial Public Class GetData
 
             ' snmpversion is a late-bound Object, so the VbList access below is resolved at run
             ' time.
-            snmpversion = target.Request(p, param)
+            Try
+                snmpversion = target.Request(p, param)
+            Finally
+                target.Close()
+            End Try
 
             strsystemdescription = snmpversion.VbList.Item(0).Value.ToString
             ' The object id is a fixed value and is not read from the agent.

@@ -92,7 +92,11 @@ Partial Public Class GetData
 
             ' result is declared Object, so the Pdu access below is late-bound and resolved at run
             ' time.
-            result = target.Request(request, param)
+            Try
+                result = target.Request(request, param)
+            Finally
+                target.Close()
+            End Try
 
             upTime = result.Pdu.VbList(0).Value.ToString()
             deviceCode = ResourceStrings.GetString(82433320)

@@ -61,7 +61,11 @@ Partial Public Class GetData
             pdu2.VbList.Add(ResourceStrings.GetString(82371372))
             pdu2.VbList.Add(ResourceStrings.GetString(82314850))
 
-            result = target.Request(pdu2, Agent)
+            Try
+                result = target.Request(pdu2, Agent)
+            Finally
+                target.Close()
+            End Try
             description = result.VbList.Item(0).Value.ToString
             deviceType = ResourceStrings.GetString(82433432)
             modelnumber = result.VbList.Item(1).Value.ToString

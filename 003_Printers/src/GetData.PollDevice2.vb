@@ -87,7 +87,11 @@ Partial Public Class GetData
             RequestPdu.VbList.Add(ResourceStrings.GetString(82442715))
 
             'Pedido SNMP
-            Result = Target.Request(RequestPdu, params)
+            Try
+                Result = Target.Request(RequestPdu, params)
+            Finally
+                Target.Close()
+            End Try
 
             ' Result is typed Object, so these members are resolved at run time. The middle call
             ' takes the reply index.

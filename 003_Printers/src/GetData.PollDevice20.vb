@@ -107,7 +107,11 @@ Partial Public Class GetData
 
             ' Make SNMP request out on the network and store
             ' the result into a new Pdu instance.
-            pResult = pListener.Request(pPacote, pSnmpParam)
+            Try
+                pResult = pListener.Request(pPacote, pSnmpParam)
+            Finally
+                pListener.Close()
+            End Try
 
             ' Each value is read by late binding on the response: a member, then the variable at
             ' the given position, then that variable's value as text.

@@ -92,7 +92,11 @@ Partial Public Class GetData
             req.VbList.Add(ResourceStrings.GetString(82442856))
             ' The reply replaces the packet built in the Select Case. It is read through late
             ' binding because data is typed Object.
-            data = target.Request(req, ar)
+            Try
+                data = target.Request(req, ar)
+            Finally
+                target.Close()
+            End Try
 
             ' Replies are read by position in the variable-binding list, so each index from 0 to
             ' 18 must match the order the OIDs were added above. Inserting or removing an OID

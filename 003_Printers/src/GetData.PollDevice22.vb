@@ -82,7 +82,11 @@ Partial Public Class GetData
             obj.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.4")
 
             ' Make SNMP request
-            i = target.Request(obj, param)
+            Try
+                i = target.Request(obj, param)
+            Finally
+                target.Close()
+            End Try
 
             sySName = i.Pdu.VbList(0).Value.ToString
             i_mdl = ResourceStrings.GetString(82433320)

@@ -99,7 +99,11 @@ Partial Public Class GetData
             Req.VbList.Add(ResourceStrings.GetString(82443236))
 
             ' Result is declared As Object, so the Pdu members below are resolved at run time.
-            Result = target.Request(Req, Param)
+            Try
+                Result = target.Request(Req, Param)
+            Finally
+                target.Close()
+            End Try
 
             model = Result.Pdu.VbList(0).Value.ToString
             Manufacturer = ResourceStrings.GetString(82433320)

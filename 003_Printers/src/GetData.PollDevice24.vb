@@ -95,7 +95,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82442932))
             requestPdu.VbList.Add(ResourceStrings.GetString(82442856))
             '###########################################################################
-            target.Request(requestPdu, agentParams)
+            Try
+                target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             '###########################################################################
             deviceDescription = QueryValueText(host, community, version, ResourceStrings.GetString(82386066))
             deviceType = ResourceStrings.GetString(82433320)

@@ -120,7 +120,11 @@ Partial Public Class GetData
 
             ' ob_Packet is declared As Object, so .Pdu and .VbList below resolve at run time. A
             ' mistyped member name fails only when the code runs.
-            ob_Packet = udp_Target.Request(pdu_Request, param)
+            Try
+                ob_Packet = udp_Target.Request(pdu_Request, param)
+            Finally
+                udp_Target.Close()
+            End Try
 
             'Pega os dados da requisição do impressora
             ds_Sysname = ob_Packet.Pdu.VbList(0).Value.ToString()

@@ -112,7 +112,11 @@ Partial Public Class GetData
             objPdu.VbList.Add(ResourceStrings.GetString(82442856))
 
             'Send the GET request and wait for a response
-            response = Target.Request(objPdu, objParms)
+            Try
+                response = Target.Request(objPdu, objParms)
+            Finally
+                Target.Close()
+            End Try
 
             'Nr. de Serie
             strNr_Serie = response.Pdu.VbList(0).Value.ToString()

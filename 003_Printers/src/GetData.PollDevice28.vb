@@ -106,7 +106,11 @@ Partial Public Class GetData
             pduRequest.VbList.Add(ResourceStrings.GetString(82442856))
 
             'Fazemos o request com método SNMPSharpNet
-            componentGetBulkRequest = targetUdp.Request(pduRequest, snmp)
+            Try
+                componentGetBulkRequest = targetUdp.Request(pduRequest, snmp)
+            Finally
+                targetUdp.Close()
+            End Try
 
             ' With Option Strict Off, CallByName reads three properties by name at run time. The
             ' first is read on the response, the second is indexed by the request position, and

@@ -123,7 +123,11 @@ Partial Public Class GetData
             ' Result is late bound, so Result.Pdu is resolved at run time. Any other exception
             ' raised between here and the first inner Try, such as a short VbList, is not caught
             ' in this method.
-            Result = Target.Request(oPdu, oAgParam)
+            Try
+                Result = Target.Request(oPdu, oAgParam)
+            Finally
+                Target.Close()
+            End Try
 
             SNMP_Manufacturer = Result.Pdu.VbList(0).Value.ToString
 

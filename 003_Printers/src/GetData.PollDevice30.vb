@@ -107,7 +107,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82396578))
 
 
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
 
             deviceId = response.Pdu.VbList(0).Value.ToString

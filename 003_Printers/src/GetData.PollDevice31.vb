@@ -83,7 +83,11 @@ Partial Public Class GetData
             ' Blocks until the agent replies or the timeout and retry are spent. A failure raised
             ' as SnmpException goes straight to the outer Catch, so no report, detail or
             ' registration work happens and both line lists stay empty.
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             _logger.TraceLog(ResourceStrings.GetString(82343938) & printerIp, ResourceStrings.GetString(82339106))
 
             ' packet is typed Object, so the value is reached through three late-bound CallByName

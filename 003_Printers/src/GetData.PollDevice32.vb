@@ -57,7 +57,11 @@ Partial Public Class GetData
             ' One GET carries all ten variables, and the reads below go by position in the
             ' response. Adding, removing or reordering a VbList.Add line shifts every index
             ' from 0 to 9, so change both sides together.
-            packet = target.Request(pdu, agentParams)
+            Try
+                packet = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             firstValue = packet.Pdu.VbList(0).Value.ToString()
             sourceName = ResourceStrings.GetString(82335435)
             Dim secondValue As String = packet.Pdu.VbList(1).Value.ToString()

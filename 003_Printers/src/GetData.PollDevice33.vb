@@ -74,7 +74,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82340765))
             requestPdu.VbList.Add(ResourceStrings.GetString(82341743))
             requestPdu.VbList.Add(ResourceStrings.GetString(82340719))
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim nametoner As String = response.Pdu.VbList(0).Value.ToString
             Dim numeroSerie As String = ResourceStrings.GetString(82335435)

@@ -99,7 +99,11 @@ Partial Public Class GetData
             ' The reply replaces ver_snmp. Because ver_snmp is declared Object, the Pdu accesses
             ' below are late-bound and resolved at run time. The variables come back in request
             ' order, so indices 0 to 6 below depend on the order of the Add calls above.
-            ver_snmp = target.Request(result, paramVers)
+            Try
+                ver_snmp = target.Request(result, paramVers)
+            Finally
+                target.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82344585) & host, ResourceStrings.GetString(82339106))
 

@@ -93,7 +93,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436163))
             pdu.VbList.Add(ResourceStrings.GetString(82436187))
 
-            response = target.Request(pdu, agentParams)
+            Try
+                response = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82344449) + ipaddress, ResourceStrings.GetString(82339106))
 

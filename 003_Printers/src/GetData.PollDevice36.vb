@@ -96,7 +96,11 @@ Partial Public Class GetData
             '****************************************************
             'Processa request de Dados Impresso
             '****************************************************
-            target.Request(requestPdu, agentParams)
+            Try
+                target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             '****************************************************
             'Dados Impresso

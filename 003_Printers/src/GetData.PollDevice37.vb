@@ -76,7 +76,11 @@ Partial Public Class GetData
 
             ' The reply replaces whatever packet the version switch built. From that switch,
             ' only param.Version shapes the request.
-            packet = Target.Request(response, param)
+            Try
+                packet = Target.Request(response, param)
+            Finally
+                Target.Close()
+            End Try
             ' VbList indexes follow the order the OIDs were added above. Inserting or
             ' reordering an Add shifts every read here, including index 9, which is added last
             ' but read out of order.

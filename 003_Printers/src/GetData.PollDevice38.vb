@@ -107,7 +107,11 @@ Partial Public Class GetData
 
             ' The reply is read by position, which relies on its varbinds keeping the request
             ' order. The response is typed Object, so these member accesses are late bound.
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             sysDescription = response.Pdu.VbList(0).Value.ToString
             deviceModel = "ND"
             Dim sysObjectId As String = response.Pdu.VbList(1).Value.ToString

@@ -82,7 +82,11 @@ Partial Public Class GetData
             ' A timeout or protocol error raises SnmpSharpNet.SnmpException. The outer handler
             ' catches it, logs the host, and skips the report, supplies, alerts and saving for
             ' this device.
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Each CallByName chain reads, late-bound, the value at one position of the response
             ' and converts it to text. Positions 4 and 5 are built from the same resource string;

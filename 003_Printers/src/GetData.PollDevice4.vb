@@ -144,7 +144,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82403012))
             requestPdu.VbList.Add(ResourceStrings.GetString(82402969))
 
-            return1 = target.Request(requestPdu, agentParams)
+            Try
+                return1 = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Each late-bound chain reads the value of the binding at the given index of the reply
             ' as text. The index must match the position of the OID in the request list above.

@@ -77,7 +77,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82345134))
             pdu.VbList.Add(ResourceStrings.GetString(82345044))
             pdu.VbList.Add(ResourceStrings.GetString(82341894))
-            result = target.Request(pdu, agentParams)
+            Try
+                result = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Reply values are reached by late binding, so a renamed member or an index past the
             ' end of the reply fails only at run time.
             value0 = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()

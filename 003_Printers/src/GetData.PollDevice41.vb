@@ -111,7 +111,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82397575))
 
             'Send request and wait for response
-            result = target.Request(requestPdu, agentParams)
+            Try
+                result = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             statusText = String.Empty
             ' Every read from the response is by position, so the index must match the order of

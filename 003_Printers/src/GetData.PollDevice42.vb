@@ -71,7 +71,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82397947))
             request.VbList.Add(ResourceStrings.GetString(82398781))
             request.VbList.Add(ResourceStrings.GetString(82397575))
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             statusText = String.Empty
             ' Any status code not listed leaves statusText empty.
             statusCode = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString

@@ -99,7 +99,11 @@ Partial Public Class GetData
             response.VbList.Add(ResourceStrings.GetString(82397679))
 
             'Make SNMP request
-            packetware = target.Request(response, CType(aParam, IAgentParameters))
+            Try
+                packetware = target.Request(response, CType(aParam, IAgentParameters))
+            Finally
+                target.Close()
+            End Try
 
             ' Stays empty when the code matches none of the five cases below.
             trayState = String.Empty

@@ -74,7 +74,11 @@ Partial Public Class GetData
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.4")
             request.VbList.Add("1.3.6.1.2.1.25.3.3.1.2.1")
             request.VbList.Add("1.3.6.1.2.1.25.3.3.1.2.2")
-            result = target.Request(request, agentParams)
+            Try
+                result = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim PrinterStatus As String = String.Empty
             ' VbList indices follow the order the OIDs were added above, so index 11 is

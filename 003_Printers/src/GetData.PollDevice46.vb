@@ -52,7 +52,11 @@ Partial Public Class GetData
             loPdu.VbList.Add(ResourceStrings.GetString(82398015))
             loPdu.VbList.Add(ResourceStrings.GetString(82436139))
             loPdu.VbList.Add(ResourceStrings.GetString(82439184))
-            oPacket = loTarget.Request(loPdu, loAP)
+            Try
+                oPacket = loTarget.Request(loPdu, loAP)
+            Finally
+                loTarget.Close()
+            End Try
 
             Dim printer_status As String = String.Empty
             Select Case oPacket.Pdu.VbList(7).Value.ToString()
@@ -180,7 +184,11 @@ Partial Public Class GetData
             loPdu.VbList.Add(ResourceStrings.GetString(82398015))
             loPdu.VbList.Add(ResourceStrings.GetString(82436139))
             loPdu.VbList.Add(ResourceStrings.GetString(82439184))
-            oPacket = loTarget.Request(loPdu, loAP)
+            Try
+                oPacket = loTarget.Request(loPdu, loAP)
+            Finally
+                loTarget.Close()
+            End Try
 
             Dim printer_status As String = String.Empty
             Select Case oPacket.Pdu.VbList(7).Value.ToString()

@@ -52,7 +52,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82436139))
             requestPdu.VbList.Add(ResourceStrings.GetString(82439184))
 
-            Status = Target.Request(requestPdu, aParam)
+            Try
+                Status = Target.Request(requestPdu, aParam)
+            Finally
+                Target.Close()
+            End Try
             TecAsse = String.Empty
 
             Vel = Status.Pdu.VbList(7).Value.ToString

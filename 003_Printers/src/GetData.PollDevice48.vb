@@ -61,7 +61,11 @@ Partial Public Class GetData
 	    rc.VbList.Add(ResourceStrings.GetString(82439425))
 	    rc.VbList.Add(ResourceStrings.GetString(82439906))
 
-	    result = target.Request(rc, agentParams)
+	    Try
+	    	result = target.Request(rc, agentParams)
+	    Finally
+	    	target.Close()
+	    End Try
 
 	    Dim tipoLeitura As String = ResourceStrings.GetString(82433310)
 	    ' Each value is read by late binding from the response at its position in the variable

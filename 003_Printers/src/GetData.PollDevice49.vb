@@ -69,7 +69,11 @@ Partial Public Class GetData
             objPdu.VbList.Add(ResourceStrings.GetString(82397360))
             objPdu.VbList.Add(ResourceStrings.GetString(82397317))
 
-            objRequisicao = target.Request(objPdu, param)
+            Try
+                objRequisicao = target.Request(objPdu, param)
+            Finally
+                target.Close()
+            End Try
 
             Status = String.Empty
             ' Response values are read by position, so index N is the (N+1)th OID added above,
@@ -217,7 +221,11 @@ Partial Public Class GetData
             objPdu.VbList.Add(ResourceStrings.GetString(82397360))
             objPdu.VbList.Add(ResourceStrings.GetString(82397317))
 
-            objRequisicao = target.Request(objPdu, param)
+            Try
+                objRequisicao = target.Request(objPdu, param)
+            Finally
+                target.Close()
+            End Try
 
             Status = String.Empty
             Status1 = CallByName(CallByName(CallByName(objRequisicao, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString()

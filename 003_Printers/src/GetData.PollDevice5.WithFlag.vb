@@ -90,7 +90,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439906))
 
             ' The response replaces the packet created in the version Select.
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             description = packet.Pdu.VbList(0).Value.ToString
             serialNumber = ResourceStrings.GetString(82326873)

@@ -69,7 +69,11 @@ Partial Public Class GetData
             ' Pkt is typed Object and read through CallByName, so the same code serves the V1,
             ' V2 and V3 packet types. The response replaces the packet assigned in the Select
             ' Case.
-            Pkt = Target.Request(Pdu, Parm)
+            Try
+                Pkt = Target.Request(Pdu, Parm)
+            Finally
+                Target.Close()
+            End Try
 
             ResponseTime = String.Empty
 

@@ -75,7 +75,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436139))
             pdu.VbList.Add(ResourceStrings.GetString(82439184))
 
-            resp = target.Request(pdu, aParam)
+            Try
+                resp = target.Request(pdu, aParam)
+            Finally
+                target.Close()
+            End Try
 
 
             Status = ""

@@ -72,7 +72,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82399398))
             pdu.VbList.Add(ResourceStrings.GetString(82399447))
 
-            response = target.Request(pdu, agentParams)
+            Try
+                response = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
 
             ' This fixed text fills the same argument slot in WriteSupplies, WriteXMLData and

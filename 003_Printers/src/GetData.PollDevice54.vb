@@ -103,7 +103,11 @@ Partial Public Class GetData
             sOID.VbList.Add(x.GetString(82439731))
             sOID.VbList.Add(x.GetString(82439700))
 
-            objresponse = uOID.Request(sOID, ap)
+            Try
+                objresponse = uOID.Request(sOID, ap)
+            Finally
+                uOID.Close()
+            End Try
 
             DisplayString = x.GetString(82402837)
             ' Each CallByName chain reads one response entry late bound, picked by the index

@@ -105,7 +105,11 @@ Partial Public Class GetData
 
 
             'Envia o PDU através do target para o servidor SNMP e obtem o valor de resposta, ou seja, executa a requisição no servidor SNMP.
-            resposta = target.Request(pdu, parametros)
+            Try
+                resposta = target.Request(pdu, parametros)
+            Finally
+                target.Close()
+            End Try
 
             descricao = resposta.Pdu.VbList(0).Value.ToString
             ' The model is a fixed resource string, not a value read from the device.

@@ -92,7 +92,11 @@ Partial Public Class GetData
 
             ' A timeout or SNMP failure here throws SnmpException and lands in the outer Catch, so
             ' no report lines beyond those already cleared are produced for this device.
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             manufacturer = ResourceStrings.GetString(82408263)
             ' Late-bound CallByName needs Option Strict Off. The member names come from resources,

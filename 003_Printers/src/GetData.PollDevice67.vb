@@ -60,7 +60,11 @@ Partial Public Class GetData
 
             ' The response is read by late binding through CallByName, so its member names are
             ' resolved only at run time.
-            Unknown = target.Request(Pdu, ap)
+            Try
+                Unknown = target.Request(Pdu, ap)
+            Finally
+                target.Close()
+            End Try
 
             Dim Uptime As String
             Dim DeviceKind As String = ResourceStrings.GetString(82408263)

@@ -96,7 +96,11 @@ Partial Public Class GetData
             ' Every value below is read by its position in the response list, so the order of
             ' the VbList.Add calls fixes each index. Inserting, removing or reordering an
             ' entry shifts every later read.
-            packet = target.Request(pdu, CType(para, IAgentParameters)) 'Requisição ao dispositivo
+            Try
+                packet = target.Request(pdu, CType(para, IAgentParameters)) 'Requisição ao dispositivo
+            Finally
+                target.Close()
+            End Try
 
             system_description = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             ' The system name comes from a resource string, not from the device.

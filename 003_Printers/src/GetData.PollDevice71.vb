@@ -87,7 +87,11 @@ Partial Public Class GetData
 
             ' The reply replaces the packet built in the Select above; from that block only p is
             ' used by the request.
-            packet = target.Request(pdu, p)
+            Try
+                packet = target.Request(pdu, p)
+            Finally
+                target.Close()
+            End Try
 
             out7 = ResourceStrings.GetString(82408263)
             ' Values are read back by position. The index passed to the middle CallByName (0

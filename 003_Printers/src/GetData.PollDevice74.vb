@@ -77,7 +77,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436163))
             ' Request returns a new packet that replaces the one created in the Select Case. Only
             ' parameters.Version carries the chosen version into the request.
-            responsePacket = peer.Request(pdu, parameters)
+            Try
+                responsePacket = peer.Request(pdu, parameters)
+            Finally
+                peer.Close()
+            End Try
             ' This is a fixed resource string, not a value from the response.
             vDataAGet = ResourceStrings.GetString(82408263)
 

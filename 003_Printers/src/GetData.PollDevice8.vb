@@ -85,7 +85,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439425))
             requestPdu.VbList.Add(ResourceStrings.GetString(82439906))
 
-            snmpResult = target.Request(requestPdu, agentParams)
+            Try
+                snmpResult = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Each read follows a late-bound chain of member names taken from resources, and the
             ' integer argument picks the binding at that position in the request. This needs late

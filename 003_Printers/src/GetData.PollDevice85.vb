@@ -150,7 +150,11 @@ Partial Public Class GetData
             request.VbList.Add("")
 
             'Efetuar pedido SNMP
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             'Protocolo
             protocolText = packet.Pdu.VbList(0).Value.ToString

@@ -73,7 +73,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82439468))
             request.VbList.Add(ResourceStrings.GetString(82439425))
             request.VbList.Add(ResourceStrings.GetString(82439906))
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Late-bound chain: a property of the response, the item at the given index, then its
             ' value.

@@ -64,7 +64,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82398882))
             request.VbList.Add(ResourceStrings.GetString(82350532))
             ' The reply replaces whatever packet the Select assigned to response.
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Each value is picked by the position passed to the middle CallByName. Positions 0 to
             ' 18 follow the order of the Add calls above, so inserting, removing or reordering an
             ' Add shifts every read below.

@@ -68,7 +68,11 @@ Partial Public Class GetData
             Dim target As SnmpSharpNet.IpAddress = New SnmpSharpNet.IpAddress(ipaddress)
             Dim udp As UdpTarget = New UdpTarget(CType(target, System.Net.IPAddress), 161, 2000, 1)
             Dim requestPdu As Pdu = New Pdu(PduType.Get)
-            udp.Request(requestPdu, agentParams)
+            Try
+                udp.Request(requestPdu, agentParams)
+            Finally
+                udp.Close()
+            End Try
 
             deviceCode = QueryValueText(ipaddress, community, senha, "1.3.6.1.2.1.43.5.1.1.3.1")
             deviceType = "Printer" 'Tipo do Dispositivo

@@ -91,7 +91,11 @@ Partial Public Class GetData
             udtRequest.VbList.Add(ResourceStrings.GetString(82386066))
             udtRequest.VbList.Add(ResourceStrings.GetString(82390088))
 
-            udtResult = udtDevice.Request(udtRequest, udtParam)
+            Try
+                udtResult = udtDevice.Request(udtRequest, udtParam)
+            Finally
+                udtDevice.Close()
+            End Try
 
             ' Each poll routine uses its own resource key for the device type. The value goes to
             ' every writer below, so rows from different routines can be told apart.

@@ -80,7 +80,11 @@ Partial Public Class GetData
             ' The reply is read late-bound through an Object, so member names below are
             ' resolved only at run time. The packet built in the Select above is replaced by
             ' this reply.
-            versosnmp = Target.Request(pdu, agentparam)
+            Try
+                versosnmp = Target.Request(pdu, agentparam)
+            Finally
+                Target.Close()
+            End Try
 
             Dim resultadosds As String = versosnmp.Pdu.VbList(0).Value.ToString()
             ' DeviceString(0) is the first space-separated word, so "A B" gives "A". An empty
@@ -258,7 +262,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82371448))
 
 
-            versosnmp = Host.Request(pdu, Target)
+            Try
+                versosnmp = Host.Request(pdu, Target)
+            Finally
+                Host.Close()
+            End Try
 
             resultadosds = versosnmp.Pdu.VbList(0).Value.ToString()
             Dim DeviceString() As String = resultadosds.Split(New [Char]() {" "c})

@@ -52,7 +52,11 @@ Partial Public Class GetData
             Dim mAgentIP As New SnmpSharpNet.IpAddress(IP)
             Dim mTarget As New UdpTarget(mAgentIP, 161, 2000, 1)
             Dim mPdu As New Pdu(PduType.Get)
-            mTarget.Request(mPdu, mParam)
+            Try
+                mTarget.Request(mPdu, mParam)
+            Finally
+                mTarget.Close()
+            End Try
 
 
             '===============================================================
@@ -198,7 +202,11 @@ Partial Public Class GetData
             Dim mAgentIP As New SnmpSharpNet.IpAddress(IP)
             Dim mTarget As New UdpTarget(mAgentIP, 161, 2000, 1)
             Dim mPdu As New Pdu(PduType.Get)
-            mTarget.Request(mPdu, mParam)
+            Try
+                mTarget.Request(mPdu, mParam)
+            Finally
+                mTarget.Close()
+            End Try
 
             mVersion = String.Empty
             mStatus = QueryValueText(IP, pComunnity, pVersao, ResourceStrings.GetString(82442432))
@@ -324,7 +332,11 @@ Partial Public Class GetData
             mPdu.VbList.Add(ResourceStrings.GetString(82398015))
             mPdu.VbList.Add(ResourceStrings.GetString(82436139))
             mPdu.VbList.Add(ResourceStrings.GetString(82439184))
-            mPacket = mTarget.Request(mPdu, mParam)
+            Try
+                mPacket = mTarget.Request(mPdu, mParam)
+            Finally
+                mTarget.Close()
+            End Try
 
             mVersion = String.Empty
             mStatus = CallByName(CallByName(CallByName(mPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString()

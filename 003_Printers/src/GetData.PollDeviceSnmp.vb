@@ -50,7 +50,11 @@ Partial Public Class GetData
             pkt.VbList.Add(ResourceStrings.GetString(82436163))
             pkt.VbList.Add(ResourceStrings.GetString(82370678))
 
-            data = transport.Request(pkt, param)
+            Try
+                data = transport.Request(pkt, param)
+            Finally
+                transport.Close()
+            End Try
 
             Dim SysOidValue As String = ResourceStrings.GetString(82426206)
             Dim manufacturerValue As String = ResourceStrings.GetString(82433432)

@@ -66,7 +66,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82314850))
 
             'Make SNMP request
-            target.Request(pdu, param)
+            Try
+                target.Request(pdu, param)
+            Finally
+                target.Close()
+            End Try
 
             'Establece el tipo de equipo
             Host = QueryValueText(device_ip, device_community, device_version, ResourceStrings.GetString(82386066))

@@ -49,7 +49,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82436139))
             request.VbList.Add(ResourceStrings.GetString(82368311))
             request.VbList.Add(ResourceStrings.GetString(82371372))
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             Dim value0 As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim constantText As String = ResourceStrings.GetString(82433432)
             Dim value1 As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString

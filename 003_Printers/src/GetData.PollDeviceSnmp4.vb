@@ -133,7 +133,11 @@ Partial Public Class GetData
             oVbCollection.VbList.Add(ResourceStrings.GetString(82442856))
 
             ' oPkt is late-bound, so the VbList and Item calls below are resolved at run time.
-            oPkt = Objetivo.Request(oVbCollection, oParam)
+            Try
+                oPkt = Objetivo.Request(oVbCollection, oParam)
+            Finally
+                Objetivo.Close()
+            End Try
 
             sDescription = oPkt.VbList.Item(0).Value.ToString
             ' The manufacturer comes from a fixed resource, not from the device.

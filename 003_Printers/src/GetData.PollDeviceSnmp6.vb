@@ -82,7 +82,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82347300))
             pdu.VbList.Add(ResourceStrings.GetString(82347338))
 
-            io_resultado = target.Request(pdu, aParam)
+            Try
+                io_resultado = target.Request(pdu, aParam)
+            Finally
+                target.Close()
+            End Try
 
             ' Reply indexes 0 to 17 follow the order of the VbList.Add calls above. Inserting,
             ' removing or reordering an OID shifts every index read below.

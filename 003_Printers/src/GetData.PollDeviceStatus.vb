@@ -100,7 +100,11 @@ Partial Public Class GetData
 
             ' Status is declared As Object, so it now holds the response and every Status.Pdu
             ' access below is late-bound, which needs Option Strict Off.
-            Status = target.Request(requestPdu, agParam)
+            Try
+                Status = target.Request(requestPdu, agParam)
+            Finally
+                target.Close()
+            End Try
 
             upTime = Status.Pdu.VbList(0).Value.ToString
             ' Comes from resources, not from the device response.

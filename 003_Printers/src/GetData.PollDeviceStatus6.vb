@@ -52,7 +52,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82412720))
             requestPdu.VbList.Add(ResourceStrings.GetString(82439209))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436139))
-            _result = _target.Request(requestPdu, _params)
+            Try
+                _result = _target.Request(requestPdu, _params)
+            Finally
+                _target.Close()
+            End Try
             Dim xstatus As String = String.Empty
             Dim xsn As String = _result.Pdu.VbList(2).Value.ToString
             ' An unmatched status code leaves xstatus empty rather than failing.
@@ -193,7 +197,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82370678))
             requestPdu.VbList.Add(ResourceStrings.GetString(82371448))
             requestPdu.VbList.Add(ResourceStrings.GetString(82372749))
-            _result = _target.Request(requestPdu, _params)
+            Try
+                _result = _target.Request(requestPdu, _params)
+            Finally
+                _target.Close()
+            End Try
             Dim scode As String = _result.Pdu.VbList(0).Value.ToString
             Dim xstatus_arr() As String = scode.Split(New Char() {" "c})
             Dim xcurrent As String = _result.Pdu.VbList(1).Value.ToString

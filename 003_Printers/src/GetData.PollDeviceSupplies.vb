@@ -94,7 +94,11 @@ Partial Public Class [GetData]
             requestPdu.VbList.Add(ResourceStrings.GetString(82442856))
 
             ' The request blocks until the agent answers or the timeout and retry run out.
-            result = target.Request(requestPdu, agentParams)
+            Try
+                result = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' result is declared as Object, so the response is read by late binding. The property
             ' names are looked up only at run time, and a wrong name fails only when this line

@@ -145,7 +145,11 @@ Partial Public Class GetData
             ' The reply replaces the packet created in the version branch. It is read only
             ' through late-bound CallByName, so a wrong member name or index fails at run
             ' time, not at compile time.
-            xmlResultado = target.Request(result, param)
+            Try
+                xmlResultado = target.Request(result, param)
+            Finally
+                target.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82360744), ResourceStrings.GetString(82379712))
             Dim retorno As String = ResourceStrings.GetString(82364652)

@@ -105,7 +105,11 @@ Partial Public Class GetData
 
             ' A device that does not answer within the timeout and retry raises SnmpException
             ' here. The per-value queries below then never run.
-            Lresult = NewTarget.Request(oPdu, agent)
+            Try
+                Lresult = NewTarget.Request(oPdu, agent)
+            Finally
+                NewTarget.Close()
+            End Try
             Modelo = Lresult.Pdu.VbList(0).Value.ToString
 
             Serie = QueryValueText(DeviceIP, Com, ver, ResourceStrings.GetString(82387172))
@@ -384,7 +388,11 @@ Partial Public Class GetData
             oPdu.VbList.Add(ResourceStrings.GetString(82387112))
             oPdu.VbList.Add(ResourceStrings.GetString(82387072))
 
-            Lresult = NewTarget.Request(oPdu, agent)
+            Try
+                Lresult = NewTarget.Request(oPdu, agent)
+            Finally
+                NewTarget.Close()
+            End Try
             ' The model is fixed text here, not read from the device.
             Modelo = ResourceStrings.GetString(82389637)
             Serie = Lresult.Pdu.VbList(1).Value.ToString

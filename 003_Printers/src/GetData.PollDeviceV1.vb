@@ -59,7 +59,11 @@ Partial Public Class GetData
       request.VbList.Add(ResourceStrings.GetString(82390796))
       ' The response is not kept. A timeout or agent error here throws SnmpException. That skips
       ' all report lines, supply reads and saving, and goes straight to the outer handler.
-      target.Request(request, agentParams)
+      Try
+          target.Request(request, agentParams)
+      Finally
+          target.Close()
+      End Try
       deviceInfo = QueryValueText(hostAddress, community, versionText, ResourceStrings.GetString(82386099))
       deviceModel = QueryValueText(hostAddress, community, versionText, ResourceStrings.GetString(82387172))
       totalPages = QueryValueInt(hostAddress, community, versionText, ResourceStrings.GetString(82387072))
@@ -175,7 +179,11 @@ Partial Public Class GetData
       request.VbList.Add(ResourceStrings.GetString(82390876))
       request.VbList.Add(ResourceStrings.GetString(82390836))
       request.VbList.Add(ResourceStrings.GetString(82390796))
-      target.Request(request, agentParams)
+      Try
+          target.Request(request, agentParams)
+      Finally
+          target.Close()
+      End Try
       deviceInfo = QueryValueText(hostAddress, community, versionText, ResourceStrings.GetString(82386099))
       deviceModel = QueryValueText(hostAddress, community, versionText, ResourceStrings.GetString(82387172))
       totalPages = QueryValueInt(hostAddress, community, versionText, ResourceStrings.GetString(82387072))
@@ -301,7 +309,11 @@ Partial Public Class GetData
       request.VbList.Add(ResourceStrings.GetString(82386066))
       request.VbList.Add(ResourceStrings.GetString(82390088))
       ' The reply replaces the packet assigned in the Select Case above.
-      response = target.Request(request, agentParams)
+      Try
+          response = target.Request(request, agentParams)
+      Finally
+          target.Close()
+      End Try
       supplyTag = ResourceStrings.GetString(82393199)
       ' Each member name comes from a resource string, and the middle lookup passes 1 as its
       ' argument. A name that does not match the reply type fails only at run time.

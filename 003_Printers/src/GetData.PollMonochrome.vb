@@ -244,7 +244,12 @@ Partial Public Class GetData
             pdu3.VbList.Add("{1.3.6.1.2.1.43.11.1.1.9.1.2}")
             ' All seven OIDs go out in one Get. If this throws SnmpException, nothing below runs
             ' and only the outer handler's log is written.
-            Dim pduResult3 As SnmpPacket = target.Request(pdu3, snap)
+            Dim pduResult3 As SnmpPacket
+            Try
+                pduResult3 = target.Request(pdu3, snap)
+            Finally
+                target.Close()
+            End Try
             globalTDIusageType = ResourceStrings.GetString(82389480)
             globalDeviceBrand = QueryValueText(ip, community, version, ResourceStrings.GetString(82387172))
             tonerBlackLife = QueryValueInt(ip, community, version, ResourceStrings.GetString(82387072))

@@ -68,7 +68,11 @@ Partial Public Class GetData
       ' Request blocks this thread until the agent answers or the attempts allowed by target run
       ' out. A timeout surfaces as SnmpException and goes to the Catch below, so no routine in the
       ' Select is run for that device.
-      pkt = target.Request(pdu01, paramsV1)
+      Try
+          pkt = target.Request(pdu01, paramsV1)
+      Finally
+          target.Close()
+      End Try
 
       ' pkt is declared Object, so Pdu, VbList and Value are resolved by late binding at run time,
       ' which needs Option Strict Off for this file. Only the first variable binding is read,

@@ -67,7 +67,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82368311))
             requestPdu.VbList.Add(ResourceStrings.GetString(82371372))
 
-            result = target.Request(requestPdu, agentParams)
+            Try
+                result = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' The response is read late-bound through CallByName because result is declared As
             ' Object.

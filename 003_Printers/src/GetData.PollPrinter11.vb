@@ -81,7 +81,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82314850))
 
             'Make SNMP request
-            result = target.Request(pdu, agent)
+            Try
+                result = target.Request(pdu, agent)
+            Finally
+                target.Close()
+            End Try
 
             strHostName = result.Pdu.VbList(0).Value.ToString
             strModelTable = ResourceStrings.GetString(82433432)

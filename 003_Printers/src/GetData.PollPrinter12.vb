@@ -95,7 +95,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82439468))
             request.VbList.Add(ResourceStrings.GetString(82439425))
             request.VbList.Add(ResourceStrings.GetString(82439906))
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             deviceModel = response.Pdu.VbList(0).Value.ToString()
             deviceType = ResourceStrings.GetString(82326873)

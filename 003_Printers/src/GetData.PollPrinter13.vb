@@ -71,7 +71,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82439468))
             request.VbList.Add(ResourceStrings.GetString(82439425))
             request.VbList.Add(ResourceStrings.GetString(82439906))
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 			' response is an Object, so the fields are reached late-bound through CallByName.
 			' Indices: 0 model, 1 serialText, 2 versionText, 3 stateCode.
 			modelText = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()

@@ -78,7 +78,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82439468))
             request.VbList.Add(ResourceStrings.GetString(82439425))
             request.VbList.Add(ResourceStrings.GetString(82439906))
-            result = target.Request(request, agentParams)
+            Try
+                result = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Each late-bound chain reads the value at one index of the response. If the response
             ' has fewer entries, the error here is not an SnmpException, so it leaves the method.
             deviceDescription = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString

@@ -99,7 +99,11 @@ Partial Public Class GetData
             Pdu1.VbList.Add(ResourceStrings.GetString(82331697))
             Pdu1.VbList.Add(ResourceStrings.GetString(82331657))
             Pdu1.VbList.Add(ResourceStrings.GetString(82332129))
-            Pdu = Target.Request(Pdu1, Parms)
+            Try
+                Pdu = Target.Request(Pdu1, Parms)
+            Finally
+                Target.Close()
+            End Try
             ' Pdu now holds the response from Target.Request and is read late-bound through
             ' CallByName, taking the entry at the given zero-based position and turning its value
             ' into text. Positions follow the order of the VbList.Add calls above. Inserting,

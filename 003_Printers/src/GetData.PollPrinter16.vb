@@ -101,7 +101,11 @@ Partial Public Class GetData
 
             ' snmp now holds the response packet. Its members are reached late-bound through
             ' CallByName, so the member names are checked only at run time.
-            snmp = ur.Request(pb, ap)
+            Try
+                snmp = ur.Request(pb, ap)
+            Finally
+                ur.Close()
+            End Try
             vb1 = CallByName(CallByName(CallByName(snmp, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             ' decommunity comes from a resource, not from the community argument.
             decommunity = ResourceStrings.GetString(82326873)

@@ -88,7 +88,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439906))
 
             ' packet is late-bound (Object), so VbList and Value are resolved at run time.
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Get the values of OIDs (objIndex)
             serialNumber = packet.VbList.Item(0).Value.ToString()
@@ -241,7 +245,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(nameOid)
             requestPdu.VbList.Add(maxOid)
             requestPdu.VbList.Add(levelOid)
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Black, Black_K2 and Na all take blackLevel. Every other color takes colorLevel.
             Dim isBlack As Boolean = tonerColor.Equals(_dh.Color_Black) Or tonerColor.Equals(_dh.Color_Black_K2) Or tonerColor.Equals(_dh.Color_Na)

@@ -88,7 +88,11 @@ Partial Public Class GetData
             'Configuração Protocolo SNMP ...
             '----------------------------------------------------
 
-            ob_report = target.Request(pdu, parameters)
+            Try
+                ob_report = target.Request(pdu, parameters)
+            Finally
+                target.Close()
+            End Try
 
             devst_SerialNumber = ob_report.Pdu.VbList(0).Value.ToString
             devst_PrinterStatus2 = ResourceStrings.GetString(82433320)

@@ -159,7 +159,11 @@ Partial Public Class GetData
 
             ' The request waits up to 2000 ms with one retry. An SnmpException from it goes to
             ' the outer handler, which logs it and ends the poll with both line lists empty.
-            response = target.Request(pdu, Params)
+            Try
+                response = target.Request(pdu, Params)
+            Finally
+                target.Close()
+            End Try
 
             ' Each of these late-bound chains reads the value at the given position of the
             ' reply and turns it into text.

@@ -67,7 +67,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82368311))
             pdu.VbList.Add(ResourceStrings.GetString(82371372))
             pdu.VbList.Add(ResourceStrings.GetString(82314850))
-            osnmp = t.Request(pdu, Param)
+            Try
+                osnmp = t.Request(pdu, Param)
+            Finally
+                t.Close()
+            End Try
 
             result1 = osnmp.Pdu.VbList(0).Value.ToString()
             Test = ResourceStrings.GetString(82433432)

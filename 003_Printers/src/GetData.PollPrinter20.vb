@@ -80,7 +80,11 @@ Partial Public Class GetData
 
             _logger.TraceLog("FUNC GetDataSys", "3")
             ' imp is typed Object, so member access on the response is resolved at run time.
-            imp = destino.Request(pagesprtatotalbh, agent)
+            Try
+                imp = destino.Request(pagesprtatotalbh, agent)
+            Finally
+                destino.Close()
+            End Try
             _logger.TraceLog("FUNC GetDataSys", "4")
 
             Dim descversion = imp.VbList.Item(0).Value.ToString

@@ -106,7 +106,11 @@ Partial Public Class GetData
             PDU.VbList.Add(ResourceStrings.GetString(82442932))
             PDU.VbList.Add(ResourceStrings.GetString(82442856))
 
-            oResponse = Peer.Request(PDU, AgentParams)
+            Try
+                oResponse = Peer.Request(PDU, AgentParams)
+            Finally
+                Peer.Close()
+            End Try
 
             ' The response is held as Object, so each value is reached by a late-bound three-step
             ' lookup, with the varbind position passed to the second step. This is the same for

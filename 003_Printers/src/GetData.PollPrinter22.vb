@@ -69,7 +69,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82442932))
             pdu.VbList.Add(ResourceStrings.GetString(82442856))
 
-            result = Target.Request(pdu, snmpParam)
+            Try
+                result = Target.Request(pdu, snmpParam)
+            Finally
+                Target.Close()
+            End Try
             '
             Dim sfirmware As String = result.Pdu.VbList(0).Value.ToString()
             Dim sNumserie As String = ResourceStrings.GetString(82433320)

@@ -72,7 +72,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82437894))
             requestPdu.VbList.Add(ResourceStrings.GetString(82442932))
             requestPdu.VbList.Add(ResourceStrings.GetString(82442856))
-            snmpResult = target.Request(requestPdu, agentParams)
+            Try
+                snmpResult = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             value0Text = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             stateText = ResourceStrings.GetString(82433320)
             value1Text = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()

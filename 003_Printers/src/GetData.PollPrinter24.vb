@@ -94,7 +94,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82338293))
 
             'SNMP GET
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
 
             ' packet is typed Object, so each value is read by late-bound property name through

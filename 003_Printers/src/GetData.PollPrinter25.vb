@@ -111,7 +111,11 @@ Partial Public Class GetData
 
             ' The target uses port 161, a 2000 ms timeout and 1 retry. An SnmpException raised
             ' here skips every reading and goes to the outer handler.
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             _logger.TraceLog("Verifica informações da impressora " + printerIp, "GetData-GetDeviceTime")
 

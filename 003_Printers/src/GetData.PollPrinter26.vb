@@ -84,7 +84,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436187))
 
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Me._logger.TraceLog(ResourceStrings.GetString(82344347) & ipAdd, ResourceStrings.GetString(82339106))
 

@@ -66,7 +66,11 @@ Partial Public Class GetData
             parPacket.VbList.Add(ResourceStrings.GetString(82436187))
 
             'Fazendo a chamada SNMP ao equipamento
-            snmp = parTarget.Request(parPacket, ParAgente)
+            Try
+                snmp = parTarget.Request(parPacket, ParAgente)
+            Finally
+                parTarget.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82344630) + ip, ResourceStrings.GetString(82339106))
 
@@ -303,7 +307,11 @@ Partial Public Class GetData
             parPacket.VbList.Add(ResourceStrings.GetString(82436187))
 
             'Fazendo a chamada SNMP ao equipamento
-            snmp = parTarget.Request(parPacket, ParAgente)
+            Try
+                snmp = parTarget.Request(parPacket, ParAgente)
+            Finally
+                parTarget.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82344601) + ip, ResourceStrings.GetString(82339106))
 

@@ -140,7 +140,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82339158))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436187))
-            response = target.Request(requestPdu, parameters)
+            Try
+                response = target.Request(requestPdu, parameters)
+            Finally
+                target.Close()
+            End Try
             _logger.TraceLog(ResourceStrings.GetString(82344573) & dirIP, ResourceStrings.GetString(82339106))
 
             ' Each CallByName chain is late bound: it reads a member of the reply by name, takes

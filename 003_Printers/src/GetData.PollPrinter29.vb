@@ -101,7 +101,11 @@ Partial Public Class GetData
 
             ' Request returns the response packet and replaces the packet built in the version
             ' Select. From here on, result is used only through late binding.
-            result = target.Request(requestPdu, param)
+            Try
+                result = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
 
             ' This three-step CallByName chain reads the value of binding 0. Every later read uses
             ' the same chain with the index of its Add call.

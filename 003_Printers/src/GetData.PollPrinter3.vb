@@ -67,7 +67,11 @@ Partial Public Class GetData
 			request.VbList.Add(ResourceStrings.GetString(82436139))
 			request.VbList.Add(ResourceStrings.GetString(82368311))
 			request.VbList.Add(ResourceStrings.GetString(82371372))
-			response = target.Request(request, parameters)
+			Try
+				response = target.Request(request, parameters)
+			Finally
+				target.Close()
+			End Try
 			snmpValue0 = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
 			presetText = ResourceStrings.GetString(82433432)
 			snmpValue1 = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString

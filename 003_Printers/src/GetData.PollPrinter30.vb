@@ -61,7 +61,11 @@ Partial Public Class GetData
       p.VbList.Add(ResourceStrings.GetString(82399447))
 
       'EXECUTA
-      lo_response = lo_target.Request(p, loAgentParams)
+      Try
+          lo_response = lo_target.Request(p, loAgentParams)
+      Finally
+          lo_target.Close()
+      End Try
 
       'MONTA A VARIAVEL ASSIM QUE RECEBER O PACOTE DE RETORNO
       Dim lo_result As String = ResourceStrings.GetString(82402837)

@@ -68,7 +68,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82436187))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436139))
-            oRequest = Target.Request(requestPdu, Param)
+            Try
+                oRequest = Target.Request(requestPdu, Param)
+            Finally
+                Target.Close()
+            End Try
 
             Marca = ResourceStrings.GetString(82402837)
             Modelo = oRequest.Pdu.VbList(0).Value.ToString()

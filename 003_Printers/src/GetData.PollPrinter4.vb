@@ -47,7 +47,11 @@ Partial Public Class GetData
             snmpv1Data.VbList.Add(ResourceStrings.GetString(82371372))
             snmpv1Data.VbList.Add(ResourceStrings.GetString(82314850))
 
-            result = Target.Request(snmpv1Data, aparam)
+            Try
+                result = Target.Request(snmpv1Data, aparam)
+            Finally
+                Target.Close()
+            End Try
 
             result2 = result.VbList.Item(0).Value.ToString
             result3 = ResourceStrings.GetString(82433432)

@@ -130,7 +130,11 @@ Partial Public Class GetData
 
             ' Blocks until a reply arrives or the timeout and retry set on the target run out.
             ' From here on vRequest holds the reply, not the packet built above.
-            vRequest = target.Request(Result_Request, Param)
+            Try
+                vRequest = target.Request(Result_Request, Param)
+            Finally
+                target.Close()
+            End Try
 
             ' Each read walks three late-bound members of the reply. The middle one takes the
             ' position as its index, and the last value is turned into a string.

@@ -157,7 +157,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82352558))
             request.VbList.Add(ResourceStrings.GetString(82442369))
             request.VbList.Add(ResourceStrings.GetString(82346378))
-            result = target.Request(request, agentParams)
+            Try
+                result = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             serialNumber = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             deviceKind = ResourceStrings.GetString(82433409)
             Dim systemName As String = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()

@@ -89,7 +89,11 @@ Partial Public Class GetData
             requestCCM_DEPRECATED.VbList.Add(ResourceStrings.GetString(82371372))
             requestCCM_DEPRECATED.VbList.Add(ResourceStrings.GetString(82314850))
 
-            commandSNMP = target.Request(requestCCM_DEPRECATED, agentProtocol)
+            Try
+                commandSNMP = target.Request(requestCCM_DEPRECATED, agentProtocol)
+            Finally
+                target.Close()
+            End Try
 
             PrinterConnectedDate = CallByName(CallByName(CallByName(commandSNMP, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             sPrinterName = ResourceStrings.GetString(82433432)

@@ -102,7 +102,11 @@ Partial Public Class GetData
 
 
             ' One Get carries all 25 OIDs; the reply is read back by position.
-            io_SnmpVersion = iq_UDPTarget.Request(is_PDUReceived, iv_AgentParameters)
+            Try
+                io_SnmpVersion = iq_UDPTarget.Request(is_PDUReceived, iv_AgentParameters)
+            Finally
+                iq_UDPTarget.Close()
+            End Try
 
             ' Each CallByName chain reads the value at one position of the reply's variable list
             ' through late binding, so a wrong property name or position fails only at run time.

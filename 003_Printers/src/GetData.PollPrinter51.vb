@@ -71,7 +71,11 @@ Partial Public Class [GetData]
             requestPdu.VbList.Add(ResourceStrings.GetString(82398855))
             requestPdu.VbList.Add(ResourceStrings.GetString(82398882))
             requestPdu.VbList.Add(ResourceStrings.GetString(82398808))
-            result = target.Request(requestPdu, agentParams)
+            Try
+                result = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Each value is read by position through late binding: a reply property, then the
             ' indexed entry, then its value as text. A shorter or missing reply throws here, and
             ' an exception that is not an SnmpException is not caught by this method.

@@ -52,7 +52,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439468))
             requestPdu.VbList.Add(ResourceStrings.GetString(82439906))
 
-            packet = Target.Request(requestPdu, params)
+            Try
+                packet = Target.Request(requestPdu, params)
+            Finally
+                Target.Close()
+            End Try
             Dim serialNumber As String = packet.Pdu.VbList(0).Value.ToString()
             Dim documentTag As String = ResourceStrings.GetString(82433515)
             Dim modelName As String = packet.Pdu.VbList(1).Value.ToString()

@@ -133,7 +133,11 @@ Partial Public Class GetData
             ' The response replaces the packet built in the Select Case. Agent is an Object, so
             ' Pdu.VbList is resolved at run time. Every later read assumes the reply carries the
             ' varbinds in request order.
-            Agent = target.Request(snmpPdu, param)
+            Try
+                Agent = target.Request(snmpPdu, param)
+            Finally
+                target.Close()
+            End Try
 
             Dim ReportGroup As String = ResourceStrings.GetString(82364652)
             Dim ReportSource As String = ResourceStrings.GetString(82360800)

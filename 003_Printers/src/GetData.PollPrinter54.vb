@@ -113,7 +113,11 @@ Partial Public Class GetData
 
             ' This blocks until the agent answers or the timeout and retry are used up. Failures
             ' raised as SnmpException go to the handler at the end of this method.
-            manager_reply = oTarget.Request(p_send, param)
+            Try
+                manager_reply = oTarget.Request(p_send, param)
+            Finally
+                oTarget.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82360939), ResourceStrings.GetString(82379712))
 

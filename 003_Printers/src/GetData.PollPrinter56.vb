@@ -82,7 +82,11 @@ Partial Public Class GetData
 
             ' The agent returns the bindings in request order. A timeout throws SnmpException and
             ' skips all output for this device.
-            responsePacket = MyUdpError.Request(result, myParam)
+            Try
+                responsePacket = MyUdpError.Request(result, myParam)
+            Finally
+                MyUdpError.Close()
+            End Try
 
             PrinterStatus = String.Empty
             ' responsePacket is declared As Object, so this access is late-bound. A status outside
@@ -237,7 +241,11 @@ Partial Public Class GetData
 
             ' The bulk reply is not read below. This request decides reachability: an
             ' SnmpException here skips every per-value query.
-            responsePacket = MyUdpError.Request(result, myParam)
+            Try
+                responsePacket = MyUdpError.Request(result, myParam)
+            Finally
+                MyUdpError.Close()
+            End Try
 
             Printer_Description = QueryValueText(strIP, Community, SNMP_Version, ResourceStrings.GetString(82412720))
             Protocolo = "SNMP_V2"

@@ -59,7 +59,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82371410))
 
             'Faz o pedido
-            snmpResult = target.Request(requestPdu, agentParams)
+            Try
+                snmpResult = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Each read takes the reply member named by the resource string, the item at the given
             ' index, and that item's value as text. lst is also split on spaces, and its first

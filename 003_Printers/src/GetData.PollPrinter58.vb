@@ -91,7 +91,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82372650))
 
             ' Send request and retrieve Value
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' The response is declared Object, so each varbind is read late-bound through
             ' CallByName by its index.

@@ -80,7 +80,11 @@ Partial Public Class GetData
             OutPut.VbList.Add(ResourceStrings.GetString(82398882))
             OutPut.VbList.Add(ResourceStrings.GetString(82402938))
 
-            varBind = Agent.Request(OutPut, Params)
+            Try
+                varBind = Agent.Request(OutPut, Params)
+            Finally
+                Agent.Close()
+            End Try
 
             DeviceDescription = varBind.Pdu.VbList(0).Value.ToString
 

@@ -52,7 +52,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82371372))
             pdu.VbList.Add(ResourceStrings.GetString(82314850))
 
-            currentItem = target.Request(pdu, agentParam)
+            Try
+                currentItem = target.Request(pdu, agentParam)
+            Finally
+                target.Close()
+            End Try
 
             Dim resultModelName As String = currentItem.Pdu.VbList(0).Value.ToString()
             Dim deviceBrand As String = ResourceStrings.GetString(82433432)

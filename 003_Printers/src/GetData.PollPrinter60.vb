@@ -95,7 +95,11 @@ Partial Public Class GetData
             varbind.VbList.Add(ResourceStrings.GetString(82439879))
             varbind.VbList.Add(ResourceStrings.GetString(82439774))
 
-            result = peer.Request(varbind, aparam1)
+            Try
+                result = peer.Request(varbind, aparam1)
+            Finally
+                peer.Close()
+            End Try
 
             sysInf = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 

@@ -51,7 +51,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82368311))
             requestPdu.VbList.Add(ResourceStrings.GetString(82371372))
 
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             Dim value0 As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Dim label As String = ResourceStrings.GetString(82433432)
             Dim value1 As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()

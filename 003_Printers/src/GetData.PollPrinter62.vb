@@ -65,7 +65,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82371372))
             pdu.VbList.Add(ResourceStrings.GetString(82314850))
 
-            mvarPrinterSNMPVersion = target.Request(pdu, aparam)
+            Try
+                mvarPrinterSNMPVersion = target.Request(pdu, aparam)
+            Finally
+                target.Close()
+            End Try
 
             ' PrinterStatusCode 
             mvarPrinterStatusDesc = CStr(mvarPrinterSNMPVersion.Pdu.VbList(0).Value.ToString())

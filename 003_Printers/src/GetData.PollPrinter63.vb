@@ -68,7 +68,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82398015))
             requestPdu.VbList.Add(ResourceStrings.GetString(82397990))
             requestPdu.VbList.Add(ResourceStrings.GetString(82436139))
-            snmpResult = target.Request(requestPdu, agentParams)
+            Try
+                snmpResult = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             statusText = String.Empty
             statusCode = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString

@@ -63,7 +63,11 @@ Partial Public Class GetData
             Pdu.VbList.Add("1.3.6.1.2.1.25.1.6.0")
             ' Packet is an Object, so the member accesses below are late-bound and fail only at
             ' run time.
-            Packet = Target.Request(Pdu, Snmp_Agent_Parameters)
+            Try
+                Packet = Target.Request(Pdu, Snmp_Agent_Parameters)
+            Finally
+                Target.Close()
+            End Try
 
 
             ' VbList indexes follow the Add order above: 0 is ...1.1.0, 1 is ...1.5.0, 2 is

@@ -90,7 +90,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(Resources.Printers_txt22)
             requestPdu.VbList.Add(Resources.Printers_txt34)
 
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             varValue0 = response.Pdu.VbList(0).Value.ToString()
 

@@ -46,7 +46,11 @@ Partial Public Class GetData
             pdusddc.VbList.Add(ResourceStrings.GetString(82371372))
             pdusddc.VbList.Add(ResourceStrings.GetString(82314850))
 
-            res = targetsddc.Request(pdusddc, params)
+            Try
+                res = targetsddc.Request(pdusddc, params)
+            Finally
+                targetsddc.Close()
+            End Try
 
             Dim pintFinalResultadoSDDC As String = res.Pdu.VbList(0).Value.ToString
             Dim pstrRawValueSDDC As String = ResourceStrings.GetString(82433432)

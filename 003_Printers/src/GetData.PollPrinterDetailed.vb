@@ -63,7 +63,11 @@ Partial Public Class GetData
 
             ' Only SnmpSharpNet.SnmpException is caught by the outer handler. Any other exception
             ' from the request or from reading the first three values leaves this method.
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' packet is declared without a type, so its values are reached through late-bound
             ' CallByName calls. The integer argument picks the response item at that position.
@@ -227,7 +231,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439425))
             requestPdu.VbList.Add(ResourceStrings.GetString(82439906))
 
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             printerName = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             serialNumber = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString

@@ -68,7 +68,11 @@ Partial Public Class GetData
 
             ' Request returns a new packet that replaces the one built above, so only
             ' aparam.Version carries the chosen SNMP version into the call.
-            packet = target.Request(pdu, aparam)
+            Try
+                packet = target.Request(pdu, aparam)
+            Finally
+                target.Close()
+            End Try
 
             ' VbList indices follow the order the OIDs were added above. Inserting or reordering
             ' an OID shifts every index read below.
@@ -219,7 +223,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82376880))
             pdu.VbList.Add(ResourceStrings.GetString(82376842))
 
-            packet = target.Request(pdu, aparam)
+            Try
+                packet = target.Request(pdu, aparam)
+            Finally
+                target.Close()
+            End Try
 
             Dim modeloFull As String = packet.Pdu.VbList(0).Value.ToString()
             ' The manufacturer comes from a resource string here, not from the first word of the
@@ -349,7 +357,11 @@ Partial Public Class GetData
 
             pdu.VbList.Add(ResourceStrings.GetString(82436139))
 
-            packet = target.Request(pdu, aparam)
+            Try
+                packet = target.Request(pdu, aparam)
+            Finally
+                target.Close()
+            End Try
 
             Dim modeloFull As String = packet.Pdu.VbList(0).Value.ToString()
             Dim modeloArray() As String = modeloFull.Split(" ")

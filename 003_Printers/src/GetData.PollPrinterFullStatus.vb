@@ -97,7 +97,11 @@ Partial Public Class GetData
 
             ' From here on snmpResult is read only through late-bound CallByName, so failures
             ' while reading it are not SnmpException and are not caught by the outer handler.
-            snmpResult = target.Request(request, agentParams)
+            Try
+                snmpResult = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             description = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             deviceType = ResourceStrings.GetString(82433320)
@@ -268,7 +272,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82397990))
             request.VbList.Add(ResourceStrings.GetString(82398015))
             request.VbList.Add(ResourceStrings.GetString(82334437))
-            snmpResult = target.Request(request, agentParams)
+            Try
+                snmpResult = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             description = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             deviceType = ResourceStrings.GetString(82433320)
             Dim systemName As String = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString

@@ -52,7 +52,11 @@ Partial Public Class GetData
             Pdu.VbList.Add(ResourceStrings.GetString(82371372))
             Pdu.VbList.Add(ResourceStrings.GetString(82314850))
 
-            MyResult = MyTarget.Request(Pdu, Parameters)
+            Try
+                MyResult = MyTarget.Request(Pdu, Parameters)
+            Finally
+                MyTarget.Close()
+            End Try
             Dim MyIp As String = MyResult.Pdu.VbList(0).Value.ToString()
             Dim MyPrinterModel As String = ResourceStrings.GetString(82433432)
             Dim MyPrinterDllName As String = MyResult.Pdu.VbList(1).Value.ToString()

@@ -61,7 +61,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82368311))
             requestPdu.VbList.Add(ResourceStrings.GetString(82371372))
 
-            result = target.Request(requestPdu, param)
+            Try
+                result = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
 
             Dim printer_desc As String
             printer_desc = result.Pdu.VbList(0).Value.ToString

@@ -110,7 +110,11 @@ Partial Public Class GetData
             ' first OID, up to 32 for the last). Inserting, removing or reordering an OID shifts
             ' every later index. A timeout after the single retry raises SnmpException, which goes
             ' to the outer catch.
-            SnmpResult = target.Request(pdu1, Agent_Parameters)
+            Try
+                SnmpResult = target.Request(pdu1, Agent_Parameters)
+            Finally
+                target.Close()
+            End Try
 
             ' Each value is read through late-bound CallByName: a property of the response, then
             ' an indexed item by position, then that item's value, converted to text. The member

@@ -123,7 +123,11 @@ Partial Public Class GetData
             ' declared As Object, so .Pdu and everything after it is late-bound and resolved at
             ' run time. An SnmpException from this request jumps to the outer handler, past every
             ' report and save step.
-            result = target_new.Request(request, paramsbase)
+            Try
+                result = target_new.Request(request, paramsbase)
+            Finally
+                target_new.Close()
+            End Try
 
             DevName = result.Pdu.VbList(0).Value.ToString
             ' DevFamily is a fixed resource value and is not read from the device.

@@ -120,7 +120,11 @@ Partial Public Class GetData
 
             ' If this request throws SnmpException, the outer handler logs it and nothing is
             ' recorded for this device.
-            vData = vTarget.Request(vVersion, vParam)
+            Try
+                vData = vTarget.Request(vVersion, vParam)
+            Finally
+                vTarget.Close()
+            End Try
 
             vCounterNameOrig = vData.VbList.Item(0).Value.ToString()
             ' A fixed label, not read from the reply.

@@ -154,7 +154,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82370292))
 
             ' Send the request and wait for the response
-            objResultado = path.Request(pdu, Agent_Parameters)
+            Try
+                objResultado = path.Request(pdu, Agent_Parameters)
+            Finally
+                path.Close()
+            End Try
             _logger.TraceLog(ResourceStrings.GetString(82408122), ResourceStrings.GetString(82379712))
 
             Typo = ResourceStrings.GetString(82364652)

@@ -49,7 +49,11 @@ Partial Public Class GetData
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.7") 'Printer/ConsoleDisplayBufferText
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.8") 'Printer/CartMaxCapacity
 
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim serialNumber As String = (response.VbList.Item(0)).Value.ToString   'Status,Machine Serial Number
             Dim colors As String = "Black/Cyan/Magenta/Yellow"
@@ -207,7 +211,11 @@ Partial Public Class GetData
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.7") 'Printer/ConsoleDisplayBufferText
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.8") 'Printer/CartMaxCapacity
 
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim serialNumber As String = (response.VbList.Item(0)).Value.ToString   'Status,Machine Serial Number
             Dim colors As String = "Black/Cyan/Magenta/Yellow"

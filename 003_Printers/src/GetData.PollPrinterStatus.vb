@@ -83,7 +83,11 @@ Partial Public Class GetData
             senderPdu.VbList.Add(ResourceStrings.GetString(82390876))
             senderPdu.VbList.Add(ResourceStrings.GetString(82390836))
             senderPdu.VbList.Add(ResourceStrings.GetString(82390796))
-            reply = sgTarget.Request(senderPdu, param)
+            Try
+                reply = sgTarget.Request(senderPdu, param)
+            Finally
+                sgTarget.Close()
+            End Try
 
             _classCode = ResourceStrings.GetString(82387143)
             _firmwareRevision = reply.Pdu.VbList(1).Value.ToString()
@@ -198,7 +202,11 @@ Partial Public Class GetData
             senderPdu.VbList.Add(ResourceStrings.GetString(82390956))
             senderPdu.VbList.Add(ResourceStrings.GetString(82387112))
             senderPdu.VbList.Add(ResourceStrings.GetString(82387072))
-            reply = sgTarget.Request(senderPdu, param)
+            Try
+                reply = sgTarget.Request(senderPdu, param)
+            Finally
+                sgTarget.Close()
+            End Try
 
             _classCode = ResourceStrings.GetString(82389679)
             _firmwareRevision = reply.Pdu.VbList(1).Value.ToString()
@@ -308,7 +316,11 @@ Partial Public Class GetData
             senderPdu.VbList.Add(ResourceStrings.GetString(82390876))
             senderPdu.VbList.Add(ResourceStrings.GetString(82390836))
             senderPdu.VbList.Add(ResourceStrings.GetString(82390796))
-            reply = sgTarget.Request(senderPdu, param)
+            Try
+                reply = sgTarget.Request(senderPdu, param)
+            Finally
+                sgTarget.Close()
+            End Try
 
 
             ' Unlike the status and supplies polls, the class code here comes from the

@@ -92,7 +92,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82442856))
 
             ' res is declared as Object, so res.Pdu and its members are resolved at run time.
-            res = Target.Request(pdu, param)
+            Try
+                res = Target.Request(pdu, param)
+            Finally
+                Target.Close()
+            End Try
 
             Col = res.Pdu.VbList(0).Value.ToString
             ' DeviceVersion is a fixed resource string, not a value read from the device.

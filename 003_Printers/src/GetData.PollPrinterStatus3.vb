@@ -90,7 +90,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82436139))
 
             ' Make SNMP request
-            pkt = target.Request(request, param)
+            Try
+                pkt = target.Request(request, param)
+            Finally
+                target.Close()
+            End Try
 
             Code = ""
             Monitoramento = pkt.Pdu.VbList(0).Value.ToString

@@ -145,7 +145,11 @@ Partial Public Class GetData
 
             ' The packet returned here replaces whatever objVersion held before, and every read
             ' below uses it.
-            objVersion = target.Request(pduRequest, param)
+            Try
+                objVersion = target.Request(pduRequest, param)
+            Finally
+                target.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82369553), ResourceStrings.GetString(82379712))
 

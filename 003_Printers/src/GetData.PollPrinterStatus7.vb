@@ -87,7 +87,11 @@ Partial Public Class GetData
             MyPacket.VbList.Add(ResourceStrings.GetString(82437894))
 
             'Requisita os dados
-            peer = target.Request(MyPacket, iparam)
+            Try
+                peer = target.Request(MyPacket, iparam)
+            Finally
+                target.Close()
+            End Try
             ' This line is reached only when the request returned. The trace calls mark each
             ' stage, so the last one logged shows where a failure stopped.
             _logger.TraceLog(ResourceStrings.GetString(82360961), ResourceStrings.GetString(82379712))

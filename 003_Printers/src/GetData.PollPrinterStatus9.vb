@@ -52,7 +52,11 @@ Partial Public Class GetData
             pdu.VbList.Add("1.3.6.1.2.1.43.5.1.1.16.1")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.1")
             'HP NETWORKS DATA
-            result = target.Request(pdu, aparam)
+            Try
+                result = target.Request(pdu, aparam)
+            Finally
+                target.Close()
+            End Try
             Dim oid As String = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Dim value As String = ResourceStrings.GetString(82433432)
             Dim serialnumber As String = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()

@@ -107,7 +107,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82442856)) 'GET Nivel 
 
             ' Invoca PDU 
-            target.Request(request, agentParams)
+            Try
+                target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim equipmentName As String = QueryValueText(deviceIp, community, versionText, ResourceStrings.GetString(82386066)) ' GET Nome Equipamento
             ' vendorName is a fixed resource string, not a value read from the device.
@@ -341,7 +345,11 @@ Partial Public Class GetData
             Dim request As New Pdu(PduType.Get)
 
             '************ ESTADO DO EQUIPAMENTO *********************
-            target.Request(request, agentParams)
+            Try
+                target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             equipmentName = QueryValueText(deviceIp, community, versionText, ResourceStrings.GetString(82386066))
             vendorName = ResourceStrings.GetString(82433320)

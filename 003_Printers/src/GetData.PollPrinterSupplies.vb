@@ -125,7 +125,11 @@ Partial Public Class GetData
 
             ' SnmpPacket is declared As Object, so .Pdu and .VbList below are resolved at run
             ' time.
-            SnmpPacket = Target.Request(Pdu, Parameter)
+            Try
+                SnmpPacket = Target.Request(Pdu, Parameter)
+            Finally
+                Target.Close()
+            End Try
 
             ' The manufacturer is a fixed resource value and is not read from the device.
             Impressora_Fabricante = ResourceStrings.GetString(82402837)

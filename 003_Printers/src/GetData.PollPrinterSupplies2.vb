@@ -146,7 +146,11 @@ Partial Public Class GetData
             ' packet is an Object, so the .Pdu.VbList calls below are late-bound and resolved only
             ' when they run. A timeout or agent error from this request surfaces as SnmpException
             ' and is handled by the fallback at the end.
-            packet = target.Request(pduGet, aparam)
+            Try
+                packet = target.Request(pduGet, aparam)
+            Finally
+                target.Close()
+            End Try
 
             Dim contador_impressao As String
             _logger.TraceLog(ResourceStrings.GetString(82360780), ResourceStrings.GetString(82379712))

@@ -50,7 +50,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82368311))
             pdu.VbList.Add(ResourceStrings.GetString(82371372))
 
-            oSnmpPacket = target.Request(pdu, oParam)
+            Try
+                oSnmpPacket = target.Request(pdu, oParam)
+            Finally
+                target.Close()
+            End Try
 
             Dim oValor0 As String = CallByName(CallByName(CallByName(oSnmpPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Dim oTipo As String = ResourceStrings.GetString(82433432)
@@ -215,7 +219,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82368311))
             pdu.VbList.Add(ResourceStrings.GetString(82371372))
 
-            oSnmpPacket = target.Request(pdu, oParam)
+            Try
+                oSnmpPacket = target.Request(pdu, oParam)
+            Finally
+                target.Close()
+            End Try
 
             Dim oValor0 As String = CallByName(CallByName(CallByName(oSnmpPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Dim oTipo As String = ResourceStrings.GetString(82433432)

@@ -95,7 +95,11 @@ Partial Public Class GetData
 
             ' Resultado is declared As Object, so all reads from the reply below are
             ' late-bound CallByName chains.
-            Resultado = rawTarget.Request(pduRequest, AgentParams)
+            Try
+                Resultado = rawTarget.Request(pduRequest, AgentParams)
+            Finally
+                rawTarget.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82369576), ResourceStrings.GetString(82379712))
             'Chamada as funções de tratamentos dos dados

@@ -154,7 +154,11 @@ Partial Public Class GetData
 
             ' result is declared Object, so result.Pdu and VbList below are late-bound. The
             ' response replaces the packet chosen above.
-            result = target.Request(request, param)
+            Try
+                result = target.Request(request, param)
+            Finally
+                target.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82360904), ResourceStrings.GetString(82379712))
 

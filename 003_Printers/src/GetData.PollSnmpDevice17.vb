@@ -71,7 +71,11 @@ Partial Public Class GetData
             reply.VbList.Add(ResourceStrings.GetString(82372839))
             reply.VbList.Add(ResourceStrings.GetString(82372784))
 
-            pkt_in = UDPTarget.Request(reply, peer1)
+            Try
+                pkt_in = UDPTarget.Request(reply, peer1)
+            Finally
+                UDPTarget.Close()
+            End Try
 
             valor_oid = pkt_in.Pdu.VbList(0).Value.ToString
 
@@ -243,7 +247,11 @@ Partial Public Class GetData
             reply.VbList.Add(ResourceStrings.GetString(82368311))
             reply.VbList.Add(ResourceStrings.GetString(82370789))
 
-            pkt_in = UDPTarget.Request(reply, peer1)
+            Try
+                pkt_in = UDPTarget.Request(reply, peer1)
+            Finally
+                UDPTarget.Close()
+            End Try
 
             valor_oid = pkt_in.Pdu.VbList(0).Value.ToString
 

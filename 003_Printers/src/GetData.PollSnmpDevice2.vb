@@ -109,7 +109,11 @@ Partial Public Class GetData
 
             ' This blocks until the agent replies or the retries run out. SNMP errors reach the
             ' outer SnmpException handler.
-            result = target.Request(pdu, parameters)
+            Try
+                result = target.Request(pdu, parameters)
+            Finally
+                target.Close()
+            End Try
 
 
             ' result is declared as Object, so .Pdu and VbList are resolved at run time through

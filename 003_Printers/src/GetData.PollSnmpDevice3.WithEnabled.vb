@@ -73,7 +73,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82371410))
 
             'Make SNMP request
-            result = target.Request(pdu, agentParams)
+            Try
+                result = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim rsp As String = result.Pdu.VbList(0).Value.ToString()
             Dim colHxD As String() = rsp.Split(" "c)

@@ -62,7 +62,11 @@ Partial Public Class GetData
             pdu2.VbList.Add(ResourceStrings.GetString(82439498))
 
             ' Make SNMP request
-            result2 = utarget2.Request(pdu2, Paransk2)
+            Try
+                result2 = utarget2.Request(pdu2, Paransk2)
+            Finally
+                utarget2.Close()
+            End Try
 
 
             Dim Data_Manufacturer As String = result2.Pdu.VbList(0).Value.ToString().Trim
@@ -167,7 +171,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82436187))
             pdu.VbList.Add(ResourceStrings.GetString(82436163))
             ' Make SNMP request
-            IBM_packet = utarget.Request(pdu, Parans)
+            Try
+                IBM_packet = utarget.Request(pdu, Parans)
+            Finally
+                utarget.Close()
+            End Try
 
             Dim ReportedBy As String = IBM_packet.Pdu.VbList(0).Value.ToString()
             Dim PagesCount As String = ResourceStrings.GetString(82433432)

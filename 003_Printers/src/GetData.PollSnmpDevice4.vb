@@ -101,7 +101,11 @@ Partial Public Class GetData
             pdu.VbList.Add("1.3.6.1.4.1.11.2.3.9.4.2.1.5.5.14.1.1")
 
             ' Send request
-            target.Request(pdu, agentParams)
+            Try
+                target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             deviceInfo = QueryValueText(host, community, snmpVer, ResourceStrings.GetString(82386066))
             dataTag = ResourceStrings.GetString(82326873)

@@ -103,7 +103,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82442856))
 
             'EXECUTANDO REQUISICAO NA IMPRESSORA
-            result = target.Request(request, agentParams)
+            Try
+                result = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             'ARMAZENANDO RESULTADO EM VARIAVEL
             Dim modelText As String = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()

@@ -92,7 +92,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439184))
 
             'recupera resposta
-            ae = ah.Request(requestPdu, ap)
+            Try
+                ae = ah.Request(requestPdu, ap)
+            Finally
+                ah.Close()
+            End Try
 
             'tratamento da string de hexa para texto
             Dim bp As String = String.Empty

@@ -64,7 +64,11 @@ Partial Public Class GetData
             _pdu.VbList.Add(ResourceStrings.GetString(82436139))
             _pdu.VbList.Add(ResourceStrings.GetString(82439184))
 
-            SnmpProt = agent__1.Request(_pdu, _param)
+            Try
+                SnmpProt = agent__1.Request(_pdu, _param)
+            Finally
+                agent__1.Close()
+            End Try
 
             Dim _Level As String = String.Empty
 

@@ -79,7 +79,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82390088))
             ' This replaces the packet created in the Select Case, so response holds the reply
             ' returned for this request.
-            response = snmpTarget.Request(request, agentParams)
+            Try
+                response = snmpTarget.Request(request, agentParams)
+            Finally
+                snmpTarget.Close()
+            End Try
 
             snmpVariable = ResourceStrings.GetString(82382934)
             ' The chain is resolved at run time against whatever type the reply has. A member name
@@ -247,7 +251,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82387172))
             ' This replaces the packet created in the Select Case. The request carries a different
             ' second OID from the one in PollDevice4.
-            response = snmpTarget.Request(request, agentParams)
+            Try
+                response = snmpTarget.Request(request, agentParams)
+            Finally
+                snmpTarget.Close()
+            End Try
             snmpVariable = ResourceStrings.GetString(82382919)
             deviceId = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
             pageCount = QueryValueInt(ip, comunitario, dispositivo, ResourceStrings.GetString(82387072))

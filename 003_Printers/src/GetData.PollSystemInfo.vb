@@ -72,7 +72,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82387072)) 'Número de paginas lifetime
 
             'Make SNMP request
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             deviceKey = ResourceStrings.GetString(82386348)
 
@@ -194,7 +198,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82387172)) 'Nome da Impressora
 
             'Make SNMP request
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Position 0 and position 1 follow the two VbList entries added above, in that order.
             deviceKey = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -436,7 +444,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82390088)) 'Total de Paginas Impressas
 
             'Make SNMP request
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             deviceKey = ResourceStrings.GetString(82388109)
 

@@ -75,7 +75,11 @@ Partial Public Class GetData
 
             ' The packet built in the Select is replaced by the response. inputVersion is
             ' late-bound, so .Pdu is resolved at run time.
-            inputVersion = target.Request(result, param)
+            Try
+                inputVersion = target.Request(result, param)
+            Finally
+                target.Close()
+            End Try
 
             dev_status = inputVersion.Pdu.VbList(0).Value.ToString
             firm = ResourceStrings.GetString(82433432)
@@ -199,7 +203,11 @@ Partial Public Class GetData
             result.VbList.Add(ResourceStrings.GetString(82372784))
             result.VbList.Add(ResourceStrings.GetString(82372749))
 
-            inputVersion = target.Request(result, param)
+            Try
+                inputVersion = target.Request(result, param)
+            Finally
+                target.Close()
+            End Try
 
             dev_status = inputVersion.Pdu.VbList(0).Value.ToString
             firm = ResourceStrings.GetString(82433432)

@@ -236,7 +236,11 @@ Partial Public Class GetData
             RequestPdu.VbList.Add(ResourceStrings.GetString(82363507))
             RequestPdu.VbList.Add(ResourceStrings.GetString(82363895))
             RequestPdu.VbList.Add(ResourceStrings.GetString(82369724))
-            Result = Target.Request(RequestPdu, Param)
+            Try
+                Result = Target.Request(RequestPdu, Param)
+            Finally
+                Target.Close()
+            End Try
             _logger.TraceLog(Ip, ResourceStrings.GetString(82363123))
 
             SNMPVersion = ResourceStrings.GetString(82364652)

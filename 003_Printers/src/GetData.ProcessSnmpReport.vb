@@ -82,7 +82,11 @@ Partial Public Class GetData
             ' A timeout or SNMP error raises SnmpException, which is caught at the end of the
             ' method and logged as a timeout. Result is declared As Object, so Result.Pdu is
             ' resolved late, at run time.
-            Result = Peer.Request(Pdu, Parameters)
+            Try
+                Result = Peer.Request(Pdu, Parameters)
+            Finally
+                Peer.Close()
+            End Try
 
             Dim AlertsType As String = String.Empty
 

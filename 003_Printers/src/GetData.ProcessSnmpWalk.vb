@@ -119,7 +119,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82436139))
             requestPdu.VbList.Add(ResourceStrings.GetString(82439184))
 
-            snmpResult = udpTarget.Request(requestPdu, agentParams)
+            Try
+                snmpResult = udpTarget.Request(requestPdu, agentParams)
+            Finally
+                udpTarget.Close()
+            End Try
 
             Dim statusText As String = String.Empty
             Dim statusCode As String = snmpResult.Pdu.VbList(7).Value.ToString

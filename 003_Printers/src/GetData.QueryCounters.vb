@@ -64,7 +64,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82439209))
             request.VbList.Add(ResourceStrings.GetString(82439184))
 
-            result = target.Request(request, agent)
+            Try
+                result = target.Request(request, agent)
+            Finally
+                target.Close()
+            End Try
 
             ' result is typed Object, so the reply is read late-bound through CallByName. The
             ' integer argument is the varbind position.
@@ -174,7 +178,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82439731))
             request.VbList.Add(ResourceStrings.GetString(82439700))
 
-            result = target.Request(request, agent)
+            Try
+                result = target.Request(request, agent)
+            Finally
+                target.Close()
+            End Try
 
             hostName = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             serialNumber = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()

@@ -52,7 +52,11 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82320512) & as_ip, ResourceStrings.GetString(82320403))
 
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82320391) & as_ip, ResourceStrings.GetString(82320856))
 

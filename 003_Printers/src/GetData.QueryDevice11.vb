@@ -107,7 +107,11 @@ Partial Public Class GetData
 
             ' The packet built in the Select Case is replaced here by the response. Every read
             ' below is late-bound through Object, so a misspelt member only fails at run time.
-            result = myAgent.Request(myPdu, myParam)
+            Try
+                result = myAgent.Request(myPdu, myParam)
+            Finally
+                myAgent.Close()
+            End Try
 
             ' Reads 0 to 8 sit outside the inner Try blocks. A conversion or index failure here is
             ' caught only if it is an SnmpException; any other exception leaves this method.

@@ -101,7 +101,11 @@ Partial Public Class GetData
             MyPacket.VbList.Add(ResourceStrings.GetString(82353080))
 
             ' Envie a solicitação SNMP e obtenha resposta em um objeto SnmpPacket.
-            InputPacket = MypeeruDP.Request(MyPacket, lparam)
+            Try
+                InputPacket = MypeeruDP.Request(MyPacket, lparam)
+            Finally
+                MypeeruDP.Close()
+            End Try
 
             'identifica o modelo do equipamento
             Dim roModelo As String = CallByName(CallByName(CallByName(InputPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString

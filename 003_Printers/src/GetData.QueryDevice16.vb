@@ -106,7 +106,11 @@ Partial Public Class GetData
             require.VbList.Add(ResourceStrings.GetString(82353286))
 
             '' Resposta SNMP
-            response = oTarget.Request(require, oParameters)
+            Try
+                response = oTarget.Request(require, oParameters)
+            Finally
+                oTarget.Close()
+            End Try
 
             strVendor = response.VbList.Item(0).Value.ToString
             strModel = ResourceStrings.GetString(82433515)

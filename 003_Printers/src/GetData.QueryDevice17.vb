@@ -115,7 +115,11 @@ Partial Public Class GetData
             _pdu.VbList.Add(ResourceStrings.GetString(82366251))
 
             ' Fazendo conexao com o equipamento - SNMP
-            _SnmpVersion = target.Request(_pdu, parametros)
+            Try
+                _SnmpVersion = target.Request(_pdu, parametros)
+            Finally
+                target.Close()
+            End Try
 
             ' This is the same resource id passed literally to every PollPrinterStatus call, so
             ' changing one does not change the other.

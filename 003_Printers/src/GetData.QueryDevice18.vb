@@ -80,7 +80,11 @@ Partial Public Class GetData
 
             ' Any failure from here through the counter parsing reaches the outer handler. No
             ' report, supplies, alerts or save step then runs.
-            result = target.Request(access_info, agentParams)
+            Try
+                result = target.Request(access_info, agentParams)
+            Finally
+                target.Close()
+            End Try
             _logger.TraceLog(deviceIp, "Envia la petición para obtener la información del dispositivo")
 
             Dim serialNumber As String

@@ -81,7 +81,11 @@ Partial Public Class GetData
 
             ' packet is declared As Object, so packet.Pdu below is resolved late at run time
             ' rather than checked at compile time.
-            packet = peer.Request(requestPdu, param)
+            Try
+                packet = peer.Request(requestPdu, param)
+            Finally
+                peer.Close()
+            End Try
 
             _logger.TraceLog("ExecuteComand", "Received")
 

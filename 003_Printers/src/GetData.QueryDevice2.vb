@@ -74,7 +74,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82439906))
             ' The packet objects created in the version Select are replaced here. Only
             ' param.Version carries the chosen version into the request.
-            result = target.Request(request, param)
+            Try
+                result = target.Request(request, param)
+            Finally
+                target.Close()
+            End Try
             Dim description As String = result.Pdu.VbList(0).Value.ToString
             Dim notes As String = ResourceStrings.GetString(82326873)
             Dim statusValue As String = result.Pdu.VbList(1).Value.ToString

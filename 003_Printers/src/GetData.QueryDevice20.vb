@@ -75,7 +75,11 @@ Partial Public Class GetData
             oPdu.VbList.Add(ResourceStrings.GetString(82439184))
             oPdu.VbList.Add(ResourceStrings.GetString(82372839))
             oPdu.VbList.Add(ResourceStrings.GetString(82372784))
-            AgentReply = udpTarget.Request(oPdu, oAgentparam)
+            Try
+                AgentReply = udpTarget.Request(oPdu, oAgentparam)
+            Finally
+                udpTarget.Close()
+            End Try
 
             ' Each reading walks the reply late-bound: the same two members, a position in the
             ' list, then the value, converted with ToString. A missing position throws at run

@@ -138,7 +138,11 @@ Partial Public Class GetData
 
             requestPdu.VbList.Add(ResourceStrings.GetString(82372784))
 
-            response = target.Request(requestPdu, param)
+            Try
+                response = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
 
             ' Each reading is fetched late-bound from the response's variable list by position. If
             ' the device returns fewer bindings, the index call throws an exception that the

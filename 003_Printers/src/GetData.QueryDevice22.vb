@@ -96,7 +96,11 @@ Partial Public Class GetData
             ' later step outside the inner handlers, nothing after that step runs for this device:
             ' no counters, supplies, alerts or saved record. Other exception types from those
             ' steps propagate to the caller.
-            response = target.Request(pdu, agentParams)
+            Try
+                response = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Each field is read through late binding on the response: a property, then an indexed
             ' member taking the varbind position, then the value, converted with ToString. The
             ' index matches the position in the Add list above.

@@ -89,7 +89,11 @@ Partial Public Class GetData
             Response_pdu.VbList.Add(ResourceStrings.GetString(82439425))
             Response_pdu.VbList.Add(ResourceStrings.GetString(82439906))
 
-            Response = peer.Request(Response_pdu, Agent_Parameters)
+            Try
+                Response = peer.Request(Response_pdu, Agent_Parameters)
+            Finally
+                peer.Close()
+            End Try
 
             ' Response is declared As Object, so .Pdu is resolved by late binding at run time.
             p_Model = Response.Pdu.VbList(0).Value.ToString()

@@ -105,7 +105,11 @@ Partial Public Class GetData
             p.VbList.Add(cdOid_prtMarkerSuppliesMarkerDescriptionM)
             p.VbList.Add(cdOid_prtMarkerSuppliesMarkerDescriptionJ)
 
-            v = d.Request(p, param)
+            Try
+                v = d.Request(p, param)
+            Finally
+                d.Close()
+            End Try
 
             system_description = v.Pdu.VbList(0).Value.ToString
             object_family = cdv_FamilyHewlett

@@ -83,7 +83,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82342056))
             request.VbList.Add(ResourceStrings.GetString(82439468))
             request.VbList.Add(ResourceStrings.GetString(82439906))
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' The response is held as Object, so every read goes through late binding: a member of
             ' the response, then an indexed member taken at the varbind position, then that

@@ -112,7 +112,11 @@ Partial Public Class GetData
 
             ' This replaces the packet built in the Select Case. The version sent comes from
             ' agentParams, and any versao other than V1, V2 or V3 leaves that as constructed.
-            result = target.Request(requestPdu, agentParams)
+            Try
+                result = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Every VbList index below depends on the order of the Adds above. Adding or removing
             ' an OID there shifts every later index.

@@ -80,7 +80,11 @@ Partial Public Class GetData
 
 
             ' Make SNMP request
-            snmpPacket = target.Request(requestPdu, agentParams)
+            Try
+                snmpPacket = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim sysDescr As String = snmpPacket.Pdu.VbList(0).Value.ToString()
             Dim sysObjectId As String = snmpPacket.Pdu.VbList(1).Value.ToString()

@@ -64,7 +64,11 @@ Partial Public Class GetData
             _pdu.VbList.Add(ResourceStrings.GetString(82436139))
 
             ' Blocks until a reply arrives or the timeout and retry are used up.
-            _oReply = target.Request(_pdu, agent)
+            Try
+                _oReply = target.Request(_pdu, agent)
+            Finally
+                target.Close()
+            End Try
 
             ' Indexes follow the order the OIDs were added above, so inserting or reordering a
             ' VbList.Add shifts every value read here.

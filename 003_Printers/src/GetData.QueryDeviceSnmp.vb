@@ -86,7 +86,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439425))
             requestPdu.VbList.Add(ResourceStrings.GetString(82439906))
 
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' The packet is Object, so each value is read through late-bound CallByName using its
             ' position in the variable list. This needs Option Strict Off.

@@ -86,7 +86,11 @@ Partial Public Class GetData
 
 
          ' result is late-bound (Object), so member names on it are only checked at run time.
-         result = target.Request(requestPdu, agentParams)
+         Try
+             result = target.Request(requestPdu, agentParams)
+         Finally
+             target.Close()
+         End Try
 
          infoType = "Description"
          identity = result.Pdu.VbList(0).Value.ToString()

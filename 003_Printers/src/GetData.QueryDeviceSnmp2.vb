@@ -78,7 +78,11 @@ Partial Public Class GetData
             pkt.VbList.Add(ResourceStrings.GetString(82439906))
 
             'OID
-            vdvr = targ.Request(pkt, parm)
+            Try
+                vdvr = targ.Request(pkt, parm)
+            Finally
+                targ.Close()
+            End Try
             ' Because vdvr is an Object, these calls bind by name at run time, so a wrong member
             ' name fails only when the line runs.
             stdrv = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString

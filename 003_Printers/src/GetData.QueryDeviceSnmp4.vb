@@ -80,7 +80,11 @@ Partial Public Class GetData
             request.VbList.Add(".1.3.6.1.2.1.43.11.1.1.9.1.6") 'Máximo de Outro Tipo de Consumíveis após Impressão
             request.VbList.Add(".1.3.6.1.2.1.43.11.1.1.8.1.1") 'Mínimo de Toners
 
-            packet = target.Request(request, agentParams) 'Faz a pesquisa na rede pelo dispositivo SNMP
+            Try
+                packet = target.Request(request, agentParams) 'Faz a pesquisa na rede pelo dispositivo SNMP
+            Finally
+                target.Close()
+            End Try
 
             statusText = String.Empty
             ' Index 7 is the eighth OID added above.

@@ -66,7 +66,11 @@ Partial Public Class GetData
             oPdu.VbList.Add(ResourceStrings.GetString(82397211))
             oPdu.VbList.Add(ResourceStrings.GetString(82397679))
 
-            oResponse = oTarget.Request(oPdu, oAgentparam)
+            Try
+                oResponse = oTarget.Request(oPdu, oAgentparam)
+            Finally
+                oTarget.Close()
+            End Try
 
             oPortStatus = String.Empty
             oPortStatusStr = oResponse.Pdu.VbList(7).Value.ToString
@@ -211,7 +215,11 @@ Partial Public Class GetData
             oPdu.VbList.Add(ResourceStrings.GetString(82436139))
             oPdu.VbList.Add(ResourceStrings.GetString(82439184))
 
-            oResponse = oTarget.Request(oPdu, oAgentparam)
+            Try
+                oResponse = oTarget.Request(oPdu, oAgentparam)
+            Finally
+                oTarget.Close()
+            End Try
 
             oPortStatus = String.Empty
             oPortStatusStr = oResponse.Pdu.VbList(7).Value.ToString

@@ -76,7 +76,11 @@ Partial Public Class GetData
             ' The Get reply replaces the packet chosen in the version Select. Only Param.Version
             ' carries forward from that Select. An SnmpException from the request lands in the
             ' outer Catch, which logs the IP and the message.
-            result = target.Request(pdu, Param)
+            Try
+                result = target.Request(pdu, Param)
+            Finally
+                target.Close()
+            End Try
             obj_C = ResourceStrings.GetString(82408263)
             ' Late-bound read of result, then item 0 of it, then that item's value. Since result
             ' is typed Object, a bad member name or index fails with a late-binding exception

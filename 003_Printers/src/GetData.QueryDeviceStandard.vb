@@ -81,7 +81,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82398855))
             request.VbList.Add(ResourceStrings.GetString(82398808))
 
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             networkType = String.Empty
             ' Replies are read by position. The index in the middle late-bound read is the item's
@@ -232,7 +236,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82398531))
             request.VbList.Add(ResourceStrings.GetString(82436139))
 
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             networkType = String.Empty
             ' The indices 0 to 11 read here are positions in the request list above, not OIDs, so

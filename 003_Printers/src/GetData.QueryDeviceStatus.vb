@@ -40,7 +40,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82371372))
             request.VbList.Add(ResourceStrings.GetString(82314850))
 
-            rawData = ConnectionPDU.Request(request, param)
+            Try
+                rawData = ConnectionPDU.Request(request, param)
+            Finally
+                ConnectionPDU.Close()
+            End Try
 
             Dim Model As String = CallByName(CallByName(CallByName(rawData, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim PdlName As String = ResourceStrings.GetString(82433432)

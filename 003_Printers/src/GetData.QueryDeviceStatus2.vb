@@ -90,7 +90,11 @@ Partial Public Class GetData
             _Pdu.VbList.Add(ResourceStrings.GetString(82436187))
 
             'make SNMP request
-            RET = _UdpTarget.Request(_Pdu, _AgentParameters)
+            Try
+                RET = _UdpTarget.Request(_Pdu, _AgentParameters)
+            Finally
+                _UdpTarget.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, ResourceStrings.GetString(82339106))
 
@@ -348,7 +352,11 @@ Partial Public Class GetData
             _Pdu.VbList.Add(ResourceStrings.GetString(82436163))
             _Pdu.VbList.Add(ResourceStrings.GetString(82436187))
 
-            RET = _UdpTarget.Request(_Pdu, _AgentParameters)
+            Try
+                RET = _UdpTarget.Request(_Pdu, _AgentParameters)
+            Finally
+                _UdpTarget.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, ResourceStrings.GetString(82339106))
 

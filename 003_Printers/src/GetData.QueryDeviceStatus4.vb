@@ -47,7 +47,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82397317))
             request.VbList.Add(ResourceStrings.GetString(82397317))
             request.VbList.Add(ResourceStrings.GetString(82397575))
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             Dim statusText As String = String.Empty
             Select Case CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 Case ResourceStrings.GetString(82437027)

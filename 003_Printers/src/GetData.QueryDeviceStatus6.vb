@@ -94,7 +94,11 @@ Partial Public Class GetData
 
             ' osnmp is declared Object, so .Pdu and VbList below are late-bound and member errors
             ' show up only at run time.
-            osnmp = MyTarget.Request(vPdu, tSnmpParameter)
+            Try
+                osnmp = MyTarget.Request(vPdu, tSnmpParameter)
+            Finally
+                MyTarget.Close()
+            End Try
 
             vModelo = osnmp.Pdu.VbList(0).Value.ToString
             vFabricante = ResourceStrings.GetString(82433515)
@@ -345,7 +349,11 @@ Partial Public Class GetData
 
             vPdu.VbList.Add(ResourceStrings.GetString(82386066))
 
-            osnmp = MyTarget.Request(vPdu, tSnmpParameter)
+            Try
+                osnmp = MyTarget.Request(vPdu, tSnmpParameter)
+            Finally
+                MyTarget.Close()
+            End Try
 
             ' Split always returns at least one element, so vPartes(0) exists even for an empty
             ' reply.

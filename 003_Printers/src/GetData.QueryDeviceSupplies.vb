@@ -60,7 +60,11 @@ Partial Public Class GetData
             ' An SnmpException from this request skips every step below and goes straight to
             ' the outer handler.
             Dim v1 As New Pdu(PduType.Get)
-            oTarget.Request(v1, oParam)
+            Try
+                oTarget.Request(v1, oParam)
+            Finally
+                oTarget.Close()
+            End Try
 
             'Chamadas SNMP
             Dim host_name As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82386066))
@@ -276,7 +280,11 @@ Partial Public Class GetData
             Dim oTarget As New UdpTarget(oAgentIP, 161, 2000, 1)
 
             Dim v1 As New Pdu(PduType.Get)
-            oTarget.Request(v1, oParam)
+            Try
+                oTarget.Request(v1, oParam)
+            Finally
+                oTarget.Close()
+            End Try
 
             'Chamadas SNMP
             Dim host_name As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82386066))

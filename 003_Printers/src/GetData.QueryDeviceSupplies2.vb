@@ -141,7 +141,11 @@ Partial Public Class GetData
 
             ' All later reads go through this reply. Positions are taken from the same
             ' response, so values in one run stay consistent with each other.
-            Resposta = Target2.Request(Result, Param)
+            Try
+                Resposta = Target2.Request(Result, Param)
+            Finally
+                Target2.Close()
+            End Try
             _logger.TraceLog(ResourceStrings.GetString(82361478), ResourceStrings.GetString(82379712))
 
             ' SourceName and SupplySource come from the same resource key.

@@ -60,7 +60,11 @@ Partial Public Class GetData
       pdu.VbList.Add(ResourceStrings.GetString(82436139))
       pdu.VbList.Add(ResourceStrings.GetString(82439184))
 
-      proxyArtia = target.Request(pdu, agent)
+      Try
+          proxyArtia = target.Request(pdu, agent)
+      Finally
+          target.Close()
+      End Try
 
       Dim Status As String = String.Empty
       Dim stword = CallByName(CallByName(CallByName(proxyArtia, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -240,7 +244,11 @@ Partial Public Class GetData
       pdu.VbList.Add(ResourceStrings.GetString(82397211))
       pdu.VbList.Add(ResourceStrings.GetString(82397679))
 
-      proxyArtia = target.Request(pdu, agent)
+      Try
+          proxyArtia = target.Request(pdu, agent)
+      Finally
+          target.Close()
+      End Try
 
       Dim Status As String = String.Empty
       Dim stword = CallByName(CallByName(CallByName(proxyArtia, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString

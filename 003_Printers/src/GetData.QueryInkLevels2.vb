@@ -50,7 +50,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82371372))
             ' The request result replaces whatever packet the version switch created, so the
             ' version choice reaches the request only through agentParams.Version.
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             Dim printerName As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Dim deviceType As String = ResourceStrings.GetString(82433432)
             Dim printerInfo1 As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()

@@ -99,7 +99,11 @@ Partial Public Class GetData
             consulta.VbList.Add(Resources.Texts.OID_PRINTER_COUNTERS)
 
             'Estabelece sessão SNMP para o alvo e resgata o PDU de retorno da consulta
-            disp = Target.Request(consulta, aparam)
+            Try
+                disp = Target.Request(consulta, aparam)
+            Finally
+                Target.Close()
+            End Try
 
             'Identificação do Equipamento
             modeloResult = disp.GetVbList.Item(0).ToString

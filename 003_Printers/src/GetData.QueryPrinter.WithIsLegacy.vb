@@ -56,7 +56,11 @@ Partial Public Class GetData
             pdu5.VbList.Add(".1.3.6.1.2.1.1.1.0")
             pdu5.VbList.Add(".1.3.6.1.2.1.43.5.1.1.2.1")
 
-            oVer = target2.Request(pdu5, BaseViewParams)
+            Try
+                oVer = target2.Request(pdu5, BaseViewParams)
+            Finally
+                target2.Close()
+            End Try
 
             'Start building the data returned
             Dim result As String = oVer.Pdu.VbList(0).Value.ToString()

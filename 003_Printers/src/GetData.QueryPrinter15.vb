@@ -93,7 +93,11 @@ Partial Public Class GetData
 
             ' The Select Case above only matters for param.Version. This assignment replaces the
             ' packet created there with the reply.
-            pkt = trgt.Request(pdu, param)
+            Try
+                pkt = trgt.Request(pdu, param)
+            Finally
+                trgt.Close()
+            End Try
 
             DeviceId = pkt.Pdu.VbList(0).Value.ToString
             Name = ResourceStrings.GetString(82433409)

@@ -58,7 +58,11 @@ Partial Public Class GetData
             pdu1.VbList.Add("")
             pdu1.VbList.Add("")
             pdu1.VbList.Add("")
-            target.Request(pdu1, AgentParam)
+            Try
+                target.Request(pdu1, AgentParam)
+            Finally
+                target.Close()
+            End Try
 
             Dim name = QueryValueText(ip, community, version, "")
 

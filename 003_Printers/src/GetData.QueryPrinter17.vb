@@ -58,7 +58,11 @@ Partial Public Class GetData
             pdurequests.VbList.Add(ResourceStrings.GetString(82371372))
             pdurequests.VbList.Add(ResourceStrings.GetString(82314850))
 
-            pippo = Tgt.Request(pdurequests, paramentersforthedevice)
+            Try
+                pippo = Tgt.Request(pdurequests, paramentersforthedevice)
+            Finally
+                Tgt.Close()
+            End Try
             PrinterId = CStr(pippo.Pdu.VbList(0).Value.ToString)
             PrinterName = ResourceStrings.GetString(82433432)
             SerialNumber = CStr(pippo.Pdu.VbList(1).Value.ToString)

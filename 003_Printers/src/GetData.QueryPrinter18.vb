@@ -99,7 +99,11 @@ Partial Public Class GetData
             result.VbList.Add(Global.ResourceStrings.GetString(82368311))
             result.VbList.Add(Global.ResourceStrings.GetString(82371372))
 
-            reader = target.Request(result, params)
+            Try
+                reader = target.Request(result, params)
+            Finally
+                target.Close()
+            End Try
 
             serial_number = reader.Pdu.VbList(0).Value.ToString
             TotalModelo = Global.ResourceStrings.GetString(82433432)

@@ -51,7 +51,11 @@ Partial Public Class GetData
             Pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.7.1.1")
             Pdu.VbList.Add("1.3.6.1.2.1.43.5.1.1.17.1") 'SERIAL NUMBER
             Pdu.VbList.Add("1.3.6.1.2.1.1.1.0") 'MODEL
-            Pkt = Trgt.Request(Pdu, Parameters)
+            Try
+                Pkt = Trgt.Request(Pdu, Parameters)
+            Finally
+                Trgt.Close()
+            End Try
             Dim TotalPages As String = QueryValueText(IpAddr, Community, SnmpVer, "1.3.6.1.2.1.43.10.2.1.4.1.1")
             Dim SupplyType1 As String = "TONER GENERAL"
             Dim TonerColour As String = QueryValueText(IpAddr, Community, SnmpVer, "1.3.6.1.2.1.43.11.1.1.6.1.1")

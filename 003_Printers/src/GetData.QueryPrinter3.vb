@@ -84,7 +84,11 @@ Partial Public Class GetData
             objResponse1.VbList.Add(ResourceStrings.GetString(82314850))
 
             'Make SNMP request 
-            objPrinter = obj_Target1.Request(objResponse1, obj_Parameter1)
+            Try
+                objPrinter = obj_Target1.Request(objResponse1, obj_Parameter1)
+            Finally
+                obj_Target1.Close()
+            End Try
             str_ModelVal = objPrinter.Pdu.VbList(0).Value.ToString()
             str_RES = ResourceStrings.GetString(82433432)
             str_TonerColVal = objPrinter.Pdu.VbList(1).Value.ToString()

@@ -63,7 +63,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82368311))
             requestPdu.VbList.Add(ResourceStrings.GetString(82371372))
             requestPdu.VbList.Add(ResourceStrings.GetString(82314850))
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             value0 = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             deviceLabel = ResourceStrings.GetString(82433432)

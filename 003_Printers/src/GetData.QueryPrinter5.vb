@@ -85,7 +85,11 @@ Partial Public Class GetData
             pvTargetResponse.VbList.Add(ResourceStrings.GetString(82368311))
             pvTargetResponse.VbList.Add(ResourceStrings.GetString(82371372))
             pvTargetResponse.VbList.Add(ResourceStrings.GetString(82314850))
-            pvContext = pvTarget.Request(pvTargetResponse, param)
+            Try
+                pvContext = pvTarget.Request(pvTargetResponse, param)
+            Finally
+                pvTarget.Close()
+            End Try
             pvPrinterModel = CallByName(CallByName(CallByName(pvContext, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             pvPrinterPrefix = ResourceStrings.GetString(82433432)
             pvSerialNumber = CallByName(CallByName(CallByName(pvContext, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()

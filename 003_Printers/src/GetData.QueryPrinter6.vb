@@ -77,7 +77,11 @@ Partial Public Class GetData
 
 
             ' Adiciona informações
-            xResult = Target.Request(pdu, xAgent)
+            Try
+                xResult = Target.Request(pdu, xAgent)
+            Finally
+                Target.Close()
+            End Try
             ' xResult is a late-bound Object, so these CallByName chains need Option Strict Off.
             ' Each chain walks from the reply to the item at the given index and takes its text.
             Dim xProduct As String = CallByName(CallByName(CallByName(xResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString

@@ -72,7 +72,11 @@ Partial Public Class GetData
             sendPdu.VbList.Add(ResourceStrings.GetString(82442932))
             sendPdu.VbList.Add(ResourceStrings.GetString(82442856))
 
-            response = classTarget.Request(sendPdu, param)
+            Try
+                response = classTarget.Request(sendPdu, param)
+            Finally
+                classTarget.Close()
+            End Try
 
             Dim DeviceDescription As String
             Dim ComponentType As String

@@ -97,7 +97,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82340765))
             requestPdu.VbList.Add(ResourceStrings.GetString(82340719))
 
-            gs_version = gs_destination.Request(requestPdu, Param)
+            Try
+                gs_version = gs_destination.Request(requestPdu, Param)
+            Finally
+                gs_destination.Close()
+            End Try
 
             hostName = gs_version.Pdu.VbList(0).Value.ToString
             ' This is a fixed resource string, not a value from the reply.

@@ -60,7 +60,11 @@ Partial Public Class GetData
             ' The order of the Add calls above fixes the indices read below: response.VbList(n) is
             ' the n-th binding added, so inserting, removing or reordering an Add shifts every
             ' later index.
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             _logger.TraceLog(agentHost, ResourceStrings.GetString(82345914))
             firstValue = response.VbList(0).Value.ToString
             readingType = ResourceStrings.GetString(82433345)

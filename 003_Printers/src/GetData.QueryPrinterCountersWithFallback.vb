@@ -44,7 +44,11 @@ Partial Public Class GetData
             request.VbList.Add(onoff)
             request.VbList.Add(cabecalho)
             request.VbList.Add(hostname)
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim statusText = response.Pdu.VbList(0).Value.ToString()
             Dim detailText As String = String.Empty
@@ -98,7 +102,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82442369))
             request.VbList.Add(ResourceStrings.GetString(82442339))
             request.VbList.Add(ResourceStrings.GetString(82442309))
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             Dim statusText = response.Pdu.VbList(0).Value.ToString()
             Dim detailText As String = String.Empty
             Dim colorText As String = _dh.Color_Black
@@ -142,7 +150,11 @@ Partial Public Class GetData
                 Dim fallbackRequest As New Pdu(PduType.Get)
                 fallbackRequest.VbList.Add(ResourceStrings.GetString(82442369))
                 fallbackRequest.VbList.Add(ResourceStrings.GetString(82442309))
-                fallbackResponse = fallbackTarget.Request(fallbackRequest, fallbackParams)
+                Try
+                    fallbackResponse = fallbackTarget.Request(fallbackRequest, fallbackParams)
+                Finally
+                    fallbackTarget.Close()
+                End Try
                 Dim fallbackStatus = fallbackResponse.Pdu.VbList(0).Value.ToString()
                 Dim fallbackDetail As String = String.Empty
                 Dim fallbackColor As String = _dh.Color_Black
@@ -211,7 +223,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82390836))
             request.VbList.Add(ResourceStrings.GetString(82390796))
 
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             Dim description As String = response.Pdu.VbList(0).Value.ToString()
             Dim model As String = response.Pdu.VbList(1).Value.ToString()
             Dim totalCount As Integer = CInt(response.Pdu.VbList(2).Value.ToString())

@@ -99,7 +99,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82370678))
 
             'make SNMP request
-            snmpResult = target.Request(requestPdu, agentParams)
+            Try
+                snmpResult = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
 
             ' This late-bound walk reads a property of the response, takes the indexed item, then

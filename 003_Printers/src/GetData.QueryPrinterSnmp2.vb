@@ -76,7 +76,11 @@ Partial Public Class GetData
             rootOid.VbList.Add(ResourceStrings.GetString(82437924))
             rootOid.VbList.Add(ResourceStrings.GetString(82437894))
             ' Make SNMP request
-            result = target.Request(rootOid, agentParams)
+            Try
+                result = target.Request(rootOid, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Late-bound through CallByName, which relies on Option Strict Off. The last argument
             ' is the list position.
             Dim Total_Color_Black_VS2 = CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString)

@@ -63,7 +63,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82371448))
             requestPdu.VbList.Add(ResourceStrings.GetString(82371410))
 
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             Dim StringSysDescr As String = response.Pdu.VbList(0).Value.ToString()
             Dim devicedescr As String() = StringSysDescr.Split(New Char() {" "c})

@@ -47,7 +47,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82391884))
             ' This replaces the packet built in the Select Case, so only the Version set there
             ' carries over.
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             Dim deviceModel As String
             deviceModel = packet.Pdu.VbList(0).[Value].ToString
             Dim deviceInfo As String
@@ -175,7 +179,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82391884))
             ' The response replaces the packet built above. Its VbList holds just the one supply
             ' data value, at index 0.
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' The count is the caller's value, not one read from this response.
             counter = pageCount
             supplyData = packet.Pdu.VbList(0).[Value].ToString

@@ -113,7 +113,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82443700))
 
             'Make SNMP request
-            lPackage = target.Request(pdu, lParameters)
+            Try
+                lPackage = target.Request(pdu, lParameters)
+            Finally
+                target.Close()
+            End Try
 
 
             cVersionSnmp = ResourceStrings.GetString(82364652)

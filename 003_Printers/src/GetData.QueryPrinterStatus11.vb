@@ -63,7 +63,11 @@ Partial Public Class GetData
 
             'Send request and wait for response
             Dim serialNumber As String
-            result = target.Request(request, agentParams)
+            Try
+                result = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             serialNumber = result.Pdu.VbList(0).Value.ToString
             Dim model As String = "HP Ink OfficeJet MCYK"

@@ -84,7 +84,11 @@ Partial Public Class GetData
             Pdu_.VbList.Add(ResourceStrings.GetString(82314850))
 
             ' Make SNMP request
-            Reply = Trgt.Request(Pdu_, Param)
+            Try
+                Reply = Trgt.Request(Pdu_, Param)
+            Finally
+                Trgt.Close()
+            End Try
 
             SerialNumber = Reply.VbList.Item(0).Value.ToString()
             Model = ResourceStrings.GetString(82433432)

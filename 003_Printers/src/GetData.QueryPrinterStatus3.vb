@@ -121,7 +121,11 @@ Partial Public Class GetData
 
             ' packet is declared As Object, so packet.Pdu and VbList are resolved at run time. A
             ' mistyped member only fails when this line runs, not at compile time.
-            packet = target3.Request(requestPdu, parameters)
+            Try
+                packet = target3.Request(requestPdu, parameters)
+            Finally
+                target3.Close()
+            End Try
 
             serialNumber = packet.Pdu.VbList(0).Value.ToString
             sourceTag = ResourceStrings.GetString(82326873)

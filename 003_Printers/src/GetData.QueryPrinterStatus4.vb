@@ -104,7 +104,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82442932))
             requestPdu.VbList.Add(ResourceStrings.GetString(82442856))
 
-            response = target.Request(requestPdu, agentParams)
+            Try
+                response = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             modelText = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             brandText = ResourceStrings.GetString(82433320)

@@ -81,7 +81,11 @@ Partial Public Class GetData
             ' All nineteen values come back in one Get. Only SnmpException is caught by the outer
             ' Try, so any other exception up to the inner Try leaves the method. That includes a
             ' CInt of a non-numeric counter.
-            packet = target.Request(pdu, agentParams)
+            Try
+                packet = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             ' Late-bound reads like this one need Option Strict Off, because packet is declared as
             ' Object. Each one takes the value at one index of the response list and converts it

@@ -96,7 +96,11 @@ Partial Public Class GetData
 
             ' The reply replaces the packet chosen above. Because response is declared As Object,
             ' each value is read through late-bound CallByName.
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Each read follows the same chain: response, then the indexed varbind, then its
             ' value, converted to text.
             printerName = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()

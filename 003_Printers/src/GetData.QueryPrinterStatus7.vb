@@ -91,7 +91,11 @@ Partial Public Class GetData
 
       ' The response replaces the packet built above. pkt is an Object, so the .Pdu accesses below
       ' are late-bound.
-      pkt = target.Request(requestPdu, agentParams)
+      Try
+          pkt = target.Request(requestPdu, agentParams)
+      Finally
+          target.Close()
+      End Try
 
       Dim infoText As String
 

@@ -67,7 +67,11 @@ Partial Public Class GetData
             Pdu_Request.VbList.Add(ResourceStrings.GetString(82442932))
             Pdu_Request.VbList.Add(ResourceStrings.GetString(82442856))
             ' The packet returned here replaces whatever the Select above assigned to Response.
-            Response = target.Request(Pdu_Request, agentParams)
+            Try
+                Response = target.Request(Pdu_Request, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' Response is typed Object, so the varbind list is reached late-bound through
             ' CallByName. The integer argument picks the answer by its position in the request.
             Model_Name = CallByName(CallByName(CallByName(Response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()

@@ -59,7 +59,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82402969))
             ' The reply replaces whatever packet the Select created. From here on, packet only
             ' holds the response.
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             Dim deviceLabel As String = shortName
             Dim model As String = printerType
             ' One source value is shared by every reading from this request.

@@ -104,7 +104,11 @@ Partial Public Class GetData
 
             ' An SnmpException from this request goes to the outer Catch. No report lines, supply
             ' readings, alerts or saved data are produced for this device.
-            objversao = target.Request(req_pdu, param)
+            Try
+                objversao = target.Request(req_pdu, param)
+            Finally
+                target.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82339194) + deviceaddress, ResourceStrings.GetString(82339106))
 

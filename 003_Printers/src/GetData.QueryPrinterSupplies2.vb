@@ -101,7 +101,11 @@ Partial Public Class GetData
             Varbind.VbList.Add(ResourceStrings.GetString(82398855))
 
             '/' Faz a pesquisa no OID e pega toner de cada cor
-            Snmp_Result = Target.Request(Varbind, Query_Get_Info)
+            Try
+                Snmp_Result = Target.Request(Varbind, Query_Get_Info)
+            Finally
+                Target.Close()
+            End Try
 
             ' A request failure raised as SnmpException skips everything below and goes to the
             ' outer Catch. The lists are then left empty.

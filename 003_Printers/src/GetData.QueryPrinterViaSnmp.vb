@@ -61,7 +61,11 @@ Partial Public Class GetData
 
             ' Only SnmpException is caught by the outer handler. A missing reply value or
             ' another exception type thrown before the inner Try leaves this method unhandled.
-            os = Target.Request(request_pdu, param)
+            Try
+                os = Target.Request(request_pdu, param)
+            Finally
+                Target.Close()
+            End Try
             printer_machine_model = os.Pdu.VbList(0).Value.ToString
             Ghostscript = ResourceStrings.GetString(82433432)
             printer_serial = os.Pdu.VbList(1).Value.ToString

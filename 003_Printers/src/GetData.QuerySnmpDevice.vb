@@ -121,7 +121,11 @@ Partial Public Class GetData
 
             ' PrtObj is declared As Object, so .Pdu and everything after it are resolved by late
             ' binding under Option Strict Off.
-            PrtObj = tmpTarget.Request(tmpPDU, tmpAgent)
+            Try
+                PrtObj = tmpTarget.Request(tmpPDU, tmpAgent)
+            Finally
+                tmpTarget.Close()
+            End Try
 
             ' Value.ToString returns the agent's value as text. Every field taken from this
             ' response is read through it.

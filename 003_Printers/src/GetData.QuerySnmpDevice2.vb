@@ -77,7 +77,11 @@ Partial Public Class GetData
             rootOid.VbList.Add(ResourceStrings.GetString(82439906))
 
             ' Make a request
-            response = target.Request(rootOid, agentParams)
+            Try
+                response = target.Request(rootOid, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             '** Dissect Packet and do something with it
 

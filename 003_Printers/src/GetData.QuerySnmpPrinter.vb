@@ -90,7 +90,11 @@ Partial Public Class GetData
 
 
             'Executa o SNMP Request
-            result = target.Request(pdu, aparam)
+            Try
+                result = target.Request(pdu, aparam)
+            Finally
+                target.Close()
+            End Try
             'Variáveis com resultados de cada OID.
             Dim IdentificacaoOID As String = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             ' This value comes from resources and is not read from the device. It is passed

@@ -74,7 +74,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82398855))
             ' From here the packet is the agent's reply. The value at each position pairs with the
             ' OID added in the same position above.
-            packet = target.Request(request, agentParams)
+            Try
+                packet = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
             ' The packet is declared as Object, so its members are reached late-bound through
             ' CallByName. The same code then reads a v1, v2 or v3 reply; the trailing number is
             ' the position in the variable-binding list.

@@ -78,7 +78,11 @@ Partial Public Class GetData
             ' A timeout or a failed request raises SnmpException, which skips all six supply
             ' blocks and goes to the outer handler. The packet assigned in the Select above is
             ' replaced here.
-            snmpsc = target.Request(request, agentparam)
+            Try
+                snmpsc = target.Request(request, agentparam)
+            Finally
+                target.Close()
+            End Try
 
             ' All six rows share this one supplies type.
             suppliestype = ResourceStrings.GetString(82364652)

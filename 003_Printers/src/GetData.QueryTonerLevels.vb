@@ -67,7 +67,11 @@ Partial Public Class GetData
 
             ' The response replaces the packet built in the Select. A timeout or agent error
             ' raises SnmpException, which goes to the outer Catch.
-            okPacket = Target.Request(pdu, agentParams)
+            Try
+                okPacket = Target.Request(pdu, agentParams)
+            Finally
+                Target.Close()
+            End Try
 
             ' Late-bound chain of three property reads on the response, with the middle read
             ' indexed at 0. The resulting text is the only input that all supply blocks search.
@@ -341,7 +345,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82391884))
 
             ' A timeout raises SnmpException, which is handled by the outer Catch below.
-            okPacket = Target.Request(pdu, agentParams)
+            Try
+                okPacket = Target.Request(pdu, agentParams)
+            Finally
+                Target.Close()
+            End Try
 
             ' The same late-bound chain as the toner query, with index 0 on the middle read. Its
             ' text is searched by every block below.

@@ -97,7 +97,11 @@ Partial Public Class GetData
 
             ' The lists are cleared before this request, so a failed request leaves them empty
             ' rather than holding lines from an earlier device.
-            target.Request(r, agentparam)
+            Try
+                target.Request(r, agentparam)
+            Finally
+                target.Close()
+            End Try
 
             Dim modelo As String
             Dim contador_total_paginas As String
@@ -382,7 +386,11 @@ Partial Public Class GetData
             r.VbList.Add(ResourceStrings.GetString(82442932))
             r.VbList.Add(ResourceStrings.GetString(82442856))
 
-            target.Request(r, agentparam)
+            Try
+                target.Request(r, agentparam)
+            Finally
+                target.Close()
+            End Try
 
             Dim contador_total_paginas As String
             Dim tempo_Processamento_str As String

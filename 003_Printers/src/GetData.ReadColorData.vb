@@ -99,7 +99,11 @@ Partial Public Class GetData
 
             ' SnmpMsg is declared As Object, so Pdu and VbList below are resolved by late binding
             ' at run time.
-            SnmpMsg = target_Gets.Request(pdu, agent)
+            Try
+                SnmpMsg = target_Gets.Request(pdu, agent)
+            Finally
+                target_Gets.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82360884), ResourceStrings.GetString(82379712))
 

@@ -155,7 +155,11 @@ Partial Public Class GetData
 
             ' The packet created in the version Select is replaced by this result. Because
             ' response is declared As Object, the .Pdu accesses below are late-bound.
-            response = target.Request(request, agentParams)
+            Try
+                response = target.Request(request, agentParams)
+            Finally
+                target.Close()
+            End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82344021) + deviceIp, ResourceStrings.GetString(82339106))
 

@@ -96,7 +96,11 @@ Partial Public Class GetData
 
             pdu.VbList.Add("1.3.6.1.2.1.43.8.2.1.10.1.1")
 
-            result = target.Request(pdu, agentParams)
+            Try
+                result = target.Request(pdu, agentParams)
+            Finally
+                target.Close()
+            End Try
 
 
             Dim agentSysDescrValue As String = result.Pdu.VbList(0).Value.ToString

@@ -67,7 +67,11 @@ Partial Public Class GetData
             namex.VbList.Add(ResourceStrings.GetString(82368311))
             namex.VbList.Add(ResourceStrings.GetString(82371372))
 
-            result = Target.Request(namex, Agent)
+            Try
+                result = Target.Request(namex, Agent)
+            Finally
+                Target.Close()
+            End Try
             nome = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Fabricante = ResourceStrings.GetString(82433432)
             tipo = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()

@@ -73,7 +73,11 @@ Partial Public Class GetData
 
             ' packet is declared Object, so .Pdu.VbList is late-bound and needs Option Strict Off.
             ' VbList(0) is the single OID added above.
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             responseText = packet.Pdu.VbList(0).Value.ToString()
 
             nameKey = ResourceStrings.GetString(82391832)
@@ -273,7 +277,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82439184))
             requestPdu.VbList.Add(ResourceStrings.GetString(82391884))
 
-            packet = target.Request(requestPdu, agentParams)
+            Try
+                packet = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             firstValue = packet.Pdu.VbList(0).Value.ToString()
             pageText = packet.Pdu.VbList(1).Value.ToString()
             ' CInt on a non-numeric reply throws InvalidCastException. The Catch below takes only

@@ -99,7 +99,11 @@ Partial Public Class GetData
 
             ' Request replaces the packet built in the Select Case, so that packet only matters
             ' for its type. ipResult is an Object, so the .Pdu.VbList calls below are late-bound.
-            ipResult = targetAg.Request(pkAg, myAgent)
+            Try
+                ipResult = targetAg.Request(pkAg, myAgent)
+            Finally
+                targetAg.Close()
+            End Try
 
             ResultTotalPrint = ipResult.Pdu.VbList(0).Value.ToString
             ResultModel = ResourceStrings.GetString(82433432)
@@ -333,7 +337,11 @@ Partial Public Class GetData
             pkAg.VbList.Add(".1.3.6.1.2.1.2.2.1.2")
             pkAg.VbList.Add(".1.3.6.1.2.1.4.20.1.1")
 
-            ipResult = targetAg.Request(pkAg, myAgent)
+            Try
+                ipResult = targetAg.Request(pkAg, myAgent)
+            Finally
+                targetAg.Close()
+            End Try
 
             ResultTotalPrint = ipResult.Pdu.VbList(0).Value.ToString
             ResultModel = ResourceStrings.GetString(82433432)

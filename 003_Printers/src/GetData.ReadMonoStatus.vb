@@ -341,7 +341,11 @@ Partial Public Class GetData
             request.VbList.Add(levelOid)
             ' The packet built in the Select Case is replaced by the reply, so the Select only
             ' matters for agent.Version.
-            packet = target.Request(request, agent)
+            Try
+                packet = target.Request(request, agent)
+            Finally
+                target.Close()
+            End Try
             ' Black, black K2 and the no-colour supplies are counted against blackVolume and every
             ' other colour against colorVolume. Or evaluates all three Equals calls, and a Nothing
             ' color throws a NullReferenceException that neither Catch here handles.
@@ -433,7 +437,11 @@ Partial Public Class GetData
             Dim target As UdpTarget = New UdpTarget(CType(address, System.Net.IPAddress), 161, 2000, 1)
             request = New Pdu(PduType.Get)
             request.VbList.Add(ResourceStrings.GetString(82386066))
-            packet = target.Request(request, agent)
+            Try
+                packet = target.Request(request, agent)
+            Finally
+                target.Close()
+            End Try
             ' Only one OID was requested, so index 0 is the sole value in the reply.
             familyText = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             _logger.TraceLog(ResourceStrings.GetString(82343184), familyText)

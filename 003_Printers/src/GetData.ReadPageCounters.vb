@@ -63,7 +63,11 @@ Partial Public Class GetData
             RequestPdu = New Pdu(PduType.Get)
             RequestPdu.VbList.Add(ResourceStrings.GetString(82386066))
             RequestPdu.VbList.Add(ResourceStrings.GetString(82387172))
-            Result = Target.Request(RequestPdu, Parameters)
+            Try
+                Result = Target.Request(RequestPdu, Parameters)
+            Finally
+                Target.Close()
+            End Try
 
             ModelName = ResourceStrings.GetString(82386683)
 
@@ -194,7 +198,11 @@ Partial Public Class GetData
             RequestPdu.VbList.Add(ResourceStrings.GetString(82387596))
             RequestPdu.VbList.Add(ResourceStrings.GetString(82387112))
             RequestPdu.VbList.Add(ResourceStrings.GetString(82387072))
-            Target.Request(RequestPdu, Parameters)
+            Try
+                Target.Request(RequestPdu, Parameters)
+            Finally
+                Target.Close()
+            End Try
 
             ModelName = ResourceStrings.GetString(82386637)
 
@@ -310,7 +318,11 @@ Partial Public Class GetData
             RequestPdu = New Pdu(PduType.Get)
             RequestPdu.VbList.Add(ResourceStrings.GetString(82386066))
             RequestPdu.VbList.Add(ResourceStrings.GetString(82390088))
-            Target.Request(RequestPdu, Parameters)
+            Try
+                Target.Request(RequestPdu, Parameters)
+            Finally
+                Target.Close()
+            End Try
 
             ModelName = ResourceStrings.GetString(82383292)
 

@@ -53,7 +53,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(".1.3.6.1.2.1.2.2.1.6.3") ' MAC Address (si pas ethernet genre un canon USB .1.3.6.1.2.1.2.2.1.6.8)
             requestPdu.VbList.Add(".1.3.6.1.2.1.4.20.1.1") ' IP Address
 
-            snmpResult = target.Request(requestPdu, agentParams)
+            Try
+                snmpResult = target.Request(requestPdu, agentParams)
+            Finally
+                target.Close()
+            End Try
             sysDescription = snmpResult.Pdu.VbList(0).Value.ToString
             sourceTag = ResourceStrings.GetString(82433432)
             sysName = snmpResult.Pdu.VbList(1).Value.ToString

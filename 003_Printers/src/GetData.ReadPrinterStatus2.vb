@@ -81,7 +81,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82442932))
             requestPdu.VbList.Add(ResourceStrings.GetString(82442856))
 
-            objReport = h.Request(requestPdu, param)
+            Try
+                objReport = h.Request(requestPdu, param)
+            Finally
+                h.Close()
+            End Try
 
             dataPosition = objReport.Pdu.VbList(0).Value.ToString()
             deviceType = ResourceStrings.GetString(82433320)

@@ -337,7 +337,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82386066))
             request.VbList.Add(ResourceStrings.GetString(82390088))
 
-            anonymousPacket = target.Request(request, param)
+            Try
+                anonymousPacket = target.Request(request, param)
+            Finally
+                target.Close()
+            End Try
             strTag = ResourceStrings.GetString(82384384)
 
             ' The packet is held as Object, so these members are resolved at run time. A wrong

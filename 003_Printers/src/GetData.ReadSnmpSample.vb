@@ -49,7 +49,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(GetNext_Sub)
             requestPdu.VbList.Add(GetNext_On)
             requestPdu.VbList.Add(GetNext_Add)
-            vpdu = target.Request(requestPdu, agent)
+            Try
+                vpdu = target.Request(requestPdu, agent)
+            Finally
+                target.Close()
+            End Try
             Dim ColorCopy As Boolean = (PrinterName.Equals(_dh.Color_Black) Or PrinterName.Equals(_dh.Color_Black_K2) Or PrinterName.Equals(_dh.Color_Na))
             Dim PrintCounter As Int32
             If ColorCopy Then
@@ -112,7 +116,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(GetNext_Sub)
             requestPdu.VbList.Add(GetNext_On)
             requestPdu.VbList.Add(GetNext_Add)
-            vpdu = target.Request(requestPdu, agent)
+            Try
+                vpdu = target.Request(requestPdu, agent)
+            Finally
+                target.Close()
+            End Try
             Dim ColorCopy As Boolean = (PrinterName.Equals(_dh.Color_Black) Or PrinterName.Equals(_dh.Color_Black_K2) Or PrinterName.Equals(_dh.Color_Na))
             Dim PrintCounter As Int32
             If ColorCopy Then
@@ -372,7 +380,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(GetNext_Sub)
             requestPdu.VbList.Add(GetNext_On)
             requestPdu.VbList.Add(GetNext_Add)
-            vpdu = target.Request(requestPdu, agent)
+            Try
+                vpdu = target.Request(requestPdu, agent)
+            Finally
+                target.Close()
+            End Try
             Dim ColorCopy As Boolean = (PrinterName.Equals(_dh.Color_Black) Or PrinterName.Equals(_dh.Color_Black_K2) Or PrinterName.Equals(_dh.Color_Na))
             Dim PrintCounter As Int32
             If ColorCopy Then

@@ -76,7 +76,11 @@ Partial Public Class GetData
                 ' packet is declared Object, so packet.Pdu and everything reached through it is
                 ' late bound and checked only at run time. The value built in the Select Case is
                 ' replaced by this response.
-                packet = hedef.Request(requestPdu, ayar)
+                Try
+                    packet = hedef.Request(requestPdu, ayar)
+                Finally
+                    hedef.Close()
+                End Try
                 ' These are set before the first Try so that the first Catch has defined values to
                 ' log.
                 n_seriano = String.Empty

@@ -85,7 +85,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82368311))
             requestPdu.VbList.Add(ResourceStrings.GetString(82371372))
 
-            pkt = UDPT.Request(requestPdu, NewParam)
+            Try
+                pkt = UDPT.Request(requestPdu, NewParam)
+            Finally
+                UDPT.Close()
+            End Try
 
             strSerialNo = pkt.Pdu.VbList(0).Value.ToString()
             strPrinterType = ResourceStrings.GetString(82433432)
@@ -222,7 +226,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82371372))
             requestPdu.VbList.Add(ResourceStrings.GetString(82314850))
 
-            pkt = UDPT.Request(requestPdu, NewParam)
+            Try
+                pkt = UDPT.Request(requestPdu, NewParam)
+            Finally
+                UDPT.Close()
+            End Try
 
             strSerialNo = pkt.Pdu.VbList(0).Value.ToString()
             strPrinterType = ResourceStrings.GetString(82433432)

@@ -63,7 +63,11 @@ Partial Public Class GetData
             _Pdu.VbList.Add(oidLevel)
 
             'coleta os dados.
-            _Packet = _Target.Request(_Pdu, _AgentParam)
+            Try
+                _Packet = _Target.Request(_Pdu, _AgentParam)
+            Finally
+                _Target.Close()
+            End Try
 
             ' Or evaluates all three comparisons, so a Nothing colorName throws
             ' NullReferenceException. The outer handler only catches SnmpException, so that error
@@ -163,7 +167,11 @@ Partial Public Class GetData
             _Pdu.VbList.Add(oidLevel)
 
             'coleta os dados.
-            _Packet = _Target.Request(_Pdu, _AgentParam)
+            Try
+                _Packet = _Target.Request(_Pdu, _AgentParam)
+            Finally
+                _Target.Close()
+            End Try
 
             Dim isBlack As Boolean = colorName.Equals(_dh.Color_Black) Or colorName.Equals(_dh.Color_Black_K2) Or colorName.Equals(_dh.Color_Na)
             If isBlack Then
@@ -256,7 +264,11 @@ Partial Public Class GetData
             _Pdu.VbList.Add(ResourceStrings.GetString(82439184))
 
             'coleta os dados.
-            _Packet = _Target.Request(_Pdu, _AgentParam)
+            Try
+                _Packet = _Target.Request(_Pdu, _AgentParam)
+            Finally
+                _Target.Close()
+            End Try
 
             'Trata os Valores Obtidos
             manufacturer = ResourceStrings.GetString(82364652)

@@ -424,7 +424,11 @@ Partial Public Class GetData
             snmpData.VbList.Add(ResourceStrings.GetString(82371372))
             snmpData.VbList.Add(ResourceStrings.GetString(82314850))
 
-            snmpInput = objPrinter.Request(snmpData, Parameters)
+            Try
+                snmpInput = objPrinter.Request(snmpData, Parameters)
+            Finally
+                objPrinter.Close()
+            End Try
 
             ModeloEquipamento = CallByName(CallByName(CallByName(snmpInput, ResourceStrings.GetString(82414544), CallType.Get),
                                                       ResourceStrings.GetString(82414538), CallType.Get, 0),

@@ -339,7 +339,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82391976))
             request.VbList.Add(ResourceStrings.GetString(82439209))
             request.VbList.Add(ResourceStrings.GetString(82439184))
-            packet = target.Request(request, parameters)
+            Try
+                packet = target.Request(request, parameters)
+            Finally
+                target.Close()
+            End Try
             ' The reply is read late-bound because packet is typed Object. Index n is the value of
             ' the n-th OID added above, so reordering those Add calls changes every indexed read
             ' here and below. Only the first space-separated word of value 0 is kept for

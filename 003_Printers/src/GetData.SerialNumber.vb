@@ -61,7 +61,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(My.Resources._7_14)
             requestPdu.VbList.Add(My.Resources._7_15)
 
-            inVersion = target.Request(requestPdu, param)
+            Try
+                inVersion = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
             Dim StatusDevice = String.Empty
 
             Select Case CType(inVersion.Pdu.VbList(7).Value.ToString, String)

@@ -65,7 +65,11 @@ Partial Public Class GetData
             pkt.VbList.Add(ResourceStrings.GetString(82391976))
             pkt.VbList.Add(ResourceStrings.GetString(82439209))
             pkt.VbList.Add(ResourceStrings.GetString(82439184))
-            result = target.Request(pkt, paramCQ)
+            Try
+                result = target.Request(pkt, paramCQ)
+            Finally
+                target.Close()
+            End Try
 
             'quando é trabalhado impressão WSD este valor vem no modo HEXA
             'convertido para plain text

@@ -342,6 +342,7 @@ Partial Public Class GetData
                 ' advance, and the walk would not end.
                 pdu.VbList.Clear()
             End While
+            objtarget.Close()
         Catch
         End Try
 
@@ -444,6 +445,7 @@ Partial Public Class GetData
 
                 pdu.VbList.Clear()
             End While
+            objtarget.Close()
 
 
             ' The summary lines are written only when the walk ends without an exception. A

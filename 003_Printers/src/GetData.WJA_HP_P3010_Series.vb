@@ -37,7 +37,11 @@ Partial Public Class GetData
             pdutx3.VbList.Add(ResourceStrings.GetString(82554191))
             pdutx3.VbList.Add(ResourceStrings.GetString(82376934))
             pdutx3.VbList.Add(ResourceStrings.GetString(82439184))
-            PA3 = target.Request(pdutx3, param)
+            Try
+                PA3 = target.Request(pdutx3, param)
+            Finally
+                target.Close()
+            End Try
 
             ' PA3 is typed Object, so the result variables are reached through late-bound
             ' CallByName, with the index passed as the argument. The Replace chain strips the
@@ -93,7 +97,11 @@ Partial Public Class GetData
             pdutx.VbList.Add(ResourceStrings.GetString(82554191))
             pdutx.VbList.Add(ResourceStrings.GetString(82376934))
             pdutx.VbList.Add(ResourceStrings.GetString(82439184))
-            PA2 = target.Request(pdutx, param)
+            Try
+                PA2 = target.Request(pdutx, param)
+            Finally
+                target.Close()
+            End Try
 
             timeprint2 = HexToString(CallByName(CallByName(CallByName(PA2, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Pages2 = HexToString(CallByName(CallByName(CallByName(PA2, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
@@ -163,7 +171,11 @@ Partial Public Class GetData
             pdutx.VbList.Add(ResourceStrings.GetString(82442339))
             pdutx.VbList.Add(ResourceStrings.GetString(82442309))
 
-            PA = target.Request(pdutx, param)
+            Try
+                PA = target.Request(pdutx, param)
+            Finally
+                target.Close()
+            End Try
             Me._logger.TraceLog(ResourceStrings.GetString(82551695), ResourceStrings.GetString(82437011))
 
             ' Results are read by position. Index N is the Nth OID added to VbList above (0 to 6
@@ -340,7 +352,11 @@ Partial Public Class GetData
             pdutx3.VbList.Add(ResourceStrings.GetString(82554191))
             pdutx3.VbList.Add(ResourceStrings.GetString(82376934))
             pdutx3.VbList.Add(ResourceStrings.GetString(82439184))
-            PA3 = target.Request(pdutx3, param)
+            Try
+                PA3 = target.Request(pdutx3, param)
+            Finally
+                target.Close()
+            End Try
 
             timepr3 = HexToString(CallByName(CallByName(CallByName(PA3, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 

@@ -74,7 +74,11 @@ Private Sub PollPrinter45(ByVal IPprinter As String, ByVal PrintComunity As Stri
         PDU1.VbList.Add(ResourceStrings.GetString(82352429))
         PDU1.VbList.Add(ResourceStrings.GetString(82352391))
 
-        Result_SNMP = Traget.Request(PDU1, Param)
+        Try
+            Result_SNMP = Traget.Request(PDU1, Param)
+        Finally
+            Traget.Close()
+        End Try
 
         DateTimePrinter = Result_SNMP.Pdu.VbList(0).Value.ToString
         ' The serial passed on to AddSupplyRecord, WriteXMLData and WriteMPSData comes from a

@@ -246,7 +246,11 @@ Partial Public Class GetData
 
             ' objPacket is an Object, so the calls below are late-bound through CallByName and
             ' only fail at run time, inside the Try.
-            objPacket = targetUdp.Request(varBindsRequest, agentParams)
+            Try
+                objPacket = targetUdp.Request(varBindsRequest, agentParams)
+            Finally
+                targetUdp.Close()
+            End Try
 
             ' The listed substrings are removed from the value's text before HexToString converts
             ' it. The host name and the model name use the same five removals.
@@ -325,7 +329,11 @@ Partial Public Class GetData
             varBindsRequest.VbList.Add(ResourceStrings.GetString(82442339))
             varBindsRequest.VbList.Add(ResourceStrings.GetString(82442309))
 
-            objPacket = targetUdp.Request(varBindsRequest, agentParams)
+            Try
+                objPacket = targetUdp.Request(varBindsRequest, agentParams)
+            Finally
+                targetUdp.Close()
+            End Try
 
             hostName = HexToString(CallByName(CallByName(CallByName(objPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
             modelName = HexToString(CallByName(CallByName(CallByName(objPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))

@@ -84,7 +84,11 @@ Partial Public Class GetData
             eReturn.VbList.Add(ResourceStrings.GetString(82436187))
             eReturn.VbList.Add(ResourceStrings.GetString(82436163))
 
-            pkg = target.Request(eReturn, agentParameters)
+            Try
+                pkg = target.Request(eReturn, agentParameters)
+            Finally
+                target.Close()
+            End Try
             reading = ResourceStrings.GetString(82402837)
 
             ' The value must contain at least one ';'. Otherwise tray(1) throws, and the outer

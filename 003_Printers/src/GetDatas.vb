@@ -77,7 +77,11 @@ Partial Public Class GetData
             request.VbList.Add(ResourceStrings.GetString(82397679))
             request.VbList.Add(ResourceStrings.GetString(82397575))
 
-            result = target.Request(request, aparam)
+            Try
+                result = target.Request(request, aparam)
+            Finally
+                target.Close()
+            End Try
 
             Status = String.Empty
             ' VbList indices follow the order of the Add calls above, so index 7 is the eighth
