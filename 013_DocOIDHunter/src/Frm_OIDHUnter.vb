@@ -166,6 +166,7 @@ Public Class Frm_OIDHUnter
                 invokeResult = target.Request(reqPdu, AgentParams)
 
             End While
+            target.Close()
 
             MsgBox("Pronto!!")
 
