@@ -44,10 +44,17 @@ Public Class Part003Tests
         Assert.NotNull(leitura.Eventos)
         Assert.Contains("127.0.0.1", ErrorLog().Substring(antes))
 
+        ' A read closes every UDP socket it opened, answered (127.0.0.1) or timed out.
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+        Dim abertos = Directory.GetFileSystemEntries("/proc/self/fd").Length
+        leitura.StartRead("127.0.0.1", "public", "VER.2", False, "2D3L3T3", "2D3L3T3")
+
         ' Nothing answers on this address: the sysName read times out into PollDevice's log entry.
         leitura.DeviceHomolog = Nothing
         antes = ErrorLog().Length
         leitura.StartRead("127.0.0.2", "public", "_82414568", False, "", "")
+        Assert.True(Directory.GetFileSystemEntries("/proc/self/fd").Length <= abertos)
         Assert.Equal("PJA", leitura.PJA_Modelo)
         Assert.Null(leitura.DeviceHomolog)
         Assert.Contains("127.0.0.2", ErrorLog().Substring(antes))
