@@ -27,7 +27,7 @@ Partial Public Class GetData
             Dim statusOid As String = "1.3.6.1.4.1.1347.42.3.1.1.2.1.1.$"
             ' timeStamp uses a fixed format for report lines and XML, while requestTime uses the
             ' resource format and goes only to SaveTonerLevels; each takes its own Date.Now.
-            timeStamp = Format(Date.Now, "MM/dd/yyyy hh:mm:ss")
+            timeStamp = Format(Date.Now, "MM/dd/yyyy HH:mm:ss")
             Dim requestTime As String = Format(Date.Now, ResourceStrings.GetString(82413824))
             ' The lists are emptied so they hold only this poll's lines; they must already be
             ' created before this call.
