@@ -53,10 +53,11 @@ Public Class Part002Tests
                                   End Sub)
         printer.Start()
         Dim library As New TorneRo.Pja.Samsung
-        library.GetFileAccounting("127.0.0.1:" & port, "logs", "127.0.0.1", "CORP", "pja", "secret")
+        ' A password with "&" and "#" reaches the printer whole, and the values after it too.
+        library.GetFileAccounting("127.0.0.1:" & port, "logs", "127.0.0.1", "CORP", "pja", "se&cr#t")
         printer.Join(5000)
         listener.Stop()
-        Assert.Equal("/sws.application/systemLog/logconfigurationManualBackup.sws?protocolValue=smb&serverAddrValue=127.0.0.1&serverPortValue=139&anonymousValue=false&loginNameValue=pja&passwordValue=secret&domainValue=CORP&pathValue=logs", asked)
+        Assert.Equal("/sws.application/systemLog/logconfigurationManualBackup.sws?protocolValue=smb&serverAddrValue=127.0.0.1&serverPortValue=139&anonymousValue=false&loginNameValue=pja&passwordValue=se%26cr%23t&domainValue=CORP&pathValue=logs", asked)
         Assert.False(File.Exists(ErrorLog))
 
         library.GetFileAccounting("127.0.0.1:" & port, "logs", "127.0.0.1", "CORP", "pja", "secret")
