@@ -165,8 +165,11 @@ Partial Public Class GetData
                 varPageCount.Clear()
                 varBIN_Levels.Clear()
                 oHTTPRequest = New System.Net.WebClient
-                varPageCount.AddRange(oHTTPRequest.DownloadString(ResourceStrings.GetString(82381403) + host + ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
-                oHTTPRequest.Dispose()
+                Try
+                    varPageCount.AddRange(oHTTPRequest.DownloadString(ResourceStrings.GetString(82381403) + host + ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
+                Finally
+                    oHTTPRequest.Dispose()
+                End Try
                 For Each oString As Object In varPageCount
                     If oString.ToString.ToLower.StartsWith(ResourceStrings.GetString(82347987)) Then
                         Dim Bin_Levels() As String = oString.ToString.ToLower.Replace(ResourceStrings.GetString(82347966), ResourceStrings.GetString(82414465)).Split("|"c)
