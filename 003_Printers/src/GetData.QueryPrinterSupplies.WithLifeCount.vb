@@ -143,7 +143,7 @@ Partial Public Class GetData
             End Try
             Try
                 Dim supplyCode As String = ResourceStrings.GetString(82364927)
-                Dim pageCount As Integer = lifeCount
+                Dim pageCount As Integer = currentPageCount
                 Dim partNumber As String = System.String.Empty
                 Dim remarks As String = System.String.Empty
                 Dim supplyName As String = _dh.Solid_Ink
