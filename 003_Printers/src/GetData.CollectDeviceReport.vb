@@ -58,7 +58,7 @@ Partial Public Class GetData
                 ' With no match the count stays 0 and is still reported and passed on.
                 If myreply(i).ToLower.Contains(ResourceStrings.GetString(82387936)) Then
                     Try
-                        mnumpaginas = myreply(i).Replace(ResourceStrings.GetString(82387936), String.Empty).Trim
+                        mnumpaginas = myreply(i).ToLower.Replace(ResourceStrings.GetString(82387936), String.Empty).Trim
                         ' The count is divided by 8, halved, then floored: 1000 pages gives 125,
                         ' then 62.5, stored as 62. A line that fails to convert leaves the count
                         ' and this value from the previous match, or 0.
@@ -373,7 +373,7 @@ Partial Public Class GetData
                 ' count stays 0.
                 If myreply(i).ToLower.Contains(ResourceStrings.GetString(82387936)) Then
                     Try
-                        mnumpaginas = myreply(i).Replace(ResourceStrings.GetString(82387936), String.Empty).Trim
+                        mnumpaginas = myreply(i).ToLower.Replace(ResourceStrings.GetString(82387936), String.Empty).Trim
                         ' The count is divided by 8, halved and floored: 1000 pages gives 62. A
                         ' failed conversion keeps the previous values.
                         x = CInt(Int((mnumpaginas / 8) * 0.5))
