@@ -172,12 +172,12 @@ Partial Public Class GetData
                     QueryCounters(host, comunnity, version)
             End Select
         Catch ex As SnmpException
-            ' The entries are bracketed by marker lines and then flushed by GravaLogError. "hh" is
-            ' a 12-hour clock with no AM/PM marker.
+            ' The entries are bracketed by marker lines and then flushed by GravaLogError. "HH" is
+            ' a 24-hour clock.
             _errorLog.Add("Erro de Comunicação SNMP")
-            _errorLog.Add(Format(DateTime.Now, "dd/MM/yyyy hh:mm:ss") + " Erro de comunicação Snmp")
-            _errorLog.Add(Format(DateTime.Now, "dd/MM/yyyy hh:mm:ss") + " Impressora:" + host)
-            _errorLog.Add(Format(DateTime.Now, "dd/MM/yyyy hh:mm:ss") + " Impressora:" + ex.Message)
+            _errorLog.Add(Format(DateTime.Now, "dd/MM/yyyy HH:mm:ss") + " Erro de comunicação Snmp")
+            _errorLog.Add(Format(DateTime.Now, "dd/MM/yyyy HH:mm:ss") + " Impressora:" + host)
+            _errorLog.Add(Format(DateTime.Now, "dd/MM/yyyy HH:mm:ss") + " Impressora:" + ex.Message)
             _errorLog.Add("Erro de Comunicação SNMP")
             GravaLogError()
         End Try
@@ -260,9 +260,8 @@ Partial Public Class GetData
                 ' logged or saved.
                 tempo = HexToString(valueReturned.Pdu.VbList(0).Value.ToString.Trim())
                 status02 = valueReturned.Pdu.VbList(4).Value.ToString.Trim
-                notestatus = valueReturned.Pdu.VbList(3).Value.ToString.Trim
                 Try
-                    notestatus = String.Empty
+                    notestatus = valueReturned.Pdu.VbList(3).Value.ToString.Trim
                 Catch
                     notestatus = String.Empty
                 End Try
