@@ -42,7 +42,7 @@ Partial Public Class GetData
             Dim cliente As String = cstCurrMethod
 
             'pega no OID a lista de variáveis do GVG para gerar o arquivo
-            Dim pegaIP As String = QueryValueText(AppHost, AppUser, AppPass, "3.6.1.2.1.1.5.0")
+            Dim pegaIP As String = QueryValueText(AppHost, AppUser, AppPass, "1.3.6.1.2.1.1.5.0")
             Dim PRINTED_IMPR As Integer
             Dim Serial As String = QueryValueText(AppHost, AppUser, AppPass, "1.3.6.1.2.1.43.5.1.1.17.1")
             Dim inventario As String = QueryValueText(AppHost, AppUser, AppPass, ResourceStrings.GetString(82442456))
