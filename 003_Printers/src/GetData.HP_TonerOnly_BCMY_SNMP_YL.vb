@@ -220,6 +220,13 @@ Partial Public Class GetData
                     SD = String.Empty
                 End If
 
+                VV = HexToString(objResponse.Pdu.VbList(2).Value.ToString.Replace(ResourceStrings.GetString(82396542), _
+                                    String.Empty).Replace(ResourceStrings.GetString(82396521), _
+                                    String.Empty).Replace(ResourceStrings.GetString(82368270), _
+                                    String.Empty).Replace(ResourceStrings.GetString(82372857), _
+                                    String.Empty).Replace(ResourceStrings.GetString(82412121), _
+                                    String.Empty))
+
                 DV = _dh.Fuser
                 'Cor
                 NA = _dh.Color_Na
