@@ -119,8 +119,9 @@ Partial Public Class GetData
                 ' truncated before it is multiplied by 100. CInt then rounds the result. For
                 ' example, a level of 1234 out of 5000 gives 0.2468 × 100 = 24.68, which is stored
                 ' as 25. A maximum of 0 gives Infinity or NaN, so CInt throws and this block's
-                ' Catch skips the black record. Nothing limits the result to 0–100.
-                PorcentagemToner = CInt(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
+                ' Catch skips the black record. A negative level or maximum is stored as the
+                ' level the printer reported.
+                PorcentagemToner = PercentualSuprimento(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString), CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString))
                 ' This field order is the record layout: dealer, customer, time, device serial,
                 ' counter, supply, ID, serial, type, percent and colour. Every block must keep the
                 ' same order. The line is added before the database save, so a failed save still
@@ -144,7 +145,7 @@ Partial Public Class GetData
                 ID = HexToString(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
                 Tipo = _dh.Toner
                 Cor = _dh.Color_Cyan
-                PorcentagemToner = CInt(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
+                PorcentagemToner = PercentualSuprimento(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString), CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8), ResourceStrings.GetString(82414521), CallType.Get).ToString))
                 ' Cyan, magenta and yellow record ColorCounter. Black, the imaging unit and the
                 ' fuser record MonoCounter.
                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & VerificaData & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & ColorCounter & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Tipo & ResourceStrings.GetString(82438990) & PorcentagemToner & ResourceStrings.GetString(82438990) & Cor)
@@ -163,7 +164,7 @@ Partial Public Class GetData
                 ID = HexToString(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
                 Tipo = _dh.Toner
                 Cor = _dh.Color_Magenta
-                PorcentagemToner = CInt(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
+                PorcentagemToner = PercentualSuprimento(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString), CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString))
                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & VerificaData & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & ColorCounter & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Tipo & ResourceStrings.GetString(82438990) & PorcentagemToner & ResourceStrings.GetString(82438990) & Cor)
 
                 SaveSupplyLevel(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, ColorCounter, ID, PorcentagemToner)
@@ -180,7 +181,7 @@ Partial Public Class GetData
                 ID = HexToString(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
                 Tipo = _dh.Toner
                 Cor = _dh.Color_Yellow
-                PorcentagemToner = CInt(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
+                PorcentagemToner = PercentualSuprimento(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString), CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString))
                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & VerificaData & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & ColorCounter & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Tipo & ResourceStrings.GetString(82438990) & PorcentagemToner & ResourceStrings.GetString(82438990) & Cor)
 
                 SaveSupplyLevel(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, ColorCounter, ID, PorcentagemToner)
@@ -201,7 +202,7 @@ Partial Public Class GetData
                 ID = String.Empty
                 Tipo = _dh.Image_Transfer_Kit
                 Cor = _dh.Color_Na
-                PorcentagemToner = CInt(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
+                PorcentagemToner = PercentualSuprimento(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString), CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString))
                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & VerificaData & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & MonoCounter & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Tipo & ResourceStrings.GetString(82438990) & PorcentagemToner & ResourceStrings.GetString(82438990) & Cor)
 
                 SaveSupplyLevel(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, MonoCounter, ID, PorcentagemToner)
@@ -218,7 +219,7 @@ Partial Public Class GetData
                 ID = String.Empty
                 Tipo = _dh.Fuser
                 Cor = _dh.Color_Na
-                PorcentagemToner = CInt(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 25), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 24), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
+                PorcentagemToner = PercentualSuprimento(CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 25), ResourceStrings.GetString(82414521), CallType.Get).ToString), CInt(CallByName(CallByName(CallByName(Request, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 24), ResourceStrings.GetString(82414521), CallType.Get).ToString))
                 _detailLines.Add(Revenda & ResourceStrings.GetString(82438990) & Cliente & ResourceStrings.GetString(82438990) & VerificaData & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82438990) & MonoCounter & ResourceStrings.GetString(82438990) & Suprimento & ResourceStrings.GetString(82438990) & ID & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82438990) & Tipo & ResourceStrings.GetString(82438990) & PorcentagemToner & ResourceStrings.GetString(82438990) & Cor)
 
                 SaveSupplyLevel(Revenda, Cliente, VerificaData, Modelo, Tags, DeviceSerial, Tipo, Cor, Suprimento, MonoCounter, ID, PorcentagemToner)
@@ -239,5 +240,14 @@ Partial Public Class GetData
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' The level as a percentage of the maximum. A negative level or maximum is a status code
+    ''' from the printer, not a quantity, so the level is kept as reported.
+    ''' </summary>
+    Private Shared Function PercentualSuprimento(ByVal Nivel As Integer, ByVal Maximo As Integer) As Integer
+        If Nivel < 0 OrElse Maximo < 0 Then Return Nivel
+        Return CInt(Nivel / Maximo * 100)
+    End Function
 
 End Class
