@@ -29,6 +29,7 @@ Partial Public Class GetData
             Dim Descricao_Tipo_tonner As String
             Dim NivelMagenta As Integer
 
+            Try
             Dim Query As New XmlDocument()
             Query.Load(NOMEArquivo)
 
@@ -106,7 +107,9 @@ Partial Public Class GetData
                 End Select
 
             Next
-            File.Delete(NOMEArquivo)
+            Finally
+                File.Delete(NOMEArquivo)
+            End Try
 
         Catch ex As Exception
             _logger.TraceLog("[HP_Ink_OfficeJet_MCYK_XML] " & DeviceSerial, "Exception: " & ex.Message)
@@ -137,6 +140,7 @@ Partial Public Class GetData
             Dim Descricao_Tipo_tonner As String
             Dim NivelMagenta As Integer
 
+            Try
             Dim Query As New XmlDocument()
             Query.Load(NOMEArquivo)
 
@@ -214,7 +218,9 @@ Partial Public Class GetData
                 End Select
 
             Next
-            File.Delete(NOMEArquivo)
+            Finally
+                File.Delete(NOMEArquivo)
+            End Try
 
         Catch ex As Exception
             _logger.TraceLog("[HP_Toner_LaserJet_XML] " & DeviceSerial, "Exception: " & ex.Message)
