@@ -135,6 +135,7 @@ Partial Public Class GetData
                 End If
 
                 path = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & IP & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(path, strResult.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 xmlCont = New XmlDocument
@@ -179,7 +180,9 @@ Partial Public Class GetData
 
                 End Try
 
-                IO.File.Delete(path)
+                Finally
+                    IO.File.Delete(path)
+                End Try
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82371544) & IP, ResourceStrings.GetString(82371497) & ex.Message)
