@@ -174,6 +174,7 @@ Partial Public Class GetData
 
             request.CookieContainer = New CookieContainer()
             response = CType(request.GetResponse(), HttpWebResponse)
+            Try
             '  Define o stream com os dados de resposta
             Dim srResponse As Stream = response.GetResponseStream()
 
@@ -188,8 +189,8 @@ Partial Public Class GetData
 
             For ym = 0 To arrayHTML.Count - 1
                 If arrayHTML(ym).Contains("xmlToken") Then
-                    Dim temp As String() = arrayHTML(ym).ToString.Replace("value=""", String.Empty).Replace("""", "").Split("|"c)
-                    textoCounter = temp(temp.Count - 1)
+                    Dim temp As String() = arrayHTML(ym).ToString.Split(New String() {"value="""}, StringSplitOptions.None)
+                    textoCounter = temp(temp.Count - 1).Split(""""c)(0)
                 End If
             Next
             reader.Close()
@@ -201,8 +202,10 @@ Partial Public Class GetData
             Next
 
 
-            ' Feche o objeto Response.
-            response.Close()
+            Finally
+                ' Feche o objeto Response.
+                response.Close()
+            End Try
 
             ' Crie a solicitação WebRequest.
             request = WebRequest.Create("https://" & Endereco & "/UI/Pages/AdvancedSettings/Maintenance/RemoteUI/ContactMessage.LogDetails.html")
@@ -272,6 +275,7 @@ Partial Public Class GetData
 
             request.CookieContainer = New CookieContainer()
             response = CType(request.GetResponse(), HttpWebResponse)
+            Try
             '  Define o stream com os dados de resposta
             Dim srResponse As Stream = response.GetResponseStream()
 
@@ -286,8 +290,8 @@ Partial Public Class GetData
 
             For ym = 0 To arrayHTML.Count - 1
                 If arrayHTML(ym).Contains("xmlToken") Then
-                    Dim temp As String() = arrayHTML(ym).ToString.Replace("value=""", String.Empty).Replace("""", "").Split("|"c)
-                    textoCounter = temp(temp.Count - 1)
+                    Dim temp As String() = arrayHTML(ym).ToString.Split(New String() {"value="""}, StringSplitOptions.None)
+                    textoCounter = temp(temp.Count - 1).Split(""""c)(0)
                 End If
             Next
             reader.Close()
@@ -299,8 +303,10 @@ Partial Public Class GetData
             Next
 
 
-            ' Feche o objeto Response.
-            response.Close()
+            Finally
+                ' Feche o objeto Response.
+                response.Close()
+            End Try
 
             ' Crie a solicitação WebRequest.
             request = WebRequest.Create("https://" & Endereco & "/UI/Pages/AdvancedSettings/Maintenance/RemoteUI/ContactMessage.detailsframe.html")
