@@ -72,7 +72,7 @@ Partial Public Class GetData
                 SN = Response.Pdu.VbList(0).Value.ToString
                 ' Spaces are stripped and the pairs 13, 19, 05 and 11 are removed from the hex
                 ' text before it is decoded.
-                Equipamento = HexToString(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty).Replace("13", String.Empty).Replace("19", String.Empty).Replace("05", String.Empty).Replace("11", String.Empty))
+                Equipamento = HexToString(StripHexPairs(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty)))
 
                 ' When the decoded text equals either of these object identifiers, the model field
                 ' is recorded empty.
@@ -80,7 +80,7 @@ Partial Public Class GetData
                     Equipamento = String.Empty
                 End If
 
-                CurrentToner = HexToString(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty).Replace("13", String.Empty).Replace("19", String.Empty).Replace("05", String.Empty).Replace("11", String.Empty))
+                CurrentToner = HexToString(StripHexPairs(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty)))
                 Toner = _dh.Toner
                 Cor = _dh.Color_Black
                 ' Integer "/" yields a Double before the outer CInt rounds it. For example, 1000 /
@@ -116,7 +116,7 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' Same as the black variant except for index 3 on the model and cartridge OIDs, the cyan
+    ''' Same as the black variant except for index 3 on the supply OIDs, the cyan
     ''' colour, and ColorCounter in place of MonoCounter.
     ''' </summary>
     Public Sub HP_TonerOnly_BCMY_SNMP_CY(ByVal Endereco As String, ByVal Comunidade As String, ByVal VerSNMP As String, ByVal Revenda As String, ByVal Cliente As String, ByVal Modelo As String, ByVal DeviceSerial As String, ByVal MonoCounter As Integer, ByVal ColorCounter As Integer)
@@ -152,10 +152,10 @@ Partial Public Class GetData
 
             pdu = New Pdu(PduType.Get)
             pdu.VbList.Add("1.3.6.1.2.1.1.5.0")
-            pdu.VbList.Add("1.3.6.1.2.1.43.5.1.1.16.3")
+            pdu.VbList.Add("1.3.6.1.2.1.43.5.1.1.16.1")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.6.1.3")
-            pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.1")
-            pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.1")
+            pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.3")
+            pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.3")
 
             Try
                 Response = target.Request(pdu, param)
@@ -166,13 +166,13 @@ Partial Public Class GetData
             Try
 
                 SN = Response.Pdu.VbList(0).Value.ToString
-                Equipamento = HexToString(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty).Replace("13", String.Empty).Replace("19", String.Empty).Replace("05", String.Empty).Replace("11", String.Empty))
+                Equipamento = HexToString(StripHexPairs(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty)))
 
                 If Equipamento.Equals("1.3.6.1.4.1.366.1.11") = True Or Equipamento.Equals("1.3.6.1.4.1.641.1.5") = True Then
                     Equipamento = String.Empty
                 End If
 
-                CurrentToner = HexToString(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty).Replace("13", String.Empty).Replace("19", String.Empty).Replace("05", String.Empty).Replace("11", String.Empty))
+                CurrentToner = HexToString(StripHexPairs(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty)))
                 Toner = _dh.Toner
                 Cor = _dh.Color_Cyan
                 TonerPercent = CInt(CInt(Response.Pdu.VbList(4).Value.ToString) / CInt(Response.Pdu.VbList(3).Value.ToString) * 100)
@@ -197,7 +197,7 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' Same as the black variant except for index 6 on the model and cartridge OIDs, the magenta
+    ''' Same as the black variant except for index 6 on the supply OIDs, the magenta
     ''' colour, and ColorCounter in place of MonoCounter.
     ''' </summary>
     Public Sub HP_TonerOnly_BCMY_SNMP_MG(ByVal Endereco As String, ByVal Comunidade As String, ByVal VerSNMP As String, ByVal Revenda As String, ByVal Cliente As String, ByVal Modelo As String, ByVal DeviceSerial As String, ByVal MonoCounter As Integer, ByVal ColorCounter As Integer)
@@ -233,10 +233,10 @@ Partial Public Class GetData
 
             pdu = New Pdu(PduType.Get)
             pdu.VbList.Add("1.3.6.1.2.1.1.5.0")
-            pdu.VbList.Add("1.3.6.1.2.1.43.5.1.1.16.6")
+            pdu.VbList.Add("1.3.6.1.2.1.43.5.1.1.16.1")
             pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.6.1.6")
-            pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.1")
-            pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.1")
+            pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.6")
+            pdu.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.6")
 
             Try
                 Response = target.Request(pdu, param)
@@ -247,13 +247,13 @@ Partial Public Class GetData
             Try
 
                 SN = Response.Pdu.VbList(0).Value.ToString
-                Equipamento = HexToString(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty).Replace("13", String.Empty).Replace("19", String.Empty).Replace("05", String.Empty).Replace("11", String.Empty))
+                Equipamento = HexToString(StripHexPairs(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty)))
 
                 If Equipamento.Equals("1.3.6.1.4.1.366.1.11") = True Or Equipamento.Equals("1.3.6.1.4.1.641.1.5") = True Then
                     Equipamento = String.Empty
                 End If
 
-                CurrentToner = HexToString(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty).Replace("13", String.Empty).Replace("19", String.Empty).Replace("05", String.Empty).Replace("11", String.Empty))
+                CurrentToner = HexToString(StripHexPairs(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty)))
                 Toner = _dh.Toner
                 Cor = _dh.Color_Magenta
                 TonerPercent = CInt(CInt(Response.Pdu.VbList(4).Value.ToString) / CInt(Response.Pdu.VbList(3).Value.ToString) * 100)
@@ -276,6 +276,18 @@ Partial Public Class GetData
             Exit Sub
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Removes the byte pairs 13, 19, 05 and 11 from a hex string, read two digits at a time.
+    ''' </summary>
+    Private Shared Function StripHexPairs(ByVal hex As String) As String
+        Dim sb As New System.Text.StringBuilder
+        For i As Integer = 0 To hex.Length - 1 Step 2
+            Dim pair As String = hex.Substring(i, Math.Min(2, hex.Length - i))
+            If pair <> "13" AndAlso pair <> "19" AndAlso pair <> "05" AndAlso pair <> "11" Then sb.Append(pair)
+        Next
+        Return sb.ToString
+    End Function
 
 #End Region
 
