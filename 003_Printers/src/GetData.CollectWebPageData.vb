@@ -27,7 +27,7 @@ Partial Public Class GetData
 
             mac = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82386066))
             Dim nomeDns As String = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82439233))
-            Dim estado As String = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82442432))
+            Dim estado As String = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82442456))
 
             'STATUS ALERTA
             statusDescricao = String.Empty
