@@ -193,7 +193,7 @@ Partial Public Class GetData
                 SuppValueSNMP = QueryValueInt(hostIp, comp_reading, snmp_type, AddsSupp)
 
                 'analisa a validade do contador
-                If MaximumSuppSNMP < 0 And SuppValueSNMP < 0 Then
+                If MaximumSuppSNMP < 0 Or SuppValueSNMP < 0 Then
                     Percentual = SuppValueSNMP
                 Else
                     ' VB "/" divides as Double and CInt rounds half to even. For example, 37 of
