@@ -97,9 +97,9 @@ Partial Public Class GetData
                 typeText = supplyType
                 colorText = colorName
                 level = 0
-                ' A negative level is kept as reported and not scaled, so it never turns into a
-                ' negative percentage.
-                Dim isNegative As Boolean = CInt(CallByName(CallByName(CallByName(_Packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()) < 0
+                ' A negative level, or a negative max capacity, keeps the level as reported and not
+                ' scaled, so it never turns into a negative percentage.
+                Dim isNegative As Boolean = CInt(CallByName(CallByName(CallByName(_Packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()) < 0 OrElse CInt(CallByName(CallByName(CallByName(_Packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()) < 0
                 If isNegative Then
                     level = CInt(CallByName(CallByName(CallByName(_Packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 Else
