@@ -294,8 +294,11 @@ Partial Public Class GetData
                 System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, sIP)
 
                 webClient = New WebClient()
-                xmlResposta = webClient.DownloadString(ResourceStrings.GetString(82381403) & sIP & ResourceStrings.GetString(82370850))
-                webClient.Dispose()
+                Try
+                    xmlResposta = webClient.DownloadString(ResourceStrings.GetString(82381403) & sIP & ResourceStrings.GetString(82370850))
+                Finally
+                    webClient.Dispose()
+                End Try
 
                 criarPasta = Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
 
@@ -332,11 +335,13 @@ Partial Public Class GetData
                 Me._reportLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataatual & ResourceStrings.GetString(82438990) & modelo & ResourceStrings.GetString(82437499) & CStr(contadorExtra2))
                 Me._reportLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataatual & ResourceStrings.GetString(82438990) & modelo & ResourceStrings.GetString(82437485) & CStr(contadorSoma))
 
-                File.Delete(caminhoArquivo)
-
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82378619) & sIP,
                                  ResourceStrings.GetString(82371497) & ex.Message)
+            Finally
+                If caminhoArquivo IsNot Nothing AndAlso File.Exists(caminhoArquivo) Then
+                    File.Delete(caminhoArquivo)
+                End If
             End Try
 
             Try
