@@ -300,11 +300,10 @@ Partial Public Class GetData
             Catch ex As Exception
                 ' The blank entries before and after frame each error block in the log.
                 _errorLog.Add("")
-                ' "hh" is the 12-hour hour with no AM/PM marker, so 01:05 and 13:05 produce
-                ' the same text.
-                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:hh:mm:ss") + " -  Error Create_Resume_SNMP_Printer ")
-                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:hh:mm:ss") + " -  Error: " + hostAddress)
-                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:hh:mm:ss") + " -  Error: " + ex.Message)
+                ' "HH" is the 24-hour hour, so 01:05 and 13:05 stay apart.
+                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:HH:mm:ss") + " -  Error Create_Resume_SNMP_Printer ")
+                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:HH:mm:ss") + " -  Error: " + hostAddress)
+                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:HH:mm:ss") + " -  Error: " + ex.Message)
                 _errorLog.Add("")
 
                 GravaLogError()
@@ -324,8 +323,8 @@ Partial Public Class GetData
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, interfaceType, protocolText, model, deviceDetails, deviceInfo, printMode, hexValue1, hexValue2, hostAddress, ethernetProtocol, usbProtocolOid, ethernetProtocolOid)
             Catch ex As Exception
                 _errorLog.Add("")
-                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:hh:mm:ss") + " -  Error WriteXMLData ")
-                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:hh:mm:ss") + " -  Error: " + ex.Message)
+                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:HH:mm:ss") + " -  Error WriteXMLData ")
+                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:HH:mm:ss") + " -  Error: " + ex.Message)
                 _errorLog.Add("")
 
                 GravaLogError()
@@ -334,9 +333,9 @@ Partial Public Class GetData
         Catch ex As SnmpException
 
             _errorLog.Add("")
-            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:hh:mm:ss") + " -  Error SNMP_Printer_Get ")
-            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:hh:mm:ss") + " -  Error: " + hostAddress)
-            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:hh:mm:ss") + " -  Error: " + ex.Message)
+            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:HH:mm:ss") + " -  Error SNMP_Printer_Get ")
+            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:HH:mm:ss") + " -  Error: " + hostAddress)
+            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy:HH:mm:ss") + " -  Error: " + ex.Message)
             _errorLog.Add("")
 
             GravaLogError()

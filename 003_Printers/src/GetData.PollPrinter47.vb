@@ -165,9 +165,9 @@ Partial Public Class GetData
 
             Catch ex As Exception
                 _errorLog.Add("******************************")
-                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy hh:mm:ss") & ResourceStrings.GetString(82354151))
-                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy hh:mm:ss") & ResourceStrings.GetString(82413964) & hostName)
-                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy hh:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy HH:mm:ss") & ResourceStrings.GetString(82354151))
+                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy HH:mm:ss") & ResourceStrings.GetString(82413964) & hostName)
+                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy HH:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
                 _errorLog.Add("******************************")
                 Me.GravaLogError()
             End Try
@@ -211,9 +211,9 @@ Partial Public Class GetData
 
             Catch ex As Exception
                 _errorLog.Add("******************************")
-                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy hh:mm:ss") & ResourceStrings.GetString(82354061))
-                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy hh:mm:ss") & ResourceStrings.GetString(82413964) & hostName)
-                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy hh:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy HH:mm:ss") & ResourceStrings.GetString(82354061))
+                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy HH:mm:ss") & ResourceStrings.GetString(82413964) & hostName)
+                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy HH:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
                 _errorLog.Add("******************************")
                 Me.GravaLogError()
             End Try
@@ -238,17 +238,17 @@ Partial Public Class GetData
             Catch ex As Exception
                 _errorLog.Add("******************************")
                 ' Unlike the other blocks, this entry does not record the host name.
-                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy hh:mm:ss") & " - ERROR Gravação XML DevicesPR")
-                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy hh:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy HH:mm:ss") & " - ERROR Gravação XML DevicesPR")
+                _errorLog.Add(Format(Date.Now, "MM/dd/yyyy HH:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
                 _errorLog.Add("******************************")
                 Me.GravaLogError()
             End Try
 
         Catch ex As SnmpException
             _errorLog.Add("******************************")
-            _errorLog.Add(Format(Date.Now, "MM/dd/yyyy hh:mm:ss") & " - ERROR Sondagem SNMP")
-            _errorLog.Add(Format(Date.Now, "MM/dd/yyyy hh:mm:ss") & ResourceStrings.GetString(82413964) & hostName)
-            _errorLog.Add(Format(Date.Now, "MM/dd/yyyy hh:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
+            _errorLog.Add(Format(Date.Now, "MM/dd/yyyy HH:mm:ss") & " - ERROR Sondagem SNMP")
+            _errorLog.Add(Format(Date.Now, "MM/dd/yyyy HH:mm:ss") & ResourceStrings.GetString(82413964) & hostName)
+            _errorLog.Add(Format(Date.Now, "MM/dd/yyyy HH:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
             _errorLog.Add("******************************")
             Me.GravaLogError()
         End Try

@@ -139,8 +139,8 @@ Partial Public Class GetData
 
             Catch ex As Exception
                 _errorLog.Add("")
-                _errorLog.Add(Format(Date.Now, "yyyy-MM-dd hh:mm:ss") & "Error on function Ricoh_GetData_Snmp:")
-                _errorLog.Add(Format(Date.Now, "yyyy-MM-dd hh:mm:ss") & ": " & ex.Message())
+                _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & "Error on function Ricoh_GetData_Snmp:")
+                _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & ": " & ex.Message())
                 _errorLog.Add("")
                 GravaLogError()
             End Try
@@ -154,9 +154,9 @@ Partial Public Class GetData
             DeviceHomolog = ResourceStrings.GetString(82433038)
         Catch ex As SnmpException
             _errorLog.Add("")
-            _errorLog.Add(Format(Date.Now, "yyyy-MM-dd hh:mm:ss") & "Error on function GetData_Snmp:")
-            _errorLog.Add(Format(Date.Now, "yyyy-MM-dd hh:mm:ss") & ": " & ipaddress)
-            _errorLog.Add(Format(Date.Now, "yyyy-MM-dd hh:mm:ss") & ": " & ex.Message())
+            _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & "Error on function GetData_Snmp:")
+            _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & ": " & ipaddress)
+            _errorLog.Add(Format(Date.Now, "yyyy-MM-dd HH:mm:ss") & ": " & ex.Message())
             _errorLog.Add("")
             GravaLogError()
 

@@ -161,8 +161,8 @@ Partial Public Class GetData
 
                 ' Blank entries bracket each error block in the log.
                 _errorLog.Add("")
-                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss") & " Falha na Gravação do XML")
-                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss") & " Texto do Erro: " & ex.Message)
+                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") & " Falha na Gravação do XML")
+                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") & " Texto do Erro: " & ex.Message)
                 _errorLog.Add("")
 
                 GravaLogError()
@@ -177,9 +177,9 @@ Partial Public Class GetData
         Catch snmpEx As SnmpSharpNet.SnmpException
 
             _errorLog.Add("")
-            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss") & " Device Discovery Error")
-            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss") & " Texto do Erro: " & deviceAddress)
-            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss") & " Texto do Erro: " & snmpEx.Message)
+            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") & " Device Discovery Error")
+            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") & " Texto do Erro: " & deviceAddress)
+            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") & " Texto do Erro: " & snmpEx.Message)
             _errorLog.Add("")
 
             GravaLogError()
@@ -231,8 +231,8 @@ Partial Public Class GetData
             Catch ex As Exception
 
                 _errorLog.Add("")
-                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss") & " Falha na Gravação do XML")
-                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss") & " Texto do Erro: " & ex.Message)
+                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") & " Falha na Gravação do XML")
+                _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") & " Texto do Erro: " & ex.Message)
                 _errorLog.Add("")
 
                 GravaLogError()
@@ -242,9 +242,9 @@ Partial Public Class GetData
         Catch snmpEx As SnmpSharpNet.SnmpException
 
             _errorLog.Add("")
-            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss") & " Erro na Descoberta")
-            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss") & " Texto do Erro: " & deviceAddress)
-            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy hh:mm:ss") & " Texto do Erro: " & snmpEx.Message)
+            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") & " Erro na Descoberta")
+            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") & " Texto do Erro: " & deviceAddress)
+            _errorLog.Add(Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") & " Texto do Erro: " & snmpEx.Message)
             _errorLog.Add("")
 
             GravaLogError()

@@ -123,17 +123,17 @@ Partial Public Class GetData
                 ' Each error entry is bracketed by the same resource string before and after, and
                 ' GravaLogError is called once per entry.
                 _errorLog.Add(ResourceStrings.GetString(82438662))
-                _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss") & ResourceStrings.GetString(82439651))
-                _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss") & ResourceStrings.GetString(82439651))
+                _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 GravaLogError()
             End Try
 
         Catch ex As SnmpSharpNet.SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
-            _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss") & " Erro ao carregar dados via SNMP")
-            _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss") & ResourceStrings.GetString(82413964) & hostIp)
-            _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd hh:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
+            _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss") & " Erro ao carregar dados via SNMP")
+            _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss") & ResourceStrings.GetString(82413964) & hostIp)
+            _errorLog.Add(Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss") & ResourceStrings.GetString(82413964) & ex.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
             GravaLogError()
         End Try
