@@ -59,14 +59,13 @@ Partial Public Class GetData
             For i = 0 To aryPageCountResults.Count() - 1
                 _logger.TraceLog(sCallerTraceLog, ResourceStrings.GetString(82387461) + CStr(i) + ResourceStrings.GetString(82387955) + aryPageCountResults(i))
                 ' Only the page line is lowercased before the test, so the marker matches only
-                ' if it is stored in lowercase. Replace on the next line is case-sensitive, so
-                ' a line matched in another casing keeps the marker text and fails conversion.
+                ' if it is stored in lowercase. The marker is removed from the lowercased line.
                 If aryPageCountResults(i).ToLower().Contains(ResourceStrings.GetString(82387936)) Then
                     Try
                         ' If a matching line does not convert to an integer, the empty Catch
                         ' swallows the error, and j and sTonerLevelMax keep their earlier
                         ' values. When several lines match, the last one that converts wins.
-                        j = CInt(aryPageCountResults(i).Replace(ResourceStrings.GetString(82387936), String.Empty).Trim())
+                        j = CInt(aryPageCountResults(i).ToLower().Replace(ResourceStrings.GetString(82387936), String.Empty).Trim())
                         ' The division is floating-point and Floor drops the fraction before
                         ' the cast. Example: j = 1000 gives 1000 / 8 * 0.5 = 62.5, stored as
                         ' 62; j = 7 gives 0.4375, stored as 0. The value always comes from the

@@ -191,7 +191,7 @@ Partial Public Class GetData
                         ' match, the last one that parses wins. pageCount and estimatedCount
                         ' always change together, because the estimate is computed only after the
                         ' parse succeeds.
-                        pageCount = CInt(messages(index).Replace(ResourceStrings.GetString(82387936), String.Empty).Trim)
+                        pageCount = CInt(messages(index).ToLower.Replace(ResourceStrings.GetString(82387936), String.Empty).Trim)
                         ' Worked example: a page count of 1000 gives 1000 / 8 = 125, times 0.5 =
                         ' 62.5, floored to 62. The division is floating point, so nothing is cut
                         ' off before the floor. A count of 15 gives 0.9375, floored to 0.
