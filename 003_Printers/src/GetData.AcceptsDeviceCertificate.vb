@@ -314,6 +314,7 @@ Partial Public Class GetData
                 caminhoArquivo = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & as400printer & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
 
                 ' The page is saved with two substrings removed, then parsed as XML from disk.
+                Try
                 System.IO.File.WriteAllText(caminhoArquivo, html.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 doc = New XmlDocument()
@@ -364,9 +365,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82437499) & pgMono3)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82437485) & pgCounter4)
 
-                ' Reached only when every read succeeded. On failure the saved page stays on
-                ' disk.
-                System.IO.File.Delete(caminhoArquivo)
+                Finally
+                    System.IO.File.Delete(caminhoArquivo)
+                End Try
 
                 ' Receives the adjusted mono count.
                 HP_Ink_OfficeJet_MCYK_XML(as400printer, [cDate], VbModel, VbSerial, pgMono, pgColor)

@@ -97,6 +97,7 @@ Partial Public Class GetData
 
                 ' Removing "xmlns=" and the "dd:" prefix lets the plain element names below match.
                 ' Without a namespace manager, XPath finds no element that sits in a namespace.
+                Try
                 System.IO.File.WriteAllText(nomedoarquivo, myString.Replace("xmlns=", String.Empty).Replace("dd:", String.Empty))
 
                 'Write the data to the file...
@@ -135,9 +136,9 @@ Partial Public Class GetData
                 ' line.
                 _reportLines.Add(_deviceName & "," & _deviceSerial & "," & DataAtuals & "," & Serial & ResourceStrings.GetString(82443833) & CStr(BlackPrints))
 
-                ' Delete runs only when parsing succeeded. After any earlier exception it is
-                ' skipped, and the file stays in the Prints folder.
-                System.IO.File.Delete(nomedoarquivo)
+                Finally
+                    System.IO.File.Delete(nomedoarquivo)
+                End Try
 
                 ' Runs after the report lines are stored. If it throws, those lines stay added,
                 ' and the error goes to the same Catch.
@@ -216,6 +217,7 @@ Partial Public Class GetData
                 nomedoarquivo = My.Application.Info.DirectoryPath + "\" + "Prints" + "\" + Endereco + "Data" + Format(DateTime.Now, ResourceStrings.GetString(82374233)) + ".xml"
 
 
+                Try
                 System.IO.File.WriteAllText(nomedoarquivo, myString.Replace("xmlns=", String.Empty).Replace("dd:", String.Empty))
 
                 'Write the data to the file...
@@ -243,7 +245,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & "," & _deviceSerial & "," & DataAtuals & "," & Serial & ResourceStrings.GetString(82437538) & CStr(color))
                 _reportLines.Add(_deviceName & "," & _deviceSerial & "," & DataAtuals & "," & Serial & ResourceStrings.GetString(82443833) & CStr(BlackPrints))
 
-                System.IO.File.Delete(nomedoarquivo)
+                Finally
+                    System.IO.File.Delete(nomedoarquivo)
+                End Try
 
                 ReadSnmpSampleDirect(_deviceName, _deviceSerial, DataAtuals, ResourceStrings.GetString(82390056), Modelo, Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Endereco, String.Empty, "1", ResourceStrings.GetString(82437233))
 
@@ -318,6 +322,7 @@ Partial Public Class GetData
 
                 nomedoarquivo = My.Application.Info.DirectoryPath + "\" + "Prints" + "\" + Endereco + "Data" + Format(DateTime.Now, ResourceStrings.GetString(82374233)) + ".xml"
 
+                Try
                 System.IO.File.WriteAllText(nomedoarquivo, myString.Replace("xmlns=", String.Empty).Replace("dd:", String.Empty))
 
                 'Write the data to the file...
@@ -342,7 +347,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & "," & _deviceSerial & "," & DataAtuals & "," & Serial & ResourceStrings.GetString(82437538) & CStr(color))
                 _reportLines.Add(_deviceName & "," & _deviceSerial & "," & DataAtuals & "," & Serial & ResourceStrings.GetString(82443833) & CStr(BlackPrints))
 
-                System.IO.File.Delete(nomedoarquivo)
+                Finally
+                    System.IO.File.Delete(nomedoarquivo)
+                End Try
 
                 ReadSnmpSampleDirect(_deviceName, _deviceSerial, DataAtuals, ResourceStrings.GetString(82390056), Modelo, Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Endereco, String.Empty, "1", ResourceStrings.GetString(82439333))
 
@@ -416,6 +423,7 @@ Partial Public Class GetData
 
                 nomedoarquivo = My.Application.Info.DirectoryPath + "\" + "Prints" + "\" + Endereco + "Data" + Format(DateTime.Now, ResourceStrings.GetString(82374233)) + ".xml"
 
+                Try
                 System.IO.File.WriteAllText(nomedoarquivo, myString.Replace("xmlns=", String.Empty).Replace("dd:", String.Empty))
 
                 'Write the data to the file...
@@ -443,7 +451,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & "," & _deviceSerial & "," & DataAtuals & "," & Serial & ResourceStrings.GetString(82437538) & CStr(color))
                 _reportLines.Add(_deviceName & "," & _deviceSerial & "," & DataAtuals & "," & Serial & ResourceStrings.GetString(82443833) & CStr(BlackPrints))
 
-                System.IO.File.Delete(nomedoarquivo)
+                Finally
+                    System.IO.File.Delete(nomedoarquivo)
+                End Try
 
                 ReadSnmpSampleDirect(_deviceName, _deviceSerial, DataAtuals, ResourceStrings.GetString(82390056), Modelo, Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Endereco, String.Empty, "1", ResourceStrings.GetString(82437233))
 

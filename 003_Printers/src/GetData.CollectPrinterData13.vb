@@ -133,6 +133,7 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
                 Dim XMLfile As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & sIpAddress & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(XMLfile, reportContent.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
                 Dim xmlDoc As New XmlDocument
                 xmlDoc.XmlResolver = Nothing
@@ -161,7 +162,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & GetHistoricalDateTime & ResourceStrings.GetString(82438990) & serial & ResourceStrings.GetString(82437499) & FourthTotal)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & GetHistoricalDateTime & ResourceStrings.GetString(82438990) & serial & ResourceStrings.GetString(82437485) & ThirdCount)
 
-                File.Delete(XMLfile)
+                Finally
+                    File.Delete(XMLfile)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(sIpAddress, DatabaseInsertDate, BlackModelNumber, serial, PagesLifetimeTotal, PagesLifetimeColor)
                 WriteXMLData(sIpAddress, sCommunity, sSnmpVersion, PrinterName, BlackModelNumber, serial, GetHistoricalDateTime)

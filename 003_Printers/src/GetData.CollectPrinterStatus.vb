@@ -247,6 +247,7 @@ Partial Public Class GetData
                 End If
 
                 xmlPath = My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135) + printerAddress + ResourceStrings.GetString(82402613) + Format(DateTime.Now, ResourceStrings.GetString(82374233)) + ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(xmlPath, pageXml.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 statusXml = New XmlDocument()
@@ -286,7 +287,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readTime + ResourceStrings.GetString(82438990) + groupName + ResourceStrings.GetString(82437499) + CStr(thirdPageCount))
                 _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readTime + ResourceStrings.GetString(82438990) + groupName + ResourceStrings.GetString(82437485) + CStr(otherCounter))
 
-                File.Delete(xmlPath)
+                Finally
+                    File.Delete(xmlPath)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(printerAddress, readStamp, deviceDescription, groupName, pageCount, totalCount)
 

@@ -89,6 +89,7 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
                 Dim xmlFile As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & iIPAddress & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(xmlFile, xmlContent.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
                 Dim xmlDoc As XmlDocument = New XmlDocument()
                 xmlDoc.XmlResolver = Nothing
@@ -108,7 +109,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dtNow & ResourceStrings.GetString(82438990) & xMarkerType & ResourceStrings.GetString(82443870) & ColorImpressions)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dtNow & ResourceStrings.GetString(82438990) & xMarkerType & ResourceStrings.GetString(82443833) & (ColorImpressions + MonoImpressions))
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dtNow & ResourceStrings.GetString(82438990) & xMarkerType & ResourceStrings.GetString(82371168) & LifeCount)
-                File.Delete(xmlFile)
+                Finally
+                    File.Delete(xmlFile)
+                End Try
                 HP_Ink_OfficeJet_MCYK_XML(iIPAddress, dtCreationDate, sSerial, xMarkerType, TotalImpressions, ColorImpressions)
                 WriteXMLData(iIPAddress, sHrDeviceindexCommunityString, sSnmpVersion, brand, sSerial, xMarkerType, dtNow)
                 SaveInventoryReport(_deviceName, _deviceSerial, dtNow, brand, sSerial, xMarkerType, CleanOID, sManufacturerDescription, brandname, String.Empty, String.Empty, iIPAddress, sModels, Version, Alert)
@@ -201,6 +204,7 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
                 Dim xmlFile As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & iIPAddress & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(xmlFile, xmlContent.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
                 Dim xmlDoc As XmlDocument = New XmlDocument()
                 xmlDoc.XmlResolver = Nothing
@@ -220,7 +224,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dtNow & ResourceStrings.GetString(82438990) & xMarkerType & ResourceStrings.GetString(82443870) & ColorImpressions)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dtNow & ResourceStrings.GetString(82438990) & xMarkerType & ResourceStrings.GetString(82443833) & (ColorImpressions + MonoImpressions))
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dtNow & ResourceStrings.GetString(82438990) & xMarkerType & ResourceStrings.GetString(82371168) & LifeCount)
-                File.Delete(xmlFile)
+                Finally
+                    File.Delete(xmlFile)
+                End Try
                 HP_Ink_OfficeJet_MCYK_XML(iIPAddress, dtCreationDate, sSerial, xMarkerType, TotalImpressions, ColorImpressions)
                 WriteXMLData(iIPAddress, sHrDeviceindexCommunityString, sSnmpVersion, brand, sSerial, xMarkerType, dtNow)
                 SaveInventoryReport(_deviceName, _deviceSerial, dtNow, brand, sSerial, xMarkerType, CleanOID, sManufacturerDescription, brandname, String.Empty, String.Empty, iIPAddress, sModels, Version, Alert)

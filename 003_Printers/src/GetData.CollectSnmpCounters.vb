@@ -176,6 +176,7 @@ Partial Public Class GetData
                 path = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & host & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
 
                 '##### ESCREVENDO ARQUIVO #####
+                Try
                 File.WriteAllText(path, reply.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 p1xml = New XmlDocument()
@@ -218,7 +219,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data & ResourceStrings.GetString(82438990) & serialbase & ResourceStrings.GetString(82437499) & pageBlackLife)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data & ResourceStrings.GetString(82438990) & serialbase & ResourceStrings.GetString(82437485) & pageColorLife)
 
-                File.Delete(path)
+                Finally
+                    File.Delete(path)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(host, dataex, sysdescr, serialbase, pageBlack, pageCourotaTotal)
 

@@ -172,6 +172,7 @@ Partial Public Class GetData
                     End If
 
                     Dim Archivo As String = My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135) + Printer + ResourceStrings.GetString(82402613) + Format(DateTime.Now, ResourceStrings.GetString(82374233)) + ResourceStrings.GetString(82414409)
+                    Try
                     File.WriteAllText(Archivo, Pagina.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                     Dim Documento As XmlDocument = New XmlDocument()
@@ -199,7 +200,9 @@ Partial Public Class GetData
                     Catch ex As Exception
                     End Try
 
-                    File.Delete(Archivo)
+                    Finally
+                        File.Delete(Archivo)
+                    End Try
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82328984) + Printer, ResourceStrings.GetString(82371497) + ex.Message)

@@ -178,6 +178,7 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
                 Dim filePath As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & host & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(filePath, responseText.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
                 Dim xml As XmlDocument = New XmlDocument()
                 xml.Load(filePath)
@@ -200,7 +201,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & decodedFour & ResourceStrings.GetString(82443870) & dayCount)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & decodedFour & ResourceStrings.GetString(82443833) & (dayCount + secondaryCount))
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & decodedFour & ResourceStrings.GetString(82371168) & supplyLevel)
-                File.Delete(filePath)
+                Finally
+                    File.Delete(filePath)
+                End Try
                 HP_Ink_OfficeJet_MCYK_XML(host, fileStamp, reading0, decodedFour, primaryCount, dayCount)
                 WriteXMLData(host, community, version, modelName, reading0, decodedFour, timestamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, modelName, reading0, decodedFour, decodedFive, reading2, trayName, String.Empty, String.Empty, host, reading1, reportKey, reportSource)

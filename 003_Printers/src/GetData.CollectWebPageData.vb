@@ -337,6 +337,7 @@ Partial Public Class GetData
                 End If
 
                 caminhoXml = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & deviceAddress & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(caminhoXml, conteudo.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 documento = New XmlDocument()
@@ -389,7 +390,9 @@ Partial Public Class GetData
 
                 _logger.TraceLog(ResourceStrings.GetString(82378301) & deviceAddress, ResourceStrings.GetString(82369045))
 
-                File.Delete(caminhoXml)
+                Finally
+                    File.Delete(caminhoXml)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(deviceAddress, dataArquivo, mac, serial, total, contador2)
                 WriteXMLData(deviceAddress, deviceReadCom, deviceModel, versaoXml, mac, serial, dataLeitura)

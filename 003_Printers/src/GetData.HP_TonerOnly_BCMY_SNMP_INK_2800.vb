@@ -306,6 +306,7 @@ Partial Public Class GetData
 
             XMLDevicePage = My.Application.Info.DirectoryPath & "\xml\" & Endereco & "_" & Format(DateTime.Now, "yyyyMMdd") & ".xml"
 
+            Try
             File.WriteAllText(XMLDevicePage, XMLClient.Replace("xmlns=""http://www.hp.com/schemas/imaging/con/ledm/consumableconfigdyn/2004/10/08""", String.Empty).Replace("ccdyn:", String.Empty))
 
             Dim XMLDoc As XmlDocument = New XmlDocument
@@ -396,7 +397,9 @@ Partial Public Class GetData
 
             Next
 
-            File.Delete(XMLDevicePage)
+            Finally
+                File.Delete(XMLDevicePage)
+            End Try
 
         Catch ex As Exception
 

@@ -150,6 +150,7 @@ Partial Public Class GetData
                 End If
 
                 Dim XmlPath As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & DeviceIP & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 System.IO.File.WriteAllText(XmlPath, XmlText.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 Dim XmlDoc As New System.Xml.XmlDocument()
@@ -174,7 +175,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ExecutionDate & ResourceStrings.GetString(82438990) & SerialNumber & ResourceStrings.GetString(82437499) & FourthValue)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ExecutionDate & ResourceStrings.GetString(82438990) & SerialNumber & ResourceStrings.GetString(82437485) & TotalSum)
 
-                System.IO.File.Delete(XmlPath)
+                Finally
+                    System.IO.File.Delete(XmlPath)
+                End Try
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82378619) & DeviceIP, ResourceStrings.GetString(82371497) & ex.Message)
             End Try

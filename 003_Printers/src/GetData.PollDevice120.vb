@@ -152,6 +152,7 @@ Partial Public Class GetData
                 End If
 
                 Dim caminhoxml As String = My.Application.Info.DirectoryPath & "\crm\" & IP & "_" & Format(DateTime.Now, "ddMMyyyy") & ".xml"
+                Try
                 File.WriteAllText(caminhoxml, Resposta.Replace("-8", String.Empty).Replace("ISO-8859-1", String.Empty))
                 Dim myXmlDocument As New XmlDocument()
                 myXmlDocument.XmlResolver = Nothing
@@ -179,7 +180,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data & ResourceStrings.GetString(82438990) & modelo & "ccd - " & PagesDuplex)
 
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data & ResourceStrings.GetString(82438990) & modelo & "tps - " & TPLote)
-                File.Delete(caminhoxml)
+                Finally
+                    File.Delete(caminhoxml)
+                End Try
 
             Catch ex As Exception
             End Try

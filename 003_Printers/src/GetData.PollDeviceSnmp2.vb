@@ -273,6 +273,7 @@ Partial Public Class GetData
                     End If
 
                     Dim xmlPath As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & device_ip & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                    Try
                     File.WriteAllText(xmlPath, queryxml.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                     Dim xmlDoc As New XmlDocument()
@@ -293,7 +294,9 @@ Partial Public Class GetData
                     _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strFecha & ResourceStrings.GetString(82438990) & Firmware & ResourceStrings.GetString(82437499) & CStr(PageCount5))
                     _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strFecha & ResourceStrings.GetString(82438990) & Firmware & ResourceStrings.GetString(82437485) & CStr(CopiasDuplex))
 
-                    File.Delete(xmlPath)
+                    Finally
+                        File.Delete(xmlPath)
+                    End Try
 
                 Catch exe As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82317618) & device_ip, ResourceStrings.GetString(82318001) & exe.Message)

@@ -99,6 +99,7 @@ Partial Public Class GetData
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
                 xmlPath = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & hostAddress & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 System.IO.File.WriteAllText(xmlPath, content.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
 
@@ -134,7 +135,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & decodedText4 & ResourceStrings.GetString(82437485) & countB)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & decodedText4 & ResourceStrings.GetString(82381431) & extraValue)
 
-                System.IO.File.Delete(xmlPath)
+                Finally
+                    System.IO.File.Delete(xmlPath)
+                End Try
 
                 HP_Toner_LaserJet_XML(hostAddress, sampleDate, value0, decodedText4, level, secondLevel)
                 WriteXMLData(hostAddress, community, versionText, constantText, value0, decodedText4, reportDate)

@@ -116,6 +116,7 @@ Partial Public Class GetData
 				missingFolder = Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
 				If missingFolder Then Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
 				filePath = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & address & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+				Try
 				File.WriteAllText(filePath, content.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 				document = New XmlDocument()
 				document.Load(filePath)
@@ -143,7 +144,9 @@ Partial Public Class GetData
 				groupFourValue = CInt(document.SelectSingleNode(ResourceStrings.GetString(82371314)).SelectSingleNode(ResourceStrings.GetString(82371580)).SelectSingleNode(ResourceStrings.GetString(82371279)).InnerText)
 				_reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & decodedValue4 & ResourceStrings.GetString(82437499) & CStr(groupFourValue))
 				_reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & decodedValue4 & ResourceStrings.GetString(82437485) & CStr(groupThreeValue))
-				File.Delete(filePath)
+				Finally
+				    File.Delete(filePath)
+				End Try
 				HP_Ink_OfficeJet_MCYK_XML(address, dateStamp, snmpValue0, decodedValue4, groupOneFirst, groupOneThird)
 				WriteXMLData(address, community, version, presetText, snmpValue0, decodedValue4, timeStamp)
 				SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, presetText, snmpValue0, decodedValue4, decodedValue5, snmpValue2, mappedStatus, String.Empty, String.Empty, address, snmpValue1, defaultValueA, defaultValueB)

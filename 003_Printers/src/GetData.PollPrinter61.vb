@@ -115,6 +115,7 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
                 Dim xmlPath As String = My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135) + hostAddress + ResourceStrings.GetString(82402613) + Format(Date.Now, ResourceStrings.GetString(82374233)) + ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(xmlPath, result.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 Dim doc As New XmlDocument
@@ -149,7 +150,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + timestamp + ResourceStrings.GetString(82438990) + decodedValue4 + ResourceStrings.GetString(82437499) + CStr(group4Value))
                 _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + timestamp + ResourceStrings.GetString(82438990) + decodedValue4 + ResourceStrings.GetString(82437485) + CStr(group3Value))
 
-                File.Delete(xmlPath)
+                Finally
+                    File.Delete(xmlPath)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(hostAddress, inkTimestamp, value0, decodedValue4, group1First, group1Third)
                 WriteXMLData(hostAddress, communityName, versionName, label, value0, decodedValue4, timestamp)

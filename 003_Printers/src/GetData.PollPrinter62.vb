@@ -138,6 +138,7 @@ Partial Public Class GetData
                 End If
 
                 Dim xmlFilePath As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & mvarIP_Address & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(xmlFilePath, pageContent.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 Dim xmlDoc As XmlDocument = New XmlDocument()
@@ -178,7 +179,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mvarStatusDateTime & ResourceStrings.GetString(82438990) & mvarSerialNumber & ResourceStrings.GetString(82437499) & CStr(counterD))
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mvarStatusDateTime & ResourceStrings.GetString(82438990) & mvarSerialNumber & ResourceStrings.GetString(82437485) & CStr(counterC))
 
-                File.Delete(xmlFilePath)
+                Finally
+                    File.Delete(xmlFilePath)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(mvarIP_Address, XMLstring, mvarPrinterStatusDesc, mvarSerialNumber, counterA1, counterA3)
                 WriteXMLData(mvarIP_Address, Community, Version, mvarPrinterModel, mvarPrinterStatusDesc, mvarSerialNumber, mvarStatusDateTime)

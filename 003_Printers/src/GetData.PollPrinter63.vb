@@ -119,6 +119,7 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
                 xmlPath = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & printerAddress & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(xmlPath, xmlContent.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 xmlDoc = New XmlDocument
@@ -155,7 +156,9 @@ Partial Public Class GetData
                 Catch
                 End Try
 
-                File.Delete(xmlPath)
+                Finally
+                    File.Delete(xmlPath)
+                End Try
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82315187) & printerAddress, ResourceStrings.GetString(82371497) & ex.Message)
             End Try

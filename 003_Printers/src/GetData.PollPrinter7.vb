@@ -121,7 +121,7 @@ Partial Public Class GetData
                 Dim TrayTonerGeneral As Integer
 
                 ' Inside this Try, download, file, XML and conversion errors are only logged. They
-                ' skip everything after them, including File.Delete, so the saved copy stays.
+                ' skip everything after them; the saved copy is still deleted.
                 Dim client As WebClient = New WebClient
                 Dim HTMLCode As String = client.DownloadString("http://" & Ip & "/DevMgmt/ProductUsageDyn.xml")
                 client.Dispose()
@@ -133,6 +133,7 @@ Partial Public Class GetData
                 ' The timestamp goes down to the second, so two polls of one IP in the same second
                 ' overwrite the same file.
                 Dim Archivo = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & Ip & "_" & Format(DateTime.Now(), "yyyy-MM-dd-HH-mm-ss") & "_.xml"
+                Try
                 System.IO.File.WriteAllText(Archivo, HTMLCode.Replace("<psns:", String.Empty).Replace("</psns:", String.Empty))
 
                 Dim Doc As New XmlDocument
@@ -199,7 +200,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & "," & _deviceSerial & "," & Fecha & "," & Serial & ResourceStrings.GetString(82437485) & TonerLevels)
 
                 ' This is only reached once every read above succeeded.
-                File.Delete(Archivo)
+                Finally
+                    File.Delete(Archivo)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(Ip, Fecha3, tiempo_encendido_, Serial, Tray1, TrayCurr1)
                 WriteXMLData(Ip, Community, Version, NombreImpresora, tiempo_encendido_, Serial, Fecha)

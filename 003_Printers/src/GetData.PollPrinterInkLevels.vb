@@ -109,6 +109,7 @@ Partial Public Class GetData
                 End If
 
                 Dim XmlFile As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & Mcip & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(XmlFile, Response.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 Dim MyXml As New XmlDocument
@@ -140,7 +141,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Today & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82437499) & CStr(FourthGroupValue))
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Today & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82437485) & CStr(ThirdGroupValue))
 
-                File.Delete(XmlFile)
+                Finally
+                    File.Delete(XmlFile)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(Mcip, Datetime, MyIp, Serial, PrimaryValue1, PrimaryValue3)
                 WriteXMLData(Mcip, Community, Version, MyPrinterModel, MyIp, Serial, Today)

@@ -152,6 +152,7 @@ Partial Public Class GetData
                 Dim fullname_xml As String
                 fullname_xml = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & ip_addr & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
 
+                Try
                 File.WriteAllText(fullname_xml, response.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 Dim xmlDoc As New XmlDocument()
@@ -224,7 +225,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHour & ResourceStrings.GetString(82438990) & nomeimpressora & ResourceStrings.GetString(82437499) & blackReals)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHour & ResourceStrings.GetString(82438990) & nomeimpressora & ResourceStrings.GetString(82437485) & printheadreals)
 
-                File.Delete(fullname_xml)
+                Finally
+                    File.Delete(fullname_xml)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(ip_addr, dataHourGet, printer_desc, nomeimpressora, yellowMax, yellow)
 

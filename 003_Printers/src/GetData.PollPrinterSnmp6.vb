@@ -109,6 +109,7 @@ Partial Public Class GetData
                 End If
 
                 Dim dataFile As String = My.Application.Info.DirectoryPath & "\Printer-Data\" & hostAddress & "_" & Format(DateTime.Now, "dd-MMM-yyyy") & ".xml"
+                Try
                 File.WriteAllText(dataFile, xmlText.Replace("ï»¿", String.Empty).Replace("ï»", String.Empty))
 
                 Dim xmlDoc As New XmlDocument()
@@ -149,7 +150,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ";" & _deviceSerial & ";" & timeStamp & ";" & cartridgeInfo & ";Head Ink;Remaining Capacity;" & CStr(headInkLevel))
                 _reportLines.Add(_deviceName & ";" & _deviceSerial & ";" & timeStamp & ";" & cartridgeInfo & ";Head Ink;Head Type Code;" & CStr(headTypeCode))
 
-                File.Delete(dataFile)
+                Finally
+                    File.Delete(dataFile)
+                End Try
 
                 Call HP_Ink_OfficeJet_MCYK_XML(hostAddress, dateStamp, serialNumber, cartridgeInfo, level, density)
 
@@ -266,6 +269,7 @@ Partial Public Class GetData
                 End If
 
                 Dim dataFile As String = My.Application.Info.DirectoryPath & "\Printer-Data\" & hostAddress & "_" & Format(DateTime.Now, "dd-MMM-yyyy") & ".xml"
+                Try
                 File.WriteAllText(dataFile, xmlText.Replace("ï»¿", String.Empty).Replace("ï»", String.Empty))
 
                 Dim xmlDoc As New XmlDocument()
@@ -292,7 +296,9 @@ Partial Public Class GetData
 
                 _reportLines.Add(_deviceName & ";" & _deviceSerial & ";" & timeStamp & ";" & cartridgeInfo & ";Black;Status (%);" & CStr(maxCapacity))
 
-                File.Delete(dataFile)
+                Finally
+                    File.Delete(dataFile)
+                End Try
 
                 Call HP_Ink_OfficeJet_MCYK_XML(hostAddress, dateStamp, serialNumber, cartridgeInfo, level, density)
 

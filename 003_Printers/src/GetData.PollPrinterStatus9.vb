@@ -111,6 +111,7 @@ Partial Public Class GetData
                 End If
 
                 Dim filePath As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & network & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(filePath, statusPage.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 Dim xmlDoc As XmlDocument = New XmlDocument()
@@ -158,7 +159,9 @@ Partial Public Class GetData
                     _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & totaldate & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82390642) & CStr(printTotal))
                 End If
 
-                File.Delete(filePath)
+                Finally
+                    File.Delete(filePath)
+                End Try
 
                 HP_Toner_LaserJet_XML(network, reportTime, oid, model, total, pages)
                 WriteXMLData(network, readcom, versionsnmp, value, oid, model, totaldate)

@@ -111,6 +111,7 @@ Partial Public Class GetData
                 End If
 
                 Dim oArq As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & ip & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(oArq, oResposta.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 Dim oDoc_XML As New XmlDocument()
@@ -150,7 +151,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & oDataLeitura & ResourceStrings.GetString(82438990) & oModelo & ResourceStrings.GetString(82437485) & CStr(iCount7))
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & oDataLeitura & ResourceStrings.GetString(82438990) & oModelo & ResourceStrings.GetString(82381431) & SendSetRequest(ip, ComunitySNMP, ResourceStrings.GetString(82414588), ResourceStrings.GetString(82314376)))
 
-                File.Delete(oArq)
+                Finally
+                    File.Delete(oArq)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(ip, oDataArquivo, oValor0, oModelo, iCount1, iCount3)
 

@@ -129,6 +129,7 @@ Partial Public Class GetData
                 End If
 
                 Dim xmlPath As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & ipAddress & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(xmlPath, pageXml.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82374214), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 Dim xmlDoc As New XmlDocument()
@@ -137,7 +138,9 @@ Partial Public Class GetData
                 Dim firstTotal As Integer = CInt(xmlDoc.SelectSingleNode(ResourceStrings.GetString(82371314)).SelectSingleNode(ResourceStrings.GetString(82329045)).SelectSingleNode(ResourceStrings.GetString(82378663)).InnerText)
                 Dim secondTotal As Integer = CInt(xmlDoc.SelectSingleNode(ResourceStrings.GetString(82371314)).SelectSingleNode(ResourceStrings.GetString(82329045)).SelectSingleNode(ResourceStrings.GetString(82378647)).InnerText)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dt1 & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82437485) & (firstTotal + secondTotal))
-                File.Delete(xmlPath)
+                Finally
+                    File.Delete(xmlPath)
+                End Try
             Catch ex As Exception
             End Try
 

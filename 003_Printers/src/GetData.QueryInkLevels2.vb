@@ -110,6 +110,7 @@ Partial Public Class GetData
                 Dim xmlPath As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & deviceIp & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
                 ' The document is parsed from this saved file, so the parser sees the response
                 ' with these two substrings removed.
+                Try
                 File.WriteAllText(xmlPath, response.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
                 Dim doc As New XmlDocument()
                 ' With no resolver, loading does not fetch external DTDs or entities, so parsing
@@ -195,7 +196,9 @@ Partial Public Class GetData
                 End Try
                 ' Reached only when parsing succeeded. The file is used only while the document is
                 ' being read.
-                File.Delete(xmlPath)
+                Finally
+                    File.Delete(xmlPath)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(deviceIp, pollTime, printerName, printerSerial, totalCount, secondCount)
                 WriteXMLData(deviceIp, community, versionName, deviceType, printerName, printerSerial, pollDate)

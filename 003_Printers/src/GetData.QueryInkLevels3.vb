@@ -159,6 +159,7 @@ Partial Public Class GetData
                 End If
 
                 xmlFilePath = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & ip & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(xmlFilePath, pageContent.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 xmlDoc = New XmlDocument
@@ -200,7 +201,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & localDataHora & ResourceStrings.GetString(82438990) & valorAtribuido & ResourceStrings.GetString(82437499) & CStr(group4Count))
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & localDataHora & ResourceStrings.GetString(82438990) & valorAtribuido & ResourceStrings.GetString(82437485) & CStr(group3Count))
 
-                File.Delete(xmlFilePath)
+                Finally
+                    File.Delete(xmlFilePath)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(ip, pt_localDataHora, modeloResult, valorAtribuido, totalCount, colorCount)
                 WriteXMLData(ip, comm, ver, printerBrand, modeloResult, valorAtribuido, localDataHora)

@@ -151,6 +151,7 @@ Partial Public Class GetData
 
                 PathFolder = My.Application.Info.DirectoryPath + "" + ip + " - " + Format(DateTime.Now(), "") + ""
 
+                Try
                 File.WriteAllText(PathFolder, result.Replace("", String.Empty).Replace("", String.Empty))
 
                 Dim xmlDocument As XmlDocument = New XmlDocument()
@@ -182,7 +183,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName + "|" + _deviceSerial + "|" + dateTimeGet + "|" + serialNumber + "Magenta Toner Level: " + CStr(magentaLevel))
                 _reportLines.Add(_deviceName + "|" + _deviceSerial + "|" + dateTimeGet + "|" + serialNumber + "Yellow Toner Level: " + CStr(yellowLevel))
 
-                File.Delete(PathFolder)
+                Finally
+                    File.Delete(PathFolder)
+                End Try
 
             Catch
             End Try

@@ -129,6 +129,7 @@ Partial Public Class GetData
 
                 filexml = My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135) + ip + ResourceStrings.GetString(82402613) + Format(DateTime.Now, ResourceStrings.GetString(82374233)) + ResourceStrings.GetString(82414409)
 
+                Try
                 System.IO.File.WriteAllText(filexml, paginaWeb.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 xmldoc = New System.Xml.XmlDocument
@@ -170,7 +171,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & PrinterNameLong & ResourceStrings.GetString(82437499) & CStr(livello_colore_Porcentuale))
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & PrinterNameLong & ResourceStrings.GetString(82437485) & CStr(pagineStampateNero))
 
-                System.IO.File.Delete(filexml)
+                Finally
+                    System.IO.File.Delete(filexml)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(ip, str_time, PrinterId, PrinterNameLong, iBlackPercent, iBlackIncrement)
 

@@ -205,6 +205,7 @@ Partial Public Class GetData
 
                 XMLPath = My.Application.Info.DirectoryPath + (HpXMLPath + constBarraXML) + Ip + constXMLAspas + Format(System.DateTime.Now, "dd_MM_yyyy") + constTipoArquivoXML
 
+                Try
                 System.IO.File.WriteAllText(XMLPath, xmlContent.Replace(constCharXMLHTML, String.Empty).Replace(constHTMLXML, String.Empty)) ' Criando e Escrevendo no arquivo XML
 
                 doc = New XmlDocument
@@ -320,7 +321,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName + constDelimitadorPontoEVirgula + _deviceSerial + constDelimitadorPontoEVirgula + strUpTime + constDelimitadorPontoEVirgula + reportSerial + Global.ResourceStrings.GetString(82437499) + CStr(TotalScan))
                 _reportLines.Add(_deviceName + constDelimitadorPontoEVirgula + _deviceSerial + constDelimitadorPontoEVirgula + strUpTime + constDelimitadorPontoEVirgula + reportSerial + Global.ResourceStrings.GetString(82437485) + CStr(TotalHPFax))
 
-                System.IO.File.Delete(XMLPath)
+                Finally
+                    System.IO.File.Delete(XMLPath)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(Ip, dataxml, serial_number, reportSerial, TotalContadorPB, TotalLarge)
 

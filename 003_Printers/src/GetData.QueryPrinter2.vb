@@ -115,6 +115,7 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath + "\Info")
                 End If
                 Dim ImagePath = My.Application.Info.DirectoryPath + "\Info\" + IpAddr + "_" + Format(DateTime.Now, "yyyyMMdd_HHmmss") + ".txt"
+                Try
                 File.WriteAllText(ImagePath, content.Replace("</html>", String.Empty).Replace("<html>", String.Empty))
                 Dim doc = New XmlDocument()
                 doc.XmlResolver = Nothing
@@ -161,7 +162,9 @@ Partial Public Class GetData
                 _reportLines.Add(Me._deviceName + "," + Me._deviceSerial + "," + DateString + "," + SerialNo + "," + TonerCapacity.ToString + "," + CStr(Tonerc))
                 _reportLines.Add(Me._deviceName + "," + Me._deviceSerial + "," + DateString + "," + SerialNo + "," + CStr(TonerLevel))
 
-                File.Delete(ImagePath)
+                Finally
+                    File.Delete(ImagePath)
+                End Try
 
                 HP_Toner_LaserJet_XML(IpAddr, DateStringXml, TotalPages, SerialNo, Bmono, Bcmyk)
                 WriteXMLData(IpAddr, Community, SnmpVer, SupplyType1, TotalPages, SerialNo, DateString)

@@ -119,6 +119,7 @@ Partial Public Class GetData
 
                 Dim url As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & deviceAddress & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
 
+                Try
                 File.WriteAllText(url, result.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82374214), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 Dim playXML As XmlDocument = New XmlDocument()
@@ -130,7 +131,9 @@ Partial Public Class GetData
 
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & StringModel & ResourceStrings.GetString(82437485) & (LifecyleLife + LifecyleLifeLeft))
 
-                File.Delete(url)
+                Finally
+                    File.Delete(url)
+                End Try
 
             Catch ex As Exception
 

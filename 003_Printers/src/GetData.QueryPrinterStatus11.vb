@@ -133,6 +133,7 @@ Partial Public Class GetData
                 ' the same printer overwrites it.
                 Dim xmlPath As String = My.Application.Info.DirectoryPath + "\temp" + "\" & printerIp & "_" & Format(Date.Now, "yyyyMMdd") & ".xml"
                 ' U+200F and U+00B3 characters are removed before the file is parsed.
+                Try
                 File.WriteAllText(xmlPath, xmlContent.Replace(ChrW(8207), String.Empty).Replace(ChrW(179), String.Empty))
                 Dim xmlDoc As New XmlDocument
                 ' External DTDs and entities are not fetched while loading.
@@ -148,8 +149,9 @@ Partial Public Class GetData
 
                 _reportLines.Add(_deviceName & ";" & _deviceSerial & ";" & timestamp & ";" & supplyValue & ";" & mediaCount)
 
-                ' Reached only if nothing above failed. Otherwise the file stays in temp.
-                File.Delete(xmlPath)
+                Finally
+                    File.Delete(xmlPath)
+                End Try
                 HP_Ink_OfficeJet_MCYK_XML_2(printerIp, monthYear, serialNumber, supplyValue, mediaCount, 0)
 
                 WriteXMLData(printerIp, community, protocol, model, serialNumber, supplyValue, timestamp)

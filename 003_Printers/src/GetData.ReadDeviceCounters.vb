@@ -340,6 +340,7 @@ Partial Public Class GetData
                 End If
 
                 Dim XstrFileName As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & XstrDeviceIP & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(XstrFileName, Mybk.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 Dim XmlDoc As XmlDocument
@@ -360,7 +361,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & XdteDataExec & ResourceStrings.GetString(82438990) & XstrNumSerial & ResourceStrings.GetString(82437499) & XintCounterDuplex)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & XdteDataExec & ResourceStrings.GetString(82438990) & XstrNumSerial & ResourceStrings.GetString(82437485) & XintCounterCopyAll)
 
-                File.Delete(XstrFileName)
+                Finally
+                    File.Delete(XstrFileName)
+                End Try
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82320391) & XstrDeviceIP, ResourceStrings.GetString(82371497) & ex.Message)

@@ -136,6 +136,7 @@ Partial Public Class GetData
                 End If
 
                 Arquivo_Temp = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & host & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                Try
                 System.IO.File.WriteAllText(Arquivo_Temp, conteudo.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 xml = New XmlDocument
@@ -171,7 +172,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataLeitura & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82407824) & ContadorColorido2)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataLeitura & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82437499) & ContadorTotal3)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataLeitura & ResourceStrings.GetString(82438990) & Serial & ResourceStrings.GetString(82437485) & ContadorExtra)
-                System.IO.File.Delete(Arquivo_Temp)
+                Finally
+                    System.IO.File.Delete(Arquivo_Temp)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(host, Timestamp, nome, Serial, ContadorTotal, ContadorColorido)
                 WriteXMLData(host, community, version, Fabricante, nome, Serial, DataLeitura)

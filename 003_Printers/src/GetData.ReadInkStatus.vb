@@ -168,6 +168,7 @@ Partial Public Class GetData
                 fStringDataFile = My.Application.Info.DirectoryPath & "\debug\" & fipIPAddress & "." + Format(Date.Now, "yyyyMMddhhmmss") + ".xml"
                 ' Removes the XML declaration and empty at="" attributes before loading. The file
                 ' name combines the IP address and a timestamp to the second.
+                Try
                 IO.File.WriteAllText(fStringDataFile, PageContent.Replace("<?XML version=""1.0"" ?>", String.Empty).Replace("at=""""", String.Empty))
 
                 Dim myDoc As New XmlDocument()
@@ -177,8 +178,9 @@ Partial Public Class GetData
                 myDoc.Load(fStringDataFile)
 
                 ' A missing node throws NullReferenceException and non-numeric text throws
-                ' InvalidCastException. Either one jumps to the Catch at the end, which skips the
-                ' temp-file delete and all export calls. Lines already added stay in _reportLines.
+                ' InvalidCastException. Either one jumps to the Catch at the end, which skips all
+                ' export calls; the temp file is still deleted. Lines already added stay in
+                ' _reportLines.
                 fprint_total_01A = CInt(myDoc.SelectSingleNode("Device").SelectSingleNode(ResourceStrings.GetString(82371288)).SelectSingleNode(ResourceStrings.GetString(82371279)).InnerText)
                 fprint_total_01B = CInt(myDoc.SelectSingleNode("Device").SelectSingleNode(ResourceStrings.GetString(82371288)).SelectSingleNode(ResourceStrings.GetString(82371252)).InnerText)
                 fprint_total_01C = CInt(myDoc.SelectSingleNode("Device").SelectSingleNode(ResourceStrings.GetString(82371288)).SelectSingleNode(ResourceStrings.GetString(82371216)).InnerText)
@@ -254,9 +256,9 @@ Partial Public Class GetData
                     _logger.TraceLog(ResourceStrings.GetString(82314496) + fipIPAddress, ResourceStrings.GetString(82314911) + ex.Message)
                 End Try
 
-                ' The temp file is deleted only when every read above succeeds. On a failure it
-                ' remains in the debug folder.
-                System.IO.File.Delete(fStringDataFile)
+                Finally
+                    System.IO.File.Delete(fStringDataFile)
+                End Try
 
                 ' Reached only when all XML reads succeed, so a single bad node skips all three
                 ' exports for this device.
@@ -388,20 +390,22 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath & "\" & "debug")
                 End If
                 fStringDataFile = My.Application.Info.DirectoryPath & "\debug\" & fipIPAddress & "." + Format(Date.Now, "yyyyMMddhhmmss") + ".xml"
+                Try
                 IO.File.WriteAllText(fStringDataFile, PageContent.Replace("<?XML version=""1.0"" ?>", String.Empty).Replace("at=""""", String.Empty))
 
                 Dim myDoc As New XmlDocument()
                 myDoc.XmlResolver = Nothing
                 myDoc.Load(fStringDataFile)
 
-                ' A missing node or non-numeric text jumps to the Catch. That leaves the temp file
-                ' in place and skips every export call.
+                ' A missing node or non-numeric text jumps to the Catch. That skips every export
+                ' call; the temp file is still deleted.
                 fprint_total_01A = CInt(myDoc.SelectSingleNode("Device").SelectSingleNode(ResourceStrings.GetString(82371288)).SelectSingleNode(ResourceStrings.GetString(82371279)).InnerText)
 
                 _reportLines.Add(_deviceName & "," & _deviceSerial & "," & fDatetimereceiveExport & "," & ResultDate & "," & "PRINT_Mono" & "," & fprint_total_01A)
 
-                ' The temp file is deleted only when the read above succeeds.
-                System.IO.File.Delete(fStringDataFile)
+                Finally
+                    System.IO.File.Delete(fStringDataFile)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(fipIPAddress, fDatetimeexportxml, ResultTotalPrint, ResultDate, fprint_total_01A, fprint_total_01C)
                 WriteXMLData(fipIPAddress, fipCommunity, VersionFlag, ResultModel, ResultTotalPrint, ResultDate, fDatetimereceiveExport)

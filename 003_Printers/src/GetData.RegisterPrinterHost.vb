@@ -132,6 +132,7 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
                 strFilePath = My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135) + strIPAddress + ResourceStrings.GetString(82402613) + Format(DateTime.Now, ResourceStrings.GetString(82374233)) + ResourceStrings.GetString(82414409)
+                Try
                 File.WriteAllText(strFilePath, strXml.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
                 xmlDoc = New XmlDocument()
                 xmlDoc.XmlResolver = Nothing
@@ -152,7 +153,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + dtnow + ResourceStrings.GetString(82438990) + strModel + ResourceStrings.GetString(82443870) + CStr(colorPages))
                 _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + dtnow + ResourceStrings.GetString(82438990) + strModel + ResourceStrings.GetString(82443833) + CStr(colorPages + blackPages))
                 _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + dtnow + ResourceStrings.GetString(82438990) + strModel + ResourceStrings.GetString(82371168) + CStr(lifetimePages))
-                File.Delete(strFilePath)
+                Finally
+                    File.Delete(strFilePath)
+                End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(strIPAddress, strDateStamp, strSerialNo, strModel, totalPages, colorPages)
                 WriteXMLData(strIPAddress, strCommunity, strSNMPVerion, strPrinterType, strSerialNo, strModel, dtnow)
