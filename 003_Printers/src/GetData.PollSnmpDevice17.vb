@@ -308,6 +308,7 @@ Partial Public Class GetData
 
                 caminhoArquivo = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & sIP & ResourceStrings.GetString(82402613) & Format(DateTime.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
 
+                Try
                 File.WriteAllText(caminhoArquivo, xmlResposta.Replace(ResourceStrings.GetString(82374220), String.Empty).Replace(ResourceStrings.GetString(82370823), String.Empty))
 
                 xmlDoc = New XmlDocument()
@@ -335,13 +336,13 @@ Partial Public Class GetData
                 Me._reportLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataatual & ResourceStrings.GetString(82438990) & modelo & ResourceStrings.GetString(82437499) & CStr(contadorExtra2))
                 Me._reportLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & dataatual & ResourceStrings.GetString(82438990) & modelo & ResourceStrings.GetString(82437485) & CStr(contadorSoma))
 
+                Finally
+                    File.Delete(caminhoArquivo)
+                End Try
+
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82378619) & sIP,
                                  ResourceStrings.GetString(82371497) & ex.Message)
-            Finally
-                If caminhoArquivo IsNot Nothing AndAlso File.Exists(caminhoArquivo) Then
-                    File.Delete(caminhoArquivo)
-                End If
             End Try
 
             Try
