@@ -232,17 +232,27 @@ Partial Public Class GetData
                     _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeNow & ResourceStrings.GetString(82438990) & serialNumb & ResourceStrings.GetString(82376607) & secureExtraValue2)
                     _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTimeNow & ResourceStrings.GetString(82438990) & serialNumb & ResourceStrings.GetString(82376580) & secureExtraValue3)
 
+                    connect = False
+
                 Catch ex As Exception
 
                     connect = True
+
+                    _errorLog.Add(ResourceStrings.GetString(82438662))
+                    _errorLog.Add(Format(DateTime.Now(), ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & printerIp)
+                    _errorLog.Add(Format(DateTime.Now(), ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                    _errorLog.Add(ResourceStrings.GetString(82438662))
+                    GravaLogError()
 
                 End Try
 
             End If
 
-            StoreTonerPercent(printerIp, securGroup, versionSNMP, nameToDiplay, counterLife, counterLife, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), ResourceStrings.GetString(82372650), _dh.Toner, _dh.Color_Black, sysInf, ResourceStrings.GetString(82433432), _deviceSerial, serialNumb)
-            StoreTonerPercent(printerIp, securGroup, versionSNMP, nameToDiplay, counterLife, counterLife, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), String.Empty, _dh.Fuser, _dh.Color_Na, sysInf, ResourceStrings.GetString(82433432), _deviceSerial, serialNumb)
-            StoreTonerPercent(printerIp, securGroup, versionSNMP, nameToDiplay, counterLife, counterLife, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), String.Empty, _dh.Maintenance_Kit, _dh.Color_Na, sysInf, ResourceStrings.GetString(82433432), _deviceSerial, serialNumb)
+            If connect.Equals(False) Then
+                StoreTonerPercent(printerIp, securGroup, versionSNMP, nameToDiplay, counterLife, counterLife, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), ResourceStrings.GetString(82372650), _dh.Toner, _dh.Color_Black, sysInf, ResourceStrings.GetString(82433432), _deviceSerial, serialNumb)
+                StoreTonerPercent(printerIp, securGroup, versionSNMP, nameToDiplay, counterLife, counterLife, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), String.Empty, _dh.Fuser, _dh.Color_Na, sysInf, ResourceStrings.GetString(82433432), _deviceSerial, serialNumb)
+                StoreTonerPercent(printerIp, securGroup, versionSNMP, nameToDiplay, counterLife, counterLife, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), String.Empty, _dh.Maintenance_Kit, _dh.Color_Na, sysInf, ResourceStrings.GetString(82433432), _deviceSerial, serialNumb)
+            End If
 
             Alertas = GetDeviceAlerts(printerIp, securGroup, versionSNMP)
             Eventos = _deviceEvents.GetDeviceAlerts(printerIp, securGroup, versionSNMP, serialNumb, _deviceName, _deviceSerial, counterLife)
