@@ -110,7 +110,7 @@ Partial Public Class GetData
 
             'os toners aparecem em forma de texto possuindo cor e abreviacao
             Dim tipo_toner As String = String.Empty
-            Dim Toner As String = (result.Pdu.VbList(3).Value.ToString)
+            Dim Toner As String = (result.Pdu.VbList(9).Value.ToString)
             ' A value matching none of these cases leaves tipo_toner empty.
             Select Case Toner
                 Case "1"
