@@ -143,9 +143,10 @@ Partial Public Class GetData
 
                 ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptDeviceCertificate
 
-                Dim wc As New WebClient()
-                Dim Resposta As String = wc.DownloadString("https://" & IP & "/xerox/clienteXerox/syspage")
-                wc.Dispose()
+                Dim Resposta As String
+                Using wc As New WebClient()
+                    Resposta = wc.DownloadString("https://" & IP & "/xerox/clienteXerox/syspage")
+                End Using
 
                 If Directory.Exists(My.Application.Info.DirectoryPath & "\crm").Equals(False) Then
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath & "\crm")
@@ -153,7 +154,7 @@ Partial Public Class GetData
 
                 Dim caminhoxml As String = My.Application.Info.DirectoryPath & "\crm\" & IP & "_" & Format(DateTime.Now, "ddMMyyyy") & ".xml"
                 Try
-                File.WriteAllText(caminhoxml, Resposta.Replace("-8", String.Empty).Replace("ISO-8859-1", String.Empty))
+                File.WriteAllText(caminhoxml, Resposta.Replace("-8", String.Empty).Replace("ISO859-1", "UTF-8"))
                 Dim myXmlDocument As New XmlDocument()
                 myXmlDocument.XmlResolver = Nothing
                 myXmlDocument.Load(caminhoxml)
@@ -172,7 +173,7 @@ Partial Public Class GetData
                     Total = TPLote
                 End If
 
-                If _deviceName.ToUpper().Equals("HP LASERJET 700 MFP M725f") And Total < TPLote Then
+                If _deviceName.ToUpper().Equals("HP LASERJET 700 MFP M725F") And Total < TPLote Then
                     Total = TPLote
                 End If
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data & ResourceStrings.GetString(82438990) & modelo & "sclc - " & TotalBlackPagesLot)
