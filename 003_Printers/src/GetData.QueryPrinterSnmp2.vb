@@ -90,16 +90,21 @@ Partial Public Class GetData
             Dim AssetTag_VS2 As String
             Dim PageCounter_VS2 As Integer = 0
 
-            ' Any failure here leaves the page count at 0, and 0 is then written as if it were a
-            ' reading. This includes a reply with no carriage return, where stringT(1) is out of
+            ' Any failure here is logged and ends the poll, so no page count is written. This
+            ' includes a reply with no carriage return, where stringT(1) is out of
             ' range, or non-numeric text.
             Try
                 Dim stringT() As String = Web_Request(ResourceStrings.GetString(82381403) & printerIP & ResourceStrings.GetString(82377966), ResourceStrings.GetString(82314025)).ToString.Split(vbCr)
                 ' Keeps only the text before the first period of the second line.
                 Dim stringT1() As String = stringT(1).Split("."c)
                 PageCounter_VS2 = CInt(stringT1(0).Replace(ResourceStrings.GetString(82402764), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty))
-            Catch
-
+            Catch exPage As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & printerIP)
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & exPage.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
+                Exit Sub
             End Try
             SerialNumber_VS2 = HexToString(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
             defaultText = ResourceStrings.GetString(82433432)
@@ -119,7 +124,7 @@ Partial Public Class GetData
             HP_TonerOnly_Black_SNMP(printerIP, strCommunity, strVersion, _deviceName, _deviceSerial, printerModel, nextCheck, PageCounter_VS2, 0)
 
             ' Both wear readings share one Try. A failure in the maintenance kit therefore skips
-            ' the paper feed too, and nothing is logged.
+            ' the paper feed too, and the error is logged.
             Try
                 'Print Cartridge (maintenance Kit)
                 Dim typeA As String = String.Empty
@@ -133,7 +138,7 @@ Partial Public Class GetData
                 typeD = _dh.Maintenance_Kit
                 ' current / max * 100 uses floating division, then CInt rounds half to even. For
                 ' example, 45000 / 200000 * 100 = 22.5 becomes 22. A max of 0 gives Infinity or
-                ' NaN, and CInt throws, which lands in the empty Catch. The result can exceed 100
+                ' NaN, and CInt throws, which lands in the Catch below. The result can exceed 100
                 ' when current is above max.
                 typeE = CInt(CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 10), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
                 ' Commas in the kit name are turned into spaces before the name is joined into the
@@ -147,7 +152,12 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateStamp & ResourceStrings.GetString(82438990) & nextCheck & ResourceStrings.GetString(82438990) & PageCounter_VS2 & ResourceStrings.GetString(82438990) & typeA & ResourceStrings.GetString(82438990) & typeB & ResourceStrings.GetString(82438990) & typeC & ResourceStrings.GetString(82438990) & typeD & ResourceStrings.GetString(82438990) & typeE & ResourceStrings.GetString(82438990) & typeF)
                 SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, printerModel, typeG, nextCheck, typeD, typeF, typeA, PageCounter_VS2, typeB, typeE)
 
-            Catch
+            Catch exWear As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & printerIP)
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & exWear.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
             End Try
 
             ' The XML is written first, so a failure there also skips SaveDeviceRecord.
