@@ -129,11 +129,7 @@ Partial Public Class GetData
 
                 Dim blackReals As Integer = 0
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
-                                                                              Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
-                                                                              Dim hostAddress As System.Net.IPAddress = Nothing
-                                                                              Return policyErrors = SslPolicyErrors.None OrElse (request IsNot Nothing AndAlso System.Net.IPAddress.TryParse(request.RequestUri.Host, hostAddress))
-                                                                          End Function
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip_addr)
 
                 Dim httpWebClient As New WebClient
 
@@ -230,10 +226,6 @@ Partial Public Class GetData
                 End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(ip_addr, dataHourGet, printer_desc, nomeimpressora, yellowMax, yellow)
-
-                WriteXMLData(ip_addr, snmpCommunity, versionSnmp, printer_brand, printer_desc, nomeimpressora, dataHour)
-
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, dataHour, printer_brand, printer_desc, nomeimpressora, nome_impressora_mac, consumable_cod, status_printer, String.Empty, String.Empty, ip_addr, consumable_serial, hp_page_1, hp_page_2)
 
             Catch errWeb As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82313796) & ip_addr, ResourceStrings.GetString(82371497) & errWeb.Message)
