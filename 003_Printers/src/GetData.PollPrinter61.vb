@@ -107,9 +107,10 @@ Partial Public Class GetData
                                                                                   Return policyErrors = SslPolicyErrors.None
                                                                               End Function
 
-                Dim webClient As New Net.WebClient
-                Dim result As String = webClient.DownloadString(ResourceStrings.GetString(82381403) + hostAddress + ResourceStrings.GetString(82370850))
-                webClient.Dispose()
+                Dim result As String
+                Using webClient As New Net.WebClient
+                    result = webClient.DownloadString(ResourceStrings.GetString(82381403) + hostAddress + ResourceStrings.GetString(82370850))
+                End Using
                 Dim exists As Boolean = Directory.Exists(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651)).Equals(False)
                 If exists Then
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
