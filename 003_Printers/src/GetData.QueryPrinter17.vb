@@ -177,7 +177,9 @@ Partial Public Class GetData
 
                 HP_Ink_OfficeJet_MCYK_XML(ip, str_time, PrinterId, PrinterNameLong, iBlackPercent, iBlackIncrement)
 
-                WriteXMLData(ip, comunidade, ver, PrinterName, PrinterId, PrinterNameLong, str_Date)
+                If writeFile Then
+                    WriteXMLData(ip, comunidade, ver, PrinterName, PrinterId, PrinterNameLong, str_Date)
+                End If
 
                 SaveInventoryReport(_deviceName, _deviceSerial, str_Date, PrinterName, PrinterId, PrinterNameLong, PrinterNameShort, statoDispositivo, StatoStampante, String.Empty, String.Empty, ip, SerialNumber, pgid, pg_type)
             Catch ex As Exception
