@@ -110,8 +110,11 @@ Partial Public Class GetData
 
                 ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, printerAddress, StringComparison.OrdinalIgnoreCase))
                 client = New WebClient
-                xmlContent = client.DownloadString(ResourceStrings.GetString(82381403) & printerAddress & ResourceStrings.GetString(82370850))
-                client.Dispose()
+                Try
+                    xmlContent = client.DownloadString(ResourceStrings.GetString(82381403) & printerAddress & ResourceStrings.GetString(82370850))
+                Finally
+                    client.Dispose()
+                End Try
 
                 folderMissing = Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
 
