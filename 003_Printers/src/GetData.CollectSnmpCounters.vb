@@ -162,9 +162,14 @@ Partial Public Class GetData
 
                 client = New WebClient()
 
-                reply = client.DownloadString(ResourceStrings.GetString(82381403) & host & ResourceStrings.GetString(82370850))
-
-                client.Dispose()
+                Try
+                    reply = client.DownloadString(ResourceStrings.GetString(82381403) & host & ResourceStrings.GetString(82370850))
+                Finally
+                    client.Dispose()
+                    SyncLock TrustedPrinterHosts
+                        TrustedPrinterHosts.Remove(host)
+                    End SyncLock
+                End Try
 
                 '##### CREATE CACHE DIRECTORY #####
                 existData = Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
