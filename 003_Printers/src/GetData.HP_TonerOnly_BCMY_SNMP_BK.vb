@@ -72,7 +72,7 @@ Partial Public Class GetData
                 SN = Response.Pdu.VbList(0).Value.ToString
                 ' Spaces are stripped and the pairs 13, 19, 05 and 11 are removed from the hex
                 ' text before it is decoded.
-                Equipamento = HexToString(StripHexPairs(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty)))
+                Equipamento = HexToString(StripHexPairs(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty), "13", "19", "05", "11"))
 
                 ' When the decoded text equals either of these object identifiers, the model field
                 ' is recorded empty.
@@ -80,7 +80,7 @@ Partial Public Class GetData
                     Equipamento = String.Empty
                 End If
 
-                CurrentToner = HexToString(StripHexPairs(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty)))
+                CurrentToner = HexToString(StripHexPairs(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty), "13", "19", "05", "11"))
                 Toner = _dh.Toner
                 Cor = _dh.Color_Black
                 ' Integer "/" yields a Double before the outer CInt rounds it. For example, 1000 /
@@ -166,13 +166,13 @@ Partial Public Class GetData
             Try
 
                 SN = Response.Pdu.VbList(0).Value.ToString
-                Equipamento = HexToString(StripHexPairs(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty)))
+                Equipamento = HexToString(StripHexPairs(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty), "13", "19", "05", "11"))
 
                 If Equipamento.Equals("1.3.6.1.4.1.366.1.11") = True Or Equipamento.Equals("1.3.6.1.4.1.641.1.5") = True Then
                     Equipamento = String.Empty
                 End If
 
-                CurrentToner = HexToString(StripHexPairs(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty)))
+                CurrentToner = HexToString(StripHexPairs(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty), "13", "19", "05", "11"))
                 Toner = _dh.Toner
                 Cor = _dh.Color_Cyan
                 TonerPercent = CInt(CInt(Response.Pdu.VbList(4).Value.ToString) / CInt(Response.Pdu.VbList(3).Value.ToString) * 100)
@@ -247,13 +247,13 @@ Partial Public Class GetData
             Try
 
                 SN = Response.Pdu.VbList(0).Value.ToString
-                Equipamento = HexToString(StripHexPairs(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty)))
+                Equipamento = HexToString(StripHexPairs(Response.Pdu.VbList(1).Value.ToString.Replace(" ", String.Empty), "13", "19", "05", "11"))
 
                 If Equipamento.Equals("1.3.6.1.4.1.366.1.11") = True Or Equipamento.Equals("1.3.6.1.4.1.641.1.5") = True Then
                     Equipamento = String.Empty
                 End If
 
-                CurrentToner = HexToString(StripHexPairs(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty)))
+                CurrentToner = HexToString(StripHexPairs(Response.Pdu.VbList(2).Value.ToString.Replace(" ", String.Empty), "13", "19", "05", "11"))
                 Toner = _dh.Toner
                 Cor = _dh.Color_Magenta
                 TonerPercent = CInt(CInt(Response.Pdu.VbList(4).Value.ToString) / CInt(Response.Pdu.VbList(3).Value.ToString) * 100)
@@ -278,13 +278,13 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' Removes the byte pairs 13, 19, 05 and 11 from a hex string, read two digits at a time.
+    ''' Removes the given byte pairs from a hex string, read two digits at a time.
     ''' </summary>
-    Private Shared Function StripHexPairs(ByVal hex As String) As String
+    Private Shared Function StripHexPairs(ByVal hex As String, ByVal ParamArray pairs() As String) As String
         Dim sb As New System.Text.StringBuilder
         For i As Integer = 0 To hex.Length - 1 Step 2
             Dim pair As String = hex.Substring(i, Math.Min(2, hex.Length - i))
-            If pair <> "13" AndAlso pair <> "19" AndAlso pair <> "05" AndAlso pair <> "11" Then sb.Append(pair)
+            If Array.IndexOf(pairs, pair) < 0 Then sb.Append(pair)
         Next
         Return sb.ToString
     End Function
