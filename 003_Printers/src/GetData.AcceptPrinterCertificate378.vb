@@ -110,6 +110,7 @@ Partial Public Class GetData
                 Dim fuser_maintain_val As Integer = QueryValueInt(ip, comm, Version, ResourceStrings.GetString(82439498))
                 Dim fuser_max_val As Integer = QueryValueInt(ip, comm, Version, ResourceStrings.GetString(82372784))
                 Dim tcm_used_val As Integer = QueryValueInt(ip, comm, Version, ResourceStrings.GetString(82372839))
+                Dim page_read As Boolean = False
 
                 Try
                     'Accept the printer's own certificate for its web page
@@ -174,11 +175,13 @@ Partial Public Class GetData
                         End If
 
                     Next
+                    page_read = True
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82317972) & ip, ex.Message)
                 End Try
 
 
+                If page_read Then
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & time_stamp_now & ResourceStrings.GetString(82438990) & media_type & ResourceStrings.GetString(82436922) & black_remaining)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & time_stamp_now & ResourceStrings.GetString(82438990) & media_type & ResourceStrings.GetString(82443894) & cyan_remaining)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & time_stamp_now & ResourceStrings.GetString(82438990) & media_type & ResourceStrings.GetString(82443870) & black_used)
@@ -196,6 +199,7 @@ Partial Public Class GetData
                 StoreTonerPercent(ip, comm, Version, poll_date, black_remaining, 0, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), String.Empty, _dh.Fuser, _dh.Color_Na, device_status, ResourceStrings.GetString(82433432), _deviceSerial, media_type)
                 StoreTonerPercent(ip, comm, Version, poll_date, black_remaining, 0, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), String.Empty, _dh.Document_Feeder, _dh.Color_Na, device_status, ResourceStrings.GetString(82433432), _deviceSerial, media_type)
                 StoreTonerPercent(ip, comm, Version, poll_date, black_remaining, 0, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), String.Empty, _dh.Clean_Document_Feeder_Rollers, _dh.Color_Na, device_status, ResourceStrings.GetString(82433432), _deviceSerial, media_type)
+                End If
 
                 WriteXMLData(ip, comm, Version, device_label, device_status, media_type, time_stamp_now)
                 SaveInventoryReport(_deviceName, _deviceSerial, time_stamp_now, device_label, device_status, media_type, active_version, traffic_info, active_status_text, String.Empty, String.Empty, ip, active_color, sqlObject_id, active_status)
