@@ -126,6 +126,7 @@ Partial Public Class GetData
                 vPageCountBlack = QueryValueInt(IpAddress, CommunityName, SnmpVersionType, ResourceStrings.GetString(82439498))
                 vPageCountColor = QueryValueInt(IpAddress, CommunityName, SnmpVersionType, ResourceStrings.GetString(82372784))
                 Dim vPageTotalPrint As Integer = QueryValueInt(IpAddress, CommunityName, SnmpVersionType, ResourceStrings.GetString(82372839))
+                Dim webCountsRead As Boolean = False
 
                 Try
 
@@ -254,6 +255,7 @@ Partial Public Class GetData
                         End If
 
                     Next
+                    webCountsRead = True
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82318265) & IpAddress, ex.Message)
@@ -261,15 +263,17 @@ Partial Public Class GetData
 
                 vGroupCountTotal = vGroupCountA + vGroupCountB
 
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82436922) & vTotalCount)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82443894) & vCounterA)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82443870) & vCounterB)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82437526) & vCounterD)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82437538) & vCounterC)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82380239) & vGroupCountTotal)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82380196) & vGroupCountA)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82380222) & vGroupCountB)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82437485) & vCounterE)
+                If webCountsRead Then
+                    _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82436922) & vTotalCount)
+                    _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82443894) & vCounterA)
+                    _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82443870) & vCounterB)
+                    _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82437526) & vCounterD)
+                    _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82437538) & vCounterC)
+                    _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82380239) & vGroupCountTotal)
+                    _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82380196) & vGroupCountA)
+                    _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82380222) & vGroupCountB)
+                    _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82437485) & vCounterE)
+                End If
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82381431) & vPageCountBlack)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82319590) & vPageTotalPrint)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateTime & ResourceStrings.GetString(82438990) & DeviceSerial & ResourceStrings.GetString(82319553) & vPageCountColor)
@@ -286,8 +290,10 @@ Partial Public Class GetData
                 StoreTonerPercent(IpAddress, CommunityName, SnmpVersionType, Date_Str, vPageCountBlack, vPageCountColor, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), String.Empty, _dh.Developer, _dh.Color_Cyan, result1, ResourceStrings.GetString(82433432), _deviceSerial, DeviceSerial)
                 StoreTonerPercent(IpAddress, CommunityName, SnmpVersionType, Date_Str, vPageCountBlack, vPageCountColor, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), String.Empty, _dh.Developer, _dh.Color_Magenta, result1, ResourceStrings.GetString(82433432), _deviceSerial, DeviceSerial)
                 StoreTonerPercent(IpAddress, CommunityName, SnmpVersionType, Date_Str, vPageCountBlack, vPageCountColor, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), String.Empty, _dh.Developer, _dh.Color_Yellow, result1, ResourceStrings.GetString(82433432), _deviceSerial, DeviceSerial)
-                StoreTonerPercent(IpAddress, CommunityName, SnmpVersionType, Date_Str, vTotalCount, 0, ResourceStrings.GetString(82410169), ResourceStrings.GetString(82410138), ResourceStrings.GetString(82410111), String.Empty, _dh.Belt, _dh.Color_Na, result1, ResourceStrings.GetString(82433432), _deviceSerial, DeviceSerial)
-                StoreTonerPercent(IpAddress, CommunityName, SnmpVersionType, Date_Str, vTotalCount, 0, ResourceStrings.GetString(82410370), ResourceStrings.GetString(82410343), ResourceStrings.GetString(82410296), String.Empty, _dh.Fuser, _dh.Color_Na, result1, ResourceStrings.GetString(82433432), _deviceSerial, DeviceSerial)
+                If webCountsRead Then
+                    StoreTonerPercent(IpAddress, CommunityName, SnmpVersionType, Date_Str, vTotalCount, 0, ResourceStrings.GetString(82410169), ResourceStrings.GetString(82410138), ResourceStrings.GetString(82410111), String.Empty, _dh.Belt, _dh.Color_Na, result1, ResourceStrings.GetString(82433432), _deviceSerial, DeviceSerial)
+                    StoreTonerPercent(IpAddress, CommunityName, SnmpVersionType, Date_Str, vTotalCount, 0, ResourceStrings.GetString(82410370), ResourceStrings.GetString(82410343), ResourceStrings.GetString(82410296), String.Empty, _dh.Fuser, _dh.Color_Na, result1, ResourceStrings.GetString(82433432), _deviceSerial, DeviceSerial)
+                End If
 
                 WriteXMLData(IpAddress, CommunityName, SnmpVersionType, Test, result1, DeviceSerial, dateTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, dateTime, Test, result1, DeviceSerial, DeviceMacAddress, mString1, vDeviceStatus, String.Empty, String.Empty, IpAddress, mString, snmpVersionText, snmpCommunityText)
