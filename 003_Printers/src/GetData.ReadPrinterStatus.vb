@@ -95,6 +95,7 @@ Partial Public Class GetData
                 firstCounter = QueryValueInt(host, community, version, ResourceStrings.GetString(82439498))
                 secondCounter = QueryValueInt(host, community, version, ResourceStrings.GetString(82372784))
                 Dim thirdCounter As Integer = QueryValueInt(host, community, version, ResourceStrings.GetString(82372839))
+                Dim countersRead As Boolean = False
                 Try
                     ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, sslPolicyErrors) sslPolicyErrors = Global.System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, host, StringComparison.OrdinalIgnoreCase))
                     Dim client As New WebClient
@@ -169,11 +170,13 @@ Partial Public Class GetData
                             blackAndColor = blackAndColor + CInt(parts(0).Trim)
                         End If
                     Next
+                    countersRead = True
                 Catch ex As Exception
                     _logger.TraceLog("SNMPv3==> " & host, ex.Message)
                 End Try
 
                 faxTotal = faxColorTotal + faxBlackTotal
+                If countersRead Then
 
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & interfaceText & ResourceStrings.GetString(82436922) & printedBlack)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & interfaceText & ResourceStrings.GetString(82443894) & copiedBlack)
@@ -187,6 +190,7 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & interfaceText & ResourceStrings.GetString(82381431) & firstCounter)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & interfaceText & ResourceStrings.GetString(82319590) & thirdCounter)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & interfaceText & ResourceStrings.GetString(82319553) & secondCounter)
+                End If
 
                 StoreTonerPercent(host, community, version, dayStamp, firstCounter, secondCounter, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), ResourceStrings.GetString(82372650), _dh.Toner, _dh.Color_Black, sysDescription, ResourceStrings.GetString(82433432), _deviceSerial, interfaceText)
                 StoreTonerPercent(host, community, version, dayStamp, firstCounter, secondCounter, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), ResourceStrings.GetString(82372912), _dh.Toner, _dh.Color_Cyan, sysDescription, ResourceStrings.GetString(82433432), _deviceSerial, interfaceText)
@@ -203,8 +207,10 @@ Partial Public Class GetData
                 StoreTonerPercent(host, community, version, dayStamp, firstCounter, secondCounter, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), String.Empty, _dh.Developer, _dh.Color_Magenta, sysDescription, ResourceStrings.GetString(82433432), _deviceSerial, interfaceText)
                 StoreTonerPercent(host, community, version, dayStamp, firstCounter, secondCounter, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), String.Empty, _dh.Developer, _dh.Color_Yellow, sysDescription, ResourceStrings.GetString(82433432), _deviceSerial, interfaceText)
 
+                If countersRead Then
                 StoreTonerPercent(host, community, version, dayStamp, printedBlack, 0, ResourceStrings.GetString(82410169), ResourceStrings.GetString(82410138), ResourceStrings.GetString(82410111), String.Empty, _dh.Belt, _dh.Color_Na, sysDescription, ResourceStrings.GetString(82433432), _deviceSerial, interfaceText)
                 StoreTonerPercent(host, community, version, dayStamp, printedBlack, 0, ResourceStrings.GetString(82410370), ResourceStrings.GetString(82410343), ResourceStrings.GetString(82410296), String.Empty, _dh.Fuser, _dh.Color_Na, sysDescription, ResourceStrings.GetString(82433432), _deviceSerial, interfaceText)
+                End If
 
                 WriteXMLData(host, community, version, sourceTag, sysDescription, interfaceText, timeStamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, sourceTag, sysDescription, interfaceText, macAddress, upTime, statusText, String.Empty, String.Empty, host, sysName, typeOfPoint, printerType)
