@@ -92,8 +92,12 @@ Partial Public Class GetData
                 'Consulta XML en Web 
                 System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress)
                 Dim client As New System.Net.WebClient
-                Dim content As String = client.DownloadString(ResourceStrings.GetString(82381403) & hostAddress & ResourceStrings.GetString(82370850))
-                client.Dispose()
+                Dim content As String
+                Try
+                    content = client.DownloadString(ResourceStrings.GetString(82381403) & hostAddress & ResourceStrings.GetString(82370850))
+                Finally
+                    client.Dispose()
+                End Try
                 Dim folderMissing As Boolean = System.IO.Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
                 If folderMissing Then
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
@@ -117,12 +121,14 @@ Partial Public Class GetData
                 Try
                     countA = CInt(document.SelectSingleNode(ResourceStrings.GetString(82371314)).SelectSingleNode(ResourceStrings.GetString(82371149)).SelectSingleNode(ResourceStrings.GetString(82371279)).InnerText)
 
-                Catch
+                Catch exCount As Exception
+                    _logger.TraceLog(ResourceStrings.GetString(82319491) & hostAddress, ResourceStrings.GetString(82371497) & exCount.Message)
 
                 End Try
                 Try
                     countB = CInt(document.SelectSingleNode(ResourceStrings.GetString(82371314)).SelectSingleNode(ResourceStrings.GetString(82371112)).SelectSingleNode(ResourceStrings.GetString(82374835)).InnerText) + CInt(document.SelectSingleNode(ResourceStrings.GetString(82371314)).SelectSingleNode(ResourceStrings.GetString(82371112)).SelectSingleNode(ResourceStrings.GetString(82374811)).InnerText)
-                Catch
+                Catch exCount As Exception
+                    _logger.TraceLog(ResourceStrings.GetString(82319491) & hostAddress, ResourceStrings.GetString(82371497) & exCount.Message)
                 End Try
                 If _deviceName.ToUpper.Equals(ResourceStrings.GetString(82382441)) And level < baseLevel Then
                     level = baseLevel
@@ -201,7 +207,12 @@ Partial Public Class GetData
                 Dim extraValue As Integer = QueryValueInt(hostAddress, community, versionText, ResourceStrings.GetString(82439498))
                 System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress)
                 Dim client As New System.Net.WebClient
-                Dim pageText As String = client.DownloadString(ResourceStrings.GetString(82381403) & hostAddress & ResourceStrings.GetString(82375531))
+                Dim pageText As String
+                Try
+                    pageText = client.DownloadString(ResourceStrings.GetString(82381403) & hostAddress & ResourceStrings.GetString(82375531))
+                Finally
+                    client.Dispose()
+                End Try
                 pageText = pageText.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(Chr(34), Chr(39))
                 _logger.TraceLog(ResourceStrings.GetString(82323342) & hostAddress, pageText)
                 _logger.TraceLog(ResourceStrings.GetString(82323342) & hostAddress, ResourceStrings.GetString(82319628))
