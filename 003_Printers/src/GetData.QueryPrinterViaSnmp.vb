@@ -26,10 +26,10 @@ Partial Public Class GetData
             param = New AgentParameters(Contacts)
             Dim MODE_DATA As String = "OBRIGATORIOS"
             Dim PingSNMP As String = ""
-            ' Date and time come from two separate reads of Now. A call that straddles
-            ' midnight can pair one day's date with the next day's time.
-            Dim print_date_file As String = Format(System.DateTime.Now, "yyyyMMdd")
-            Dim print_time_file As String = Format(System.DateTime.Now, "HH:mm:ss")
+            ' Date and time come from one read of Now, so both describe the same moment.
+            Dim poll_now As DateTime = System.DateTime.Now
+            Dim print_date_file As String = Format(poll_now, "yyyyMMdd")
+            Dim print_time_file As String = Format(poll_now, "HH:mm:ss")
             ' Only _reportLines is reset here; _detailLines, DeviceHomolog and Alertas keep
             ' what they held before.
             _reportLines.Clear()
@@ -110,11 +110,12 @@ Partial Public Class GetData
 
                 Dim extraction_value As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82439498))
 
-                Dim wc As WebClient = New WebClient
+                Using wc As WebClient = New WebClient
 
-                ' Counters come from the device's web page, not SNMP, so the device must serve
-                ' HTTP on port 80 at this fixed path.
-                tots = wc.DownloadString("http://" & ip & "/web/guest/pt/websys/status/getUnificationCounter.cgi")
+                    ' Counters come from the device's web page, not SNMP, so the device must serve
+                    ' HTTP on port 80 at this fixed path.
+                    tots = wc.DownloadString("http://" & ip & "/web/guest/pt/websys/status/getUnificationCounter.cgi")
+                End Using
                 ' Double quotes become single quotes before the text is split on "|", so each
                 ' counter lands in its own piece.
                 tots = tots.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(Chr(34), Chr(39))
