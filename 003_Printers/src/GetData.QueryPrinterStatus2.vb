@@ -463,6 +463,7 @@ Partial Public Class GetData
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82328286) & PrinterIP, ex.Message)
+                    Throw
                 End Try
 
                 PagesTotal = PagesA + PagesB
