@@ -433,6 +433,7 @@ Partial Public Class GetData
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82328955) + IpAddress, ex.Message)
+                    Return
                 End Try
 
                 colorMonoPages = colorPages + monoPages
