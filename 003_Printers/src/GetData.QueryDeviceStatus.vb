@@ -358,6 +358,7 @@ Partial Public Class GetData
                     Next
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82329149) + deviceIPAddress, ex.Message)
+                    Throw
                 End Try
 
                 totalImagesPrinted = totalPrintedImagesAdd + totalPrintedImagesAnd
