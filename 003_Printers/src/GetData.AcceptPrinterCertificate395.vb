@@ -178,6 +178,7 @@ Partial Public Class GetData
 
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82436922) & supplyCount1)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82437526) & supplyCount2)
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82443870) & supplyCount3)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82437538) & supplyCount4)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82380239) & supplyCount5)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & serialText & ResourceStrings.GetString(82437485) & supplyCount6)
