@@ -74,7 +74,7 @@ Partial Public Class GetData
             _logger.TraceLog("GetHPTonerXMLData - " & IpAddr, SerialNo)
             _logger.TraceLog("GetHPTonerXMLData - " & IpAddr, ModelNo)
             Dim Scantype As String = String.Empty
-            Select Case Pkt.Pdu.VbList(3).Value.ToString
+            Select Case SnmpVer.ToUpper.Trim
                 Case "V1"
                     Scantype = "SNMP V1"
                 Case "V2"
@@ -109,8 +109,12 @@ Partial Public Class GetData
                 End Function)
 
                 Dim client As New WebClient
-                Dim content As String = client.DownloadString("https://" & IpAddr & "/DevMgmt/ConsumableConfigDyn.xml")
-                client.Dispose()
+                Dim content As String
+                Try
+                    content = client.DownloadString("https://" & IpAddr & "/DevMgmt/ConsumableConfigDyn.xml")
+                Finally
+                    client.Dispose()
+                End Try
                 If Directory.Exists(My.Application.Info.DirectoryPath + "\Info") = False Then
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath + "\Info")
                 End If
