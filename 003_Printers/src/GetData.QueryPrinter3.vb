@@ -218,6 +218,7 @@ Partial Public Class GetData
                     Next
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82318265) & sb_IPAddress, ex.Message)
+                    Throw
                 End Try
                 Impression_Total = Copie_Fax_Total + int_OrigineValue
 
