@@ -73,13 +73,13 @@ Partial Public Class GetData
             ' VbList indexes follow the Add order above: 0 is ...1.1.0, 1 is ...1.5.0, 2 is
             ' ...43.8.2.1.14.1.1, 3 is ...43.5.1.1.17.1, 4 is ...1.3.0 and 5 is ...25.1.6.0.
             ' Reordering the Add calls shifts every value read here.
-            Dim tiempo_encendido_ = Packet.Pdu.VbList(0).Value.ToString()
+            Dim tiempo_encendido_ = Packet.Pdu.VbList(4).Value.ToString()
             Dim NombreImpresora = "NOMBRE DE IMPRESORA"
             Dim ModeloImpresora = Packet.Pdu.VbList(1).Value.ToString()
             Dim SerialNumber = Packet.Pdu.VbList(2).Value.ToString()
-            ' Serial, from index 4, prefixes every report line. Both lines apply the same
+            ' Serial, from index 3, prefixes every report line. Both lines apply the same
             ' stripping, so keep them in step.
-            Dim Serial = HexToString(Packet.Pdu.VbList(4).Value.ToString().Replace("45-50-4E-", String.Empty).Replace("20-00", String.Empty).Replace("00-20", String.Empty).Replace("0-0-0", String.Empty).Replace("0-0-0-", String.Empty))
+            Dim Serial = HexToString(Packet.Pdu.VbList(3).Value.ToString().Replace("45-50-4E-", String.Empty).Replace("20-00", String.Empty).Replace("00-20", String.Empty).Replace("0-0-0", String.Empty).Replace("0-0-0-", String.Empty))
             Dim Serial1 = HexToString(Packet.Pdu.VbList(5).Value.ToString().Replace("45-50-4E-", String.Empty).Replace("20-00", String.Empty).Replace("00-20", String.Empty).Replace("0-0-0", String.Empty).Replace("0-0-0-", String.Empty))
             _logger.TraceLog("IP=" & Ip, tiempo_encendido_)
             _logger.TraceLog("IP=" & Ip, NombreImpresora)
@@ -123,8 +123,12 @@ Partial Public Class GetData
                 ' Inside this Try, download, file, XML and conversion errors are only logged. They
                 ' skip everything after them; the saved copy is still deleted.
                 Dim client As WebClient = New WebClient
-                Dim HTMLCode As String = client.DownloadString("http://" & Ip & "/DevMgmt/ProductUsageDyn.xml")
-                client.Dispose()
+                Dim HTMLCode As String
+                Try
+                    HTMLCode = client.DownloadString("http://" & Ip & "/DevMgmt/ProductUsageDyn.xml")
+                Finally
+                    client.Dispose()
+                End Try
 
                 If System.IO.Directory.Exists(My.Application.Info.DirectoryPath & "\files04\").Equals(False) Then
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & "\files04\")
