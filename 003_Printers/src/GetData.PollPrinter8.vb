@@ -164,8 +164,9 @@ Partial Public Class GetData
                     _trustedPrinterHosts403(address) = True
                 End If
                 ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidatePrinterCertificate
-                Dim client As New System.Net.WebClient
-                _resultStr = client.DownloadString(Resources.Printers_txt39 + address + Resources.Printers_txt35)
+                Using client As New System.Net.WebClient
+                    _resultStr = client.DownloadString(Resources.Printers_txt39 + address + Resources.Printers_txt35)
+                End Using
 
                 _resultStr = _resultStr.ToString().Replace("<br>", "|").Replace(""""c, "'"c)
                 _logger.TraceLog(Resources.Printers_txt6 + address, _resultStr)
@@ -212,7 +213,7 @@ Partial Public Class GetData
 
                     If _line.ToString().Contains(Resources.Printers_txt68) Then
 
-                        Dim _toks() As String = _line.ToString().Replace(Resources.Printers_txt69, String.Empty).Replace(Resources.Printers_txt76, String.Empty).Replace(Resources.Printers_txt40, String.Empty).Split("."c)
+                        Dim _toks() As String = _line.ToString().Replace(Resources.Printers_txt68, String.Empty).Replace(Resources.Printers_txt76, String.Empty).Replace(Resources.Printers_txt40, String.Empty).Split("."c)
                         total5 += CInt(_toks(0).Trim)
 
                     End If
