@@ -119,9 +119,10 @@ Partial Public Class GetData
             Try
                 Dim pageUri As New Uri(ResourceStrings.GetString(82381403) & ipAddress & ResourceStrings.GetString(82370850))
                 ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, pageUri.Host, StringComparison.OrdinalIgnoreCase))
-                Dim webClient As New WebClient()
-                Dim pageXml As String = webClient.DownloadString(pageUri)
-                webClient.Dispose()
+                Dim pageXml As String
+                Using webClient As New WebClient()
+                    pageXml = webClient.DownloadString(pageUri)
+                End Using
 
                 Dim createFolder As Boolean = Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)
                 If createFolder Then
