@@ -114,9 +114,9 @@ Partial Public Class GetData
 
                 ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidateDeviceCertificate406
 
-                Dim client As New WebClient
-
-                website = client.DownloadString(statusUrl)
+                Using client As New WebClient
+                    website = client.DownloadString(statusUrl)
+                End Using
 
                 website = website.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(Chr(34), "'"c)
                 'Capturamos los datos
