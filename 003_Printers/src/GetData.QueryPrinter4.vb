@@ -109,6 +109,7 @@ Partial Public Class GetData
                 groupTotal1 = 0
                 groupTotal2 = 0
                 countG = 0
+                Dim countsValid As Boolean = False
                 queriedValue1 = QueryValueInt(printerIp, community, version, ResourceStrings.GetString(82439498))
                 queriedValue2 = QueryValueInt(printerIp, community, version, ResourceStrings.GetString(82372784))
                 Dim queriedValue3 As Integer = QueryValueInt(printerIp, community, version, ResourceStrings.GetString(82372839))
@@ -187,11 +188,13 @@ Partial Public Class GetData
                             countF = countF + CInt(parts(0).Trim())
                         End If
                     Next
+                    countsValid = True
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82326364) & printerIp, ex.Message)
                 End Try
 
                 grandTotal = groupTotal1 + groupTotal2
+                If countsValid Then
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAdded & ResourceStrings.GetString(82438990) & decodedValue4 & ResourceStrings.GetString(82436922) & countA)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAdded & ResourceStrings.GetString(82438990) & decodedValue4 & ResourceStrings.GetString(82443894) & countB)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAdded & ResourceStrings.GetString(82438990) & decodedValue4 & ResourceStrings.GetString(82443870) & countC)
@@ -201,6 +204,7 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAdded & ResourceStrings.GetString(82438990) & decodedValue4 & ResourceStrings.GetString(82380196) & groupTotal1)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAdded & ResourceStrings.GetString(82438990) & decodedValue4 & ResourceStrings.GetString(82380222) & groupTotal2)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAdded & ResourceStrings.GetString(82438990) & decodedValue4 & ResourceStrings.GetString(82437485) & countF)
+                End If
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAdded & ResourceStrings.GetString(82438990) & decodedValue4 & ResourceStrings.GetString(82381431) & queriedValue1)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAdded & ResourceStrings.GetString(82438990) & decodedValue4 & ResourceStrings.GetString(82319590) & queriedValue3)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateAdded & ResourceStrings.GetString(82438990) & decodedValue4 & ResourceStrings.GetString(82319553) & queriedValue2)
@@ -217,8 +221,10 @@ Partial Public Class GetData
                 StoreTonerPercent(printerIp, community, version, dateScanned, queriedValue1, queriedValue2, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), String.Empty, _dh.Developer, _dh.Color_Cyan, value0, ResourceStrings.GetString(82433432), _deviceSerial, decodedValue4)
                 StoreTonerPercent(printerIp, community, version, dateScanned, queriedValue1, queriedValue2, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), String.Empty, _dh.Developer, _dh.Color_Magenta, value0, ResourceStrings.GetString(82433432), _deviceSerial, decodedValue4)
                 StoreTonerPercent(printerIp, community, version, dateScanned, queriedValue1, queriedValue2, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), String.Empty, _dh.Developer, _dh.Color_Yellow, value0, ResourceStrings.GetString(82433432), _deviceSerial, decodedValue4)
+                If countsValid Then
                 StoreTonerPercent(printerIp, community, version, dateScanned, countA, 0, ResourceStrings.GetString(82410169), ResourceStrings.GetString(82410138), ResourceStrings.GetString(82410111), String.Empty, _dh.Belt, _dh.Color_Na, value0, ResourceStrings.GetString(82433432), _deviceSerial, decodedValue4)
                 StoreTonerPercent(printerIp, community, version, dateScanned, countA, 0, ResourceStrings.GetString(82410370), ResourceStrings.GetString(82410343), ResourceStrings.GetString(82410296), String.Empty, _dh.Fuser, _dh.Color_Na, value0, ResourceStrings.GetString(82433432), _deviceSerial, decodedValue4)
+                End If
                 WriteXMLData(printerIp, community, version, deviceLabel, value0, decodedValue4, dateAdded)
                 SaveInventoryReport(_deviceName, _deviceSerial, dateAdded, deviceLabel, value0, decodedValue4, decodedValue5, value2, statusText, String.Empty, String.Empty, printerIp, value1, extraField1, extraField2)
             Catch ex As Exception
