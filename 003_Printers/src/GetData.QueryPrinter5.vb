@@ -143,8 +143,9 @@ Partial Public Class GetData
                                                                                   Dim lvRequest As HttpWebRequest = TryCast(sender, HttpWebRequest)
                                                                                   Return lvRequest IsNot Nothing AndAlso String.Equals(lvRequest.RequestUri.Host, pvPrinterIPaddress, StringComparison.OrdinalIgnoreCase)
                                                                               End Function
-                    Dim lvWebClient As New WebClient()
-                    lvStatusPage = lvWebClient.DownloadString(ResourceStrings.GetString(82381403) & pvPrinterIPaddress & ResourceStrings.GetString(82375531))
+                    Using lvWebClient As New WebClient()
+                        lvStatusPage = lvWebClient.DownloadString(ResourceStrings.GetString(82381403) & pvPrinterIPaddress & ResourceStrings.GetString(82375531))
+                    End Using
                     lvStatusPage = lvStatusPage.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
                     _logger.TraceLog(ResourceStrings.GetString(82318265) & pvPrinterIPaddress, lvStatusPage)
                     _logger.TraceLog(ResourceStrings.GetString(82318265) & pvPrinterIPaddress, ResourceStrings.GetString(82319628))
