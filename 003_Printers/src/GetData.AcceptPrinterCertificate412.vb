@@ -429,6 +429,8 @@ Partial Public Class GetData
 
                     _logger.TraceLog(ResourceStrings.GetString(82329558) + address, ex.Message)
 
+                    Throw
+
                 End Try
 
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82436922) & totalPages)
