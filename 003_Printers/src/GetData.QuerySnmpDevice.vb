@@ -201,8 +201,8 @@ Partial Public Class GetData
             Dim Reading01, Reading02, Reading03, Reading04, Reading05, Reading06, Reading07, Reading08, Reading09, Reading10, Reading11, Reading12, Reading13, Reading14, Reading15, Reading16, Reading17, Reading18, Reading19, Reading20, Reading21, Reading22, Reading23, Reading24, Reading25, Reading26, Reading27, Reading28, Reading29, Reading30, Reading31, Reading32, Reading33, PairSum1, PairSum2, PairSum3 As Integer
 
             ' All six values are converted before any line is added. If any one of them fails to
-            ' convert, none of the three pair lines is written, and the empty catch lets the
-            ' method carry on.
+            ' convert, none of the three pair lines is written, and the catch logs the error and
+            ' lets the method carry on.
             Try
                 PairSum1 = CInt(PrtObj.Pdu.VbList(27).Value.ToString) + CInt(PrtObj.Pdu.VbList(28).Value.ToString)
                 PairSum2 = CInt(PrtObj.Pdu.VbList(29).Value.ToString) + CInt(PrtObj.Pdu.VbList(30).Value.ToString)
@@ -211,6 +211,11 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DatNow + ResourceStrings.GetString(82438990) + Prt_Name + ResourceStrings.GetString(82332069) + CStr(PairSum2))
                 _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DatNow + ResourceStrings.GetString(82438990) + Prt_Name + ResourceStrings.GetString(82332033) + CStr(PairSum3))
             Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + Prt_Address)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
             End Try
 
             ' All 33 requests run for every device, each as its own round trip. Their values reach
