@@ -6,7 +6,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' This polls one printer: identity, status, counters and five supplies, then alerts, events
-    ''' and XML output. Only SnmpException is logged.
+    ''' and XML output. SnmpException and supply errors are logged.
     ''' </summary>
     Private Sub CollectPrinterData2(ByVal strIp As String, _
                         ByVal strCommunity As String, _
@@ -120,8 +120,8 @@ Partial Public Class GetData
                 Dim intSupply_Max As Integer = QueryValueInt(strIp, strCommunity, strCommunity_Send_Trap, ResourceStrings.GetString(82442339))
                 ' VB "/" divides as Double, so the percentage is not truncated. CInt then rounds
                 ' to even: a level of 37 with a max of 120 gives 30.83, reported as 31. A max of 0
-                ' gives Infinity or NaN, and CInt throws on it. The empty catch then drops this
-                ' supply's detail line and record.
+                ' gives Infinity or NaN, and CInt throws on it. The catch then logs it and drops
+                ' this supply's detail line and record.
                 strSupply_Percent = CInt(intSupply_Level / intSupply_Max * 100)
 
                 strSupply_ColorName = _dh.Color_Cyan
@@ -133,7 +133,7 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
 
             Catch Ex As Exception
-
+                LogSupplyError(strIp, Ex)
             End Try
 
             'Toner
@@ -155,7 +155,7 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
 
             Catch Ex As Exception
-
+                LogSupplyError(strIp, Ex)
             End Try
 
             'Toner
@@ -177,7 +177,7 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
 
             Catch Ex As Exception
-
+                LogSupplyError(strIp, Ex)
             End Try
 
             'Toner
@@ -199,7 +199,7 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, strSupply_Percent)
 
             Catch Ex As Exception
-
+                LogSupplyError(strIp, Ex)
             End Try
 
             'Waste toner
@@ -222,7 +222,7 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, strSupply_Printer_Name, strModel, strDeviceType, strSerial, strSupply_ColorValue, strSupply_ColorName, strSupply_Description, strPageCount, strSupply_Type, intWaste_Level)
 
             Catch Ex As Exception
-
+                LogSupplyError(strIp, Ex)
             End Try
 
             ' These run outside any inner Try. An SnmpException here skips both XML writes and
@@ -257,6 +257,14 @@ Partial Public Class GetData
             GravaLogError()
         End Try
 
+    End Sub
+
+    Private Sub LogSupplyError(ByVal strIp As String, ByVal Ex As Exception)
+        _errorLog.Add(ResourceStrings.GetString(82438662))
+        _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & strIp)
+        _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & Ex.Message)
+        _errorLog.Add(ResourceStrings.GetString(82438662))
+        GravaLogError()
     End Sub
 
 End Class
