@@ -302,8 +302,11 @@ Partial Public Class GetData
                 ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors) AcceptsDeviceCertificate(sender, errors, deviceHost))
 
                 webGet = New WebClient
-                html = webGet.DownloadString(ResourceStrings.GetString(82381403) & as400printer & ResourceStrings.GetString(82370850))
-                webGet.Dispose()
+                Try
+                    html = webGet.DownloadString(ResourceStrings.GetString(82381403) & as400printer & ResourceStrings.GetString(82370850))
+                Finally
+                    webGet.Dispose()
+                End Try
 
                 If System.IO.Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False) Then
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
