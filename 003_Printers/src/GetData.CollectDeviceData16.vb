@@ -100,9 +100,12 @@ Partial Public Class GetData
                 ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, seg)
 
                 wc = New WebClient()
-                respuesta = wc.DownloadString(ResourceStrings.GetString(82389888) & seg & ResourceStrings.GetString(82375531))
+                Try
+                    respuesta = wc.DownloadString(ResourceStrings.GetString(82389888) & seg & ResourceStrings.GetString(82375531))
+                Finally
+                    wc.Dispose()
+                End Try
                 respuesta = respuesta.Replace("<"c, "|"c).Replace(">"c, "|"c)
-                wc.Dispose()
 
                 _logger.TraceLog(ResourceStrings.GetString(82420932), respuesta)
 
