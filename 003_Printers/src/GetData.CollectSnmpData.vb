@@ -160,7 +160,7 @@ Partial Public Class GetData
                                 Return True
                             End If
                             Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
-                            Return request IsNot Nothing AndAlso (request.RequestUri.HostNameType = UriHostNameType.IPv4 OrElse request.RequestUri.HostNameType = UriHostNameType.IPv6)
+                            Return request IsNot Nothing AndAlso String.Equals(request.RequestUri.Host, Printer, StringComparison.OrdinalIgnoreCase) AndAlso (request.RequestUri.HostNameType = UriHostNameType.IPv4 OrElse request.RequestUri.HostNameType = UriHostNameType.IPv6)
                         End Function
 
                     Dim Cliente As WebClient = New WebClient()
