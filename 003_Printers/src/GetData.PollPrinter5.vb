@@ -158,7 +158,11 @@ Partial Public Class GetData
                 Try
                     ServicePointManager.ServerCertificateValidationCallback = New Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, pPrinterIP))
                     Dim webClient As New WebClient()
-                    webResponse = webClient.DownloadString(ResourceStrings.GetString(82381403) + pPrinterIP + ResourceStrings.GetString(82375531))
+                    Try
+                        webResponse = webClient.DownloadString(ResourceStrings.GetString(82381403) + pPrinterIP + ResourceStrings.GetString(82375531))
+                    Finally
+                        webClient.Dispose()
+                    End Try
                     webResponse = webResponse.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
                     _logger.TraceLog(ResourceStrings.GetString(82327750) + pPrinterIP, webResponse)
                     _logger.TraceLog(ResourceStrings.GetString(82327750) + pPrinterIP, ResourceStrings.GetString(82319628))
@@ -302,10 +306,6 @@ Partial Public Class GetData
                             Dim printerData As String() = Item.ToString().Replace(ResourceStrings.GetString(82324960), String.Empty).Replace(ResourceStrings.GetString(82320021), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty).Split("."c)
                             TotalPrintColorA3 = TotalPrintColorA3 + CInt(printerData(0).Trim())
                         End If
-                        If Item.ToString().Contains(ResourceStrings.GetString(82324960)) Then
-                            Dim printerData As String() = Item.ToString().Replace(ResourceStrings.GetString(82324960), String.Empty).Replace(ResourceStrings.GetString(82320021), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty).Split("."c)
-                            TotalPrintColorA3 = TotalPrintColorA3 + CInt(printerData(0).Trim())
-                        End If
                         If Item.ToString().Contains(ResourceStrings.GetString(82328017)) Then
                             Dim printerData As String() = Item.ToString().Replace(ResourceStrings.GetString(82328017), String.Empty).Replace(ResourceStrings.GetString(82320021), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty).Split("."c)
                             TotalPrintColorA3 = TotalPrintColorA3 + CInt(printerData(0).Trim())
@@ -432,6 +432,7 @@ Partial Public Class GetData
                                 End If
                             Next
                         Catch ex As Exception
+                            _logger.TraceLog(ResourceStrings.GetString(82327750) + pPrinterIP, ex.Message)
                         End Try
                         TotalCopyColorA3 = TotalPrintColorA3 + HardwareCounterColorCopyA3
                     End If
