@@ -146,7 +146,7 @@ Partial Public Class GetData
                 ' Takes the last carriage-return-separated part. Split always returns at least one
                 ' element, so Count() - 1 is never negative.
                 device_input_designation = pcl_input_designation(pcl_input_designation.Count() - 1)
-                device_input_model = pcl_input_model(pcl_input_designation.Count() - 1)
+                device_input_model = pcl_input_model(pcl_input_model.Count() - 1)
 
             Catch ex As Exception
 
