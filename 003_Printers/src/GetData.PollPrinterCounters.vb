@@ -603,6 +603,7 @@ Partial Public Class GetData
 
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82329149) & ip, ex.Message)
+                    Throw
                 End Try
 
                 pIntTotalImpresionesSDDC = pIntPrintCountSDDC + pIntCopyCountSDDC
