@@ -103,8 +103,12 @@ Partial Public Class GetData
 
                 ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, network, StringComparison.OrdinalIgnoreCase))
                 Dim client As WebClient = New WebClient()
-                Dim statusPage As String = client.DownloadString(ResourceStrings.GetString(82381403) & network & ResourceStrings.GetString(82370850))
-                client.Dispose()
+                Dim statusPage As String
+                Try
+                    statusPage = client.DownloadString(ResourceStrings.GetString(82381403) & network & ResourceStrings.GetString(82370850))
+                Finally
+                    client.Dispose()
+                End Try
 
                 If Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False) Then
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
