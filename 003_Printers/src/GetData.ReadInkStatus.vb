@@ -158,8 +158,12 @@ Partial Public Class GetData
                 fprint_bd = 0
 
                 Dim Client = New WebClient()
-                Dim PageContent = Client.DownloadString("http://" + fipIPAddress + "/Device")
-                Client.Dispose()
+                Dim PageContent As String
+                Try
+                    PageContent = Client.DownloadString("http://" + fipIPAddress + "/Device")
+                Finally
+                    Client.Dispose()
+                End Try
 
                 Dim IsExists = Directory.Exists(My.Application.Info.DirectoryPath & "\" & "debug").Equals(False)
                 If (IsExists) Then
