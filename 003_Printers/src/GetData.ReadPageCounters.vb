@@ -101,9 +101,7 @@ Partial Public Class GetData
             WriteXMLData(Ip, Community, Version, ModelName, DeviceInfo, countTotal, countDifference)
 
             ' The counters are already saved before this block, so a failed XML or CSV write is
-            ' logged without undoing the save. Here the alert step sits inside this block, so such
-            ' a failure also skips it and leaves Alertas and Eventos holding values from the
-            ' previous call.
+            ' logged without undoing the save. The alert step below still runs if it fails.
             Try
 
                 'WRITE XML FILE
@@ -112,13 +110,6 @@ Partial Public Class GetData
                 ' Write_CSV_File takes its fields by position. This call leaves empty the slots
                 ' that ReadDeviceStatus fills with its extra text values and status text.
                 SaveInventoryReport(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Ip, String.Empty, CsvTag1, CsvTag2)
-
-                'DEVICE ALERTS
-                Alertas = Me.GetDeviceAlerts(Ip, Community, Version)
-
-                ' Eventos is replaced on every call that reaches this line and is built from the
-                ' device identity plus countTotal.
-                Eventos = Me._deviceEvents.GetDeviceAlerts(Ip, Community, Version, DeviceInfo, Me._deviceName, Me._deviceSerial, countTotal)
 
             Catch ex As System.Exception
 
@@ -132,6 +123,13 @@ Partial Public Class GetData
                 GravaLogError()
 
             End Try
+
+            'DEVICE ALERTS
+            Alertas = Me.GetDeviceAlerts(Ip, Community, Version)
+
+            ' Eventos is replaced on every call that reaches this line and is built from the
+            ' device identity plus countTotal.
+            Eventos = Me._deviceEvents.GetDeviceAlerts(Ip, Community, Version, DeviceInfo, Me._deviceName, Me._deviceSerial, countTotal)
 
         Catch exsnmp As SnmpSharpNet.SnmpException
 
@@ -231,7 +229,7 @@ Partial Public Class GetData
             ReadSnmpSampleRounded(Ip, Community, Version, DateStamp, countTotal, countTotal, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Fuser, _dh.Color_Na, ModelName, ResourceStrings.GetString(82390056), _deviceSerial, DeviceInfo)
             ReadSnmpSampleRounded(Ip, Community, Version, DateStamp, countTotal, countTotal, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.ADF_Maintenance_Kit, _dh.Color_Na, ModelName, ResourceStrings.GetString(82390056), _deviceSerial, DeviceInfo)
 
-            ' Only the file writes are guarded here. Unlike ReadPageCounters, the alert step below
+            ' Only the file writes are guarded here. As in ReadPageCounters, the alert step below
             ' runs even when XML or CSV output failed, and an SNMP error there still reaches the
             ' outer handler.
             Try
