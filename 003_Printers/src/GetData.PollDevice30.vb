@@ -31,8 +31,9 @@ Partial Public Class GetData
             Dim insertTag As String = "INSERE_PROGRAMACAO_REDE"
             ' Taken once so every line from this poll carries the same date and time. The "/" in
             ' the format is the culture's date separator, not a literal slash.
-            readDate = Format(DateTime.Now, "dd/MM/yyyy")
-            Dim readTime As String = Format(DateTime.Now, "HH:mm")
+            Dim readNow As DateTime = DateTime.Now
+            readDate = Format(readNow, "dd/MM/yyyy")
+            Dim readTime As String = Format(readNow, "HH:mm")
 
             ' Report and detail lines hold only this device's readings, while _errorLog keeps
             ' accumulating across polls.

@@ -46,8 +46,9 @@ Partial Public Class GetData
 
             ' The date and time are taken once, so every line of this poll shares the same stamp.
             ' The error log entries read the clock again.
-            currentDate = Format(DateTime.Now, "yyyy/MM/dd")
-            currentTime = Format(DateTime.Now, "HH:mm:ss")
+            Dim readNow As DateTime = DateTime.Now
+            currentDate = Format(readNow, "yyyy/MM/dd")
+            currentTime = Format(readNow, "HH:mm:ss")
 
             ' Both lists hold only this poll's lines. If a later step throws, they keep whatever
             ' lines were added before the failure.

@@ -50,8 +50,9 @@ Partial Public Class GetData
             Dim oidqtdpaginasFrente As String = ResourceStrings.GetString(82437233)
             ' In the "MM/dd/yyyy" pattern, "/" is replaced by the current culture's date
             ' separator.
-            data_atual = Format(Date.Now, "MM/dd/yyyy")
-            hora_atual = Format(Date.Now, "HH:mm:ss")
+            Dim readNow As DateTime = Date.Now
+            data_atual = Format(readNow, "MM/dd/yyyy")
+            hora_atual = Format(readNow, "HH:mm:ss")
             ' Cleared so the lists hold only lines from this poll.
             _reportLines.Clear()
             _detailLines.Clear()

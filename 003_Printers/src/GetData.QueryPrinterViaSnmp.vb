@@ -239,8 +239,9 @@ Partial Public Class GetData
             ' HexToString.
             Dim counter_machine_error_03 As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82370789)).Replace(ResourceStrings.GetString(82412121), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty))
 
-            date_string = Format(System.DateTime.Now, "yyyyMMdd")
-            time_string = Format(System.DateTime.Now, "HH:mm:ss")
+            Dim poll_now As DateTime = System.DateTime.Now
+            date_string = Format(poll_now, "yyyyMMdd")
+            time_string = Format(poll_now, "HH:mm:ss")
             Dim MODE_DATA As String = ResourceStrings.GetString(82443000)
             Dim PingSNMP As String = ""
 

@@ -38,8 +38,9 @@ Partial Public Class GetData
 
         Try
 
-            Dim Data As String = Format(System.DateTime.Now, "yyyyMMdd")
-            Dim Hora As String = Format(System.DateTime.Now, "HH:mm:ss")
+            Dim readNow As DateTime = System.DateTime.Now
+            Dim Data As String = Format(readNow, "yyyyMMdd")
+            Dim Hora As String = Format(readNow, "HH:mm:ss")
 
             Dim TonerLevel As Integer
             Dim CWApage_Total As Integer
