@@ -141,7 +141,7 @@ Partial Public Class GetData
 
             Try
 
-                ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptDeviceCertificate
+                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP)
 
                 Dim Resposta As String
                 Using wc As New WebClient()

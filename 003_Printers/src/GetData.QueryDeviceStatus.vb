@@ -107,12 +107,7 @@ Partial Public Class GetData
                 Dim MonoPC_4_ImpDeducao As Integer = 0
 
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
-                                                                                  If policyErrors = SslPolicyErrors.None Then Return True
-                                                                                  Dim webRequest As HttpWebRequest = TryCast(sender, HttpWebRequest)
-                                                                                  Dim parsedAddress As System.Net.IPAddress = Nothing
-                                                                                  Return webRequest IsNot Nothing AndAlso System.Net.IPAddress.TryParse(webRequest.RequestUri.Host, parsedAddress)
-                                                                              End Function
+                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, deviceIPAddress)
                     Dim webClient As New WebClient()
                     Dim pageContent As String = webClient.DownloadString(ResourceStrings.GetString(82381403) + deviceIPAddress + ResourceStrings.GetString(82375531))
                     pageContent = pageContent.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
