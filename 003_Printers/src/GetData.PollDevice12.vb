@@ -161,7 +161,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & TimeField & ResourceStrings.GetString(82438990) & DeviceName & ResourceStrings.GetString(82438990) & HourCounter & ResourceStrings.GetString(82438990) & WasteColor & ResourceStrings.GetString(82438990) & TonerLifeCount & ResourceStrings.GetString(82438990) & LifeCount & ResourceStrings.GetString(82438990) & SupplyName & ResourceStrings.GetString(82438990) & WasteLevel & ResourceStrings.GetString(82438990) & ColorNA)
                 SaveSupplyLevel(_deviceName, _deviceSerial, TimeAlert, FirmwareVersion, SerialNumber, DeviceName, SupplyName, ColorNA, WasteColor, HourCounter, TonerLifeCount, WasteLevel)
             Catch ex As Exception
-
+                _logger.TraceLog(ResourceStrings.GetString(82331641), ex.Message)
             End Try
 
             ' Alerts and events are gathered whether or not the supply readings succeeded.
