@@ -256,8 +256,10 @@ Partial Public Class GetData
 
             Catch ex1 As Exception
 
-                ' Report lines added before the first failure stay in the list, and this
-                ' attempt appends its own lines after them.
+                ' Report lines added before the first failure are dropped, and this
+                ' attempt adds its own lines in their place.
+                _reportLines.Clear()
+
                 Try
 
                     Peso2 = Web_Request(ResourceStrings.GetString(82381403) & IpAddress & ResourceStrings.GetString(82335791), ResourceStrings.GetString(82336252)).ToString().Split(Chr(13))
