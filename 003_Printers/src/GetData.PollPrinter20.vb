@@ -93,7 +93,7 @@ Partial Public Class GetData
             Dim descripcion2 = imp.VbList.Item(1).Value.ToString
             Dim arearegistro2 = imp.VbList.Item(2).Value.ToString
             Dim estadoImpX As String = String.Empty
-            Dim EstadoImpXnum As String = imp.VbList.Item(3).Value.ToString
+            Dim EstadoImpXnum As String = imp.VbList.Item(2).Value.ToString
             ' Values outside 1 to 5 leave estadoImpX empty.
             If EstadoImpXnum = "1" Then
                 estadoImpX = "other"
