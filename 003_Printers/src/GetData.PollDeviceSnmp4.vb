@@ -225,7 +225,7 @@ Partial Public Class GetData
                 Dim TotalDuplex As Integer = CannotPrintDuplex - ClearingDuplex
 
                 ' All sixteen queries run before any line is added. If one query fails, none of
-                ' these 24 lines is written and the empty handler logs nothing.
+                ' these 24 lines is written and the handler logs the error.
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sFecha & ResourceStrings.GetString(82438990) & sModel & ResourceStrings.GetString(82380239) & PaperJam)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sFecha & ResourceStrings.GetString(82438990) & sModel & ResourceStrings.GetString(82380222) & TotalPaperJams)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sFecha & ResourceStrings.GetString(82438990) & sModel & ResourceStrings.GetString(82380196) & ClearingPaperJams)
@@ -252,6 +252,12 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sFecha & ResourceStrings.GetString(82438990) & sModel & ResourceStrings.GetString(82337307) & ClearingDuplex)
 
             Catch ex As Exception
+
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ip)
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
 
             End Try
 
