@@ -142,6 +142,7 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hjDBT & ResourceStrings.GetString(82438990) & hp_snMib & ResourceStrings.GetString(82337285) & diffCounter8)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & hjDBT & ResourceStrings.GetString(82438990) & hp_snMib & ResourceStrings.GetString(82337307) & partCounter8)
             Catch ex As Exception
+                _logger.TraceLog(ResourceStrings.GetString(82425258), ResourceStrings.GetString(82407319) & ex.Message)
             End Try
 
             Try
@@ -150,8 +151,10 @@ Partial Public Class GetData
                     policyErrors = SslPolicyErrors.None OrElse _
                     (TypeOf sender Is System.Net.HttpWebRequest AndAlso _
                      String.Equals(DirectCast(sender, System.Net.HttpWebRequest).RequestUri.Host, ip, StringComparison.OrdinalIgnoreCase))
-                Dim client As System.Net.WebClient = New System.Net.WebClient()
-                Dim pageText As String = client.DownloadString(ResourceStrings.GetString(82389888) & ip & ResourceStrings.GetString(82335791))
+                Dim pageText As String
+                Using client As System.Net.WebClient = New System.Net.WebClient()
+                    pageText = client.DownloadString(ResourceStrings.GetString(82389888) & ip & ResourceStrings.GetString(82335791))
+                End Using
                 pageText = pageText.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82333820))
                 Dim pageParts As System.Collections.ArrayList = New System.Collections.ArrayList
                 pageParts.Clear()
