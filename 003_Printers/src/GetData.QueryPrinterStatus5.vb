@@ -137,7 +137,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82443870) & counter10)
 
             ' Every reading is fetched before any line is added. If one query fails, this block
-            ' adds none of its lines and the failure is dropped without a log entry. Either all
+            ' adds none of its lines and the failure is written to the error log. Either all
             ' seventeen lines appear or none do.
             Try
                 reading1 = QueryValueInt(host, community, versionText, ResourceStrings.GetString(82336593))
@@ -219,7 +219,12 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82437485) & extraReading)
 
             Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now(), ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & host)
+                _errorLog.Add(Format(DateTime.Now(), ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message())
+                _errorLog.Add(ResourceStrings.GetString(82438662))
 
+                GravaLogError()
             End Try
 
             ' Unlike the block above, lines and saves happen supply by supply. If a later supply
