@@ -326,6 +326,7 @@ Partial Public Class GetData
                 GravaLogError()
             End Try
 
+            Dim previousCallback As RemoteCertificateValidationCallback = ServicePointManager.ServerCertificateValidationCallback
             Try
                 ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
                                                                               Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
@@ -352,6 +353,8 @@ Partial Public Class GetData
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 GravaLogError()
+            Finally
+                ServicePointManager.ServerCertificateValidationCallback = previousCallback
             End Try
 
             Alertas = GetDeviceAlerts(str_Ip, str_Community, str_Port)
