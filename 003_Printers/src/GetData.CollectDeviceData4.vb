@@ -78,6 +78,7 @@ Partial Public Class GetData
                 Try
                     pageText = client.DownloadString(ResourceStrings.GetString(82389888) & address & ResourceStrings.GetString(82335791))
                 Finally
+                    client.Dispose()
                     ServicePointManager.ServerCertificateValidationCallback = previousCallback
                 End Try
                 pageText = pageText.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82333820))
