@@ -255,6 +255,13 @@ Partial Public Class GetData
 
             Catch ex As Exception
 
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82335931))
+                _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & strIpAddress)
+                _errorLog.Add(Format(System.DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
+
             End Try
 
             Try
