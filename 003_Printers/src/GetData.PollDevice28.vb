@@ -166,7 +166,7 @@ Partial Public Class GetData
 
             ' All the queries run before any line is added. One failing query therefore drops
             ' every level and status line from this block, while the three counter lines above
-            ' remain. The catch records nothing, and the supply block below still runs.
+            ' remain. The catch logs the failure, and the supply block below still runs.
             Try
 
                 Dim valor_TOTAL_PRINTERR_CURRENT_LEVEL As Integer = QueryValueInt(endereco, ComunidadeSNMP, VersaoSNMP, ResourceStrings.GetString(82336593))
@@ -251,6 +251,13 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeGet & ResourceStrings.GetString(82438990) & num_serie_imp & ResourceStrings.GetString(82437485) & valor_TOTAL_PRINTER_STATUS)
 
             Catch ex As Exception
+
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & endereco)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+
+                Call GravaLogError()
 
             End Try
 
