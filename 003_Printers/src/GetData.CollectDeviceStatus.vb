@@ -216,7 +216,7 @@ Partial Public Class GetData
       _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82395528) & meterD)
       _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82401323) & meterG)
       _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82390642) & meterA)
-      ' Any failure in this block drops the toner detail line and its save without a log entry.
+      ' Any failure in this block drops the toner detail line and its save, and the message is logged.
       ' The drum reading below still runs.
       Try
         Dim tonerDescription As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82545762))
@@ -240,8 +240,9 @@ Partial Public Class GetData
         ' timestamp.
         SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, modelTag, protocolTag, deviceId, tonerType, tonerColor, tonerDescription, totalPages, tonerPart, tonerLevel)
       Catch ex As Exception
+        _logger.TraceLog(ResourceStrings.GetString(82430609), ex.Message)
       End Try
-      ' Any failure here drops the drum line and its save without logging, so the alerts and
+      ' Any failure here drops the drum line and its save, logs the message, and the alerts and
       ' device record below are still produced.
       Try
         Dim drumDescription As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82545680))
@@ -260,6 +261,7 @@ Partial Public Class GetData
         _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & drumDescription & ResourceStrings.GetString(82438990) & drumPart & ResourceStrings.GetString(82438990) & drumExtra & ResourceStrings.GetString(82438990) & drumType & ResourceStrings.GetString(82438990) & drumLevel & ResourceStrings.GetString(82438990) & drumColor)
         SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, modelTag, protocolTag, deviceId, drumType, drumColor, drumDescription, totalPages, drumPart, drumLevel)
       Catch ex As Exception
+        _logger.TraceLog(ResourceStrings.GetString(82430609), ex.Message)
       End Try
       ' These calls sit outside the inner Try blocks. An SnmpException here skips the device
       ' record save, and any other exception leaves the method.
@@ -321,7 +323,7 @@ Partial Public Class GetData
       ' saved as 0.
       Dim totalPages As Integer = QueryValueInt(host, community, snmpVersion, ResourceStrings.GetString(82545064))
       _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82436922) & totalPages)
-      ' A toner failure drops its detail line and save without logging, and the method then goes
+      ' A toner failure drops its detail line and save, logs the message, and the method then goes
       ' straight to alerts.
       Try
         Dim tonerDescription As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82545035))
@@ -340,6 +342,7 @@ Partial Public Class GetData
         _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & tonerDescription & ResourceStrings.GetString(82438990) & tonerPart & ResourceStrings.GetString(82438990) & tonerExtra & ResourceStrings.GetString(82438990) & tonerType & ResourceStrings.GetString(82438990) & tonerLevel & ResourceStrings.GetString(82438990) & tonerColor)
         SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, modelTag, protocolTag, deviceId, tonerType, tonerColor, tonerDescription, totalPages, tonerPart, tonerLevel)
       Catch ex As Exception
+        _logger.TraceLog(ResourceStrings.GetString(82430488), ex.Message)
       End Try
       ' Both replace the values left by the previous device, and they run even when the toner
       ' block failed.
