@@ -76,7 +76,7 @@ Partial Public Class GetData
             ' statusCode is passed to SaveDeviceReport exactly as the SNMP query returned it.
             Dim statusCode As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442456))
             statusText = String.Empty
-            Select Case statusText
+            Select Case QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442432))
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
@@ -393,7 +393,7 @@ Partial Public Class GetData
             Dim statusCode As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442456))
             statusText = String.Empty
             ' The status mapping is the same as in CollectPrinterData6.
-            Select Case statusText
+            Select Case QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442432))
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
@@ -503,7 +503,7 @@ Partial Public Class GetData
             Dim commentText As String = String.Empty
             Dim statusCode As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442456))
             statusText = String.Empty
-            Select Case statusText
+            Select Case QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442432))
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
