@@ -29,7 +29,7 @@ Partial Public Class GetData
 
             Dim Telefone As String = QueryValueText(Endereco, Comunidade, VerSNMP, ResourceStrings.GetString(82442456))
 
-            Dim Status As String = String.Empty
+            Dim Status As String = SendSetRequest(Endereco, Comunidade, VerSNMP, ResourceStrings.GetString(82546548))
 
             Select Case Status
                 Case ResourceStrings.GetString(82437027)
