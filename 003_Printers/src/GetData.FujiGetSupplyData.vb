@@ -812,7 +812,7 @@ Partial Public Class GetData
                 ' A counter file is created whenever any counter lines exist, even if none pass
                 ' the filter, in which case the file is empty.
                 If Me._reportLines.Count > 0 Then
-                    Dim CounterDataWrite As New System.IO.StreamWriter(UOCounterFile)
+                    Using CounterDataWrite As New System.IO.StreamWriter(UOCounterFile)
                     Dim ip As Integer
                     For ip = 0 To Me._reportLines.Count - 1
                         Dim cellcounter() As String = Me._reportLines.Item(ip).ToString.Split(","c)
@@ -835,7 +835,7 @@ Partial Public Class GetData
 
                     Next
                     CounterDataWrite.Close()
-                    CounterDataWrite.Dispose()
+                    End Using
 
                 End If
 
