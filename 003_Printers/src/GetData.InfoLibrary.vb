@@ -395,6 +395,7 @@ Partial Public Class GetData
                ElseIf bytes.Length = 8 Then
                    ' An 8-byte value is read as a Double. Any length other than 4 or 8 leaves the
                    ' result at 0.
+                   Array.Reverse(bytes, 0, bytes.Length)
                    temp = Convert.ToInt32(BitConverter.ToDouble(bytes, 0), Globalization.CultureInfo.InvariantCulture)
                End If
            End If
