@@ -233,6 +233,8 @@ Partial Public Class GetData
             End Try
         Catch ex As SnmpSharpNet.SnmpException
             Me._logger.TraceLog(ResourceStrings.GetString(82551695), ResourceStrings.GetString(82552027) + ex.Message)
+        Catch ex As Exception
+            Me._logger.TraceLog(ResourceStrings.GetString(82551695), ex.Message)
         End Try
     End Sub
 #End Region
@@ -295,7 +297,7 @@ Partial Public Class GetData
                     For Each Item As Object In LinesList
                         If Item.ToString().StartsWith(ResourceStrings.GetString(82551875)) Then
                             ' Splits(1) is the text after the first "=". A line without "="
-                            ' throws, the empty per-file Catch swallows it, and that file is then
+                            ' throws, the per-file Catch logs it, and that file is then
                             ' neither saved nor deleted. If a key appears on several lines, the
                             ' last one wins.
                             Dim Splits As String() = Item.ToString().Replace(ResourceStrings.GetString(82412121), String.Empty).Split("="c)
@@ -319,7 +321,9 @@ Partial Public Class GetData
                     Dim chf As FileStream = File.Create(Filestatus.ToString())
                     chf.Close()
                     chf.Dispose()
-                Catch
+                Catch ex As Exception
+                    Me._logger.TraceLog(timepr, Filestatus.ToString())
+                    Me._logger.TraceLog(timepr, ex.Message)
                 End Try
             Next
         Catch ex As Exception
