@@ -50,11 +50,11 @@ Partial Public Class GetData
 
             ' Spaces and the label tokens are stripped from the query reply before HexToString
             ' sees it.
-            Dim Code_B As String = HexToString((QueryValueText(ResourceStrings.GetString(82554207), ResourceStrings.GetString(82412303), ResourceStrings.GetString(82414588), ResourceStrings.GetString(82328254)).ToString).Replace(" ", String.Empty).Replace("filter", String.Empty).Replace("value:", String.Empty).Replace(";", String.Empty).Replace("hexvalue:", String.Empty))
+            Dim Code_B As String = HexToString((QueryValueText(ResourceStrings.GetString(82554207), ResourceStrings.GetString(82412303), ResourceStrings.GetString(82414588), ResourceStrings.GetString(82328254)).ToString).Replace(" ", String.Empty).Replace("filter", String.Empty).Replace("hexvalue:", String.Empty).Replace("value:", String.Empty).Replace(";", String.Empty))
 
             _logger.TraceLog("Entrada Hora_Leitura...", "Serial Number: " & Code_B)
 
-            Dim Code_A As String = HexToString((QueryValueText(ResourceStrings.GetString(82554207), ResourceStrings.GetString(82412303), ResourceStrings.GetString(82414588), ResourceStrings.GetString(82368311)).ToString).Replace(" ", String.Empty).Replace("filter", String.Empty).Replace("value:", String.Empty).Replace(";", String.Empty).Replace("hexvalue:", String.Empty))
+            Dim Code_A As String = HexToString((QueryValueText(ResourceStrings.GetString(82554207), ResourceStrings.GetString(82412303), ResourceStrings.GetString(82414588), ResourceStrings.GetString(82368311)).ToString).Replace(" ", String.Empty).Replace("filter", String.Empty).Replace("hexvalue:", String.Empty).Replace("value:", String.Empty).Replace(";", String.Empty))
 
             _logger.TraceLog("Entrada Hora_Leitura...", "Serial Number: " & Code_A)
 
