@@ -550,8 +550,8 @@ Partial Public Class GetData
             WriteXmlDataUSB(regexType, ResourceStrings.GetString(82391832), regexSerial, dtExec1)
 
             _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec1 + ResourceStrings.GetString(82438990) + regexType + ResourceStrings.GetString(82436922) + CStr(regexTotale))
-            _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec1 + ResourceStrings.GetString(82438990) + regexType + ResourceStrings.GetString(82443894) + CStr(regexColor))
-            _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec1 + ResourceStrings.GetString(82438990) + regexType + ResourceStrings.GetString(82443870) + CStr(regexMono))
+            _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec1 + ResourceStrings.GetString(82438990) + regexType + ResourceStrings.GetString(82443894) + CStr(regexMono))
+            _reportLines.Add(Parceiro + ResourceStrings.GetString(82438990) + Cliente + ResourceStrings.GetString(82438990) + dtExec1 + ResourceStrings.GetString(82438990) + regexType + ResourceStrings.GetString(82443870) + CStr(regexColor))
 
             SaveInventoryReport(Parceiro, Cliente, dtExec1, ResourceStrings.GetString(82391832), regexSerial, regexType, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
             Try
