@@ -71,14 +71,16 @@ Partial Public Class GetData
                 DataAtuals = Format(DateTime.Now, ResourceStrings.GetString(82439080))
 
                 'Make the webClient Object
-                Dim client As New System.Net.WebClient()
+                Dim myString As String
+                Using client As New System.Net.WebClient()
                 'Make the webClient Object
 
                 'Download the data 
 
-                Dim myString As String = client.DownloadString("http://" + Endereco + "/devices/deviceinformation.xml")
+                myString = client.DownloadString("http://" + Endereco + "/devices/deviceinformation.xml")
                 'Close the connection.
                 client.Dispose()
+                End Using
                 'Close the connection.
 
                 'Write the data to the file...
@@ -197,14 +199,16 @@ Partial Public Class GetData
                 DataAtuals = Format(DateTime.Now, ResourceStrings.GetString(82439080))
 
                 'Make the webClient Object
-                Dim client As New System.Net.WebClient()
+                Dim myString As String
+                Using client As New System.Net.WebClient()
                 'Make the webClient Object
 
                 'Download the data 
-                Dim myString As String = client.DownloadString("http://" + Endereco + "/devices/deviceinformation.xml")
+                myString = client.DownloadString("http://" + Endereco + "/devices/deviceinformation.xml")
 
                 'Close the connection.
                 client.Dispose()
+                End Using
                 'Close the connection.
 
                 'Write the data to the file...
@@ -303,14 +307,16 @@ Partial Public Class GetData
                 DataAtuals = Format(DateTime.Now, ResourceStrings.GetString(82439080))
 
                 'Make the webClient Object
-                Dim client As New System.Net.WebClient()
+                Dim myString As String
+                Using client As New System.Net.WebClient()
                 'Make the webClient Object
 
                 'Download the data 
-                Dim myString As String = client.DownloadString("http://" + Endereco + "/devices/deviceinformation.xml")
+                myString = client.DownloadString("http://" + Endereco + "/devices/deviceinformation.xml")
 
                 'Close the connection.
                 client.Dispose()
+                End Using
                 'Close the connection.
 
                 'Write the data to the file...
@@ -404,14 +410,16 @@ Partial Public Class GetData
                 DataAtuals = Format(DateTime.Now, ResourceStrings.GetString(82439080))
 
                 'Make the webClient Object
-                Dim client As New System.Net.WebClient()
+                Dim myString As String
+                Using client As New System.Net.WebClient()
                 'Make the webClient Object
 
                 'Download the data 
-                Dim myString As String = client.DownloadString("http://" + Endereco + "/devices/deviceinformation.xml")
+                myString = client.DownloadString("http://" + Endereco + "/devices/deviceinformation.xml")
 
                 'Close the connection.
                 client.Dispose()
+                End Using
                 'Close the connection.
 
                 'Write the data to the file...
