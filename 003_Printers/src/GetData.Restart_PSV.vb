@@ -20,7 +20,7 @@ Partial Public Class GetData
         _logger.TraceLog(ResourceStrings.GetString(82558854), ResourceStrings.GetString(82555590))
 
         Try
-            Dim SCP_PSV As New ServiceProcess.ServiceController(ResourceStrings.GetString(82555566), My.Computer.Name)
+            Using SCP_PSV As New ServiceProcess.ServiceController(ResourceStrings.GetString(82555566), My.Computer.Name)
             Dim SCP_Status As String = SCP_PSV.Status.ToString
             _logger.TraceLog(ResourceStrings.GetString(82558854), ResourceStrings.GetString(82555533) & SCP_Status)
 
@@ -34,7 +34,7 @@ Partial Public Class GetData
                     _logger.TraceLog(ResourceStrings.GetString(82558854), ResourceStrings.GetString(82555457))
                     SCP_PSV.Start()
             End Select
-            SCP_PSV.Dispose()
+            End Using
         Catch ex As Exception
             _logger.TraceLog(ResourceStrings.GetString(82558854), ResourceStrings.GetString(82555445) & ex.Message)
         End Try
