@@ -81,10 +81,10 @@ Partial Public Class GetData
             End Try
 
             Dim PrinterStatus As String = String.Empty
-            ' VbList indices follow the order the OIDs were added above, so index 11 is
-            ' "1.3.6.1.2.1.25.2.4.1.2.3.1". Any reply other than "1" to "5" leaves PrinterStatus
+            ' VbList indices follow the order the OIDs were added above, so index 4 is
+            ' "1.3.6.1.2.1.25.3.5.1.1.1". Any reply other than "1" to "5" leaves PrinterStatus
             ' empty.
-            Select Case result.Pdu.VbList(11).Value.ToString()
+            Select Case result.Pdu.VbList(4).Value.ToString()
                 Case "1"
                     PrinterStatus = "Other"
                 Case "2"
