@@ -156,8 +156,8 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_registro & ResourceStrings.GetString(82438990) & Val_Serie_Impresora & ResourceStrings.GetString(82436922) & Cont_ID)
 
             ' CInt throws on an empty, non-numeric or out-of-range reply, and the sum throws on
-            ' Integer overflow. Either way the whole block is skipped, with neither line added and
-            ' nothing logged.
+            ' Integer overflow. Either way the whole block is skipped, with neither line added, and
+            ' the error is logged.
             Try
 
                 'total de paginas - soma dos contadores
@@ -180,7 +180,12 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_registro & ResourceStrings.GetString(82438990) & Val_Serie_Impresora & ResourceStrings.GetString(82390642) & Contador_Tonner_Black)
 
             Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ip)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
 
+                GravaLogError()
             End Try
 
             Try
@@ -202,13 +207,19 @@ Partial Public Class GetData
 
                 ' The page must split into at least 45 pieces. Example: pieces 43 = "250" and 44 =
                 ' "100" give 350. A short or non-numeric page throws, and in this method the paper
-                ' line is then just absent, with nothing logged.
+                ' line is then absent and the error is logged.
                 total_carga_papel = CInt(b(43)) + CInt(b(44))
 
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_registro & ResourceStrings.GetString(82438990) & Val_Serie_Impresora & ResourceStrings.GetString(82437485) & total_carga_papel)
 
             Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82336118))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ip)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
 
+                GravaLogError()
             End Try
 
             Try
@@ -470,7 +481,12 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_registro & ResourceStrings.GetString(82438990) & Val_Serie_Impresora & ResourceStrings.GetString(82390642) & Contador_Tonner_Black)
 
             Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ip)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
 
+                GravaLogError()
             End Try
 
             ' Cartridges are read in the order black, cyan, magenta, yellow. A failure stops the
@@ -483,8 +499,8 @@ Partial Public Class GetData
                 perc_cartucho = 0
                 cartucho_cor = String.Empty
 
-                ' The separator is not stripped from this alert text.
-                Cartucho_Alerta = QueryValueText(ip, community, snmp_v, ResourceStrings.GetString(82442369))
+                ' The separator is stripped from this alert text.
+                Cartucho_Alerta = QueryValueText(ip, community, snmp_v, ResourceStrings.GetString(82442369)).Replace(ResourceStrings.GetString(82438990), String.Empty)
                 perc_cartucho = QueryValueInt(ip, community, snmp_v, ResourceStrings.GetString(82442309))
                 cartucho_cor = _dh.Color_Black
                 Cartucho_Val_Alerta = String.Empty
@@ -543,8 +559,8 @@ Partial Public Class GetData
                     ID_Loop = ID_Loop + 1
                 Next t
 
-                ' Example: pieces 43 = "250" and 44 = "100" give 350. Unlike the black variant, a
-                ' failure here is logged with its own message.
+                ' Example: pieces 43 = "250" and 44 = "100" give 350. A failure here is logged
+                ' with its own message.
                 total_carga_papel = CInt(b(43)) + CInt(b(44))
 
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_registro & ResourceStrings.GetString(82438990) & Val_Serie_Impresora & ResourceStrings.GetString(82437485) & total_carga_papel)
