@@ -170,6 +170,7 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dt & ResourceStrings.GetString(82438990) & Serial_Doc & ResourceStrings.GetString(82337285) & diffH)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dt & ResourceStrings.GetString(82438990) & Serial_Doc & ResourceStrings.GetString(82337307) & partH)
             Catch ex As Exception
+                _logger.TraceLog(ResourceStrings.GetString(82425632), hostname & ResourceStrings.GetString(82413964) & ex.Message)
             End Try
 
             Try
