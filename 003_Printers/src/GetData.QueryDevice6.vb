@@ -90,7 +90,7 @@ Partial Public Class GetData
             requestPdu = New Pdu(PduType.Get)
 
             requestPdu.VbList.Add("1.3.6.1.2.1.1.1.0")       '' Descrição da Sistema
-            requestPdu.VbList.Add("1.2.6.1.4.1.11.1.3.1.1")
+            requestPdu.VbList.Add("1.3.6.1.4.1.11.1.3.1.1")
             requestPdu.VbList.Add("1.3.6.1.2.1.25.1.5.0")    '' Número de Usuários do Sistema
             requestPdu.VbList.Add("1.3.6.1.2.1.25.1.6.0")    '' Número de Processos do Sistema
             requestPdu.VbList.Add("1.3.6.1.2.1.25.4.2.1.2")  '' Nome do Executável
@@ -100,7 +100,7 @@ Partial Public Class GetData
             requestPdu.VbList.Add("1.3.6.1.2.1.25.2.3.1.4")  '' Nº de Alocação das Unidades
             requestPdu.VbList.Add("1.3.6.1.2.1.25.2.3.1.5")  '' Tamanho da Unidade de Armazenamento
             requestPdu.VbList.Add("1.3.6.1.2.1.25.2.3.1.6")  '' Utilização das Unidades de Armazenamento
-            requestPdu.VbList.Add("1.3.6.1.2.1.25.2.2")      '' Memória RAM Utilizada Pela Impressora
+            requestPdu.VbList.Add("1.3.6.1.2.1.25.2.2.0")      '' Memória RAM Utilizada Pela Impressora
             requestPdu.VbList.Add("1.3.6.1.2.1.25.3.2.1.1")  '' Indice do Dispositivo HR
             requestPdu.VbList.Add("1.3.6.1.2.1.25.3.2.1.2")  '' Tipo de Dispositivo
             requestPdu.VbList.Add("1.3.6.1.2.1.25.3.2.1.3")  '' Descrição do Dispositivo HR
@@ -123,12 +123,12 @@ Partial Public Class GetData
             systemDescription = result.Pdu.VbList(0).Value.ToString   '' Descrição da Sistema
             ' The manufacturer is fixed here rather than read from the device.
             manufacturer = "HP"                                         '' Fabricante da impressora
-            systemUsers = result.Pdu.VbList(1).Value.ToString
-            systemProcesses = result.Pdu.VbList(2).Value.ToString
+            systemUsers = result.Pdu.VbList(2).Value.ToString
+            systemProcesses = result.Pdu.VbList(3).Value.ToString
             ' This stays empty when the returned value matches none of the cases.
             storageType = String.Empty
 
-            Select Case result.Pdu.VbList(3).Value.ToString
+            Select Case result.Pdu.VbList(6).Value.ToString
 
                 Case ResourceStrings.GetString(82437027)
 
@@ -160,8 +160,8 @@ Partial Public Class GetData
             ' supply Catch.
             allocationUnits = CInt(result.Pdu.VbList(8).Value.ToString)     '' Nº de Alocação das Unidades
             storageSize = CInt(result.Pdu.VbList(9).Value.ToString)         '' Tamanho da Unidade de Armazenamento
-            ' This is allocation units minus storage size, e.g. 4096 - 1000 = 3096.
-            freeMemory = allocationUnits - storageSize
+            ' This is the unused units times the bytes per unit, e.g. (1000 - 600) * 4096.
+            freeMemory = (storageSize - CInt(result.Pdu.VbList(10).Value.ToString)) * allocationUnits
             memorySize = CInt(result.Pdu.VbList(11).Value.ToString)
 
             _reportLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & timeStamp & vbTab & executableName & vbTab & "Unidade de alocação: " & allocationUnits)
