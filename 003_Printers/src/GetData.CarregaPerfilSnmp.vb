@@ -89,7 +89,7 @@ Partial Public Class GetData
                 _logger.TraceLog("SNMP", String.Format("Verificando a versão do DEVICE:{0} com o COMUNIDADE:{1}", SnmpPerfil.DEVICE_ADDRESS, Comunidade))
                 Dim octetstring1 As New SnmpSharpNet.OctetString(Comunidade)
                 mypParam2 = New SnmpSharpNet.AgentParameters(octetstring1)
-                mypParam2.Version = SnmpSharpNet.SnmpVersion.Ver2   'set snmp version to 2
+                mypParam2.Version = SnmpSharpNet.SnmpVersion.Ver1   'set snmp version to 1
 
                 snmpRequestV2 = New SnmpSharpNet.SnmpV1Packet     'snmp response data
 
@@ -210,6 +210,7 @@ Partial Public Class GetData
                 ' Force engine ID discovery
                 If unsecureTarget.Discovery(secureParam).Equals(False) Then
                     unsecureTarget.Close()
+                    Return (0)
                 End If
 
                 snmpP4 = New SnmpSharpNet.Pdu(PduType.Get)
@@ -245,6 +246,8 @@ Partial Public Class GetData
                 End If
             Catch ex As SnmpSharpNet.SnmpException
                 _logger.TraceLog("SNMP", String.Format("{0} -{1}", SnmpPerfil.DEVICE_ADDRESS, ex.Message))
+            Finally
+                If unsecureTarget IsNot Nothing Then unsecureTarget.Close()
             End Try
         End If
 

@@ -128,7 +128,7 @@ Public Class Part003Tests
     End Sub
 
     <Fact>
-    Public Sub GetSnmpVersionFindsVersion2AndWritesTheProfileThatCarregaPerfilReads()
+    Public Sub GetSnmpVersionFindsVersion2Or1AndWritesTheProfileThatCarregaPerfilReads()
         Dim leitura As New GetData
         File.Delete(App & "_82561624")
         Dim perfil As New SnmpConfig With {.DEVICE_ADDRESS = "127.0.0.1", .SNMP_PORT = "161", .SNMP_TIMEOUT = "1000", .SNMP_RETRY = "0"}
@@ -139,6 +139,9 @@ Public Class Part003Tests
         Assert.Equal(2, lido.SNMP_VERSION)
         Assert.Equal("public", lido.PERFIL)
         Assert.Equal("161", lido.SNMP_PORT)
+
+        ' The stand-in's community "v1only" answers SNMPv1 requests only.
+        Assert.Equal(1, leitura.GetSnmpVersion(perfil, "v1only"))
     End Sub
 
     <Fact>
