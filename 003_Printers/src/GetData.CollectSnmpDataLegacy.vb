@@ -114,11 +114,11 @@ Partial Public Class GetData
 
                 Dim arquivoLocal As String = GetDownloadFilePath(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135), Filename)
 
-                Dim wClient As New WebClient()
+                Using wClient As New WebClient()
 
-                'Destino para o arquivo
-                wClient.DownloadFile(ResourceStrings.GetString(82381403) + ip + ResourceStrings.GetString(82396159), arquivoLocal)
-                wClient.Dispose()
+                    'Destino para o arquivo
+                    wClient.DownloadFile(ResourceStrings.GetString(82381403) + ip + ResourceStrings.GetString(82396159), arquivoLocal)
+                End Using
 
                 Dim Lista As New ArrayList()
                 'Atribui variavel utilizada o objeto ArryList
@@ -152,7 +152,12 @@ Partial Public Class GetData
                 Catch
                 End Try
 
-            Catch
+            Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ip)
+                _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
             End Try
 
             _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + datahoraleitura + ResourceStrings.GetString(82438990) + Filename + ResourceStrings.GetString(82436922) + CStr(NumPagTotal))
@@ -290,11 +295,11 @@ Partial Public Class GetData
 
                 Dim arquivoLocal As String = GetDownloadFilePath(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135), Filename)
 
-                Dim wClient As New WebClient()
+                Using wClient As New WebClient()
 
-                'Destino para o arquivo
-                wClient.DownloadFile(ResourceStrings.GetString(82381403) + ip + ResourceStrings.GetString(82396159), arquivoLocal)
-                wClient.Dispose()
+                    'Destino para o arquivo
+                    wClient.DownloadFile(ResourceStrings.GetString(82381403) + ip + ResourceStrings.GetString(82396159), arquivoLocal)
+                End Using
 
                 Dim Lista As New ArrayList()
                 'Atribui variavel utilizada o objeto ArryList
@@ -327,7 +332,12 @@ Partial Public Class GetData
                 Catch
                 End Try
 
-            Catch
+            Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ip)
+                _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
             End Try
 
             If _deviceName.ToUpper().Equals(ResourceStrings.GetString(82382441)) Then
@@ -347,11 +357,21 @@ Partial Public Class GetData
 
                 ReadSnmpSampleDirect(_deviceName, _deviceSerial, datahoraleitura, Name_Print, SNDevice, Filename, Status, ModeloDevice, estado_aa_cons, SNSource, SNSourceName, ip, VersionDevice, tutorial_url, manual_url)
 
-            Catch
+            Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
+                _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
             End Try
 
         Catch ex As SnmpException
-
+            _errorLog.Add(ResourceStrings.GetString(82438662))
+            _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82392637))
+            _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ip)
+            _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
+            _errorLog.Add(ResourceStrings.GetString(82438662))
+            GravaLogError()
         End Try
     End Sub
 
