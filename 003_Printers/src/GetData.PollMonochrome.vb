@@ -235,13 +235,13 @@ Partial Public Class GetData
             ' Uses SNMP agent port 161, a 2000 ms timeout and one retry.
             Dim target As New SnmpSharpNet.UdpTarget(CType(Dst, System.Net.IPAddress), 161, 2000, 1)
             Dim pdu3 As New SnmpSharpNet.Pdu(PduType.Get)
-            pdu3.VbList.Add("{1.3.6.1.2.1.2.50}")
+            pdu3.VbList.Add("1.3.6.1.2.1.2.50")
             pdu3.VbList.Add(ResourceStrings.GetString(82390088))
             pdu3.VbList.Add(ResourceStrings.GetString(82387072))
             pdu3.VbList.Add(ResourceStrings.GetString(82390916))
-            pdu3.VbList.Add("{1.3.6.1.2.1.43.11.1.1.6.1.2}")
-            pdu3.VbList.Add("{1.3.6.1.2.1.43.11.1.1.8.1.2}")
-            pdu3.VbList.Add("{1.3.6.1.2.1.43.11.1.1.9.1.2}")
+            pdu3.VbList.Add("1.3.6.1.2.1.43.11.1.1.6.1.2")
+            pdu3.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.2")
+            pdu3.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.2")
             ' All seven OIDs go out in one Get. If this throws SnmpException, nothing below runs
             ' and only the outer handler's log is written.
             Dim pduResult3 As SnmpPacket
