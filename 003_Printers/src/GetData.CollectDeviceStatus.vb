@@ -31,7 +31,7 @@ Partial Public Class GetData
       Dim location As String = String.Empty
       Dim systemDescription As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82442456))
       Dim statusText As String = String.Empty
-      statusCode = String.Empty
+      statusCode = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82442432))
       Select Case statusCode
         Case ResourceStrings.GetString(82437027)
           statusText = ResourceStrings.GetString(82436987)
@@ -302,7 +302,7 @@ Partial Public Class GetData
       Dim location As String = String.Empty
       Dim systemDescription As String = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82442456))
       Dim statusText As String = String.Empty
-      statusCode = String.Empty
+      statusCode = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82442432))
       Select Case statusCode
         Case ResourceStrings.GetString(82437027)
           statusText = ResourceStrings.GetString(82436987)

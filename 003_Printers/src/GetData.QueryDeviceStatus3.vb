@@ -46,7 +46,7 @@ Partial Public Class GetData
             Dim blank1 As String = String.Empty
             Dim deviceInfo As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442456))
             statusText = String.Empty
-            Select Case statusText
+            Select Case QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442432))
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
