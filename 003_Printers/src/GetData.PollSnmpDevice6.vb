@@ -150,19 +150,21 @@ Partial Public Class GetData
                         (TypeOf bk Is HttpWebRequest AndAlso _
                          String.Equals(DirectCast(bk, HttpWebRequest).RequestUri.Host, reportHost, StringComparison.OrdinalIgnoreCase))
 
-                Dim ac As New WebClient
+                Dim reportFile As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & Path.GetFileName(tq)
 
-                ac.DownloadFile(reportUri, My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & tq)
+                Using ac As New WebClient
 
-                'dispose do objeto!
-                ac.Dispose()
+                    ac.DownloadFile(reportUri, reportFile)
+
+                    'dispose do objeto!
+                End Using
 
                 Dim lines As New ArrayList
                 lines.Clear()
 
                 Dim culture As New System.Globalization.CultureInfo(ResourceStrings.GetString(82396114))
 
-                Dim scontent As New IO.StreamReader(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & tq, System.Text.Encoding.GetEncoding(culture.TextInfo.ANSICodePage))
+                Dim scontent As New IO.StreamReader(reportFile, System.Text.Encoding.GetEncoding(culture.TextInfo.ANSICodePage))
 
                 While scontent.EndOfStream = False
                     lines.Add(scontent.ReadLine)
@@ -188,7 +190,7 @@ Partial Public Class GetData
 
                 'deleta o arquivo sfdp
                 Try
-                    File.Delete(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & tq)
+                    File.Delete(reportFile)
                 Catch
                 End Try
 
