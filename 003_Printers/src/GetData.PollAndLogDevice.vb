@@ -309,6 +309,13 @@ Partial Public Class GetData
                 End Try
 
             Catch ex As Exception
+                Me._errorLog.Add(ResourceStrings.GetString(82438662))
+                Me._errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ipImpressora)
+                Me._errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                Me._errorLog.Add(ResourceStrings.GetString(82438662))
+
+                Me.GravaLogError()
+                Exit Sub
             End Try
 
             Me._reportLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & lastupdate & ResourceStrings.GetString(82438990) & version & ResourceStrings.GetString(82437485) & qtypages)
@@ -342,9 +349,22 @@ Partial Public Class GetData
                               deviceCategory,
                               deviceType)
             Catch ex As Exception
+                Me._errorLog.Add(ResourceStrings.GetString(82438662))
+                Me._errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
+                Me._errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                Me._errorLog.Add(ResourceStrings.GetString(82438662))
+
+                Me.GravaLogError()
             End Try
 
         Catch ex As SnmpException
+            Me._errorLog.Add(ResourceStrings.GetString(82438662))
+            Me._errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82398484))
+            Me._errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ipImpressora)
+            Me._errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+            Me._errorLog.Add(ResourceStrings.GetString(82438662))
+
+            Me.GravaLogError()
         End Try
 
     End Sub
