@@ -116,7 +116,12 @@ Partial Public Class GetData
                 level = CInt(Convert.ToInt32(supplyData.Substring(supplyData.IndexOf(ResourceStrings.GetString(82392247)), 20).Substring(15, 5).Replace(ResourceStrings.GetString(82412121), String.Empty), 16) / 100)
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + timeStamp + ResourceStrings.GetString(82438990) + deviceId + ResourceStrings.GetString(82438990) + CStr(counter1) + ResourceStrings.GetString(82438990) + slot + ResourceStrings.GetString(82438990) + productCode + ResourceStrings.GetString(82438990) + supplyCode + ResourceStrings.GetString(82438990) + description + ResourceStrings.GetString(82438990) + CStr(level) + ResourceStrings.GetString(82438990) + color)
                 SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, value0, sourceTag, deviceId, description, color, slot, counter1, productCode, level)
-            Catch
+            Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + address)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
             End Try
             Try
                 If Directory.Exists(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651)).Equals(False) Then
@@ -124,18 +129,17 @@ Partial Public Class GetData
                 End If
                 ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, policyErrors) policyErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, address, StringComparison.OrdinalIgnoreCase)))
                 Dim reportFile As String = My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135) + String.Join("_", deviceId.Split(Path.GetInvalidFileNameChars()))
-                Dim client As New WebClient()
-                client.DownloadFile(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82396159), reportFile)
-                client.Dispose()
+                Using client As New WebClient()
+                    client.DownloadFile(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82396159), reportFile)
+                End Using
                 Dim lines As New ArrayList
                 lines.Clear()
                 Dim culture As New System.Globalization.CultureInfo(ResourceStrings.GetString(82396114))
-                Dim objReader As New StreamReader(reportFile, System.Text.Encoding.GetEncoding(culture.TextInfo.ANSICodePage))
-                Do While Not objReader.EndOfStream
-                    lines.Add(objReader.ReadLine)
-                Loop
-                objReader.Close()
-                objReader.Dispose()
+                Using objReader As New StreamReader(reportFile, System.Text.Encoding.GetEncoding(culture.TextInfo.ANSICodePage))
+                    Do While Not objReader.EndOfStream
+                        lines.Add(objReader.ReadLine)
+                    Loop
+                End Using
                 If lines.Count > 1 Then
                     Dim fields() As String = lines.Item(1).ToString.Replace(ResourceStrings.GetString(82414433), String.Empty).Split(CChar(","))
                     column20 = CInt(fields(20).Trim)
