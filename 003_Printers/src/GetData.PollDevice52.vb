@@ -129,10 +129,11 @@ Partial Public Class GetData
                 If Not String.Equals(Path.GetDirectoryName(Path.GetFullPath(localFile)), localDir, StringComparison.OrdinalIgnoreCase) Then
                     Throw New IOException()
                 End If
-                Dim objClient As New WebClient()
-                objClient.DownloadFile(urlArquivoServidor, localFile)
-                objClient.Dispose()
+                Using objClient As New WebClient()
+                    objClient.DownloadFile(urlArquivoServidor, localFile)
+                End Using
 
+                Try
                 arrItens = New ArrayList()
                 arrItens.Clear()
 
@@ -170,9 +171,11 @@ Partial Public Class GetData
                     SaveSupplyLevel(_deviceName, _deviceSerial, TimeGet, fStatus, fType, fName, _dh.Ink_Cartridge, _dh.Color_Black, ResourceStrings.GetString(82392481), Capacity, String.Empty, fLevel13)
 
                 End If
+                Finally
                 Try
                     File.Delete(localFile)
                 Catch
+                End Try
                 End Try
             Catch
             End Try
