@@ -167,10 +167,9 @@ Partial Public Class GetData
                 Dim csvPath As String = System.IO.Path.GetFullPath(csvPrefix + supplyName)
 
                 If String.Equals(System.IO.Path.GetDirectoryName(csvPath), csvFolder, StringComparison.OrdinalIgnoreCase) Then
-                    Dim client As New WebClient()
-
-                    client.DownloadFile(ResourceStrings.GetString(82381403) + deviceIp + ResourceStrings.GetString(82396159), csvPath)
-                    client.Dispose()
+                    Using client As New WebClient()
+                        client.DownloadFile(ResourceStrings.GetString(82381403) + deviceIp + ResourceStrings.GetString(82396159), csvPath)
+                    End Using
 
                     Dim fileLines As New ArrayList
                     fileLines.Clear()
@@ -204,7 +203,12 @@ Partial Public Class GetData
                     End Try
                 End If
 
-            Catch
+            Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + deviceIp)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
             End Try
 
             _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + captureDate + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82436922) + CStr(totalCount))
