@@ -172,7 +172,7 @@ Partial Public Class GetData
             Try
                 values = pkt.Pdu.VbList(6).Value.ToString.Replace(":", ResourceStrings.GetString(82403324)).Split("@")
                 toner0 = values(0).Trim
-                toner1 = values(1).Trim
+                toner1 = If(values.Length > 1, values(1).Trim, String.Empty)
 
                 Dim MaximumCapacity As Integer = pkt.Pdu.VbList(7).Value.ToString 'prtMarkerSuppliesMaxCapacity
                 Dim LevelCapacity As Integer = pkt.Pdu.VbList(8).Value.ToString 'prtMarkerSuppliesLevel
