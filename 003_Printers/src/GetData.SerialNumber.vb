@@ -150,7 +150,14 @@ Partial Public Class GetData
                     File.Delete(csvPath)
                 Catch : End Try
 
-            Catch : End Try
+            Catch ex As Exception
+                _errorLog.Add("---------------------------------------------------------------------")
+                _errorLog.Add(Format(DateTime.Now, My.Resources._7_3) & My.Resources._7_27 & newIPAddress)
+                _errorLog.Add(Format(DateTime.Now, My.Resources._7_3) & My.Resources._7_27 & ex.Message)
+                _errorLog.Add("---------------------------------------------------------------------")
+                GravaLogError()
+                If Not _deviceName.Equals(ResourceStrings.GetString(82393292)) Then Exit Sub
+            End Try
 
             If _deviceName.Equals(ResourceStrings.GetString(82393292)) Then
                 If Pg_Printed = 0 And Pg_ToPrint = 0 Then
