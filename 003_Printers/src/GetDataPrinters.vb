@@ -70,7 +70,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82390088))
 
             'envia a requisicao
-            result = target.Request(requestPdu, param)
+            Try
+                result = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
 
             ' popDeviceSerial comes from the device, but the report lines and consumable polls use
             ' the _deviceSerial field. popDeviceSerial reaches only GravaBanco.
@@ -233,7 +237,11 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82436163))
 
             'envia a requisicao
-            result = target.Request(requestPdu, param)
+            Try
+                result = target.Request(requestPdu, param)
+            Finally
+                target.Close()
+            End Try
 
             ' popDeviceSerial is always empty here. The report lines and consumable queries use
             ' the _deviceSerial field instead.
