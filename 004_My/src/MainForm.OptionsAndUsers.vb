@@ -15,8 +15,8 @@ Partial Public NotInheritable Class MainForm
             Dim hora() As String = TextBox12.Text.Trim.Split(CChar(":"))
             Dim hor As Integer = CInt(hora(0))
             Dim min As Integer = CInt(hora(1))
-            If hor > 23 Then MsgBox(StringDecoder.GetString(1055825820), MsgBoxStyle.Information, StringDecoder.GetString(1055821082)) : TextBox12.Focus() : Exit Sub
-            If min > 59 Then MsgBox(StringDecoder.GetString(1055825820), MsgBoxStyle.Information, StringDecoder.GetString(1055821082)) : TextBox12.Focus() : Exit Sub
+            If hor < 0 Or hor > 23 Then MsgBox(StringDecoder.GetString(1055825820), MsgBoxStyle.Information, StringDecoder.GetString(1055821082)) : TextBox12.Focus() : Exit Sub
+            If min < 0 Or min > 59 Then MsgBox(StringDecoder.GetString(1055825820), MsgBoxStyle.Information, StringDecoder.GetString(1055821082)) : TextBox12.Focus() : Exit Sub
             ' The box is rewritten from the parsed integers, so what was typed is replaced by the
             ' formatted hour and minute.
             TextBox12.Text = hor.ToString(StringDecoder.GetString(1055825847)) & StringDecoder.GetString(1055825854) & min.ToString(StringDecoder.GetString(1055825847))
@@ -44,7 +44,7 @@ Partial Public NotInheritable Class MainForm
                 Dim ip2 As Integer = CInt(ips(1))
                 Dim ip3 As Integer = CInt(ips(2))
                 Dim ip4 As Integer = CInt(ips(3))
-                If ip1 > 255 Or ip2 > 255 Or ip3 > 255 Or ip4 > 255 Then MsgBox(StringDecoder.GetString(1055820434), MsgBoxStyle.Information, StringDecoder.GetString(1055821082)) : txIP.Focus() : Exit Sub
+                If ip1 < 0 Or ip2 < 0 Or ip3 < 0 Or ip4 < 0 Or ip1 > 255 Or ip2 > 255 Or ip3 > 255 Or ip4 > 255 Then MsgBox(StringDecoder.GetString(1055820434), MsgBoxStyle.Information, StringDecoder.GetString(1055821082)) : txIP.Focus() : Exit Sub
                 ' The text is rebuilt from the parsed integers, so leading zeros and spaces inside
                 ' each part are dropped, e.g. "010" becomes 10.
                 txIP.Text = ip1 & StringDecoder.GetString(1055820430) & ip2 & StringDecoder.GetString(1055820430) & ip3 & StringDecoder.GetString(1055820430) & ip4

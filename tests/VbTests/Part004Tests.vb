@@ -292,6 +292,9 @@ Public Class Part004Tests
                 SetText(main, "txIP", "192.168.0.256")
                 Raise(main, Field(Of TextBox)(main, "txIP"), "OnLeave", EventArgs.Empty)
                 Assert.Equal("_1055820434", Answer(DialogResult.OK))
+                SetText(main, "txIP", "192.168.0.-1")
+                Raise(main, Field(Of TextBox)(main, "txIP"), "OnLeave", EventArgs.Empty)
+                Assert.Equal("_1055820434", Answer(DialogResult.OK))
 
                 SetText(main, "txIP", "192.168.0.10")
                 OnUi(main, Sub() Field(Of NumericUpDown)(main, "NumericUpDown17").Value = 5)
