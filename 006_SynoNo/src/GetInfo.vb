@@ -46,6 +46,7 @@ Public Class GetInfo
             Dim DriverName As String = queue.GetSingleValue(Of String)("Driver Name")
             Dim Status As Integer = queue.GetSingleValue(Of Integer)("Status")
             Dim ShareName As String = queue.GetSingleValue(Of String)("Share Name")
+            tree.Add(queue.GetSingleValue(Of String)("Printer Name"))
 
 
             ' Contains is case-sensitive, so a port name written in lower case is not treated as
@@ -59,6 +60,7 @@ Public Class GetInfo
             Call ServiceConfiguration(DriverName)
 
         Next
+        Return tree
     End Function
 
     ''' <summary>
@@ -89,6 +91,7 @@ Public Class GetInfo
 
                 Dim lenght As Integer = 0
                 Dim ReadModelFile = My.Computer.FileSystem.OpenTextFileReader(FileHpModel, System.Text.Encoding.Unicode)
+                Try
 
                 If My.Computer.FileSystem.GetFileInfo(FileHpModel).Length > 2000 Then
                     lenght = 2000
@@ -96,14 +99,17 @@ Public Class GetInfo
                     lenght = My.Computer.FileSystem.GetFileInfo(FileHpModel).Length
                 End If
 
-                DeviceModel = ReadModelFile.ReadLine(lenght)
+                DeviceModel = ReadModelFile.ReadLine()
+                Finally
                 ReadModelFile.Close()
+                End Try
             End If
 
             If File.Exists(FileHpId) = True Then
 
                 Dim lenght As Integer = 0
                 Dim ReadModelId = My.Computer.FileSystem.OpenTextFileReader(FileHpId, System.Text.Encoding.Unicode)
+                Try
 
                 If My.Computer.FileSystem.GetFileInfo(FileHpId).Length > 2000 Then
                     lenght = 2000
@@ -111,8 +117,10 @@ Public Class GetInfo
                     lenght = My.Computer.FileSystem.GetFileInfo(FileHpId).Length
                 End If
 
-                DeviceSerial = ReadModelId.ReadLine(lenght)
+                DeviceSerial = ReadModelId.ReadLine()
+                Finally
                 ReadModelId.Close()
+                End Try
 
             End If
 
@@ -120,6 +128,7 @@ Public Class GetInfo
 
                 Dim lenght As Integer = 0
                 Dim ReadModelIp = My.Computer.FileSystem.OpenTextFileReader(FileHpAddress, System.Text.Encoding.Unicode)
+                Try
 
                 If My.Computer.FileSystem.GetFileInfo(FileHpAddress).Length > 2000 Then
                     lenght = 2000
@@ -127,8 +136,10 @@ Public Class GetInfo
                     lenght = My.Computer.FileSystem.GetFileInfo(FileHpAddress).Length
                 End If
 
-                DeviceAddress = ReadModelIp.ReadLine(lenght)
+                DeviceAddress = ReadModelIp.ReadLine()
+                Finally
                 ReadModelIp.Close()
+                End Try
             End If
 
             spoolCounter = True
