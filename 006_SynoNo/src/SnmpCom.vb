@@ -6,7 +6,7 @@ Public Class SnmpCom
 
     Public Function GetIpFromPort(PortName As String) As String
         Dim ip As String = ""
-        Dim key As String = "HKEY_LOCAL_MACHINE\SYSTEM\ControlSet001\Control\Print\Monitors\Standard TCP/IP Port\Ports\" + PortName
+        Dim key As String = "HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Control\Print\Monitors\Standard TCP/IP Port\Ports\" + PortName
         Try
             ' HostName is read first; only when it is blank does IPAddress get used. Any failure
             ' is logged and returns an empty string.
@@ -21,7 +21,7 @@ Public Class SnmpCom
 
     Public Function GetCommunitFromPort(PortName As String) As String
         Dim snmpCommunity As String = ""
-        Dim key As String = "HKEY_LOCAL_MACHINE\SYSTEM\ControlSet001\Control\Print\Monitors\Standard TCP/IP Port\Ports\" + PortName
+        Dim key As String = "HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Control\Print\Monitors\Standard TCP/IP Port\Ports\" + PortName
         Try
             snmpCommunity = New String(CType(My.Computer.Registry.GetValue(key, "SNMP Community", Nothing), Char()))
             ' A blank or unreadable community falls back to "public", so callers always get a
@@ -46,7 +46,7 @@ Public Class SnmpCom
     Public Sub SetSerialOnReg(Fila As String, Modelo As String, Serial As String)
         ' A blank serial leaves any stored values unchanged.
         If Serial.Trim = "" Then Exit Sub
-        Dim reg_Printer As RegistryKey
+        Dim reg_Printer As RegistryKey = Nothing
         Try
             ' A missing printer key makes OpenSubKey return Nothing. SetValue then throws, and the
             ' error is caught and logged.
@@ -56,6 +56,8 @@ Public Class SnmpCom
         Catch ex As Exception
             log.TraceLog(My.Application.Info.AssemblyName, "Falha ao inserir dados de hardware no registro do Windows'")
             log.TraceLog(My.Application.Info.AssemblyName, ex.Message)
+        Finally
+            If reg_Printer IsNot Nothing Then reg_Printer.Close()
         End Try
     End Sub
 
