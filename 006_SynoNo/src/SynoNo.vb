@@ -18,6 +18,7 @@ Public Class SynoNo
     Public ClearPrintedJobs As New Timers.Timer
     Private PjaClass As New PrintJobAccounting
     Private extras As New CodigosAuxiliares
+    Private ReadOnly CompactaLock As New Object
 
 
     Protected Overrides Sub OnStart(ByVal args() As String)
@@ -62,10 +63,12 @@ Public Class SynoNo
         Relogio.Stop()
         EnvioTmr.Stop()
         SearchNewPrinters.Stop()
+        ClearPrintedJobs.Stop()
 
         Relogio.Dispose()
         EnvioTmr.Dispose()
         SearchNewPrinters.Dispose()
+        ClearPrintedJobs.Dispose()
         Log.TraceLog(My.Application.Info.AssemblyName, "Finalizando o serviço")
     End Sub
 
@@ -114,6 +117,7 @@ Public Class SynoNo
     Public Sub Compacta()
         Log.TraceLog(My.Application.Info.AssemblyName, "Iniciando a compactação das logs para envio")
 
+        SyncLock CompactaLock
         Try
             Log.TraceLog(My.Application.Info.AssemblyName, "Verificando a existencia de arquivos para compactação...")
             Dim aFiles() As String
@@ -132,7 +136,7 @@ Public Class SynoNo
                 ' The archive is built in PrintJobs. Its name starts with the partner, not PJA_,
                 ' so a zip left there is not swept into a later archive. Windows paths ignore
                 ' case, so the upper-cased file is still found by the Move below.
-                Dim ZipTimer As New Ionic.Zip.ZipFile(zipFill.ToUpper)
+                Using ZipTimer As New Ionic.Zip.ZipFile(zipFill.ToUpper)
                 For i = 0 To aFiles.Count() - 1
                     Dim spoolFileInformation As System.IO.FileInfo
                     spoolFileInformation = My.Computer.FileSystem.GetFileInfo(aFiles(i))
@@ -144,18 +148,20 @@ Public Class SynoNo
                 Next
                 Log.TraceLog(My.Application.Info.AssemblyName, "Salvando o arquivo " & zipFill.ToUpper)
                 ZipTimer.Save()
+                End Using
                 'MOVENDO ZIP PARA PASTA "ENVIO"
                 Try
                     If System.IO.Directory.Exists(My.Application.Info.DirectoryPath & "\Envio").Equals(False) Then
                         Directory.CreateDirectory(My.Application.Info.DirectoryPath & "\Envio")
                     End If
                     Log.TraceLog(My.Application.Info.AssemblyName, "Movendo o arquivo " & zipFill.ToUpper & " para a pasta de Envio")
-                    ' A failed move is only logged. Cleanup still runs, so the job files are
-                    ' deleted while the zip stays in PrintJobs.
+                    ' A failed move is logged and skips the cleanup, so the job files stay for
+                    ' the next pass.
                     File.Move(zipFill, My.Application.Info.DirectoryPath & "\Envio\" & System.IO.Path.GetFileName(zipFill))
                 Catch ex As Exception
                     Log.TraceLog(My.Application.Info.AssemblyName, "Falha ao mover arquivo para pasta 'Envio'")
                     Log.TraceLog(My.Application.Info.AssemblyName, ex.Message)
+                    Throw
                 End Try
 
                 Log.TraceLog(My.Application.Info.AssemblyName, "Iniciando a limpeza dos arquivos enviados")
@@ -177,6 +183,7 @@ Public Class SynoNo
             Log.TraceLog(My.Application.Info.AssemblyName, "Falha na rotina de compactação!")
             Log.TraceLog(My.Application.Info.AssemblyName, ex.Message)
         End Try
+        End SyncLock
 
     End Sub
 
