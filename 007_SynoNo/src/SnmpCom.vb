@@ -13,9 +13,9 @@ Public Class SnmpCom
         Try
             ' A missing port key or HostName value yields an empty string here, which sends the
             ' lookup to IPAddress instead.
-            strIp = New String(CType(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\ControlSet001\Control\Print\Monitors\Standard TCP/IP Port\Ports\" & PortName, "HostName", Nothing), Char()))
+            strIp = New String(CType(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Control\Print\Monitors\Standard TCP/IP Port\Ports\" & PortName, "HostName", Nothing), Char()))
             If strIp.Trim.Equals("") Then
-                strIp = New String(CType(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\ControlSet001\Control\Print\Monitors\Standard TCP/IP Port\Ports\" & PortName, "IPAddress", Nothing), Char()))
+                strIp = New String(CType(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Control\Print\Monitors\Standard TCP/IP Port\Ports\" & PortName, "IPAddress", Nothing), Char()))
             End If
         Catch ex As Exception
             ' After a failure the address returned is blank, so callers must handle that case.
@@ -29,7 +29,7 @@ Public Class SnmpCom
     Public Function GetCommunitFromPort(ByVal PortName As String) As String
         Dim strCom As String = ""
         Try
-            strCom = New String(CType(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\ControlSet001\Control\Print\Monitors\Standard TCP/IP Port\Ports\" & PortName, "SNMP Community", Nothing), Char()))
+            strCom = New String(CType(My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\Control\Print\Monitors\Standard TCP/IP Port\Ports\" & PortName, "SNMP Community", Nothing), Char()))
             ' A blank or missing community falls back to "public", the same value used when the
             ' read throws.
             If strCom.Trim.Equals("") Then
@@ -73,6 +73,7 @@ Public Class SnmpCom
                 regStr.SetValue("TorneRoModel", Modelo)
                 regStr.SetValue("TorneRoSerial", Serial)
                 regStr.SetValue("TorneRoLastUpdate", Format(Date.Now, "dd/MM/yyyy HH:mm:ss"))
+                regStr.Close()
             Catch ex As Exception
                 log.TraceLog(My.Application.Info.AssemblyName, "Falha ao inserir dados de hardware no registro do Windows'")
                 log.TraceLog(My.Application.Info.AssemblyName, ex.Message)

@@ -94,7 +94,7 @@ Public Class Port
     ' The Standard TCP/IP Port monitor keeps each port's address and community in the registry.
     Friend Sub WriteRegistry()
         If Value(_values, "HostName") = "" Then Return
-        Using key As RegistryKey = Registry.LocalMachine.CreateSubKey("SYSTEM\ControlSet001\Control\Print\Monitors\Standard TCP/IP Port\Ports\" & _name)
+        Using key As RegistryKey = Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Control\Print\Monitors\Standard TCP/IP Port\Ports\" & _name)
             SetRegistryValue(key, "HostName", Value(_values, "HostName"))
             SetRegistryValue(key, "SNMP Community", Value(_values, "SnmpCommunity"))
         End Using
