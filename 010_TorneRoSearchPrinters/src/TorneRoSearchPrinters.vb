@@ -13,11 +13,12 @@ Public Class TorneRoSearchPrinters
     Dim RawLprUse As Boolean
     Dim TcpTimeOut As Integer
     Dim DefaultCommunity As String
+    Dim APP_MUTEX As Mutex
 
 
     Private Sub TorneRoSearchPrinters_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim NOME_MUTEX As String = "SINGLE_INSTANCE_APP_MUTEX"
-        Dim APP_MUTEX As New Mutex(False, NOME_MUTEX)
+        APP_MUTEX = New Mutex(False, NOME_MUTEX)
         ' WaitOne(0) does not block. It returns False when another process already owns the named
         ' mutex, and in that case this instance ends at once.
         Dim APP_MUTEX_EXISTE As Boolean = APP_MUTEX.WaitOne(0, False)
@@ -254,13 +255,13 @@ Public Class TorneRoSearchPrinters
 
                     Dim NetSub = MaskSplit(0) & "." & MaskSplit(1) & "." & MaskSplit(2)
                     ' The fourth and fifth parts are the first and last host numbers, both
-                    ' included. For "10.50", that gives Maximum 40 on the progress bar.
+                    ' included. For "10.50", that gives Maximum 41 on the progress bar.
                     Dim StartRange As Integer = CInt(MaskSplit(3))
                     Dim EndRange As Integer = CInt(MaskSplit(4))
 
                     Me.lblSNetAtual.Text = NetSub & "." & StartRange & " > " & EndRange
 
-                    Me.pgAndamento.Maximum = (EndRange - StartRange)
+                    Me.pgAndamento.Maximum = (EndRange - StartRange + 1)
                     Me.pgAndamento.Value = 0
 
                     'DEVE INICIAR A LEITURA
@@ -299,6 +300,7 @@ Public Class TorneRoSearchPrinters
                         End If
                     Next
                 Catch ex As Exception
+                    MsgBox("Erro ao ler sub-rede " & SubNet(CONT).ToString & vbCr & ex.Message, MsgBoxStyle.Exclamation, "DOC|MPS Search Printers")
                 End Try
 
                 ' Stop has to end the outer loop too, or the next subnet would start.
@@ -329,13 +331,13 @@ Public Class TorneRoSearchPrinters
 
             Dim NetSub = MaskSplit(0) & "." & MaskSplit(1) & "." & MaskSplit(2)
             ' If the selected name does not have five parts, or they are not numeric, the scan is
-            ' abandoned here, and "Concluído!" is still shown.
+            ' abandoned here with an error message.
             Dim StartRange As Integer = CInt(MaskSplit(3))
             Dim EndRange As Integer = CInt(MaskSplit(4))
 
             Me.lblSNetAtual.Text = NetSub & "." & StartRange & " > " & EndRange
 
-            Me.pgAndamento.Maximum = EndRange - StartRange
+            Me.pgAndamento.Maximum = EndRange - StartRange + 1
             Me.pgAndamento.Value = 0
 
             'DEVE INICIAR A LEITURA
@@ -370,6 +372,9 @@ Public Class TorneRoSearchPrinters
                 End If
             Next
         Catch ex As Exception
+            MsgBox("Erro ao ler sub-rede " & IP & vbCr & ex.Message, MsgBoxStyle.Exclamation, "DOC|MPS Search Printers")
+            Me.cmdBuscar.Enabled = True
+            Exit Sub
         End Try
 
         MsgBox("Concluído!", MsgBoxStyle.Information, "DOC|MPS Search Printers")
@@ -445,6 +450,9 @@ Public Class TorneRoSearchPrinters
             Next
 
         Catch ex As Exception
+            MsgBox("Erro ao ler a base" & vbCr & ex.Message, MsgBoxStyle.Exclamation, "DOC|MPS Search Printers")
+            Me.cmdBuscar.Enabled = True
+            Exit Sub
         End Try
         MsgBox("Concluído!", MsgBoxStyle.Information, "DOC|MPS Search Printers")
         Me.cmdBuscar.Enabled = True

@@ -98,6 +98,17 @@ Public Class Part010Tests
         Assert.Equal("127.0.0.3", Label("lblEndereco"))
         Settle(Main)
         Assert.True(OnUi(Main, Function() Ctl(Of Button)(Main, "cmdBuscar").Enabled))
+
+        ' A subnet file name without five parts is reported, and the other subnets are still read.
+        IO.File.WriteAllText(P.App & "/Base/SubNet/127.0.0.subnet", "")
+        Try
+            Choose(0)
+            Click(Main, "cmdBuscar")
+            Assert.StartsWith("Erro ao ler sub-rede 127.0.0" & vbCr, NextBox())
+            Assert.Equal("Concluído!", NextBox())
+        Finally
+            IO.File.Delete(P.App & "/Base/SubNet/127.0.0.subnet")
+        End Try
     End Sub
 
     ''' <summary>Base holds 127.0.0.1 to 127.0.0.3, with the BASEFULL trace switched on and empty.</summary>
