@@ -124,7 +124,7 @@ Public Class frm_Main
         End If
 
         ' Runs the sync now with the values on screen, not the saved LDAP.xml.
-        MsgBox(LDAP.Escreve_Arquivo(Parceiro, Cliente, txt_Server.Text.Trim, txt_User.Text.Trim, txt_Senha.Text.Trim, "samaccountname", txt_AtribName.Text.Trim, txt_AtribMail.Text.Trim, CCent), vbInformation, "DOC|PJA - LDAP Integração")
+        MsgBox(LDAP.Escreve_Arquivo(Parceiro, Cliente, txt_Server.Text.Trim, usuario, txt_Senha.Text.Trim, "samaccountname", txt_AtribName.Text.Trim, txt_AtribMail.Text.Trim, CCent), vbInformation, "DOC|PJA - LDAP Integração")
     End Sub
 
     Private Sub frm_Main_Load(sender As Object, e As EventArgs) Handles MyBase.Load
