@@ -54,6 +54,8 @@ Public Class Frm_OIDHUnter
         ' The flag is reset so that a Stop pressed during an earlier walk does not end this one at
         ' once.
         Me.StopSNMP = False
+        cmd_Walk.Enabled = False
+        Dim target As UdpTarget = Nothing
 
         Try
 
@@ -88,11 +90,12 @@ Public Class Frm_OIDHUnter
 
             ' OID to walk
             Dim startOid As String = Me.txt_OIDRoot.Text.Trim()
+            Dim rootOid As String = startOid.TrimStart("."c) & "."
 
             ' create a target
             ' this class describes an SNMP peer
 
-            Dim target As UdpTarget = New UdpTarget(peer, 161, 2000, 1)
+            target = New UdpTarget(peer, 161, 2000, 1)
 
 
             ' create pdu class used for GetNextRequest calls
@@ -105,10 +108,15 @@ Public Class Frm_OIDHUnter
 
             Dim lastValue As String
             ' lastValue starts as Nothing, which VB compares as an empty string, so the loop always
-            ' runs at least once. It ends only on a "Null" value, on end of MIB view, or on Stop.
+            ' runs at least once. It ends on a "Null" value, on end of MIB view, on Stop, or when an
+            ' OID leaves the root subtree.
             While lastValue <> "FIM"
                 'Para continuar a execução do sistema após cada Varbind
                 Application.DoEvents()
+
+                If Not invokeResult.Pdu.VbList.Item(0).Oid.ToString.StartsWith(rootOid) Then
+                    Exit While
+                End If
 
                 'Testando se a resposta traz string com caractere contendo " ".
                 'Isso é claro sinal de resposta em HEX
@@ -163,16 +171,22 @@ Public Class Frm_OIDHUnter
                 reqPdu.VbList.Add(lastOid)
 
                 ' re-request with new oid
-                invokeResult = target.Request(reqPdu, AgentParams)
+                If lastValue <> "FIM" Then
+                    invokeResult = target.Request(reqPdu, AgentParams)
+                End If
 
             End While
-            target.Close()
 
             MsgBox("Pronto!!")
 
 
         Catch ex As Exception
             MsgBox("Falha ao executar a chamada!" & vbCr & ex.Message)
+        Finally
+            If target IsNot Nothing Then
+                target.Close()
+            End If
+            cmd_Walk.Enabled = True
         End Try
 
 

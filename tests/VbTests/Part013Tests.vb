@@ -40,9 +40,15 @@ Public Class Part013Tests
                 Assert.Contains("1.3.6.1.2.1.43.11.1.1.6.1.2|Imaging Drum|", linhas)
                 ' A value that is not printable comes as hex pairs; the third column decodes them.
                 Assert.Contains("1.3.6.1.2.1.25.3.5.1.2.1|40 00|@" & Chr(0), linhas)
-                ' The walk goes on past the root's subtree to the agent's last OID, which the
-                ' end-of-MIB answer repeats.
-                Assert.Contains("1.3.6.1.2.1.43.18.1.1.9.1.1|500|", linhas)
+                ' The walk ends with the root's subtree.
+                Assert.Equal("1.3.6.1.2.1.43.18.1.1.9.1.1|500|", linhas.Last())
+
+                ' From the agent's last subtree the walk goes to its last OID, which the end-of-MIB
+                ' answer repeats.
+                OnUi(main, Sub() Ctl(Of TextBox)(main, "txt_OIDRoot").Text = ".1.3.6.1.4.1.2001")
+                Click(main, "cmd_Walk")
+                Assert.Equal("Pronto!!", NextBox())
+                linhas = Rows(main)
                 Assert.Equal(linhas(linhas.Count - 2).Split("|"c)(0) & "|" & endValue & "|", linhas.Last())
             End Sub)
     End Sub
@@ -53,9 +59,11 @@ Public Class Part013Tests
             Sub(main)
                 OnUi(main, Sub() Ctl(Of TextBox)(main, "txt_EnderecoIP").Text = "127.0.0.1")
                 Click(main, "cmd_Walk")
-                ' Queued behind the walk's click, Stop runs in the walk's first DoEvents.
+                ' Queued behind the walk's click, a second Walk and Stop run in the walk's first DoEvents.
+                main.BeginInvoke(New Action(Sub() Ctl(Of Button)(main, "cmd_Walk").PerformClick()))
                 main.BeginInvoke(New Action(Sub() Ctl(Of Button)(main, "Button1").PerformClick()))
                 Assert.Equal("Pronto!!", NextBox())
+                Settle(main)
                 Assert.Equal({"1.3.6.1.2.1.1.1.0|Laser Printer LP-100|"}, Rows(main).ToArray())
             End Sub)
     End Sub
