@@ -149,8 +149,11 @@ Partial Public Class GetData
                 End If
 
                 arquivoNome = New WebClient()
-                arquivoNome.DownloadFile(ResourceStrings.GetString(82381403) + TargetIP + ResourceStrings.GetString(82396159), sheetPath)
-                arquivoNome.Dispose()
+                Try
+                    arquivoNome.DownloadFile(ResourceStrings.GetString(82381403) + TargetIP + ResourceStrings.GetString(82396159), sheetPath)
+                Finally
+                    arquivoNome.Dispose()
+                End Try
 
                 ArrayOfDataTmp = New ArrayList
                 ArrayOfDataTmp.Clear()
@@ -183,6 +186,12 @@ Partial Public Class GetData
                 End Try
 
             Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & TargetIP)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
+                Exit Sub
             End Try
 
             If _deviceName.ToUpper.Equals(ResourceStrings.GetString(82382441)) Then
@@ -212,7 +221,11 @@ Partial Public Class GetData
                 SaveInventoryReport(_deviceName, _deviceSerial, data, Header, DadosMaquinas, Info, PowerOn, PowerSave, Vendor, Bandeja_1, Bandeja_2, TargetIP, PrinterModel, componentId5, componentId6)
 
             Catch ex As Exception
-
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
             End Try
 
         Catch ex As SnmpException
