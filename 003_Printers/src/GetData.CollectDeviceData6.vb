@@ -176,8 +176,8 @@ Partial Public Class GetData
 
                 'Drum_Photoconductor
                 is_MyDescription = _dh.Drum_Photoconductor
-                ' Toner, drum, laser and fuser share one Try with an empty Catch. An exception at
-                ' any supply skips it and every supply after it, and nothing is logged, so the
+                ' Toner, drum, laser and fuser share one Try and one Catch. An exception at
+                ' any supply skips it and every supply after it and is logged, so the
                 ' order decides what is still recorded.
                 ls_TipoInfo = ResourceStrings.GetString(82395878)
                 ls_srSerialDev = _dh.Spl_Serial_Doc
@@ -206,7 +206,12 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + is_DateAdd + ResourceStrings.GetString(82438990) + ls_SerialNumber + ResourceStrings.GetString(82438990) & iipart & ResourceStrings.GetString(82438990) + ls_TipoInfo + ResourceStrings.GetString(82438990) + _
                        ls_srSerialDev + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82392178) + ResourceStrings.GetString(82438990) + is_MyDescription + ResourceStrings.GetString(82438990) & il_TonerLevel & ResourceStrings.GetString(82438990) + ls_ColorInfo)
                 SaveSupplyLevel(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
-            Catch
+            Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + as_PrinterHost)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
             End Try
 
             ' Persiste datos de Consumibles en tabla de dispositivos
@@ -427,7 +432,12 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + is_DateAdd + ResourceStrings.GetString(82438990) + ls_SerialNumber + ResourceStrings.GetString(82438990) & iipart & ResourceStrings.GetString(82438990) + ls_TipoInfo + ResourceStrings.GetString(82438990) + _
                        ls_srSerialDev + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82392178) + ResourceStrings.GetString(82438990) + is_MyDescription + ResourceStrings.GetString(82438990) & il_TonerLevel & ResourceStrings.GetString(82438990) + ls_ColorInfo)
                 SaveSupplyLevel(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
-            Catch
+            Catch ex As Exception
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + as_PrinterHost)
+                _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+                GravaLogError()
             End Try
 
             ' Persiste datos de Consumibles en tabla de dispositivos
