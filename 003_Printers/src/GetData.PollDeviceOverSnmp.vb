@@ -131,6 +131,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mDateCreate & ResourceStrings.GetString(82438990) & mNome & ResourceStrings.GetString(82438990) & mLifeCount & ResourceStrings.GetString(82438990) & miD & ResourceStrings.GetString(82438990) & miSerial & ResourceStrings.GetString(82438990) & miDescription & ResourceStrings.GetString(82438990) & miType & ResourceStrings.GetString(82438990) & miStatus & ResourceStrings.GetString(82438990) & miColor)
                 SaveSupplyLevel(_deviceName, _deviceSerial, mHourCreate, mModel, mMethodSNMP, mNome, miType, miColor, miD, mLifeCount, miSerial, miStatus)
             Catch ex As Exception
+                _logger.TraceLog(mMethodSNMP, ex.Message)
             End Try
 
             'grava xml file 
@@ -166,6 +167,7 @@ Partial Public Class GetData
 
     Private Sub PollBrotherDevice(ByVal IP As String, ByVal pComunnity As String, ByVal pVersao As String, ByVal pVerifyBW As Boolean)
         Dim mPageCount As Integer
+        Dim mPageCountOk As Boolean
         Try
 
             Dim mVersion As String
@@ -240,6 +242,7 @@ Partial Public Class GetData
                     Dim mClient As New WebClient()
                     mResponse = Web_Brother_3(ResourceStrings.GetString(82381403) & IP & ResourceStrings.GetString(82396196))
                     mPageCount = Convert.ToInt32(mResponse)
+                    mPageCountOk = True
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82391832), ResourceStrings.GetString(82396670) & ex.Message)
                 End Try
@@ -247,7 +250,7 @@ Partial Public Class GetData
 
             mMethodSNMP = ResourceStrings.GetString(82391832)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mDateCreate & ResourceStrings.GetString(82438990) & mNome & ResourceStrings.GetString(82436922) & mLifeCount)
-            If _deviceName.ToUpper().Equals(ResourceStrings.GetString(82396215)) Then
+            If _deviceName.ToUpper().Equals(ResourceStrings.GetString(82396215)) AndAlso mPageCountOk Then
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mDateCreate & ResourceStrings.GetString(82438990) & mNome & ResourceStrings.GetString(82396651) & mPageCount)
             End If
             _logger.TraceLog(mMethodSNMP, CStr(mPageCount))
