@@ -349,6 +349,7 @@ Partial Public Class GetData
             totalPages = QueryValueInt(ip, comunidade, versaoSNMP, ResourceStrings.GetString(82439498))
             Dim counterA As Integer = QueryValueInt(ip, comunidade, versaoSNMP, ResourceStrings.GetString(82392781))
             Dim counterB As Integer = QueryValueInt(ip, comunidade, versaoSNMP, ResourceStrings.GetString(82392361))
+            _reportLines.Clear()
 
             _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + packTime + ResourceStrings.GetString(82438990) + destination + ResourceStrings.GetString(82436922) + CStr(totalPages))
             ' counterB is written before counterA. The labels, not the variable names,
@@ -379,6 +380,11 @@ Partial Public Class GetData
                     printerName, _
                     printerModel)
         Catch ex As Exception
+            _errorLog.Add(ResourceStrings.GetString(82438662))
+            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ip)
+            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
+            _errorLog.Add(ResourceStrings.GetString(82438662))
+            GravaLogError()
         End Try
 
     End Sub
