@@ -172,9 +172,9 @@ Partial Public Class GetData
 
                 ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, myip)
 
-                Dim client As New WebClient()
-                client.DownloadFile(ResourceStrings.GetString(82381403) + myip + ResourceStrings.GetString(82396159), reportPath)
-                client.Dispose()
+                Using client As New WebClient()
+                    client.DownloadFile(ResourceStrings.GetString(82381403) + myip + ResourceStrings.GetString(82396159), reportPath)
+                End Using
 
                 Dim Lines As New ArrayList
                 Lines.Clear()
