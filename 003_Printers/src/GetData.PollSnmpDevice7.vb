@@ -110,6 +110,8 @@ Partial Public Class GetData
 
             Dim _alertDescription As String = SnmpProt.Pdu.VbList(6).Value.ToString()
 
+            Dim _tableRead As Boolean = False
+
             Try
 
                 If Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False) Then
@@ -165,6 +167,8 @@ Partial Public Class GetData
 
                     _minimumCapacity = CInt(_cpctArray(10).Trim())
 
+                    _tableRead = True
+
                     QueryTonerLevels(_Address, _comunnity, _snmp_version, _hostId, _alertType, _maximumCapacity, _minimumCapacity)
 
                 End If
@@ -178,17 +182,30 @@ Partial Public Class GetData
 
                 End Try
 
-            Catch
-                ' Do nothing.
-                ' Não fazer nada
+            Catch ex As Exception
+                ' Register the error.
+                ' Registrar o erro
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & _Address)
+
+                _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
+
+                _errorLog.Add(ResourceStrings.GetString(82438662))
+
+                GravaLogError()
 
             End Try
 
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & _DateNow & ResourceStrings.GetString(82438990) & _alertType & ResourceStrings.GetString(82436922) & _maximumCapacity)
 
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & _DateNow & ResourceStrings.GetString(82438990) & _alertType & ResourceStrings.GetString(82443894) & _printedPages)
+            If _tableRead Then
 
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & _DateNow & ResourceStrings.GetString(82438990) & _alertType & ResourceStrings.GetString(82443870) & _minimumCapacity)
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & _DateNow & ResourceStrings.GetString(82438990) & _alertType & ResourceStrings.GetString(82443894) & _printedPages)
+
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & _DateNow & ResourceStrings.GetString(82438990) & _alertType & ResourceStrings.GetString(82443870) & _minimumCapacity)
+
+            End If
 
             Alertas = GetDeviceAlerts(_Address, _comunnity, _snmp_version)
 
