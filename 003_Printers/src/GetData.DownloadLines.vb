@@ -78,6 +78,11 @@ Partial Public Class GetData
             Return myList
 
         Catch ex As Exception
+            _errorLog.Add(ResourceStrings.GetString(82438662))
+            _errorLog.Add(Format(Date.Now, "dd/MM/yyyy HH:mm:ss") & Chr(9) & url)
+            _errorLog.Add(Format(Date.Now, "dd/MM/yyyy HH:mm:ss") & Chr(9) & ex.Message)
+            _errorLog.Add(ResourceStrings.GetString(82438662))
+            GravaLogError()
             Dim myList As New ArrayList
             myList.Clear()
             Return myList
