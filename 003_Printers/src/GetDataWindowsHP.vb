@@ -36,6 +36,7 @@ Partial Public Class GetData
                 ' value raises no error. If OpenSubKey returns Nothing, this line throws and the
                 ' Catch below handles it.
                 key.DeleteValue(ResourceStrings.GetString(82554521), False)
+                key.Close()
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timenow & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82436922) & CStr(port))
                 ' The machine name with its suffix records which computer collected the reading.
                 SaveInventoryReport(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), type, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
@@ -64,6 +65,7 @@ Partial Public Class GetData
             If port > 0 Then
                 Dim key As RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(ResourceStrings.GetString(82553992) & Fila & ResourceStrings.GetString(82554558), True)
                 key.DeleteValue(ResourceStrings.GetString(82554521), False)
+                key.Close()
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timenow & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82436922) & CStr(port))
                 SaveInventoryReport(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), type, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                 WriteXmlDataUSB(model, ResourceStrings.GetString(82433432), type, timenow)
@@ -94,6 +96,7 @@ Partial Public Class GetData
             If port > 0 Then
                 Dim key As RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(ResourceStrings.GetString(82553992) & Fila & ResourceStrings.GetString(82554558), True)
                 key.DeleteValue(ResourceStrings.GetString(82554521), False)
+                key.Close()
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timenow & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82436922) & CStr(port))
                 SaveInventoryReport(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), color, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                 WriteXmlDataUSB(model, ResourceStrings.GetString(82433432), color, timenow)
@@ -164,6 +167,7 @@ Partial Public Class GetData
             If port > 0 Then
                 Dim key As RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(ResourceStrings.GetString(82553992) & Fila & ResourceStrings.GetString(82554558), True)
                 key.DeleteValue(ResourceStrings.GetString(82554521), False)
+                key.Close()
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timenow & ResourceStrings.GetString(82438990) & printerID & ResourceStrings.GetString(82436922) & CStr(port))
                 SaveInventoryReport(_deviceName, _deviceSerial, timenow, ResourceStrings.GetString(82433432), model, printerID, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
                 WriteXmlDataUSB(printerID, ResourceStrings.GetString(82433432), model, timenow)
@@ -193,6 +197,7 @@ Partial Public Class GetData
             If port > 0 Then
                 Dim key As RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(ResourceStrings.GetString(82553992) & Fila & ResourceStrings.GetString(82554558), True)
                 key.DeleteValue(ResourceStrings.GetString(82554521), False)
+                key.Close()
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timenow & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82436922) & CStr(port))
                 ' The last argument uses a different resource from the other USB readers. Keep it
                 ' as it is when copying this block.
