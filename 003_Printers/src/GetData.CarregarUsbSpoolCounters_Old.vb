@@ -63,6 +63,7 @@ Partial Public Class GetData
                         ' not throw. This happens only after the count has been written to the
                         ' report, the XML and the log.
                         masterKey.DeleteValue("Jobs", False)
+                        masterKey.Close()
                     End If
                 Catch ex As Exception
                     _logger.TraceLog("USB Counter", "Erro para Ler Registro")
@@ -176,6 +177,7 @@ Partial Public Class GetData
                 ' GravaLog or WriteXmlDataUSB after this point leaves the counter already cleared.
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
+                masterKey.Close()
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
                 SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
@@ -203,6 +205,7 @@ Partial Public Class GetData
                 Dim masterKey As RegistryKey
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
+                masterKey.Close()
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
                 SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
@@ -227,6 +230,7 @@ Partial Public Class GetData
                 Dim masterKey As RegistryKey
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
+                masterKey.Close()
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
                 SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
@@ -252,6 +256,7 @@ Partial Public Class GetData
                 Dim masterKey As RegistryKey
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
+                masterKey.Close()
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
                 SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
@@ -276,6 +281,7 @@ Partial Public Class GetData
                 Dim masterKey As RegistryKey
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
+                masterKey.Close()
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
                 SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
@@ -300,6 +306,7 @@ Partial Public Class GetData
                 Dim masterKey As RegistryKey
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
+                masterKey.Close()
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
                 SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
@@ -324,6 +331,7 @@ Partial Public Class GetData
                 Dim masterKey As RegistryKey
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
+                masterKey.Close()
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
                 SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
@@ -348,6 +356,7 @@ Partial Public Class GetData
                 Dim masterKey As RegistryKey
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
+                masterKey.Close()
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
                 SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
@@ -372,6 +381,7 @@ Partial Public Class GetData
                 Dim masterKey As RegistryKey
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
+                masterKey.Close()
                 _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + datee + ";" + port + ";" & counter)
                 SaveInventoryReport(_deviceName, _deviceSerial, datee, "Norvitor", modelo, port, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & " 2", String.Empty)
                 WriteXmlDataUSB(port, "Norvitor", modelo, datee)
