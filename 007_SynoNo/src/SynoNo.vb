@@ -26,6 +26,7 @@ Public Class SynoNo
     Dim extras As New CodigosAuxiliares
     Dim Migra As New MakeBillingFile
     Public InitKeep As Boolean
+    Private ReadOnly CompactaLock As New Object
 
     Protected Overrides Sub OnStart(ByVal args() As String)
 
@@ -227,6 +228,7 @@ Public Class SynoNo
 
         Log.TraceLog(My.Application.Info.AssemblyName, "Iniciando a compactação das logs para envio")
 
+        SyncLock CompactaLock
         Try
 
             Log.TraceLog(My.Application.Info.AssemblyName, "Verificando a existencia de arquivos para compactação...")
@@ -253,7 +255,7 @@ Public Class SynoNo
 
                 Log.TraceLog(My.Application.Info.AssemblyName, "Montando o arquivo " & FileName.ToUpper)
 
-                Dim Zipper As ZipFile = New ZipFile(FileName)
+                Using Zipper As ZipFile = New ZipFile(FileName)
 
                 Dim i As Integer
 
@@ -273,6 +275,7 @@ Public Class SynoNo
                 Log.TraceLog(My.Application.Info.AssemblyName, "Salvando o arquivo " & FileName.ToUpper)
 
                 Zipper.Save()
+                End Using
 
                 Try
 
@@ -283,13 +286,14 @@ Public Class SynoNo
                     Log.TraceLog(My.Application.Info.AssemblyName, "Movendo o arquivo " & FileName.ToUpper & " para a pasta de Envio")
 
                     ' Move fails if Envio already holds a file of that name. The zip then stays in
-                    ' PrintJobs, and the records are still deleted below.
+                    ' PrintJobs, and the records stay for the next run.
                     IO.File.Move(FileName, (My.Application.Info.DirectoryPath & "\Envio\" & IO.Path.GetFileName(FileName)))
 
                 Catch ex As Exception
 
                     Log.TraceLog(My.Application.Info.AssemblyName, "Falha ao mover arquivo para pasta 'Envio'")
                     Log.TraceLog(My.Application.Info.AssemblyName, ex.Message)
+                    Throw
 
                 End Try
 
@@ -324,6 +328,7 @@ Public Class SynoNo
             Log.TraceLog(My.Application.Info.AssemblyName, ex.Message)
 
         End Try
+        End SyncLock
 
     End Sub
 

@@ -202,6 +202,17 @@ Public Class Part007Tests
             Assert.Equal({"PJA_WINSPOOL_REV01_CLI01_A1.pja"}, archive.EntryFileNames.ToArray())
         End Using
         Assert.Empty(Directory.GetFiles(folder))
+
+        ' A zip that cannot reach Envio leaves the record for the next pass.
+        Directory.Delete(Path.Combine(App(), "Envio"), True)
+        File.WriteAllText(Path.Combine(App(), "Envio"), "")
+        Try
+            File.WriteAllText(Path.Combine(folder, "PJA_WINSPOOL_REV01_CLI01_A3.pja"), "<PJA/>")
+            Call New Global.SynoNo.SynoNo().Compacta()
+            Assert.True(File.Exists(Path.Combine(folder, "PJA_WINSPOOL_REV01_CLI01_A3.pja")))
+        Finally
+            File.Delete(Path.Combine(App(), "Envio"))
+        End Try
     End Sub
 
     <Fact>
