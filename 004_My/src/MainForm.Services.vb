@@ -507,7 +507,7 @@ Partial Public NotInheritable Class MainForm
                 _Ip3 = CInt(_ary_ip_add(2))
                 _Ip4 = CInt(_ary_ip_add(3))
 
-                If _Ip1 > 255 Or _Ip2 > 255 Or _Ip3 > 255 Or _Ip4 > 255 Then
+                If _Ip1 < 0 Or _Ip2 < 0 Or _Ip3 < 0 Or _Ip4 < 0 Or _Ip1 > 255 Or _Ip2 > 255 Or _Ip3 > 255 Or _Ip4 > 255 Then
                     MsgBox("La dirección IP supera el rango valido. Revise la dirección ingresada, e intente nuevamente", MsgBoxStyle.Information, "[L.A.S]")
                     txt_IP_set_prn.Focus()
                     Exit Sub

@@ -329,9 +329,9 @@ Partial Public NotInheritable Class MainForm
                 Dim S3 As Integer = CInt(splitSubnet(2))
                 Dim S4 As Integer = CInt(splitSubnet(3))
 
-                ' Only the upper bound is tested. A part that is not a number makes CInt throw and
-                ' shows the same message from the catch.
-                If S1 > 255 Or S2 > 255 Or S3 > 255 Or S4 > 255 Then
+                ' A part that is not a number makes CInt throw and shows the same message from the
+                ' catch.
+                If S1 < 0 Or S2 < 0 Or S3 < 0 Or S4 < 0 Or S1 > 255 Or S2 > 255 Or S3 > 255 Or S4 > 255 Then
 
                     MsgBox("Invalid Ip address" & vbNewLine & "Please correct invalid portion of the Ip address and try again.", vbInformation, Application.ProductName)
 
