@@ -18,10 +18,8 @@ Friend Module UiDriver
     Function WaitForm(Of T As Form)() As T
         For i As Integer = 1 To 200
             For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
-                If TypeOf f Is T AndAlso f.IsHandleCreated AndAlso f.Visible Then
-                    ' A call through the form's queue runs once its Load has ended.
-                    f.Invoke(New Action(Sub()
-                                        End Sub))
+                ' Mono shows the form before its Load runs; its is_loaded is set once Load has ended.
+                If TypeOf f Is T AndAlso f.IsHandleCreated AndAlso f.Visible AndAlso CBool(GetType(Form).GetField("is_loaded", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)) Then
                     Return CType(f, T)
                 End If
             Next
