@@ -8,7 +8,7 @@ Partial Public Class GetData
     ''' Only SnmpException is caught at this level. An exception of any other type raised
     ''' outside the inner Try blocks leaves the method unlogged.
     ''' </summary>
-    Private Sub CollectDeviceData2(ByVal stringCommunity As String, ByVal ip As String, ByVal port As String, ByVal lastCounter As Boolean)
+    Private Sub CollectDeviceData2(ByVal ip As String, ByVal community As String, ByVal version As String, ByVal lastCounter As Boolean)
         Try
             Dim reportValue1 As String = ResourceStrings.GetString(82443000)
             Dim reportValue2 As String = ResourceStrings.GetString(82437233)
@@ -24,12 +24,12 @@ Partial Public Class GetData
             _reportLines.Clear()
             _detailLines.Clear()
 
-            Dim ID_Device As String = QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82386066))
+            Dim ID_Device As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82386066))
             Dim n_puter As String = ResourceStrings.GetString(82326873)
-            Dim DeviceModel As String = QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82333059))
-            Dim DeviceSerial As String = QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82442456))
+            Dim DeviceModel As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82333059))
+            Dim DeviceSerial As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82442456))
             Dim ID_Prt_Type As String = String.Empty
-            Dim PrinterType As String = QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82442432))
+            Dim PrinterType As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82442432))
             ' A type reply that matches none of the cases leaves ID_Prt_Type as String.Empty,
             ' and CreateXml receives it empty.
             Select Case PrinterType
@@ -45,31 +45,31 @@ Partial Public Class GetData
                     ID_Prt_Type = ResourceStrings.GetString(82436943)
             End Select
 
-            Dim ID_Supplier As String = QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82390088))
-            Dim PrinterBrand As String = QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82329601))
+            Dim ID_Supplier As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82390088))
+            Dim PrinterBrand As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82329601))
             ' The resource-defined substring is removed from the raw reply before HexToString
             ' sees it.
-            Dim decodedText1 As String = HexToString(QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82436163)).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim decodedText2 As String = HexToString(QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82439233)).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim decodedText1 As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82436163)).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim decodedText2 As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82439233)).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
 
-            Dim totPages As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82327039))
-            Dim BlackPages As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82327372))
+            Dim totPages As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82327039))
+            Dim BlackPages As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82327372))
             ' The four queries are summed in sequence. If any query throws, the method falls
             ' to the outer handler and no report lines are added.
-            BlackPages = BlackPages + QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82327332))
-            BlackPages = BlackPages + QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82331366))
-            BlackPages = BlackPages + QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82331326))
+            BlackPages = BlackPages + QueryValueInt(ip, community, version, ResourceStrings.GetString(82327332))
+            BlackPages = BlackPages + QueryValueInt(ip, community, version, ResourceStrings.GetString(82331366))
+            BlackPages = BlackPages + QueryValueInt(ip, community, version, ResourceStrings.GetString(82331326))
 
             ' Colour is whatever the total has beyond the four summed black counters. For
             ' example, 1000 total minus 620 black gives 380. Nothing clamps the result, so a
             ' black sum above the total yields a negative count.
             Dim ColorPages As Integer = (totPages - BlackPages)
 
-            Dim extraCounter1 As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82326957))
-            Dim extraCounter2 As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82326999))
-            Dim extraCounter3 As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82331286))
-            extraCounter3 = extraCounter3 + QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82333306))
-            extraCounter3 = extraCounter3 + QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82326915))
+            Dim extraCounter1 As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82326957))
+            Dim extraCounter2 As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82326999))
+            Dim extraCounter3 As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82331286))
+            extraCounter3 = extraCounter3 + QueryValueInt(ip, community, version, ResourceStrings.GetString(82333306))
+            extraCounter3 = extraCounter3 + QueryValueInt(ip, community, version, ResourceStrings.GetString(82326915))
 
             ' These lines use the _deviceName and _deviceSerial fields, not the DeviceSerial
             ' just queried. That queried value reaches only CreateXml. Each line differs from
@@ -85,13 +85,13 @@ Partial Public Class GetData
             ' supply does not stop the others, the alerts or the XML step.
             Try
                 ' Tratamento de toner por impressora .
-                Dim Descr As String = QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82442369))
+                Dim Descr As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82442369))
                 Dim Perc1 As String = ""
                 Dim Perc2 As String = ""
                 Dim Level As String = _dh.Toner
 
-                Dim TonerLevel As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82442309))
-                Dim TonerMax As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82442339))
+                Dim TonerLevel As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82442309))
+                Dim TonerMax As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82442339))
                 ' VB's "/" divides Integers as Double. For example, 25 / 200 * 100 = 12.5, and
                 ' CInt rounds half to even, giving 12. If TonerMax is 0 the quotient is
                 ' Infinity or NaN, CInt throws OverflowException, and the empty Catch drops
@@ -110,13 +110,13 @@ Partial Public Class GetData
             End Try
 
             Try
-                Dim Descr As String = QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82442279))
+                Dim Descr As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82442279))
                 Dim Perc1 As String = ""
                 Dim Perc2 As String = ""
                 Dim Level As String = _dh.Toner
 
-                Dim TonerLevel As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82442715))
-                Dim TonerMax As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82442745))
+                Dim TonerLevel As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82442715))
+                Dim TonerMax As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82442745))
                 Dim CurrentToner As Integer = CInt(TonerLevel / TonerMax * 100)
                 Dim SensorColor As String = _dh.Color_Magenta
 
@@ -127,13 +127,13 @@ Partial Public Class GetData
             End Try
 
             Try
-                Dim Descr As String = QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82437954))
+                Dim Descr As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82437954))
                 Dim Perc1 As String = ""
                 Dim Perc2 As String = ""
                 Dim Level As String = _dh.Toner
 
-                Dim TonerLevel As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82437894))
-                Dim TonerMax As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82437924))
+                Dim TonerLevel As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82437894))
+                Dim TonerMax As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82437924))
                 Dim CurrentToner As Integer = CInt(TonerLevel / TonerMax * 100)
                 Dim SensorColor As String = _dh.Color_Yellow
 
@@ -144,13 +144,13 @@ Partial Public Class GetData
             End Try
 
             Try
-                Dim Descr As String = QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82442932))
+                Dim Descr As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82442932))
                 Dim Perc1 As String = ""
                 Dim Perc2 As String = ""
                 Dim Level As String = _dh.Toner
 
-                Dim TonerLevel As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82442856))
-                Dim TonerMax As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82442902))
+                Dim TonerLevel As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82442856))
+                Dim TonerMax As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82442902))
                 Dim CurrentToner As Integer = CInt(TonerLevel / TonerMax * 100)
                 Dim SensorColor As String = _dh.Color_Black
 
@@ -162,14 +162,14 @@ Partial Public Class GetData
 
             Try
                 ' Waste Toner
-                Dim Descr As String = QueryValueText(stringCommunity, ip, port, ResourceStrings.GetString(82442826))
+                Dim Descr As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82442826))
                 Dim Perc1 As String = ""
                 Dim Perc2 As String = ""
                 Dim Level As String = _dh.Waste_Toner
 
                 ' Unlike the four toner blocks, this value is written exactly as queried, with
                 ' no max query and no scaling to a percentage.
-                Dim CurrentToner As Integer = QueryValueInt(stringCommunity, ip, port, ResourceStrings.GetString(82443236))
+                Dim CurrentToner As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82443236))
                 Dim SensorColor As String = _dh.Color_Na
 
                 ' Same field layout as the toner lines, with Waste_Toner as the level label
@@ -181,15 +181,15 @@ Partial Public Class GetData
             End Try
 
             ' ALERTAS
-            Alertas = GetDeviceAlerts(stringCommunity, ip, port)
+            Alertas = GetDeviceAlerts(ip, community, version)
             ' These two calls sit outside any inner Try. An SnmpException here jumps to the
             ' outer handler, and both XML steps are skipped.
-            Eventos = _deviceEvents.GetDeviceAlerts(stringCommunity, ip, port, ID_Supplier, _deviceName, _deviceSerial, totPages)
+            Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, ID_Supplier, _deviceName, _deviceSerial, totPages)
             Try
                 ' Create XML file
-                WriteXMLData(stringCommunity, ip, port, n_puter, ID_Device, ID_Supplier, CounterDate)
+                WriteXMLData(ip, community, version, n_puter, ID_Device, ID_Supplier, CounterDate)
 
-                SaveInventoryReport(_deviceName, _deviceSerial, CounterDate, n_puter, ID_Device, ID_Supplier, PrinterBrand, DeviceSerial, ID_Prt_Type, decodedText1, decodedText2, stringCommunity, DeviceModel, reportValue1, reportValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, CounterDate, n_puter, ID_Device, ID_Supplier, PrinterBrand, DeviceSerial, ID_Prt_Type, decodedText1, decodedText2, ip, DeviceModel, reportValue1, reportValue2)
 
             Catch ex As Exception
 
@@ -207,7 +207,7 @@ Partial Public Class GetData
             ' GravaLogError.
             _errorLog.Add(ResourceStrings.GetString(82438662))
             _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82326791))
-            _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + stringCommunity)
+            _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ip)
             _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
             GravaLogError()
