@@ -17,7 +17,7 @@ Partial Public Class GetData
     ''' SnmpException is handled in the outer Try. A CInt conversion failure or a short firmware
     ''' value reaches the caller.
     ''' </summary>
-    Private Sub CollectColorLaser(ByVal IP As String, ByVal PublicCommunity As String, ByVal PrivateCommunity As String, ByVal Device_Type As Boolean)
+    Private Sub CollectColorLaser(ByVal IP As String, ByVal PublicCommunity As String, ByVal Version As String, ByVal Device_Type As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82360858), ResourceStrings.GetString(82379739))
 
@@ -42,7 +42,7 @@ Partial Public Class GetData
 
             ' FinalName is read before anything else because every report line, supply call and
             ' alert call uses it. An SnmpException here stops the poll before any other query.
-            FinalName = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82390088))
+            FinalName = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82390088))
 
             Dim ReportTime As String
             Dim Engine_State As String
@@ -51,16 +51,16 @@ Partial Public Class GetData
             Dim Pagecount2_Base As Integer
             Dim Counter_Base As Integer
 
-            Dim IpNumber As String = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82439233))
-            Dim DeviceVersion As String = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82442456))
-            Dim HexSerialNumber As String = HexToString(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim IpNumber As String = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82439233))
+            Dim DeviceVersion As String = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82442456))
+            Dim HexSerialNumber As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             ' Commas and semicolons are treated as the same separator. For "a,1.2;b" the parts are
             ' "a", "1.2", "b" and SoftVersion is "1.2". The value needs at least one separator, or
             ' Split(1) throws IndexOutOfRangeException, which the SnmpException handler does not
             ' catch.
-            Dim Split As String() = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
+            Dim Split As String() = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             Dim SoftVersion As String = Split(1)
 
             ' ReportDate is computed once and reused in every report line and in the stored
@@ -77,24 +77,24 @@ Partial Public Class GetData
             ' CInt converts the text with Visual Basic rules and rounds fractions to even (2.5
             ' becomes 2). Text that does not convert raises InvalidCastException. That is not an
             ' SnmpException, so it skips the handler below and leaves the routine.
-            Counter_Used = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82365557)))
-            Pagecount1 = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82365784)))
-            Pagecount2 = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82365748)))
-            Pagecount1_Base = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82366053)))
-            Pagecount2_Base = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82366001)))
-            Counter_Base = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82366089)))
+            Counter_Used = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365557)))
+            Pagecount1 = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365784)))
+            Pagecount2 = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365748)))
+            Pagecount1_Base = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82366053)))
+            Pagecount2_Base = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82366001)))
+            Counter_Base = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82366089)))
             ' Each total is the sum of two separate readings, e.g. 120 + 35 = 155. The sum is
             ' Integer, so a result above 2,147,483,647 raises OverflowException while overflow
             ' checking is on.
-            Dim Total_Scanned_Pages As Integer = QueryValueInt(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82370072)) + QueryValueInt(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82364249))
-            Dim Total_Media_Counters As Integer = QueryValueInt(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82365965)) + QueryValueInt(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82366438))
-            Dim Total_Non_Media_Counters As Integer = QueryValueInt(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82363674)) + QueryValueInt(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82364150))
+            Dim Total_Scanned_Pages As Integer = QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82370072)) + QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82364249))
+            Dim Total_Media_Counters As Integer = QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82365965)) + QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82366438))
+            Dim Total_Non_Media_Counters As Integer = QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82363674)) + QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82364150))
             '--------------------------------------------------------
 
             'Riscos
             _logger.TraceLog(ResourceStrings.GetString(82360858), ResourceStrings.GetString(82379679))
 
-            Engine_State = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82442432))
+            Engine_State = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82442432))
 
             If Not Engine_State = ResourceStrings.GetString(82437027) AndAlso _
                Not Engine_State = ResourceStrings.GetString(82437019) AndAlso _
@@ -143,34 +143,34 @@ Partial Public Class GetData
             ' One call per supply: three resource keys, a supply kind from _dh and a colour. Every
             ' call in this poll gets the same Counter_Used and Pagecount2, so these must be read
             ' before this point.
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, UserName, PcName, _deviceSerial, FinalName)
 
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Drum_Photoconductor, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Cyan, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Magenta, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Yellow, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Drum_Photoconductor, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Cyan, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Magenta, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Yellow, UserName, PcName, _deviceSerial, FinalName)
 
             ' These four supplies take _dh.Color_Na in place of a toner colour.
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Fuser, _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Waste_Toner, _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), CStr(_dh.Xerox_Transfer_Belt_Cleaner), _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), CStr(_dh.Xerox_Second_Bias_Transfer_Roll), _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Fuser, _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Waste_Toner, _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), CStr(_dh.Xerox_Transfer_Belt_Cleaner), _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), CStr(_dh.Xerox_Second_Bias_Transfer_Roll), _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
 
             'GetDeviceAlerts
-            Alertas = GetDeviceAlerts(IP, PublicCommunity, PrivateCommunity)
+            Alertas = GetDeviceAlerts(IP, PublicCommunity, Version)
             ' Two alert sources. Alertas is the text from this class's GetDeviceAlerts. Eventos is
             ' the table from _deviceEvents, built from the name, serial and Counter_Used read
             ' above.
-            Eventos = _deviceEvents.GetDeviceAlerts(IP, PublicCommunity, PrivateCommunity, FinalName, _deviceName, _deviceSerial, Counter_Used)
+            Eventos = _deviceEvents.GetDeviceAlerts(IP, PublicCommunity, Version, FinalName, _deviceName, _deviceSerial, Counter_Used)
 
             ' Only this routine wraps the output steps. An exception of any type from WriteXMLData
             ' or InsertFileOnServer, SnmpException included, goes to _errorLog and the routine
             ' returns normally. The outer handler never sees it.
             Try
-                WriteXMLData(IP, PublicCommunity, PrivateCommunity, PcName, UserName, FinalName, ReportDate)
+                WriteXMLData(IP, PublicCommunity, Version, PcName, UserName, FinalName, ReportDate)
                 ' Commas in the serial, MAC and IP number are replaced with '#', e.g. "A,B"
                 ' becomes "A#B". The plain IP argument is passed unchanged.
                 SaveInventoryReport(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
@@ -197,7 +197,7 @@ Partial Public Class GetData
     ''' five page counters and ink, waste tray and cleaner supplies. WriteXMLData and
     ''' InsertFileOnServer are not wrapped here, so their non-SNMP exceptions reach the caller.
     ''' </summary>
-    Private Sub CollectSolidInk(ByVal IP As String, ByVal PublicCommunity As String, ByVal PrivateCommunity As String, ByVal Device_Type As Boolean)
+    Private Sub CollectSolidInk(ByVal IP As String, ByVal PublicCommunity As String, ByVal Version As String, ByVal Device_Type As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82360838), ResourceStrings.GetString(82379739))
 
@@ -211,7 +211,7 @@ Partial Public Class GetData
             Dim PcName As String = ResourceStrings.GetString(82364652)
             Dim UserName As String = ResourceStrings.GetString(82360838)
 
-            FinalName = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82390088))
+            FinalName = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82390088))
 
             Dim ReportDate As String
             Dim Counter_Used As Integer
@@ -219,14 +219,14 @@ Partial Public Class GetData
             Dim ReportTime As String
             Dim Engine_State As String
 
-            Dim IpNumber As String = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82439233))
-            Dim DeviceVersion As String = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82442456))
-            Dim HexSerialNumber As String = HexToString(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim IpNumber As String = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82439233))
+            Dim DeviceVersion As String = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82442456))
+            Dim HexSerialNumber As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             ' Same rule as the colour routine: the value needs a comma or semicolon, or Split(1)
             ' throws IndexOutOfRangeException.
-            Dim Split As String() = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
+            Dim Split As String() = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             Dim SoftVersion As String = Split(1)
 
             ReportDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -239,18 +239,18 @@ Partial Public Class GetData
 
             ' All five page counters go through CInt, so any non-numeric reading raises
             ' InvalidCastException past the SnmpException handler.
-            Counter_Used = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82365557)))
-            Dim Pagecount1 As Integer = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82365784)))
-            Pagecount2 = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82365748)))
-            Dim Pagecount3 As Integer = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82363507)))
-            Dim Pagecount4 As Integer = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82363895)))
-            Dim Pagecount5 As Integer = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82369724)))
+            Counter_Used = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365557)))
+            Dim Pagecount1 As Integer = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365784)))
+            Pagecount2 = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365748)))
+            Dim Pagecount3 As Integer = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82363507)))
+            Dim Pagecount4 As Integer = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82363895)))
+            Dim Pagecount5 As Integer = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82369724)))
             '--------------------------------------------------------
 
             'Riscos
             _logger.TraceLog(ResourceStrings.GetString(82360838), ResourceStrings.GetString(82379679))
 
-            Engine_State = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82442432))
+            Engine_State = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82442432))
 
             If Not Engine_State = ResourceStrings.GetString(82437027) AndAlso _
                Not Engine_State = ResourceStrings.GetString(82437019) AndAlso _
@@ -271,20 +271,20 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82360838), ResourceStrings.GetString(82379655))
 
             ' Each of the four colours is read with _dh.Solid_Ink as its supply kind.
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Solid_Ink, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Solid_Ink, _dh.Color_Cyan, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Solid_Ink, _dh.Color_Magenta, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Solid_Ink, _dh.Color_Yellow, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Solid_Ink, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Solid_Ink, _dh.Color_Cyan, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Solid_Ink, _dh.Color_Magenta, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Solid_Ink, _dh.Color_Yellow, UserName, PcName, _deviceSerial, FinalName)
 
             ' These key triples also appear in CollectColorLaser's drum calls. Here they are read
             ' with the waste tray and cleaner unit kinds.
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), CStr(_dh.Xerox_Waste_Tray), _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Cleaner_Unit, _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), CStr(_dh.Xerox_Waste_Tray), _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Pagecount2, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Cleaner_Unit, _dh.Color_Na, UserName, PcName, _deviceSerial, FinalName)
 
             'GetDeviceAlerts
-            Alertas = GetDeviceAlerts(IP, PublicCommunity, PrivateCommunity)
-            Eventos = _deviceEvents.GetDeviceAlerts(IP, PublicCommunity, PrivateCommunity, FinalName, _deviceName, _deviceSerial, Counter_Used)
-            WriteXMLData(IP, PublicCommunity, PrivateCommunity, PcName, UserName, FinalName, ReportDate)
+            Alertas = GetDeviceAlerts(IP, PublicCommunity, Version)
+            Eventos = _deviceEvents.GetDeviceAlerts(IP, PublicCommunity, Version, FinalName, _deviceName, _deviceSerial, Counter_Used)
+            WriteXMLData(IP, PublicCommunity, Version, PcName, UserName, FinalName, ReportDate)
             SaveInventoryReport(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
 
         Catch errSnmp As SnmpException
@@ -296,7 +296,7 @@ Partial Public Class GetData
     ''' differs from the colour routines. Counter readings use CInt, so non-numeric text leaves the
     ''' routine through InvalidCastException.
     ''' </summary>
-    Private Sub CollectMonochrome(ByVal IP As String, ByVal PublicCommunity As String, ByVal PrivateCommunity As String, ByVal Device_Type As Boolean)
+    Private Sub CollectMonochrome(ByVal IP As String, ByVal PublicCommunity As String, ByVal Version As String, ByVal Device_Type As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82361314), ResourceStrings.GetString(82379739))
 
@@ -313,16 +313,16 @@ Partial Public Class GetData
             Dim PcName As String = ResourceStrings.GetString(82364652)
             Dim UserName As String = ResourceStrings.GetString(82361314)
 
-            FinalName = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82390088))
+            FinalName = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82390088))
 
-            Dim IpNumber As String = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82439233))
-            Dim DeviceVersion As String = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82442456))
-            Dim HexSerialNumber As String = HexToString(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim IpNumber As String = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82439233))
+            Dim DeviceVersion As String = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82442456))
+            Dim HexSerialNumber As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             ' Needs a comma or semicolon in the value, or Split(1) throws
             ' IndexOutOfRangeException.
-            Dim Split As String() = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
+            Dim Split As String() = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             Dim SoftVersion As String = Split(1)
 
             ReportDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -333,20 +333,20 @@ Partial Public Class GetData
             '----------------------------------------------------------
             _logger.TraceLog(ResourceStrings.GetString(82361314), ResourceStrings.GetString(82379703))
 
-            Counter_Used = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82365557)))
+            Counter_Used = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365557)))
             ' These non-media and tray keys differ from the ones in CollectMonoWithDrum, so the
             ' two mono routines cannot be swapped for each other.
-            Dim Total_Non_Media_Counters As Integer = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82362566)))
-            Dim Total_Media_Counters As Integer = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82365965)))
+            Dim Total_Non_Media_Counters As Integer = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82362566)))
+            Dim Total_Media_Counters As Integer = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365965)))
             ' Tray pages are the sum of two readings, e.g. 300 + 45 = 345. The CInt conversion of
             ' each reading happens before the add.
-            Dim Total_Tray_Pages As Integer = CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82370551))) + CInt(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82370499)))
+            Dim Total_Tray_Pages As Integer = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82370551))) + CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82370499)))
             '--------------------------------------------------------
 
             'Riscos
             _logger.TraceLog(ResourceStrings.GetString(82361314), ResourceStrings.GetString(82379679))
 
-            Engine_State = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82442432))
+            Engine_State = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82442432))
 
             If Not Engine_State = ResourceStrings.GetString(82437027) AndAlso _
                Not Engine_State = ResourceStrings.GetString(82437019) AndAlso _
@@ -364,13 +364,13 @@ Partial Public Class GetData
 
             ' This routine reads no second page count, so Counter_Used is passed for both counter
             ' arguments.
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Counter_Used, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Counter_Used, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
 
             'GetDeviceAlerts
-            Alertas = GetDeviceAlerts(IP, PublicCommunity, PrivateCommunity)
-            Eventos = _deviceEvents.GetDeviceAlerts(IP, PublicCommunity, PrivateCommunity, FinalName, _deviceName, _deviceSerial, Counter_Used)
+            Alertas = GetDeviceAlerts(IP, PublicCommunity, Version)
+            Eventos = _deviceEvents.GetDeviceAlerts(IP, PublicCommunity, Version, FinalName, _deviceName, _deviceSerial, Counter_Used)
 
-            WriteXMLData(IP, PublicCommunity, PrivateCommunity, PcName, UserName, FinalName, ReportDate)
+            WriteXMLData(IP, PublicCommunity, Version, PcName, UserName, FinalName, ReportDate)
             SaveInventoryReport(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
 
         Catch errSnmp As SnmpException
@@ -382,7 +382,7 @@ Partial Public Class GetData
     ''' CollectMonochrome, using its own keys and QueryValueInt for the counters, then black toner
     ''' and drum.
     ''' </summary>
-    Private Sub CollectMonoWithDrum(ByVal IP As String, ByVal PublicCommunity As String, ByVal PrivateCommunity As String, ByVal Device_Type As Boolean)
+    Private Sub CollectMonoWithDrum(ByVal IP As String, ByVal PublicCommunity As String, ByVal Version As String, ByVal Device_Type As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82361295), ResourceStrings.GetString(82379739))
 
@@ -399,17 +399,17 @@ Partial Public Class GetData
             Dim PcName As String = ResourceStrings.GetString(82364652)
             Dim UserName As String = ResourceStrings.GetString(82361295)
 
-            FinalName = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82390088))
+            FinalName = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82390088))
 
             Dim ReportTime As String
-            Dim IpNumber As String = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82439233))
-            Dim DeviceVersion As String = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82442456))
-            Dim HexSerialNumber As String = HexToString(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim IpNumber As String = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82439233))
+            Dim DeviceVersion As String = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82442456))
+            Dim HexSerialNumber As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             ' Needs a comma or semicolon in the value, or Split(1) throws
             ' IndexOutOfRangeException.
-            Dim Split As String() = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
+            Dim Split As String() = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             Dim SoftVersion As String = Split(1)
 
             ReportDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -422,17 +422,17 @@ Partial Public Class GetData
 
             ' Counters come from QueryValueInt rather than CInt of the text, unlike
             ' CollectMonochrome.
-            Counter_Used = QueryValueInt(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82365557))
-            Dim Total_Non_Media_Counters As Integer = QueryValueInt(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82366386))
-            Dim Total_Media_Counters As Integer = QueryValueInt(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82365965))
+            Counter_Used = QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82365557))
+            Dim Total_Non_Media_Counters As Integer = QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82366386))
+            Dim Total_Media_Counters As Integer = QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82365965))
             ' Tray pages are the sum of two readings, e.g. 300 + 45 = 345.
-            Dim Total_Tray_Pages As Integer = QueryValueInt(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82369499)) + QueryValueInt(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82369449))
+            Dim Total_Tray_Pages As Integer = QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82369499)) + QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82369449))
             '--------------------------------------------------------
 
             'Riscos
             _logger.TraceLog(ResourceStrings.GetString(82361295), ResourceStrings.GetString(82379679))
 
-            Engine_State = QueryValueText(IP, PublicCommunity, PrivateCommunity, ResourceStrings.GetString(82442432))
+            Engine_State = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82442432))
 
             If Not Engine_State = ResourceStrings.GetString(82437027) AndAlso _
                Not Engine_State = ResourceStrings.GetString(82437019) AndAlso _
@@ -450,16 +450,16 @@ Partial Public Class GetData
 
             ' Counter_Used fills both counter arguments for toner and drum, as no second page
             ' count is read here.
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Counter_Used, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
-            PollPrinterStatus(IP, PublicCommunity, PrivateCommunity, ReportTime, Counter_Used, Counter_Used, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Counter_Used, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
+            PollPrinterStatus(IP, PublicCommunity, Version, ReportTime, Counter_Used, Counter_Used, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Black, UserName, PcName, _deviceSerial, FinalName)
 
             'GetDeviceAlerts
-            Alertas = GetDeviceAlerts(IP, PublicCommunity, PrivateCommunity)
-            Eventos = _deviceEvents.GetDeviceAlerts(IP, PublicCommunity, PrivateCommunity, FinalName, _deviceName, _deviceSerial, Counter_Used)
+            Alertas = GetDeviceAlerts(IP, PublicCommunity, Version)
+            Eventos = _deviceEvents.GetDeviceAlerts(IP, PublicCommunity, Version, FinalName, _deviceName, _deviceSerial, Counter_Used)
 
             ' Not wrapped in a Try: only an SnmpException from these calls is handled, by the
             ' trace below. Any other exception reaches the caller.
-            WriteXMLData(IP, PublicCommunity, PrivateCommunity, PcName, UserName, FinalName, ReportDate)
+            WriteXMLData(IP, PublicCommunity, Version, PcName, UserName, FinalName, ReportDate)
             SaveInventoryReport(_deviceName, _deviceSerial, ReportDate, PcName, UserName, FinalName, SoftVersion, DeviceVersion, String.Empty, HexSerialNumber.Replace(","c, "#"c), HexMac.Replace(","c, "#"c), IP, IpNumber.Replace(","c, "#"c), ModelValue, PrinterName)
 
         Catch errSnmp As SnmpException
