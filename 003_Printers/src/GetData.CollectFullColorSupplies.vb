@@ -20,7 +20,7 @@ Partial Public Class GetData
     ''' here. Any other exception leaves the method with the lists partly filled and propagates to
     ''' the caller.
     ''' </summary>
-    Private Sub CollectFullColorSupplies(ByVal DAddress As String, ByVal DCommunity As String, ByVal DPrivilege As String, ByVal Clean As Boolean)
+    Private Sub CollectFullColorSupplies(ByVal DAddress As String, ByVal DCommunity As String, ByVal DVersion As String, ByVal Clean As Boolean)
         Try
 
             _logger.TraceLog(ResourceStrings.GetString(82430838), ResourceStrings.GetString(82379739))
@@ -42,16 +42,16 @@ Partial Public Class GetData
             ' the XML record and the inventory entry are therefore tagged with the same text as
             ' this routine's log lines.
             Dim routineName As String = ResourceStrings.GetString(82430838)
-            deviceModel = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82390088))
+            deviceModel = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82390088))
             Dim pageCount, colorPageCount As Integer
             Dim sampleDate, reportDate, statusCode As String
-            Dim deviceLocation As String = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82439233))
-            Dim deviceContact As String = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82442456))
+            Dim deviceLocation As String = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82439233))
+            Dim deviceContact As String = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82442456))
             ' Every occurrence of one resource string is removed from the queried text before
             ' HexToString decodes it. At inventory time the decoded text also has its commas
             ' swapped for '#'.
-            Dim hexField1 As String = HexToString(QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim hexField2 As String = HexToString(QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim hexField1 As String = HexToString(QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim hexField2 As String = HexToString(QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim extraField As String = String.Empty
 
             ' Both stamps are taken once, before any counter is read. Every report line and supply
@@ -66,25 +66,25 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82430838), ResourceStrings.GetString(82379703))
 
-            pageCount = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82439498))
-            Dim counter2 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82345173))
-            colorPageCount = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342247))
-            Dim counter4 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342558))
-            Dim counter5 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342507))
-            Dim counter6 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82345134))
-            Dim counter7 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82345044))
+            pageCount = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82439498))
+            Dim counter2 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82345173))
+            colorPageCount = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342247))
+            Dim counter4 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342558))
+            Dim counter5 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342507))
+            Dim counter6 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82345134))
+            Dim counter7 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82345044))
             ' Two counters are summed into one report value. Under Visual Basic's default overflow
             ' checking, a sum past Integer.MaxValue raises OverflowException, for example
             ' 2,000,000,000 + 200,000,000 = 2,200,000,000 > 2,147,483,647. The SnmpException
             ' handler does not catch that exception.
-            Dim counter8 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342468)) + QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82343099))
-            Dim counter9 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82343015))
-            Dim counter10 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342021)) + QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82341969))
-            Dim counter11 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342111))
+            Dim counter8 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342468)) + QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82343099))
+            Dim counter9 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82343015))
+            Dim counter10 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342021)) + QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82341969))
+            Dim counter11 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342111))
 
             _logger.TraceLog(ResourceStrings.GetString(82430838), ResourceStrings.GetString(82379679))
 
-            statusCode = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82442432))
+            statusCode = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82442432))
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                 Case ResourceStrings.GetString(82437019)
@@ -117,34 +117,34 @@ Partial Public Class GetData
             ' routines, and waste toner in the waste routine. A triple does not by itself identify
             ' a supply. This is the only routine that passes a separate colour page count in the
             ' sixth argument.
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Cyan, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Magenta, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Yellow, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Cyan, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Magenta, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Yellow, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
             ' Waste toner and the fuser are recorded with Color_Na, not with one of the four
             ' colours.
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
 
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Cyan, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Magenta, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Yellow, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Drum_Photoconductor, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Cyan, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Magenta, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Yellow, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Drum_Photoconductor, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
 
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Developer, _dh.Color_Cyan, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), _dh.Developer, _dh.Color_Magenta, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), _dh.Developer, _dh.Color_Yellow, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82410169), ResourceStrings.GetString(82410138), ResourceStrings.GetString(82410111), _dh.Developer, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Developer, _dh.Color_Cyan, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), _dh.Developer, _dh.Color_Magenta, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), _dh.Developer, _dh.Color_Yellow, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82410169), ResourceStrings.GetString(82410138), ResourceStrings.GetString(82410111), _dh.Developer, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
 
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82410064), ResourceStrings.GetString(82410037), ResourceStrings.GetString(82410006), _dh.Fuser, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, colorPageCount, ResourceStrings.GetString(82410064), ResourceStrings.GetString(82410037), ResourceStrings.GetString(82410006), _dh.Fuser, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
 
             ' Alerts come from two sources: Alertas from this class's own query, and Eventos from
             ' _deviceEvents. _deviceEvents also receives the total page count, not the colour
             ' count.
-            Alertas = GetDeviceAlerts(DAddress, DCommunity, DPrivilege)
-            Eventos = _deviceEvents.GetDeviceAlerts(DAddress, DCommunity, DPrivilege, deviceModel, _deviceName, _deviceSerial, pageCount)
+            Alertas = GetDeviceAlerts(DAddress, DCommunity, DVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(DAddress, DCommunity, DVersion, deviceModel, _deviceName, _deviceSerial, pageCount)
 
             'Escreve dados no arquivo XML
-            WriteXMLData(DAddress, DCommunity, DPrivilege, deviceLabel, routineName, deviceModel, reportDate)
+            WriteXMLData(DAddress, DCommunity, DVersion, deviceLabel, routineName, deviceModel, reportDate)
             ' Commas in the location and in the two decoded fields become '#'. For example, "Floor
             ' 2, Room 5" is stored as "Floor 2# Room 5". The contact string is passed as read.
             SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
@@ -161,7 +161,7 @@ Partial Public Class GetData
     ''' fuser details. The steps, the precondition on _deviceName and _deviceSerial, and the
     ''' exception handling are the same as in the colour routine.
     ''' </summary>
-    Private Sub CollectMonochromeSupplies(ByVal DAddress As String, ByVal DCommunity As String, ByVal DPrivilege As String, ByVal Clean As Boolean)
+    Private Sub CollectMonochromeSupplies(ByVal DAddress As String, ByVal DCommunity As String, ByVal DVersion As String, ByVal Clean As Boolean)
         Try
 
             _logger.TraceLog(ResourceStrings.GetString(82430813), ResourceStrings.GetString(82379739))
@@ -178,12 +178,12 @@ Partial Public Class GetData
             Dim reportDate As String
             Dim deviceLabel As String = ResourceStrings.GetString(82433345)
             Dim routineName As String = ResourceStrings.GetString(82430813)
-            deviceModel = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82390088))
+            deviceModel = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82390088))
             Dim statusCode, sampleDate As String
-            Dim deviceLocation As String = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82439233))
-            Dim deviceContact As String = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82442456))
-            Dim hexField1 As String = HexToString(QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim hexField2 As String = HexToString(QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim deviceLocation As String = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82439233))
+            Dim deviceContact As String = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82442456))
+            Dim hexField1 As String = HexToString(QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim hexField2 As String = HexToString(QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim extraField As String = String.Empty
 
             ' One timestamp per run, taken before the counter queries, shared by all lines and
@@ -196,20 +196,20 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82430813), ResourceStrings.GetString(82379703))
 
-            pageCount = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82439498))
-            Dim counter2 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82345134))
-            Dim counter3 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82345044))
-            Dim counter4 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342468))
-            Dim counter5 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82343015))
+            pageCount = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82439498))
+            Dim counter2 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82345134))
+            Dim counter3 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82345044))
+            Dim counter4 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342468))
+            Dim counter5 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82343015))
             ' Summed like the colour routine's combined counters, but from a different key pair.
             ' An Integer overflow here raises OverflowException, which the handler below does not
             ' catch.
-            Dim counter6 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342942)) + QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82343403))
-            Dim counter7 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342111))
+            Dim counter6 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342942)) + QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82343403))
+            Dim counter7 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342111))
 
             _logger.TraceLog(ResourceStrings.GetString(82430813), ResourceStrings.GetString(82379679))
 
-            statusCode = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82442432))
+            statusCode = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82442432))
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                 Case ResourceStrings.GetString(82437019)
@@ -233,17 +233,17 @@ Partial Public Class GetData
 
             ' There is no colour counter on this device, so the total page count fills both
             ' page-count arguments of every detail call.
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Drum_Photoconductor, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Developer, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Fuser, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Drum_Photoconductor, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Developer, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Fuser, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
 
-            Alertas = GetDeviceAlerts(DAddress, DCommunity, DPrivilege)
+            Alertas = GetDeviceAlerts(DAddress, DCommunity, DVersion)
             ' Events receive the total page count, matching the value in the first report line.
-            Eventos = _deviceEvents.GetDeviceAlerts(DAddress, DCommunity, DPrivilege, deviceModel, _deviceName, _deviceSerial, pageCount)
+            Eventos = _deviceEvents.GetDeviceAlerts(DAddress, DCommunity, DVersion, deviceModel, _deviceName, _deviceSerial, pageCount)
 
             'Escreve dados no arquivo XML
-            WriteXMLData(DAddress, DCommunity, DPrivilege, deviceLabel, routineName, deviceModel, reportDate)
+            WriteXMLData(DAddress, DCommunity, DVersion, deviceLabel, routineName, deviceModel, reportDate)
             ' Commas in the location and in the decoded fields become '#'. The contact is stored
             ' unchanged.
             SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
@@ -260,7 +260,7 @@ Partial Public Class GetData
     ''' with a waste toner detail inserted between black toner and drum. Its summed counter comes
     ''' from a key pair different from the monochrome routine's.
     ''' </summary>
-    Private Sub CollectSuppliesWithWaste(ByVal DAddress As String, ByVal DCommunity As String, ByVal DPrivilege As String, ByVal Clean As Boolean)
+    Private Sub CollectSuppliesWithWaste(ByVal DAddress As String, ByVal DCommunity As String, ByVal DVersion As String, ByVal Clean As Boolean)
         Try
 
             _logger.TraceLog(ResourceStrings.GetString(82430784), ResourceStrings.GetString(82379739))
@@ -277,12 +277,12 @@ Partial Public Class GetData
             Dim reportDate As String
             Dim deviceLabel As String = ResourceStrings.GetString(82433345)
             Dim routineName As String = ResourceStrings.GetString(82430784)
-            deviceModel = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82390088))
+            deviceModel = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82390088))
             Dim sampleDate, statusCode As String
-            Dim deviceLocation As String = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82439233))
-            Dim deviceContact As String = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82442456))
-            Dim hexField1 As String = HexToString(QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim hexField2 As String = HexToString(QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim deviceLocation As String = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82439233))
+            Dim deviceContact As String = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82442456))
+            Dim hexField1 As String = HexToString(QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim hexField2 As String = HexToString(QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim extraField As String = String.Empty
 
             reportDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -293,19 +293,19 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82430784), ResourceStrings.GetString(82379703))
 
-            pageCount = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82439498))
-            Dim counter2 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82345134))
-            Dim counter3 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82345044))
-            Dim counter4 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342468))
-            Dim counter5 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82343015))
+            pageCount = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82439498))
+            Dim counter2 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82345134))
+            Dim counter3 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82345044))
+            Dim counter4 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342468))
+            Dim counter5 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82343015))
             ' Two queries are added into one Integer. A sum past Integer.MaxValue raises
             ' OverflowException, not SnmpException, so the handler below does not catch it.
-            Dim counter6 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82343364)) + QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82343313))
-            Dim counter7 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342111))
+            Dim counter6 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82343364)) + QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82343313))
+            Dim counter7 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342111))
 
             _logger.TraceLog(ResourceStrings.GetString(82430784), ResourceStrings.GetString(82379679))
 
-            statusCode = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82442432))
+            statusCode = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82442432))
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                 Case ResourceStrings.GetString(82437019)
@@ -326,18 +326,18 @@ Partial Public Class GetData
 
             ' The total page count fills both page-count arguments because this device has no
             ' colour counter.
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
             ' Waste toner is paired with Color_Na, like the fuser, rather than with black.
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Waste_Toner, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Drum_Photoconductor, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Developer, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Fuser, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Waste_Toner, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Drum_Photoconductor, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Developer, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Fuser, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
 
-            Alertas = GetDeviceAlerts(DAddress, DCommunity, DPrivilege)
-            Eventos = _deviceEvents.GetDeviceAlerts(DAddress, DCommunity, DPrivilege, deviceModel, _deviceName, _deviceSerial, pageCount)
+            Alertas = GetDeviceAlerts(DAddress, DCommunity, DVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(DAddress, DCommunity, DVersion, deviceModel, _deviceName, _deviceSerial, pageCount)
 
             'Escreve dados no arquivo XML
-            WriteXMLData(DAddress, DCommunity, DPrivilege, deviceLabel, routineName, deviceModel, reportDate)
+            WriteXMLData(DAddress, DCommunity, DVersion, deviceLabel, routineName, deviceModel, reportDate)
             ' The commas-to-'#' replacement applies to the location and the two decoded fields
             ' only.
             SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
@@ -353,7 +353,7 @@ Partial Public Class GetData
     ''' Collects a minimal device: six report counters with no summed pair, and the same four
     ''' supplies as the monochrome routine (black toner, drum, developer, fuser).
     ''' </summary>
-    Private Sub CollectMinimalSupplies(ByVal DAddress As String, ByVal DCommunity As String, ByVal DPrivilege As String, ByVal Clean As Boolean)
+    Private Sub CollectMinimalSupplies(ByVal DAddress As String, ByVal DCommunity As String, ByVal DVersion As String, ByVal Clean As Boolean)
         Try
 
             _logger.TraceLog(ResourceStrings.GetString(82430775), ResourceStrings.GetString(82379739))
@@ -370,12 +370,12 @@ Partial Public Class GetData
             Dim reportDate As String
             Dim deviceLabel As String = ResourceStrings.GetString(82433345)
             Dim routineName As String = ResourceStrings.GetString(82430775)
-            deviceModel = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82390088))
+            deviceModel = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82390088))
             Dim statusCode, sampleDate As String
-            Dim deviceLocation As String = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82439233))
-            Dim deviceContact As String = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82442456))
-            Dim hexField1 As String = HexToString(QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim hexField2 As String = HexToString(QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim deviceLocation As String = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82439233))
+            Dim deviceContact As String = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82442456))
+            Dim hexField1 As String = HexToString(QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim hexField2 As String = HexToString(QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim extraField As String = String.Empty
 
             ' Both formats are stamped before any counter is read, so every line of this run
@@ -388,16 +388,16 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82430775), ResourceStrings.GetString(82379703))
 
-            pageCount = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82439498))
-            Dim counter2 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82345134))
-            Dim counter3 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82345044))
-            Dim counter4 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82343274))
-            Dim counter5 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342056))
-            Dim counter6 As Integer = QueryValueInt(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82342111))
+            pageCount = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82439498))
+            Dim counter2 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82345134))
+            Dim counter3 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82345044))
+            Dim counter4 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82343274))
+            Dim counter5 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342056))
+            Dim counter6 As Integer = QueryValueInt(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82342111))
 
             _logger.TraceLog(ResourceStrings.GetString(82430775), ResourceStrings.GetString(82379679))
 
-            statusCode = QueryValueText(DAddress, DCommunity, DPrivilege, ResourceStrings.GetString(82442432))
+            statusCode = QueryValueText(DAddress, DCommunity, DVersion, ResourceStrings.GetString(82442432))
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                 Case ResourceStrings.GetString(82437019)
@@ -419,16 +419,16 @@ Partial Public Class GetData
 
             ' The total page count fills both page-count arguments, as in the other single-colour
             ' routines.
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Drum_Photoconductor, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Developer, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
-            RecordDeviceDetail(DAddress, DCommunity, DPrivilege, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Fuser, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Drum_Photoconductor, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Developer, _dh.Color_Black, routineName, deviceLabel, _deviceSerial, deviceModel)
+            RecordDeviceDetail(DAddress, DCommunity, DVersion, sampleDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Fuser, _dh.Color_Na, routineName, deviceLabel, _deviceSerial, deviceModel)
 
-            Alertas = GetDeviceAlerts(DAddress, DCommunity, DPrivilege)
-            Eventos = _deviceEvents.GetDeviceAlerts(DAddress, DCommunity, DPrivilege, deviceModel, _deviceName, _deviceSerial, pageCount)
+            Alertas = GetDeviceAlerts(DAddress, DCommunity, DVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(DAddress, DCommunity, DVersion, deviceModel, _deviceName, _deviceSerial, pageCount)
 
             'Escreve dados no arquivo XML
-            WriteXMLData(DAddress, DCommunity, DPrivilege, deviceLabel, routineName, deviceModel, reportDate)
+            WriteXMLData(DAddress, DCommunity, DVersion, deviceLabel, routineName, deviceModel, reportDate)
             ' Location and decoded fields have commas changed to '#'. Contact, address and the
             ' fixed fields are passed as they are.
             SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceLabel, routineName, deviceModel, extraField, deviceContact, String.Empty, hexField1.Replace(","c, "#"c), hexField2.Replace(","c, "#"c), DAddress, deviceLocation.Replace(","c, "#"c), fixedField1, fixedField2)
