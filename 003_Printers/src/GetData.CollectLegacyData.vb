@@ -11,7 +11,7 @@ Partial Public Class GetData
     ''' record from three page counters. Only SnmpException is caught, and it is logged under this
     ''' collector's source name; any other exception leaves the method.
     ''' </summary>
-    Private Sub CollectLegacyData(ByVal ip As String, ByVal comm As String, ByVal dev_mac As String, ByVal pagina As Boolean)
+    Private Sub CollectLegacyData(ByVal ip As String, ByVal comm As String, ByVal version As String, ByVal pagina As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82361256), ResourceStrings.GetString(82379739))
             ' DeviceHomolog is reset at the start of every collector, before any SNMP query. A
@@ -28,19 +28,19 @@ Partial Public Class GetData
             Dim SourceName As String = ResourceStrings.GetString(82361256)
             ' The model is read before the counters because every report line and supply poll
             ' below includes it.
-            model = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82390088))
+            model = QueryValueText(ip, comm, version, ResourceStrings.GetString(82390088))
             Dim TotalPrintCounter As Integer
             Dim TotalPrintCounter_mono_box As Integer
             Dim Data_e_Hora_do_Syslog As String
             Dim Data_e_Hora_do_Scaneamento As String
             Dim DeviceState As String
-            Dim HRS_IND2 As String = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82439233))
-            Dim SDeviceName As String = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82442456))
+            Dim HRS_IND2 As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82439233))
+            Dim SDeviceName As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82442456))
             ' The resource string is removed before HexToString runs, so it never reaches the
             ' decoder.
-            Dim HRS_OF As String = HexToString(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim HRS_IND1 As String = HexToString(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim DeviceModels() As String = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
+            Dim HRS_OF As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim HRS_IND1 As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim DeviceModels() As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' DeviceModels must hold at least two fields. Commas and semicolons both split, so
             ' "A,B;C" gives {"A","B","C"} and Device_Model2 is "B". With a single field this index
             ' throws IndexOutOfRangeException, which the SnmpException handler does not catch.
@@ -55,11 +55,11 @@ Partial Public Class GetData
             ' CInt on the returned text throws InvalidCastException for empty or non-numeric text,
             ' and OverflowException above Integer.MaxValue. Neither is an SnmpException, so either
             ' one leaves the method before any report line is added.
-            TotalPrintCounter = CInt(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82365557)))
-            Dim TotalPrintCounter_color_box As Integer = CInt(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82365784)))
-            TotalPrintCounter_mono_box = CInt(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82365748)))
+            TotalPrintCounter = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365557)))
+            Dim TotalPrintCounter_color_box As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365784)))
+            TotalPrintCounter_mono_box = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365748)))
             _logger.TraceLog(ResourceStrings.GetString(82361256), ResourceStrings.GetString(82379679))
-            DeviceState = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82442432))
+            DeviceState = QueryValueText(ip, comm, version, ResourceStrings.GetString(82442432))
             Select Case DeviceState
                 Case ResourceStrings.GetString(82437027), ResourceStrings.GetString(82437019), ResourceStrings.GetString(82437011), ResourceStrings.GetString(82437003)
                 Case ResourceStrings.GetString(82436995)
@@ -76,24 +76,24 @@ Partial Public Class GetData
             ' Every call receives the same poll time, total and mono counters and identity fields.
             ' Only the three keys, the supply type and the colour change from one call to the
             ' next.
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Drum_Photoconductor, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Drum_Photoconductor, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
 
             ' Alertas and Eventos are overwritten on every poll. They are set before WriteXMLData
             ' and SaveDeviceEvents run.
-            Alertas = GetDeviceAlerts(ip, comm, dev_mac)
-            Eventos = _deviceEvents.GetDeviceAlerts(ip, comm, dev_mac, model, _deviceName, _deviceSerial, TotalPrintCounter)
+            Alertas = GetDeviceAlerts(ip, comm, version)
+            Eventos = _deviceEvents.GetDeviceAlerts(ip, comm, version, model, _deviceName, _deviceSerial, TotalPrintCounter)
 
             ' Unlike the other two collectors, WriteXMLData and SaveDeviceEvents have no inner
             ' handler here. A failure other than SnmpException leaves the method and writes
             ' nothing to _errorLog.
-            WriteXMLData(ip, comm, dev_mac, StatusRet, SourceName, model, Data_e_Hora_do_Scaneamento)
+            WriteXMLData(ip, comm, version, StatusRet, SourceName, model, Data_e_Hora_do_Scaneamento)
 
             ' Commas in the three HRS values become "#" first, so none of them reaches
             ' SaveDeviceEvents with a comma in it. Device_Model2 and SDeviceName are passed
@@ -110,7 +110,7 @@ Partial Public Class GetData
     ''' and polls four more supplies. Numbers are read through QueryValueInt rather than CInt on
     ''' text.
     ''' </summary>
-    Private Sub CollectExtendedData(ByVal ip As String, ByVal comm As String, ByVal dev_mac As String, ByVal pagina As Boolean)
+    Private Sub CollectExtendedData(ByVal ip As String, ByVal comm As String, ByVal version As String, ByVal pagina As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82361237), ResourceStrings.GetString(82379739))
             DeviceHomolog = ResourceStrings.GetString(82437252)
@@ -124,7 +124,7 @@ Partial Public Class GetData
             ' SourceName matches the trace log key of this collector, which tells the three
             ' collectors apart in logs and records.
             Dim SourceName As String = ResourceStrings.GetString(82361237)
-            model = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82390088))
+            model = QueryValueText(ip, comm, version, ResourceStrings.GetString(82390088))
             Dim TotalPrintCounter_mono_box As Integer
             Dim Data_e_Hora_do_Scaneamento As String
             Dim Data_e_Hora_do_Syslog As String
@@ -133,11 +133,11 @@ Partial Public Class GetData
             Dim ColorSubCounter As Integer
             Dim MonoSubCounter As Integer
             Dim TotalSubCounter As Integer
-            Dim HRS_IND2 As String = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82439233))
-            Dim SDeviceName As String = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82442456))
-            Dim HRS_OF As String = HexToString(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim HRS_IND1 As String = HexToString(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim DeviceModels() As String = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
+            Dim HRS_IND2 As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82439233))
+            Dim SDeviceName As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82442456))
+            Dim HRS_OF As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim HRS_IND1 As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim DeviceModels() As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             Dim Device_Model2 As String = DeviceModels(1)
             Data_e_Hora_do_Scaneamento = Format(Date.Now, ResourceStrings.GetString(82439080))
             Data_e_Hora_do_Syslog = Format(Date.Now, ResourceStrings.GetString(82413824))
@@ -146,18 +146,18 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82361237), ResourceStrings.GetString(82379703))
             ' These counters follow QueryValueInt's conversion rules rather than CInt's, so a bad
             ' reply is handled by that helper instead of throwing here.
-            TotalPrintCounter = QueryValueInt(ip, comm, dev_mac, ResourceStrings.GetString(82365557))
-            TotalPrintCounter_color_box = QueryValueInt(ip, comm, dev_mac, ResourceStrings.GetString(82365784))
-            TotalPrintCounter_mono_box = QueryValueInt(ip, comm, dev_mac, ResourceStrings.GetString(82365748))
-            ColorSubCounter = QueryValueInt(ip, comm, dev_mac, ResourceStrings.GetString(82366053))
-            MonoSubCounter = QueryValueInt(ip, comm, dev_mac, ResourceStrings.GetString(82366001))
-            TotalSubCounter = QueryValueInt(ip, comm, dev_mac, ResourceStrings.GetString(82366089))
+            TotalPrintCounter = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365557))
+            TotalPrintCounter_color_box = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365784))
+            TotalPrintCounter_mono_box = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365748))
+            ColorSubCounter = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82366053))
+            MonoSubCounter = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82366001))
+            TotalSubCounter = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82366089))
             ' Visual Basic checks Integer addition for overflow, so two values whose sum passes
             ' Integer.MaxValue throw OverflowException instead of wrapping. The two keys read here
             ' differ from the ones CollectBasicData sums.
-            Dim ExtraCounterSum As Integer = QueryValueInt(ip, comm, dev_mac, ResourceStrings.GetString(82370463)) + QueryValueInt(ip, comm, dev_mac, ResourceStrings.GetString(82370410))
+            Dim ExtraCounterSum As Integer = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82370463)) + QueryValueInt(ip, comm, version, ResourceStrings.GetString(82370410))
             _logger.TraceLog(ResourceStrings.GetString(82361237), ResourceStrings.GetString(82379679))
-            DeviceState = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82442432))
+            DeviceState = QueryValueText(ip, comm, version, ResourceStrings.GetString(82442432))
             Select Case DeviceState
                 Case ResourceStrings.GetString(82437027), ResourceStrings.GetString(82437019), ResourceStrings.GetString(82437011), ResourceStrings.GetString(82437003)
                 Case ResourceStrings.GetString(82436995)
@@ -189,31 +189,31 @@ Partial Public Class GetData
             End If
             _logger.TraceLog(ResourceStrings.GetString(82361237), ResourceStrings.GetString(82379655))
 
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Drum_Photoconductor, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Drum_Photoconductor, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
             ' These four supplies are polled only in CollectExtendedData, each passed with
             ' Color_Na.
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Fuser, _dh.Color_Na, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Waste_Toner, _dh.Color_Na, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Fuser, _dh.Color_Na, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Waste_Toner, _dh.Color_Na, SourceName, StatusRet, _deviceSerial, model)
             ' CStr turns these two _dh members into the string argument the other supply types
             ' pass directly.
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), CStr(_dh.Xerox_Transfer_Belt_Cleaner), _dh.Color_Na, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), CStr(_dh.Xerox_Second_Bias_Transfer_Roll), _dh.Color_Na, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), CStr(_dh.Xerox_Transfer_Belt_Cleaner), _dh.Color_Na, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82400819), ResourceStrings.GetString(82400788), ResourceStrings.GetString(82401257), CStr(_dh.Xerox_Second_Bias_Transfer_Roll), _dh.Color_Na, SourceName, StatusRet, _deviceSerial, model)
 
-            Alertas = GetDeviceAlerts(ip, comm, dev_mac)
-            Eventos = _deviceEvents.GetDeviceAlerts(ip, comm, dev_mac, model, _deviceName, _deviceSerial, TotalPrintCounter)
+            Alertas = GetDeviceAlerts(ip, comm, version)
+            Eventos = _deviceEvents.GetDeviceAlerts(ip, comm, version, model, _deviceName, _deviceSerial, TotalPrintCounter)
 
             ' Only WriteXMLData and SaveDeviceEvents are guarded here. If WriteXMLData throws,
             ' SaveDeviceEvents is skipped for this poll and the failure goes to _errorLog rather
             ' than to the SnmpException handler.
             Try
-                WriteXMLData(ip, comm, dev_mac, StatusRet, SourceName, model, Data_e_Hora_do_Scaneamento)
+                WriteXMLData(ip, comm, version, StatusRet, SourceName, model, Data_e_Hora_do_Scaneamento)
 
                 ' Commas in the three HRS values are swapped for "#" at this call only. The
                 ' variables themselves keep their commas.
@@ -238,7 +238,7 @@ Partial Public Class GetData
     ''' non-numeric reply throws instead of going through QueryValueInt. Only toner and drum
     ''' supplies are polled.
     ''' </summary>
-    Private Sub CollectBasicData(ByVal ip As String, ByVal comm As String, ByVal dev_mac As String, ByVal pagina As Boolean)
+    Private Sub CollectBasicData(ByVal ip As String, ByVal comm As String, ByVal version As String, ByVal pagina As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82360800), ResourceStrings.GetString(82379739))
             DeviceHomolog = ResourceStrings.GetString(82437252)
@@ -251,7 +251,7 @@ Partial Public Class GetData
             Dim TotalPrintCounter As Integer
             Dim StatusRet As String = ResourceStrings.GetString(82364652)
             Dim SourceName As String = ResourceStrings.GetString(82360800)
-            model = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82390088))
+            model = QueryValueText(ip, comm, version, ResourceStrings.GetString(82390088))
             Dim TotalPrintCounter_mono_box As Integer
             Dim Data_e_Hora_do_Syslog As String
             Dim DeviceState As String
@@ -259,11 +259,11 @@ Partial Public Class GetData
             Dim ColorSubCounter As Integer
             Dim MonoSubCounter As Integer
             Dim TotalSubCounter As Integer
-            Dim HRS_IND2 As String = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82439233))
-            Dim SDeviceName As String = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82442456))
-            Dim HRS_OF As String = HexToString(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim HRS_IND1 As String = HexToString(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim DeviceModels() As String = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
+            Dim HRS_IND2 As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82439233))
+            Dim SDeviceName As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82442456))
+            Dim HRS_OF As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim HRS_IND1 As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim DeviceModels() As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             Dim Device_Model2 As String = DeviceModels(1)
             Data_e_Hora_do_Scaneamento = Format(Date.Now, ResourceStrings.GetString(82439080))
             Data_e_Hora_do_Syslog = Format(Date.Now, ResourceStrings.GetString(82413824))
@@ -273,17 +273,17 @@ Partial Public Class GetData
             ' Each CInt throws InvalidCastException on empty or non-numeric text and
             ' OverflowException beyond Integer range. The first such failure stops the poll before
             ' any report line is written.
-            TotalPrintCounter = CInt(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82365557)))
-            TotalPrintCounter_color_box = CInt(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82365784)))
-            TotalPrintCounter_mono_box = CInt(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82365748)))
-            ColorSubCounter = CInt(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82366053)))
-            MonoSubCounter = CInt(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82366001)))
-            TotalSubCounter = CInt(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82366089)))
+            TotalPrintCounter = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365557)))
+            TotalPrintCounter_color_box = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365784)))
+            TotalPrintCounter_mono_box = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365748)))
+            ColorSubCounter = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82366053)))
+            MonoSubCounter = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82366001)))
+            TotalSubCounter = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82366089)))
             ' Both values are converted before they are added, and the sum is overflow-checked.
             ' Any one bad reply throws before ExtraCounterSum is set.
-            Dim ExtraCounterSum As Integer = CInt(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82369499))) + CInt(QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82369449)))
+            Dim ExtraCounterSum As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82369499))) + CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82369449)))
             _logger.TraceLog(ResourceStrings.GetString(82360800), ResourceStrings.GetString(82379679))
-            DeviceState = QueryValueText(ip, comm, dev_mac, ResourceStrings.GetString(82442432))
+            DeviceState = QueryValueText(ip, comm, version, ResourceStrings.GetString(82442432))
             Select Case DeviceState
                 Case ResourceStrings.GetString(82437027), ResourceStrings.GetString(82437019), ResourceStrings.GetString(82437011), ResourceStrings.GetString(82437003)
                 Case ResourceStrings.GetString(82436995)
@@ -312,22 +312,22 @@ Partial Public Class GetData
             End If
             _logger.TraceLog(ResourceStrings.GetString(82360800), ResourceStrings.GetString(82379655))
 
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
-            PollPrinterStatus(ip, comm, dev_mac, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Drum_Photoconductor, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Drum_Photoconductor, _dh.Color_Black, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443058), ResourceStrings.GetString(82443498), ResourceStrings.GetString(82443468), _dh.Drum_Photoconductor, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Drum_Photoconductor, _dh.Color_Magenta, SourceName, StatusRet, _deviceSerial, model)
+            PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Drum_Photoconductor, _dh.Color_Yellow, SourceName, StatusRet, _deviceSerial, model)
 
-            Alertas = GetDeviceAlerts(ip, comm, dev_mac)
-            Eventos = _deviceEvents.GetDeviceAlerts(ip, comm, dev_mac, model, _deviceName, _deviceSerial, TotalPrintCounter)
+            Alertas = GetDeviceAlerts(ip, comm, version)
+            Eventos = _deviceEvents.GetDeviceAlerts(ip, comm, version, model, _deviceName, _deviceSerial, TotalPrintCounter)
 
             ' If WriteXMLData throws, SaveDeviceEvents does not run for this poll. The failure is
             ' written to _errorLog instead of reaching the outer handler.
             Try
-                WriteXMLData(ip, comm, dev_mac, StatusRet, SourceName, model, Data_e_Hora_do_Scaneamento)
+                WriteXMLData(ip, comm, version, StatusRet, SourceName, model, Data_e_Hora_do_Scaneamento)
 
                 SaveInventoryReport(_deviceName, _deviceSerial, Data_e_Hora_do_Scaneamento, StatusRet, SourceName, model, Device_Model2, SDeviceName, String.Empty, HRS_OF.Replace(","c, "#"c), HRS_IND1.Replace(","c, "#"c), ip, HRS_IND2.Replace(","c, "#"c), EventCategory, EventSource)
             Catch ex As Exception
