@@ -8,7 +8,7 @@ Partial Public Class GetData
 
 #Region "   TELEMETRIA    "
 
-    Private Sub CollectWebPageData(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceModel As String, ByVal [false] As Boolean)
+    Private Sub CollectWebPageData(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceVersion As String, ByVal [false] As Boolean)
         Try
             Dim serial As String
             Dim dataLeitura As String
@@ -25,13 +25,13 @@ Partial Public Class GetData
 
             _reportLines.Clear()
 
-            mac = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82386066))
-            Dim nomeDns As String = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82439233))
-            Dim estado As String = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82442456))
+            mac = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82386066))
+            Dim nomeDns As String = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82439233))
+            Dim estado As String = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82442456))
 
             'STATUS ALERTA
             statusDescricao = String.Empty
-            statusCode = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82442432))
+            statusCode = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82442432))
 
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
@@ -46,10 +46,10 @@ Partial Public Class GetData
                     statusDescricao = ResourceStrings.GetString(82436943)
             End Select
 
-            serial = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82390088))
-            Dim versao As String = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82370789))
-            Dim descricaoErro As String = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82436187))
-            Dim statusCartucho As String = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82377753))
+            serial = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82390088))
+            Dim versao As String = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82370789))
+            Dim descricaoErro As String = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82436187))
+            Dim statusCartucho As String = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82377753))
 
             paginasImpressas = 0
 
@@ -66,14 +66,14 @@ Partial Public Class GetData
             Catch ex As Exception
             End Try
 
-            total = QueryValueInt(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82377728)) + QueryValueInt(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82378192))
-            contador1 = QueryValueInt(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82439498))
-            contador2 = QueryValueInt(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82378144))
-            contador3 = QueryValueInt(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82378099))
-            contador4 = QueryValueInt(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82378048))
-            contador5 = QueryValueInt(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82378001))
-            contador6 = QueryValueInt(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82378478))
-            contador7 = QueryValueInt(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82378431))
+            total = QueryValueInt(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82377728)) + QueryValueInt(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82378192))
+            contador1 = QueryValueInt(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82439498))
+            contador2 = QueryValueInt(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82378144))
+            contador3 = QueryValueInt(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82378099))
+            contador4 = QueryValueInt(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82378048))
+            contador5 = QueryValueInt(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82378001))
+            contador6 = QueryValueInt(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82378478))
+            contador7 = QueryValueInt(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82378431))
 
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataLeitura & ResourceStrings.GetString(82438990) & serial & ResourceStrings.GetString(82436922) & total)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataLeitura & ResourceStrings.GetString(82438990) & serial & ResourceStrings.GetString(82377864) & paginasImpressas)
@@ -85,14 +85,14 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataLeitura & ResourceStrings.GetString(82438990) & serial & ResourceStrings.GetString(82377503) & contador6)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataLeitura & ResourceStrings.GetString(82438990) & serial & ResourceStrings.GetString(82392937) & contador7)
 
-            HP_TonerOnly_Black_SNMP(deviceAddress, deviceReadCom, deviceModel, _deviceName, _deviceSerial, mac, serial, total, total)
+            HP_TonerOnly_Black_SNMP(deviceAddress, deviceReadCom, deviceVersion, _deviceName, _deviceSerial, mac, serial, total, total)
 
-            Alertas = GetDeviceAlerts(deviceAddress, deviceReadCom, deviceModel)
+            Alertas = GetDeviceAlerts(deviceAddress, deviceReadCom, deviceVersion)
             'PRINTER ERROR LIST
-            Eventos = _deviceEvents.GetDeviceAlerts(deviceAddress, deviceReadCom, deviceModel, serial, _deviceName, _deviceSerial, total)
+            Eventos = _deviceEvents.GetDeviceAlerts(deviceAddress, deviceReadCom, deviceVersion, serial, _deviceName, _deviceSerial, total)
 
             Try
-                WriteXMLData(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82433432), mac, serial, dataLeitura)
+                WriteXMLData(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82433432), mac, serial, dataLeitura)
                 SaveInventoryReport(_deviceName, _deviceSerial, dataLeitura, ResourceStrings.GetString(82433432), mac, serial, versao, estado, statusDescricao, statusCartucho, descricaoErro, deviceAddress, nomeDns, campoExtra1, campoExtra2)
 
             Catch ex As Exception
@@ -114,7 +114,7 @@ Partial Public Class GetData
         End Try
     End Sub
 
-    Private Sub CollectSnmpData4(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceModel As String, ByVal [false] As Boolean)
+    Private Sub CollectSnmpData4(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceVersion As String, ByVal [false] As Boolean)
         Try
             Dim result As Object
             Dim linhas As String()
@@ -137,7 +137,7 @@ Partial Public Class GetData
             _reportLines.Clear()
 
             'VERIFICA SER ESTA ATIVA
-            versionsnmp = deviceModel.ToUpper().Trim
+            versionsnmp = deviceVersion.ToUpper().Trim
             Select Case versionsnmp
                 Case ResourceStrings.GetString(82414588)
                     agent.Version = SnmpVersion.Ver1
@@ -206,7 +206,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataLeitura & ResourceStrings.GetString(82438990) & descricao & ResourceStrings.GetString(82437499) & tonerPercent)
 
             Try
-                WriteXMLData(deviceAddress, deviceReadCom, deviceModel, versaoPartes(0), versaoCompleta, descricao, dataLeitura)
+                WriteXMLData(deviceAddress, deviceReadCom, deviceVersion, versaoPartes(0), versaoCompleta, descricao, dataLeitura)
                 SaveInventoryReport(_deviceName, _deviceSerial, dataLeitura, versaoPartes(0), versaoCompleta, descricao, erroTecnico, estado, statusDescricao, statusCartucho, descricaoErro, deviceAddress, nomeDns, campoExtra1, campoExtra2)
 
             Catch ex As Exception
@@ -229,7 +229,7 @@ Partial Public Class GetData
         End Try
     End Sub
 
-    Private Sub CollectXmlDeviceData(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceModel As String, ByVal [false] As Boolean)
+    Private Sub CollectXmlDeviceData(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceVersion As String, ByVal [false] As Boolean)
         Dim serial As String
         Dim dataLeitura As String
         Dim documento As XmlDocument
@@ -269,12 +269,12 @@ Partial Public Class GetData
 
             _reportLines.Clear()
 
-            mac = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82386066))
+            mac = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82386066))
             versaoXml = ResourceStrings.GetString(82433432)
-            nomeDns = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82439233))
-            estado = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82442456))
-            serial = HexToString(QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82368311)).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            versao = HexToString(QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82371372)).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            nomeDns = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82439233))
+            estado = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82442456))
+            serial = HexToString(QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82368311)).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            versao = HexToString(QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82371372)).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             _logger.TraceLog(ResourceStrings.GetString(82378301) & deviceAddress, mac)
             _logger.TraceLog(ResourceStrings.GetString(82378301) & deviceAddress, versaoXml)
@@ -285,7 +285,7 @@ Partial Public Class GetData
 
             'STATUS ALERTA
             statusDescricao = String.Empty
-            statusCode = QueryValueText(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82442432))
+            statusCode = QueryValueText(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82442432))
 
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
@@ -316,7 +316,7 @@ Partial Public Class GetData
                 nivelPreto = 0
 
                 Try
-                    nivelPreto = CInt(SendSetRequest(deviceAddress, deviceReadCom, deviceModel, ResourceStrings.GetString(82378270)))
+                    nivelPreto = CInt(SendSetRequest(deviceAddress, deviceReadCom, deviceVersion, ResourceStrings.GetString(82378270)))
                 Catch ex As Exception
                     nivelPreto = 0
                 End Try
@@ -395,7 +395,7 @@ Partial Public Class GetData
                 End Try
 
                 HP_Ink_OfficeJet_MCYK_XML(deviceAddress, dataArquivo, mac, serial, total, contador2)
-                WriteXMLData(deviceAddress, deviceReadCom, deviceModel, versaoXml, mac, serial, dataLeitura)
+                WriteXMLData(deviceAddress, deviceReadCom, deviceVersion, versaoXml, mac, serial, dataLeitura)
                 SaveInventoryReport(_deviceName, _deviceSerial, dataLeitura, versaoXml, mac, serial, versao, estado, statusDescricao, String.Empty, String.Empty, deviceAddress, nomeDns, campoExtra1, campoExtra2)
 
             Catch ex As Exception
