@@ -5,7 +5,7 @@ Partial Public Class GetData
 
 #Region "Data Gathering -> Events"
 
-   Private Sub CollectPrinterData9(ByVal ipAddress As String, ByVal community As String, ByVal type As String, ByVal commit As Boolean)
+   Private Sub CollectPrinterData9(ByVal ipAddress As String, ByVal community As String, ByVal version As String, ByVal commit As Boolean)
       Try
          ' Only this method resets DeviceHomolog. CollectPrinterDataWithAlerts leaves it as it
          ' was.
@@ -27,9 +27,9 @@ Partial Public Class GetData
          ' polled last.
          _reportLines.Clear()
          _detailLines.Clear()
-         ' A type matching none of the cases leaves Version unset here, and the request still goes
+         ' A version word matching none of the cases leaves Version unset here, and the request still goes
          ' out with whatever the AgentParameters already holds.
-         Select Case (type.ToUpper().Trim())
+         Select Case (version.ToUpper().Trim())
             Case ResourceStrings.GetString(82414588)
                aParamV1.Version = SnmpVersion.Ver1
                result = New SnmpV1Packet
@@ -96,10 +96,10 @@ Partial Public Class GetData
          Dim statusFTP As String = String.Empty
 
          Dim totalSquawk As Int32 = 0
-         Dim totalColor As Int32 = QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82408471))
-         Dim totalOriginal As Int32 = QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82409131))
-         Dim totalExtra As Int32 = QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82409325))
-         Dim totalOther As Int32 = QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82408933)) + QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82409375))
+         Dim totalColor As Int32 = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82408471))
+         Dim totalOriginal As Int32 = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82409131))
+         Dim totalExtra As Int32 = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82409325))
+         Dim totalOther As Int32 = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82408933)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82409375))
          ' Worked example: color 1200 plus original 300 gives totalSquawk 1500. With totalOther
          ' 200, totalBlack is 1300.
          totalSquawk = totalColor + totalOriginal
@@ -117,12 +117,12 @@ Partial Public Class GetData
          _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + sysUptimeStr + ResourceStrings.GetString(82438990) + eventoClass + ResourceStrings.GetString(82379870) + CStr(totalBlack))
          _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + sysUptimeStr + ResourceStrings.GetString(82438990) + eventoClass + ResourceStrings.GetString(82437485) + CStr(totalExtra))
 
-         QueryTonerLevels(ipAddress, community, type, sysUptimeISO8601, totalSquawk, totalSquawk, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sysUptimeSamsungV1, jobPages, _deviceSerial, eventoClass)
+         QueryTonerLevels(ipAddress, community, version, sysUptimeISO8601, totalSquawk, totalSquawk, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sysUptimeSamsungV1, jobPages, _deviceSerial, eventoClass)
 
          ' XML is written before storage. If WriteXMLData throws, insereBanco is skipped for this
          ' reading and only the error log records it.
          Try
-            WriteXMLData(ipAddress, community, type, jobPages, sysUptimeSamsungV1, eventoClass, sysUptimeStr)
+            WriteXMLData(ipAddress, community, version, jobPages, sysUptimeSamsungV1, eventoClass, sysUptimeStr)
             SaveInventoryReport(_deviceName, _deviceSerial, sysUptimeStr, jobPages, sysUptimeSamsungV1, eventoClass, statusFTP, samsungCounterV1, jobJobType, prtJobOriginatingUserName, prtJobDocumentName, ipAddress, samsungCounterV1Toner, statusCode, statusDescription)
          Catch ex As Exception
             ' The block is framed by the same marker line at start and end, and GravaLogError is
@@ -143,7 +143,7 @@ Partial Public Class GetData
       End Try
    End Sub
 
-   Private Sub CollectPrinterDataWithAlerts(ByVal ipAddress As String, ByVal community As String, ByVal type As String, ByVal commit As Boolean)
+   Private Sub CollectPrinterDataWithAlerts(ByVal ipAddress As String, ByVal community As String, ByVal version As String, ByVal commit As Boolean)
       Try
          ' SNMP community name
          Dim commVar As New OctetString(community)
@@ -162,7 +162,7 @@ Partial Public Class GetData
          _reportLines.Clear()
          _detailLines.Clear()
 
-         Select Case (type.ToUpper().Trim())
+         Select Case (version.ToUpper().Trim())
             Case ResourceStrings.GetString(82414588)
                aParam.Version = SnmpVersion.Ver1
                result = New SnmpV1Packet
@@ -239,17 +239,17 @@ Partial Public Class GetData
          Dim totalExtra As Int32 = 0
          Dim totalExtra2 As Int32 = 0
 
-         totalSquawk = QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82408471)) + QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82409131))
+         totalSquawk = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82408471)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82409131))
          ' Worked example: totalCounter 5000 minus totalSquawk 1500 gives totalBlack 3500.
          totalBlack = totalCounter - totalSquawk
          ' Each term is a separate QueryValueInt call. Adding or removing one changes totalGroup
          ' and, through it, totalAll.
-         totalGroup = QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82409081)) + QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82408883)) + QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82409047)) + QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82408997)) + QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82409459)) + QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82409409))
-         totalOther = QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82409375)) + QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82408933))
+         totalGroup = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82409081)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82408883)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82409047)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82408997)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82409459)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82409409))
+         totalOther = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82409375)) + QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82408933))
          ' totalAll covers totalOther plus totalGroup. For example, 200 plus 450 gives 650.
          totalAll = totalOther + totalGroup
-         totalExtra = QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82409325))
-         totalExtra2 = QueryValueInt(ipAddress, community, type, ResourceStrings.GetString(82409273))
+         totalExtra = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82409325))
+         totalExtra2 = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82409273))
 
          _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + sysUptimeStr + ResourceStrings.GetString(82438990) + eventoClass + ResourceStrings.GetString(82443894) + CStr(totalSquawk))
          _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + sysUptimeStr + ResourceStrings.GetString(82438990) + eventoClass + ResourceStrings.GetString(82443870) + CStr(totalBlack))
@@ -261,14 +261,14 @@ Partial Public Class GetData
 
          ' Alertas and Eventos are public and set only when execution gets this far. After an
          ' earlier failure they keep the values from the previous call.
-         Alertas = GetDeviceAlerts(ipAddress, community, type)
+         Alertas = GetDeviceAlerts(ipAddress, community, version)
          ' Receives totalCounter, the raw device total, rather than the derived totals below.
-         Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, type, eventoClass, _deviceName, _deviceSerial, totalCounter)
+         Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, eventoClass, _deviceName, _deviceSerial, totalCounter)
 
          Try
             ' jobQueued takes the slot that sysUptimeSamsungV1 fills in CollectPrinterData9, so
             ' both writers get the same argument positions.
-            WriteXMLData(ipAddress, community, type, jobPages, jobQueued, eventoClass, sysUptimeStr)
+            WriteXMLData(ipAddress, community, version, jobPages, jobQueued, eventoClass, sysUptimeStr)
             SaveInventoryReport(_deviceName, _deviceSerial, sysUptimeStr, jobPages, jobQueued, eventoClass, statusFTP, samsungCounterV1, jobJobType, prtJobOriginatingUserName, prtJobDocumentName, ipAddress, samsungCounterV1Toner, statusCode, statusDescription)
          Catch ex As Exception
             _errorLog.Add(ResourceStrings.GetString(82438662))
