@@ -8,7 +8,7 @@ Partial Public Class GetData
 
 #Region "   TELEMETRIA    "
 
-    Private Sub CollectWebPageData(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceVersion As String, ByVal [false] As Boolean)
+    Private Sub CollectWebPageData(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceVersion As String, ByVal flag As Boolean)
         Try
             Dim serial As String
             Dim dataLeitura As String
@@ -114,7 +114,7 @@ Partial Public Class GetData
         End Try
     End Sub
 
-    Private Sub CollectSnmpData4(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceVersion As String, ByVal [false] As Boolean)
+    Private Sub CollectSnmpData4(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceVersion As String, ByVal flag As Boolean)
         Try
             Dim result As Object
             Dim linhas As String()
@@ -229,7 +229,7 @@ Partial Public Class GetData
         End Try
     End Sub
 
-    Private Sub CollectXmlDeviceData(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceVersion As String, ByVal [false] As Boolean)
+    Private Sub CollectXmlDeviceData(ByVal deviceAddress As String, ByVal deviceReadCom As String, ByVal deviceVersion As String, ByVal flag As Boolean)
         Dim serial As String
         Dim dataLeitura As String
         Dim documento As XmlDocument
