@@ -22,7 +22,7 @@ Partial Public Class GetData
     ''' <summary>
     ''' Consulta SNMP V1, V2c ou V3;
     ''' </summary>
-    Private Sub QuerySnmpDevice4(ByVal as400printer As String, ByVal comunnity As String, ByVal versao As String, ByVal opcao As Boolean)
+    Private Sub QuerySnmpDevice4(ByVal ip As String, ByVal comunnity As String, ByVal versao As String, ByVal opcao As Boolean)
         ' Only SnmpException is caught here. Failures such as a short reply or a non-numeric
         ' counter in CInt propagate to the caller.
         Try
@@ -69,7 +69,7 @@ Partial Public Class GetData
 
             End Select
 
-            Dim ipaddress As New SnmpSharpNet.IpAddress(as400printer)
+            Dim ipaddress As New SnmpSharpNet.IpAddress(ip)
             ' Agent port 161, a 2000 ms timeout and 1 retry.
             Dim target As New UdpTarget(CType(ipaddress, System.Net.IPAddress), 161, 2000, 1)
             ' The order of these OIDs is the contract for the reads below. Reply entries are
@@ -130,19 +130,19 @@ Partial Public Class GetData
 
             ' The single SNMP counter goes in as the black count. 0 is passed for the last
             ' argument.
-            HP_TonerOnly_Black_SNMP(as400printer, comunnity, versao, _deviceName, _deviceSerial, VbModel, VbSerial, counter, 0)
+            HP_TonerOnly_Black_SNMP(ip, comunnity, versao, _deviceName, _deviceSerial, VbModel, VbSerial, counter, 0)
 
             ' These calls sit outside the inner Try. A failure here skips the XML write and
             ' the data record.
-            Alertas = GetDeviceAlerts(as400printer, comunnity, versao)
-            Eventos = _deviceEvents.GetDeviceAlerts(as400printer, comunnity, versao, VbSerial, _deviceName, _deviceSerial, counter)
+            Alertas = GetDeviceAlerts(ip, comunnity, versao)
+            Eventos = _deviceEvents.GetDeviceAlerts(ip, comunnity, versao, VbSerial, _deviceName, _deviceSerial, counter)
 
             ' Storage failures are logged to _errorLog and end the poll normally. If
             ' WriteXMLData throws, RecordDeviceData does not run.
             Try
 
-                WriteXMLData(as400printer, comunnity, versao, deviceType, VbModel, VbSerial, [cStr])
-                SaveInventoryReport(_deviceName, _deviceSerial, [cStr], deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, extra1, extra2, as400printer, VbSysName, tipoConsulta, origemConsulta)
+                WriteXMLData(ip, comunnity, versao, deviceType, VbModel, VbSerial, [cStr])
+                SaveInventoryReport(_deviceName, _deviceSerial, [cStr], deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, extra1, extra2, ip, VbSysName, tipoConsulta, origemConsulta)
 
             Catch ex As Exception
 
@@ -160,7 +160,7 @@ Partial Public Class GetData
             ' identified in the log.
             _errorLog.Add(ResourceStrings.GetString(82438662))
             _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82374786))
-            _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & as400printer)
+            _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ip)
             _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & exSnmp.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
             GravaLogError()
@@ -171,8 +171,8 @@ Partial Public Class GetData
     ''' <summary>
     ''' Consulta SNMP V1, V2c ou V3 e contadores pela página da impressora;
     ''' </summary>
-    Private Sub ReadDeviceSupplies3(ByVal as400printer As String, ByVal comunnity As String, ByVal versao As String, ByVal opcao As Boolean)
-        _logger.TraceLog(ResourceStrings.GetString(82313872) & as400printer, ResourceStrings.GetString(82358185))
+    Private Sub ReadDeviceSupplies3(ByVal ip As String, ByVal comunnity As String, ByVal versao As String, ByVal opcao As Boolean)
+        _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, ResourceStrings.GetString(82358185))
 
         Dim VbSerial, [cStr] As String
         Dim doc As XmlDocument
@@ -230,7 +230,7 @@ Partial Public Class GetData
 
             End Select
 
-            ipaddress = New SnmpSharpNet.IpAddress(as400printer)
+            ipaddress = New SnmpSharpNet.IpAddress(ip)
             target = New UdpTarget(CType(ipaddress, System.Net.IPAddress), 161, 2000, 1)
             p = New Pdu(PduType.Get)
             ' Six OIDs, read back by position 0 to 5. Unlike QuerySnmpDevice4, the serial at
@@ -256,12 +256,12 @@ Partial Public Class GetData
             VbSerial = HexToString(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
             VbHexValue = HexToString(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
-            _logger.TraceLog(ResourceStrings.GetString(82313872) & as400printer, VbModel)
-            _logger.TraceLog(ResourceStrings.GetString(82313872) & as400printer, deviceType)
-            _logger.TraceLog(ResourceStrings.GetString(82313872) & as400printer, VbSysName)
-            _logger.TraceLog(ResourceStrings.GetString(82313872) & as400printer, VbMacAddress)
-            _logger.TraceLog(ResourceStrings.GetString(82313872) & as400printer, VbSerial)
-            _logger.TraceLog(ResourceStrings.GetString(82313872) & as400printer, VbHexValue)
+            _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, VbModel)
+            _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, deviceType)
+            _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, VbSysName)
+            _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, VbMacAddress)
+            _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, VbSerial)
+            _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, VbHexValue)
 
             statusDesc = String.Empty
             VbStatus = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -279,7 +279,7 @@ Partial Public Class GetData
                     statusDesc = ResourceStrings.GetString(82436943)
             End Select
 
-            _logger.TraceLog(ResourceStrings.GetString(82313872) & as400printer, statusDesc)
+            _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, statusDesc)
 
             ' Any failure from here on is only traced. It skips the remaining steps, including
             ' the saved data. Report lines added before the failure stay in _reportLines.
@@ -298,12 +298,12 @@ Partial Public Class GetData
                 ' ServerCertificateValidationCallback applies process-wide and stays installed
                 ' after this method returns. Each call replaces it with one bound to the
                 ' latest host.
-                Dim deviceHost As String = as400printer
+                Dim deviceHost As String = ip
                 ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors) AcceptsDeviceCertificate(sender, errors, deviceHost))
 
                 webGet = New WebClient
                 Try
-                    html = webGet.DownloadString(ResourceStrings.GetString(82381403) & as400printer & ResourceStrings.GetString(82370850))
+                    html = webGet.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82370850))
                 Finally
                     webGet.Dispose()
                 End Try
@@ -314,7 +314,7 @@ Partial Public Class GetData
 
                 ' The file name includes the device address and the current time, so files for
                 ' different devices or polls do not collide.
-                caminhoArquivo = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & as400printer & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
+                caminhoArquivo = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & ip & ResourceStrings.GetString(82402613) & Format(Date.Now, ResourceStrings.GetString(82374233)) & ResourceStrings.GetString(82414409)
 
                 ' The page is saved with two substrings removed, then parsed as XML from disk.
                 Try
@@ -373,13 +373,13 @@ Partial Public Class GetData
                 End Try
 
                 ' Receives the adjusted mono count.
-                HP_Ink_OfficeJet_MCYK_XML(as400printer, [cDate], VbModel, VbSerial, pgMono, pgColor)
-                WriteXMLData(as400printer, comunnity, versao, deviceType, VbModel, VbSerial, [cStr])
-                SaveInventoryReport(_deviceName, _deviceSerial, [cStr], deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, String.Empty, String.Empty, as400printer, VbSysName, tipoConsulta, origemConsulta)
+                HP_Ink_OfficeJet_MCYK_XML(ip, [cDate], VbModel, VbSerial, pgMono, pgColor)
+                WriteXMLData(ip, comunnity, versao, deviceType, VbModel, VbSerial, [cStr])
+                SaveInventoryReport(_deviceName, _deviceSerial, [cStr], deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, String.Empty, String.Empty, ip, VbSysName, tipoConsulta, origemConsulta)
 
             Catch ex As Exception
 
-                _logger.TraceLog(ResourceStrings.GetString(82313872) & as400printer, ResourceStrings.GetString(82371497) & ex.Message)
+                _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, ResourceStrings.GetString(82371497) & ex.Message)
 
             End Try
 
@@ -387,8 +387,8 @@ Partial Public Class GetData
 
             ' SNMP failures in this method go only to the trace log, not to _errorLog, and
             ' GravaLogError is not called.
-            _logger.TraceLog(ResourceStrings.GetString(82313872) & as400printer, ResourceStrings.GetString(82378750))
-            _logger.TraceLog(ResourceStrings.GetString(82313872) & as400printer, exSnmp.Message)
+            _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, ResourceStrings.GetString(82378750))
+            _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, exSnmp.Message)
 
         End Try
     End Sub
