@@ -30,7 +30,7 @@ Partial Public Class GetData
             Dim p As Pdu
             Dim statusDesc, VbSerial, VbStatus As String
             Dim param As AgentParameters
-            Dim [cStr], VbModel As String
+            Dim dataHora, VbModel As String
             Dim counter As Integer
             Dim deviceType As String
 
@@ -41,7 +41,7 @@ Partial Public Class GetData
 
             ' One timestamp is taken per poll, so every report line and saved record for this
             ' device carries the same value.
-            [cStr] = Format(Date.Now, ResourceStrings.GetString(82439080))
+            dataHora = Format(Date.Now, ResourceStrings.GetString(82439080))
 
             ' Both lists are cleared before the request. After an SNMP failure they are empty
             ' rather than holding the previous device's lines.
@@ -126,7 +126,7 @@ Partial Public Class GetData
             Dim extra1 As String = String.Empty
             Dim extra2 As String = String.Empty
 
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82436922) & counter)
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82436922) & counter)
 
             ' The single SNMP counter goes in as the black count. 0 is passed for the last
             ' argument.
@@ -141,8 +141,8 @@ Partial Public Class GetData
             ' WriteXMLData throws, RecordDeviceData does not run.
             Try
 
-                WriteXMLData(ip, comunnity, versao, deviceType, VbModel, VbSerial, [cStr])
-                SaveInventoryReport(_deviceName, _deviceSerial, [cStr], deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, extra1, extra2, ip, VbSysName, tipoConsulta, origemConsulta)
+                WriteXMLData(ip, comunnity, versao, deviceType, VbModel, VbSerial, dataHora)
+                SaveInventoryReport(_deviceName, _deviceSerial, dataHora, deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, extra1, extra2, ip, VbSysName, tipoConsulta, origemConsulta)
 
             Catch ex As Exception
 
@@ -174,7 +174,7 @@ Partial Public Class GetData
     Private Sub ReadDeviceSupplies3(ByVal ip As String, ByVal comunnity As String, ByVal versao As String, ByVal opcao As Boolean)
         _logger.TraceLog(ResourceStrings.GetString(82313872) & ip, ResourceStrings.GetString(82358185))
 
-        Dim VbSerial, [cStr] As String
+        Dim VbSerial, dataHora As String
         Dim doc As XmlDocument
         Dim result As Object
         Dim p As Pdu
@@ -191,7 +191,7 @@ Partial Public Class GetData
         Dim pgMono2, pgCopy2, pgColor2, pgCounter4, pgMono3 As Integer
         Dim webGet As WebClient
         Dim octets As OctetString
-        Dim tipoConsulta, origemConsulta, [cDate] As String
+        Dim tipoConsulta, origemConsulta, dataHoraEvento As String
         Dim ipaddress As SnmpSharpNet.IpAddress
         Dim target As UdpTarget
         Dim html As String
@@ -204,9 +204,9 @@ Partial Public Class GetData
             tipoConsulta = ResourceStrings.GetString(82443000)
             origemConsulta = ResourceStrings.GetString(82437233)
 
-            [cStr] = Format(Date.Now, ResourceStrings.GetString(82439080))
+            dataHora = Format(Date.Now, ResourceStrings.GetString(82439080))
             ' A second date format, passed only to HP_Ink_OfficeJet_MCYK_XML.
-            [cDate] = Format(Date.Now, ResourceStrings.GetString(82413824))
+            dataHoraEvento = Format(Date.Now, ResourceStrings.GetString(82413824))
 
             ' Only _reportLines is cleared here. _detailLines is left as it was.
             _reportLines.Clear()
@@ -344,13 +344,13 @@ Partial Public Class GetData
                 End If
 
                 ' Reports pgMono after that adjustment.
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82436922) & pgMono)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82443894) & pgCopy)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82443870) & pgColor)
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82436922) & pgMono)
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82443894) & pgCopy)
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82443870) & pgColor)
                 ' Sum of the color and copy counters. For example, 300 + 200 reports 500. An
                 ' Int32 overflow throws into the inner Catch.
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82443833) & (pgColor + pgCopy))
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82371168) & pgTotal)
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82443833) & (pgColor + pgCopy))
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82371168) & pgTotal)
 
                 ' Read only after the first five lines are added. A missing node here leaves
                 ' those lines in the report without the ones below.
@@ -358,24 +358,24 @@ Partial Public Class GetData
                 pgCopy2 = CInt(doc.SelectSingleNode(ResourceStrings.GetString(82371314)).SelectSingleNode(ResourceStrings.GetString(82371149)).SelectSingleNode(ResourceStrings.GetString(82371252)).InnerText)
                 pgColor2 = CInt(doc.SelectSingleNode(ResourceStrings.GetString(82371314)).SelectSingleNode(ResourceStrings.GetString(82371149)).SelectSingleNode(ResourceStrings.GetString(82371216)).InnerText)
 
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82437526) & pgMono2)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82407848) & pgCopy2)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82407824) & pgColor2)
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82437526) & pgMono2)
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82407848) & pgCopy2)
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82407824) & pgColor2)
 
                 pgCounter4 = CInt(doc.SelectSingleNode(ResourceStrings.GetString(82371314)).SelectSingleNode(ResourceStrings.GetString(82371112)).SelectSingleNode(ResourceStrings.GetString(82371095)).InnerText)
                 pgMono3 = CInt(doc.SelectSingleNode(ResourceStrings.GetString(82371314)).SelectSingleNode(ResourceStrings.GetString(82371580)).SelectSingleNode(ResourceStrings.GetString(82371279)).InnerText)
 
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82437499) & pgMono3)
-                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & [cStr] & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82437485) & pgCounter4)
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82437499) & pgMono3)
+                _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dataHora & ResourceStrings.GetString(82438990) & VbSerial & ResourceStrings.GetString(82437485) & pgCounter4)
 
                 Finally
                     System.IO.File.Delete(caminhoArquivo)
                 End Try
 
                 ' Receives the adjusted mono count.
-                HP_Ink_OfficeJet_MCYK_XML(ip, [cDate], VbModel, VbSerial, pgMono, pgColor)
-                WriteXMLData(ip, comunnity, versao, deviceType, VbModel, VbSerial, [cStr])
-                SaveInventoryReport(_deviceName, _deviceSerial, [cStr], deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, String.Empty, String.Empty, ip, VbSysName, tipoConsulta, origemConsulta)
+                HP_Ink_OfficeJet_MCYK_XML(ip, dataHoraEvento, VbModel, VbSerial, pgMono, pgColor)
+                WriteXMLData(ip, comunnity, versao, deviceType, VbModel, VbSerial, dataHora)
+                SaveInventoryReport(_deviceName, _deviceSerial, dataHora, deviceType, VbModel, VbSerial, VbHexValue, VbMacAddress, statusDesc, String.Empty, String.Empty, ip, VbSysName, tipoConsulta, origemConsulta)
 
             Catch ex As Exception
 
