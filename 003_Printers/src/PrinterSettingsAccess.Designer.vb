@@ -3,7 +3,6 @@
 Friend Module PrinterSettingsAccess
     
     Friend Function GetPrinterSettings() As My.MySettings
-        Dim settings As My.MySettings = My.MySettings.Default
-        Return settings
+        Return My.MySettings.Default
     End Function
 End Module
