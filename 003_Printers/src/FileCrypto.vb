@@ -12,10 +12,8 @@ Public Module FileCrypto
     End Sub
 
     Public Function GenerateDesKey() As String
-        Dim keyText As String
         Dim desCrypto As DESCryptoServiceProvider = CType(DES.Create(), DESCryptoServiceProvider)
-        keyText = Encoding.ASCII.GetString(desCrypto.Key)
-        Return keyText
+        Return Encoding.ASCII.GetString(desCrypto.Key)
     End Function
 
     Public Sub EncryptFile(ByVal inputFile As String, ByVal outputFile As String, ByVal keyText As String)
