@@ -21,7 +21,7 @@ Public Class Events
             Dim param As New AgentParameters(New OctetString(comunidade))
             ' The version words of DeviceAlerts and of the V1/V2/V2C/V3 readers; any other word
             ' keeps the AgentParameters default.
-            Select Case CStr(VerSNMP).ToUpper.Trim
+            Select Case VerSNMP.ToUpper.Trim
                 Case ResourceStrings.GetString(82414588), "V1"
                     param.Version = SnmpVersion.Ver1
                 Case ResourceStrings.GetString(82414568), "V2", "V2C"
