@@ -97,10 +97,10 @@ Partial Public Class GetData
             End Select
 
             ColorMode = ResourceStrings.GetString(82439669)
-            _reportLines.Add(CStr(_deviceName) & ResourceStrings.GetString(82438990) & CStr(_deviceSerial) & ResourceStrings.GetString(82438990) & CStr(CurrentTime) & ResourceStrings.GetString(82438990) & CStr(printerUpTime) & ResourceStrings.GetString(82436922) & CStr(printedCounter)) 'EPM
-            _reportLines.Add(CStr(_deviceName) & ResourceStrings.GetString(82438990) & CStr(_deviceSerial) & ResourceStrings.GetString(82438990) & CStr(CurrentTime) & ResourceStrings.GetString(82438990) & CStr(printerUpTime) & ResourceStrings.GetString(82443894) & CStr(copiedPagesColor)) 'parcial color
-            _reportLines.Add(CStr(_deviceName) & ResourceStrings.GetString(82438990) & CStr(_deviceSerial) & ResourceStrings.GetString(82438990) & CStr(CurrentTime) & ResourceStrings.GetString(82438990) & CStr(printerUpTime) & ResourceStrings.GetString(82443870) & CStr(copiedPagesMono)) 'parcial black
-            _reportLines.Add(CStr(_deviceName) & ResourceStrings.GetString(82438990) & CStr(_deviceSerial) & ResourceStrings.GetString(82438990) & CStr(CurrentTime) & ResourceStrings.GetString(82438990) & CStr(printerUpTime) & ResourceStrings.GetString(82437485) & CStr(ScanCounter))
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CurrentTime & ResourceStrings.GetString(82438990) & printerUpTime & ResourceStrings.GetString(82436922) & CStr(printedCounter)) 'EPM
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CurrentTime & ResourceStrings.GetString(82438990) & printerUpTime & ResourceStrings.GetString(82443894) & CStr(copiedPagesColor)) 'parcial color
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CurrentTime & ResourceStrings.GetString(82438990) & printerUpTime & ResourceStrings.GetString(82443870) & CStr(copiedPagesMono)) 'parcial black
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CurrentTime & ResourceStrings.GetString(82438990) & printerUpTime & ResourceStrings.GetString(82437485) & CStr(ScanCounter))
 
             ' The argument order here is snmpver before community, which is the reverse of the
             ' other calls in this method.
@@ -237,10 +237,10 @@ Partial Public Class GetData
             ' These four lines share the same prefix: device name, serial, poll time and uptime,
             ' joined by one separator. After the prefix comes a label and the value. The order is
             ' total, color, mono, then scans.
-            _reportLines.Add(CStr(_deviceName) & ResourceStrings.GetString(82438990) & CStr(_deviceSerial) & ResourceStrings.GetString(82438990) & CStr(CurrentTime) & ResourceStrings.GetString(82438990) & CStr(printerUpTime) & ResourceStrings.GetString(82436922) & CStr(printedCounter)) 'EPM
-            _reportLines.Add(CStr(_deviceName) & ResourceStrings.GetString(82438990) & CStr(_deviceSerial) & ResourceStrings.GetString(82438990) & CStr(CurrentTime) & ResourceStrings.GetString(82438990) & CStr(printerUpTime) & ResourceStrings.GetString(82443894) & CStr(copiedPagesColor)) 'parcial color
-            _reportLines.Add(CStr(_deviceName) & ResourceStrings.GetString(82438990) & CStr(_deviceSerial) & ResourceStrings.GetString(82438990) & CStr(CurrentTime) & ResourceStrings.GetString(82438990) & CStr(printerUpTime) & ResourceStrings.GetString(82443870) & CStr(copiedPagesMono)) 'parcial black
-            _reportLines.Add(CStr(_deviceName) & ResourceStrings.GetString(82438990) & CStr(_deviceSerial) & ResourceStrings.GetString(82438990) & CStr(CurrentTime) & ResourceStrings.GetString(82438990) & CStr(printerUpTime) & ResourceStrings.GetString(82437485) & CStr(ScanCounter))
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CurrentTime & ResourceStrings.GetString(82438990) & printerUpTime & ResourceStrings.GetString(82436922) & CStr(printedCounter)) 'EPM
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CurrentTime & ResourceStrings.GetString(82438990) & printerUpTime & ResourceStrings.GetString(82443894) & CStr(copiedPagesColor)) 'parcial color
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CurrentTime & ResourceStrings.GetString(82438990) & printerUpTime & ResourceStrings.GetString(82443870) & CStr(copiedPagesMono)) 'parcial black
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CurrentTime & ResourceStrings.GetString(82438990) & printerUpTime & ResourceStrings.GetString(82437485) & CStr(ScanCounter))
             LexmarkGetCounters_sheets(ip, snmpver, community, _deviceName, _deviceSerial, CurrentTime, printerUpTime)
 
             ' The keys here differ from the mono method's for the same supply kinds. Each call
