@@ -10,7 +10,7 @@ Partial Public Class GetData
     ''' Collects serial number, identity data, total page count, toner state, alerts and events for
     ''' one device, then writes its XML and CSV records.
     ''' </summary>
-    Private Sub CollectDeviceData15(ByVal sIP As String, ByVal sCommunity As String, ByVal sPort As String, ByVal bWalkMode As Boolean)
+    Private Sub CollectDeviceData15(ByVal sIP As String, ByVal sCommunity As String, ByVal sVersion As String, ByVal bWalkMode As Boolean)
 
         Try
             _logger.TraceLog(ResourceStrings.GetString(82361522), ResourceStrings.GetString(82379739))
@@ -30,13 +30,13 @@ Partial Public Class GetData
             Dim sModeloEquipamento As String = ResourceStrings.GetString(82364652)
             Dim sModelName As String = ResourceStrings.GetString(82361522)
 
-            sSerialNo = QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82390088))
+            sSerialNo = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82390088))
             Dim sCurrDate As String
-            Dim sFirmwareName As String = QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82439233))
-            Dim sMAC As String = QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82442456))
-            Dim sModel As String = HexToString(QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim sFirmwareVersion As String = HexToString(QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim sValueParts As String() = QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
+            Dim sFirmwareName As String = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82439233))
+            Dim sMAC As String = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82442456))
+            Dim sModel As String = HexToString(QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim sFirmwareVersion As String = HexToString(QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim sValueParts As String() = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
             ' Commas and semicolons both act as separators, so index 1 is the second field. If the
             ' reply has no separator, the array has one element and this throws
             ' IndexOutOfRangeException, which the SnmpException handler does not catch.
@@ -50,10 +50,10 @@ Partial Public Class GetData
             ' CInt throws InvalidCastException on non-numeric text, and that exception propagates
             ' out of this method. CollectCounterData2 reads the same counter through QueryValueInt
             ' instead.
-            iPagesCountTotal = CInt(QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82365557)))
+            iPagesCountTotal = CInt(QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82365557)))
 
             _logger.TraceLog(ResourceStrings.GetString(82361522), ResourceStrings.GetString(82379679))
-            sPrinterStatus = QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82442432))
+            sPrinterStatus = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82442432))
             Select Case sPrinterStatus
                 Case ResourceStrings.GetString(82437027)
                 Case ResourceStrings.GetString(82437019)
@@ -66,14 +66,14 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82361522), ResourceStrings.GetString(82379655))
             ' The adjusted total is passed for both page-count arguments.
-            PollPrinterStatus(sIP, sCommunity, sPort, sCurrDateCom, iPagesCountTotal, iPagesCountTotal, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sModelName, sModeloEquipamento, _deviceSerial, sSerialNo)
+            PollPrinterStatus(sIP, sCommunity, sVersion, sCurrDateCom, iPagesCountTotal, iPagesCountTotal, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sModelName, sModeloEquipamento, _deviceSerial, sSerialNo)
 
-            Alertas = GetDeviceAlerts(sIP, sCommunity, sPort)
-            Eventos = _deviceEvents.GetDeviceAlerts(sIP, sCommunity, sPort, sSerialNo, _deviceName, _deviceSerial, iPagesCountTotal)
+            Alertas = GetDeviceAlerts(sIP, sCommunity, sVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(sIP, sCommunity, sVersion, sSerialNo, _deviceName, _deviceSerial, iPagesCountTotal)
 
             ' This method handles only SnmpException, so a failure while writing the XML or CSV
             ' records propagates to the caller.
-            WriteXMLData(sIP, sCommunity, sPort, sModeloEquipamento, sModelName, sSerialNo, sCurrDate)
+            WriteXMLData(sIP, sCommunity, sVersion, sModeloEquipamento, sModelName, sSerialNo, sCurrDate)
             ' Commas inside the model, firmware version and firmware name are replaced by '#' so
             ' these values cannot add extra CSV columns.
             SaveInventoryReport(_deviceName, _deviceSerial, sCurrDate, sModeloEquipamento, sModelName, sSerialNo, sValuePart, sMAC, String.Empty, sModel.Replace(","c, "#"c), sFirmwareVersion.Replace(","c, "#"c), sIP, sFirmwareName.Replace(","c, "#"c), sExtraInfo1, sExtraInfo2)
@@ -88,7 +88,7 @@ Partial Public Class GetData
     ''' Like CollectDeviceData15, but also reads the black-and-white, colour, extra and duplex
     ''' counters, and polls the drum and fuser as well as the toner.
     ''' </summary>
-    Private Sub CollectCounterData2(ByVal sIP As String, ByVal sCommunity As String, ByVal sPort As String, ByVal bWalkMode As Boolean)
+    Private Sub CollectCounterData2(ByVal sIP As String, ByVal sCommunity As String, ByVal sVersion As String, ByVal bWalkMode As Boolean)
 
         Try
             _logger.TraceLog(ResourceStrings.GetString(82361498), ResourceStrings.GetString(82379739))
@@ -106,14 +106,14 @@ Partial Public Class GetData
             Dim sModeloEquipamento As String = ResourceStrings.GetString(82364652)
             Dim sModelName As String = ResourceStrings.GetString(82361498)
 
-            sSerialNo = QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82390088))
+            sSerialNo = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82390088))
             Dim sPrinterStatus As String, sCurrDateCom As String
             Dim iExtraPagesCount As Integer
-            Dim sFirmwareName As String = QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82439233))
-            Dim sMAC As String = QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82442456))
-            Dim sModel As String = HexToString(QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim sFirmwareVersion As String = HexToString(QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim sValueParts As String() = QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
+            Dim sFirmwareName As String = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82439233))
+            Dim sMAC As String = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82442456))
+            Dim sModel As String = HexToString(QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim sFirmwareVersion As String = HexToString(QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim sValueParts As String() = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
             Dim sValuePart As String = sValueParts(1)
             sCurrDate = Format(Date.Now, ResourceStrings.GetString(82439080))
             sCurrDateCom = Format(Date.Now, ResourceStrings.GetString(82413824))
@@ -121,15 +121,15 @@ Partial Public Class GetData
             Dim sExtraInfo2 As String = ResourceStrings.GetString(82437233)
 
             _logger.TraceLog(ResourceStrings.GetString(82361498), ResourceStrings.GetString(82379703))
-            iPagesCountTotal = QueryValueInt(sIP, sCommunity, sPort, ResourceStrings.GetString(82365557))
-            Dim iPagesBw As Integer = QueryValueInt(sIP, sCommunity, sPort, ResourceStrings.GetString(82363924))
-            Dim iPagesColor As Integer = QueryValueInt(sIP, sCommunity, sPort, ResourceStrings.GetString(82365965))
-            iExtraPagesCount = QueryValueInt(sIP, sCommunity, sPort, ResourceStrings.GetString(82366053))
+            iPagesCountTotal = QueryValueInt(sIP, sCommunity, sVersion, ResourceStrings.GetString(82365557))
+            Dim iPagesBw As Integer = QueryValueInt(sIP, sCommunity, sVersion, ResourceStrings.GetString(82363924))
+            Dim iPagesColor As Integer = QueryValueInt(sIP, sCommunity, sVersion, ResourceStrings.GetString(82365965))
+            iExtraPagesCount = QueryValueInt(sIP, sCommunity, sVersion, ResourceStrings.GetString(82366053))
             ' The duplex figure is the sum of two counters. For example, 200 and 30 give 230.
-            Dim iDuplexTotal As Integer = QueryValueInt(sIP, sCommunity, sPort, ResourceStrings.GetString(82370463)) + QueryValueInt(sIP, sCommunity, sPort, ResourceStrings.GetString(82370410))
+            Dim iDuplexTotal As Integer = QueryValueInt(sIP, sCommunity, sVersion, ResourceStrings.GetString(82370463)) + QueryValueInt(sIP, sCommunity, sVersion, ResourceStrings.GetString(82370410))
 
             _logger.TraceLog(ResourceStrings.GetString(82361498), ResourceStrings.GetString(82379679))
-            sPrinterStatus = QueryValueText(sIP, sCommunity, sPort, ResourceStrings.GetString(82442432))
+            sPrinterStatus = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82442432))
             Select Case sPrinterStatus
                 Case ResourceStrings.GetString(82437027)
                 Case ResourceStrings.GetString(82437019)
@@ -159,20 +159,20 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82361498), ResourceStrings.GetString(82379655))
             ' The toner, drum and fuser states are polled separately, each with its own three keys
             ' and supply type. The fuser uses Color_Na instead of Color_Black.
-            PollPrinterStatus(sIP, sCommunity, sPort, sCurrDateCom, iPagesCountTotal, iPagesCountTotal, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sModelName, sModeloEquipamento, _deviceSerial, sSerialNo)
+            PollPrinterStatus(sIP, sCommunity, sVersion, sCurrDateCom, iPagesCountTotal, iPagesCountTotal, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sModelName, sModeloEquipamento, _deviceSerial, sSerialNo)
 
-            PollPrinterStatus(sIP, sCommunity, sPort, sCurrDateCom, iPagesCountTotal, iPagesCountTotal, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Drum_Photoconductor, _dh.Color_Black, sModelName, sModeloEquipamento, _deviceSerial, sSerialNo)
+            PollPrinterStatus(sIP, sCommunity, sVersion, sCurrDateCom, iPagesCountTotal, iPagesCountTotal, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Drum_Photoconductor, _dh.Color_Black, sModelName, sModeloEquipamento, _deviceSerial, sSerialNo)
 
-            PollPrinterStatus(sIP, sCommunity, sPort, sCurrDateCom, iPagesCountTotal, iPagesCountTotal, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Fuser, _dh.Color_Na, sModelName, sModeloEquipamento, _deviceSerial, sSerialNo)
+            PollPrinterStatus(sIP, sCommunity, sVersion, sCurrDateCom, iPagesCountTotal, iPagesCountTotal, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Fuser, _dh.Color_Na, sModelName, sModeloEquipamento, _deviceSerial, sSerialNo)
 
-            Alertas = GetDeviceAlerts(sIP, sCommunity, sPort)
-            Eventos = _deviceEvents.GetDeviceAlerts(sIP, sCommunity, sPort, sSerialNo, _deviceName, _deviceSerial, iPagesCountTotal)
+            Alertas = GetDeviceAlerts(sIP, sCommunity, sVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(sIP, sCommunity, sVersion, sSerialNo, _deviceName, _deviceSerial, iPagesCountTotal)
 
             ' The inner Try sends write failures to the error log instead of the SNMP trace.
             ' SnmpException is a subclass of Exception, so one raised by WriteXMLData is caught
             ' here, not by the outer handler.
             Try
-                WriteXMLData(sIP, sCommunity, sPort, sModeloEquipamento, sModelName, sSerialNo, sCurrDate)
+                WriteXMLData(sIP, sCommunity, sVersion, sModeloEquipamento, sModelName, sSerialNo, sCurrDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, sCurrDate, sModeloEquipamento, sModelName, sSerialNo, sValuePart, sMAC, String.Empty, sModel.Replace(","c, "#"c), sFirmwareVersion.Replace(","c, "#"c), sIP, sFirmwareName.Replace(","c, "#"c), sExtraInfo1, sExtraInfo2)
 
             Catch ex As Exception
