@@ -8,7 +8,7 @@ Imports TorneRo.Resources.Library
 
 Partial Public Class GetData
 
-    Private Sub CollectDeviceData3(ByVal str_Ip As String, ByVal str_Community As String, ByVal str_Port As String, ByVal Bannereq As Boolean)
+    Private Sub CollectDeviceData3(ByVal str_Ip As String, ByVal str_Community As String, ByVal str_Version As String, ByVal Bannereq As Boolean)
 
         Try
 
@@ -30,14 +30,14 @@ Partial Public Class GetData
             _reportLines.Clear()
             _detailLines.Clear()
 
-            str_PrintSerialNumber = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82386066))
+            str_PrintSerialNumber = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82386066))
             str_Manufacturer = ResourceStrings.GetString(82433320)
-            Dim str_Location As String = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82439233))
-            Dim str_Memory As String = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82442456))
+            Dim str_Location As String = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82439233))
+            Dim str_Memory As String = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82442456))
 
             '- EnergyConservation
             str_EnergyStar = String.Empty
-            str_PrinterEnergyConservation = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82442432))
+            str_PrinterEnergyConservation = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82442432))
             Select Case str_PrinterEnergyConservation
                 Case ResourceStrings.GetString(82437027)
                     str_EnergyStar = ResourceStrings.GetString(82436987)
@@ -52,15 +52,15 @@ Partial Public Class GetData
             End Select
 
             '- Get Name.
-            str_PrinterModel = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82331539))
-            Dim str_DeviceName As String = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82331496))
-            Dim str_HexInfo1 As String = HexToString(QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82436163)).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim str_HexInfo2 As String = HexToString(QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82436187)).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            str_PrinterModel = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82331539))
+            Dim str_DeviceName As String = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82331496))
+            Dim str_HexInfo1 As String = HexToString(QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82436163)).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim str_HexInfo2 As String = HexToString(QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82436187)).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             '-- Get counters.
-            int_CounterPrintTotal = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82439498))
-            Dim int_CounterPrintColor As Integer = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82331421))
-            Dim int_CounterPrintMono As Integer = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82335991))
+            int_CounterPrintTotal = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82439498))
+            Dim int_CounterPrintColor As Integer = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82331421))
+            Dim int_CounterPrintMono As Integer = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82335991))
 
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82436922) & int_CounterPrintTotal)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82443894) & int_CounterPrintColor)
@@ -76,8 +76,8 @@ Partial Public Class GetData
                 str_Ink_Color = String.Empty
 
                 '- Black
-                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334931))
-                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334893))
+                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334931))
+                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334893))
                 str_Ink_Color = _dh.Color_Black
                 str_Spl_TypeUsage = String.Empty
                 '
@@ -87,8 +87,8 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Cyan
-                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334855))
-                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334129))
+                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334855))
+                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334129))
                 str_Ink_Color = _dh.Color_Cyan
                 str_Spl_TypeUsage = String.Empty
                 '
@@ -98,8 +98,8 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Magenta
-                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334801))
-                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334763))
+                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334801))
+                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334763))
                 str_Ink_Color = _dh.Color_Magenta
                 str_Spl_TypeUsage = String.Empty
                 '
@@ -109,8 +109,8 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Yellow
-                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334725))
-                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82335199))
+                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334725))
+                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82335199))
                 str_Ink_Color = _dh.Color_Yellow
                 str_Spl_TypeUsage = String.Empty
                 '
@@ -121,8 +121,8 @@ Partial Public Class GetData
 
                 '- Waste
                 str_Ink_Cartridge = _dh.Waste_Ink
-                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82333931))
-                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82336463))
+                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82333931))
+                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82336463))
                 str_Ink_Color = _dh.Color_Na
                 str_Spl_TypeUsage = String.Empty
                 '
@@ -161,11 +161,11 @@ Partial Public Class GetData
                 GravaLogError()
             End Try
 
-            Alertas = GetDeviceAlerts(str_Ip, str_Community, str_Port)
-            Eventos = _deviceEvents.GetDeviceAlerts(str_Ip, str_Community, str_Port, str_PrinterModel, _deviceName, _deviceSerial, int_CounterPrintTotal)
+            Alertas = GetDeviceAlerts(str_Ip, str_Community, str_Version)
+            Eventos = _deviceEvents.GetDeviceAlerts(str_Ip, str_Community, str_Version, str_PrinterModel, _deviceName, _deviceSerial, int_CounterPrintTotal)
 
             Try
-                WriteXMLData(str_Ip, str_Community, str_Port, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_Date)
+                WriteXMLData(str_Ip, str_Community, str_Version, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_Date)
                 SaveInventoryReport(_deviceName, _deviceSerial, str_Date, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_DeviceName, str_Memory, str_EnergyStar, str_HexInfo1, str_HexInfo2, str_Ip, str_Location, str_Reserved1, str_Reserved2)
             Catch ex As Exception
                 '-- Adiciona log de erro.
@@ -189,7 +189,7 @@ Partial Public Class GetData
 
     End Sub
 
-    Private Sub CollectDeviceDataAllowingAllCertificates(ByVal str_Ip As String, ByVal str_Community As String, ByVal str_Port As String, ByVal Bannereq As Boolean)
+    Private Sub CollectDeviceDataAllowingAllCertificates(ByVal str_Ip As String, ByVal str_Community As String, ByVal str_Version As String, ByVal Bannereq As Boolean)
 
         Try
 
@@ -211,14 +211,14 @@ Partial Public Class GetData
             _reportLines.Clear()
             _detailLines.Clear()
 
-            str_PrintSerialNumber = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82386066))
+            str_PrintSerialNumber = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82386066))
             str_Manufacturer = ResourceStrings.GetString(82433320)
-            Dim str_Location As String = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82439233))
-            Dim str_Memory As String = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82442456))
+            Dim str_Location As String = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82439233))
+            Dim str_Memory As String = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82442456))
 
             '- EnergyConservation
             str_EnergyStar = String.Empty
-            str_PrinterEnergyConservation = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82442432))
+            str_PrinterEnergyConservation = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82442432))
             Select Case str_PrinterEnergyConservation
                 Case ResourceStrings.GetString(82437027)
                     str_EnergyStar = ResourceStrings.GetString(82436987)
@@ -233,16 +233,16 @@ Partial Public Class GetData
             End Select
 
             '- Get Name.
-            str_PrinterModel = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82331539))
-            Dim str_DeviceName As String = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82331496))
-            Dim str_HexInfo1 As String = HexToString(QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82436163)).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim str_HexInfo2 As String = HexToString(QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82436187)).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            str_PrinterModel = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82331539))
+            Dim str_DeviceName As String = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82331496))
+            Dim str_HexInfo1 As String = HexToString(QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82436163)).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim str_HexInfo2 As String = HexToString(QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82436187)).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             '-- Get counters.
-            int_CounterPrintTotal = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82439498))
-            Dim int_CounterPrintColor As Integer = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82331421))
-            Dim int_CounterPrintMono As Integer = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82335991))
-            int_CounterOther = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82336368))
+            int_CounterPrintTotal = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82439498))
+            Dim int_CounterPrintColor As Integer = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82331421))
+            Dim int_CounterPrintMono As Integer = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82335991))
+            int_CounterOther = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82336368))
             Dim int_CounterDifference As Integer = int_CounterPrintTotal - int_CounterOther
 
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & str_PrinterModel & ResourceStrings.GetString(82436922) & int_CounterPrintTotal)
@@ -261,8 +261,8 @@ Partial Public Class GetData
                 str_Ink_Color = String.Empty
 
                 '- Black
-                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334931))
-                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334893))
+                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334931))
+                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334893))
                 str_Ink_Color = _dh.Color_Black
                 str_Spl_TypeUsage = String.Empty
                 '
@@ -272,8 +272,8 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Cyan
-                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334855))
-                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334129))
+                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334855))
+                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334129))
                 str_Ink_Color = _dh.Color_Cyan
                 str_Spl_TypeUsage = String.Empty
                 '
@@ -283,8 +283,8 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Magenta
-                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334801))
-                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334763))
+                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334801))
+                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334763))
                 str_Ink_Color = _dh.Color_Magenta
                 str_Spl_TypeUsage = String.Empty
                 '
@@ -294,8 +294,8 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, str_DateEvent, str_PrintSerialNumber, str_Manufacturer, str_PrinterModel, str_Ink_Cartridge, str_Ink_Color, str_StatusCode_SupplyType, int_CounterPrintTotal, str_Spl_Serial_Doc, int_Ink_level)
 
                 '- Yellow
-                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82334725))
-                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82335199))
+                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82334725))
+                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82335199))
                 str_Ink_Color = _dh.Color_Yellow
                 str_Spl_TypeUsage = String.Empty
                 '
@@ -306,8 +306,8 @@ Partial Public Class GetData
 
                 '- Waste
                 str_Ink_Cartridge = _dh.Waste_Ink
-                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82333931))
-                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Port, ResourceStrings.GetString(82336463))
+                str_StatusCode_SupplyType = QueryValueText(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82333931))
+                int_Ink_level = QueryValueInt(str_Ip, str_Community, str_Version, ResourceStrings.GetString(82336463))
                 str_Ink_Color = _dh.Color_Na
                 str_Spl_TypeUsage = String.Empty
                 '
@@ -357,11 +357,11 @@ Partial Public Class GetData
                 ServicePointManager.ServerCertificateValidationCallback = previousCallback
             End Try
 
-            Alertas = GetDeviceAlerts(str_Ip, str_Community, str_Port)
-            Eventos = _deviceEvents.GetDeviceAlerts(str_Ip, str_Community, str_Port, str_PrinterModel, _deviceName, _deviceSerial, int_CounterPrintTotal)
+            Alertas = GetDeviceAlerts(str_Ip, str_Community, str_Version)
+            Eventos = _deviceEvents.GetDeviceAlerts(str_Ip, str_Community, str_Version, str_PrinterModel, _deviceName, _deviceSerial, int_CounterPrintTotal)
 
             Try
-                WriteXMLData(str_Ip, str_Community, str_Port, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_Date)
+                WriteXMLData(str_Ip, str_Community, str_Version, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_Date)
                 SaveInventoryReport(_deviceName, _deviceSerial, str_Date, str_Manufacturer, str_PrintSerialNumber, str_PrinterModel, str_DeviceName, str_Memory, str_EnergyStar, str_HexInfo1, str_HexInfo2, str_Ip, str_Location, str_Reserved1, str_Reserved2)
             Catch ex As Exception
                 '-- Adiciona log de erro.
