@@ -25,7 +25,7 @@ Partial Public Class GetData
 
             Dim aparam As New SnmpSharpNet.AgentParameters(oct)
 
-            ' These two values are fixed resource strings passed on to AddInfo2Printers. They
+            ' These two values are fixed resource strings passed on to SaveInventoryReport. They
             ' are not read from the device.
             Dim printer_maxprintresolution As String = ResourceStrings.GetString(82439336)
             Dim printer_availablepapersize As String = ResourceStrings.GetString(82437233)
@@ -154,7 +154,7 @@ Partial Public Class GetData
                 ' Every consumable line carries the colour page count, not a count per supply.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + Date1 + ResourceStrings.GetString(82438990) + Serial + ResourceStrings.GetString(82438990) + PagColor.ToString + ResourceStrings.GetString(82438990) + Capacidade + ResourceStrings.GetString(82438990) + PercDisp + ResourceStrings.GetString(82438990) + Current + ResourceStrings.GetString(82438990) + TipoConsum + ResourceStrings.GetString(82438990) + PercToner.ToString + ResourceStrings.GetString(82438990) + TipoCor)
 
-                ' The detail line is added before the record is stored. If AddInfo2Consum
+                ' The detail line is added before the record is stored. If SaveSupplyLevel
                 ' fails, the detail line remains without a matching record.
                 SaveSupplyLevel(_deviceName, _deviceSerial, Date1_1, MacAdd, SupplyDesc, Serial, TipoConsum, TipoCor, Capacidade, PagColor, PercDisp, PercToner)
 
