@@ -24,48 +24,48 @@ Partial Public Class GetData
             'marca de compatibilidade
             DeviceHomolog = ResourceStrings.GetString(82437252)
 
-            Dim ty As New OctetString(community)
-            Dim ap As New AgentParameters(ty)
+            Dim communityString As New OctetString(community)
+            Dim agentParams As New AgentParameters(communityString)
 
             'dados do arquivo XML
-            Dim cx As String = ResourceStrings.GetString(82443000)
-            Dim cw As String = ResourceStrings.GetString(82437233)
+            Dim reportField1 As String = ResourceStrings.GetString(82443000)
+            Dim reportField2 As String = ResourceStrings.GetString(82437233)
 
             'recupera data e hora
-            Dim tb As String = Format(Date.Now, ResourceStrings.GetString(82439080))
+            Dim readDate As String = Format(Date.Now, ResourceStrings.GetString(82439080))
 
             'limpa collection
             _reportLines.Clear()
 
-            Dim ae As Object
+            Dim packet As Object
 
             Select Case snmpVer.ToUpper.Trim
 
                 Case ResourceStrings.GetString(82414588)
 
                     'define os parâmetros snmp
-                    ap.Version = SnmpVersion.Ver1
+                    agentParams.Version = SnmpVersion.Ver1
 
-                    ae = New SnmpV1Packet
+                    packet = New SnmpV1Packet
 
                 Case ResourceStrings.GetString(82414568)
 
                     'define os parâmetros snmp
-                    ap.Version = SnmpVersion.Ver2
+                    agentParams.Version = SnmpVersion.Ver2
 
-                    ae = New SnmpV2Packet
+                    packet = New SnmpV2Packet
 
                 Case ResourceStrings.GetString(82414564)
 
                     'define os parâmetros snmp
-                    ap.Version = SnmpVersion.Ver3
+                    agentParams.Version = SnmpVersion.Ver3
 
-                    ae = New SnmpV3Packet
+                    packet = New SnmpV3Packet
 
             End Select
 
-            Dim ag As New SnmpSharpNet.IpAddress(deviceIp)
-            Dim ah As New UdpTarget(ag, 161, 2000, 1)
+            Dim agentAddress As New SnmpSharpNet.IpAddress(deviceIp)
+            Dim target As New UdpTarget(agentAddress, 161, 2000, 1)
 
             'consultando o OID especificado via snmp get
             Dim requestPdu As New Pdu(PduType.Get)
@@ -93,43 +93,43 @@ Partial Public Class GetData
 
             'recupera resposta
             Try
-                ae = ah.Request(requestPdu, ap)
+                packet = target.Request(requestPdu, agentParams)
             Finally
-                ah.Close()
+                target.Close()
             End Try
 
             'tratamento da string de hexa para texto
-            Dim bp As String = String.Empty
-            Dim texttovalidate As String = (ae.Pdu.VbList(7)).Value.ToString
+            Dim printerStatus As String = String.Empty
+            Dim texttovalidate As String = (packet.Pdu.VbList(7)).Value.ToString
 
             'identificando status
             Select Case texttovalidate
                 Case ResourceStrings.GetString(82437027)
-                    bp = ResourceStrings.GetString(82436987)
+                    printerStatus = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
-                    bp = ResourceStrings.GetString(82436983)
+                    printerStatus = ResourceStrings.GetString(82436983)
                 Case ResourceStrings.GetString(82437011)
-                    bp = ResourceStrings.GetString(82436965)
+                    printerStatus = ResourceStrings.GetString(82436965)
                 Case ResourceStrings.GetString(82437003)
-                    bp = ResourceStrings.GetString(82436958)
+                    printerStatus = ResourceStrings.GetString(82436958)
                 Case ResourceStrings.GetString(82436995)
-                    bp = ResourceStrings.GetString(82436943)
+                    printerStatus = ResourceStrings.GetString(82436943)
             End Select
 
             'informações básicas do cartucho
-            Dim ao As Integer = CInt((ae.Pdu.VbList(8)).Value.ToString)
-            Dim am As Integer = 0
-            Dim an As Integer = 0
-            Dim al As Integer = 0
-            Dim tp As String = ResourceStrings.GetString(82391832)
+            Dim pageCount As Integer = CInt((packet.Pdu.VbList(8)).Value.ToString)
+            Dim colorCount As Integer = 0
+            Dim monoCount As Integer = 0
+            Dim extraCount As Integer = 0
+            Dim manufacturer As String = ResourceStrings.GetString(82391832)
 
-            Dim tr As String = (ae.Pdu.VbList(0)).Value.ToString
-            Dim tq As String = (ae.Pdu.VbList(1)).Value.ToString
-            Dim ts As String = (ae.Pdu.VbList(2)).Value.ToString
-            Dim tt As String = (ae.Pdu.VbList(3)).Value.ToString
-            Dim tu As String = (ae.Pdu.VbList(4)).Value.ToString
-            Dim tv As String = (ae.Pdu.VbList(5)).Value.ToString
-            Dim tw As String = (ae.Pdu.VbList(6)).Value.ToString
+            Dim model As String = (packet.Pdu.VbList(0)).Value.ToString
+            Dim serialNumber As String = (packet.Pdu.VbList(1)).Value.ToString
+            Dim extraSerial As String = (packet.Pdu.VbList(2)).Value.ToString
+            Dim firmwareVersion As String = (packet.Pdu.VbList(3)).Value.ToString
+            Dim supplyInfo1 As String = (packet.Pdu.VbList(4)).Value.ToString
+            Dim supplyInfo2 As String = (packet.Pdu.VbList(5)).Value.ToString
+            Dim supplyInfo3 As String = (packet.Pdu.VbList(6)).Value.ToString
 
             Try
 
@@ -142,19 +142,19 @@ Partial Public Class GetData
                 Dim reportHost As String = reportUri.Host
 
                 System.Net.ServicePointManager.ServerCertificateValidationCallback = _
-                    Function(bk As Object, _
-                             bj As System.Security.Cryptography.X509Certificates.X509Certificate, _
-                             bl As System.Security.Cryptography.X509Certificates.X509Chain, _
-                             bm As System.Net.Security.SslPolicyErrors) _
-                        bm = System.Net.Security.SslPolicyErrors.None OrElse _
-                        (TypeOf bk Is HttpWebRequest AndAlso _
-                         String.Equals(DirectCast(bk, HttpWebRequest).RequestUri.Host, reportHost, StringComparison.OrdinalIgnoreCase))
+                    Function(sender As Object, _
+                             certificate As System.Security.Cryptography.X509Certificates.X509Certificate, _
+                             chain As System.Security.Cryptography.X509Certificates.X509Chain, _
+                             sslPolicyErrors As System.Net.Security.SslPolicyErrors) _
+                        sslPolicyErrors = System.Net.Security.SslPolicyErrors.None OrElse _
+                        (TypeOf sender Is HttpWebRequest AndAlso _
+                         String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, reportHost, StringComparison.OrdinalIgnoreCase))
 
-                Dim reportFile As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & Path.GetFileName(tq)
+                Dim reportFile As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & Path.GetFileName(serialNumber)
 
-                Using ac As New WebClient
+                Using webClient As New WebClient
 
-                    ac.DownloadFile(reportUri, reportFile)
+                    webClient.DownloadFile(reportUri, reportFile)
 
                     'dispose do objeto!
                 End Using
@@ -176,15 +176,15 @@ Partial Public Class GetData
                 If lines.Count > 1 Then
 
                     Dim xmlstring() As String = lines.Item(1).ToString.Replace(ResourceStrings.GetString(82414433), String.Empty).Split(","c)
-                    an = CInt(xmlstring(11).Trim)
-                    am = CInt(xmlstring(10).Trim)
+                    monoCount = CInt(xmlstring(11).Trim)
+                    colorCount = CInt(xmlstring(10).Trim)
 
                     Try
-                        al = CInt(xmlstring(69).Trim)
+                        extraCount = CInt(xmlstring(69).Trim)
                     Catch
                     End Try
 
-                    QueryTonerLevels(deviceIp, community, snmpVer, tr, tq, ao, am)
+                    QueryTonerLevels(deviceIp, community, snmpVer, model, serialNumber, pageCount, colorCount)
 
                 End If
 
@@ -201,52 +201,52 @@ Partial Public Class GetData
             'guardar informações sobre a granularidade, que podem ser
             'consultadas no OID "pd"
             If _deviceName.Equals(ResourceStrings.GetString(82397108)) Then
-                If am = 0 And an = 0 Then
+                If colorCount = 0 And monoCount = 0 Then
                     'iniciar verificações adicionais mesmo que o MDS não forneça o máximo de paginas do toner!
-                    QueryTonerLevels(deviceIp, community, snmpVer, tr, tq, ao, ao)
+                    QueryTonerLevels(deviceIp, community, snmpVer, model, serialNumber, pageCount, pageCount)
                 End If
             End If
 
             If _deviceName.Equals(ResourceStrings.GetString(82397102)) Then
-                If am = 0 And an = 0 Then
+                If colorCount = 0 And monoCount = 0 Then
                     'iniciar verificações adicionais mesmo que o MDS não forneça o máximo de paginas do toner!
-                    am = QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82397317)) + QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82396625)) + QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82397174))
-                    an = ao - am
-                    QueryTonerLevels(deviceIp, community, snmpVer, tr, tq, ao, am)
+                    colorCount = QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82397317)) + QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82396625)) + QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82397174))
+                    monoCount = pageCount - colorCount
+                    QueryTonerLevels(deviceIp, community, snmpVer, model, serialNumber, pageCount, colorCount)
                 End If
             End If
 
             If _deviceName.Equals(ResourceStrings.GetString(82395668)) Then
-                If am = 0 And an = 0 Then
+                If colorCount = 0 And monoCount = 0 Then
                     'iniciar verificações adicionais mesmo que o MDS não forneça o máximo de paginas do toner!
-                    am = QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82397317)) + QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82396625)) + QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82397174))
-                    an = ao - am
-                    QueryTonerLevels(deviceIp, community, snmpVer, tr, tq, ao, am)
+                    colorCount = QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82397317)) + QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82396625)) + QueryValueInt(deviceIp, community, snmpVer, ResourceStrings.GetString(82397174))
+                    monoCount = pageCount - colorCount
+                    QueryTonerLevels(deviceIp, community, snmpVer, model, serialNumber, pageCount, colorCount)
                 End If
             End If
 
             'inserindo texto no ArrayList
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tb & ResourceStrings.GetString(82438990) & tq & ResourceStrings.GetString(82436922) & ao)
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tb & ResourceStrings.GetString(82438990) & tq & ResourceStrings.GetString(82443894) & an)
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tb & ResourceStrings.GetString(82438990) & tq & ResourceStrings.GetString(82443870) & am)
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82436922) & pageCount)
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82443894) & monoCount)
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82443870) & colorCount)
 
             'adição da informação com o nivel de tolerancia
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tb & ResourceStrings.GetString(82438990) & tq & ResourceStrings.GetString(82437485) & al)
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82437485) & extraCount)
 
             'armazena as informações nas classes públicas
             'informações de alertas
             Alertas = GetDeviceAlerts(deviceIp, community, snmpVer)
 
             'coleta e armazena dados sobre os eventos
-            Eventos = _deviceEvents.GetDeviceAlerts(deviceIp, community, snmpVer, tq, _deviceName, _deviceSerial, ao)
+            Eventos = _deviceEvents.GetDeviceAlerts(deviceIp, community, snmpVer, serialNumber, _deviceName, _deviceSerial, pageCount)
 
             Try
 
                 'gera o arquivo de inventário do equipamento na pasta "Inventory" 
-                WriteXMLData(deviceIp, community, snmpVer, tp, tr, tq, tb)
+                WriteXMLData(deviceIp, community, snmpVer, manufacturer, model, serialNumber, readDate)
 
                 'grava os dados dentro do banco de dados do webreports
-                SaveInventoryReport(_deviceName, _deviceSerial, tb, tp, tr, tq, ts, tu, bp, tv, tw, deviceIp, tt, cx, cw)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, model, serialNumber, extraSerial, supplyInfo1, printerStatus, supplyInfo2, supplyInfo3, deviceIp, firmwareVersion, reportField1, reportField2)
 
             Catch ex As Exception
 
@@ -284,79 +284,79 @@ Partial Public Class GetData
 
         Try
 
-            Dim tq As String
-            Dim cx As String = ResourceStrings.GetString(82443000)
-            Dim cw As String = ResourceStrings.GetString(82439333)
+            Dim serialNumber As String
+            Dim reportField1 As String = ResourceStrings.GetString(82443000)
+            Dim reportField2 As String = ResourceStrings.GetString(82439333)
 
             'recupera data e hora
-            Dim tb As String = Format(Date.Now, ResourceStrings.GetString(82439080))
+            Dim readDate As String = Format(Date.Now, ResourceStrings.GetString(82439080))
 
             'limpa collection
             _reportLines.Clear()
 
-            Dim tp As String = ResourceStrings.GetString(82391832)
+            Dim manufacturer As String = ResourceStrings.GetString(82391832)
 
             'serial base
-            Dim tt As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82386066))
+            Dim model As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82386066))
 
             'número de série
-            tq = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82390088))
+            serialNumber = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82390088))
 
             'versão do firmware
-            Dim tu As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392673))
+            Dim firmwareVersion As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392673))
 
             'partnumber
-            Dim tv As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82439233))
+            Dim partNumber As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82439233))
 
             'informações adicionais
-            Dim tw As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82442456))
-            Dim tx As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82436163))
-            Dim ty As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82436187))
+            Dim additionalInfo1 As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82442456))
+            Dim additionalInfo2 As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82436163))
+            Dim additionalInfo3 As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82436187))
 
             'status da impressora
-            Dim tz As String = String.Empty
+            Dim printerStatus As String = String.Empty
 
-            Dim ua As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82442432))
+            Dim statusCode As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82442432))
 
             'verificando o status da impressora
-            Select Case ua
+            Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
-                    tz = ResourceStrings.GetString(82436987)
+                    printerStatus = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
-                    tz = ResourceStrings.GetString(82436983)
+                    printerStatus = ResourceStrings.GetString(82436983)
                 Case ResourceStrings.GetString(82437011)
-                    tz = ResourceStrings.GetString(82436965)
+                    printerStatus = ResourceStrings.GetString(82436965)
                 Case ResourceStrings.GetString(82437003)
-                    tz = ResourceStrings.GetString(82436958)
+                    printerStatus = ResourceStrings.GetString(82436958)
                 Case ResourceStrings.GetString(82436995)
-                    tz = ResourceStrings.GetString(82436943)
+                    printerStatus = ResourceStrings.GetString(82436943)
             End Select
 
-            Dim ao As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82439498))
-            Dim an As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392781))
-            Dim am As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392361))
+            Dim pageCount As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82439498))
+            Dim colorCount As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392781))
+            Dim monoCount As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392361))
 
             'adiciona as informações ao log
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tb & ResourceStrings.GetString(82438990) & tq & ResourceStrings.GetString(82436922) & ao)
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tb & ResourceStrings.GetString(82438990) & tq & ResourceStrings.GetString(82443894) & am)
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tb & ResourceStrings.GetString(82438990) & tq & ResourceStrings.GetString(82443870) & an)
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82436922) & pageCount)
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82443894) & monoCount)
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82443870) & colorCount)
 
             'gera o arquivo XML
-            QueryInkLevels(ipaddress, community, snmpVersion, tt, tq, ao, an)
+            QueryInkLevels(ipaddress, community, snmpVersion, model, serialNumber, pageCount, colorCount)
 
             'Coleta informações de alerta!
             Alertas = GetDeviceAlerts(ipaddress, community, snmpVersion)
 
             'coleta e armazena dados sobre os eventos
-            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, community, snmpVersion, tq, _deviceName, _deviceSerial, ao)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, community, snmpVersion, serialNumber, _deviceName, _deviceSerial, pageCount)
 
             Try
 
                 'gera o arquivo de inventário do equipamento
-                WriteXMLData(ipaddress, community, snmpVersion, tp, tt, tq, tb)
+                WriteXMLData(ipaddress, community, snmpVersion, manufacturer, model, serialNumber, readDate)
 
                 'grava as informações na base de dados do WebReports
-                SaveInventoryReport(_deviceName, _deviceSerial, tb, tp, tt, tq, tu, tw, tz, tx, ty, ipaddress, tv, cx, cw)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, model, serialNumber, firmwareVersion, additionalInfo1, printerStatus, additionalInfo2, additionalInfo3, ipaddress, partNumber, reportField1, reportField2)
 
             Catch ex As Exception
 
@@ -393,83 +393,83 @@ Partial Public Class GetData
 
         Try
 
-            Dim cx As String = ResourceStrings.GetString(82443000)
-            Dim cw As String = ResourceStrings.GetString(82439333)
+            Dim reportField1 As String = ResourceStrings.GetString(82443000)
+            Dim reportField2 As String = ResourceStrings.GetString(82439333)
 
             'recupera data e hora
-            Dim tb As String = Format(Date.Now, ResourceStrings.GetString(82439080))
+            Dim readDate As String = Format(Date.Now, ResourceStrings.GetString(82439080))
 
             'limpa collection
             _reportLines.Clear()
 
-            Dim tp As String = ResourceStrings.GetString(82391832)
+            Dim manufacturer As String = ResourceStrings.GetString(82391832)
 
             'serial base
-            Dim tt As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82386066))
+            Dim model As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82386066))
 
             'número de série
-            Dim tq As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82390088))
+            Dim serialNumber As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82390088))
 
             'versão do firmware
-            Dim tu As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392673))
+            Dim firmwareVersion As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392673))
 
             'partnumber
-            Dim tv As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82439233))
+            Dim partNumber As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82439233))
 
             'informações adicionais
-            Dim tw As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82442456))
-            Dim tx As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82436163))
-            Dim ty As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82436187))
+            Dim additionalInfo1 As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82442456))
+            Dim additionalInfo2 As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82436163))
+            Dim additionalInfo3 As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82436187))
 
             'status da impressora
-            Dim tz As String = String.Empty
+            Dim printerStatus As String = String.Empty
 
-            Dim ua As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82442432))
+            Dim statusCode As String = QueryValueText(ipaddress, community, snmpVersion, ResourceStrings.GetString(82442432))
 
             'verificando o status da impressora
-            Select Case ua
+            Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
-                    tz = ResourceStrings.GetString(82436987)
+                    printerStatus = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
-                    tz = ResourceStrings.GetString(82436983)
+                    printerStatus = ResourceStrings.GetString(82436983)
                 Case ResourceStrings.GetString(82437011)
-                    tz = ResourceStrings.GetString(82436965)
+                    printerStatus = ResourceStrings.GetString(82436965)
                 Case ResourceStrings.GetString(82437003)
-                    tz = ResourceStrings.GetString(82436958)
+                    printerStatus = ResourceStrings.GetString(82436958)
                 Case ResourceStrings.GetString(82436995)
-                    tz = ResourceStrings.GetString(82436943)
+                    printerStatus = ResourceStrings.GetString(82436943)
             End Select
 
-            Dim ao As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82439498))
-            Dim an As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392781))
-            Dim am As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392361))
+            Dim pageCount As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82439498))
+            Dim colorCount As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392781))
+            Dim monoCount As Integer = QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82392361))
 
             'ajusta o contador quando a soma não confere com o total
-            If (an + am).Equals(ao) Then
+            If (colorCount + monoCount).Equals(pageCount) Then
             Else
-                an = ao - am
+                colorCount = pageCount - monoCount
             End If
 
             'adiciona as informações ao log
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tb & ResourceStrings.GetString(82438990) & tq & ResourceStrings.GetString(82436922) & ao)
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tb & ResourceStrings.GetString(82438990) & tq & ResourceStrings.GetString(82443894) & am)
-            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tb & ResourceStrings.GetString(82438990) & tq & ResourceStrings.GetString(82443870) & an)
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82436922) & pageCount)
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82443894) & monoCount)
+            _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82443870) & colorCount)
 
-            ReadSupplyLevels(ipaddress, community, snmpVersion, an)
+            ReadSupplyLevels(ipaddress, community, snmpVersion, colorCount)
 
             'Coleta informações de alerta!
             Alertas = GetDeviceAlerts(ipaddress, community, snmpVersion)
 
             'coleta e armazena dados sobre os eventos
-            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, community, snmpVersion, tq, _deviceName, _deviceSerial, ao)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, community, snmpVersion, serialNumber, _deviceName, _deviceSerial, pageCount)
 
             Try
 
                 'gera o arquivo de inventário do equipamento
-                WriteXMLData(ipaddress, community, snmpVersion, tp, tt, tq, tb)
+                WriteXMLData(ipaddress, community, snmpVersion, manufacturer, model, serialNumber, readDate)
 
                 'grava as informações na base de dados do WebReports
-                SaveInventoryReport(_deviceName, _deviceSerial, tb, tp, tt, tq, tu, tw, tz, tx, ty, ipaddress, tv, cx, cw)
+                SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, model, serialNumber, firmwareVersion, additionalInfo1, printerStatus, additionalInfo2, additionalInfo3, ipaddress, partNumber, reportField1, reportField2)
 
             Catch ex As Exception
 
