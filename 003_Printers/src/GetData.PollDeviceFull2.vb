@@ -19,23 +19,23 @@ Partial Public Class GetData
 
 
     ''' <summary>
-    ''' Polls one device at address as1 with community by1 and SNMP version s3. It builds five
+    ''' Polls one device at address with community and SNMP version. It builds five
     ''' report lines and four detail lines, then gathers alerts and events, and writes the
     ''' reading.
     ''' </summary>
-    Private Sub PollDeviceFull2(ByVal as1 As String, ByVal by1 As String, ByVal s3 As String, ByVal tempo As Boolean)
+    Private Sub PollDeviceFull2(ByVal address As String, ByVal community As String, ByVal version As String, ByVal tempo As Boolean)
 
 
         Try
 
-            Dim versosnmp As Object
+            Dim packet As Object
             Dim pdu As Pdu
-            Dim ets As New OctetString(by1) 'Community
+            Dim communityString As New OctetString(community) 'Community
 
-            Dim agentparam As New AgentParameters(ets)
+            Dim agentparam As New AgentParameters(communityString)
 
-            Dim Uptime As String = ResourceStrings.GetString(82443000)
-            Dim LastSnmpTime As String = ResourceStrings.GetString(82437233)
+            Dim reportField1 As String = ResourceStrings.GetString(82443000)
+            Dim reportField2 As String = ResourceStrings.GetString(82437233)
             Dim SnmpTimeString As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
 
             ' These lists are shared fields. Clearing them stops lines from a previous device
@@ -44,21 +44,21 @@ Partial Public Class GetData
             _detailLines.Clear()
 
             ' The match ignores case and surrounding spaces.
-            Select Case s3.ToUpper().Trim()
+            Select Case version.ToUpper().Trim()
                 Case ResourceStrings.GetString(82414588)
                     agentparam.Version = SnmpVersion.Ver1
-                    versosnmp = New SnmpV1Packet()
+                    packet = New SnmpV1Packet()
                 Case ResourceStrings.GetString(82414568)
                     agentparam.Version = SnmpVersion.Ver2
-                    versosnmp = New SnmpV2Packet()
+                    packet = New SnmpV2Packet()
                 Case ResourceStrings.GetString(82414564)
                     agentparam.Version = SnmpVersion.Ver3
-                    versosnmp = New SnmpV3Packet()
+                    packet = New SnmpV3Packet()
             End Select
 
-            Dim Comando As New SnmpSharpNet.IpAddress(as1)
+            Dim agentAddress As New SnmpSharpNet.IpAddress(address)
             ' Port 161, 2000 ms timeout and one retry.
-            Dim Target As New UdpTarget(Comando, 161, 2000, 1)
+            Dim Target As New UdpTarget(agentAddress, 161, 2000, 1)
 
             pdu = New Pdu(PduType.[Get])
 
@@ -81,19 +81,19 @@ Partial Public Class GetData
             ' resolved only at run time. The packet built in the Select above is replaced by
             ' this reply.
             Try
-                versosnmp = Target.Request(pdu, agentparam)
+                packet = Target.Request(pdu, agentparam)
             Finally
                 Target.Close()
             End Try
 
-            Dim resultadosds As String = versosnmp.Pdu.VbList(0).Value.ToString()
+            Dim resultadosds As String = packet.Pdu.VbList(0).Value.ToString()
             ' DeviceString(0) is the first space-separated word, so "A B" gives "A". An empty
             ' string still yields one element, so index 0 exists.
             Dim DeviceString() As String = resultadosds.Split(New [Char]() {" "c})
-            Dim model As String = versosnmp.Pdu.VbList(1).Value.ToString()
-            Dim deviceID As String = versosnmp.Pdu.VbList(2).Value.ToString()
+            Dim model As String = packet.Pdu.VbList(1).Value.ToString()
+            Dim deviceID As String = packet.Pdu.VbList(2).Value.ToString()
             Dim statusImpressoraText As String = String.Empty
-            Dim statusImpressora As String = versosnmp.Pdu.VbList(3).Value.ToString()
+            Dim statusImpressora As String = packet.Pdu.VbList(3).Value.ToString()
             ' A value that matches no Case leaves the status text empty.
             Select Case statusImpressora
                 Case ResourceStrings.GetString(82437027)
@@ -110,15 +110,15 @@ Partial Public Class GetData
 
             ' Both tray reads strip the same five substrings before HexToString. Keep the two
             ' lists in step.
-            Dim Jam_Tray1 As String = HexToString(versosnmp.Pdu.VbList(4).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim Jam_Tray2 As String = HexToString(versosnmp.Pdu.VbList(5).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim Jam_Tray1 As String = HexToString(packet.Pdu.VbList(4).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim Jam_Tray2 As String = HexToString(packet.Pdu.VbList(5).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' CInt throws if the value is not numeric. That error is not an SnmpException, so
             ' no log entry is written for it here.
-            Dim cor1 As Integer = CInt(versosnmp.Pdu.VbList(6).Value.ToString())
-            Dim cor2 As Integer = CInt(versosnmp.Pdu.VbList(7).Value.ToString())
-            Dim cor3 As Integer = CInt(versosnmp.Pdu.VbList(8).Value.ToString())
-            Dim cor4 As Integer = CInt(versosnmp.Pdu.VbList(9).Value.ToString())
-            Dim cor5 As Integer = CInt(versosnmp.Pdu.VbList(10).Value.ToString())
+            Dim cor1 As Integer = CInt(packet.Pdu.VbList(6).Value.ToString())
+            Dim cor2 As Integer = CInt(packet.Pdu.VbList(7).Value.ToString())
+            Dim cor3 As Integer = CInt(packet.Pdu.VbList(8).Value.ToString())
+            Dim cor4 As Integer = CInt(packet.Pdu.VbList(9).Value.ToString())
+            Dim cor5 As Integer = CInt(packet.Pdu.VbList(10).Value.ToString())
 
             Dim lastCounterValue As String = String.Empty
             Dim lastCounterLabel As String = String.Empty
@@ -138,14 +138,14 @@ Partial Public Class GetData
                 ' segments 1 to 4 are read below, so every response needs at least five
                 ' segments. With fewer, the index error lands in the Catch below and the poll
                 ' carries on.
-                Dim column1 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + as1 + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82371891)).Split(ControlChars.Cr), String())
-                Dim column2 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + as1 + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82373894)).Split(ControlChars.Cr), String())
-                Dim column3 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + as1 + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82372336)).Split(ControlChars.Cr), String())
-                Dim column4 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + as1 + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82372291)).Split(ControlChars.Cr), String())
-                Dim column5 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + as1 + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82373981)).Split(ControlChars.Cr), String())
-                Dim column6 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + as1 + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82374046)).Split(ControlChars.Cr), String())
-                Dim historyLabels As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + as1 + ResourceStrings.GetString(82372236), ResourceStrings.GetString(82372192)).Split(ControlChars.Cr), String())
-                Dim historyValues As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + as1 + ResourceStrings.GetString(82372236), ResourceStrings.GetString(82372149)).Split(ControlChars.Cr), String())
+                Dim column1 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82371891)).Split(ControlChars.Cr), String())
+                Dim column2 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82373894)).Split(ControlChars.Cr), String())
+                Dim column3 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82372336)).Split(ControlChars.Cr), String())
+                Dim column4 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82372291)).Split(ControlChars.Cr), String())
+                Dim column5 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82373981)).Split(ControlChars.Cr), String())
+                Dim column6 As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82374073), ResourceStrings.GetString(82374046)).Split(ControlChars.Cr), String())
+                Dim historyLabels As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82372236), ResourceStrings.GetString(82372192)).Split(ControlChars.Cr), String())
+                Dim historyValues As String() = CType(Web_Request(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82372236), ResourceStrings.GetString(82372149)).Split(ControlChars.Cr), String())
 
                 ' Detail lines are added only after all eight requests succeed. An index
                 ' failure in a later line still leaves the earlier detail lines in the list.
@@ -170,16 +170,16 @@ Partial Public Class GetData
                 GravaLogError()
             End Try
 
-            Alertas = GetDeviceAlerts(as1, by1, s3)
+            Alertas = GetDeviceAlerts(address, community, version)
             ' _deviceEvents must refer to an instance before this runs.
-            Eventos = _deviceEvents.GetDeviceAlerts(as1, by1, s3, Jam_Tray1, _deviceName, _deviceSerial, cor1)
+            Eventos = _deviceEvents.GetDeviceAlerts(address, community, version, Jam_Tray1, _deviceName, _deviceSerial, cor1)
 
             ' XML is written first, so if it throws, the reading is not saved either.
             Try
-                WriteXMLData(as1, by1, s3, DeviceString(0), resultadosds, Jam_Tray1, SnmpTimeString)
+                WriteXMLData(address, community, version, DeviceString(0), resultadosds, Jam_Tray1, SnmpTimeString)
                 ' Arguments are positional. The counter value and label fill the slots where
                 ' the basic poll passes empty strings.
-                SaveInventoryReport(_deviceName, _deviceSerial, SnmpTimeString, DeviceString(0), resultadosds, Jam_Tray1, Jam_Tray2, deviceID, statusImpressoraText, lastCounterValue, lastCounterLabel, as1, model, Uptime, LastSnmpTime)
+                SaveInventoryReport(_deviceName, _deviceSerial, SnmpTimeString, DeviceString(0), resultadosds, Jam_Tray1, Jam_Tray2, deviceID, statusImpressoraText, lastCounterValue, lastCounterLabel, address, model, reportField1, reportField2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -194,7 +194,7 @@ Partial Public Class GetData
             ' identified.
             _errorLog.Add(ResourceStrings.GetString(82438662))
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82392920))
-            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + as1)
+            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + address)
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
 
@@ -208,42 +208,42 @@ Partial Public Class GetData
     ''' This is the shorter poll. It reads eight values, writes two report lines and no detail
     ''' lines, and also queries black toner.
     ''' </summary>
-    Private Sub PollDeviceBasic2(ByVal as1 As String, ByVal by1 As String, ByVal s3 As String, ByVal tempo As Boolean)
+    Private Sub PollDeviceBasic2(ByVal address As String, ByVal community As String, ByVal version As String, ByVal tempo As Boolean)
 
 
         Try
 
-            Dim versosnmp As Object
+            Dim packet As Object
             Dim resultadosds As String
-            Dim ets As New OctetString(by1) 'Community
+            Dim communityString As New OctetString(community) 'Community
 
-            Dim Target As AgentParameters
-            Target = New AgentParameters(ets)
+            Dim agentParams As AgentParameters
+            agentParams = New AgentParameters(communityString)
 
-            ' This Uptime text comes from a different resource than the full poll's.
-            Dim Uptime As String = ResourceStrings.GetString(82439336)
-            Dim LastSnmpTime As String = ResourceStrings.GetString(82437233)
+            ' This reportField1 text comes from a different resource than the full poll's.
+            Dim reportField1 As String = ResourceStrings.GetString(82439336)
+            Dim reportField2 As String = ResourceStrings.GetString(82437233)
 
             Dim SnmpTimeString As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
 
             _reportLines.Clear()
             _detailLines.Clear()
 
-            Select Case s3.ToUpper().Trim()
+            Select Case version.ToUpper().Trim()
                 Case ResourceStrings.GetString(82414588)
-                    Target.Version = SnmpVersion.Ver1
-                    versosnmp = New SnmpV1Packet()
+                    agentParams.Version = SnmpVersion.Ver1
+                    packet = New SnmpV1Packet()
                 Case ResourceStrings.GetString(82414568)
-                    Target.Version = SnmpVersion.Ver2
-                    versosnmp = New SnmpV2Packet()
+                    agentParams.Version = SnmpVersion.Ver2
+                    packet = New SnmpV2Packet()
                 Case ResourceStrings.GetString(82414564)
-                    Target.Version = SnmpVersion.Ver3
-                    versosnmp = New SnmpV3Packet()
+                    agentParams.Version = SnmpVersion.Ver3
+                    packet = New SnmpV3Packet()
             End Select
 
-            Dim Comando As New SnmpSharpNet.IpAddress(as1)
+            Dim agentAddress As New SnmpSharpNet.IpAddress(address)
             ' Port 161, 2000 ms timeout and one retry, the same as the full poll.
-            Dim Host As New UdpTarget(Comando, 161, 2000, 1)
+            Dim target As New UdpTarget(agentAddress, 161, 2000, 1)
 
 
             Dim pdu As New Pdu(PduType.Get)
@@ -263,19 +263,19 @@ Partial Public Class GetData
 
 
             Try
-                versosnmp = Host.Request(pdu, Target)
+                packet = target.Request(pdu, agentParams)
             Finally
-                Host.Close()
+                target.Close()
             End Try
 
-            resultadosds = versosnmp.Pdu.VbList(0).Value.ToString()
+            resultadosds = packet.Pdu.VbList(0).Value.ToString()
             Dim DeviceString() As String = resultadosds.Split(New [Char]() {" "c})
 
-            Dim model123 As String = versosnmp.Pdu.VbList(1).Value.ToString()
-            Dim DeviceID As String = versosnmp.Pdu.VbList(2).Value.ToString()
+            Dim model123 As String = packet.Pdu.VbList(1).Value.ToString()
+            Dim DeviceID As String = packet.Pdu.VbList(2).Value.ToString()
 
             Dim statusImpressoraText As String = String.Empty
-            Dim statusImpressora As String = versosnmp.Pdu.VbList(3).Value.ToString()
+            Dim statusImpressora As String = packet.Pdu.VbList(3).Value.ToString()
             Select Case statusImpressora
                 Case ResourceStrings.GetString(82437027)
                     statusImpressoraText = ResourceStrings.GetString(82436987)
@@ -291,12 +291,12 @@ Partial Public Class GetData
 
             ' Index 4 is used as raw text. Only index 5 gets the stripping and HexToString
             ' treatment.
-            Dim Leituras_Id As String = versosnmp.Pdu.VbList(4).Value.ToString()
-            Dim DeviceInfo As String = HexToString(versosnmp.Pdu.VbList(5).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim Leituras_Id As String = packet.Pdu.VbList(4).Value.ToString()
+            Dim DeviceInfo As String = HexToString(packet.Pdu.VbList(5).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' CInt throws on a non-numeric value, and the outer Catch does not handle that
             ' error.
-            Dim Leituras As Integer = CInt(versosnmp.Pdu.VbList(6).Value.ToString())
-            Dim Hard_Drive_Montado As Int32 = CInt(versosnmp.Pdu.VbList(7).Value.ToString())
+            Dim Leituras As Integer = CInt(packet.Pdu.VbList(6).Value.ToString())
+            Dim Hard_Drive_Montado As Int32 = CInt(packet.Pdu.VbList(7).Value.ToString())
 
             ' These stay empty and fill the slots where the full poll passes the last counter
             ' value and label.
@@ -308,15 +308,15 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + SnmpTimeString + ResourceStrings.GetString(82438990) + Leituras_Id + ResourceStrings.GetString(82437526) + CStr(Hard_Drive_Montado))
 
             ' Toner is read after the report lines are built and before alerts are gathered.
-            HP_TonerOnly_Black_SNMP(as1, by1, s3, _deviceName, _deviceSerial, resultadosds, Leituras_Id, Leituras, 0)
+            HP_TonerOnly_Black_SNMP(address, community, version, _deviceName, _deviceSerial, resultadosds, Leituras_Id, Leituras, 0)
 
-            Alertas = GetDeviceAlerts(as1, by1, s3)
-            Eventos = _deviceEvents.GetDeviceAlerts(as1, by1, s3, Leituras_Id, _deviceName, _deviceSerial, Leituras)
+            Alertas = GetDeviceAlerts(address, community, version)
+            Eventos = _deviceEvents.GetDeviceAlerts(address, community, version, Leituras_Id, _deviceName, _deviceSerial, Leituras)
 
             ' If WriteXMLData throws, SaveDeviceReading is skipped.
             Try
-                WriteXMLData(as1, by1, s3, DeviceString(0), resultadosds, Leituras_Id, SnmpTimeString)
-                SaveInventoryReport(_deviceName, _deviceSerial, SnmpTimeString, DeviceString(0), resultadosds, Leituras_Id, DeviceInfo, DeviceID, statusImpressoraText, Alertas_Stuff, Drum_ID, as1, model123, Uptime, LastSnmpTime)
+                WriteXMLData(address, community, version, DeviceString(0), resultadosds, Leituras_Id, SnmpTimeString)
+                SaveInventoryReport(_deviceName, _deviceSerial, SnmpTimeString, DeviceString(0), resultadosds, Leituras_Id, DeviceInfo, DeviceID, statusImpressoraText, Alertas_Stuff, Drum_ID, address, model123, reportField1, reportField2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82439651))
@@ -329,7 +329,7 @@ Partial Public Class GetData
         Catch ex As SnmpSharpNet.SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82374786))
-            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + as1)
+            _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + address)
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82413964) + ex.Message)
             _errorLog.Add(ResourceStrings.GetString(82438662))
 
