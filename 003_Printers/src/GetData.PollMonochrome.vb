@@ -211,24 +211,24 @@ Partial Public Class GetData
             Dim usageUnits As String
             ' The community string is wrapped as an OctetString for the agent parameters used by
             ' the direct request.
-            Dim version3 As New OctetString(community)
-            Dim snap As New AgentParameters(version3)
+            Dim communityString As New OctetString(community)
+            Dim agentParams As New AgentParameters(communityString)
             Dim globalTDIsystem As String = ResourceStrings.GetString(82443000)
             Dim globalTDIglobalvar As String = "Network"
             globalDeviceName = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
             TimeString = Format(DateTime.Now, "dd/MM/yyyy HH:mm:ss")
             _reportLines.Clear()
             ' The version text is matched after trimming and upper-casing, so "version 2 " selects
-            ' Ver2. Any other text leaves snap.Version as the constructor set it.
+            ' Ver2. Any other text leaves agentParams.Version as the constructor set it.
             Select Case version.ToUpper.Trim
                 Case "VERSION 1"
-                    snap.Version = SnmpVersion.Ver1
+                    agentParams.Version = SnmpVersion.Ver1
                     Dim pkt As New SnmpV1Packet
                 Case "VERSION 2"
-                    snap.Version = SnmpVersion.Ver2
+                    agentParams.Version = SnmpVersion.Ver2
                     Dim pkt As New SnmpV2Packet
                 Case "VERSION 3"
-                    snap.Version = SnmpVersion.Ver3
+                    agentParams.Version = SnmpVersion.Ver3
                     Dim pkt As New SnmpV3Packet
             End Select
             Dim Dst As New SnmpSharpNet.IpAddress(ip)
@@ -246,7 +246,7 @@ Partial Public Class GetData
             ' and only the outer handler's log is written.
             Dim pduResult3 As SnmpPacket
             Try
-                pduResult3 = target.Request(pdu3, snap)
+                pduResult3 = target.Request(pdu3, agentParams)
             Finally
                 target.Close()
             End Try
@@ -336,8 +336,8 @@ Partial Public Class GetData
         Try
             Dim mono_clicks As Integer
             Dim globalDeviceBrand, globalTDIusageType, globalDeviceName, TimeString, printer_m_type, deviceType, usageUnits As String
-            Dim version3 As New OctetString(community)
-            Dim snap As New AgentParameters(version3)
+            Dim communityString As New OctetString(community)
+            Dim agentParams As New AgentParameters(communityString)
             Dim globalTDIsystem As String = ResourceStrings.GetString(82443000)
             ' Ink devices take the global variable from a resource. The other poll methods use the
             ' literal "Network".
