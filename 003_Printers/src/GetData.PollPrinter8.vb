@@ -9,7 +9,7 @@ Partial Public Class GetData
 
 #Region "Declarations"
 
-    Private Shared ReadOnly _trustedPrinterHosts403 As New ConcurrentDictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
+    Private Shared ReadOnly _trustedCertificateHosts As New ConcurrentDictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
 #End Region
 #Region "Canon"
     Private Sub PollPrinter8(ByVal address As String, ByVal community As String, ByVal versionText As String, ByVal flag As Boolean)
@@ -161,7 +161,7 @@ Partial Public Class GetData
 
                 Dim _resultStr As String
                 If address IsNot Nothing Then
-                    _trustedPrinterHosts403(address) = True
+                    _trustedCertificateHosts(address) = True
                 End If
                 ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidatePrinterCertificate
                 Using client As New System.Net.WebClient
@@ -364,7 +364,7 @@ Partial Public Class GetData
     Private Shared Function ValidatePrinterCertificate(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal policyErrors As SslPolicyErrors) As Boolean
         If policyErrors = SslPolicyErrors.None Then Return True
         Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
-        Return request IsNot Nothing AndAlso _trustedPrinterHosts403.ContainsKey(request.RequestUri.Host)
+        Return request IsNot Nothing AndAlso _trustedCertificateHosts.ContainsKey(request.RequestUri.Host)
     End Function
 
 #End Region
