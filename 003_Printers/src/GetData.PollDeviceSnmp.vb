@@ -190,7 +190,7 @@ Partial Public Class GetData
         End Try
     End Sub
 
-    Private Sub PollDeviceCounters372(host As String, comm As String, ver As String, check As Boolean)
+    Private Sub PollDeviceCountersAndToner(host As String, comm As String, ver As String, check As Boolean)
         Try
             _logger.TraceLog(ResourceStrings.GetString(82426985), ResourceStrings.GetString(82379739))
             DeviceHomolog = ResourceStrings.GetString(82437252)
