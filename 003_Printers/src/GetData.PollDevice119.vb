@@ -57,7 +57,7 @@ Partial Public Class GetData
             _reportLines.Clear()
             _detailLines.Clear()
             ' Upper-cased and trimmed, so the version match ignores case and surrounding spaces.
-            versionText = CStr(version).ToUpper.Trim
+            versionText = version.ToUpper.Trim
 
             Select Case versionText
                 Case ResourceStrings.GetString(82414588)
