@@ -33,7 +33,7 @@ Partial Public Class GetData
       _reportLines.Clear()
       ' Matching ignores case and surrounding spaces. A value that matches no case leaves the
       ' version that AgentParameters was created with.
-      versionKey = CStr(versionText).ToUpper.Trim
+      versionKey = versionText.ToUpper.Trim
       Select Case versionKey
         Case ResourceStrings.GetString(82414588)
           agentParams.Version = SnmpVersion.Ver1
@@ -157,7 +157,7 @@ Partial Public Class GetData
       timestamp = (Format(Date.Now, ResourceStrings.GetString(82439080)))
       dateText = Format(Date.Now, ResourceStrings.GetString(82413824))
       _reportLines.Clear()
-      versionKey = CStr(versionText).ToUpper.Trim
+      versionKey = versionText.ToUpper.Trim
       Select Case versionKey
         Case ResourceStrings.GetString(82414588)
           agentParams.Version = SnmpVersion.Ver1
@@ -291,7 +291,7 @@ Partial Public Class GetData
       ' No dateText is taken here, because ProcessSupplyLevels has no date parameter.
       timestamp = (Format(Date.Now, ResourceStrings.GetString(82439080)))
       _reportLines.Clear()
-      versionKey = CStr(versionText).ToUpper.Trim
+      versionKey = versionText.ToUpper.Trim
       Select Case versionKey
         Case ResourceStrings.GetString(82414588)
           agentParams.Version = SnmpVersion.Ver1
@@ -303,7 +303,7 @@ Partial Public Class GetData
           agentParams.Version = SnmpVersion.Ver3
           response = New SnmpV3Packet
       End Select
-      Dim targetAddress As New IpAddress(CStr(hostAddress))
+      Dim targetAddress As New IpAddress(hostAddress)
       Dim target As New UdpTarget(CType(targetAddress, System.Net.IPAddress), 161, 2000, 1)
       request = New Pdu(PduType.Get)
       request.VbList.Add(ResourceStrings.GetString(82386066))
