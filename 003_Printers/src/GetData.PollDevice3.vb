@@ -225,12 +225,12 @@ Partial Public Class GetData
 
 				' These six lines are added only if the page fetch and parsing above did not
 				' throw. The label-to-counter pairing is fixed here.
-				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§Black§" & CInt(xMonoB))
-				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§Color§" & CInt(xBW))
-				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§MediumColor§" & CInt(xTransfer))
-				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§TransferKit§" & CInt(xColor))
-				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§Fuser§" & CInt(xMediumColor))
-				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§BW§" & CInt(xBaixo))
+				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§Black§" & xMonoB)
+				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§Color§" & xBW)
+				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§MediumColor§" & xTransfer)
+				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§TransferKit§" & xColor)
+				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§Fuser§" & xMediumColor)
+				_reportLines.Add(_deviceName & "§" & _deviceSerial & "§" & aDateTime & "§" & controller & "§BW§" & xBaixo)
 
 
 			Catch ex As Exception
