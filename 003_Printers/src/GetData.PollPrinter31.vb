@@ -25,8 +25,8 @@ Partial Public Class GetData
             Dim TonerLevel As Integer
             Dim data_coleta, FuserName As String
             Dim FuserMax, FuserRemaining As Integer
-            Dim Model As OctetString = New OctetString(sComm)
-            Param = New AgentParameters(Model)
+            Dim communityString As OctetString = New OctetString(sComm)
+            Param = New AgentParameters(communityString)
             Dim Ultima_alteracao As String = ResourceStrings.GetString(82439336)
             Dim Numero_serie As String = ResourceStrings.GetString(82437233)
             ephour = Format(DateTime.Now, ResourceStrings.GetString(82439080))
