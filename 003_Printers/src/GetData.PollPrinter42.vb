@@ -21,7 +21,7 @@ Partial Public Class GetData
 
         Try
 
-            Dim manufacturer As OctetString
+            Dim communityString As OctetString
             Dim ag As AgentParameters
             Dim packet As Object 'SnmpPacket
             Dim obj_qtd_paginas As String
@@ -39,9 +39,9 @@ Partial Public Class GetData
             Dim data_atual As String
             Dim DescricaoPrioridade As String
 
-            manufacturer = New OctetString(comunity)
+            communityString = New OctetString(comunity)
 
-            ag = New AgentParameters(manufacturer)
+            ag = New AgentParameters(communityString)
 
             'leitura do OID
 
