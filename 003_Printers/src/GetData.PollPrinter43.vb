@@ -20,7 +20,7 @@ Partial Public Class GetData
             Dim vStatusImpressora As String
             Dim vSerie As String
             Dim vCodigoStatus As String
-            Dim time As SnmpSharpNet.AgentParameters
+            Dim agentParams As SnmpSharpNet.AgentParameters
             Dim vDataHora As String
             Dim vPaginas As Integer
             Dim vFabricanteImpressora As String
@@ -30,8 +30,8 @@ Partial Public Class GetData
             Dim vErrorStatusID As Integer
 
             ' The community string comes from RedeNome.
-            Dim t As New SnmpSharpNet.OctetString(RedeNome)
-            time = New SnmpSharpNet.AgentParameters(t)
+            Dim communityString As New SnmpSharpNet.OctetString(RedeNome)
+            agentParams = New SnmpSharpNet.AgentParameters(communityString)
             Dim vSNMP_Auth_Protocol As String = ResourceStrings.GetString(82439336)
             Dim vSNMP_Privacy_Protocol As String = ResourceStrings.GetString(82439333)
 
@@ -52,13 +52,13 @@ Partial Public Class GetData
             Select Case strVersao
 
                 Case ResourceStrings.GetString(82414588)
-                    time.Version = SnmpVersion.Ver1
+                    agentParams.Version = SnmpVersion.Ver1
                     objResult = New SnmpSharpNet.SnmpV1Packet
                 Case ResourceStrings.GetString(82414568)
-                    time.Version = SnmpVersion.Ver2
+                    agentParams.Version = SnmpVersion.Ver2
                     objResult = New SnmpSharpNet.SnmpV2Packet
                 Case ResourceStrings.GetString(82414564)
-                    time.Version = SnmpVersion.Ver3
+                    agentParams.Version = SnmpVersion.Ver3
                     objResult = New SnmpSharpNet.SnmpV3Packet
             End Select
 
@@ -82,7 +82,7 @@ Partial Public Class GetData
             reqPDU.VbList.Add(ResourceStrings.GetString(82346419))
             reqPDU.VbList.Add(ResourceStrings.GetString(82346378))
 
-            objResult = ipUdpTarget.Request(reqPDU, time)
+            objResult = ipUdpTarget.Request(reqPDU, agentParams)
             Finally
                 ipUdpTarget.Close()
             End Try
