@@ -76,7 +76,7 @@ Partial Public Class GetData
             ' Standard SNMP agent port 161, a 2000 ms timeout and a retry count of 1. A printer
             ' that does not answer makes Request raise an SnmpException, which the outer handler
             ' logs with the address.
-            Dim path As SnmpSharpNet.UdpTarget = New SnmpSharpNet.UdpTarget(agent, 161, 2000, 1)
+            Dim target As SnmpSharpNet.UdpTarget = New SnmpSharpNet.UdpTarget(agent, 161, 2000, 1)
             ' Pdu class used for all requests
             pdu = New SnmpSharpNet.Pdu(SnmpSharpNet.PduType.Get)
 
@@ -155,9 +155,9 @@ Partial Public Class GetData
 
             ' Send the request and wait for the response
             Try
-                objResultado = path.Request(pdu, Agent_Parameters)
+                objResultado = target.Request(pdu, Agent_Parameters)
             Finally
-                path.Close()
+                target.Close()
             End Try
             _logger.TraceLog(ResourceStrings.GetString(82408122), ResourceStrings.GetString(82379712))
 
