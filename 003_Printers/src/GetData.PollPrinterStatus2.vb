@@ -30,8 +30,8 @@ Partial Public Class GetData
 
             Dim res As Object
             Dim mac As String
-            Dim oid As OctetString = New OctetString(Comunidade)
-            Dim param As AgentParameters = New AgentParameters(oid)
+            Dim communityString As OctetString = New OctetString(Comunidade)
+            Dim param As AgentParameters = New AgentParameters(communityString)
             Dim InfoExtra1 As String = ResourceStrings.GetString(82443000)
             Dim InfoExtra2 As String = ResourceStrings.GetString(82437233)
             ' Both timestamps are taken once, so every line and row from this poll carries the
