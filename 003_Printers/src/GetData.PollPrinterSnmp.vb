@@ -37,8 +37,8 @@ Partial Public Class GetData
 
             ' The community string is wrapped as an OctetString to build the agent parameters used
             ' for every version branch.
-            Dim Pdu_RV As New OctetString(Comunidade)
-            Agent_Parameters = New AgentParameters(Pdu_RV)
+            Dim communityString As New OctetString(Comunidade)
+            Agent_Parameters = New AgentParameters(communityString)
 
             Dim Versao_Lib As String = ResourceStrings.GetString(82443000)
             Dim Versao_SNMP As String = ResourceStrings.GetString(82437233)
