@@ -58,10 +58,10 @@ Partial Public Class GetData
                     inputX = New SnmpV3Packet()
             End Select
 
-            Dim container As New SnmpSharpNet.IpAddress(ip)
+            Dim agentAddress As New SnmpSharpNet.IpAddress(ip)
             ' This targets SNMP agent port 161 with a 2000 ms timeout and 1 retry. An unreachable
             ' printer therefore stalls this call for seconds, not milliseconds.
-            Dim targetX As New UdpTarget(container, 161, 2000, 1)
+            Dim targetX As New UdpTarget(agentAddress, 161, 2000, 1)
 
             '  Pdu class used for all requests
             pdux = New Pdu(PduType.Get)
@@ -257,9 +257,9 @@ Partial Public Class GetData
                     inputX = New SnmpV3Packet()
             End Select
 
-            Dim container As New SnmpSharpNet.IpAddress(ip)
+            Dim agentAddress As New SnmpSharpNet.IpAddress(ip)
             ' Port 161, 2000 ms timeout and 1 retry, as in PollPrinterStatus5.
-            Dim targetX As New UdpTarget(container, 161, 2000, 1)
+            Dim targetX As New UdpTarget(agentAddress, 161, 2000, 1)
 
             '  Pdu class used for all requests
             pdux = New Pdu(PduType.Get)
