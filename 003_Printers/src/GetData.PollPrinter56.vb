@@ -62,7 +62,7 @@ Partial Public Class GetData
             Dim IpAddr As IpAddress = New IpAddress(strIP)
             ' Port 161, 2000 ms timeout and 1 retry. A silent device costs a few seconds before
             ' SnmpException reaches the handler below.
-            Dim MyUdpError As UdpTarget = New UdpTarget(IpAddr, 161, 2000, 1)
+            Dim target As UdpTarget = New UdpTarget(IpAddr, 161, 2000, 1)
 
             result = New Pdu(PduType.Get)
 
@@ -83,9 +83,9 @@ Partial Public Class GetData
             ' The agent returns the bindings in request order. A timeout throws SnmpException and
             ' skips all output for this device.
             Try
-                responsePacket = MyUdpError.Request(result, myParam)
+                responsePacket = target.Request(result, myParam)
             Finally
-                MyUdpError.Close()
+                target.Close()
             End Try
 
             PrinterStatus = String.Empty
@@ -224,7 +224,7 @@ Partial Public Class GetData
 
             Dim IpAddr As IpAddress = New IpAddress(strIP)
             ' Port 161, 2000 ms timeout and 1 retry, as in PollPrinter56.
-            Dim MyUdpError As UdpTarget = New UdpTarget(IpAddr, 161, 2000, 1)
+            Dim target As UdpTarget = New UdpTarget(IpAddr, 161, 2000, 1)
 
             result = New Pdu(PduType.Get)
 
@@ -242,9 +242,9 @@ Partial Public Class GetData
             ' The bulk reply is not read below. This request decides reachability: an
             ' SnmpException here skips every per-value query.
             Try
-                responsePacket = MyUdpError.Request(result, myParam)
+                responsePacket = target.Request(result, myParam)
             Finally
-                MyUdpError.Close()
+                target.Close()
             End Try
 
             Printer_Description = QueryValueText(strIP, Community, SNMP_Version, ResourceStrings.GetString(82412720))
