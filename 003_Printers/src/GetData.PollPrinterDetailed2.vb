@@ -29,10 +29,10 @@ Partial Public Class GetData
             Dim paletteCount, copyCount, pagesCount As Integer
             Dim copiesAsPages, extraCount, otherCount As Integer
 
-            ' oVersion holds the community string, which AgentParameters carries into every
+            ' communityString holds the community string, which AgentParameters carries into every
             ' request made with parameters.
-            Dim oVersion As New SnmpSharpNet.OctetString(GivenCommunity)
-            parameters = New SnmpSharpNet.AgentParameters(oVersion)
+            Dim communityString As New SnmpSharpNet.OctetString(GivenCommunity)
+            parameters = New SnmpSharpNet.AgentParameters(communityString)
 
             Dim NetworkName As String = ResourceStrings.GetString(82443000)
             Dim DescriptionName As String = ResourceStrings.GetString(82437233)
@@ -268,8 +268,8 @@ Partial Public Class GetData
             Dim paletteCount, copyCount, pagesCount As Integer
             Dim copiesAsPages, extraCount, otherCount As Integer
 
-            Dim oVersion As New SnmpSharpNet.OctetString(GivenCommunity)
-            parameters = New SnmpSharpNet.AgentParameters(oVersion)
+            Dim communityString As New SnmpSharpNet.OctetString(GivenCommunity)
+            parameters = New SnmpSharpNet.AgentParameters(communityString)
 
             Dim NetworkName As String = ResourceStrings.GetString(82443000)
             Dim DescriptionName As String = ResourceStrings.GetString(82437233)
