@@ -33,9 +33,9 @@ Partial Public Class GetData
 
             Dim result As Object
             Dim pduBusca As Pdu
-            Dim objVersao As AgentParameters
+            Dim agentParams As AgentParameters
             Dim comunidade As New OctetString(strcomunitySNMP)
-            objVersao = New AgentParameters(comunidade)
+            agentParams = New AgentParameters(comunidade)
 
             ' Both values are passed unchanged to GravaLogKonica and are not sent as part of the
             ' request.
@@ -67,13 +67,13 @@ Partial Public Class GetData
                 ' surrounding spaces do not matter. A value matching none of the cases leaves
                 ' Version as the AgentParameters constructor set it.
                 Case ResourceStrings.GetString(82414588)
-                    objVersao.Version = SnmpVersion.Ver1
+                    agentParams.Version = SnmpVersion.Ver1
                     result = New SnmpV1Packet
                 Case ResourceStrings.GetString(82414568)
-                    objVersao.Version = SnmpVersion.Ver2
+                    agentParams.Version = SnmpVersion.Ver2
                     result = New SnmpV2Packet
                 Case ResourceStrings.GetString(82414564)
-                    objVersao.Version = SnmpVersion.Ver3
+                    agentParams.Version = SnmpVersion.Ver3
                     result = New SnmpV3Packet
             End Select
 
@@ -119,7 +119,7 @@ Partial Public Class GetData
             ' typed Object, so result.Pdu is resolved late at run time. An SnmpException raised by
             ' the request goes to the outer Catch, which logs it with strip.
             Try
-                result = target.Request(pduBusca, objVersao)
+                result = target.Request(pduBusca, agentParams)
             Finally
                 target.Close()
             End Try
