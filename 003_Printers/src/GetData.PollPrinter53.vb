@@ -35,9 +35,9 @@ Partial Public Class GetData
             Dim SupplyGroup As String
             Dim param As SnmpSharpNet.AgentParameters
 
-            Dim UserGenericName As New OctetString(CommunityString)
+            Dim communityOctets As New OctetString(CommunityString)
 
-            param = New SnmpSharpNet.AgentParameters(UserGenericName)
+            param = New SnmpSharpNet.AgentParameters(communityOctets)
 
 
             Dim geral As String = ResourceStrings.GetString(82443000)
