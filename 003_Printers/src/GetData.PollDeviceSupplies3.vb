@@ -30,11 +30,11 @@ Partial Public Class GetData
             Dim trocar_toner As Integer
             Dim trocar_tambor As Integer
 
-            Dim RewBlitz As SnmpSharpNet.OctetString
+            Dim communityString As SnmpSharpNet.OctetString
             Dim param As SnmpSharpNet.AgentParameters
 
-            RewBlitz = New SnmpSharpNet.OctetString(read)
-            param = New SnmpSharpNet.AgentParameters(RewBlitz)
+            communityString = New SnmpSharpNet.OctetString(read)
+            param = New SnmpSharpNet.AgentParameters(communityString)
 
             Dim hostid As String = ResourceStrings.GetString(82443000)
             Dim hostkey As String = ResourceStrings.GetString(82437233)
