@@ -29,8 +29,8 @@ Partial Public Class GetData
                    ByVal flagprint As Boolean)
         Try
             'Definir um ip address para o target
-            Dim test4 As New OctetString(comm)
-            Dim oAgentParam As New AgentParameters(test4)
+            Dim communityString As New OctetString(comm)
+            Dim oAgentParam As New AgentParameters(communityString)
             ' Aux1 and Aux2 differ between the two device families and reach RecordDeviceHistory
             ' as its last two arguments.
             Dim Aux1 As String = ResourceStrings.GetString(82443000)
@@ -228,8 +228,8 @@ Partial Public Class GetData
             ' Set before any request, so it holds this value even when the poll fails.
             DeviceHomolog = ResourceStrings.GetString(82437252)
             'Definir um ip address para o target
-            Dim test4 As New OctetString(comm)
-            Dim oAgentParam As New AgentParameters(test4)
+            Dim communityString As New OctetString(comm)
+            Dim oAgentParam As New AgentParameters(communityString)
             Dim Aux1 As String = ResourceStrings.GetString(82439336)
             Dim Aux2 As String = ResourceStrings.GetString(82439333)
             Dim Disp As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
