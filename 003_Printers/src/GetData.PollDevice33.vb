@@ -21,10 +21,10 @@ Partial Public Class GetData
         Try
             Dim response As Object
 
-            Dim server As OctetString
-            server = New OctetString(community)
+            Dim communityString As OctetString
+            communityString = New OctetString(community)
             Dim agentParams As AgentParameters
-            agentParams = New AgentParameters(server)
+            agentParams = New AgentParameters(communityString)
 
             Dim serialNum As String = ResourceStrings.GetString(82443000)
             Dim macaddress As String = ResourceStrings.GetString(82439333)
