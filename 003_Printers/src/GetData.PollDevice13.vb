@@ -20,10 +20,10 @@ Partial Public Class GetData
             Dim Output As Object
             Dim Resultado As Pdu
 
-            Dim lg As OctetString
+            Dim communityString As OctetString
 
-            lg = New OctetString(community)
-            Dim lh As New AgentParameters(lg)
+            communityString = New OctetString(community)
+            Dim agentParams As New AgentParameters(communityString)
 
             Dim Hostname As String = ResourceStrings.GetString(82439336)
             Dim Location As String = ResourceStrings.GetString(82437233)
@@ -37,23 +37,23 @@ Partial Public Class GetData
             Select Case brand.ToUpper.Trim
 
                 Case ResourceStrings.GetString(82414588)
-                    lh.Version = SnmpVersion.Ver1
+                    agentParams.Version = SnmpVersion.Ver1
                     Output = New SnmpV1Packet
 
                 Case ResourceStrings.GetString(82414568)
-                    lh.Version = SnmpVersion.Ver2
+                    agentParams.Version = SnmpVersion.Ver2
                     Output = New SnmpV2Packet
 
                 Case ResourceStrings.GetString(82414564)
 
-                    lh.Version = SnmpVersion.Ver3
+                    agentParams.Version = SnmpVersion.Ver3
                     Output = New SnmpV3Packet
 
             End Select
 
-            Dim li As New SnmpSharpNet.IpAddress(host)
+            Dim agentAddress As New SnmpSharpNet.IpAddress(host)
             ' Targets UDP port 161 with a 2000 ms timeout and one retry.
-            Dim lj As New UdpTarget(CType(li, System.Net.IPAddress), 161, 2000, 1)
+            Dim target As New UdpTarget(CType(agentAddress, System.Net.IPAddress), 161, 2000, 1)
 
             ' The order of the VbList entries fixes the indexes 0 to 14 read below. Inserting or
             ' moving an OID shifts every later index.
@@ -80,12 +80,12 @@ Partial Public Class GetData
             Resultado.VbList.Add(ResourceStrings.GetString(82439425))
             Resultado.VbList.Add(ResourceStrings.GetString(82439906))
 
-            ' The version comes from lh, so the packet objects built in the Select are replaced by
-            ' the response here. If brand matches no case, lh keeps its default version.
+            ' The version comes from agentParams, so the packet objects built in the Select are replaced by
+            ' the response here. If brand matches no case, agentParams keeps its default version.
             Try
-                Output = lj.Request(Resultado, lh)
+                Output = target.Request(Resultado, agentParams)
             Finally
-                lj.Close()
+                target.Close()
             End Try
 
             Dim Printer_Model As String = Output.Pdu.VbList(0).Value.ToString
