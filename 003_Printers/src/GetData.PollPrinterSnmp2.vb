@@ -10,7 +10,7 @@ Partial Public Class GetData
 #Region "Funçoes de pedido de informações"
 
 
-    Private Sub PollPrinterSnmp2(ByVal ip As String, ByVal port As String, ByVal snmpversion As String, ByVal GetToner As Boolean)
+    Private Sub PollPrinterSnmp2(ByVal ip As String, ByVal community As String, ByVal snmpversion As String, ByVal GetToner As Boolean)
         Try
             'Snmp Variaveis
             Dim DevEstado As String
@@ -37,10 +37,10 @@ Partial Public Class GetData
             Dim tonerLevel As Integer
             Dim tonerMax As Integer
 
-            ' The value passed as port becomes the SNMP community in AgentParameters. It never
-            ' selects the UDP port, which is always 161 below.
-            Dim oid As OctetString = New OctetString(port)
-            paramsbase = New AgentParameters(oid)
+            ' The community goes into AgentParameters. It never selects the UDP port,
+            ' which is always 161 below.
+            Dim communityString As OctetString = New OctetString(community)
+            paramsbase = New AgentParameters(communityString)
             ' These credentials come from resources and are passed only to SaveDeviceInfo.
             Dim DefaultSystemUsername As String = ResourceStrings.GetString(82443000)
             Dim DefaultSystemPassword As String = ResourceStrings.GetString(82437233)
@@ -164,15 +164,15 @@ Partial Public Class GetData
             Dim DevCounter13 As Integer = CInt(result.Pdu.VbList(13).Value.ToString)
             ' Two separate queries are added together. Each QueryValueInt call is its own request,
             ' made in addition to the main Get.
-            Dim DevCountersScan As Integer = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82333306)) + QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82326915))
+            Dim DevCountersScan As Integer = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82333306)) + QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82326915))
             ' DevCountersBW always ends up equal to DevCounter10 + DevCounter12, and
             ' DevCountersCor is the rest of DevCounters. For example, DevCounters 1000,
             ' DevCounter10 300 and DevCounter12 50 give Cor 650 and BW 350. If that pair adds up
             ' to more than the total, Cor is negative.
             DevCountersCor = DevCounters - (DevCounter10 + DevCounter12)
             DevCountersBW = DevCounters - DevCountersCor
-            DevQueryCounter1 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332384))
-            DevQueryCounter2 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82333139))
+            DevQueryCounter1 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332384))
+            DevQueryCounter2 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82333139))
             ' This difference is reported as it stands and is negative when the second value
             ' exceeds the first.
             Dim DevQueryCounterDiff As Integer = DevQueryCounter1 - DevQueryCounter2
@@ -209,39 +209,39 @@ Partial Public Class GetData
 
             ' Each of these 33 values is a separate query to the device and runs for every model.
             ' The values are written only when isSpecialModel is true.
-            extraCounter1 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332660))
-            extraCounter2 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82333388))
-            extraCounter3 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82333428))
-            extraCounter4 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332620))
-            extraCounter5 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330033))
-            extraCounter6 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82329993))
-            extraCounter7 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332580))
-            extraCounter8 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82329953))
-            extraCounter9 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82329913))
-            extraCounter10 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332540))
-            extraCounter11 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82329873))
-            extraCounter12 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330345))
-            extraCounter13 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332500))
-            extraCounter14 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330305))
-            extraCounter15 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330265))
-            extraCounter16 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332460))
-            extraCounter17 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330225))
-            extraCounter18 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330185))
-            extraCounter19 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332420))
-            extraCounter20 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330145))
-            extraCounter21 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330617))
-            extraCounter22 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332892))
-            extraCounter23 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330577))
-            extraCounter24 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330537))
-            extraCounter25 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332852))
-            extraCounter26 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330497))
-            extraCounter27 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330456))
-            extraCounter28 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332815))
-            extraCounter29 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330419))
-            extraCounter30 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330378))
-            extraCounter31 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82332774))
-            extraCounter32 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330853))
-            extraCounter33 = QueryValueInt(ip, port, snmpversion, ResourceStrings.GetString(82330812))
+            extraCounter1 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332660))
+            extraCounter2 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82333388))
+            extraCounter3 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82333428))
+            extraCounter4 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332620))
+            extraCounter5 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330033))
+            extraCounter6 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82329993))
+            extraCounter7 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332580))
+            extraCounter8 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82329953))
+            extraCounter9 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82329913))
+            extraCounter10 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332540))
+            extraCounter11 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82329873))
+            extraCounter12 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330345))
+            extraCounter13 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332500))
+            extraCounter14 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330305))
+            extraCounter15 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330265))
+            extraCounter16 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332460))
+            extraCounter17 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330225))
+            extraCounter18 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330185))
+            extraCounter19 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332420))
+            extraCounter20 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330145))
+            extraCounter21 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330617))
+            extraCounter22 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332892))
+            extraCounter23 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330577))
+            extraCounter24 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330537))
+            extraCounter25 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332852))
+            extraCounter26 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330497))
+            extraCounter27 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330456))
+            extraCounter28 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332815))
+            extraCounter29 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330419))
+            extraCounter30 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330378))
+            extraCounter31 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82332774))
+            extraCounter32 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330853))
+            extraCounter33 = QueryValueInt(ip, community, snmpversion, ResourceStrings.GetString(82330812))
             ' String.Equals here is an ordinal, case-sensitive comparison against the device name
             ' field, not against DevName read from the reply.
             Dim isSpecialModel As Boolean = _deviceName.Equals(ResourceStrings.GetString(82397102))
@@ -349,13 +349,13 @@ Partial Public Class GetData
 
             ' Alerts and events are collected even when the toner block failed, because that block
             ' handles its own exceptions.
-            Alertas = GetDeviceAlerts(ip, port, snmpversion)
-            Eventos = _deviceEvents.GetDeviceAlerts(ip, port, snmpversion, DevEstado, _deviceName, _deviceSerial, DevCounters)
+            Alertas = GetDeviceAlerts(ip, community, snmpversion)
+            Eventos = _deviceEvents.GetDeviceAlerts(ip, community, snmpversion, DevEstado, _deviceName, _deviceSerial, DevCounters)
 
             ' WriteXMLData and SaveDeviceInfo share one Try, so if the XML write throws, the
             ' device data is not saved.
             Try
-                WriteXMLData(ip, port, snmpversion, DevFamily, DevName, DevEstado, dateNow)
+                WriteXMLData(ip, community, snmpversion, DevFamily, DevName, DevEstado, dateNow)
                 SaveInventoryReport(_deviceName, _deviceSerial, dateNow, DevFamily, DevName, DevEstado, DevLocation, DevDescription, DevStatusText, DevContact, DevAssetTag, ip, DevSerialNumber, DefaultSystemUsername, DefaultSystemPassword)
             Catch ex As Exception
                 _errorLog.Add("---------------------------------")
