@@ -7,7 +7,7 @@ Partial Public Class GetData
         _logger.TraceLog(ResourceStrings.GetString(82314580) & ip, ResourceStrings.GetString(82358185))
 
         Dim PrinterNameLong, str_Date As String
-        Dim pippo As Object
+        Dim packet As Object
         Dim xmldoc As System.Xml.XmlDocument
         Dim pdurequests As SnmpSharpNet.Pdu
         Dim StatoStampante As String
@@ -38,13 +38,13 @@ Partial Public Class GetData
             Select Case ver.ToUpper().Trim()
                 Case ResourceStrings.GetString(82414588)
                     paramentersforthedevice.Version = SnmpSharpNet.SnmpVersion.Ver1
-                    pippo = New SnmpSharpNet.SnmpV1Packet
+                    packet = New SnmpSharpNet.SnmpV1Packet
                 Case ResourceStrings.GetString(82414568)
                     paramentersforthedevice.Version = SnmpSharpNet.SnmpVersion.Ver2
-                    pippo = New SnmpSharpNet.SnmpV2Packet
+                    packet = New SnmpSharpNet.SnmpV2Packet
                 Case ResourceStrings.GetString(82414564)
                     paramentersforthedevice.Version = SnmpSharpNet.SnmpVersion.Ver3
-                    pippo = New SnmpSharpNet.SnmpV3Packet
+                    packet = New SnmpSharpNet.SnmpV3Packet
             End Select
 
             Tgt = New SnmpSharpNet.UdpTarget(CType(New SnmpSharpNet.IpAddress(ip), System.Net.IPAddress), 161, 2000, 1)
@@ -59,16 +59,16 @@ Partial Public Class GetData
             pdurequests.VbList.Add(ResourceStrings.GetString(82314850))
 
             Try
-                pippo = Tgt.Request(pdurequests, paramentersforthedevice)
+                packet = Tgt.Request(pdurequests, paramentersforthedevice)
             Finally
                 Tgt.Close()
             End Try
-            PrinterId = CStr(pippo.Pdu.VbList(0).Value.ToString)
+            PrinterId = CStr(packet.Pdu.VbList(0).Value.ToString)
             PrinterName = ResourceStrings.GetString(82433432)
-            SerialNumber = CStr(pippo.Pdu.VbList(1).Value.ToString)
-            statoDispositivo = CStr(pippo.Pdu.VbList(2).Value.ToString)
-            PrinterNameLong = CStr(HexToString(pippo.Pdu.VbList(4).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty)))
-            PrinterNameShort = CStr(HexToString(pippo.Pdu.VbList(5).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty)))
+            SerialNumber = CStr(packet.Pdu.VbList(1).Value.ToString)
+            statoDispositivo = CStr(packet.Pdu.VbList(2).Value.ToString)
+            PrinterNameLong = CStr(HexToString(packet.Pdu.VbList(4).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty)))
+            PrinterNameShort = CStr(HexToString(packet.Pdu.VbList(5).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty)))
 
             _logger.TraceLog(ResourceStrings.GetString(82314580) & ip, PrinterId)
             _logger.TraceLog(ResourceStrings.GetString(82314580) & ip, PrinterName)
@@ -79,7 +79,7 @@ Partial Public Class GetData
 
             StatoStampante = String.Empty
 
-            Select Case pippo.Pdu.VbList(3).Value.ToString
+            Select Case packet.Pdu.VbList(3).Value.ToString
                 Case ResourceStrings.GetString(82437027)
                     StatoStampante = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
@@ -106,7 +106,7 @@ Partial Public Class GetData
                 Paperjam = 0
 
                 Try
-                    Paperjam = CInt(pippo.Pdu.VbList(6).Value.ToString)
+                    Paperjam = CInt(packet.Pdu.VbList(6).Value.ToString)
                     _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & str_Date & ResourceStrings.GetString(82438990) & PrinterNameLong & ResourceStrings.GetString(82381431) & CStr(Paperjam))
                 Catch
                 End Try
