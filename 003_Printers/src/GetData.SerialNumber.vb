@@ -22,7 +22,7 @@ Partial Public Class GetData
 
             Dim param As New AgentParameters(octet)
 
-            Dim inVersion As Object
+            Dim packet As Object
             'Deverá ser levado como parametro na importação de arquivos
             Dim API_KYOCERA As String = My.Resources._1_API_KYOCERA
             Dim vID As String = My.Resources._7_1
@@ -33,15 +33,15 @@ Partial Public Class GetData
 
                 Case My.Resources._7_4
                     param.Version = SnmpVersion.Ver1
-                    inVersion = New SnmpV1Packet
+                    packet = New SnmpV1Packet
 
                 Case My.Resources._7_5
                     param.Version = SnmpVersion.Ver2
-                    inVersion = New SnmpV2Packet
+                    packet = New SnmpV2Packet
 
                 Case My.Resources._7_6
                     param.Version = SnmpVersion.Ver3
-                    inVersion = New SnmpV3Packet
+                    packet = New SnmpV3Packet
 
             End Select
 
@@ -62,13 +62,13 @@ Partial Public Class GetData
             requestPdu.VbList.Add(My.Resources._7_15)
 
             Try
-                inVersion = target.Request(requestPdu, param)
+                packet = target.Request(requestPdu, param)
             Finally
                 target.Close()
             End Try
             Dim StatusDevice = String.Empty
 
-            Select Case CType(inVersion.Pdu.VbList(7).Value.ToString, String)
+            Select Case CType(packet.Pdu.VbList(7).Value.ToString, String)
                 Case My.Resources._7_16
                     StatusDevice = My.Resources._7_17
                 Case My.Resources._7_18
@@ -81,19 +81,19 @@ Partial Public Class GetData
                     StatusDevice = My.Resources._7_25
             End Select
 
-            Dim UpTime As Integer = CInt(inVersion.Pdu.VbList(8).Value.ToString)
+            Dim UpTime As Integer = CInt(packet.Pdu.VbList(8).Value.ToString)
             Dim Pg_Printed As Integer = 0
             Dim Pg_ToPrint As Integer = 0
             Dim Pg_Lack As Integer = 0
             Dim dataArquivo As String = My.Resources._7_2
 
-            Dim PrinterModel As String = inVersion.Pdu.VbList(0).Value.ToString
-            Dim PrinterNumSerial As String = inVersion.Pdu.VbList(1).Value.ToString
-            Dim PrinterLocation As String = inVersion.Pdu.VbList(2).Value.ToString
-            Dim PrinterOwner As String = inVersion.Pdu.VbList(3).Value.ToString
-            Dim PrinterFWVersion As String = inVersion.Pdu.VbList(4).Value.ToString
-            Dim PrinterManufaturer As String = inVersion.Pdu.VbList(5).Value.ToString
-            Dim PrinterInventoryNum As String = inVersion.Pdu.VbList(6).Value.ToString
+            Dim PrinterModel As String = packet.Pdu.VbList(0).Value.ToString
+            Dim PrinterNumSerial As String = packet.Pdu.VbList(1).Value.ToString
+            Dim PrinterLocation As String = packet.Pdu.VbList(2).Value.ToString
+            Dim PrinterOwner As String = packet.Pdu.VbList(3).Value.ToString
+            Dim PrinterFWVersion As String = packet.Pdu.VbList(4).Value.ToString
+            Dim PrinterManufaturer As String = packet.Pdu.VbList(5).Value.ToString
+            Dim PrinterInventoryNum As String = packet.Pdu.VbList(6).Value.ToString
 
             Try
                 Dim strDirectory As Boolean = Directory.Exists(My.Application.Info.DirectoryPath & "\Archives\XMLFiles").Equals(False)
