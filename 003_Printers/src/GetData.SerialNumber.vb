@@ -45,9 +45,9 @@ Partial Public Class GetData
 
             End Select
 
-            Dim ipAddress_Renamed As New SnmpSharpNet.IpAddress(newIPAddress)
+            Dim agentAddress As New SnmpSharpNet.IpAddress(newIPAddress)
 
-            Dim target As New UdpTarget(CType(ipAddress_Renamed, System.Net.IPAddress), _
+            Dim target As New UdpTarget(CType(agentAddress, System.Net.IPAddress), _
                         161, 2000, 1)
             Dim requestPdu As New Pdu(PduType.Get)
 
