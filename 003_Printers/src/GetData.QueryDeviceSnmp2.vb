@@ -13,7 +13,7 @@ Partial Public Class GetData
     ''' </summary>
     Private Sub QueryDeviceSnmp2(ByVal stip As String, ByVal vcomm As String, ByVal vaversao As String, ByVal snm As Boolean)
         Try
-            Dim vdvr As Object
+            Dim packet As Object
             Dim pkt As Pdu
             Dim errmsg As String, aest As String
             Dim sna As IpAddress, targ As UdpTarget, parm As AgentParameters, cm As OctetString
@@ -39,17 +39,17 @@ Partial Public Class GetData
                     With parm
                         .Version = SnmpVersion.Ver1
                     End With
-                    vdvr = New SnmpV1Packet
+                    packet = New SnmpV1Packet
                 Case ResourceStrings.GetString(82414568)
                     With parm
                         .Version = SnmpVersion.Ver2
                     End With
-                    vdvr = New SnmpV2Packet
+                    packet = New SnmpV2Packet
                 Case ResourceStrings.GetString(82414564)
                     With parm
                         .Version = SnmpVersion.Ver3
                     End With
-                    vdvr = New SnmpV3Packet
+                    packet = New SnmpV3Packet
             End Select
             sna = New IpAddress(stip)
             ' Port 161, 2000 ms timeout, one retry.
@@ -79,18 +79,18 @@ Partial Public Class GetData
 
             'OID
             Try
-                vdvr = targ.Request(pkt, parm)
+                packet = targ.Request(pkt, parm)
             Finally
                 targ.Close()
             End Try
-            ' Because vdvr is an Object, these calls bind by name at run time, so a wrong member
+            ' Because packet is an Object, these calls bind by name at run time, so a wrong member
             ' name fails only when the line runs.
-            stdrv = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            stdrv = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             stnome = ResourceStrings.GetString(82326873)
-            stges = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            stres = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            stges = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            stres = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString
             acson = String.Empty
-            stcod = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            stcod = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
             ' A code matching none of the cases leaves acson empty.
             Select Case stcod
                 Case ResourceStrings.GetString(82437027)
@@ -104,17 +104,17 @@ Partial Public Class GetData
                 Case ResourceStrings.GetString(82436995)
                     acson = ResourceStrings.GetString(82436943)
             End Select
-            stver = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            stsit = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            stver = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            stsit = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString
             ' The resource string is stripped from the value before it is hex-decoded.
-            vd = HexToString(CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
-            ier = HexToString(CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            vd = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            ier = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Assigning the text to an Integer converts it implicitly. Non-numeric text throws
             ' outside any inner Try.
-            vdcom = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            spap = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            vdcom = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            spap = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim intb As Integer
-            intb = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 10), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            intb = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 10), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim aGetTmpAbertaCV As Integer
 
             ' Two extra round trips, added together. One reuses the key sent as index 11.
@@ -144,18 +144,18 @@ Partial Public Class GetData
 
             ' A failure in this block is logged, and alerts, events and the save still run.
             Try
-                intp4 = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString
+                intp4 = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 intp5 = String.Empty
                 Dim ipvcpd As String
                 Dim ipvcpc As String = String.Empty
                 ipvcpd = _dh.Toner
-                intp9 = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString
+                intp9 = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
-                intmx = CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString
+                intmx = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 ' Index 14 divided by index 13, times 100. Example: 3 and 8 give 37.5, which
                 ' rounds half to even into 38. When index 13 is 0 the Double result cannot fit an
                 ' Integer and throws, and the Catch below logs it.
-                rnumaux = (CInt(CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(vdvr, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString)) * 100
+                rnumaux = (CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString)) * 100
 
 
                 Color_Black = _dh.Color_Black
