@@ -146,9 +146,9 @@ Partial Public Class GetData
             Try
                 intp4 = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 intp5 = String.Empty
-                Dim ipvcpd As String
+                Dim supplyType As String
                 Dim ipvcpc As String = String.Empty
-                ipvcpd = _dh.Toner
+                supplyType = _dh.Toner
                 intp9 = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
                 intmx = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -162,10 +162,10 @@ Partial Public Class GetData
 
 
                 ' intp5 and ipvcpc are always empty at this point, so their fields are blank.
-                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & errmsg & ResourceStrings.GetString(82438990) & stver & ResourceStrings.GetString(82438990) & vdcom & ResourceStrings.GetString(82438990) & intp4 & ResourceStrings.GetString(82438990) & intp5 & ResourceStrings.GetString(82438990) & ipvcpc & ResourceStrings.GetString(82438990) & ipvcpd & ResourceStrings.GetString(82438990) & rnumaux & ResourceStrings.GetString(82438990) & Color_Black)
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & errmsg & ResourceStrings.GetString(82438990) & stver & ResourceStrings.GetString(82438990) & vdcom & ResourceStrings.GetString(82438990) & intp4 & ResourceStrings.GetString(82438990) & intp5 & ResourceStrings.GetString(82438990) & ipvcpc & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & rnumaux & ResourceStrings.GetString(82438990) & Color_Black)
 
                 ' This receives htmp1, the second timestamp format, rather than errmsg.
-                SaveSupplyLevel(_deviceName, _deviceSerial, htmp1, stdrv, stnome, stver, ipvcpd, Color_Black, intp4, vdcom, intp5, rnumaux)
+                SaveSupplyLevel(_deviceName, _deviceSerial, htmp1, stdrv, stnome, stver, supplyType, Color_Black, intp4, vdcom, intp5, rnumaux)
 
             Catch ex As Exception
                 ' Each failure block is bracketed by the same marker line and written out at once
