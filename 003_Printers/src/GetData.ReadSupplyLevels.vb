@@ -16,7 +16,7 @@ Partial Public Class GetData
                 Dim packet As Object
                 Dim getvalue, myvalue As String
                 Dim C_Json() As String
-                Dim tbc As String
+                Dim supplyType As String
                 Dim sppt As OctetString = New OctetString(s_Community)
                 Dim ayar As AgentParameters = New AgentParameters(sppt)
                 ' Taken once, so every row written by this poll carries the same timestamp.
@@ -86,7 +86,7 @@ Partial Public Class GetData
                 n_seriano = String.Empty
                 n_partijano = String.Empty
                 myvalue = String.Empty
-                tbc = String.Empty
+                supplyType = String.Empty
                 n_cerno = String.Empty
                 bars = 0
                 ' getvalue is not changed afterwards, so every report entry from this poll carries
@@ -105,7 +105,7 @@ Partial Public Class GetData
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = C_Json(1)
-                    tbc = _dh.Toner
+                    supplyType = _dh.Toner
                     n_cerno = _dh.Color_Black
                     ' "/" divides as Double before the result is rounded into the Integer, so 37
                     ' over 120 gives 30.83 and stores 31. A zero divisor gives Infinity or NaN,
@@ -116,10 +116,10 @@ Partial Public Class GetData
                     ' n_seriano, value, n_partijano, supply type, percentage and colour. Consumers
                     ' of _detailLines rely on this order.
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
                     ' The detail line is added first. If RaportXML throws, the line stays in
                     ' _detailLines while the Catch still logs the reading as not supported.
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     ' Each failed reading writes three trace lines under the same SNMP name and id
@@ -133,13 +133,13 @@ Partial Public Class GetData
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = C_Json(1)
-                    tbc = _dh.Toner
+                    supplyType = _dh.Toner
                     n_cerno = _dh.Color_Yellow
                     bars = CInt(packet.Pdu.VbList(5).Value.ToString) / CInt(packet.Pdu.VbList(4).Value.ToString) * 100
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -151,13 +151,13 @@ Partial Public Class GetData
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = C_Json(1)
-                    tbc = _dh.Toner
+                    supplyType = _dh.Toner
                     n_cerno = _dh.Color_Magenta
                     bars = CInt(packet.Pdu.VbList(8).Value.ToString) / CInt(packet.Pdu.VbList(7).Value.ToString) * 100
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -169,13 +169,13 @@ Partial Public Class GetData
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = C_Json(1)
-                    tbc = _dh.Toner
+                    supplyType = _dh.Toner
                     n_cerno = _dh.Color_Cyan
                     bars = CInt(packet.Pdu.VbList(11).Value.ToString) / CInt(packet.Pdu.VbList(10).Value.ToString) * 100
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -183,19 +183,19 @@ Partial Public Class GetData
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, ex.Message)
                 End Try
                 ' Drum readings follow the same text, divisor and dividend pattern as the toner
-                ' blocks, with the drum type in tbc.
+                ' blocks, with the drum type in supplyType.
                 Try
                     C_Json = packet.Pdu.VbList(12).Value.ToString.Trim.Replace(".	 : ", "").Replace(","c, " "c).Split(";")
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = C_Json(1)
-                    tbc = _dh.Drum_Photoconductor
+                    supplyType = _dh.Drum_Photoconductor
                     n_cerno = _dh.Color_Black
                     bars = CInt(packet.Pdu.VbList(14).Value.ToString) / CInt(packet.Pdu.VbList(13).Value.ToString) * 100
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -207,13 +207,13 @@ Partial Public Class GetData
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = C_Json(1)
-                    tbc = _dh.Drum_Photoconductor
+                    supplyType = _dh.Drum_Photoconductor
                     n_cerno = _dh.Color_Yellow
                     bars = CInt(packet.Pdu.VbList(17).Value.ToString) / CInt(packet.Pdu.VbList(16).Value.ToString) * 100
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -225,13 +225,13 @@ Partial Public Class GetData
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = C_Json(1)
-                    tbc = _dh.Drum_Photoconductor
+                    supplyType = _dh.Drum_Photoconductor
                     n_cerno = _dh.Color_Magenta
                     bars = CInt(packet.Pdu.VbList(20).Value.ToString) / CInt(packet.Pdu.VbList(19).Value.ToString) * 100
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -243,13 +243,13 @@ Partial Public Class GetData
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = C_Json(1)
-                    tbc = _dh.Drum_Photoconductor
+                    supplyType = _dh.Drum_Photoconductor
                     n_cerno = _dh.Color_Cyan
                     bars = CInt(packet.Pdu.VbList(23).Value.ToString) / CInt(packet.Pdu.VbList(22).Value.ToString) * 100
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & i_imp & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -264,13 +264,13 @@ Partial Public Class GetData
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = ""
-                    tbc = _dh.Xerox_Waste_Tray
+                    supplyType = _dh.Xerox_Waste_Tray
                     n_cerno = _dh.Color_Na
                     bars = packet.Pdu.VbList(24).Value.ToString
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -281,13 +281,13 @@ Partial Public Class GetData
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = ""
-                    tbc = _dh.Transfer_Roller
+                    supplyType = _dh.Transfer_Roller
                     n_cerno = _dh.Color_Na
                     bars = packet.Pdu.VbList(25).Value.ToString
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -298,13 +298,13 @@ Partial Public Class GetData
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = ""
-                    tbc = _dh.Belt
+                    supplyType = _dh.Belt
                     n_cerno = _dh.Color_Na
                     bars = packet.Pdu.VbList(26).Value.ToString
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
@@ -315,13 +315,13 @@ Partial Public Class GetData
                     n_seriano = ""
                     n_partijano = String.Empty
                     myvalue = ""
-                    tbc = _dh.Fuser
+                    supplyType = _dh.Fuser
                     n_cerno = _dh.Color_Na
                     bars = packet.Pdu.VbList(27).Value.ToString
 
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
-                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & tbc & sep & bars & sep & n_cerno)
-                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, tbc, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
+                           sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
+                    SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 
                 Catch ex As Exception
                     _logger.TraceLog("|" & s_SNMPname & comma & s_SNMPid, " : Not Supported: " & n_seriano & comma & "Value:" & n_cerno)
