@@ -17,8 +17,8 @@ Partial Public Class GetData
                 Dim getvalue, myvalue As String
                 Dim C_Json() As String
                 Dim supplyType As String
-                Dim sppt As OctetString = New OctetString(s_Community)
-                Dim ayar As AgentParameters = New AgentParameters(sppt)
+                Dim communityOctet As OctetString = New OctetString(s_Community)
+                Dim ayar As AgentParameters = New AgentParameters(communityOctet)
                 ' Taken once, so every row written by this poll carries the same timestamp.
                 Dim currentDate As String = Format(DateTime.Now, comma & "yyyy-MM-dd HH:mm:ss" & comma)
                 ' The version text is matched after trimming and upper-casing, so " v2 " selects
