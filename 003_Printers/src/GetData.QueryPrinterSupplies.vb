@@ -27,7 +27,7 @@ Partial Public Class GetData
             Dim value_text As String
 
             Dim req_pdu As Pdu
-            Dim objversao As Object
+            Dim packet As Object
 
             Dim oid_Drum_Black_Life As Integer
             Dim oid_Drum_Cyan_Life As Integer
@@ -69,15 +69,15 @@ Partial Public Class GetData
 
                 Case ResourceStrings.GetString(82414588)
                     param.Version = SnmpVersion.Ver1
-                    objversao = New SnmpV1Packet()
+                    packet = New SnmpV1Packet()
 
                 Case ResourceStrings.GetString(82414568)
                     param.Version = SnmpVersion.Ver2
-                    objversao = New SnmpV2Packet()
+                    packet = New SnmpV2Packet()
 
                 Case ResourceStrings.GetString(82414564)
                     param.Version = SnmpVersion.Ver3
-                    objversao = New SnmpV3Packet()
+                    packet = New SnmpV3Packet()
 
             End Select
 
@@ -105,17 +105,17 @@ Partial Public Class GetData
             ' An SnmpException from this request goes to the outer Catch. No report lines, supply
             ' readings, alerts or saved data are produced for this device.
             Try
-                objversao = target.Request(req_pdu, param)
+                packet = target.Request(req_pdu, param)
             Finally
                 target.Close()
             End Try
 
             _logger.TraceLog(ResourceStrings.GetString(82339194) + deviceaddress, ResourceStrings.GetString(82339106))
 
-            ' objversao is declared As Object, so the reply is read through late-bound CallByName.
+            ' packet is declared As Object, so the reply is read through late-bound CallByName.
             ' The chain gets a member, takes entry 0 of it, then reads that entry's value as text.
             ' The index passed in the middle call must match the OID's position in VbList.
-            data = CallByName(CallByName(CallByName(objversao, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            data = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
             _logger.TraceLog(ResourceStrings.GetString(82339194) + deviceaddress, data)
 
@@ -125,11 +125,11 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82339194) + deviceaddress, versao)
 
-            str_oper = CallByName(CallByName(CallByName(objversao, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            str_oper = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
             _logger.TraceLog(ResourceStrings.GetString(82339194) + deviceaddress, str_oper)
 
-            read_result = CallByName(CallByName(CallByName(objversao, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            read_result = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
             _logger.TraceLog(ResourceStrings.GetString(82339194) + deviceaddress, read_result)
 
@@ -137,7 +137,7 @@ Partial Public Class GetData
             ' empty string.
             xml_str_oper = String.Empty
 
-            dt_data = CallByName(CallByName(CallByName(objversao, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            dt_data = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
             'conver data
             Select Case dt_data
@@ -158,7 +158,7 @@ Partial Public Class GetData
 
             ' errback (entry 4) is copied into every report line and every detail line, and is
             ' passed to SaveSupplyLevel and to the events query.
-            errback = CallByName(CallByName(CallByName(objversao, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            errback = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
             _logger.TraceLog(ResourceStrings.GetString(82339194) + deviceaddress, errback)
 
@@ -170,10 +170,10 @@ Partial Public Class GetData
 
             ' Entry 5 has a resource substring removed before HexToString converts it; entry 6
             ' below is handled the same way.
-            oid_Count_Black = HexToString(CallByName(CallByName(CallByName(objversao, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
+            oid_Count_Black = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
             _logger.TraceLog(ResourceStrings.GetString(82339194) + deviceaddress, oid_Count_Black)
 
-            oid_Count_Color_Total = HexToString(CallByName(CallByName(CallByName(objversao, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
+            oid_Count_Color_Total = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
             _logger.TraceLog(ResourceStrings.GetString(82339194) + deviceaddress, oid_Count_Color_Total)
 
             _logger.TraceLog(ResourceStrings.GetString(82339194) + deviceaddress, ResourceStrings.GetString(82339559))
