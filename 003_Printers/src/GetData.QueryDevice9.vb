@@ -21,7 +21,7 @@ Partial Public Class GetData
 
         Try
             Dim objResponse As Pdu
-            Dim objTypeSnmpVersion As Object
+            Dim packet As Object
 
             Dim esNomeImpressora As String
             Dim esDataHora As String
@@ -68,15 +68,15 @@ Partial Public Class GetData
             Select Case esVersion
                 Case ResourceStrings.GetString(82414588)
                     objSnmpAgent.Version = SnmpVersion.Ver1
-                    objTypeSnmpVersion = New SnmpSharpNet.SnmpV1Packet
+                    packet = New SnmpSharpNet.SnmpV1Packet
 
                 Case ResourceStrings.GetString(82414568)
                     objSnmpAgent.Version = SnmpVersion.Ver2
-                    objTypeSnmpVersion = New SnmpSharpNet.SnmpV2Packet
+                    packet = New SnmpSharpNet.SnmpV2Packet
 
                 Case ResourceStrings.GetString(82414564)
                     objSnmpAgent.Version = SnmpVersion.Ver3
-                    objTypeSnmpVersion = New SnmpSharpNet.SnmpV3Packet
+                    packet = New SnmpSharpNet.SnmpV3Packet
 
             End Select
 
@@ -116,17 +116,17 @@ Partial Public Class GetData
             ' The reply is handled late-bound. Each value below is read through three
             ' resource-named members: a property of the reply, an element of that property taken
             ' at the given position, and a member whose ToString is used.
-            objTypeSnmpVersion = objTarget.Request(objResponse, objSnmpAgent)
+            packet = objTarget.Request(objResponse, objSnmpAgent)
 
-            esName = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            esName = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             ' A fixed resource value; the device is not asked for it.
             esMarca = ResourceStrings.GetString(82433409)
-            Dim esOid As String = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            Dim esDescription As String = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Dim esOid As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Dim esDescription As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
             ' Stays empty when the device reports a value outside the five cases below.
             esStatus = String.Empty
-            esStatusValor = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            esStatusValor = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
             Select Case esStatusValor
                 Case ResourceStrings.GetString(82437027)
@@ -141,11 +141,11 @@ Partial Public Class GetData
                     esStatus = ResourceStrings.GetString(82436943)
             End Select
 
-            esNomeImpressora = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            Dim esSerial As String = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            esNomeImpressora = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Dim esSerial As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             ' Every occurrence of the resource string is removed before HexToString runs.
-            Dim esDisplayText1 As String = HexToString(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim esDisplayText2 As String = HexToString(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim esDisplayText1 As String = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim esDisplayText2 As String = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             ' Fetches the same OID as position 8 again, through a separate request.
             PagTotalPb = QueryValueInt(ipAddress, communityName, communityVersion, ResourceStrings.GetString(82346648))
@@ -165,16 +165,16 @@ Partial Public Class GetData
 
                 ' CInt throws if the agent returns a non-numeric value at this position. The
                 ' exception is caught below and the rest of the block is skipped.
-                Dim leitura11 As Integer = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString())
+                Dim leitura11 As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82437526) & CStr(leitura11))
 
-                Dim leitura12 As Integer = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString())
+                Dim leitura12 As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82437538) & CStr(leitura12))
 
-                Dim leitura13 As Integer = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString())
+                Dim leitura13 As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82380239) & CStr(leitura13))
 
-                Dim leitura14 As Integer = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString())
+                Dim leitura14 As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82390642) & CStr(leitura14))
 
                 PagContadorA = QueryValueInt(ipAddress, communityName, communityVersion, ResourceStrings.GetString(82352429))
@@ -210,38 +210,38 @@ Partial Public Class GetData
                 ' Each color uses a pair of positions, toner then level: 15/16 black, 17/18 cyan,
                 ' 19/20 magenta, 21/22 yellow. If one color fails, the colors after it are
                 ' skipped. Colors already passed to GravaNivelToner stay stored.
-                esToner = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+                esToner = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 esSerialDoc = CStr(_dh.Spl_Serial_Doc)
                 esTipo = ResourceStrings.GetString(82392178)
                 esTipoToner = _dh.Toner
-                levelToner = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString())
+                levelToner = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 esCorToner = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82438990) & CStr(PagTotalPb) & ResourceStrings.GetString(82438990) & esToner & ResourceStrings.GetString(82438990) & esSerialDoc & ResourceStrings.GetString(82438990) & esTipo & ResourceStrings.GetString(82438990) & esTipoToner & ResourceStrings.GetString(82438990) & CStr(levelToner) & ResourceStrings.GetString(82438990) & esCorToner)
                 SaveSupplyLevel(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagTotalPb, esSerialDoc, levelToner)
 
-                esToner = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+                esToner = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 esSerialDoc = CStr(_dh.Spl_Serial_Doc)
                 esTipo = ResourceStrings.GetString(82392178)
                 esTipoToner = _dh.Toner
-                levelToner = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString())
+                levelToner = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 esCorToner = _dh.Color_Cyan
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82438990) & CStr(PagDiferenca) & ResourceStrings.GetString(82438990) & esToner & ResourceStrings.GetString(82438990) & esSerialDoc & ResourceStrings.GetString(82438990) & esTipo & ResourceStrings.GetString(82438990) & esTipoToner & ResourceStrings.GetString(82438990) & CStr(levelToner) & ResourceStrings.GetString(82438990) & esCorToner)
                 SaveSupplyLevel(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagDiferenca, esSerialDoc, levelToner)
 
-                esToner = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+                esToner = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 19), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 esSerialDoc = CStr(_dh.Spl_Serial_Doc)
                 esTipo = ResourceStrings.GetString(82392178)
                 esTipoToner = _dh.Toner
-                levelToner = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString())
+                levelToner = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 esCorToner = _dh.Color_Magenta
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82438990) & CStr(PagDiferenca) & ResourceStrings.GetString(82438990) & esToner & ResourceStrings.GetString(82438990) & esSerialDoc & ResourceStrings.GetString(82438990) & esTipo & ResourceStrings.GetString(82438990) & esTipoToner & ResourceStrings.GetString(82438990) & CStr(levelToner) & ResourceStrings.GetString(82438990) & esCorToner)
                 SaveSupplyLevel(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagDiferenca, esSerialDoc, levelToner)
 
-                esToner = CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+                esToner = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 esSerialDoc = CStr(_dh.Spl_Serial_Doc)
                 esTipo = ResourceStrings.GetString(82392178)
                 esTipoToner = _dh.Toner
-                levelToner = CInt(CallByName(CallByName(CallByName(objTypeSnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString())
+                levelToner = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 22), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 esCorToner = _dh.Color_Yellow
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & esDataHora & ResourceStrings.GetString(82438990) & esNomeImpressora & ResourceStrings.GetString(82438990) & CStr(PagDiferenca) & ResourceStrings.GetString(82438990) & esToner & ResourceStrings.GetString(82438990) & esSerialDoc & ResourceStrings.GetString(82438990) & esTipo & ResourceStrings.GetString(82438990) & esTipoToner & ResourceStrings.GetString(82438990) & CStr(levelToner) & ResourceStrings.GetString(82438990) & esCorToner)
                 SaveSupplyLevel(_deviceName, _deviceSerial, esDataHoraInclusao, esName, esMarca, esNomeImpressora, esTipoToner, esCorToner, esToner, PagDiferenca, esSerialDoc, levelToner)
