@@ -19,7 +19,7 @@ Partial Public Class GetData
     Private Sub QueryPrinter(ipAddress As String, community As String, varVersion As String, isLegacy As Boolean)
         _logger.TraceLog("Start Collecting Data: " & ipAddress, "StartHttpRFC")
         Try
-            Dim oVer As Object
+            Dim packet As Object
 
             Dim BaseVersionParam As OctetString = New OctetString(community)
             Dim BaseViewParams As AgentParameters = New AgentParameters(BaseVersionParam)
@@ -33,13 +33,13 @@ Partial Public Class GetData
             Select Case varVersion.ToUpper().Trim()
                 Case "V1"
                     BaseViewParams.Version = SnmpVersion.Ver1
-                    oVer = New SnmpV1Packet
+                    packet = New SnmpV1Packet
                 Case "V2"
                     BaseViewParams.Version = SnmpVersion.Ver2
-                    oVer = New SnmpV2Packet
+                    packet = New SnmpV2Packet
                 Case "V3"
                     BaseViewParams.Version = SnmpVersion.Ver3
-                    oVer = New SnmpV3Packet
+                    packet = New SnmpV3Packet
             End Select
 
             'Connect to the specified IP
@@ -57,18 +57,18 @@ Partial Public Class GetData
             pdu5.VbList.Add(".1.3.6.1.2.1.43.5.1.1.2.1")
 
             Try
-                oVer = target2.Request(pdu5, BaseViewParams)
+                packet = target2.Request(pdu5, BaseViewParams)
             Finally
                 target2.Close()
             End Try
 
             'Start building the data returned
-            Dim result As String = oVer.Pdu.VbList(0).Value.ToString()
+            Dim result As String = packet.Pdu.VbList(0).Value.ToString()
             Dim check_result As String = "SNMP Ok"
-            Dim snmpResultBW As String = oVer.Pdu.VbList(1).Value.ToString()
-            Dim snmpResultCl As String = oVer.Pdu.VbList(2).Value.ToString()
-            Dim resultClean As String = HexToString(oVer.Pdu.VbList(4).Value.ToString().Replace(" ", String.Empty).Replace(Chr(13), String.Empty).Replace(Chr(10), String.Empty).Replace(vbCrLf, String.Empty).Replace(Chr(32), String.Empty))
-            Dim snmpResultVersion As String = HexToString(oVer.Pdu.VbList(5).Value.ToString().Replace(" ", String.Empty).Replace(Chr(13), String.Empty).Replace(Chr(10), String.Empty).Replace(vbCrLf, String.Empty).Replace(Chr(32), String.Empty))
+            Dim snmpResultBW As String = packet.Pdu.VbList(1).Value.ToString()
+            Dim snmpResultCl As String = packet.Pdu.VbList(2).Value.ToString()
+            Dim resultClean As String = HexToString(packet.Pdu.VbList(4).Value.ToString().Replace(" ", String.Empty).Replace(Chr(13), String.Empty).Replace(Chr(10), String.Empty).Replace(vbCrLf, String.Empty).Replace(Chr(32), String.Empty))
+            Dim snmpResultVersion As String = HexToString(packet.Pdu.VbList(5).Value.ToString().Replace(" ", String.Empty).Replace(Chr(13), String.Empty).Replace(Chr(10), String.Empty).Replace(vbCrLf, String.Empty).Replace(Chr(32), String.Empty))
 
             _logger.TraceLog("Start Collecting Data: " & ipAddress, result)
             _logger.TraceLog("Start Collecting Data: " & ipAddress, check_result)
@@ -81,7 +81,7 @@ Partial Public Class GetData
             Dim PrinerStatus As String = String.Empty
 
             'Determine Printer Status
-            snmpResultPrinterStatus = oVer.Pdu.VbList(3).Value.ToString()
+            snmpResultPrinterStatus = packet.Pdu.VbList(3).Value.ToString()
             Select Case snmpResultPrinterStatus
                 Case ResourceStrings.GetString(82437027)
                     PrinerStatus = ResourceStrings.GetString(82436987)
