@@ -19,7 +19,7 @@ Partial Public Class GetData
         Try
 
             Dim requestPdu As Pdu
-            Dim gs_version As Object
+            Dim packet As Object
             Dim modelName As String
             Dim pageCount As Integer
             Dim timeStamp, statusCode, hostName, pr_serial_number_value, statusText As String
@@ -60,13 +60,13 @@ Partial Public Class GetData
             Select Case versionText.ToUpper.Trim
                 Case ResourceStrings.GetString(82414588)
                     Param.Version = SnmpVersion.Ver1
-                    gs_version = New SnmpV1Packet
+                    packet = New SnmpV1Packet
                 Case ResourceStrings.GetString(82414568)
                     Param.Version = SnmpVersion.Ver2
-                    gs_version = New SnmpV2Packet
+                    packet = New SnmpV2Packet
                 Case ResourceStrings.GetString(82414564)
                     Param.Version = SnmpVersion.Ver3
-                    gs_version = New SnmpV3Packet
+                    packet = New SnmpV3Packet
             End Select
 
             Dim gs_target As New SnmpSharpNet.IpAddress(host)
@@ -98,19 +98,19 @@ Partial Public Class GetData
             requestPdu.VbList.Add(ResourceStrings.GetString(82340719))
 
             Try
-                gs_version = gs_destination.Request(requestPdu, Param)
+                packet = gs_destination.Request(requestPdu, Param)
             Finally
                 gs_destination.Close()
             End Try
 
-            hostName = gs_version.Pdu.VbList(0).Value.ToString
+            hostName = packet.Pdu.VbList(0).Value.ToString
             ' This is a fixed resource string, not a value from the reply.
             pr_serial_number_value = ResourceStrings.GetString(82335435)
-            Dim deviceDescription As String = gs_version.Pdu.VbList(1).Value.ToString
-            Dim deviceDescription2 As String = gs_version.Pdu.VbList(2).Value.ToString
+            Dim deviceDescription As String = packet.Pdu.VbList(1).Value.ToString
+            Dim deviceDescription2 As String = packet.Pdu.VbList(2).Value.ToString
             ' Stays empty when the status text matches none of the five cases.
             statusCode = String.Empty
-            statusText = gs_version.Pdu.VbList(3).Value.ToString
+            statusText = packet.Pdu.VbList(3).Value.ToString
             Select Case statusText
                 Case ResourceStrings.GetString(82437027)
                     statusCode = ResourceStrings.GetString(82436987)
@@ -123,15 +123,15 @@ Partial Public Class GetData
                 Case ResourceStrings.GetString(82436995)
                     statusCode = ResourceStrings.GetString(82436943)
             End Select
-            modelName = gs_version.Pdu.VbList(4).Value.ToString
-            Dim lastReading As String = gs_version.Pdu.VbList(17).Value.ToString
+            modelName = packet.Pdu.VbList(4).Value.ToString
+            Dim lastReading As String = packet.Pdu.VbList(17).Value.ToString
             ' Every occurrence of the resource string is removed from the octet text before
             ' HexToString runs.
-            Dim decodedText1 As String = HexToString(gs_version.Pdu.VbList(5).Value.ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim decodedText2 As String = HexToString(gs_version.Pdu.VbList(6).Value.ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim decodedText1 As String = HexToString(packet.Pdu.VbList(5).Value.ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim decodedText2 As String = HexToString(packet.Pdu.VbList(6).Value.ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Non-numeric counter text makes CInt throw InvalidCastException. That is not an
             ' SnmpException, so it leaves this method.
-            pageCount = CInt(gs_version.Pdu.VbList(16).Value.ToString)
+            pageCount = CInt(packet.Pdu.VbList(16).Value.ToString)
             ' The report line is added before any supply is queried, so it is present even
             ' when every supply block below fails.
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82436922) & pageCount)
