@@ -52,7 +52,7 @@ Partial Public Class GetData
             Dim _pdu As Pdu
             ' Declared As Object so that the members read from the response are resolved at run
             ' time through CallByName.
-            Dim _SnmpVersion As Object
+            Dim packet As Object
 
             ' Data e Hora do Procedimento da MPS
             EventosLdv = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
@@ -68,13 +68,13 @@ Partial Public Class GetData
             Select Case version.ToUpper().Trim
                 Case ResourceStrings.GetString(82414588)
                     parametros.Version = SnmpVersion.Ver1
-                    _SnmpVersion = New SnmpSharpNet.SnmpV1Packet
+                    packet = New SnmpSharpNet.SnmpV1Packet
                 Case ResourceStrings.GetString(82414568)
                     parametros.Version = SnmpVersion.Ver2
-                    _SnmpVersion = New SnmpSharpNet.SnmpV2Packet
+                    packet = New SnmpSharpNet.SnmpV2Packet
                 Case ResourceStrings.GetString(82414564)
                     parametros.Version = SnmpVersion.Ver3
-                    _SnmpVersion = New SnmpSharpNet.SnmpV3Packet
+                    packet = New SnmpSharpNet.SnmpV3Packet
             End Select
 
             'Definindo IP, PORTA(default 161), TIMEOUT(2 seg) 
@@ -116,7 +116,7 @@ Partial Public Class GetData
 
             ' Fazendo conexao com o equipamento - SNMP
             Try
-                _SnmpVersion = target.Request(_pdu, parametros)
+                packet = target.Request(_pdu, parametros)
             Finally
                 target.Close()
             End Try
@@ -128,42 +128,42 @@ Partial Public Class GetData
             ' position. Index 0 is split on ';', and SerialNumber later takes element 1, so a
             ' value without a ';' throws IndexOutOfRangeException, which the SnmpException handler
             ' does not catch.
-            Dim DeviceStatus As String() = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString().Split(";"c)
+            Dim DeviceStatus As String() = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString().Split(";"c)
             ' This is a fixed resource string, not a device reading. The same value goes to every
             ' PollPrinterStatus call, WriteXMLData and GerarEstatistica.
             TotalPaginasSeparadas = ResourceStrings.GetString(82360255)
             ' ErrorState comes from index 1. It is embedded in every report line and passed to the
             ' events, component, XML and statistics calls.
-            Dim ErrorState As String = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Dim ErrorState As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             ' Index 2 is passed on only to GerarEstatistica.
-            Dim variableBindings As String = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            Dim HrsPowerOffTime As String = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Dim variableBindings As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Dim HrsPowerOffTime As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             ' Indices 4 and 5 have a resource-defined token removed before HexToString converts
             ' them.
-            Dim TrayTypes As String = HexToString(CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim MatrizTrayTypes As String = HexToString(CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim TrayTypes As String = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim MatrizTrayTypes As String = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' This is the serial reported by the device. Report lines use Me._deviceSerial
             ' instead, and this value goes only to GerarEstatistica.
             Dim SerialNumber As String = DeviceStatus(1).Replace(ResourceStrings.GetString(82438990), String.Empty).Replace(ResourceStrings.GetString(82414314), String.Empty).Trim
             ' Indices 7 to 18 are assigned as text to Integer variables and converted implicitly.
             ' A value that is not a whole number throws InvalidCastException, and one above
             ' 2,147,483,647 throws OverflowException; neither is caught in this method.
-            TotalPaginasImpressas = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            PainelFrontal_Copiador = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            TotalPainelFrontal = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            Black_A4 = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 10), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            Black_Total_Revestimento = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            Cyan_A4 = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            Cyan_Total_Revestimento = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            Magenta_A4 = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            Magenta_Total_Revestimento = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            Yellow_A4 = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            Yellow_Total_Revestimento = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            TotalPaginasEnviadasFax = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            TotalPaginasImpressas = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            PainelFrontal_Copiador = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            TotalPainelFrontal = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Black_A4 = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 10), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Black_Total_Revestimento = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Cyan_A4 = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Cyan_Total_Revestimento = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Magenta_A4 = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Magenta_Total_Revestimento = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Yellow_A4 = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Yellow_Total_Revestimento = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            TotalPaginasEnviadasFax = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             ColorDescrum = String.Empty
             ' Index 6 is read here, out of sequence with the counters; it is the seventh OID
             ' added.
-            ValorDescrum = CallByName(CallByName(CallByName(_SnmpVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            ValorDescrum = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             ' There is no Case Else, so a value matching none of these leaves ColorDescrum as the
             ' empty string set above, and that empty string goes to GerarEstatistica.
             Select Case ValorDescrum
