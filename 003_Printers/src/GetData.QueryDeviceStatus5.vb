@@ -12,7 +12,7 @@ Partial Public Class GetData
         Try
 
             Dim varData As SnmpSharpNet.Pdu
-            Dim snmpoid As Object
+            Dim packet As Object
             Dim ip As New OctetString(Comunnity)
             Dim aparams As New AgentParameters(ip)
 
@@ -35,13 +35,13 @@ Partial Public Class GetData
             Select Case SNMPVersion.ToUpper().Trim()
                 Case ResourceStrings.GetString(82414588)
                     aparams.Version = SnmpSharpNet.SnmpVersion.Ver1
-                    snmpoid = New SnmpV1Packet
+                    packet = New SnmpV1Packet
                 Case ResourceStrings.GetString(82414568)
                     aparams.Version = SnmpSharpNet.SnmpVersion.Ver2
-                    snmpoid = New SnmpV2Packet
+                    packet = New SnmpV2Packet
                 Case ResourceStrings.GetString(82414564)
                     aparams.Version = SnmpSharpNet.SnmpVersion.Ver3
-                    snmpoid = New SnmpV3Packet
+                    packet = New SnmpV3Packet
             End Select
 
 
@@ -63,24 +63,24 @@ Partial Public Class GetData
 
             ' This replaces whatever packet the Select above created. Members are then late-bound
             ' through Object.
-            snmpoid = oldip.Request(varData, aparams)
+            packet = oldip.Request(varData, aparams)
             End Using
 
             'write result Datas
             Dim strModel As String = ResourceStrings.GetString(82408263)
-            Dim strStatus As String = snmpoid.Pdu.VbList(0).Value.ToString()
+            Dim strStatus As String = packet.Pdu.VbList(0).Value.ToString()
             Dim strLowPaperWarning As String = String.Empty
-            Dim strNoPaperWarning As String = snmpoid.Pdu.VbList(3).Value.ToString()
-            Dim strDoorOpenWarning As String = snmpoid.Pdu.VbList(2).Value.ToString()
-            Dim InstanceStr As String = snmpoid.Pdu.VbList(1).Value.ToString()
+            Dim strNoPaperWarning As String = packet.Pdu.VbList(3).Value.ToString()
+            Dim strDoorOpenWarning As String = packet.Pdu.VbList(2).Value.ToString()
+            Dim InstanceStr As String = packet.Pdu.VbList(1).Value.ToString()
             ' The value's text is converted to Integer implicitly. A non-numeric value raises
             ' InvalidCastException, which the outer Catch does not handle.
-            Dim intNumberofPages As Integer = snmpoid.Pdu.VbList(5).Value.ToString()
-            Dim strPrinterName As String = HexToString(snmpoid.Pdu.VbList(6).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim strDescription As String = HexToString(snmpoid.Pdu.VbList(7).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim intNumberofPages As Integer = packet.Pdu.VbList(5).Value.ToString()
+            Dim strPrinterName As String = HexToString(packet.Pdu.VbList(6).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim strDescription As String = HexToString(packet.Pdu.VbList(7).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             Dim StrPaperErrors As String = String.Empty
-            Dim LowPaperError As String = snmpoid.Pdu.VbList(4).Value.ToString()
+            Dim LowPaperError As String = packet.Pdu.VbList(4).Value.ToString()
             ' The raw code is matched against five known values. Any other code leaves
             ' StrPaperErrors empty.
             If LowPaperError = ResourceStrings.GetString(82437027) Then
@@ -221,7 +221,7 @@ Partial Public Class GetData
         Try
 
             Dim varData As SnmpSharpNet.Pdu
-            Dim snmpoid As Object
+            Dim packet As Object
             Dim ip As New OctetString(Comunnity)
             Dim aparams As New AgentParameters(ip)
 
@@ -238,13 +238,13 @@ Partial Public Class GetData
             Select Case SNMPVersion.ToUpper().Trim()
                 Case ResourceStrings.GetString(82414588)
                     aparams.Version = SnmpSharpNet.SnmpVersion.Ver1
-                    snmpoid = New SnmpV1Packet
+                    packet = New SnmpV1Packet
                 Case ResourceStrings.GetString(82414568)
                     aparams.Version = SnmpSharpNet.SnmpVersion.Ver2
-                    snmpoid = New SnmpV2Packet
+                    packet = New SnmpV2Packet
                 Case ResourceStrings.GetString(82414564)
                     aparams.Version = SnmpSharpNet.SnmpVersion.Ver3
-                    snmpoid = New SnmpV3Packet
+                    packet = New SnmpV3Packet
             End Select
 
 
@@ -263,25 +263,25 @@ Partial Public Class GetData
             varData.VbList.Add(ResourceStrings.GetString(82436187))
             varData.VbList.Add(ResourceStrings.GetString(82436163))
 
-            snmpoid = oldip.Request(varData, aparams)
+            packet = oldip.Request(varData, aparams)
             End Using
 
             'write result Datas
             Dim strModel As String = ResourceStrings.GetString(82408263)
-            Dim strStatus As String = snmpoid.Pdu.VbList(0).Value.ToString()
+            Dim strStatus As String = packet.Pdu.VbList(0).Value.ToString()
             Dim strLowPaperWarning As String = String.Empty
-            Dim strNoPaperWarning As String = snmpoid.Pdu.VbList(3).Value.ToString()
-            Dim strDoorOpenWarning As String = snmpoid.Pdu.VbList(2).Value.ToString()
-            Dim InstanceStr As String = snmpoid.Pdu.VbList(1).Value.ToString()
+            Dim strNoPaperWarning As String = packet.Pdu.VbList(3).Value.ToString()
+            Dim strDoorOpenWarning As String = packet.Pdu.VbList(2).Value.ToString()
+            Dim InstanceStr As String = packet.Pdu.VbList(1).Value.ToString()
             ' The text is converted to Integer implicitly. Non-numeric input raises
             ' InvalidCastException, which is not caught by this method.
-            Dim intNumberofPages As Integer = snmpoid.Pdu.VbList(5).Value.ToString()
-            Dim strPrinterName As String = HexToString(snmpoid.Pdu.VbList(6).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            Dim strDescription As String = HexToString(snmpoid.Pdu.VbList(7).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim intNumberofPages As Integer = packet.Pdu.VbList(5).Value.ToString()
+            Dim strPrinterName As String = HexToString(packet.Pdu.VbList(6).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            Dim strDescription As String = HexToString(packet.Pdu.VbList(7).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
 
             Dim StrPaperErrors As String = String.Empty
-            Dim LowPaperError As String = snmpoid.Pdu.VbList(4).Value.ToString()
+            Dim LowPaperError As String = packet.Pdu.VbList(4).Value.ToString()
             ' Only five codes are mapped. Any other code leaves StrPaperErrors empty.
             If LowPaperError = ResourceStrings.GetString(82437027) Then
                 StrPaperErrors = ResourceStrings.GetString(82436987)
