@@ -35,7 +35,7 @@ Partial Public Class GetData
             ' the split gives three parts, and the second, "b", is kept. If the reply has no
             ' separator, DataHora(1) throws IndexOutOfRangeException. That is not an
             ' SnmpException, so it is not handled in this method.
-            Dim iddjhj As String = DataHora(1)
+            Dim dataHoraPart2 As String = DataHora(1)
             ' sDataLeitura stamps the report lines, the XML data and the stored record. sDatatmp,
             ' in another format, goes only to PollPrinterStatus. Each reads DateTime.Now
             ' separately, so on a second boundary the two can differ.
@@ -97,10 +97,10 @@ Partial Public Class GetData
             WriteXMLData(ipAddress, community, version, sDeviceType, sHomolog, bModelo, sDataLeitura)
 
             ' Commas in the chip, data and serial values become '#' before saving, so none of
-            ' these three puts a comma into the record. sSystem and the model go unchanged. iddjhj
+            ' these three puts a comma into the record. sSystem and the model go unchanged. dataHoraPart2
             ' cannot hold a comma or semicolon because it came from that split. The ninth argument
             ' is always empty.
-            SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+            SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, dataHoraPart2, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
         Catch ex As SnmpSharpNet.SnmpException
             ' Only SnmpException is handled. Index, overflow and save exceptions reach the caller.
             ' Any report lines already added stay in _reportLines.
@@ -133,7 +133,7 @@ Partial Public Class GetData
             Dim DataHora() As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' Same rule as the other readers: the reply must have a comma or semicolon. Otherwise
             ' DataHora(1) throws an exception the SnmpException handler does not catch.
-            Dim iddjhj As String = DataHora(1)
+            Dim dataHoraPart2 As String = DataHora(1)
             sDataLeitura = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             sDatatmp = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim sExtra1 As String = ResourceStrings.GetString(82443000)
@@ -197,7 +197,7 @@ Partial Public Class GetData
                 WriteXMLData(ipAddress, community, version, sDeviceType, sHomolog, bModelo, sDataLeitura)
                 ' Commas in bChip, bData and bSerial become '#', as in the monochrome readers. The
                 ' ninth argument is always empty.
-                SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, dataHoraPart2, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
             Catch exLog As Exception
                 ' Each save failure adds four lines. The same resource line opens and closes the
                 ' block, with two timestamped lines between them. Each timestamp reads the clock
@@ -239,7 +239,7 @@ Partial Public Class GetData
             Dim DataHora() As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' The reply must have at least two fields split by comma or semicolon. With one field,
             ' DataHora(1) throws outside the handled exception type.
-            Dim iddjhj As String = DataHora(1)
+            Dim dataHoraPart2 As String = DataHora(1)
             sDataLeitura = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             sDatatmp = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim sExtra1 As String = ResourceStrings.GetString(82439336)
@@ -274,7 +274,7 @@ Partial Public Class GetData
             ' any exception except SnmpException passes to the caller.
             WriteXMLData(ipAddress, community, version, sDeviceType, sHomolog, bModelo, sDataLeitura)
 
-            SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+            SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, dataHoraPart2, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
         Catch ex As SnmpSharpNet.SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82361917), ResourceStrings.GetString(82379631) & ex.Message)
         End Try
@@ -305,7 +305,7 @@ Partial Public Class GetData
             Dim DataHora() As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' DataHora(1) needs a second field after a comma or semicolon. Without one, the
             ' IndexOutOfRangeException leaves this method unhandled.
-            Dim iddjhj As String = DataHora(1)
+            Dim dataHoraPart2 As String = DataHora(1)
             sDataLeitura = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             sDatatmp = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim sExtra1 As String = ResourceStrings.GetString(82443000)
@@ -370,7 +370,7 @@ Partial Public Class GetData
             ' SnmpException from the queries.
             Try
                 WriteXMLData(ipAddress, community, version, sDeviceType, sHomolog, bModelo, sDataLeitura)
-                SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, iddjhj, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
+                SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, dataHoraPart2, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
             Catch exLog As Exception
                 ' Same four-line block as in ReadColorSupplies, then GravaLogError is called.
                 _errorLog.Add(ResourceStrings.GetString(82438662))
