@@ -96,7 +96,7 @@ Partial Public Class GetData
                 printedMono = HexToString(_oReply.Pdu.VbList(5).Value.ToString.Replace("Octet String: ", String.Empty))
             End Try
 
-            Dim glin As Integer = CInt(_oReply.Pdu.VbList(7).Value.ToString)
+            Dim totalCount As Integer = CInt(_oReply.Pdu.VbList(7).Value.ToString)
 
             Dim _nivel As String = String.Empty
             Dim _status As String = _oReply.Pdu.VbList(8).Value.ToString
@@ -117,9 +117,9 @@ Partial Public Class GetData
 
             Dim KDrum As String = "303"
 
-            ' Fields are separated by "$", and the printer serial and glin are joined by ";". It
+            ' Fields are separated by "$", and the printer serial and totalCount are joined by ";". It
             ' uses the _deviceName field, not the name read from the device.
-            _reportLines.Add(_deviceName & "$" & _deviceSerial & "$" & strCurrTime & "$" & strPrinter_serial & ";" & CStr(glin))
+            _reportLines.Add(_deviceName & "$" & _deviceSerial & "$" & strCurrTime & "$" & strPrinter_serial & ";" & CStr(totalCount))
 
             LexmarkGetCounters_sheets(ipaddress, versao, community, _deviceName, _deviceSerial, strCurrTime, strPrinter_serial)
 
@@ -148,7 +148,7 @@ Partial Public Class GetData
 
             Alertas = GetDeviceAlerts(ipaddress, community, versao)
 
-            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, community, versao, strPrinter_serial, _deviceName, _deviceSerial, glin)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, community, versao, strPrinter_serial, _deviceName, _deviceSerial, totalCount)
             ' Replaced only after every step has run; if an SnmpException occurs earlier, the
             ' value set at entry stays.
             DeviceHomolog = ResourceStrings.GetString(82433038)
