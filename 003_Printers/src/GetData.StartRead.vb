@@ -1,7 +1,7 @@
 Imports SnmpSharpNet
 
 ''' <summary>
-''' The start of GetData (StartRead) and the members the per-model readers call but no file held:
+''' The start of GetData (StartRead) and the members the per-model readers call:
 ''' the supply and XML writers, the alert text and code, the named constants and the qualifier
 ''' classes. The 15-value device rows go to SaveInventoryReport.
 ''' </summary>
