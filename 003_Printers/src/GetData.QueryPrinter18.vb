@@ -17,7 +17,7 @@ Partial Public Class GetData
         Dim reportSerial As String
         Dim strUpTime As String
         Dim doc As XmlDocument
-        Dim reader As Object
+        Dim packet As Object
         Dim StatusPrinter As String
         Dim result As Pdu
         Dim TotalContadorPB As Integer
@@ -69,19 +69,19 @@ Partial Public Class GetData
 
                     params.Version = SnmpVersion.Ver1
 
-                    reader = New SnmpV1Packet()
+                    packet = New SnmpV1Packet()
 
                 Case constV2
 
                     params.Version = SnmpVersion.Ver2
 
-                    reader = New SnmpV2Packet()
+                    packet = New SnmpV2Packet()
 
                 Case constV3
 
                     params.Version = SnmpVersion.Ver3
 
-                    reader = New SnmpV3Packet()
+                    packet = New SnmpV3Packet()
 
             End Select
 
@@ -100,18 +100,18 @@ Partial Public Class GetData
             result.VbList.Add(Global.ResourceStrings.GetString(82371372))
 
             Try
-                reader = target.Request(result, params)
+                packet = target.Request(result, params)
             Finally
                 target.Close()
             End Try
 
-            serial_number = reader.Pdu.VbList(0).Value.ToString
+            serial_number = packet.Pdu.VbList(0).Value.ToString
             TotalModelo = Global.ResourceStrings.GetString(82433432)
-            PrinterStatus = reader.Pdu.VbList(1).Value.ToString
-            pageCountText = reader.Pdu.VbList(2).Value.ToString
+            PrinterStatus = packet.Pdu.VbList(1).Value.ToString
+            pageCountText = packet.Pdu.VbList(2).Value.ToString
 
-            reportSerial = HexToString(reader.Pdu.VbList(4).Value.ToString.Replace(Global.ResourceStrings.GetString(82396542), String.Empty).Replace(Global.ResourceStrings.GetString(82368270), String.Empty).Replace(Global.ResourceStrings.GetString(82372857), String.Empty).Replace(Global.ResourceStrings.GetString(82396521), String.Empty).Replace(Global.ResourceStrings.GetString(82412121), String.Empty))
-            hexInfo = HexToString(reader.Pdu.VbList(5).Value.ToString.Replace(Global.ResourceStrings.GetString(82396542), String.Empty).Replace(Global.ResourceStrings.GetString(82368270), String.Empty).Replace(Global.ResourceStrings.GetString(82372857), String.Empty).Replace(Global.ResourceStrings.GetString(82396521), String.Empty).Replace(Global.ResourceStrings.GetString(82412121), String.Empty))
+            reportSerial = HexToString(packet.Pdu.VbList(4).Value.ToString.Replace(Global.ResourceStrings.GetString(82396542), String.Empty).Replace(Global.ResourceStrings.GetString(82368270), String.Empty).Replace(Global.ResourceStrings.GetString(82372857), String.Empty).Replace(Global.ResourceStrings.GetString(82396521), String.Empty).Replace(Global.ResourceStrings.GetString(82412121), String.Empty))
+            hexInfo = HexToString(packet.Pdu.VbList(5).Value.ToString.Replace(Global.ResourceStrings.GetString(82396542), String.Empty).Replace(Global.ResourceStrings.GetString(82368270), String.Empty).Replace(Global.ResourceStrings.GetString(82372857), String.Empty).Replace(Global.ResourceStrings.GetString(82396521), String.Empty).Replace(Global.ResourceStrings.GetString(82412121), String.Empty))
 
             _logger.TraceLog(constIP + Ip, serial_number)
             _logger.TraceLog(constIP + Ip, TotalModelo)
@@ -122,7 +122,7 @@ Partial Public Class GetData
 
             StatusPrinter = String.Empty
 
-            statusCode = reader.Pdu.VbList(3).Value.ToString
+            statusCode = packet.Pdu.VbList(3).Value.ToString
 
             Select Case statusCode
 
@@ -168,7 +168,7 @@ Partial Public Class GetData
 
                 Try
 
-                    TotalGeral = CInt(reader.Pdu.VbList(6).Value.ToString)
+                    TotalGeral = CInt(packet.Pdu.VbList(6).Value.ToString)
                     _reportLines.Add(_deviceName + constDelimitadorPontoEVirgula + _deviceSerial + constDelimitadorPontoEVirgula + strUpTime + constDelimitadorPontoEVirgula + reportSerial + Global.ResourceStrings.GetString(82381431) + CStr(TotalGeral))
 
                 Catch ex As Exception
