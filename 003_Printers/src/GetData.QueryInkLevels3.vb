@@ -19,7 +19,7 @@ Partial Public Class GetData
         _logger.TraceLog(Resources.Texts.TRACE_LOG_STARTING_COLLECTION & ip, Resources.Texts.TRACE_LOG_FUNCTION_GET_DATA_BY_SNMP)
 
         'Variáveis necessárias para endereçamento do alvo da consulta
-        Dim disp As Object
+        Dim packet As Object
         Dim ipaddr As SnmpSharpNet.IpAddress
         Dim Target As UdpTarget
         Dim consulta As Pdu
@@ -74,13 +74,13 @@ Partial Public Class GetData
             Select Case ver.ToUpper().Trim()
                 Case "V1"
                     aparam.Version = SnmpVersion.Ver1
-                    disp = New SnmpV1Packet
+                    packet = New SnmpV1Packet
                 Case "V2"
                     aparam.Version = SnmpVersion.Ver2
-                    disp = New SnmpV2Packet
+                    packet = New SnmpV2Packet
                 Case "V3"
                     aparam.Version = SnmpVersion.Ver3
-                    disp = New SnmpV3Packet
+                    packet = New SnmpV3Packet
             End Select
 
             'Define a Classe de endereço
@@ -100,18 +100,18 @@ Partial Public Class GetData
 
             'Estabelece sessão SNMP para o alvo e resgata o PDU de retorno da consulta
             Try
-                disp = Target.Request(consulta, aparam)
+                packet = Target.Request(consulta, aparam)
             Finally
                 Target.Close()
             End Try
 
             'Identificação do Equipamento
-            modeloResult = disp.GetVbList.Item(0).ToString
+            modeloResult = packet.GetVbList.Item(0).ToString
             printerBrand = ResourceStrings.GetString(82433432)
-            machineType = disp.GetVbList.Item(1).ToString
-            scannerType = disp.GetVbList.Item(2).ToString
-            valorAtribuido = HexToString(disp.GetVbList.Item(4).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            hexInfo = HexToString(disp.GetVbList.Item(5).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            machineType = packet.GetVbList.Item(1).ToString
+            scannerType = packet.GetVbList.Item(2).ToString
+            valorAtribuido = HexToString(packet.GetVbList.Item(4).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            hexInfo = HexToString(packet.GetVbList.Item(5).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             _logger.TraceLog(Resources.Texts.TRACE_LOG_STARTING_COLLECTION & ip, modeloResult)
             _logger.TraceLog(Resources.Texts.TRACE_LOG_STARTING_COLLECTION & ip, printerBrand)
@@ -122,7 +122,7 @@ Partial Public Class GetData
 
             valor = String.Empty
 
-            Select Case disp.GetVbList.Item(3).ToString
+            Select Case packet.GetVbList.Item(3).ToString
                 Case ResourceStrings.GetString(82437027)
                     valor = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
