@@ -26,7 +26,7 @@ Partial Public Class GetData
             Dim pvBaseColorCounter As Integer
             Dim pvTonerLowBlack As Integer
             Dim pvTonerLowColor As Integer
-            Dim pvContext As Object
+            Dim packet As Object
             Dim pvTargetResponse As SnmpSharpNet.Pdu
             Dim pvTargetBrand As String
             Dim pvBW As Integer
@@ -63,13 +63,13 @@ Partial Public Class GetData
             Select Case pvSnmpVersion.ToUpper().Trim()
                 Case ResourceStrings.GetString(82414588)
                     param.Version = SnmpSharpNet.SnmpVersion.Ver1
-                    pvContext = New SnmpSharpNet.SnmpV1Packet()
+                    packet = New SnmpSharpNet.SnmpV1Packet()
                 Case ResourceStrings.GetString(82414568)
                     param.Version = SnmpSharpNet.SnmpVersion.Ver2
-                    pvContext = New SnmpSharpNet.SnmpV2Packet()
+                    packet = New SnmpSharpNet.SnmpV2Packet()
                 Case ResourceStrings.GetString(82414564)
                     param.Version = SnmpSharpNet.SnmpVersion.Ver3
-                    pvContext = New SnmpSharpNet.SnmpV3Packet()
+                    packet = New SnmpSharpNet.SnmpV3Packet()
             End Select
 
             Dim pvIpAddress As New SnmpSharpNet.IpAddress(pvPrinterIPaddress)
@@ -86,16 +86,16 @@ Partial Public Class GetData
             pvTargetResponse.VbList.Add(ResourceStrings.GetString(82371372))
             pvTargetResponse.VbList.Add(ResourceStrings.GetString(82314850))
             Try
-                pvContext = pvTarget.Request(pvTargetResponse, param)
+                packet = pvTarget.Request(pvTargetResponse, param)
             Finally
                 pvTarget.Close()
             End Try
-            pvPrinterModel = CallByName(CallByName(CallByName(pvContext, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            pvPrinterModel = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             pvPrinterPrefix = ResourceStrings.GetString(82433432)
-            pvSerialNumber = CallByName(CallByName(CallByName(pvContext, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            pvPrinterLife = CallByName(CallByName(CallByName(pvContext, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            pvTonerLifeBlack = HexToString(CallByName(CallByName(CallByName(pvContext, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            pvTonerLifeColor = HexToString(CallByName(CallByName(CallByName(pvContext, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            pvSerialNumber = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            pvPrinterLife = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            pvTonerLifeBlack = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            pvTonerLifeColor = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             _logger.TraceLog(ResourceStrings.GetString(82318265) & pvPrinterIPaddress, pvPrinterModel)
             _logger.TraceLog(ResourceStrings.GetString(82318265) & pvPrinterIPaddress, pvPrinterPrefix)
@@ -105,7 +105,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82318265) & pvPrinterIPaddress, pvTonerLifeColor)
 
             pvTargetBrand = String.Empty
-            Select Case CallByName(CallByName(CallByName(pvContext, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString()
+            Select Case CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 Case ResourceStrings.GetString(82437027)
                     pvTargetBrand = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
