@@ -52,20 +52,20 @@ Partial Public Class GetData
             _reportLines.Clear()
             _detailLines.Clear()
 
-            Dim RET As Object
+            Dim packet As Object
             ' Version is trimmed and upper-cased before matching, so case and surrounding spaces
             ' in the setting don't matter. If no case matches, the agent parameters keep the
             ' version they were constructed with.
             Select Case Version.ToUpper.Trim
                 Case ResourceStrings.GetString(82414588)
                     _AgentParameters.Version = SnmpSharpNet.SnmpVersion.Ver1
-                    RET = New SnmpSharpNet.SnmpV1Packet
+                    packet = New SnmpSharpNet.SnmpV1Packet
                 Case ResourceStrings.GetString(82414568)
                     _AgentParameters.Version = SnmpSharpNet.SnmpVersion.Ver2
-                    RET = New SnmpSharpNet.SnmpV2Packet
+                    packet = New SnmpSharpNet.SnmpV2Packet
                 Case ResourceStrings.GetString(82414564)
                     _AgentParameters.Version = SnmpSharpNet.SnmpVersion.Ver3
-                    RET = New SnmpSharpNet.SnmpV3Packet
+                    packet = New SnmpSharpNet.SnmpV3Packet
             End Select
 
             ip_addr = New IpAddress(IP)
@@ -91,7 +91,7 @@ Partial Public Class GetData
 
             'make SNMP request
             Try
-                RET = _UdpTarget.Request(_Pdu, _AgentParameters)
+                packet = _UdpTarget.Request(_Pdu, _AgentParameters)
             Finally
                 _UdpTarget.Close()
             End Try
@@ -99,25 +99,25 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, ResourceStrings.GetString(82339106))
 
             Dim StatusSNMP As String
-            ' RET is typed Object, so the response is read through CallByName with member names
+            ' packet is typed Object, so the response is read through CallByName with member names
             ' held in resource strings; a wrong name only fails at run time.
-            StatusSNMP = CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            StatusSNMP = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, StatusSNMP)
 
             ' Brand and model come from a fixed resource string, not from the response.
             MP_BrandAndModel = ResourceStrings.GetString(82335435)
             _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, MP_BrandAndModel)
 
-            NumPage = CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            NumPage = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
             _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, NumPage)
 
-            NumPageIncr = CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            NumPageIncr = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString
             _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, NumPageIncr)
 
             ' SystemDescription stays empty when the returned value matches none of the five known
             ' values, and is then traced and written empty.
             SystemDescription = String.Empty
-            SystemDescriptionSNMP = CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            SystemDescriptionSNMP = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
             Select Case SystemDescriptionSNMP
                 Case ResourceStrings.GetString(82437027)
@@ -133,7 +133,7 @@ Partial Public Class GetData
             End Select
             _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, SystemDescription)
 
-            DateStartSNMP = CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            DateStartSNMP = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
             _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, DateStartSNMP)
 
             ' The serial number comes from a separate query, not from the batched request above.
@@ -142,10 +142,10 @@ Partial Public Class GetData
 
             ' Every occurrence of a resource substring is removed from the raw value before
             ' HexToString converts it.
-            MP_BlackAndWhite = HexToString(CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            MP_BlackAndWhite = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
             _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, MP_BlackAndWhite)
 
-            MP_Colored = HexToString(CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            MP_Colored = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
             _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, MP_Colored)
 
             _logger.TraceLog(ResourceStrings.GetString(82344050) & IP, ResourceStrings.GetString(82339559))
@@ -324,17 +324,17 @@ Partial Public Class GetData
             _reportLines.Clear()
             _detailLines.Clear()
 
-            Dim RET As Object
+            Dim packet As Object
             Select Case Version.ToUpper.Trim
                 Case ResourceStrings.GetString(82414588)
                     _AgentParameters.Version = SnmpSharpNet.SnmpVersion.Ver1
-                    RET = New SnmpSharpNet.SnmpV1Packet
+                    packet = New SnmpSharpNet.SnmpV1Packet
                 Case ResourceStrings.GetString(82414568)
                     _AgentParameters.Version = SnmpSharpNet.SnmpVersion.Ver2
-                    RET = New SnmpSharpNet.SnmpV2Packet
+                    packet = New SnmpSharpNet.SnmpV2Packet
                 Case ResourceStrings.GetString(82414564)
                     _AgentParameters.Version = SnmpSharpNet.SnmpVersion.Ver3
-                    RET = New SnmpSharpNet.SnmpV3Packet
+                    packet = New SnmpSharpNet.SnmpV3Packet
             End Select
 
             ip_addr = New IpAddress(IP)
@@ -353,7 +353,7 @@ Partial Public Class GetData
             _Pdu.VbList.Add(ResourceStrings.GetString(82436187))
 
             Try
-                RET = _UdpTarget.Request(_Pdu, _AgentParameters)
+                packet = _UdpTarget.Request(_Pdu, _AgentParameters)
             Finally
                 _UdpTarget.Close()
             End Try
@@ -361,20 +361,20 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, ResourceStrings.GetString(82339106))
 
             Dim StatusSNMP As String
-            StatusSNMP = CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            StatusSNMP = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, StatusSNMP)
 
             MP_BrandAndModel = ResourceStrings.GetString(82335435)
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, MP_BrandAndModel)
 
-            NumPage = CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            NumPage = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, NumPage)
 
-            NumPageIncr = CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            NumPageIncr = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, NumPageIncr)
 
             SystemDescription = String.Empty
-            SystemDescriptionSNMP = CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            SystemDescriptionSNMP = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
             Select Case SystemDescriptionSNMP
                 Case ResourceStrings.GetString(82437027)
@@ -390,16 +390,16 @@ Partial Public Class GetData
             End Select
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, SystemDescription)
 
-            DateStartSNMP = CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
+            DateStartSNMP = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, DateStartSNMP)
 
             SerialNumber = QueryValueText(IP, ReadCommunity, Version, ResourceStrings.GetString(82339095))
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, SerialNumber)
 
-            MP_BlackAndWhite = HexToString(CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            MP_BlackAndWhite = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, MP_BlackAndWhite)
 
-            MP_Colored = HexToString(CallByName(CallByName(CallByName(RET, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
+            MP_Colored = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, MP_Colored)
 
             _logger.TraceLog(ResourceStrings.GetString(82344037) & IP, ResourceStrings.GetString(82339559))
