@@ -17,7 +17,7 @@ Partial Public Class GetData
         Try
             Dim printer_alert As String
             Dim command_sts, reponse_error_printer, printer_machine_model, printer_serial, installado, Ghostscript As String
-            Dim itemptr1, os As Object
+            Dim itemptr1, packet As Object
             Dim counter_total, counter_total_b, counter_total_c, counter_total_copy, counter_total_faxes, counter_total_v As Integer
             Dim tots As String
             Dim ArrayListTOTS As ArrayList
@@ -36,13 +36,13 @@ Partial Public Class GetData
             Select Case version.ToUpper.Trim
                 Case "V1"
                     param.Version = SnmpVersion.Ver1
-                    os = New SnmpV1Packet
+                    packet = New SnmpV1Packet
                 Case "V2"
                     param.Version = SnmpVersion.Ver2
-                    os = New SnmpV2Packet
+                    packet = New SnmpV2Packet
                 Case "V3"
                     param.Version = SnmpVersion.Ver3
-                    os = New SnmpV3Packet
+                    packet = New SnmpV3Packet
             End Select
             Dim IPAddr As New SnmpSharpNet.IpAddress(ip)
             ' Port 161, 2000 ms timeout, 1 retry, so an unreachable device costs a few seconds
@@ -62,16 +62,16 @@ Partial Public Class GetData
             ' Only SnmpException is caught by the outer handler. A missing reply value or
             ' another exception type thrown before the inner Try leaves this method unhandled.
             Try
-                os = Target.Request(request_pdu, param)
+                packet = Target.Request(request_pdu, param)
             Finally
                 Target.Close()
             End Try
-            printer_machine_model = os.Pdu.VbList(0).Value.ToString
+            printer_machine_model = packet.Pdu.VbList(0).Value.ToString
             Ghostscript = ResourceStrings.GetString(82433432)
-            printer_serial = os.Pdu.VbList(1).Value.ToString
-            installado = os.Pdu.VbList(2).Value.ToString
-            command_sts = HexToString(os.Pdu.VbList(4).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            reponse_error_printer = HexToString(os.Pdu.VbList(5).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            printer_serial = packet.Pdu.VbList(1).Value.ToString
+            installado = packet.Pdu.VbList(2).Value.ToString
+            command_sts = HexToString(packet.Pdu.VbList(4).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            reponse_error_printer = HexToString(packet.Pdu.VbList(5).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             _logger.TraceLog("[HP] SNMP: " & ip, printer_machine_model)
             _logger.TraceLog("[HP] SNMP: " & ip, Ghostscript)
@@ -83,7 +83,7 @@ Partial Public Class GetData
             printer_alert = String.Empty
             ' Only five status values map to an alert text; any other value leaves
             ' printer_alert empty.
-            Select Case os.Pdu.VbList(3).Value.ToString
+            Select Case packet.Pdu.VbList(3).Value.ToString
                 Case ResourceStrings.GetString(82437027)
                     printer_alert = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
