@@ -259,7 +259,7 @@ Partial Public Class GetData
     Public Sub LexmarkGetCounters_sheets(Endereco As String, VerSNMP As String, Comunidade As String, Revenda As String, ClienteRevenda As String, Atualizacao As String, SerialNumber As String)
 
         Try
-            Dim oValue As Object
+            Dim packet As Object
 
             ' Prepare agent community based on version
             Dim Community As OctetString = New OctetString(Comunidade)
@@ -274,15 +274,15 @@ Partial Public Class GetData
                     objAgentParameters.Version = SnmpVersion.Ver1
                     ' The packet assigned here is replaced by the Request result. Only the Version
                     ' setting carries into the walk.
-                    oValue = New SnmpV1Packet()
+                    packet = New SnmpV1Packet()
 
                 Case ResourceStrings.GetString(82414568)
                     objAgentParameters.Version = SnmpVersion.Ver2
-                    oValue = New SnmpV2Packet()
+                    packet = New SnmpV2Packet()
 
                 Case ResourceStrings.GetString(82414564)
                     objAgentParameters.Version = SnmpVersion.Ver3
-                    oValue = New SnmpV3Packet()
+                    packet = New SnmpV3Packet()
 
             End Select
 
@@ -303,13 +303,13 @@ Partial Public Class GetData
 
 
                 pdu.VbList.Add(strOID)
-                oValue = objtarget.Request(pdu, objAgentParameters)
+                packet = objtarget.Request(pdu, objAgentParameters)
 
-                ' oValue is declared Object, so Pdu and VbList are resolved by late binding at run
+                ' packet is declared Object, so Pdu and VbList are resolved by late binding at run
                 ' time.
-                If oValue.Pdu.VbList(0).Oid.ToString().StartsWith(ResourceStrings.GetString(82562203)) Then
+                If packet.Pdu.VbList(0).Oid.ToString().StartsWith(ResourceStrings.GetString(82562203)) Then
 
-                    Dim parts As String() = oValue.Pdu.VbList(0).Oid.ToString().Split(".")
+                    Dim parts As String() = packet.Pdu.VbList(0).Oid.ToString().Split(".")
                     ' The last OID segment is the row index. It is appended to two other column
                     ' prefixes so the count and status read belong to the same row.
                     Dim ultimo As String = parts(parts.Count - 1)
@@ -321,7 +321,7 @@ Partial Public Class GetData
 
                         ' Value is the counter type code of this row. A non-numeric value makes
                         ' CInt throw, and the row is skipped by the Catch below.
-                        Dim type As String = LexmarkCountersGetType(CInt(oValue.Pdu.VbList(0).Value.ToString()), status)
+                        Dim type As String = LexmarkCountersGetType(CInt(packet.Pdu.VbList(0).Value.ToString()), status)
 
 
                         ' Only rows of column value 1 with status 5 are recorded.
@@ -335,7 +335,7 @@ Partial Public Class GetData
 
                 End If
 
-                strOID = oValue.Pdu.VbList(0).Oid.ToString()
+                strOID = packet.Pdu.VbList(0).Oid.ToString()
 
                 ' Clearing is needed so each request carries only the current OID. Without it the
                 ' first varbind would stay the starting OID, the reply's first entry would never
@@ -353,7 +353,7 @@ Partial Public Class GetData
 
         Try
             Dim lexmarkGetCounters_PrintCount As Integer
-            Dim oValue As Object
+            Dim packet As Object
 
             ' Prepare agent community based on version
             Dim Community As OctetString = New OctetString(Comunidade)
@@ -366,15 +366,15 @@ Partial Public Class GetData
 
                 Case ResourceStrings.GetString(82414588)
                     objAgentParameters.Version = SnmpVersion.Ver1
-                    oValue = New SnmpV1Packet()
+                    packet = New SnmpV1Packet()
 
                 Case ResourceStrings.GetString(82414568)
                     objAgentParameters.Version = SnmpVersion.Ver2
-                    oValue = New SnmpV2Packet()
+                    packet = New SnmpV2Packet()
 
                 Case ResourceStrings.GetString(82414564)
                     objAgentParameters.Version = SnmpVersion.Ver3
-                    oValue = New SnmpV3Packet()
+                    packet = New SnmpV3Packet()
 
             End Select
 
@@ -397,11 +397,11 @@ Partial Public Class GetData
             ' table prefix.
             While strOID.StartsWith(ResourceStrings.GetString(82562203))
                 pdu.VbList.Add(strOID)
-                oValue = objtarget.Request(pdu, objAgentParameters)
+                packet = objtarget.Request(pdu, objAgentParameters)
 
-                If oValue.Pdu.VbList(0).Oid.ToString().StartsWith(ResourceStrings.GetString(82562203)) Then
+                If packet.Pdu.VbList(0).Oid.ToString().StartsWith(ResourceStrings.GetString(82562203)) Then
 
-                    Dim parts As String() = oValue.Pdu.VbList(0).Oid.ToString().Split(".")
+                    Dim parts As String() = packet.Pdu.VbList(0).Oid.ToString().Split(".")
                     Dim ultimo As String = parts(parts.Count - 1)
 
                     ' A failure reading one row drops only that row. The walk continues with the
@@ -410,7 +410,7 @@ Partial Public Class GetData
                         Dim cont As Integer = QueryValueInt(Endereco, Comunidade, VerSNMP, ResourceStrings.GetString(82562173) & ultimo)
                         Dim status As Integer = QueryValueInt(Endereco, Comunidade, VerSNMP, ResourceStrings.GetString(82562131) & ultimo)
 
-                        Dim type As String = LexmarkCountersGetType(CInt(oValue.Pdu.VbList(0).Value.ToString()), status)
+                        Dim type As String = LexmarkCountersGetType(CInt(packet.Pdu.VbList(0).Value.ToString()), status)
 
                         ' Every row is written individually, including suffixed ones. The four
                         ' summary lines after the loop are extra.
@@ -441,7 +441,7 @@ Partial Public Class GetData
 
                 End If
 
-                strOID = oValue.Pdu.VbList(0).Oid.ToString()
+                strOID = packet.Pdu.VbList(0).Oid.ToString()
 
                 pdu.VbList.Clear()
             End While
