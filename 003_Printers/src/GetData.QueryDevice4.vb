@@ -19,7 +19,7 @@ Partial Public Class GetData
         Try
 
             Dim p As Pdu
-            Dim v As Object
+            Dim packet As Object
 
             Dim secName As OctetString
 
@@ -67,13 +67,13 @@ Partial Public Class GetData
             Select Case ThreadVersion.ToUpper.Trim
                 Case cdSnmpV1
                     param.Version = SnmpVersion.Ver1
-                    v = New SnmpV1Packet
+                    packet = New SnmpV1Packet
                 Case cdSnmpV2
                     param.Version = SnmpVersion.Ver2
-                    v = New SnmpV2Packet
+                    packet = New SnmpV2Packet
                 Case cdSnmpV3
                     param.Version = SnmpVersion.Ver3
-                    v = New SnmpV3Packet
+                    packet = New SnmpV3Packet
             End Select
 
             Dim target As New IpAddress(ThreadValue)
@@ -106,19 +106,19 @@ Partial Public Class GetData
             p.VbList.Add(cdOid_prtMarkerSuppliesMarkerDescriptionJ)
 
             Try
-                v = d.Request(p, param)
+                packet = d.Request(p, param)
             Finally
                 d.Close()
             End Try
 
-            system_description = v.Pdu.VbList(0).Value.ToString
+            system_description = packet.Pdu.VbList(0).Value.ToString
             object_family = cdv_FamilyHewlett
-            ip = v.Pdu.VbList(1).Value.ToString
-            serial_number = v.Pdu.VbList(2).Value.ToString
+            ip = packet.Pdu.VbList(1).Value.ToString
+            serial_number = packet.Pdu.VbList(2).Value.ToString
             bl = String.Empty
 
             ' A value matching none of the cases leaves bl empty.
-            Select Case v.Pdu.VbList(3).Value.ToString
+            Select Case packet.Pdu.VbList(3).Value.ToString
                 Case cdv_Warning
                     bl = ResourceStrings.GetString(82436987)
                 Case cdv_Critical
@@ -131,20 +131,20 @@ Partial Public Class GetData
                     bl = ResourceStrings.GetString(82436943)
             End Select
 
-            a = v.Pdu.VbList(4).Value.ToString
+            a = packet.Pdu.VbList(4).Value.ToString
 
-            Dim step_01 As String = v.Pdu.VbList(5).Value.ToString
+            Dim step_01 As String = packet.Pdu.VbList(5).Value.ToString
 
             ' Spaces are stripped so the space-separated hex pairs reach HexToString as one run,
             ' e.g. "41 42" becomes "4142".
-            c1 = HexToString(v.Pdu.VbList(6).Value.ToString.Replace(cdSpace, String.Empty))
-            c2 = HexToString(v.Pdu.VbList(7).Value.ToString.Replace(cdSpace, String.Empty))
+            c1 = HexToString(packet.Pdu.VbList(6).Value.ToString.Replace(cdSpace, String.Empty))
+            c2 = HexToString(packet.Pdu.VbList(7).Value.ToString.Replace(cdSpace, String.Empty))
 
             ' c, c4 and c5 must be numeric text, or CInt throws outside the inner handlers.
-            c = CInt(v.Pdu.VbList(8).Value.ToString)
+            c = CInt(packet.Pdu.VbList(8).Value.ToString)
 
-            Dim c4 As Integer = CInt(v.Pdu.VbList(9).Value.ToString)
-            Dim c5 As Integer = CInt(v.Pdu.VbList(10).Value.ToString)
+            Dim c4 As Integer = CInt(packet.Pdu.VbList(9).Value.ToString)
+            Dim c5 As Integer = CInt(packet.Pdu.VbList(10).Value.ToString)
 
             _reportLines.Add(_deviceName & cdChar_Pipe & _deviceSerial & cdChar_Pipe & scan_start & cdChar_Pipe & a & cdStr_ObjectName & CStr(c))
             _reportLines.Add(_deviceName & cdChar_Pipe & _deviceSerial & cdChar_Pipe & scan_start & cdChar_Pipe & a & cdStr_OId & CStr(c4))
@@ -186,8 +186,8 @@ Partial Public Class GetData
                 Dim ink_color As String = String.Empty
 
                 ' Pipes are removed because the pipe separates fields in the detail line.
-                ik_descricao = v.Pdu.VbList(11).Value.ToString.Replace(cdChar_Pipe, String.Empty)
-                ik_max_capacidade = CInt(v.Pdu.VbList(12).Value.ToString)
+                ik_descricao = packet.Pdu.VbList(11).Value.ToString.Replace(cdChar_Pipe, String.Empty)
+                ik_max_capacidade = CInt(packet.Pdu.VbList(12).Value.ToString)
 
                 ink_color = _dh.Color_Black
                 serial = String.Empty
@@ -199,8 +199,8 @@ Partial Public Class GetData
 
                 SaveSupplyLevel(_deviceName, _deviceSerial, date_scan, system_description, object_family, a, _dh.Ink_Cartridge, _dh.Color_Black, ik_descricao, c, serial_doc, ik_max_capacidade)
 
-                ik_descricao = v.Pdu.VbList(13).Value.ToString.Replace(cdChar_Pipe, String.Empty)
-                ik_max_capacidade = CInt(v.Pdu.VbList(14).Value.ToString)
+                ik_descricao = packet.Pdu.VbList(13).Value.ToString.Replace(cdChar_Pipe, String.Empty)
+                ik_max_capacidade = CInt(packet.Pdu.VbList(14).Value.ToString)
 
                 ink_color = _dh.Color_Cyan
                 serial = String.Empty
@@ -210,8 +210,8 @@ Partial Public Class GetData
 
                 SaveSupplyLevel(_deviceName, _deviceSerial, date_scan, system_description, object_family, a, _dh.Ink_Cartridge, _dh.Color_Cyan, ik_descricao, c5, serial_doc, ik_max_capacidade)
 
-                ik_descricao = v.Pdu.VbList(15).Value.ToString.Replace(cdChar_Pipe, String.Empty)
-                ik_max_capacidade = CInt(v.Pdu.VbList(16).Value.ToString)
+                ik_descricao = packet.Pdu.VbList(15).Value.ToString.Replace(cdChar_Pipe, String.Empty)
+                ik_max_capacidade = CInt(packet.Pdu.VbList(16).Value.ToString)
 
                 ink_color = _dh.Color_Magenta
                 serial = String.Empty
@@ -221,8 +221,8 @@ Partial Public Class GetData
 
                 SaveSupplyLevel(_deviceName, _deviceSerial, date_scan, system_description, object_family, a, _dh.Ink_Cartridge, _dh.Color_Magenta, ik_descricao, c5, serial_doc, ik_max_capacidade)
 
-                ik_descricao = v.Pdu.VbList(17).Value.ToString.Replace(cdChar_Pipe, String.Empty)
-                ik_max_capacidade = CInt(v.Pdu.VbList(18).Value.ToString)
+                ik_descricao = packet.Pdu.VbList(17).Value.ToString.Replace(cdChar_Pipe, String.Empty)
+                ik_max_capacidade = CInt(packet.Pdu.VbList(18).Value.ToString)
 
                 ink_color = _dh.Color_Yellow
                 serial = String.Empty
