@@ -21,7 +21,7 @@ Partial Public Class GetData
     ''' read back by fixed position, so the response indexes depend on the order of the OIDs added
     ''' below.
     ''' </summary>
-    Private Sub QueryDevice10(ByVal ip As String, ByVal community As String, ByVal v As String, ByVal be As Boolean)
+    Private Sub QueryDevice10(ByVal ip As String, ByVal community As String, ByVal version As String, ByVal be As Boolean)
         Try
             Dim strName, strDate, strModelo, strError, strVersion As String
             Dim intPaginas, intFuser, intVT As Integer
@@ -50,8 +50,8 @@ Partial Public Class GetData
             _detailLines.Clear()
 
             ' The version text is upper-cased and trimmed first, so surrounding spaces and letter
-            ' case in v do not affect the match.
-            Select Case v.ToUpper().Trim()
+            ' case in version do not affect the match.
+            Select Case version.ToUpper().Trim()
                 Case ResourceStrings.GetString(82414588)
                     aparam.Version = SnmpSharpNet.SnmpVersion.Ver1
                     objResponse = New SnmpSharpNet.SnmpV1Packet
@@ -158,7 +158,7 @@ Partial Public Class GetData
 
                 ' This total comes from two separate Get requests whose values are added, e.g.
                 ' 1200 + 300 gives 1500.
-                intVT = QueryValueInt(ip, community, v, ResourceStrings.GetString(82347338)) + QueryValueInt(ip, community, v, ResourceStrings.GetString(82353514))
+                intVT = QueryValueInt(ip, community, version, ResourceStrings.GetString(82347338)) + QueryValueInt(ip, community, version, ResourceStrings.GetString(82353514))
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ms & ResourceStrings.GetString(82438990) & strModelo & ResourceStrings.GetString(82437485) & intVT)
 
 
@@ -200,13 +200,13 @@ Partial Public Class GetData
 
             ' These run outside the inner handlers, so they run even when the counter or detail
             ' steps failed.
-            Me.Alertas = GetDeviceAlerts(ip, community, v)
-            Me.Eventos = Me._deviceEvents.GetDeviceAlerts(ip, community, v, strModelo, _deviceName, _deviceSerial, intPaginas)
+            Me.Alertas = GetDeviceAlerts(ip, community, version)
+            Me.Eventos = Me._deviceEvents.GetDeviceAlerts(ip, community, version, strModelo, _deviceName, _deviceSerial, intPaginas)
 
             ' The XML write and the device save share one handler, so a failure in WriteXMLData
             ' also skips SaveDeviceInfo.
             Try
-                WriteXMLData(ip, community, v, strDate, strName, strModelo, ms)
+                WriteXMLData(ip, community, version, strDate, strName, strModelo, ms)
                 SaveInventoryReport(_deviceName, _deviceSerial, ms, strDate, strName, strModelo, ag2, oid, strStatus, Serie, strErro, ip, strVersion, ciphper, seckey)
 
             Catch ex As Exception
