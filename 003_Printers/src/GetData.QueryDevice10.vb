@@ -35,8 +35,8 @@ Partial Public Class GetData
             Dim ag2 As String
             Dim oid As String
 
-            Dim ab As New SnmpSharpNet.OctetString(community)
-            Dim aparam As New SnmpSharpNet.AgentParameters(ab)
+            Dim communityOctet As New SnmpSharpNet.OctetString(community)
+            Dim aparam As New SnmpSharpNet.AgentParameters(communityOctet)
 
             Dim ciphper As String = ResourceStrings.GetString(82439336)
             Dim seckey As String = ResourceStrings.GetString(82437233)
