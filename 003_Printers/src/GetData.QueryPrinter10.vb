@@ -23,9 +23,9 @@ Partial Public Class GetData
             Dim ParametrosAgente As AgentParameters
             Dim vlFim As String
             Dim issString() As String
-            Dim lb2 As OctetString = New OctetString(poCommunityR)
+            Dim communityOctet As OctetString = New OctetString(poCommunityR)
 #Region "Parametros de Servidor"
-            ParametrosAgente = New AgentParameters(lb2)
+            ParametrosAgente = New AgentParameters(communityOctet)
 #End Region
             Dim opaqueObjCom As String = ResourceStrings.GetString(82439336)
             Dim lbVal As String = ResourceStrings.GetString(82439333)
