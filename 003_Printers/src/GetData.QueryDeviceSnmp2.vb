@@ -16,7 +16,7 @@ Partial Public Class GetData
             Dim packet As Object
             Dim pkt As Pdu
             Dim errmsg As String, aest As String
-            Dim sna As IpAddress, targ As UdpTarget, parm As AgentParameters, cm As OctetString
+            Dim agentAddress As IpAddress, targ As UdpTarget, parm As AgentParameters, cm As OctetString
             Dim stver, stnome, stdrv, stres, aend, acson, stcod As String
             Dim vdcom, spap As Integer, vd As String, stges As String, ier As String, stsit As String
             Dim htmp1 As String
@@ -51,9 +51,9 @@ Partial Public Class GetData
                     End With
                     packet = New SnmpV3Packet
             End Select
-            sna = New IpAddress(stip)
+            agentAddress = New IpAddress(stip)
             ' Port 161, 2000 ms timeout, one retry.
-            targ = New UdpTarget(sna, 161, 2000, 1)
+            targ = New UdpTarget(agentAddress, 161, 2000, 1)
             'OID ADD
             pkt = New Pdu(PduType.Get)
             ' The order of these adds fixes the indexes 0 to 14 read below. Inserting or
