@@ -1,5 +1,5 @@
-' The two MainForm members that the code calls and that no file holds. No code says what either
-' shows or removes, so each is the smallest Sub that lets its caller run.
+' Two MainForm Subs with empty bodies: the display set-up of the options dialog and the clean-up
+' after the uninstall steps. No code says what either shows or removes.
 Partial Public NotInheritable Class MainForm
     Inherits System.Windows.Forms.Form
 
