@@ -4,7 +4,7 @@ Partial NotInheritable Class MainForm
 
     Private _configDirectory As String
     Private _secondValue As String
-    Private _firstValue As String
+    Private _subnetMask As String
     Private _mode As String
     Private _periodOption As String
     Private _selectionLabel As String

@@ -380,7 +380,7 @@ Partial Public NotInheritable Class MainForm
 
         Else
 
-            _firstValue = GetSubnetMaskTextBox().Text
+            _subnetMask = GetSubnetMaskTextBox().Text
 
             If GetNameTextBox().Text.Equals(String.Empty) Then
 
@@ -407,7 +407,7 @@ Partial Public NotInheritable Class MainForm
 
                 'Call this fn to write data into xml file
 
-                SaveEntry(_firstValue, _secondValue, _mode)
+                SaveEntry(_subnetMask, _secondValue, _mode)
                 ' The grid is cleared first because LoadEntries only appends rows.
                 RefreshGridState()
                 LoadEntries()
