@@ -3,7 +3,7 @@ Partial NotInheritable Class MainForm
     Inherits System.Windows.Forms.Form
 
     Private _configDirectory As String
-    Private _secondValue As String
+    Private _serverName As String
     Private _subnetMask As String
     Private _mode As String
     Private _periodOption As String

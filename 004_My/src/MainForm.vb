@@ -389,7 +389,7 @@ Partial Public NotInheritable Class MainForm
 
             Else
 
-                _secondValue = GetNameTextBox().Text
+                _serverName = GetNameTextBox().Text
 
                 ' If neither radio button is checked, _mode keeps its previous value, which is
                 ' Nothing before the first save.
@@ -407,7 +407,7 @@ Partial Public NotInheritable Class MainForm
 
                 'Call this fn to write data into xml file
 
-                SaveEntry(_subnetMask, _secondValue, _mode)
+                SaveEntry(_subnetMask, _serverName, _mode)
                 ' The grid is cleared first because LoadEntries only appends rows.
                 RefreshGridState()
                 LoadEntries()
