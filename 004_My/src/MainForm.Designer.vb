@@ -11,7 +11,7 @@ Partial NotInheritable Class MainForm
     Private _checkFlagA As Integer
     Private _numericValueA As Integer
     Private _selectedRowIndex As Integer
-    Private _fourthCount As Integer
+    Private _fileListRowIndex As Integer
     Private _checkFlagB As Integer
     Private _sixthText As String
     Private _checkFlagC As Integer

@@ -128,9 +128,9 @@ Partial Public NotInheritable Class MainForm
     ''' Borra archivo ya existente
     ''' </summary>
     Private Sub DeleteSelectedFile(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' _fourthCount is the row index from the last cell event and stays 0 until one arrives. A
+        ' _fileListRowIndex is the row index from the last cell event and stays 0 until one arrives. A
         ' header cell reports -1, and Item throws for that index.
-        Dim IP As String = CStr(DataGridView20.Item(0, _fourthCount).Value & StringDecoder.GetString(1055820430) & DataGridView20.Item(1, _fourthCount).Value)
+        Dim IP As String = CStr(DataGridView20.Item(0, _fileListRowIndex).Value & StringDecoder.GetString(1055820430) & DataGridView20.Item(1, _fileListRowIndex).Value)
         Dim nIP() As String = IP.Split("."c)
         ' Index 7 relies on the joined text splitting on "."c into eight parts, four from column 0
         ' and four from column 1. This makes nIP(7) the number that RefreshFileList took from the
@@ -138,7 +138,7 @@ Partial Public NotInheritable Class MainForm
         ' picks.
         Dim nomArchivo As String = nIP(0) & StringDecoder.GetString(1055820430) & nIP(1) & StringDecoder.GetString(1055820430) & nIP(2) & StringDecoder.GetString(1055820430) & nIP(3) & StringDecoder.GetString(1055820430) & nIP(7) & StringDecoder.GetString(1055825830)
         If MsgBox(StringDecoder.GetString(1055825685) &
-            DataGridView20.Item(0, _fourthCount).Value &
+            DataGridView20.Item(0, _fileListRowIndex).Value &
             StringDecoder.GetString(1055825703) & nIP(7) & StringDecoder.GetString(1055825409),
             vbQuestion & vbYesNo, StringDecoder.GetString(1055821082)) = MsgBoxResult.Yes Then
             ' A file that is already gone is skipped without a message, and the grid is still
@@ -158,7 +158,7 @@ Partial Public NotInheritable Class MainForm
     ''' selecciona una fila de archivos
     ''' </summary>
     Private Sub RememberSelectedRow(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs)
-        _fourthCount = e.RowIndex
+        _fileListRowIndex = e.RowIndex
     End Sub
 
     Private Sub OnSwClick(ByVal sender As Object, ByVal e As System.EventArgs)
