@@ -23,7 +23,7 @@ Partial NotInheritable Class MainForm
     Private _cachedValueTwo As String
     Private _checkFlagE As Integer
     Private _selectedIndexValue As Integer
-    Private _eleventhText As String
+    Private _targetPath As String
     Private _configuredName As String
     Private _settings As TextHolder
     Private _components As System.ComponentModel.IContainer

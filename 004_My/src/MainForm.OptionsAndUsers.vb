@@ -296,9 +296,9 @@ Partial Public NotInheritable Class MainForm
 
     Private Sub SelectTargetFolder(ByVal sender As Object, ByVal e As System.EventArgs)
         If CheckBox69.Checked = True Then
-            _eleventhText = My.Application.Info.DirectoryPath & StringDecoder.GetString(1055821513)
+            _targetPath = My.Application.Info.DirectoryPath & StringDecoder.GetString(1055821513)
         Else
-            _eleventhText = My.Application.Info.DirectoryPath & StringDecoder.GetString(1055823936)
+            _targetPath = My.Application.Info.DirectoryPath & StringDecoder.GetString(1055823936)
         End If
     End Sub
 

@@ -29,7 +29,7 @@ Partial Public NotInheritable Class MainForm
 
             ' Both branches write the same key and value. Writing under HKLM needs administrative
             ' rights. If it fails, the user sees a message and loading carries on with
-            ' _eleventhText left unset.
+            ' _targetPath left unset.
             ib64Bit = Environment.Is64BitOperatingSystem   'Verify whether Operating system is running 64Bit or 32Bit
 
             ' Check if registry key has been created, if not then create it
@@ -39,12 +39,12 @@ Partial Public NotInheritable Class MainForm
                 Dim iSubKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
                 addScheduledTransfer = iSubKey.CreateSubKey("TorneRo_ScheduledTransfers")
                 addScheduledTransfer.SetValue("Version", "1.41.4.2013")
-                _eleventhText = My.Application.Info.DirectoryPath & "\"
+                _targetPath = My.Application.Info.DirectoryPath & "\"
             Else
                 Dim iSubKey As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE", True)
                 addMPSAdmin = iSubKey.CreateSubKey("TorneRo_ScheduledTransfers")
                 addMPSAdmin.SetValue("Version", "1.41.4.2013")
-                _eleventhText = My.Application.Info.DirectoryPath & "\"
+                _targetPath = My.Application.Info.DirectoryPath & "\"
             End If
 
         Catch ex As Exception
