@@ -19,7 +19,7 @@ Partial NotInheritable Class MainForm
     Private _seventhText As String
     Private _eighthCount As Integer
     Private _cachedValueOne As String
-    Private _draftSecond As String
+    Private _proxyPassword As String
     Private _cachedValueTwo As String
     Private _checkFlagE As Integer
     Private _selectedIndexValue As Integer

@@ -169,7 +169,7 @@ Partial Public NotInheritable Class MainForm
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818873), _seventhText)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818862), _eighthCount)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818781), _cachedValueOne)
-            UpdateWriter.WriteElementString(StringDecoder.GetString(1055818764), _draftSecond)
+            UpdateWriter.WriteElementString(StringDecoder.GetString(1055818764), _proxyPassword)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818812), _cachedValueTwo)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055819217), _checkFlagE)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055819228), _selectedIndexValue)
@@ -239,7 +239,7 @@ Partial Public NotInheritable Class MainForm
                 vvProxyPasswordBase64 = New Secret.Cripto()
                 ' The stored value is the encrypted form. LoadSettingsFile reverses it with
                 ' Decripta using My.Computer.Name.
-                _draftSecond = vvProxyPasswordBase64.Encripta(GetTextBox33().Text.Trim)
+                _proxyPassword = vvProxyPasswordBase64.Encripta(GetTextBox33().Text.Trim)
             Else
                 ' Returning here skips the registry and file writes. The fields assigned above
                 ' already hold the new values in memory.
@@ -251,7 +251,7 @@ Partial Public NotInheritable Class MainForm
                 If GetCheckBox27().Checked Then
                     ' With both options on, the save is refused only when the user and the stored
                     ' password are both empty.
-                    If _cachedValueOne.Equals(String.Empty) And _draftSecond.Equals(String.Empty) Then
+                    If _cachedValueOne.Equals(String.Empty) And _proxyPassword.Equals(String.Empty) Then
                         MsgBox(StringDecoder.GetString(1055819049), MsgBoxStyle.Information, StringDecoder.GetString(1055821082))
                         Exit Sub
                     End If
@@ -403,9 +403,9 @@ Partial Public NotInheritable Class MainForm
             If AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText <> String.Empty Then
                 vvProxyUser = New Secret.Cripto
                 vvProxyUser.Decripta(My.Computer.Name, AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText)
-                _draftSecond = vvProxyUser.Decripta(My.Computer.Name, AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText)
+                _proxyPassword = vvProxyUser.Decripta(My.Computer.Name, AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText)
             Else
-                _draftSecond = AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText
+                _proxyPassword = AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText
             End If
 
 
@@ -415,8 +415,8 @@ Partial Public NotInheritable Class MainForm
             GetTextBox32().Text = _cachedValueTwo
             ' Both boxes get the same text, so the match check in ApplySettings passes unless the
             ' user edits one of them.
-            GetTextBox33().Text = _draftSecond
-            GetTextBox31().Text = _draftSecond
+            GetTextBox33().Text = _proxyPassword
+            GetTextBox31().Text = _proxyPassword
 
             If AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(18).InnerText.Equals(StringDecoder.GetString(1055819439)) = True Then
                 GetCheckBox63().Checked = True

@@ -120,7 +120,7 @@ Partial Public NotInheritable Class MainForm
         End Try
 
         _cachedValueOne = String.Empty
-        _draftSecond = String.Empty
+        _proxyPassword = String.Empty
         _configuredName = _settings.OutputFolder
 
         'name correction 28092012
