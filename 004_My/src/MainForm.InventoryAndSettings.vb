@@ -296,7 +296,7 @@ Partial Public NotInheritable Class MainForm
         Try
 
             Dim AppDocument As Xml.XmlDocument
-            Dim vvProxyUser As Secret.Cripto
+            Dim vvProxyPasswordBase64 As Secret.Cripto
             Dim vsXmlPath As String
 
             AppDocument = New Xml.XmlDocument
@@ -401,9 +401,9 @@ Partial Public NotInheritable Class MainForm
             ' A non-empty value is decrypted with the machine name. An empty value is taken as is,
             ' so an empty proxy password stays empty.
             If AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText <> String.Empty Then
-                vvProxyUser = New Secret.Cripto
-                vvProxyUser.Decripta(My.Computer.Name, AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText)
-                _proxyPassword = vvProxyUser.Decripta(My.Computer.Name, AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText)
+                vvProxyPasswordBase64 = New Secret.Cripto
+                vvProxyPasswordBase64.Decripta(My.Computer.Name, AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText)
+                _proxyPassword = vvProxyPasswordBase64.Decripta(My.Computer.Name, AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText)
             Else
                 _proxyPassword = AppDocument.SelectSingleNode(StringDecoder.GetString(1055821642)).ChildNodes(16).InnerText
             End If
