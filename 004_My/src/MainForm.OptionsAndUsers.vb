@@ -484,7 +484,7 @@ Partial Public NotInheritable Class MainForm
                 ' With no resolver, Load does not fetch external DTDs or entities named in the
                 ' user files.
                 SUsers.XmlResolver = Nothing
-                SUsers.Load(CStr(users(i)))
+                SUsers.Load(users(i))
                 ' Values are read by child position, not by name: children 0 to 6 feed nomUsr,
                 ' SYSRole, SYSTras, SYSDato, SYSEsta, SYSLo and SYSpw. A file with fewer children
                 ' throws into the empty Catch, which ends the whole loop. Rows added so far stay,
