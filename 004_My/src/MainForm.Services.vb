@@ -455,7 +455,7 @@ Partial Public NotInheritable Class MainForm
 
     End Sub
 
-    Public Function DecryptString(plaintext As Object) As String
+    Public Function DecryptString(ciphertext As Object) As String
         ''clave unica 
         Dim password As String = "<INVENTORY_KEY_PLACEHOLDER>"
         ''sal
@@ -468,7 +468,7 @@ Partial Public NotInheritable Class MainForm
         ''escojemos el vector de inicialización para el desencriptado simétrico
         rjndl.IV = deriveBytes.GetBytes(16)
 
-        Dim input_array As Byte() = Convert.FromBase64String(CStr(plaintext))
+        Dim input_array As Byte() = Convert.FromBase64String(CStr(ciphertext))
         Using input As New IO.MemoryStream(input_array)
             Using output As New IO.MemoryStream()
                 ''escojemos el derive del array del memorystream
