@@ -17,7 +17,7 @@ Partial NotInheritable Class MainForm
     Private _checkFlagC As Integer
     Private _checkFlagD As Integer
     Private _seventhText As String
-    Private _eighthCount As Integer
+    Private _poolPort As Integer
     Private _cachedValueOne As String
     Private _proxyPassword As String
     Private _cachedValueTwo As String

@@ -167,7 +167,7 @@ Partial Public NotInheritable Class MainForm
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818836), _checkFlagC)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818821), _checkFlagD)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818873), _seventhText)
-            UpdateWriter.WriteElementString(StringDecoder.GetString(1055818862), _eighthCount)
+            UpdateWriter.WriteElementString(StringDecoder.GetString(1055818862), _poolPort)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818781), _cachedValueOne)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818764), _proxyPassword)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818812), _cachedValueTwo)
@@ -268,7 +268,7 @@ Partial Public NotInheritable Class MainForm
             End If
 
             _selectedIndexValue = GetComboBox66().SelectedIndex
-            _eighthCount = Convert.ToInt32(PoolPortUpDown().Value)
+            _poolPort = Convert.ToInt32(PoolPortUpDown().Value)
             _seventhText = GetTextBox26().Text.Trim
 
 
