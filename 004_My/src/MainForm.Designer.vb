@@ -8,7 +8,7 @@ Partial NotInheritable Class MainForm
     Private _mode As String
     Private _periodOption As String
     Private _selectionLabel As String
-    Private _checkFlagA As Integer
+    Private _ativaImpQuebrada As Integer
     Private _numericValueA As Integer
     Private _selectedRowIndex As Integer
     Private _fileListRowIndex As Integer

@@ -160,7 +160,7 @@ Partial Public NotInheritable Class MainForm
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818998), _periodOption)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818983), DevicePoolUpDown().Value)
             ' Flags are saved as the text 1 or 0, and integers as their decimal text.
-            UpdateWriter.WriteElementString(StringDecoder.GetString(1055818896), _checkFlagA)
+            UpdateWriter.WriteElementString(StringDecoder.GetString(1055818896), _ativaImpQuebrada)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818886), _numericValueA)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818935), _checkFlagB)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818916), _sixthText)
@@ -209,9 +209,9 @@ Partial Public NotInheritable Class MainForm
                 _periodOption = StringDecoder.GetString(1055819125)
             End If
             If ifAtivaImpQuebrada().Checked.Equals(True) Then
-                _checkFlagA = 1
+                _ativaImpQuebrada = 1
             Else
-                _checkFlagA = 0
+                _ativaImpQuebrada = 0
             End If
 
             If GetCheckBox13().Checked.Equals(True) Then
