@@ -13,7 +13,7 @@ Partial NotInheritable Class MainForm
     Private _selectedRowIndex As Integer
     Private _fileListRowIndex As Integer
     Private _checkFlagB As Integer
-    Private _sixthText As String
+    Private _timeText As String
     Private _checkFlagC As Integer
     Private _checkFlagD As Integer
     Private _seventhText As String

@@ -163,7 +163,7 @@ Partial Public NotInheritable Class MainForm
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818896), _ativaImpQuebrada)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818886), _numericValueA)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818935), _checkFlagB)
-            UpdateWriter.WriteElementString(StringDecoder.GetString(1055818916), _sixthText)
+            UpdateWriter.WriteElementString(StringDecoder.GetString(1055818916), _timeText)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818836), _checkFlagC)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818821), _checkFlagD)
             UpdateWriter.WriteElementString(StringDecoder.GetString(1055818873), _seventhText)
@@ -221,7 +221,7 @@ Partial Public NotInheritable Class MainForm
             End If
             _numericValueA = Convert.ToInt32(GetNumericUpDown10().Value)
 
-            _sixthText = GetTextBox12().Text
+            _timeText = GetTextBox12().Text
 
             If GetCheckBox27().Checked Then
                 _checkFlagC = 1
