@@ -21,8 +21,8 @@ Public Class TorneRoSearchPrinters
         APP_MUTEX = New Mutex(False, NOME_MUTEX)
         ' WaitOne(0) does not block. It returns False when another process already owns the named
         ' mutex, and in that case this instance ends at once.
-        Dim APP_MUTEX_EXISTE As Boolean = APP_MUTEX.WaitOne(0, False)
-        If Not APP_MUTEX_EXISTE Then
+        Dim APP_MUTEX_OBTIDO As Boolean = APP_MUTEX.WaitOne(0, False)
+        If Not APP_MUTEX_OBTIDO Then
             APP_MUTEX.Close()
             APP_MUTEX = Nothing
             End
