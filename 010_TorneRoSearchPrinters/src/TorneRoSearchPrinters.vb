@@ -411,13 +411,13 @@ Public Class TorneRoSearchPrinters
             End If
 
             For index As Integer = 0 To ArBase.Count - 1
-                Dim IdPrinter As String = String.Empty, NetSub As String = String.Empty
+                Dim IdPrinter As String = String.Empty, Endereco As String = String.Empty
                 Dim ErrMount As String = String.Empty
                 Me.lblEndereco.Text = IO.Path.GetFileName(ArBase(index))
-                NetSub = IO.Path.GetFileName(ArBase(index))
+                Endereco = IO.Path.GetFileName(ArBase(index))
 
 
-                Dim SerialString As String = Me.Consulta.SearchNewNetworkPrinter(NetSub)
+                Dim SerialString As String = Me.Consulta.SearchNewNetworkPrinter(Endereco)
                 If Not SerialString = "" Then
                     Dim padrao As String = "\[(?<Modelo>.*?)\];\[(?<Serial>.*?)\]"
                     Dim correspondencia As Match = Regex.Match(SerialString, padrao)
@@ -426,7 +426,7 @@ Public Class TorneRoSearchPrinters
                         Dim Modelo As String = correspondencia.Groups("Modelo").Value
                         Dim Serial As String = correspondencia.Groups("Serial").Value
                         If Not Serial = "PJA" And Not Modelo = "PJA" Then
-                            Me.lstRangeLido.Items.Add(NetSub & " [" & Modelo & " | " & Serial & "]")
+                            Me.lstRangeLido.Items.Add(Endereco & " [" & Modelo & " | " & Serial & "]")
                             Me.DeviceCount = Me.DeviceCount + 1
                             Me.lblDevCount.Text = Me.DeviceCount
                         End If
@@ -445,7 +445,7 @@ Public Class TorneRoSearchPrinters
 
                 ' IdPrinter and ErrMount are never assigned in this loop, so those two columns are
                 ' written empty.
-                LogWrite.TraceLog("BASEFULL", DateMount & ";" & NetSub & ";" & IdPrinter & ";" & ErrMount)
+                LogWrite.TraceLog("BASEFULL", DateMount & ";" & Endereco & ";" & IdPrinter & ";" & ErrMount)
 
             Next
 
