@@ -250,8 +250,8 @@ Public Class TorneRoSearchPrinters
                 ' Subnet position is shown as 1-based, for example "LENDO SUBNET 1/3".
                 Me.lblSubNet.Text = "LENDO SUBNET " & CONT + 1 & "/" & SubNet.Count
                 Try
-                    Dim IP As String = SubNet(CONT).ToString
-                    Dim MaskSplit As String() = IP.Split(".")
+                    Dim SubNetRange As String = SubNet(CONT).ToString
+                    Dim MaskSplit As String() = SubNetRange.Split(".")
 
                     Dim NetSub = MaskSplit(0) & "." & MaskSplit(1) & "." & MaskSplit(2)
                     ' The fourth and fifth parts are the first and last host numbers, both
@@ -322,12 +322,12 @@ Public Class TorneRoSearchPrinters
         Me.StopRead = False
 
         Me.cmdBuscar.Enabled = False
-        Dim IP As String = cmb_Search.Text
-        Me.lblSubNet.Text = "LENDO SUBNET " & IP
+        Dim SubNetRange As String = cmb_Search.Text
+        Me.lblSubNet.Text = "LENDO SUBNET " & SubNetRange
 
 
         Try
-            Dim MaskSplit As String() = IP.Split(".")
+            Dim MaskSplit As String() = SubNetRange.Split(".")
 
             Dim NetSub = MaskSplit(0) & "." & MaskSplit(1) & "." & MaskSplit(2)
             ' If the selected name does not have five parts, or they are not numeric, the scan is
@@ -372,7 +372,7 @@ Public Class TorneRoSearchPrinters
                 End If
             Next
         Catch ex As Exception
-            MsgBox("Erro ao ler sub-rede " & IP & vbCr & ex.Message, MsgBoxStyle.Exclamation, "DOC|MPS Search Printers")
+            MsgBox("Erro ao ler sub-rede " & SubNetRange & vbCr & ex.Message, MsgBoxStyle.Exclamation, "DOC|MPS Search Printers")
             Me.cmdBuscar.Enabled = True
             Exit Sub
         End Try
