@@ -251,13 +251,13 @@ Public Class TorneRoSearchPrinters
                 Me.lblSubNet.Text = "LENDO SUBNET " & CONT + 1 & "/" & SubNet.Count
                 Try
                     Dim SubNetRange As String = SubNet(CONT).ToString
-                    Dim MaskSplit As String() = SubNetRange.Split(".")
+                    Dim RangeSplit As String() = SubNetRange.Split(".")
 
-                    Dim NetSub = MaskSplit(0) & "." & MaskSplit(1) & "." & MaskSplit(2)
+                    Dim NetSub = RangeSplit(0) & "." & RangeSplit(1) & "." & RangeSplit(2)
                     ' The fourth and fifth parts are the first and last host numbers, both
                     ' included. For "10.50", that gives Maximum 41 on the progress bar.
-                    Dim StartRange As Integer = CInt(MaskSplit(3))
-                    Dim EndRange As Integer = CInt(MaskSplit(4))
+                    Dim StartRange As Integer = CInt(RangeSplit(3))
+                    Dim EndRange As Integer = CInt(RangeSplit(4))
 
                     Me.lblSNetAtual.Text = NetSub & "." & StartRange & " > " & EndRange
 
@@ -327,13 +327,13 @@ Public Class TorneRoSearchPrinters
 
 
         Try
-            Dim MaskSplit As String() = SubNetRange.Split(".")
+            Dim RangeSplit As String() = SubNetRange.Split(".")
 
-            Dim NetSub = MaskSplit(0) & "." & MaskSplit(1) & "." & MaskSplit(2)
+            Dim NetSub = RangeSplit(0) & "." & RangeSplit(1) & "." & RangeSplit(2)
             ' If the selected name does not have five parts, or they are not numeric, the scan is
             ' abandoned here with an error message.
-            Dim StartRange As Integer = CInt(MaskSplit(3))
-            Dim EndRange As Integer = CInt(MaskSplit(4))
+            Dim StartRange As Integer = CInt(RangeSplit(3))
+            Dim EndRange As Integer = CInt(RangeSplit(4))
 
             Me.lblSNetAtual.Text = NetSub & "." & StartRange & " > " & EndRange
 
