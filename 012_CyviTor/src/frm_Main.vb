@@ -323,13 +323,13 @@ Public Class frm_Main
         ' One Process object is reused. Each Start launches the current StartInfo, and WaitForExit
         ' keeps the steps sequential.
         Dim started As New Process
-        Dim pathService = My.Application.Info.DirectoryPath & "\Utils\InstallUtil32.exe"
+        Dim pathInstallUtil = My.Application.Info.DirectoryPath & "\Utils\InstallUtil32.exe"
         Try
             started.StartInfo.UseShellExecute = True
             started.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
 
             'instala serviço
-            started.StartInfo.FileName = pathService
+            started.StartInfo.FileName = pathInstallUtil
             ' Quoted so that an install folder with spaces reaches InstallUtil as one argument.
             started.StartInfo.Arguments = Chr(34) & My.Application.Info.DirectoryPath & "\TorneRoPjaLdapService.exe" & Chr(34)
             started.Start()
