@@ -68,7 +68,7 @@ Public Class Frm_OIDHUnter
 
             Dim invokeResult As SnmpPacket
 
-            Dim OK As String = Format(DateTime.Now, "dd/MM/yyyy HH:mm:ss")
+            Dim DataHora As String = Format(DateTime.Now, "dd/MM/yyyy HH:mm:ss")
 
             ' Determina a versão SNMP
             Select Case cmb_SNMPver.Text.ToUpper.Trim
