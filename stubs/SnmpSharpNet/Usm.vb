@@ -36,7 +36,7 @@ Friend Class V3Message
         Dim tag As Byte
         message.AuthOffset = security.ReadHeader(tag, message.AuthLength)
         message.PrivParameters = security.ReadBytes(TagOctetString)
-        If (message.Flags And 2) <> 0 Then
+        If (message.Flags And FlagPriv) <> 0 Then
             message.Encrypted = reader.ReadBytes(TagOctetString)
         Else
             message.ScopedPdu = reader
