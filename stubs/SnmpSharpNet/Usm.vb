@@ -20,7 +20,7 @@ Friend Class V3Message
     ''' <summary>Reads a message; returns Nothing when it is not SNMPv3.</summary>
     Friend Shared Function Parse(ByVal data As Byte(), ByVal length As Integer) As V3Message
         Dim reader As BerReader = New BerReader(data, 0, length).ReadNested(TagSequence)
-        If reader.ReadInteger() <> 3 Then Return Nothing
+        If reader.ReadInteger() <> SnmpVersion.Ver3 Then Return Nothing
         Dim message As New V3Message()
         Dim header As BerReader = reader.ReadNested(TagSequence)
         message.MessageId = CInt(header.ReadInteger())
@@ -56,7 +56,7 @@ Friend Module Usm
         Dim header As Byte() = Constructed(TagSequence, EncodeInteger(messageId), EncodeInteger(65507), Tlv(TagOctetString, New Byte() {flags}), EncodeInteger(3))
         Dim security As Byte() = Constructed(TagSequence, Tlv(TagOctetString, engineId), EncodeInteger(boots), EncodeInteger(time),
                                              Tlv(TagOctetString, Text.Encoding.UTF8.GetBytes(userName)), Tlv(TagOctetString, New Byte(authLength - 1) {}), Tlv(TagOctetString, privParameters))
-        Return Constructed(TagSequence, EncodeInteger(3), header, Tlv(TagOctetString, security), data)
+        Return Constructed(TagSequence, EncodeInteger(SnmpVersion.Ver3), header, Tlv(TagOctetString, security), data)
     End Function
 
     Private Function NewHash(ByVal digest As AuthenticationDigests) As HashAlgorithm
