@@ -554,8 +554,7 @@ namespace PSVAgent4s
         private string PropertiesFilePath()
         {
             string LogDir = PSVAgent.PSVAgentConfig.Local.InstallLocation;
-            string LogFileName = LogDir + @"\Properties.txt";
-            return LogFileName;
+            return LogDir + @"\Properties.txt";
         }
 
         void Restart()
