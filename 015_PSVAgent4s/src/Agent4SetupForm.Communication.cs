@@ -26,7 +26,6 @@ using PSVCore.Monitor;
 using System.Xml;
 using System.Configuration.Install;
 using PSVCore.Printing;
-using PSVCore;
 using PSVCore.Botsai;
 
 namespace PSVAgent4s
