@@ -13,7 +13,7 @@ Imports TorneRo.Resources
 Partial Public Class GetData
 
 
-    Private Shared Function AcceptPrinterCertificate378(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
+    Private Shared Function AcceptPollPrinterCertificate(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
         If sslPolicyErrors = System.Net.Security.SslPolicyErrors.None Then Return True
         Dim request As System.Net.HttpWebRequest = TryCast(sender, System.Net.HttpWebRequest)
         If request Is Nothing OrElse request.Address Is Nothing Then Return False
@@ -117,7 +117,7 @@ Partial Public Class GetData
                     SyncLock _printerHosts
                         _printerHosts.Add(ip.Trim().Trim("["c, "]"c))
                     End SyncLock
-                    Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(AddressOf AcceptPrinterCertificate378)
+                    Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(AddressOf AcceptPollPrinterCertificate)
                     Dim wc As New System.Net.WebClient
                     Dim html As String = wc.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82375531))
 
