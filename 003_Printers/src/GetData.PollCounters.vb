@@ -12,7 +12,7 @@ Partial Public Class GetData
 
     Private Shared ReadOnly _trustedPrinterHosts As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
-    Private Shared Function AcceptPrinterCertificate395(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal policyErrors As SslPolicyErrors) As Boolean
+    Private Shared Function AcceptPollCountersCertificate(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal policyErrors As SslPolicyErrors) As Boolean
         If policyErrors = SslPolicyErrors.None Then Return True
         Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
         If request Is Nothing Then Return False
@@ -127,7 +127,7 @@ Partial Public Class GetData
                 SyncLock _trustedPrinterHosts
                     _trustedPrinterHosts.Add(printerAddress)
                 End SyncLock
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptPrinterCertificate395
+                System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptPollCountersCertificate
                 Dim client As System.Net.WebClient = New System.Net.WebClient
                 reply = client.DownloadString(ResourceStrings.GetString(82381403) & printerAddress & ResourceStrings.GetString(82375531))
                 reply = reply.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
