@@ -7,7 +7,7 @@ Partial Public Class GetData
 
     Private Shared ReadOnly _printerCertificateHosts As New System.Collections.Generic.HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
-    Private Shared Function AcceptPrinterCertificate412(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal policyErrors As System.Net.Security.SslPolicyErrors) As Boolean
+    Private Shared Function AcceptLegacyPrinterCertificate(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal policyErrors As System.Net.Security.SslPolicyErrors) As Boolean
 
         If policyErrors = System.Net.Security.SslPolicyErrors.None Then Return True
 
@@ -253,7 +253,7 @@ Partial Public Class GetData
 
                     End SyncLock
 
-                    System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptPrinterCertificate412
+                    System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptLegacyPrinterCertificate
 
                     Dim client As System.Net.WebClient = New System.Net.WebClient()
 
