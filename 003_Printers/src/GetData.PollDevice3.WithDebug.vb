@@ -15,7 +15,7 @@ Partial Public Class GetData
 
     Private Shared ReadOnly _deviceWebHosts As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
-    Private Shared Function ValidateDeviceCertificate406(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal errors As SslPolicyErrors) As Boolean
+    Private Shared Function ValidatePollDevice3Certificate(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal errors As SslPolicyErrors) As Boolean
         If errors = SslPolicyErrors.None Then Return True
         Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
         If request Is Nothing OrElse request.Address Is Nothing Then Return False
@@ -112,7 +112,7 @@ Partial Public Class GetData
                     End SyncLock
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidateDeviceCertificate406
+                ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidatePollDevice3Certificate
 
                 Using client As New WebClient
                     website = client.DownloadString(statusUrl)
