@@ -8,7 +8,7 @@ Partial Public Class GetData
     ''' This collects one ink device: identity strings, five cartridge samples and a waste ink
     ''' sample. It then writes XML, stores the record, and fetches alerts and events in that order.
     ''' </summary>
-    Private Sub CollectInkSupplies2(ByVal ipAddress As String, ByVal community As String, ByVal snmpPort As String)
+    Private Sub CollectInkSupplies2(ByVal ipAddress As String, ByVal community As String, ByVal snmpVersion As String)
 
         Try
             Dim pageCount As Integer
@@ -36,10 +36,10 @@ Partial Public Class GetData
 
             printerType = ResourceStrings.GetString(82384640)
 
-            modelName = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82387537))
-            Dim systemName As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82390491))
-            Dim model As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82439233))
-            Dim serial As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82442456))
+            modelName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82387537))
+            Dim systemName As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82390491))
+            Dim model As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82439233))
+            Dim serial As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442456))
 
             statusCode = String.Empty
             statusText = String.Empty
@@ -63,19 +63,19 @@ Partial Public Class GetData
             source = ResourceStrings.GetString(82390056)
             ' The argument after printerType reads the same key as source, so the two must change
             ' together.
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Ink_Cartridge, _dh.Color_Black_MB1, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Ink_Cartridge, _dh.Color_Black, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Ink_Cartridge, _dh.Color_Yellow, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Ink_Cartridge, _dh.Color_Magenta, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Ink_Cartridge, _dh.Color_Cyan, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Ink_Cartridge, _dh.Color_Black_MB1, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Ink_Cartridge, _dh.Color_Black, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Ink_Cartridge, _dh.Color_Yellow, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Ink_Cartridge, _dh.Color_Magenta, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Ink_Cartridge, _dh.Color_Cyan, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
             ' The waste container is sampled with Color_Na in place of a colour.
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Waste_Ink, _dh.Color_Na, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Waste_Ink, _dh.Color_Na, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
 
             ' This catches any exception, SnmpException included, from writing the XML or storing
             ' the record. It logs it as a storage failure and carries on, so alerts and events are
             ' still fetched. If WriteXMLData throws, StoreDeviceRecord does not run.
             Try
-                WriteXMLData(ipAddress, community, snmpPort, source, printerType, modelName, logTime)
+                WriteXMLData(ipAddress, community, snmpVersion, source, printerType, modelName, logTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -89,8 +89,8 @@ Partial Public Class GetData
             ' Alertas and Eventos are only assigned here. When an SNMP failure jumps to the
             ' handler before this point, they keep the values from the previous run, possibly of
             ' another device.
-            Alertas = GetDeviceAlerts(ipAddress, community, snmpPort)
-            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpPort, modelName, _deviceName, _deviceSerial, pageCount)
+            Alertas = GetDeviceAlerts(ipAddress, community, snmpVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, modelName, _deviceName, _deviceSerial, pageCount)
 
         Catch ex As SnmpException
             ' An SnmpException from any query ends the collection for this device. No later
@@ -111,7 +111,7 @@ Partial Public Class GetData
     ''' This follows the same steps as CollectInkSupplies2 and differs only in the printer type key,
     ''' which marks the record.
     ''' </summary>
-    Private Sub CollectInkSuppliesAlt(ByVal ipAddress As String, ByVal community As String, ByVal snmpPort As String)
+    Private Sub CollectInkSuppliesAlt(ByVal ipAddress As String, ByVal community As String, ByVal snmpVersion As String)
 
         Try
             Dim pageCount As Integer
@@ -135,10 +135,10 @@ Partial Public Class GetData
 
             printerType = ResourceStrings.GetString(82389237)
 
-            modelName = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82387537))
-            Dim systemName As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82390491))
-            Dim model As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82439233))
-            Dim serial As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82442456))
+            modelName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82387537))
+            Dim systemName As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82390491))
+            Dim model As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82439233))
+            Dim serial As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442456))
 
             statusCode = String.Empty
             statusText = String.Empty
@@ -158,17 +158,17 @@ Partial Public Class GetData
 
             pageCount = 0
             source = ResourceStrings.GetString(82390056)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Ink_Cartridge, _dh.Color_Black_MB1, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Ink_Cartridge, _dh.Color_Black, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Ink_Cartridge, _dh.Color_Yellow, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Ink_Cartridge, _dh.Color_Magenta, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Ink_Cartridge, _dh.Color_Cyan, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Waste_Ink, _dh.Color_Na, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Ink_Cartridge, _dh.Color_Black_MB1, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Ink_Cartridge, _dh.Color_Black, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Ink_Cartridge, _dh.Color_Yellow, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Ink_Cartridge, _dh.Color_Magenta, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Ink_Cartridge, _dh.Color_Cyan, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82443206), ResourceStrings.GetString(82443134), ResourceStrings.GetString(82443088), _dh.Waste_Ink, _dh.Color_Na, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
 
             ' The storage failure handling is the same as in CollectInkSupplies2: the error is
             ' logged and the alerts are still fetched.
             Try
-                WriteXMLData(ipAddress, community, snmpPort, source, printerType, modelName, logTime)
+                WriteXMLData(ipAddress, community, snmpVersion, source, printerType, modelName, logTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -178,8 +178,8 @@ Partial Public Class GetData
                 GravaLogError()
             End Try
             ' Alerts are fetched even when storing failed, but never after an SNMP failure above.
-            Alertas = GetDeviceAlerts(ipAddress, community, snmpPort)
-            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpPort, modelName, _deviceName, _deviceSerial, pageCount)
+            Alertas = GetDeviceAlerts(ipAddress, community, snmpVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, modelName, _deviceName, _deviceSerial, pageCount)
 
         Catch ex As SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -198,7 +198,7 @@ Partial Public Class GetData
     ''' counter, then samples four toners and the waste container, passing the total and the derived
     ''' mono count.
     ''' </summary>
-    Private Sub CollectTonerSupplies2(ByVal ipAddress As String, ByVal community As String, ByVal snmpPort As String)
+    Private Sub CollectTonerSupplies2(ByVal ipAddress As String, ByVal community As String, ByVal snmpVersion As String)
 
         Try
             Dim modelName As String
@@ -232,13 +232,13 @@ Partial Public Class GetData
             printerType = ResourceStrings.GetString(82389223)
 
             ' The toner model comes from a different key than the one the ink collectors use.
-            modelName = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82387172))
-            Dim systemName As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82390491))
-            Dim model As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82439233))
-            Dim serial As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82442456))
-            statusCode = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82442432))
-            QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82436187))
-            QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82436163))
+            modelName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82387172))
+            Dim systemName As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82390491))
+            Dim model As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82439233))
+            Dim serial As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442456))
+            statusCode = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442432))
+            QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82436187))
+            QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82436163))
 
             statusText = String.Empty
             ' A status code that matches no case, including an empty reply, leaves statusText
@@ -257,22 +257,22 @@ Partial Public Class GetData
             End Select
 
             source = ResourceStrings.GetString(82390056)
-            pageCount = QueryValueInt(ipAddress, community, snmpPort, ResourceStrings.GetString(82387018))
+            pageCount = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82387018))
             ' totalPages keeps the raw counter for the report lines. pageCount is the value passed
             ' to the samples and to the event lookup.
             totalPages = pageCount
-            colorPages = QueryValueInt(ipAddress, community, snmpPort, ResourceStrings.GetString(82390916))
+            colorPages = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82390916))
             ' Mono pages are derived, not read: 1200 total minus 450 colour gives 750. The result
             ' is not bounded, so a colour count above the total gives a negative mono count in the
             ' report lines and in every sample below.
             monoPages = totalPages - colorPages
             firstSum = 0
-            firstCounter = QueryValueInt(ipAddress, community, snmpPort, ResourceStrings.GetString(82390876))
-            secondCounter = QueryValueInt(ipAddress, community, snmpPort, ResourceStrings.GetString(82387450))
+            firstCounter = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82390876))
+            secondCounter = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82387450))
             secondSum = 0
-            thirdCounter = QueryValueInt(ipAddress, community, snmpPort, ResourceStrings.GetString(82386978))
-            fourthCounter = QueryValueInt(ipAddress, community, snmpPort, ResourceStrings.GetString(82387410))
-            Dim fifthCounter As Integer = QueryValueInt(ipAddress, community, snmpPort, ResourceStrings.GetString(82387216))
+            thirdCounter = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82386978))
+            fourthCounter = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82387410))
+            Dim fifthCounter As Integer = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82387216))
             ' Each sum adds two device counters, e.g. 300 + 120 gives 420. With Visual Basic's
             ' default overflow checking, a sum past Integer.MaxValue throws OverflowException, and
             ' the SnmpException handler below does not catch it.
@@ -301,16 +301,16 @@ Partial Public Class GetData
 
             ' These samples use the same three keys per slot as the ink collectors, but pair them
             ' with other colours. A colour argument should only move together with its keys.
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, monoPages, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, monoPages, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, monoPages, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, monoPages, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, monoPages, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, monoPages, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, monoPages, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, monoPages, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, monoPages, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, monoPages, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
 
             ' A storage failure here is logged without losing the counter lines already added
             ' above.
             Try
-                WriteXMLData(ipAddress, community, snmpPort, source, printerType, modelName, logTime)
+                WriteXMLData(ipAddress, community, snmpVersion, source, printerType, modelName, logTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -319,8 +319,8 @@ Partial Public Class GetData
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 GravaLogError()
             End Try
-            Alertas = GetDeviceAlerts(ipAddress, community, snmpPort)
-            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpPort, modelName, _deviceName, _deviceSerial, pageCount)
+            Alertas = GetDeviceAlerts(ipAddress, community, snmpVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, modelName, _deviceName, _deviceSerial, pageCount)
 
         Catch ex As SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -338,7 +338,7 @@ Partial Public Class GetData
     ''' This follows the same steps as CollectInkSupplies2, with its own printer type key and no
     ''' waste ink sample.
     ''' </summary>
-    Private Sub CollectInkSuppliesCompact(ByVal ipAddress As String, ByVal community As String, ByVal snmpPort As String)
+    Private Sub CollectInkSuppliesCompact(ByVal ipAddress As String, ByVal community As String, ByVal snmpVersion As String)
 
         Try
             Dim pageCount As Integer
@@ -362,10 +362,10 @@ Partial Public Class GetData
 
             printerType = ResourceStrings.GetString(82389198)
 
-            modelName = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82387537))
-            Dim systemName As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82390491))
-            Dim model As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82439233))
-            Dim serial As String = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82442456))
+            modelName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82387537))
+            Dim systemName As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82390491))
+            Dim model As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82439233))
+            Dim serial As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442456))
 
             statusCode = String.Empty
             statusText = String.Empty
@@ -385,14 +385,14 @@ Partial Public Class GetData
 
             pageCount = 0
             source = ResourceStrings.GetString(82390056)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Ink_Cartridge, _dh.Color_Black_MB1, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Ink_Cartridge, _dh.Color_Black, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Ink_Cartridge, _dh.Color_Yellow, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Ink_Cartridge, _dh.Color_Magenta, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
-            ReadSnmpSample(ipAddress, community, snmpPort, readDate, pageCount, pageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Ink_Cartridge, _dh.Color_Cyan, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Ink_Cartridge, _dh.Color_Black_MB1, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Ink_Cartridge, _dh.Color_Black, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Ink_Cartridge, _dh.Color_Yellow, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Ink_Cartridge, _dh.Color_Magenta, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
+            ReadSnmpSample(ipAddress, community, snmpVersion, readDate, pageCount, pageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Ink_Cartridge, _dh.Color_Cyan, printerType, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
 
             Try
-                WriteXMLData(ipAddress, community, snmpPort, source, printerType, modelName, logTime)
+                WriteXMLData(ipAddress, community, snmpVersion, source, printerType, modelName, logTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -401,8 +401,8 @@ Partial Public Class GetData
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 GravaLogError()
             End Try
-            Alertas = GetDeviceAlerts(ipAddress, community, snmpPort)
-            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpPort, modelName, _deviceName, _deviceSerial, pageCount)
+            Alertas = GetDeviceAlerts(ipAddress, community, snmpVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, modelName, _deviceName, _deviceSerial, pageCount)
 
         Catch ex As SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -420,7 +420,7 @@ Partial Public Class GetData
     ''' This collects only page counters. The record is stored with empty system name, serial,
     ''' status and model, because this collector does not query them.
     ''' </summary>
-    Private Sub CollectPageCounters2(ByVal ipAddress As String, ByVal community As String, ByVal snmpPort As String)
+    Private Sub CollectPageCounters2(ByVal ipAddress As String, ByVal community As String, ByVal snmpVersion As String)
 
         Try
             Dim modelName As String
@@ -436,9 +436,9 @@ Partial Public Class GetData
 
             printerType = ResourceStrings.GetString(82391414)
 
-            modelName = QueryValueText(ipAddress, community, snmpPort, ResourceStrings.GetString(82387172))
-            pageCount = QueryValueInt(ipAddress, community, snmpPort, ResourceStrings.GetString(82387072))
-            Dim secondCount As Integer = QueryValueInt(ipAddress, community, snmpPort, ResourceStrings.GetString(82387688))
+            modelName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82387172))
+            pageCount = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82387072))
+            Dim secondCount As Integer = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82387688))
             source = ResourceStrings.GetString(82390056)
 
             ' The second counter is only reported. The fallback query gets pageCount for both
@@ -448,10 +448,10 @@ Partial Public Class GetData
 
             ' This runs after the report lines are added and before the XML write, like the
             ' samples in the other collectors.
-            QueryPrinterCountersWithFallback(ipAddress, community, snmpPort, printerType, modelName, pageCount, pageCount)
+            QueryPrinterCountersWithFallback(ipAddress, community, snmpVersion, printerType, modelName, pageCount, pageCount)
 
             Try
-                WriteXMLData(ipAddress, community, snmpPort, source, printerType, modelName, logTime)
+                WriteXMLData(ipAddress, community, snmpVersion, source, printerType, modelName, logTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, logTime, source, printerType, modelName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, vendor, family)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -460,8 +460,8 @@ Partial Public Class GetData
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 GravaLogError()
             End Try
-            Alertas = GetDeviceAlerts(ipAddress, community, snmpPort)
-            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpPort, modelName, _deviceName, _deviceSerial, pageCount)
+            Alertas = GetDeviceAlerts(ipAddress, community, snmpVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, modelName, _deviceName, _deviceSerial, pageCount)
 
         Catch ex As SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
