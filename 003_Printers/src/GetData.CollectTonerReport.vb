@@ -8,7 +8,7 @@ Partial Public Class GetData
     ''' report lines and supply samples, saves them, and then loads current alerts and events into
     ''' Alertas and Eventos. Arguments go unchanged to every query.
     ''' </summary>
-    Private Sub CollectTonerReport(ByVal ipaddress As String, ByVal sComm As String, ByVal sPort As String)
+    Private Sub CollectTonerReport(ByVal ipaddress As String, ByVal sComm As String, ByVal sVersion As String)
         Try
             Dim sysName, InicData As String
             Dim intPageCount As Integer
@@ -32,11 +32,11 @@ Partial Public Class GetData
             _reportLines.Clear()
 
             modelType = ResourceStrings.GetString(82384531)
-            sysName = QueryValueText(ipaddress, sComm, sPort, ResourceStrings.GetString(82387172))
-            Dim descr1 As String = QueryValueText(ipaddress, sComm, sPort, ResourceStrings.GetString(82390491))
-            Dim descr2 As String = QueryValueText(ipaddress, sComm, sPort, ResourceStrings.GetString(82439233))
-            Dim descr3 As String = QueryValueText(ipaddress, sComm, sPort, ResourceStrings.GetString(82442456))
-            statusCode = QueryValueText(ipaddress, sComm, sPort, ResourceStrings.GetString(82442432))
+            sysName = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387172))
+            Dim descr1 As String = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390491))
+            Dim descr2 As String = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82439233))
+            Dim descr3 As String = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82442456))
+            statusCode = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82442432))
 
             ' The status stays empty when the code matches none of the five cases, and the empty
             ' text is then passed on to SaveDeviceReport.
@@ -54,17 +54,17 @@ Partial Public Class GetData
                     statusText = ResourceStrings.GetString(82436943)
             End Select
 
-            intPageCount = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82387072))
-            Dim intExtraCount As Integer = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82387216))
+            intPageCount = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387072))
+            Dim intExtraCount As Integer = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387216))
             recordType = ResourceStrings.GetString(82390056)
             ' This reads the same key as intPageCount, in a separate query, so the two values can
             ' differ if the counter moves between reads.
-            Dim intPageCount2 As Integer = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82387072))
-            Dim intPageCount3 As Integer = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82390956))
-            intCounter1 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82390876))
-            intCounter2 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82386978))
-            intCounter3 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82387450))
-            intCounter4 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82387410))
+            Dim intPageCount2 As Integer = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387072))
+            Dim intPageCount3 As Integer = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390956))
+            intCounter1 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390876))
+            intCounter2 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82386978))
+            intCounter3 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387450))
+            intCounter4 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387410))
             ' The paired counters are added, e.g. 400 and 100 give 500. The result is an Integer,
             ' so a sum above Integer.MaxValue throws instead of wrapping.
             Dim intSum1 As Integer = intCounter1 + intCounter2
@@ -86,19 +86,19 @@ Partial Public Class GetData
 
             ' There is one sample per supply, each with its own three keys plus a supply kind and
             ' colour. The page count is passed for both count arguments.
-            ReadSnmpSample(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
-            ReadSnmpSample(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
-            ReadSnmpSample(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
-            ReadSnmpSample(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSample(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSample(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSample(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSample(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
             ' Waste toner has no colour, so it is recorded with Color_Na through the Direct
             ' variant rather than ReadSnmpSample.
-            ReadSnmpSampleDirect(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSampleDirect(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
 
             ' Saving has its own handler, so a failure in WriteXMLData or SaveDeviceReport is
             ' logged and alerts are still fetched below. If WriteXMLData throws, SaveDeviceReport
             ' is not run.
             Try
-                WriteXMLData(ipaddress, sComm, sPort, recordType, modelType, sysName, InicData)
+                WriteXMLData(ipaddress, sComm, sVersion, recordType, modelType, sysName, InicData)
                 SaveInventoryReport(_deviceName, _deviceSerial, InicData, recordType, modelType, sysName, descr1, descr3, statusText, String.Empty, String.Empty, ipaddress, descr2, strInfoA, strInfoB)
             Catch ex As Exception
                 ' Each error entry is framed by the same marker line before and after, and every
@@ -113,8 +113,8 @@ Partial Public Class GetData
 
             ' Alerts are fetched only after the save attempt, whether or not it succeeded. The
             ' event query also receives the page count read at the start.
-            Alertas = GetDeviceAlerts(ipaddress, sComm, sPort)
-            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, sComm, sPort, sysName, _deviceName, _deviceSerial, intPageCount)
+            Alertas = GetDeviceAlerts(ipaddress, sComm, sVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, sComm, sVersion, sysName, _deviceName, _deviceSerial, intPageCount)
 
         Catch ex As SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -130,7 +130,7 @@ Partial Public Class GetData
     ''' This is the monochrome variant. It reads no descriptions or status, and it samples toner,
     ''' waste toner and drum through the Rounded reader.
     ''' </summary>
-    Private Sub CollectMonoReport(ByVal ipaddress As String, ByVal sComm As String, ByVal sPort As String)
+    Private Sub CollectMonoReport(ByVal ipaddress As String, ByVal sComm As String, ByVal sVersion As String)
         Try
             Dim sysName, InicData As String
             Dim intPageCount As Integer
@@ -148,13 +148,13 @@ Partial Public Class GetData
             _reportLines.Clear()
 
             modelType = ResourceStrings.GetString(82384518)
-            sysName = QueryValueText(ipaddress, sComm, sPort, ResourceStrings.GetString(82387172))
-            intPageCount = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82387072))
-            Dim intPageCount2 As Integer = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82387072))
-            Dim intPageCount3 As Integer = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82390956))
-            Dim intCounter1 As Integer = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82390876))
-            Dim intCounter2 As Integer = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82386978))
-            Dim intExtraCount As Integer = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82387216))
+            sysName = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387172))
+            intPageCount = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387072))
+            Dim intPageCount2 As Integer = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387072))
+            Dim intPageCount3 As Integer = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390956))
+            Dim intCounter1 As Integer = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390876))
+            Dim intCounter2 As Integer = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82386978))
+            Dim intExtraCount As Integer = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387216))
             recordType = ResourceStrings.GetString(82390056)
 
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & InicData & ResourceStrings.GetString(82438990) & sysName & ResourceStrings.GetString(82436922) & intPageCount)
@@ -164,12 +164,12 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & InicData & ResourceStrings.GetString(82438990) & sysName & ResourceStrings.GetString(82388944) & intCounter2)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & InicData & ResourceStrings.GetString(82438990) & sysName & ResourceStrings.GetString(82437485) & intExtraCount)
 
-            ReadSnmpSampleRounded(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
-            ReadSnmpSampleRounded(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Waste_Toner, _dh.Color_Na, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
-            ReadSnmpSampleRounded(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Drum_Photoconductor, _dh.Color_Black, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSampleRounded(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSampleRounded(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Waste_Toner, _dh.Color_Na, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSampleRounded(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Drum_Photoconductor, _dh.Color_Black, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
 
             Try
-                WriteXMLData(ipaddress, sComm, sPort, recordType, modelType, sysName, InicData)
+                WriteXMLData(ipaddress, sComm, sVersion, recordType, modelType, sysName, InicData)
                 ' The descriptions and status are not read for this variant, so empty strings take
                 ' their places in the saved report.
                 SaveInventoryReport(_deviceName, _deviceSerial, InicData, recordType, modelType, sysName, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipaddress, String.Empty, strInfoA, strInfoB)
@@ -181,8 +181,8 @@ Partial Public Class GetData
                 GravaLogError()
             End Try
 
-            Alertas = GetDeviceAlerts(ipaddress, sComm, sPort)
-            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, sComm, sPort, sysName, _deviceName, _deviceSerial, intPageCount)
+            Alertas = GetDeviceAlerts(ipaddress, sComm, sVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, sComm, sVersion, sysName, _deviceName, _deviceSerial, intPageCount)
 
         Catch ex As SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -198,7 +198,7 @@ Partial Public Class GetData
     ''' This is the colour variant. It splits the total into mono and colour counts, and reads one
     ''' of two counter sets depending on the device name.
     ''' </summary>
-    Private Sub CollectColorReport(ByVal ipaddress As String, ByVal sComm As String, ByVal sPort As String)
+    Private Sub CollectColorReport(ByVal ipaddress As String, ByVal sComm As String, ByVal sVersion As String)
         Try
             Dim sysName, InicData As String
             Dim intPageCount As Integer
@@ -219,11 +219,11 @@ Partial Public Class GetData
             _reportLines.Clear()
 
             modelType = ResourceStrings.GetString(82384494)
-            sysName = QueryValueText(ipaddress, sComm, sPort, ResourceStrings.GetString(82387172))
-            Dim descr1 As String = QueryValueText(ipaddress, sComm, sPort, ResourceStrings.GetString(82390491))
-            Dim descr2 As String = QueryValueText(ipaddress, sComm, sPort, ResourceStrings.GetString(82439233))
-            Dim descr3 As String = QueryValueText(ipaddress, sComm, sPort, ResourceStrings.GetString(82442456))
-            statusCode = QueryValueText(ipaddress, sComm, sPort, ResourceStrings.GetString(82442432))
+            sysName = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387172))
+            Dim descr1 As String = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390491))
+            Dim descr2 As String = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82439233))
+            Dim descr3 As String = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82442456))
+            statusCode = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82442432))
 
             statusText = String.Empty
             Select Case statusCode
@@ -239,13 +239,13 @@ Partial Public Class GetData
                     statusText = ResourceStrings.GetString(82436943)
             End Select
 
-            intPageCount = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82387072))
-            intMonoCount = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82390916))
+            intPageCount = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387072))
+            intMonoCount = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390916))
             ' The colour count is derived, not read: total minus the mono counter, e.g. 1500 total
             ' and 1200 mono give 300. It is negative if the mono read comes back higher than the
             ' total.
             Dim intColorCount As Integer = intPageCount - intMonoCount
-            Dim intExtraCount As Integer = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82387216))
+            Dim intExtraCount As Integer = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387216))
             recordType = ResourceStrings.GetString(82390056)
 
             ' Every counter starts at 0, so whichever branch below is skipped leaves its values at
@@ -273,19 +273,19 @@ Partial Public Class GetData
             ' 255 and 268. All three must stay in step, or lines will report values that were
             ' never read and show 0.
             If _deviceName.Equals(ResourceStrings.GetString(82393292)) Then
-                intValue1 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82394996))
-                intValue2 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82393397))
-                intValue3 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82394956))
-                intValue4 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82393437))
-                intCounter1 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82390876))
-                intCounter2 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82386978))
+                intValue1 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82394996))
+                intValue2 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82393397))
+                intValue3 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82394956))
+                intValue4 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82393437))
+                intCounter1 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390876))
+                intCounter2 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82386978))
             Else
-                intPageCount2 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82387072))
-                intPageCount3 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82390956))
-                intCounter1 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82390876))
-                intCounter2 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82386978))
-                intCounter3 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82393351))
-                intCounter4 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82393823))
+                intPageCount2 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82387072))
+                intPageCount3 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390956))
+                intCounter1 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390876))
+                intCounter2 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82386978))
+                intCounter3 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82393351))
+                intCounter4 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82393823))
                 ' Weighted total with the first counter of each pair counted twice, e.g.
                 ' intCounter3 = 100 and intCounter4 = 50 give 250. It is computed only in the Else
                 ' branch, so it stays 0 for the named device.
@@ -297,12 +297,12 @@ Partial Public Class GetData
                 ' Each term is a separate SNMP query, and intPart1 and intPart2 below query the
                 ' same keys again. If the device counts pages between reads, intSum1 need not
                 ' equal intPart1 + intPart2.
-                intSum1 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82390876)) + QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82393351))
-                intPart1 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82390876))
-                intPart2 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82393351))
-                intSum2 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82386978)) + QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82393823))
-                intPart3 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82386978))
-                intPart4 = QueryValueInt(ipaddress, sComm, sPort, ResourceStrings.GetString(82393823))
+                intSum1 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390876)) + QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82393351))
+                intPart1 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82390876))
+                intPart2 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82393351))
+                intSum2 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82386978)) + QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82393823))
+                intPart3 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82386978))
+                intPart4 = QueryValueInt(ipaddress, sComm, sVersion, ResourceStrings.GetString(82393823))
             End If
 
             ' The first three lines are always written: total, mono and derived colour. The branch
@@ -337,14 +337,14 @@ Partial Public Class GetData
             ' lines.
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & InicData & ResourceStrings.GetString(82438990) & sysName & ResourceStrings.GetString(82437485) & intExtraCount)
 
-            ReadSnmpSample(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
-            ReadSnmpSample(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
-            ReadSnmpSample(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
-            ReadSnmpSample(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
-            ReadSnmpSampleDirect(ipaddress, sComm, sPort, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSample(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSample(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Cyan, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSample(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSample(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Yellow, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
+            ReadSnmpSampleDirect(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
 
             Try
-                WriteXMLData(ipaddress, sComm, sPort, recordType, modelType, sysName, InicData)
+                WriteXMLData(ipaddress, sComm, sVersion, recordType, modelType, sysName, InicData)
                 SaveInventoryReport(_deviceName, _deviceSerial, InicData, recordType, modelType, sysName, descr1, descr3, statusText, String.Empty, String.Empty, ipaddress, descr2, strInfoA, strInfoB)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -354,8 +354,8 @@ Partial Public Class GetData
                 GravaLogError()
             End Try
 
-            Alertas = GetDeviceAlerts(ipaddress, sComm, sPort)
-            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, sComm, sPort, sysName, _deviceName, _deviceSerial, intPageCount)
+            Alertas = GetDeviceAlerts(ipaddress, sComm, sVersion)
+            Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, sComm, sVersion, sysName, _deviceName, _deviceSerial, intPageCount)
 
         Catch ex As SnmpException
             _errorLog.Add(ResourceStrings.GetString(82438662))
