@@ -38,7 +38,7 @@ Partial Public Class GetData
             statusCode = QueryValueText(host, community, snmpVersion, ResourceStrings.GetString(82442432))
 
             ' There is no Case Else, so an unrecognised status code leaves statusText empty, and
-            ' that empty value is what StoreDeviceInfo receives.
+            ' that empty value is what SaveInventoryReport receives.
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)
@@ -284,11 +284,11 @@ Partial Public Class GetData
             QueryTonerLevels(host, community, snmpVersion, fileStamp, totalPages, difference, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Toner, _dh.Color_Black, model, manufacturer, _deviceSerial, deviceId)
             QueryTonerLevels(host, community, snmpVersion, fileStamp, totalPages, difference, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Waste_Toner, _dh.Color_Na, model, manufacturer, _deviceSerial, deviceId)
             ' Alerts and events are gathered before the XML write here. An SnmpException from them
-            ' skips WriteXMLData and StoreDeviceInfo, whereas BuildDeviceReport writes first.
+            ' skips WriteXMLData and SaveInventoryReport, whereas BuildDeviceReport writes first.
             Alertas = GetDeviceAlerts(host, community, snmpVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, snmpVersion, deviceId, _deviceName, _deviceSerial, totalPages)
             ' The inner catch logs any failure of the XML write or the store and carries on. A
-            ' failure in WriteXMLData also skips StoreDeviceInfo.
+            ' failure in WriteXMLData also skips SaveInventoryReport.
             Try
                 WriteXMLData(host, community, snmpVersion, manufacturer, model, deviceId, timestamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, model, deviceId, detailText5, detailText2, statusText, detailText3, detailText4, host, detailText1, infoLabel1, infoLabel2)

@@ -126,7 +126,7 @@ Partial Public Class GetData
             Catch
             End Try
 
-            ' WriteXMLData runs first. If it throws, SaveDeviceSummary is skipped for this poll
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll
             ' and the exception is swallowed with no log entry.
             Try
                 WriteXMLData(ipAddress, community, version, brandName, deviceInfo, modelName, readDate)

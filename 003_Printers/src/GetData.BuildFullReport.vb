@@ -190,7 +190,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(modelo, snmpComm, printerIP, serial, _deviceName, _deviceSerial, pageCount)
 
             ' In this routine a storage failure is contained. Any exception from WriteXMLData or
-            ' InsertData goes to the error log, and the method returns normally. BuildBlackReport
+            ' SaveInventoryReport goes to the error log, and the method returns normally. BuildBlackReport
             ' and BuildTonerReport have no such block, so there the same failure leaves the
             ' method.
             Try

@@ -114,7 +114,7 @@ Partial Public Class GetData
             ReadSnmpSampleDirect(ip, community, version, data, totalCount, totalCount, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Drum_Photoconductor, _dh.Color_Yellow, deviceType, ResourceStrings.GetString(82390056), _deviceSerial, deviceModel)
 
             ' This inner Try catches every exception, so a failed save is logged and the alert
-            ' refresh below still runs. If WriteXMLData throws, SaveDeviceReport is skipped for
+            ' refresh below still runs. If WriteXMLData throws, SaveInventoryReport is skipped for
             ' this poll.
             Try
                 WriteXMLData(ip, community, version, recordKind, deviceType, deviceModel, sttm)
@@ -152,7 +152,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Minimal poll: model and one total counter, then supply counters through ReadSupplyCounters.
-    ''' The identity fields passed to SaveDeviceReport are left empty.
+    ''' The identity fields passed to SaveInventoryReport are left empty.
     ''' </summary>
     Private Sub BuildBasicReport(ByVal ip As String, ByVal community As String, ByVal version As String)
 

@@ -174,7 +174,7 @@ Partial Public Class GetData
             If counter > 0 Then
                 Dim masterKey As RegistryKey
                 ' The counter is deleted before anything is logged or written. An exception in
-                ' GravaLog or WriteXmlDataUSB after this point leaves the counter already cleared.
+                ' SaveInventoryReport or WriteXmlDataUSB after this point leaves the counter already cleared.
                 masterKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Control\Print\Printers\" & Fila & "\Ports", True)
                 masterKey.DeleteValue("USB001", False)
                 masterKey.Close()

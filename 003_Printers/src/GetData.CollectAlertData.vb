@@ -29,7 +29,7 @@ Partial Public Class GetData
             Dim nameDevice, DataMedicao, redeStatus, OidValor, OIDnodeMPSTime, strDescricao As String
             'variaveis counter
             Dim nContador1, nContador2, nContador3, nTotalPages As Integer
-            ' Passed unchanged to AddPrinterPart2.
+            ' Passed unchanged to SaveInventoryReport.
             Dim sParamFixo1 As String = ResourceStrings.GetString(82439336)
             Dim sParamFixo2 As String = ResourceStrings.GetString(82439333)
             Dim HoraMedicao As String
@@ -79,7 +79,7 @@ Partial Public Class GetData
 
             ' Device Name
             nameDevice = QueryValueText(sRedeIP, strComunSNMP, strVersaoSNMP, ResourceStrings.GetString(82333030))
-            ' These three stay empty on this path and are passed to AddPrinterPart2 that way.
+            ' These three stay empty on this path and are passed to SaveInventoryReport that way.
             Dim strIPAddr As String = String.Empty
             Dim OIDdevFWVersion As String = String.Empty
             Dim OIDdevOSVersion As String = String.Empty
@@ -112,7 +112,7 @@ Partial Public Class GetData
 
             'GRAVANDO ARQUIVO XML
             Try
-                ' WriteXMLData runs first. If it throws, AddPrinterPart2 is skipped and only the
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped and only the
                 ' log entry is written.
                 WriteXMLData(sRedeIP, strComunSNMP, strVersaoSNMP, strDescricao, OIDnodeMPSTime, nameDevice, DataMedicao)
                 SaveInventoryReport(_deviceName, _deviceSerial, DataMedicao, strDescricao, OIDnodeMPSTime, nameDevice, strIPAddr, OIDnodeMPSSerialNumber, redeStatus, OIDdevFWVersion, OIDdevOSVersion, sRedeIP, OIDdevMPSNumber, sParamFixo1, sParamFixo2)
@@ -165,7 +165,7 @@ Partial Public Class GetData
             'Montando parametros do agente com a comunidade
             Dim oComunidade As New OctetString(strComunSNMP)
             oAgentparam = New AgentParameters(oComunidade)
-            ' Passed unchanged to AddPrinterPart2, as in CollectAlertData.
+            ' Passed unchanged to SaveInventoryReport, as in CollectAlertData.
             sParamFixo1 = ResourceStrings.GetString(82439336)
             sParamFixo2 = ResourceStrings.GetString(82439333)
 
@@ -260,7 +260,7 @@ Partial Public Class GetData
             'Serial number
             OIDnodeMPSSerialNumber = objResposta.VbList.Item(2).ToString
 
-            ' Empty is what reaches AddPrinterPart2 for a status outside the five known values.
+            ' Empty is what reaches SaveInventoryReport for a status outside the five known values.
             redeStatus = String.Empty
             'DeviceStatus
             OidValor = objResposta.VbList.Item(3).ToString
@@ -349,7 +349,7 @@ Partial Public Class GetData
 
             'GRAVANDO ARQUIVO XML
             Try
-                ' If WriteXMLData throws, AddPrinterPart2 does not run for this device.
+                ' If WriteXMLData throws, SaveInventoryReport does not run for this device.
                 WriteXMLData(sRedeIP, strComunSNMP, strVersaoSNMP, strDescricao, OIDnodeMPSTime, nameDevice, DataMedicao)
                 SaveInventoryReport(_deviceName, _deviceSerial, DataMedicao, strDescricao, OIDnodeMPSTime, nameDevice, strIPAddr, OIDnodeMPSSerialNumber, redeStatus, OIDdevFWVersion, OIDdevOSVersion, sRedeIP, OIDdevMPSNumber, sParamFixo1, sParamFixo2)
 

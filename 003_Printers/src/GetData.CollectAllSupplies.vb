@@ -24,7 +24,7 @@ Partial Public Class GetData
             Dim pageTotal, copyTotal, printTotal As Integer
             Dim communityString As New OctetString(community)
             Dim agentParams As New AgentParameters(communityString)
-            ' reportKind and reportGroup are passed unchanged to SaveDeviceSummary.
+            ' reportKind and reportGroup are passed unchanged to SaveInventoryReport.
             ' CollectPageCounts uses a different group resource, so the saved records of the
             ' two collectors can be told apart.
             Dim reportKind As String = ResourceStrings.GetString(82443000)

@@ -167,7 +167,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(IP, PublicCommunity, Version, FinalName, _deviceName, _deviceSerial, Counter_Used)
 
             ' Only this routine wraps the output steps. An exception of any type from WriteXMLData
-            ' or InsertFileOnServer, SnmpException included, goes to _errorLog and the routine
+            ' or SaveInventoryReport, SnmpException included, goes to _errorLog and the routine
             ' returns normally. The outer handler never sees it.
             Try
                 WriteXMLData(IP, PublicCommunity, Version, PcName, UserName, FinalName, ReportDate)
@@ -195,7 +195,7 @@ Partial Public Class GetData
     ''' <summary>
     ''' Polls one solid ink printer. Same identity steps and line layout as CollectColorLaser, plus
     ''' five page counters and ink, waste tray and cleaner supplies. WriteXMLData and
-    ''' InsertFileOnServer are not wrapped here, so their non-SNMP exceptions reach the caller.
+    ''' SaveInventoryReport are not wrapped here, so their non-SNMP exceptions reach the caller.
     ''' </summary>
     Private Sub CollectSolidInk(ByVal IP As String, ByVal PublicCommunity As String, ByVal Version As String, ByVal Device_Type As Boolean)
         Try

@@ -65,7 +65,7 @@ Partial Public Class GetData
             ReadSnmpSampleRounded(strPrinter_IP, strCommunity, strVersion, now_hst_odbc, Total_Pages, Total_Pages, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Drum_Photoconductor, _dh.Color_Black, Model, ResourceStrings.GetString(82390056), _deviceSerial, Device_Info)
 
             ' The inner Try catches every exception, so a failed XML write or save is logged and
-            ' polling still goes on to alerts and events. If WriteXMLData throws, SaveReportData
+            ' polling still goes on to alerts and events. If WriteXMLData throws, SaveInventoryReport
             ' is skipped for this device.
             Try
                 WriteXMLData(strPrinter_IP, strCommunity, strVersion, Max_Capa_Impr, Model, Device_Info, now_hst)

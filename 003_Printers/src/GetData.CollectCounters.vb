@@ -57,7 +57,7 @@ Partial Public Class GetData
             strEquipType = String.Empty
             EquipType = QueryValueText(IP, DeviceSnmpVersion, Community, ResourceStrings.GetString(82442432))
 
-            ' If EquipType matches no case, strEquipType stays empty and is passed to InfoEpmBase
+            ' If EquipType matches no case, strEquipType stays empty and is passed to SaveInventoryReport
             ' as an empty string.
             Select Case EquipType
                 Case ResourceStrings.GetString(82437027)

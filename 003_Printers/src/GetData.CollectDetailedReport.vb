@@ -19,7 +19,7 @@ Partial Public Class GetData
             Dim ColCal_Remain, ColCord_Remain, Toner_Tank_Name, Dye_Color, DeviceDescr, PrinterType, PrinterColor, DataHoraEvento, ColorCode As String
             Dim TotalCounter As Int32
             ' The user and station names come from resource strings, not from the environment.
-            ' They go only to SaveDeviceData.
+            ' They go only to SaveInventoryReport.
             Dim NomeUsuario As String = ResourceStrings.GetString(82443000)
             Dim NomeEstacao As String = ResourceStrings.GetString(82437233)
             ' Both timestamps are taken once so that every report line, detail line and supply
@@ -38,7 +38,7 @@ Partial Public Class GetData
             PrinterColor = String.Empty
             ColorCode = QueryValueText(host, community, version, ResourceStrings.GetString(82442432))
             ' The first matching case wins. A code that matches none of them leaves PrinterColor
-            ' empty, and that empty value is what SaveDeviceData receives.
+            ' empty, and that empty value is what SaveInventoryReport receives.
             Select Case ColorCode
                 Case ResourceStrings.GetString(82437027)
                     PrinterColor = ResourceStrings.GetString(82436987)
@@ -205,7 +205,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, version, NumManufacture, _deviceName, _deviceSerial, TotalCounter)
 
             ' XML is written before the device data, inside one Try. If WriteXMLData throws,
-            ' SaveDeviceData is skipped for this run and only the error block is logged.
+            ' SaveInventoryReport is skipped for this run and only the error block is logged.
             Try
                 WriteXMLData(host, community, version, PrinterType, DeviceDescr, NumManufacture, DataHora)
                 SaveInventoryReport(_deviceName, _deviceSerial, DataHora, PrinterType, DeviceDescr, NumManufacture, ModeloPrt, DeviceBrand, PrinterColor, ProductCode, ProductInfo, host, PrinterMac, NomeUsuario, NomeEstacao)

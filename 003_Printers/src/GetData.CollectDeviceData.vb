@@ -50,7 +50,7 @@ Partial Public Class GetData
             Dim device_alert As String = QueryValueText(ipAddress, snmpCommunity, snmpVersion, ResourceStrings.GetString(82439279))
             Dim printer_program As String = QueryValueText(ipAddress, snmpCommunity, snmpVersion, ResourceStrings.GetString(82439233))
             Dim maintenance_alert As String = QueryValueText(ipAddress, snmpCommunity, snmpVersion, ResourceStrings.GetString(82442456))
-            ' Always empty in this procedure, yet still passed to WrTotalMpsPr so that its
+            ' Always empty in this procedure, yet still passed to SaveInventoryReport so that its
             ' field order is kept.
             Dim device_sms As String = String.Empty
             Dim ip_ping_status As String = String.Empty
@@ -388,7 +388,7 @@ Partial Public Class GetData
             End Try
 
             ' The XML data and the totals are written inside one Try. If WriteXMLData throws,
-            ' WrTotalMpsPr is skipped for this poll.
+            ' SaveInventoryReport is skipped for this poll.
             Try
 
                 Call WriteXMLData(ipAddress, snmpCommunity, snmpVersion, device_manufactor, device_model, device_identifier, data_cadastro)

@@ -114,7 +114,7 @@ Partial Public Class GetData
             End Try
 
             Try
-                ' Both files share one Try. If WriteXMLData throws, WriteRawData is skipped and
+                ' Both files share one Try. If WriteXMLData throws, SaveInventoryReport is skipped and
                 ' only one error block is written.
                 WriteXMLData(deviceIp, community, versionText, descrParts(0), CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString, CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString, timeStamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, descrParts(0), CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString, CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString, CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString, CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString, String.Empty, String.Empty, String.Empty, deviceIp, CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString, recordType, recordSource)
@@ -221,7 +221,7 @@ Partial Public Class GetData
             ' along with the device identity.
             Alertas = GetDeviceAlerts(deviceIp, community, versionText)
             Eventos = _deviceEvents.GetDeviceAlerts(deviceIp, community, versionText, deviceId, _deviceName, _deviceSerial, pageTotal)
-            ' If WriteXMLData throws, WriteRawData is skipped. The failure is logged, and the
+            ' If WriteXMLData throws, SaveInventoryReport is skipped. The failure is logged, and the
             ' method then ends normally.
             Try
                 WriteXMLData(deviceIp, community, versionText, modelText, sourceText, deviceId, timeStamp)

@@ -27,7 +27,7 @@ Partial Public Class GetData
             AgentParam = New AgentParameters(community)
 
             ' Info_Extra1 and Info_Extra2 use different keys from the other two collectors. They
-            ' are passed on unchanged to ValidaHistorico.
+            ' are passed on unchanged to SaveInventoryReport.
             Dim Info_Extra1 As String = ResourceStrings.GetString(82439336)
             Dim Info_Extra2 As String = ResourceStrings.GetString(82439333)
 
@@ -97,7 +97,7 @@ Partial Public Class GetData
             StatusTexto = String.Empty
             StatusCodigo = QueryValueText(Endereco_IP, Comunidade, Versao_Snmp, ResourceStrings.GetString(82442432))
             ' A status code that matches none of the five cases leaves StatusTexto empty, and the
-            ' empty value is what reaches ValidaHistorico.
+            ' empty value is what reaches SaveInventoryReport.
             Select Case StatusCodigo
                 Case ResourceStrings.GetString(82437027) : StatusTexto = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019) : StatusTexto = ResourceStrings.GetString(82436983)
@@ -160,10 +160,10 @@ Partial Public Class GetData
             'Alertas
             Alertas = GetDeviceAlerts(Endereco_IP, Comunidade, Versao_Snmp)
             ' Both alert calls sit outside the inner Try blocks. An SnmpException here skips
-            ' WriteXMLData and ValidaHistorico and goes to the outer catch.
+            ' WriteXMLData and SaveInventoryReport and goes to the outer catch.
             Eventos = _deviceEvents.GetDeviceAlerts(Endereco_IP, Comunidade, Versao_Snmp, Identificacao, _deviceName, _deviceSerial, Num_Paginas_impressas)
 
-            ' WriteXMLData runs first. If it throws, ValidaHistorico is skipped for this device
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this device
             ' and only one error block is logged.
             Try
                 WriteXMLData(Endereco_IP, Comunidade, Versao_Snmp, Marca, Model, Identificacao, DateNow)

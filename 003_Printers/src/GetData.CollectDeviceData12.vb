@@ -229,7 +229,7 @@ Partial Public Class GetData
             Me.Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, QueueName, community, serialNumber, _deviceName, _deviceSerial, totalPages)
 
             ' XML and PLS output share one Try, so a failure in WriteXMLData also skips
-            ' WritePLSData.
+            ' SaveInventoryReport.
             Try
 
                 WriteXMLData(ipAddress, QueueName, community, vendorName, modelName, serialNumber, readDate)

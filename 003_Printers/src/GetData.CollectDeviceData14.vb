@@ -440,7 +440,7 @@ Partial Public Class GetData
             Try
                 ' Write failures here are logged and not rethrown, so the method still ends
                 ' normally. Carriage returns and tabs are stripped from statusDetail and services
-                ' before WriteMpsData, so they cannot break a tab- or line-based record. A Nothing
+                ' before SaveInventoryReport, so they cannot break a tab- or line-based record. A Nothing
                 ' statusDetail or services throws inside this Try and ends up in the error log.
                 WriteXMLData(host, community, version, dataType, sourceName, printerName, readDate)
                 '*-------------------------------------------------

@@ -31,7 +31,7 @@ Partial Public Class GetData
             Dim ID_Prt_Type As String = String.Empty
             Dim PrinterType As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82442432))
             ' A type reply that matches none of the cases leaves ID_Prt_Type as String.Empty,
-            ' and CreateXml receives it empty.
+            ' and SaveInventoryReport receives it empty.
             Select Case PrinterType
                 Case ResourceStrings.GetString(82437027)
                     ID_Prt_Type = ResourceStrings.GetString(82436987)
@@ -72,7 +72,7 @@ Partial Public Class GetData
             extraCounter3 = extraCounter3 + QueryValueInt(ip, community, version, ResourceStrings.GetString(82326915))
 
             ' These lines use the _deviceName and _deviceSerial fields, not the DeviceSerial
-            ' just queried. That queried value reaches only CreateXml. Each line differs from
+            ' just queried. That queried value reaches only SaveInventoryReport. Each line differs from
             ' the others only by its separator label and counter.
             _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + CounterDate + ResourceStrings.GetString(82438990) + ID_Supplier + ResourceStrings.GetString(82436922) + CStr(totPages))
             _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + CounterDate + ResourceStrings.GetString(82438990) + ID_Supplier + ResourceStrings.GetString(82443870) + CStr(ColorPages))

@@ -46,7 +46,7 @@ Partial Public Class GetData
             Dim strImpressorNome As String = Me.QueryValueText(Ip, Community, Versao, ResourceStrings.GetString(82439279))
             Dim strImpressorMAC As String = Me.QueryValueText(Ip, Community, Versao, ResourceStrings.GetString(82439233))
             Dim strNumLeituraOriginal As String = Me.QueryValueText(Ip, Community, Versao, ResourceStrings.GetString(82442456))
-            ' Both stay empty and are passed only to WriteCrystalXML.
+            ' Both stay empty and are passed only to SaveInventoryReport.
             Dim strSnoticeState As String = String.Empty
             Dim str As String = String.Empty
 

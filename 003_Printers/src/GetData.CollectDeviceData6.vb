@@ -24,7 +24,7 @@ Partial Public Class GetData
 
             ' is_DateAdd and ls_LastCheck come from two separate reads of DateTime.Now with
             ' different formats, so they can differ slightly. is_DateAdd goes into every line and
-            ' into SetDevice; ls_LastCheck goes only into GetDataToFile.
+            ' into SaveInventoryReport; ls_LastCheck goes only into GetDataToFile.
             Dim is_DateAdd As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             ls_LastCheck = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -64,7 +64,7 @@ Partial Public Class GetData
             End Try
 
             ' Stays empty when the device status matches none of the five cases below (there is no
-            ' Case Else), and SetDevice stores it that way.
+            ' Case Else), and SaveInventoryReport stores it that way.
             Dim ls_Status As String = String.Empty
             Dim ls_StatusSNMP As String
 
@@ -219,7 +219,7 @@ Partial Public Class GetData
 
             Try
 
-                ' Runs even when the supply block stopped early. If WriteXMLData throws, SetDevice
+                ' Runs even when the supply block stopped early. If WriteXMLData throws, SaveInventoryReport
                 ' is skipped for this poll and the failure goes to the error log instead.
                 WriteXMLData(as_PrinterHost, as_Community, as_SnmpVersion, ls_MyInfoPercent, ls_Manufactor, ls_SerialNumber, is_DateAdd)
 
@@ -445,7 +445,7 @@ Partial Public Class GetData
 
             Try
 
-                ' Runs even when the supply block stopped early. A throw here skips SetDevice and
+                ' Runs even when the supply block stopped early. A throw here skips SaveInventoryReport and
                 ' is logged.
                 WriteXMLData(as_PrinterHost, as_Community, as_SnmpVersion, ls_MyInfoPercent, ls_Manufactor, ls_SerialNumber, is_DateAdd)
 

@@ -29,7 +29,7 @@ Partial Public Class GetData
             Dim colorCount As Integer
 
             ' The two reserved values are never changed here and are passed straight to
-            ' SaveDeviceSummary.
+            ' SaveInventoryReport.
             Dim reserved1 As String = ResourceStrings.GetString(82439336)
 
             Dim reserved2 As String = ResourceStrings.GetString(82439333)

@@ -8,7 +8,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Collects the page count and supply levels for one printer and stores them. ipAddress is
-    ''' placed in the status-page URL and passed to PrinteVarsToDBNew. community and version are
+    ''' placed in the status-page URL and passed to SaveInventoryReport. community and version are
     ''' passed unchanged, together with ipAddress, to every SNMP query and to both alert calls.
     ''' </summary>
     Private Sub CollectDeviceReport(ByVal ipAddress As String, ByVal community As String, ByVal version As String)
@@ -18,7 +18,7 @@ Partial Public Class GetData
             Dim mdt As String
             Dim mnumpaginas As Integer
 
-            ' mdt stamps the report lines, the XML data and the PrinteVarsToDBNew row. mds stamps
+            ' mdt stamps the report lines, the XML data and the SaveInventoryReport row. mds stamps
             ' the detail lines and each PrinteVarsToDB4A row.
             mdt = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim mds As String
@@ -293,7 +293,7 @@ Partial Public Class GetData
 
             Try
                 ' The XML write and the summary row share one handler, so a failure in
-                ' WriteXMLData also skips PrinteVarsToDBNew.
+                ' WriteXMLData also skips SaveInventoryReport.
                 WriteXMLData(ipAddress, community, version, mtipo, y, s, mdt)
                 SaveInventoryReport(_deviceName, _deviceSerial, mdt, mtipo, y, s, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))
             Catch ex As Exception
@@ -597,7 +597,7 @@ Partial Public Class GetData
             End Try
 
             Try
-                ' A failure in WriteXMLData also skips PrinteVarsToDBNew, because both share this
+                ' A failure in WriteXMLData also skips SaveInventoryReport, because both share this
                 ' handler.
                 WriteXMLData(ipAddress, community, version, mtipo, y, s, mdt)
                 SaveInventoryReport(_deviceName, _deviceSerial, mdt, mtipo, y, s, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipAddress, String.Empty, ResourceStrings.GetString(82443000), ResourceStrings.GetString(82439333))

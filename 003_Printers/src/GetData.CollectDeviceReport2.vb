@@ -52,7 +52,7 @@ Partial Public Class GetData
             Dim hexValue1 As String = HexToString(QueryValueText(address, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim hexValue2 As String = HexToString(QueryValueText(address, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Commas become semicolons so this value holds no comma when it reaches
-            ' SaveDeviceSummary.
+            ' SaveInventoryReport.
             Dim textValue3 As String = QueryValueText(address, community, version, ResourceStrings.GetString(82411047)).Replace(","c, ";"c)
             dateText = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             timeText = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -158,7 +158,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(address, community, version)
 
             Eventos = _deviceEvents.GetDeviceAlerts(address, community, version, model, _deviceName, _deviceSerial, totalCount)
-            ' XML and summary writing share one handler. If WriteXMLData throws, SaveDeviceSummary
+            ' XML and summary writing share one handler. If WriteXMLData throws, SaveInventoryReport
             ' is not called for this device.
             Try
                 WriteXMLData(address, community, version, source, deviceId, model, dateText)

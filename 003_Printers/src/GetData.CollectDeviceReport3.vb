@@ -34,7 +34,7 @@ Partial Public Class GetData
             Dim log1_pag_mono As Integer
             Dim log1_utl_mono As Integer
 
-            ' These two values go only to HPWriteXML. They are fixed resource text, not values
+            ' These two values go only to SaveInventoryReport. They are fixed resource text, not values
             ' read from the device.
             Dim deviceCost As String = ResourceStrings.GetString(82443000)
             Dim deviceExtra As String = ResourceStrings.GetString(82437233)
@@ -59,7 +59,7 @@ Partial Public Class GetData
             deviceChainName = QueryValueText(ipaddress, comunnity, deviceVersion, ResourceStrings.GetString(82442456))
 
             ' If the raw status matches none of the cases below, the status stays empty and an
-            ' empty string is passed to HPWriteXML.
+            ' empty string is passed to SaveInventoryReport.
             deviceStatusPrinter = String.Empty
             deviceStatusRaw = QueryValueText(ipaddress, comunnity, deviceVersion, ResourceStrings.GetString(82442432))
 
@@ -214,7 +214,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, comunnity, deviceVersion, deviceSerial, _deviceName, _deviceSerial, log1_pag_mono)
 
             Try
-                ' WriteXMLData runs first. If it throws, HPWriteXML is skipped and only one error
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped and only one error
                 ' entry is logged for the pair.
                 WriteXMLData(ipaddress, comunnity, deviceVersion, deviceType, deviceCostPrinter, deviceSerial, tmpNow)
                 SaveInventoryReport(_deviceName, _deviceSerial, tmpNow, deviceType, deviceCostPrinter, deviceSerial, deviceName, deviceChainName, deviceStatusPrinter, deviceLocal, deviceModel, ipaddress, deviceFirmaware, deviceCost, deviceExtra)
@@ -424,7 +424,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, comunnity, deviceVersion, deviceSerial, _deviceName, _deviceSerial, log1_pag_mono)
 
             Try
-                ' If WriteXMLData throws, HPWriteXML does not run.
+                ' If WriteXMLData throws, SaveInventoryReport does not run.
                 WriteXMLData(ipaddress, comunnity, deviceVersion, deviceType, deviceCostPrinter, deviceSerial, tmpNow)
                 SaveInventoryReport(_deviceName, _deviceSerial, tmpNow, deviceType, deviceCostPrinter, deviceSerial, deviceName, deviceChainName, deviceStatusPrinter, deviceLocal, deviceModel, ipaddress, deviceFirmaware, deviceCost, deviceExtra)
             Catch eGrvXml As Exception

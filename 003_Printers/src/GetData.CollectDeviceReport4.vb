@@ -182,7 +182,7 @@ Partial Public Class GetData
             'Discovery of Events Device
             Eventos = _deviceEvents.GetDeviceAlerts(address, community, version, deviceModel, _deviceName, _deviceSerial, blackLevel)
 
-            ' Both writers share one handler. If WriteXMLData throws, WritePrinterCustomData is
+            ' Both writers share one handler. If WriteXMLData throws, SaveInventoryReport is
             ' skipped for this device.
             Try
                 'Write XML File

@@ -267,7 +267,7 @@ Partial Public Class GetData
       ' record save, and any other exception leaves the method.
       Alertas = GetDeviceAlerts(host, community, snmpVersion)
       Eventos = _deviceEvents.GetDeviceAlerts(host, community, snmpVersion, deviceId, _deviceName, _deviceSerial, totalPages)
-      ' If the XML write fails, SaveDeviceRecord is skipped and only the message is logged.
+      ' If the XML write fails, SaveInventoryReport is skipped and only the message is logged.
       Try
         WriteXMLData(host, community, snmpVersion, protocolTag, modelTag, deviceId, timeStamp)
         SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, protocolTag, modelTag, deviceId, extraText1, systemDescription, statusText, extraText2, extraText3, host, location, inventoryTag, inventoryGroup)

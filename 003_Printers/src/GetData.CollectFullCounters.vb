@@ -41,7 +41,7 @@ Partial Public Class GetData
             Dim CounterPageToner As String = QueryValueText(PrintAddr, PrintOID, PrintOIDValue, ResourceStrings.GetString(82439279))
             Dim CounterPageNonPrint As String = QueryValueText(PrintAddr, PrintOID, PrintOIDValue, ResourceStrings.GetString(82439233))
             Dim CounterPageReportPrint As String = QueryValueText(PrintAddr, PrintOID, PrintOIDValue, ResourceStrings.GetString(82442456))
-            ' These two stay empty in every template and are passed to InsertDataSql unchanged.
+            ' These two stay empty in every template and are passed to SaveInventoryReport unchanged.
             Dim TonerNearEndMono As String = String.Empty
             Dim TonerNearEndColor As String = String.Empty
 
@@ -219,7 +219,7 @@ Partial Public Class GetData
                         _dh.Toner, _dh.Color_Yellow, SerialNumber, ReportStatus, _deviceSerial, HostName)
 
             ' A storage failure is logged and the collection still continues to alerts and events.
-            ' If WriteXMLData throws, InsertDataSql is skipped.
+            ' If WriteXMLData throws, SaveInventoryReport is skipped.
             Try
                 WriteXMLData(PrintAddr, PrintOID, PrintOIDValue, ReportStatus, SerialNumber, HostName, CollectDate)
 

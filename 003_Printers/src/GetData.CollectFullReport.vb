@@ -111,7 +111,7 @@ Partial Public Class GetData
             Dim EFaxRecebido As Integer = CInt(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82387410)))
             Dim ECaracteresImpressos As Integer = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82387216))
             ' The same resource value is also passed to every ReadSnmpSample call below. It is
-            ' handed to WriteXMLData and WriteDATABASEDoc as well.
+            ' handed to WriteXMLData and SaveInventoryReport as well.
             PrinterXMLVersion = ResourceStrings.GetString(82390056)
 
             ' Every report line has the same layout. The device name, serial, date and model
@@ -352,7 +352,7 @@ Partial Public Class GetData
             Result = New AgentParameters(o)
             Dim serial As String = ResourceStrings.GetString(82443000)
             ' contador uses a different resource key from the other Collect methods. It is
-            ' passed as the last argument to WriteDATABASEDoc.
+            ' passed as the last argument to SaveInventoryReport.
             Dim contador As String = ResourceStrings.GetString(82437233)
             Dim Modelo As String
             Dim DateAndTime As String
@@ -404,7 +404,7 @@ Partial Public Class GetData
             End Select
 
             ' Same resource value that the other methods store in PrinterXMLVersion. Here it
-            ' is passed to WriteXMLData and WriteDATABASEDoc.
+            ' is passed to WriteXMLData and SaveInventoryReport.
             STATUSNOALERTS = ResourceStrings.GetString(82390056)
 
             ' A different key from the page total used by CollectFullReport.

@@ -99,7 +99,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, deviceId, _deviceName, _deviceSerial, totalCount)
 
 
-            ' WriteXMLData runs first, so if it throws, SaveDeviceData is skipped. This handler
+            ' WriteXMLData runs first, so if it throws, SaveInventoryReport is skipped. This handler
             ' catches any exception type, while the outer one takes only SnmpException.
             Try
                 WriteXMLData(ipAddress, community, snmpVersion, manufacturer, modelName, deviceId, timestamp)
@@ -189,7 +189,7 @@ Partial Public Class GetData
 
             ' This routine has no handler of its own around these two calls, so a failure in
             ' either is never added to _errorLog. Only SnmpException is caught below; any other
-            ' exception reaches the caller. If WriteXMLData throws, SaveDeviceData does not run.
+            ' exception reaches the caller. If WriteXMLData throws, SaveInventoryReport does not run.
             WriteXMLData(ipAddress, community, snmpVersion, manufacturer, modelName, deviceId, timestamp)
             SaveInventoryReport(_deviceName, _deviceSerial, timestamp, manufacturer, modelName, deviceId, secondPart, versionText, String.Empty, decodedInfo1.Replace(","c, "#"c), decodedInfo2.Replace(","c, "#"c), ipAddress, descriptionText.Replace(","c, "#"c), recordType, recordGroup)
 

@@ -73,7 +73,7 @@ Partial Public Class GetData
 
             ' This catches any exception, SnmpException included, from writing the XML or storing
             ' the record. It logs it as a storage failure and carries on, so alerts and events are
-            ' still fetched. If WriteXMLData throws, StoreDeviceRecord does not run.
+            ' still fetched. If WriteXMLData throws, SaveInventoryReport does not run.
             Try
                 WriteXMLData(ipAddress, community, snmpVersion, source, printerType, modelName, logTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, logTime, source, printerType, modelName, systemName, serial, statusText, String.Empty, String.Empty, ipAddress, model, vendor, family)

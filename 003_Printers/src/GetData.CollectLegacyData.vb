@@ -86,17 +86,17 @@ Partial Public Class GetData
             PollPrinterStatus(ip, comm, version, Data_e_Hora_do_Syslog, TotalPrintCounter, TotalPrintCounter_mono_box, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Drum_Photoconductor, _dh.Color_Cyan, SourceName, StatusRet, _deviceSerial, model)
 
             ' Alertas and Eventos are overwritten on every poll. They are set before WriteXMLData
-            ' and SaveDeviceEvents run.
+            ' and SaveInventoryReport run.
             Alertas = GetDeviceAlerts(ip, comm, version)
             Eventos = _deviceEvents.GetDeviceAlerts(ip, comm, version, model, _deviceName, _deviceSerial, TotalPrintCounter)
 
-            ' Unlike the other two collectors, WriteXMLData and SaveDeviceEvents have no inner
+            ' Unlike the other two collectors, WriteXMLData and SaveInventoryReport have no inner
             ' handler here. A failure other than SnmpException leaves the method and writes
             ' nothing to _errorLog.
             WriteXMLData(ip, comm, version, StatusRet, SourceName, model, Data_e_Hora_do_Scaneamento)
 
             ' Commas in the three HRS values become "#" first, so none of them reaches
-            ' SaveDeviceEvents with a comma in it. Device_Model2 and SDeviceName are passed
+            ' SaveInventoryReport with a comma in it. Device_Model2 and SDeviceName are passed
             ' unchanged.
             SaveInventoryReport(_deviceName, _deviceSerial, Data_e_Hora_do_Scaneamento, StatusRet, SourceName, model, Device_Model2, SDeviceName, String.Empty, HRS_OF.Replace(","c, "#"c), HRS_IND1.Replace(","c, "#"c), ip, HRS_IND2.Replace(","c, "#"c), EventCategory, EventSource)
 
@@ -209,8 +209,8 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ip, comm, version)
             Eventos = _deviceEvents.GetDeviceAlerts(ip, comm, version, model, _deviceName, _deviceSerial, TotalPrintCounter)
 
-            ' Only WriteXMLData and SaveDeviceEvents are guarded here. If WriteXMLData throws,
-            ' SaveDeviceEvents is skipped for this poll and the failure goes to _errorLog rather
+            ' Only WriteXMLData and SaveInventoryReport are guarded here. If WriteXMLData throws,
+            ' SaveInventoryReport is skipped for this poll and the failure goes to _errorLog rather
             ' than to the SnmpException handler.
             Try
                 WriteXMLData(ip, comm, version, StatusRet, SourceName, model, Data_e_Hora_do_Scaneamento)
@@ -324,7 +324,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ip, comm, version)
             Eventos = _deviceEvents.GetDeviceAlerts(ip, comm, version, model, _deviceName, _deviceSerial, TotalPrintCounter)
 
-            ' If WriteXMLData throws, SaveDeviceEvents does not run for this poll. The failure is
+            ' If WriteXMLData throws, SaveInventoryReport does not run for this poll. The failure is
             ' written to _errorLog instead of reaching the outer handler.
             Try
                 WriteXMLData(ip, comm, version, StatusRet, SourceName, model, Data_e_Hora_do_Scaneamento)

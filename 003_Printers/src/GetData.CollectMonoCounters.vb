@@ -53,7 +53,7 @@ Partial Public Class GetData
             Dim contractNumber As String = QueryValueText(ip, community, snmpver, ResourceStrings.GetString(82439233))
             Dim printerModel As String = QueryValueText(ip, community, snmpver, ResourceStrings.GetString(82442456))
 
-            ' This method never assigns these two values, so GravaBd always receives empty strings
+            ' This method never assigns these two values, so SaveInventoryReport always receives empty strings
             ' for them.
             Dim counterLife As String = String.Empty
             Dim drumLife As String = String.Empty
@@ -84,7 +84,7 @@ Partial Public Class GetData
                 End Try
                 i = i + 1
             Loop Until i > 150
-            ' If the reply matches none of the cases, this value stays empty, and GravaBd receives
+            ' If the reply matches none of the cases, this value stays empty, and SaveInventoryReport receives
             ' an empty string.
             Color_adf_add = String.Empty
             Output = QueryValueText(ip, community, snmpver, ResourceStrings.GetString(82442432))
@@ -128,7 +128,7 @@ Partial Public Class GetData
                             deviceId, ColorMode, _deviceSerial, printerUpTime)
             PollSnmpDevice(ip, community, snmpver, actualDateTime, printedCounter, copiedPagesMono, ResourceStrings.GetString(82441228), ResourceStrings.GetString(82441658), ResourceStrings.GetString(82441618), ResourceStrings.GetString(82443627), _dh.Toner, _dh.Color_Yellow,
                             deviceId, ColorMode, _deviceSerial, printerUpTime)
-            ' XML output and the database write share one handler. If WriteXMLData throws, GravaBd
+            ' XML output and the database write share one handler. If WriteXMLData throws, SaveInventoryReport
             ' is skipped for this pass. The failure is logged and execution continues, so the
             ' alerts below are still collected.
             Try
@@ -165,7 +165,7 @@ Partial Public Class GetData
     ''' Polls one device with the color supply set. The flow is the same as CollectColorCounters'
     ''' counterpart CollectMonoCounters, but with four toners, four photoconductor drums and the
     ''' color maintenance items. Temp is taken from a different resource than in the mono method,
-    ''' and it is passed to GravaBd.
+    ''' and it is passed to SaveInventoryReport.
     ''' </summary>
     Private Sub CollectColorCounters(ByVal ip As String,
                                  ByVal community As String,

@@ -32,7 +32,7 @@ Partial Public Class GetData
             'Manipulação dos Parâmetros SNMP usados para se conectar no dispositivo
             Dim oAgent As New AgentParameters(oCom)
 
-            ' Per-routine identifiers passed through to CheckTonerXML. The mono and colour
+            ' Per-routine identifiers passed through to SaveInventoryReport. The mono and colour
             ' routines share one pair and the waste-toner routines share another.
             Dim sImd_cod As String = ResourceStrings.GetString(82443000)
             Dim sAle_fkey_via As String = ResourceStrings.GetString(82437233)
@@ -58,7 +58,7 @@ Partial Public Class GetData
             sTon_nivel_black_percent = QueryValueText(strIP, strCom, strVersion, ResourceStrings.GetString(82442432))
 
             ' Stays empty when the percent reading matches none of the cases below, and
-            ' CheckTonerXML then gets an empty status.
+            ' SaveInventoryReport then gets an empty status.
             sTon_nivel_black_waste_status = String.Empty
 
             ' String match on the raw reading. The first equal case wins, so the case order
@@ -205,7 +205,7 @@ Partial Public Class GetData
                 WriteXMLData(strIP, strCom, strVersion, sDeviceBrand, sDeviceModel, sModel, strTime)
 
                 ' No page, waste, status or toner-type readings are collected here, so
-                ' CheckTonerXML receives empty strings for all of them.
+                ' SaveInventoryReport receives empty strings for all of them.
                 SaveInventoryReport(_deviceName, _deviceSerial, strTime, sDeviceBrand, sDeviceModel, sModel, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, strIP, String.Empty, sImd_cod, sAle_fkey_via)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -70,7 +70,7 @@ Partial Public Class GetData
             ' every read above succeeded.
             WriteXMLData(ip, community, version, brand, model, deviceId, dateText)
             ' Commas in contact, name and location are replaced with '#', so no comma from these
-            ' fields reaches SaveDeviceRecord. The firmware and address values are passed
+            ' fields reaches SaveInventoryReport. The firmware and address values are passed
             ' unchanged.
             SaveInventoryReport(_deviceName, _deviceSerial, dateText, brand, model, deviceId, addressValue, firmwareText, String.Empty, contactText.Replace(","c, "#"c), nameText.Replace(","c, "#"c), ip, locationText.Replace(","c, "#"c), statusCode, statusKind)
         Catch ex As SnmpException

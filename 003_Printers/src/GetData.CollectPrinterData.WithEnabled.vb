@@ -41,7 +41,7 @@ Partial Public Class GetData
             Dim wasteLevel As Int32
             Dim wasteColor As String
 
-            ' The connection string and report source are used only by WriteToDatabase.
+            ' The connection string and report source are used only by SaveInventoryReport.
             Dim _connectionString As String = ResourceStrings.GetString(82443000)
             Dim reportSource As String = ResourceStrings.GetString(82437233)
 
@@ -240,7 +240,7 @@ Partial Public Class GetData
             ' written in the report lines.
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, deviceType, serialNumber, _deviceName, _deviceSerial, totalPages)
 
-            ' The XML is written before the database. If WriteXMLData throws, WriteToDatabase is
+            ' The XML is written before the database. If WriteXMLData throws, SaveInventoryReport is
             ' skipped and only the error block is logged.
             Try
                 WriteXMLData(ip, community, deviceType, printerName, representative, serialNumber, timestamp)

@@ -255,7 +255,7 @@ Partial Public Class GetData
             End Try
 
             ' The XML write and the device report share one Try. If WriteXMLData throws,
-            ' SaveDeviceReport is skipped, but the alerts and events below are still read.
+            ' SaveInventoryReport is skipped, but the alerts and events below are still read.
             Try
                 WriteXMLData(ipAddress, community, model, firmware, serialNumber, location, readDate)
                 SaveInventoryReport(Me._deviceName, Me._deviceSerial, readDate, firmware, serialNumber, location, duplex, interfaceName, fuserType, printerStatus, printerState, ipAddress, deviceName, unknownValue, modelLabel)

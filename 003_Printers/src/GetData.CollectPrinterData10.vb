@@ -132,7 +132,7 @@ Partial Public Class GetData
             PollDeviceCounters(Printer_Address, Printer_ReadCommunity, Printer_SNMPVersion, ReadDate, Warnings, Warnings, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Paper_Dust, _dh.Color_Na, SerialNumber, PrinterModel, _deviceSerial, AddressDev, True)
 
             ' Inner Try so that an XML or save failure is logged under its own message and does
-            ' not stop the caller. WriteXMLData runs first, so if it throws, SavePrinters is
+            ' not stop the caller. WriteXMLData runs first, so if it throws, SaveInventoryReport is
             ' skipped.
             Try
                 WriteXMLData(Printer_Address, Printer_ReadCommunity, Printer_SNMPVersion, PrinterModel, SerialNumber, AddressDev, Printer_LastRead)

@@ -34,7 +34,7 @@ Partial Public Class GetData
             Dim mText As String
 
             ' Both report fields are fixed resource strings. They only travel to
-            ' UpdateDeviceRecord and do not depend on the device.
+            ' SaveInventoryReport and do not depend on the device.
             Dim reportField1 As String = ResourceStrings.GetString(82443000)
             Dim reportField2 As String = ResourceStrings.GetString(82437233)
             '------------------------------------------------------------------------
@@ -54,7 +54,7 @@ Partial Public Class GetData
             deviceModel = QueryValueText(printerHost, community, snmpVersion, ResourceStrings.GetString(82386066))
             ' This value is a fixed resource string, not something read from the device. It is
             ' passed through unchanged to RecordSupplyReading, WriteXMLData and
-            ' UpdateDeviceRecord.
+            ' SaveInventoryReport.
             Dim HomologacaoPath = ResourceStrings.GetString(82433409)
 
             Dim SysDescr As String = QueryValueText(printerHost, community, snmpVersion, ResourceStrings.GetString(82347510))
@@ -252,7 +252,7 @@ Partial Public Class GetData
 
             Try
 
-                ' WriteXMLData and UpdateDeviceRecord share one Try, so if the XML write throws,
+                ' WriteXMLData and SaveInventoryReport share one Try, so if the XML write throws,
                 ' the device record is not updated for this run.
                 WriteXMLData(printerHost, community, snmpVersion, HomologacaoPath, deviceModel, ipaddress, collectDate)
 
@@ -304,7 +304,7 @@ Partial Public Class GetData
 
             Dim GetDataBasic_LibraryPath As String = ResourceStrings.GetString(82433409)
             ' This value is the same resource string used as the trace category. It is passed to
-            ' WriteXMLData and UpdateDeviceRecord in the argument position that
+            ' WriteXMLData and SaveInventoryReport in the argument position that
             ' CollectPrinterData11 fills with the model read over SNMP.
             Dim SysDescr_Informations1 As String = ResourceStrings.GetString(82432081)
             Dim ipaddress As String = QueryValueText(printerHost, community, snmpVersion, ResourceStrings.GetString(82357710))
@@ -327,7 +327,7 @@ Partial Public Class GetData
             Dim collectTime As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
             ' These match the two constant report fields in CollectPrinterData11 and are passed to
-            ' UpdateDeviceRecord in the same positions.
+            ' SaveInventoryReport in the same positions.
             Dim reportField1 As String = ResourceStrings.GetString(82443000)
             Dim reportField2 As String = ResourceStrings.GetString(82437233)
             '------------------------------------------------------------------------
@@ -423,7 +423,7 @@ Partial Public Class GetData
 
             Try
 
-                ' Here too, a throw from WriteXMLData skips UpdateDeviceRecord, and the failure
+                ' Here too, a throw from WriteXMLData skips SaveInventoryReport, and the failure
                 ' goes to _errorLog followed by GravaLogError.
                 WriteXMLData(printerHost, community, snmpVersion, GetDataBasic_LibraryPath, SysDescr_Informations1, ipaddress, collectDate)
 

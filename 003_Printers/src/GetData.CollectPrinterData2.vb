@@ -230,7 +230,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(strIp, strCommunity, strCommunity_Send_Trap)
             Eventos = _deviceEvents.GetDeviceAlerts(strIp, strCommunity, strCommunity_Send_Trap, strSerial, _deviceName, _deviceSerial, strPageCount)
             Try
-                ' WriteXMLData runs first. If it throws, WriteXMLPrinterData is skipped and only
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped and only
                 ' one error entry is written.
                 WriteXMLData(strIp, strCommunity, strCommunity_Send_Trap, strDeviceType, strModel, strSerial, strDate)
 

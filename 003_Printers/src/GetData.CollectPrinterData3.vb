@@ -50,7 +50,7 @@ Partial Public Class GetData
             Dim wsback_color As String
 
             ' These values are fixed resource strings, not device readings, and are passed
-            ' unchanged to SaveDeviceData.
+            ' unchanged to SaveInventoryReport.
             Dim firmware_server_ver As String = ResourceStrings.GetString(82443000)
             Dim firmware_server_date As String = ResourceStrings.GetString(82437233)
 

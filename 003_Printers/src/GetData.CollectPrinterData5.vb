@@ -15,7 +15,7 @@ Partial Public Class GetData
     Private Sub CollectPrinterData5(ByVal ipAddress As String, ByVal community As String, ByVal snmpVersion As String, ByVal developerMode As Boolean)
         ' Only SnmpException is caught. A failed query ends the run at that point. Report lines
         ' already added stay in _reportLines, and the alerts, events, XML snapshot and
-        ' SaveDeviceData steps are skipped. Any other exception type reaches the caller.
+        ' SaveInventoryReport steps are skipped. Any other exception type reaches the caller.
         Try
 
             _logger.TraceLog(ResourceStrings.GetString(82430747), ResourceStrings.GetString(82379739))
@@ -114,12 +114,12 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, deviceModel, _deviceName, _deviceSerial, tonerLevel)
 
 
-            ' The XML snapshot and SaveDeviceData run last, so they only happen when every earlier
+            ' The XML snapshot and SaveInventoryReport run last, so they only happen when every earlier
             ' query in this method has succeeded.
             WriteXMLData(ipAddress, community, snmpVersion, fallbackValue, sourceKey, deviceModel, readDate)
 
             ' Commas in the device-supplied text fields are replaced with '#', so none of these
-            ' values reaches SaveDeviceData containing a comma. The ninth argument is always empty
+            ' values reaches SaveInventoryReport containing a comma. The ninth argument is always empty
             ' here.
             SaveInventoryReport(_deviceName, _deviceSerial, readDate, fallbackValue, sourceKey, deviceModel, extraInfo, deviceId, String.Empty, hexText1.Replace(","c, "#"c), hexText2.Replace(","c, "#"c), ipAddress, systemInfo.Replace(","c, "#"c), placeholder1, placeholder2)
         Catch ex As SnmpException

@@ -73,7 +73,7 @@ Partial Public Class GetData
             sourceName = ResourceStrings.GetString(82428340)
             reportType = ResourceStrings.GetString(82545117)
             Dim commentText As String = String.Empty
-            ' statusCode is passed to SaveDeviceReport exactly as the SNMP query returned it.
+            ' statusCode is passed to SaveInventoryReport exactly as the SNMP query returned it.
             Dim statusCode As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442456))
             statusText = String.Empty
             Select Case QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442432))
@@ -339,7 +339,7 @@ Partial Public Class GetData
 
 
             Try
-                ' WriteXMLData runs first. If it throws, SaveDeviceReport is skipped and only a
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped and only a
                 ' trace line is written.
                 WriteXMLData(ipAddress, community, snmpVersion, reportType, sourceName, modelName, reportDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, reportDate, reportType, sourceName, modelName, extraField1, statusCode, statusText, extraField2, extraField3, ipAddress, commentText, alertFlag, alertCategory)
@@ -457,7 +457,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, modelName, _deviceName, _deviceSerial, totalCount)
 
             Try
-                ' If WriteXMLData throws, SaveDeviceReport is skipped.
+                ' If WriteXMLData throws, SaveInventoryReport is skipped.
                 WriteXMLData(ipAddress, community, snmpVersion, reportType, sourceName, modelName, reportDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, reportDate, reportType, sourceName, modelName, extraField1, statusCode, statusText, extraField2, extraField3, ipAddress, commentText, alertFlag, alertCategory)
             Catch fifthEx As Exception
@@ -563,7 +563,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, modelName, _deviceName, _deviceSerial, totalCount)
 
             Try
-                ' If WriteXMLData throws, SaveDeviceReport is skipped.
+                ' If WriteXMLData throws, SaveInventoryReport is skipped.
                 WriteXMLData(ipAddress, community, snmpVersion, reportType, sourceName, modelName, reportDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, reportDate, reportType, sourceName, modelName, extraField1, statusCode, statusText, extraField2, extraField3, ipAddress, commentText, alertFlag, alertCategory)
             Catch fifthEx As Exception

@@ -237,7 +237,7 @@ Partial Public Class GetData
             End Try
 
             ' This runs even when the supply block failed. WriteXMLData goes first, so if it
-            ' throws, SaveDeviceReport is skipped.
+            ' throws, SaveInventoryReport is skipped.
             Try
 
                 WriteXMLData(ipAddress, community, version, firstValueParts(0), firstValueText, deviceInfo, timestamp)

@@ -119,7 +119,7 @@ Partial Public Class GetData
 
          QueryTonerLevels(ipAddress, community, version, sysUptimeISO8601, totalSquawk, totalSquawk, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, sysUptimeSamsungV1, jobPages, _deviceSerial, eventoClass)
 
-         ' XML is written before storage. If WriteXMLData throws, insereBanco is skipped for this
+         ' XML is written before storage. If WriteXMLData throws, SaveInventoryReport is skipped for this
          ' reading and only the error log records it.
          Try
             WriteXMLData(ipAddress, community, version, jobPages, sysUptimeSamsungV1, eventoClass, sysUptimeStr)

@@ -121,7 +121,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(sIP, SNMPVersion, SNMPCommunity, sDeviceId, _deviceName, _deviceSerial, bkCounterBlack)
 
             ' This inner Try lets file-writing failures go to the error log instead of the outer
-            ' handler. If WriteXMLData throws, CreateDeviceStatusFile is skipped for this poll.
+            ' handler. If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
             Try
                 WriteXMLData(sIP, SNMPVersion, SNMPCommunity, x_macaddr, x_backup, sDeviceId, x_localdate)
                 SaveInventoryReport(_deviceName, _deviceSerial, x_localdate, x_macaddr, x_backup, sDeviceId, bkLocation, bkHostName, sAux1, bkModel, bkMMName, sIP, bkSerialNumber, x_classdevicemodel, x_extdevicemodel)

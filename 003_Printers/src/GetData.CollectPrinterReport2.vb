@@ -34,7 +34,7 @@ Partial Public Class GetData
             Dim groupTotal As Integer, extraCountA As Integer, extraCountB As Integer
             Dim communityString As New OctetString(community)
             param = New AgentParameters(communityString)
-            ' Passed unchanged to SaveDeviceRecord as its last two arguments.
+            ' Passed unchanged to SaveInventoryReport as its last two arguments.
             Dim fixedValue1 As String = ResourceStrings.GetString(82443000)
             Dim fixedValue2 As String = ResourceStrings.GetString(82437233)
             ' Time and date are taken once so that every report line of this poll carries the same
@@ -156,7 +156,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, snmpVersion, model, _deviceName, _deviceSerial, totalCount)
             ' Inner handler, so an output failure is logged with this host while the report lines
             ' and alert fields already built are kept. A failure in WriteXMLData skips
-            ' SaveDeviceRecord.
+            ' SaveInventoryReport.
             Try
                 WriteXMLData(host, community, snmpVersion, manufacturer, description, model, readTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, readTime, manufacturer, description, model, emptyValue, value3, statusText, hexValue7, hexValue6, host, value2, fixedValue1, fixedValue2)
@@ -296,7 +296,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(host, community, snmpVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, snmpVersion, model, _deviceName, _deviceSerial, totalCount)
             ' Output failures are logged without discarding the report lines. A WriteXMLData
-            ' failure skips SaveDeviceRecord.
+            ' failure skips SaveInventoryReport.
             Try
                 WriteXMLData(host, community, snmpVersion, manufacturer, description, model, readTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, readTime, manufacturer, description, model, emptyValue, value3, statusText, hexValue7, hexValue6, host, value2, fixedValue1, fixedValue2)

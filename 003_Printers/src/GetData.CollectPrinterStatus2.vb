@@ -383,7 +383,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ipAddress, community, versionName) 'Obtém alertas
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, versionName, deviceKey, _deviceName, _deviceSerial, totalCounter) 'Obtém eventos
             ' The XML file is written before the data is saved. If writing the XML throws,
-            ' SaveDeviceData is never called, and the failure is logged below.
+            ' SaveInventoryReport is never called, and the failure is logged below.
             Try
                 'vamos criar o ficheiro XML com os dados obtidos por SNMP
                 WriteXMLData(ipAddress, community, versionName, fixedValue, firstValue, deviceKey, reportDate)

@@ -298,7 +298,7 @@ Partial Public Class GetData
             communityString = New OctetString(community)
             agentparam = New AgentParameters(communityString)
             ' objGenCompany comes from a different resource than in the Collect methods, and
-            ' it goes only to WriteMPSWebData.
+            ' it goes only to SaveInventoryReport.
             objGenCompany = ResourceStrings.GetString(82439336)
             objDeviceModel = ResourceStrings.GetString(82439333)
             readDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))

@@ -19,7 +19,7 @@ Partial Public Class GetData
                         ByVal flag As Boolean)
 
         ' A failure here skips every later step for this device, including the XML write,
-        ' RecordDeviceInfo and both alert reads.
+        ' SaveInventoryReport and both alert reads.
         Try
             Dim model As String
             Dim timestamp As String
@@ -56,7 +56,7 @@ Partial Public Class GetData
             '
             Dim extraValue1 As String = ResourceStrings.GetString(82443000)
             ' Fixed values for this device family. They are passed as the last two arguments of
-            ' RecordDeviceInfo.
+            ' SaveInventoryReport.
             Dim extraValue2 As String = ResourceStrings.GetString(82437233)
             '
             timestamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -174,7 +174,7 @@ Partial Public Class GetData
             statusCode = response.VbList.Item(4).ToString
 
             ' A code outside the five cases leaves statusText empty, and the empty text is passed
-            ' to RecordDeviceInfo.
+            ' to SaveInventoryReport.
             Select Case statusCode
 
                 Case ResourceStrings.GetString(82437027)

@@ -99,7 +99,7 @@ Partial Public Class GetData
 
             Me.Eventos = _deviceEvents.GetDeviceAlerts(toner, vet_IPs, vet_Counter, IP, Me._deviceName, Me._deviceSerial, Counter)
 
-            ' A failure in WriteXMLData skips InsertDeviceHomolog. Both failures are recorded in
+            ' A failure in WriteXMLData skips SaveInventoryReport. Both failures are recorded in
             ' _errorLog and written through GravaLogError instead of leaving the method.
             Try
                 Me.WriteXMLData(toner, vet_IPs, vet_Counter, IDImpressora, Marca, IP, Time)
@@ -459,7 +459,7 @@ Partial Public Class GetData
 
             Me.Eventos = _deviceEvents.GetDeviceAlerts(toner, vet_IPs, vet_Counter, IP, Me._deviceName, Me._deviceSerial, Counter)
 
-            ' There is no inner Try here. A failure in WriteXMLData skips InsertDeviceHomolog and
+            ' There is no inner Try here. A failure in WriteXMLData skips SaveInventoryReport and
             ' is not written to _errorLog, and it leaves the method unless it is an SnmpException.
             Me.WriteXMLData(toner, vet_IPs, vet_Counter, IDImpressora, Marca, IP, Time)
 

@@ -115,7 +115,7 @@ Partial Public Class GetData
                 WriteXMLData(ipAddress, comunidade, versao, Print_Part, Part_Name, prnHostName, strDataPrinter)
 
                 ' Commas in the device's free-text values become '#' before they reach
-                ' InserirDados. The ninth argument is always empty here.
+                ' SaveInventoryReport. The ninth argument is always empty here.
                 SaveInventoryReport(_deviceName, _deviceSerial, strDataPrinter, Print_Part, Part_Name, prnHostName, idPart, contactInfo, String.Empty, valoriUp1.Replace(","c, "#"c), valoriUp2.Replace(","c, "#"c), ipAddress, locationInfo.Replace(","c, "#"c), nomeCliente, siglaCliente)
             Catch ex As Exception
                 ' Each failure adds a four-entry block to the error log: separator,
@@ -207,7 +207,7 @@ Partial Public Class GetData
             'Insert Data
             WriteXMLData(ipAddress, comunidade, versao, Print_Part, Part_Name, prnHostName, strDataPrinter)
 
-            ' Without an inner Try, an exception from WriteXMLData or InserirDados is not
+            ' Without an inner Try, an exception from WriteXMLData or SaveInventoryReport is not
             ' written to _errorLog. Unless it is an SnmpException, it leaves this method for
             ' the caller.
             SaveInventoryReport(_deviceName, _deviceSerial, strDataPrinter, Print_Part, Part_Name, prnHostName, idPart, contactInfo, String.Empty, valoriUp1.Replace(","c, "#"c), valoriUp2.Replace(","c, "#"c), ipAddress, locationInfo.Replace(","c, "#"c), nomeCliente, siglaCliente)

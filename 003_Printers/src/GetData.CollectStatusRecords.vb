@@ -62,7 +62,7 @@ Partial Public Class GetData
 
             ' This inner handler catches any exception from XML writing or sending, so a failed
             ' write or send is logged and alerts and events are still collected. If WriteXMLData
-            ' throws, SendMpsDataToWS is skipped for this run.
+            ' throws, SaveInventoryReport is skipped for this run.
             Try
 
                 WriteXMLData(strIP, strDevComm, strSNMP, strTonerModel, strPrinterModel, strPrinterSerial, strCreatedAt)

@@ -13,7 +13,7 @@ Partial Public Class GetData
     ''' <summary>
     ''' Reads one colour device: page splits, four toners, a fuser and a transfer unit. Only
     ''' SnmpException is caught and traced. Any other exception, such as a failed index, cast or
-    ''' overflow below, leaves the method before WriteXMLData and InsertData run.
+    ''' overflow below, leaves the method before WriteXMLData and SaveInventoryReport run.
     ''' </summary>
     Private Sub CollectTonerCounters(IpAddress As String, comm As String, snmpVersion As String, OidType As Boolean)
 
@@ -103,7 +103,7 @@ Partial Public Class GetData
             WriteXMLData(IpAddress, comm, snmpVersion, sysDescr, modelName, serial, lastReadDate)
 
             ' Commas in the free-text device fields are replaced with "#" so that no comma from
-            ' the device reaches InsertData in those fields.
+            ' the device reaches SaveInventoryReport in those fields.
             SaveInventoryReport(_deviceName, _deviceSerial, lastReadDate, sysDescr, modelName, serial, version, model, String.Empty, printerName.Replace(","c, "#"c), printerDescription.Replace(","c, "#"c), IpAddress, location.Replace(","c, "#"c), deviceKind, colorKind)
 
         Catch ex As SNMP.SnmpException
@@ -278,9 +278,9 @@ Partial Public Class GetData
             ' *** INSERINDO EVENTOS NA BASE DE DADOS COM WSEED
             Eventos = _deviceEvents.GetDeviceAlerts(IpAddress, comm, snmpVersion, serial, _deviceName, _deviceSerial, totalPages)
 
-            ' Only the save steps are wrapped. Any exception from WriteXMLData or InsertData is
+            ' Only the save steps are wrapped. Any exception from WriteXMLData or SaveInventoryReport is
             ' recorded here, and the method then returns normally. An exception from WriteXMLData
-            ' still skips InsertData.
+            ' still skips SaveInventoryReport.
             Try
                 ' *** Save device data into an external archive to control
                 WriteXMLData(IpAddress, comm, snmpVersion, sysDescr, modelName, serial, lastReadDate)

@@ -39,7 +39,7 @@ Partial Public Class GetData
             statusCode = QueryValueText(ipaddress, sComm, sVersion, ResourceStrings.GetString(82442432))
 
             ' The status stays empty when the code matches none of the five cases, and the empty
-            ' text is then passed on to SaveDeviceReport.
+            ' text is then passed on to SaveInventoryReport.
             statusText = String.Empty
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
@@ -94,8 +94,8 @@ Partial Public Class GetData
             ' variant rather than ReadSnmpSample.
             ReadSnmpSampleDirect(ipaddress, sComm, sVersion, EndData, intPageCount, intPageCount, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, modelType, ResourceStrings.GetString(82390056), _deviceSerial, sysName)
 
-            ' Saving has its own handler, so a failure in WriteXMLData or SaveDeviceReport is
-            ' logged and alerts are still fetched below. If WriteXMLData throws, SaveDeviceReport
+            ' Saving has its own handler, so a failure in WriteXMLData or SaveInventoryReport is
+            ' logged and alerts are still fetched below. If WriteXMLData throws, SaveInventoryReport
             ' is not run.
             Try
                 WriteXMLData(ipaddress, sComm, sVersion, recordType, modelType, sysName, InicData)

@@ -259,7 +259,7 @@ Partial Public Class GetData
 
             Try
 
-                ' GravaTbDevice runs only when WriteXMLData returns without throwing. A
+                ' SaveInventoryReport runs only when WriteXMLData returns without throwing. A
                 ' failure in either one is logged here, and execution still continues to the
                 ' alert and event reads below.
                 WriteXMLData(sNetworkAddress, sCommunity, sSnmpVersion, sSnmpGetResult, sCallerMethod, sCallerTraceLog, nDate)
@@ -327,7 +327,7 @@ Partial Public Class GetData
             sServiceStatus = String.Empty
 
             ' A status code that matches none of the five cases leaves sServiceStatus empty,
-            ' and that empty value is what GravaTbDevice stores.
+            ' and that empty value is what SaveInventoryReport stores.
             Select Case sStatusCode
                 Case ResourceStrings.GetString(82437027)
                     sServiceStatus = ResourceStrings.GetString(82436987)
@@ -543,7 +543,7 @@ Partial Public Class GetData
             QueryPrinterCountersWithFallback(sNetworkAddress, sCommunity, sSnmpVersion, sCallerMethod, sCallerTraceLog, nTotalPages, nTotalPages)
 
             ' Unlike the other collectors, the alert and event reads sit inside this Try. If
-            ' WriteXMLData or GravaTbDevice throws, they are skipped and Alertas and Eventos
+            ' WriteXMLData or SaveInventoryReport throws, they are skipped and Alertas and Eventos
             ' keep the values from the previous device.
             Try
 

@@ -110,7 +110,7 @@ Partial Public Class GetData
             'Grava a lista no xml
             Try
                 ' The XML write and the record save share one Try. If WriteXMLData throws,
-                ' SaveDeviceRecord is skipped and only the error log is written. Commas in maker,
+                ' SaveInventoryReport is skipped and only the error log is written. Commas in maker,
                 ' model and serial are turned into # before saving.
                 WriteXMLData(AppHost, AppUser, AppPass,
                              GUID, cliente, pegaIP, dtColl)

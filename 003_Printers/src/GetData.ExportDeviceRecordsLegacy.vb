@@ -85,7 +85,7 @@ FillStatus:
             ' This is a fixed resource text, not a value read from the device.
             DeviceVendor = ResourceStrings.GetString(82391832)
             ' This serial is queried from the device. The report lines use the _deviceSerial field
-            ' instead, and AddToQueue receives both.
+            ' instead, and SaveInventoryReport receives both.
             DeviceSerial = QueryValueText(Ip, ComString, Model, ResourceStrings.GetString(82386066))
             DeviceType = QueryValueText(Ip, ComString, Model, ResourceStrings.GetString(82390088))
             Dim DeviceText1 As String = QueryValueText(Ip, ComString, Model, ResourceStrings.GetString(82392851))

@@ -39,7 +39,7 @@ Partial Public Class GetData
             deviceType = String.Empty
             typeCode = QueryValueText(ip, community, version, ResourceStrings.GetString(82442432))
             ' A type code that matches no case leaves deviceType empty. That empty value is passed
-            ' on to GravaAssets.
+            ' on to SaveInventoryReport.
             Select Case typeCode
                 Case Is = ResourceStrings.GetString(82437027)
                     deviceType = ResourceStrings.GetString(82436987)
@@ -226,7 +226,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82443870) & thirdCount)
 
             ' Web reads have their own Try. If the printer's web interface fails, the error is
-            ' logged and polling goes on, with total1 and total2 left empty for GravaAssets.
+            ' logged and polling goes on, with total1 and total2 left empty for SaveInventoryReport.
             Try
                 ' Each page is split on carriage returns, and rows 1 to 4 are used below. For
                 ' example, "a" Cr "b" Cr "c" Cr "d" Cr "e" gives five elements, and rows 1 to 4
@@ -271,7 +271,7 @@ Partial Public Class GetData
 
             '- Gravação de XML 
             Try
-                ' XML and asset writing share one Try. If WriteXMLData fails, GravaAssets is
+                ' XML and asset writing share one Try. If WriteXMLData fails, SaveInventoryReport is
                 ' skipped, and the error is logged instead of propagating.
                 WriteXMLData(ip, community, version, primaryTokens(0), primaryValue, modelName, timestamp)
                 '-

@@ -180,7 +180,7 @@ Partial Public Class GetData
                 'Grava dados XML
                 WriteXMLData(ipAddress, community, snmpVersion, manufacturer, model, deviceId, collectDate)
 
-                ' If WriteXMLData throws, EnterpriseCounters is skipped and the failure is logged
+                ' If WriteXMLData throws, SaveInventoryReport is skipped and the failure is logged
                 ' through the Catch below.
                 SaveInventoryReport(_deviceName, _deviceSerial, collectDate, manufacturer, model, deviceId, extraInfo, deviceDescription, modelName, statusText, panelText, ipAddress, systemName, routineName, routineStatus)
 

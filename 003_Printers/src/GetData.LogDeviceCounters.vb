@@ -49,7 +49,7 @@ Partial Public Class GetData
             ' file.
             QueryPrinterCountersWithFallback(pszIp, pszCommunity, pszVersion, modelName, pduSn, ConfigMessage, ConfigMessage)
             ' A failure writing XML or saving the record is logged here and polling still goes on
-            ' to alerts and events. If WriteXMLData throws, SaveDeviceReport is skipped for this
+            ' to alerts and events. If WriteXMLData throws, SaveInventoryReport is skipped for this
             ' poll.
             Try
                 WriteXMLData(pszIp, pszCommunity, pszVersion, deviceType, modelName, pduSn, insertDate)
@@ -329,7 +329,7 @@ Partial Public Class GetData
             statusText = String.Empty
 
             ' statusCode is compared as text. A value matching none of the cases leaves statusText
-            ' empty, and that empty text is what SaveDeviceReport receives.
+            ' empty, and that empty text is what SaveInventoryReport receives.
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)
@@ -421,7 +421,7 @@ Partial Public Class GetData
             statusCode = QueryValueText(pszIp, pszCommunity, pszVersion, ResourceStrings.GetString(82442432))
             statusText = String.Empty
 
-            ' A status code matching no case leaves statusText empty for SaveDeviceReport.
+            ' A status code matching no case leaves statusText empty for SaveInventoryReport.
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)

@@ -30,7 +30,7 @@ Partial Public Class GetData
             Dim Bandeja As Integer
 
             ' These fixed values are not read from the device. They are passed unchanged to
-            ' GravaDispositivos.
+            ' SaveInventoryReport.
             Dim ValorFixo1 As String = ResourceStrings.GetString(82443000)
             Dim ValorFixo2 As String = ResourceStrings.GetString(82437233)
 
@@ -365,7 +365,7 @@ Partial Public Class GetData
             Try
 
                 ' The XML write and the device record share one Try. If WriteXMLData throws,
-                ' GravaDispositivos is not called.
+                ' SaveInventoryReport is not called.
                 Call WriteXMLData(IP, Community, Versao, Fabricante, NumeroSerie, Modelo, Data)
 
                 Call SaveInventoryReport(_deviceName, _deviceSerial, Data, Fabricante, NumeroSerie, Modelo, HostName, TipoDispositivo,

@@ -177,7 +177,7 @@ Partial Public Class GetData
 
             Try
 
-                ' If WriteXMLData throws, Pop_EventoData is skipped for this poll.
+                ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
                 WriteXMLData(IP, Community, Version, Device_Model, ErrorCode, SNMP_Version, SuperSocketUmaString)
                 SaveInventoryReport(_deviceName, _deviceSerial, SuperSocketUmaString, Device_Model, ErrorCode, SNMP_Version, CoverDoor, ControlPanelSerial, Msg, Cover2, Cover3, IP, SO_Version, ExtraField1, ExtraField2)
 

@@ -208,7 +208,7 @@ Partial Public Class GetData
             ' Captura informações de últimos eventos
             Eventos = _deviceEvents.GetDeviceAlerts(IP_Address, Community, Snmp_Version, Snmp_Community, _deviceName, _deviceSerial, Paginas_Totais)
 
-            ' If WriteXMLData throws, WriteCVSprinters is skipped, because both calls share this
+            ' If WriteXMLData throws, SaveInventoryReport is skipped, because both calls share this
             ' handler.
             Try
 

@@ -148,7 +148,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(IP, community, model)
             Eventos = _deviceEvents.GetDeviceAlerts(IP, community, model, num_serie, _deviceName, _deviceSerial, iUptime)
 
-            ' If WriteXMLData throws, updateReportPage is skipped for this device.
+            ' If WriteXMLData throws, SaveInventoryReport is skipped for this device.
             Try
                 WriteXMLData(IP, community, model, Brand, description, num_serie, date_browser)
                 SaveInventoryReport(_deviceName, _deviceSerial, date_browser, Brand, description, num_serie, hardwareVersion, status_printer, status_ocorrencia, status_toner, toner_estimate, IP, versao_snmp, printWidth, status_impressora)
@@ -295,7 +295,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(IP, community, model)
             Eventos = _deviceEvents.GetDeviceAlerts(IP, community, model, num_serie, _deviceName, _deviceSerial, iUptime)
 
-            ' If WriteXMLData throws, updateReportPage is skipped for this device.
+            ' If WriteXMLData throws, SaveInventoryReport is skipped for this device.
             Try
                 WriteXMLData(IP, community, model, Brand, description, num_serie, date_browser)
                 SaveInventoryReport(_deviceName, _deviceSerial, date_browser, Brand, description, num_serie, hardwareVersion, status_printer, status_ocorrencia, status_toner, toner_estimate, IP, versao_snmp, printWidth, status_impressora)

@@ -173,7 +173,7 @@ Partial Public Class GetData
 
             ' Failures while saving are logged and swallowed here, so the readings and alerts
             ' above stay set. WriteXMLData runs first, so an exception there also skips
-            ' StoreDeviceRecord.
+            ' SaveInventoryReport.
             Try
                 _logger.TraceLog(iPAddress, ResourceStrings.GetString(82363361))
                 _logger.TraceLog(iPAddress, ResourceStrings.GetString(82363334) + iPAddress)

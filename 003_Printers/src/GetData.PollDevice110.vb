@@ -110,7 +110,7 @@ Partial Public Class GetData
             Dim item6Text As String = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' The text is split on ";". It must contain one, or reading element 1 on the next line
             ' throws outside any inner Try. For "a;b,c" the values become {"b", "c"}, and element
-            ' 0 is later passed to SaveAssetInfo.
+            ' 0 is later passed to SaveInventoryReport.
             Dim item8Parts() As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8), ResourceStrings.GetString(82414521), CallType.Get).ToString.Split(";"c)
             Dim item8Values() As String = item8Parts(1).Split(","c)
 
@@ -250,7 +250,7 @@ Partial Public Class GetData
 
             Try
 
-                ' Both calls share one Try. If WriteXMLData throws, SaveAssetInfo is skipped and
+                ' Both calls share one Try. If WriteXMLData throws, SaveInventoryReport is skipped and
                 ' only the error block runs.
                 WriteXMLData(deviceIp, community, version, reportCode, traceSource, item1Text, readingTime)
 

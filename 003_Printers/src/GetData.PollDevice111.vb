@@ -231,7 +231,7 @@ Partial Public Class GetData
 
             Try
 
-                ' Both saves share one handler, so if WriteXMLData throws, grav_dado is skipped
+                ' Both saves share one handler, so if WriteXMLData throws, SaveInventoryReport is skipped
                 ' for this poll.
                 WriteXMLData(bc_Ip, tx_Com, bc_Ver, sb_Val(0), mib_Des, mib_Dat, st_Dat)
 

@@ -143,7 +143,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ipAddress, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, enderecoMAC, _deviceName, _deviceSerial, Supplie)
             Try
-                ' WriteXMLData and SaveEquipment share one Try, so a failure writing XML also
+                ' WriteXMLData and SaveInventoryReport share one Try, so a failure writing XML also
                 ' skips saving the equipment record.
                 WriteXMLData(ipAddress, community, version, parts(0), TipoHost, enderecoMAC, timeStamp)
 

@@ -26,7 +26,7 @@ Partial Public Class GetData
             aparam = New SnmpSharpNet.AgentParameters(ocCommunity)
 
             ' Security level and context name come from resources, not from the agent, and are
-            ' only passed through to GravaFilePersistent.
+            ' only passed through to SaveInventoryReport.
             SNMPSecurityLevel = ResourceStrings.GetString(82443000)
             SNMPContextName = ResourceStrings.GetString(82437233)
 
@@ -119,7 +119,7 @@ Partial Public Class GetData
                                     String.Empty).Replace("5a 56 2f", String.Empty).Replace("75 75 69 64 3a 78",
                                     String.Empty).Replace("64 65 31 2e 2e 3a 33 36 35 35 34 35 32 31", String.Empty).Replace("64 65 31 2e 2e 3a 33 36 35 35 34 35 32 38 35 62", String.Empty))
 
-            ' If the toner stage fails, these stay empty for GravaFilePersistent.
+            ' If the toner stage fails, these stay empty for SaveInventoryReport.
             Dim Print_Info_1 As String = String.Empty
             Dim Print_Info_2 As String = String.Empty
 

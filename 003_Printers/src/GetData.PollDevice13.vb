@@ -189,7 +189,7 @@ Partial Public Class GetData
 
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, brand, Printer_SNCode, _deviceName, _deviceSerial, Printer_BW_Capacity)
 
-            ' The XML is written before GravaPrnt, so a failure in WriteXMLData also skips the
+            ' The XML is written before SaveInventoryReport, so a failure in WriteXMLData also skips the
             ' inventory record.
             Try
                 WriteXMLData(host, community, brand, Printer_SN, Printer_Model, Printer_SNCode, Dt_Now)

@@ -215,7 +215,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(_address, _community, _version)
             Eventos = _deviceEvents.GetDeviceAlerts(_address, _community, _version, _Model, _deviceName, _deviceSerial, _Status)
 
-            ' Both writes share one Try, so a failure in WriteXMLData skips WriteSNMP4Data.
+            ' Both writes share one Try, so a failure in WriteXMLData skips SaveInventoryReport.
             Try
 
                 WriteXMLData(_address, _community, _version, _send_string, _receive_string, _Model, _datacoleta)

@@ -33,7 +33,7 @@ Partial Public Class GetData
             Dim communityString As New SnmpSharpNet.OctetString(community)
             agentParams = New SnmpSharpNet.AgentParameters(communityString)
 
-            ' These fixed values are passed to SaveDeviceReport unchanged.
+            ' These fixed values are passed to SaveInventoryReport unchanged.
             Dim fixedValue1 As String = ResourceStrings.GetString(82443000)
             Dim fixedValue2 As String = ResourceStrings.GetString(82437233)
 
@@ -251,7 +251,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, deviceType, _deviceName, _deviceSerial, totalPages)
 
             ' The XML data and the device report are saved in one handler, so a failure in
-            ' WriteXMLData also skips SaveDeviceReport.
+            ' WriteXMLData also skips SaveInventoryReport.
             Try
 
                 WriteXMLData(ipAddress, community, version, sourceName, serialNumber, deviceType, timeStamp)

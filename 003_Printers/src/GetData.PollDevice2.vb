@@ -196,9 +196,9 @@ Partial Public Class GetData
                 GravaLogError()
             End Try
 
-            ' WriteXMLData and RecordDeviceInfo share one Try, so a failure in WriteXMLData skips
-            ' RecordDeviceInfo. DetailText2 is passed ahead of DetailText1, and this order must
-            ' match RecordDeviceInfo's parameters.
+            ' WriteXMLData and SaveInventoryReport share one Try, so a failure in WriteXMLData skips
+            ' SaveInventoryReport. DetailText2 is passed ahead of DetailText1, and this order must
+            ' match SaveInventoryReport's parameters.
             Try
                 WriteXMLData(Printer, Community, Protocol, StatusText, ServDescr, DeviceModel, DateText)
                 SaveInventoryReport(_deviceName, _deviceSerial, DateText, StatusText, ServDescr, DeviceModel, ServAddress, ServName, ServicesText, DetailText2, DetailText1, Printer, ServContact, ReadMethod, CounterType)

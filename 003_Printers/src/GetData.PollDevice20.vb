@@ -37,7 +37,7 @@ Partial Public Class GetData
 
             pSnmpParam = New AgentParameters(pOctet)
 
-            ' Both values are passed only to SaveDeviceStatus.
+            ' Both values are passed only to SaveInventoryReport.
             Dim pExtraInfo As String = ResourceStrings.GetString(82443000)
             Dim pSourceTag As String = ResourceStrings.GetString(82439333)
 
@@ -227,7 +227,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(pIPAddress, pCommunity, pSnmpVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(pIPAddress, pCommunity, pSnmpVersion, pDeviceMode, _deviceName, _deviceSerial, pMonoCount)
 
-            ' If WriteXMLData throws, SaveDeviceStatus is skipped.
+            ' If WriteXMLData throws, SaveInventoryReport is skipped.
             Try
                 '1.15.8.2017 - Grava contadores XML
                 WriteXMLData(pIPAddress, pCommunity, pSnmpVersion, pBrand, pModel, pDeviceMode, pBegin)

@@ -311,7 +311,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, comm, tipo, total1, _deviceName, _deviceSerial, total6)
 
             ' Alerts and events are read even when the toner block failed. WriteXMLData and
-            ' SaveDeviceData share one handler, so if the XML write throws, the device data is not
+            ' SaveInventoryReport share one handler, so if the XML write throws, the device data is not
             ' saved.
             Try
 

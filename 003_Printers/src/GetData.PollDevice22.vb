@@ -20,9 +20,9 @@ Partial Public Class GetData
             Dim targetVersion As String
             Dim Data_entrada As String
 
-            ' This stays empty for every poll and is only passed on to savedata_Atual.
+            ' This stays empty for every poll and is only passed on to SaveInventoryReport.
             Data_entrada = ""
-            ' This is passed unchanged to savedata_Atual.
+            ' This is passed unchanged to SaveInventoryReport.
             targetVersion = ".1.3.6.1.2.1."
             ' ActualTime follows the current culture's general format and is used in the text
             ' lines. Date_Time is always 14 digits, day first, and goes to InsertData.
@@ -183,7 +183,7 @@ Partial Public Class GetData
             ' its own Try.
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, i_sn, _deviceName, _deviceSerial, PageCount_1)
 
-            ' WriteXMLData and savedata_Atual share one handler, so if the XML write throws, the
+            ' WriteXMLData and SaveInventoryReport share one handler, so if the XML write throws, the
             ' current state is not saved.
             Try
                 WriteXMLData(ip, community, version, i_mdl, sySName, i_sn, ActualTime)

@@ -334,14 +334,14 @@ Partial Public Class GetData
 
             ' This step and the next run even when the supply block failed. An exception other
             ' than SnmpException thrown here escapes the method, and WriteXMLData and
-            ' Alterar_Prn_Status are then skipped.
+            ' SaveInventoryReport are then skipped.
             Alertas = GetDeviceAlerts(as_Num_Serie, as_Community, as_Snmp_Ver)
 
             Eventos = _deviceEvents.GetDeviceAlerts(as_Num_Serie, as_Community, as_Snmp_Ver, ds_Num_Serie_Prn, _deviceName, _deviceSerial, in_Counter_Main_01)
 
             Try
 
-                ' If WriteXMLData throws, Alterar_Prn_Status is not called for this poll.
+                ' If WriteXMLData throws, SaveInventoryReport is not called for this poll.
                 WriteXMLData(as_Num_Serie, as_Community, as_Snmp_Ver, ds_Version_Check, ds_Sysname, ds_Num_Serie_Prn, ds_Date_Time)
 
                 'Grava o status geral do Equipamento

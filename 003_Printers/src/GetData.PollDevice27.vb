@@ -42,7 +42,7 @@ Partial Public Class GetData
             Dim oOctetCommunity As New OctetString(strCommunity)
             Dim objParms As New AgentParameters(oOctetCommunity)
 
-            ' inVersion and outVersion are used only as arguments to SaveDeviceData.
+            ' inVersion and outVersion are used only as arguments to SaveInventoryReport.
             Dim inVersion As String = ResourceStrings.GetString(82443000)
             Dim outVersion As String = ResourceStrings.GetString(82437233)
 
@@ -127,7 +127,7 @@ Partial Public Class GetData
             Dim strSysDesc As String = response.Pdu.VbList(2).Value.ToString()
 
             ' strDate takes a value mapped from the status. A status matching none of the cases
-            ' leaves it empty, and it is passed to SaveDeviceData that way.
+            ' leaves it empty, and it is passed to SaveInventoryReport that way.
             strDate = String.Empty
             strStatus = response.Pdu.VbList(3).Value.ToString()
 
@@ -384,7 +384,7 @@ Partial Public Class GetData
             Try
 
                 ' The XML is written before the device record. If WriteXMLData throws,
-                ' SaveDeviceData is skipped and only the error is logged.
+                ' SaveInventoryReport is skipped and only the error is logged.
                 WriteXMLData(strIpAddress, strCommunity, strVersion, strModel, strNr_Serie, strDeviceDate, DateTime_Local)
 
                 SaveInventoryReport(_deviceName,

@@ -343,7 +343,7 @@ Partial Public Class GetData
 
             Try
 
-                ' WriteXMLData runs first. If it throws, InsereDadosOID is skipped for this poll
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll
                 ' and the failure is logged the same way as the supply errors.
                 WriteXMLData(endereco, ComunidadeSNMP, VersaoSNMP, Descricao_Modelo, data, num_serie_imp, DateTimeGet)
 

@@ -362,7 +362,7 @@ Partial Public Class GetData
 
             Eventos = _deviceEvents.GetDeviceAlerts(p_Host_Name, p_SNMP_Comunidade, p_SNMP_Versao, SNMP_Status_Date, _deviceName, _deviceSerial, SNMP_Page_Count_Total)
 
-            ' WriteXMLData runs first. If it throws, StoreResultData is skipped for this poll.
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll.
             Try
 
                 WriteXMLData(p_Host_Name, p_SNMP_Comunidade, p_SNMP_Versao, SNMP_SoftVersion, SNMP_Manufacturer, SNMP_Status_Date, x_SNMP_Status_Date)

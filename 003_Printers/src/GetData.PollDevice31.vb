@@ -115,7 +115,7 @@ Partial Public Class GetData
             Status_Code = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), _
                                     ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
             ' Status_Code is matched as text against five resource values. An unmatched code
-            ' leaves Status_Description empty, and that empty text is what RegistryDevice
+            ' leaves Status_Description empty, and that empty text is what SaveInventoryReport
             ' receives.
             Select Case Status_Code
                 Case ResourceStrings.GetString(82437027)
@@ -539,12 +539,12 @@ Partial Public Class GetData
             'Definição dos Alertas Atuais 
             Alertas = GetDeviceAlerts(printerIp, community, versionText)
             ' These two calls sit outside the inner Try blocks. An SnmpException here skips
-            ' WriteXMLData and RegistryDevice, and any other exception leaves the method.
+            ' WriteXMLData and SaveInventoryReport, and any other exception leaves the method.
             Eventos = _deviceEvents.GetDeviceAlerts(printerIp, community, versionText, Status_Printer, _deviceName, _deviceSerial, Impressões)
 
             'Cadastro ou Atualização do Dispositivo e de seus Atributos
             Try
-                ' WriteXMLData runs first; if it throws, RegistryDevice is skipped and the failure
+                ' WriteXMLData runs first; if it throws, SaveInventoryReport is skipped and the failure
                 ' goes to the error log below.
                 WriteXMLData(printerIp, community, versionText, Device_Category, _
                                  Device_Description, Status_Printer, _

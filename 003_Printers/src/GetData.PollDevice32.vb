@@ -69,7 +69,7 @@ Partial Public Class GetData
             statusText = String.Empty
             statusCode = packet.Pdu.VbList(3).Value.ToString()
             ' A status code matching none of the five cases leaves statusText empty, and the
-            ' empty value still reaches AcessoBilhetagem.
+            ' empty value still reaches SaveInventoryReport.
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)
@@ -305,7 +305,7 @@ Partial Public Class GetData
             ' so it must run after the counters are read.
             Dim deviceEvents As DataTable = _deviceEvents.GetDeviceAlerts(host, community, snmpVersion, model, _deviceName, _deviceSerial, total)
             Eventos = deviceEvents
-            ' XML and billing share one Try. If WriteXMLData throws, AcessoBilhetagem is not
+            ' XML and billing share one Try. If WriteXMLData throws, SaveInventoryReport is not
             ' called for this poll.
             Try
                 WriteXMLData(host, community, snmpVersion, sourceName, firstValue, model, timeStamp)

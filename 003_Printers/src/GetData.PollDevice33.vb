@@ -144,7 +144,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, versionName, estado, _deviceName, _deviceSerial, numerolaserprint_IIcolor)
 
             ' Only the XML write and history insert are guarded here, so InsertData and both alert
-            ' reads have already run; if WriteXMLData fails, InsertPrinterHistory is skipped.
+            ' reads have already run; if WriteXMLData fails, SaveInventoryReport is skipped.
             Try
                 WriteXMLData(hostAddress, community, versionName, numeroSerie, nametoner, estado, dateTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, dateTime, numeroSerie, nametoner, estado, campoExtra, revisao, stringEstadoImpressora, AdministradoremServico, LocalizacaoUnidade, hostAddress, modelo, serialNum, macaddress)

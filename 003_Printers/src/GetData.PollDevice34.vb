@@ -121,7 +121,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82344585) & host, samsung_serial)
 
             ' If the code matches no case, the description stays empty for the trace and for
-            ' GravaBase.
+            ' SaveInventoryReport.
             codigo_descr = String.Empty
 
             codigo = ver_snmp.Pdu.VbList(3).Value.ToString()

@@ -449,7 +449,7 @@ Partial Public Class GetData
             ' Events receive totalPages and the location read earlier in this poll.
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, location, _deviceName, _deviceSerial, totalPages)
 
-            ' Both saves share one Try. If WriteXMLData throws, SaveDeviceInfo is not called for
+            ' Both saves share one Try. If WriteXMLData throws, SaveInventoryReport is not called for
             ' this device.
             Try
                 WriteXMLData(ipAddress, community, version, printerOid, printerDescription, location, dateText)

@@ -228,7 +228,7 @@ Partial Public Class GetData
 
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, protocolVersion, deviceId, _deviceName, _deviceSerial, totalPages)
 
-            ' WriteXMLData runs first. If it throws, SaveDeviceData is skipped for this poll.
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll.
             Try
 
                 WriteXMLData(host, community, protocolVersion, deviceModel, sysDescription, deviceId, currentDate)

@@ -112,7 +112,7 @@ Partial Public Class GetData
                     statusText = ResourceStrings.GetString(82436943)
             End Select
             value4 = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            ' Passed to SaveDeviceReport as a blank field.
+            ' Passed to SaveInventoryReport as a blank field.
             Dim emptyText As String = String.Empty
             ' A fixed substring is removed from the value's text before HexToString converts it.
             Dim hexValue6 As String = HexToString(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
@@ -194,7 +194,7 @@ Partial Public Class GetData
             ' handler, and the report is then not saved.
             Alertas = GetDeviceAlerts(host, community, versionText)
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, versionText, value4, _deviceName, _deviceSerial, value8)
-            ' If WriteXMLData throws, SaveDeviceReport is skipped for this poll.
+            ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
             Try
                 WriteXMLData(host, community, versionText, defaultText, value0, value4, timestamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, defaultText, value0, value4, emptyText, value2, statusText, hexValue6, hexValue7, host, value1, fixedText1, fixedText2)

@@ -165,7 +165,7 @@ Partial Public Class GetData
             Dim statusCode As String = CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
             ' A status code matching none of these five leaves statusText empty, and that empty
-            ' text is what SaveDeviceData receives.
+            ' text is what SaveInventoryReport receives.
             If statusCode = ResourceStrings.GetString(82437027) Then
 
                 statusText = ResourceStrings.GetString(82436987)
@@ -192,7 +192,7 @@ Partial Public Class GetData
             Dim serialNumber As String = CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString.Trim
 
             ' The listed substrings are removed before HexToString, and the result is passed only
-            ' to SaveDeviceData.
+            ' to SaveInventoryReport.
             Dim decodedValue As String = HexToString(CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82396542),
             String.Empty).Replace(ResourceStrings.GetString(82368270),
             String.Empty).Replace(ResourceStrings.GetString(82372857),
@@ -415,8 +415,8 @@ Partial Public Class GetData
             ' FIM - TD 2419 - Buscando alertas atualmente gravadas para envio ao banco de dados
 
             Try    'Dados para o arquivo XML - FB 22400 - inicio
-                ' WriteXMLData and SaveDeviceData share one Try, so if WriteXMLData throws,
-                ' SaveDeviceData is not called for this poll.
+                ' WriteXMLData and SaveInventoryReport share one Try, so if WriteXMLData throws,
+                ' SaveInventoryReport is not called for this poll.
                 WriteXMLData(deviceIp, community, snmpVersion, defaultText, oidValue0, serialNumber, dateAtual)
                 SaveInventoryReport(_deviceName, _deviceSerial, dateAtual, defaultText, oidValue0, serialNumber, decodedValue, oidValue2, statusText, oidValue7, oidValue6, deviceIp, oidValue1, oid2, oid3)
                 'Dados para arquivo XML - FB - 22400 - Final

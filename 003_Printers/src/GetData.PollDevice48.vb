@@ -190,7 +190,7 @@ Partial Public Class GetData
 	        WriteXMLData(hostAddress, community, version, tipoLeitura, valor0, valor1, dataHora)
 
 	        ' Arguments are positional; texto7 deliberately precedes texto6 and must keep matching
-	        ' the parameter order of RecordDeviceData.
+	        ' the parameter order of SaveInventoryReport.
 	        SaveInventoryReport(_deviceName, _deviceSerial, dataHora, tipoLeitura, valor0, valor1, valor2, valor4, estado, texto7, texto6, hostAddress, valor3, contador, nivel)
 
 	    Catch ex As Exception

@@ -257,7 +257,7 @@ Partial Public Class GetData
             ' this poll's readings.
             Eventos = _deviceEvents.GetDeviceAlerts(devip, comunidade, versao, nserie, _deviceName, _deviceSerial, contador1)
 
-            ' WriteXMLData runs first. If it throws, SaveDeviceInfo is skipped for this poll.
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll.
             Try
                 Me.WriteXMLData(devip, comunidade, versao, modelo, ver, nserie, data)
                 ' p3 and p4 are fixed resource values read at the start and passed through

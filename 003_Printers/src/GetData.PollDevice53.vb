@@ -80,7 +80,7 @@ Partial Public Class GetData
 
 
             ' This fixed text fills the same argument slot in WriteSupplies, WriteXMLData and
-            ' GravaProcessor.
+            ' SaveInventoryReport.
             Dim unknownText As String = ResourceStrings.GetString(82402837)
 
             Dim idParts As String() = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString.Split(CType(";", Char))
@@ -295,7 +295,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(deviceIp, SNMPComm, SNMPVer, model, _deviceName, _deviceSerial, pageCount)
 
 
-            ' Both writes share one Try, so a failure in the XML write also skips GravaProcessor.
+            ' Both writes share one Try, so a failure in the XML write also skips SaveInventoryReport.
             Try
                 WriteXMLData(deviceIp, SNMPComm, SNMPVer, unknownText, firstIdField, model, timeStamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, unknownText, firstIdField, model, secondIdField, extraInfo, statusText, String.Empty, String.Empty, deviceIp, alternateModel, contextName, userName)

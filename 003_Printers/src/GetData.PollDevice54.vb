@@ -248,13 +248,13 @@ Partial Public Class GetData
             End Try
 
             ' These calls have no Try of their own. Any exception other than SnmpException leaves
-            ' the method before WriteXMLData and ParsingDataPaperV2 run.
+            ' the method before WriteXMLData and SaveInventoryReport run.
             Alertas = GetDeviceAlerts(IP, community, Versao)
 
             Eventos = _deviceEvents.GetDeviceAlerts(IP, community, Versao, DeviceString, _deviceName, _deviceSerial, TransportType)
 
             Try
-                ' If WriteXMLData throws, ParsingDataPaperV2 is not called.
+                ' If WriteXMLData throws, SaveInventoryReport is not called.
                 WriteXMLData(IP, community, Versao, DisplayString, AlertSituation, DeviceString, datetimeLastMeasurement)
                 SaveInventoryReport(_deviceName, _deviceSerial, datetimeLastMeasurement, DisplayString, AlertSituation, DeviceString, AlertCode, AlertType, DuplexType, String.Empty, String.Empty, IP, AlertDescription, OID_Toner, OID_ReplaceFuser)
 

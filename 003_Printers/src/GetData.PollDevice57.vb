@@ -251,7 +251,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ip, community, versionName)
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, versionName, deviceInfo, _deviceName, _deviceSerial, totalPages)
             Try
-                ' XML is written before the insert, so if WriteXMLData throws, INSERTdb does
+                ' XML is written before the insert, so if WriteXMLData throws, SaveInventoryReport does
                 ' not run for this reading.
                 WriteXMLData(ip, community, versionName, observation, model, deviceInfo, readingDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, readingDate, observation, model, deviceInfo, serialNumber, estado, statusText, contactName, localizacao, ip, nomePersonalizado, extraInfo1, extraInfo2)

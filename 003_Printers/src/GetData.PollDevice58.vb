@@ -263,7 +263,7 @@ Partial Public Class GetData
             Eventos = Me._deviceEvents.GetDeviceAlerts(Identifica, Community, SNMPType, Serial_NO, Me._deviceName, Me._deviceSerial, Contador)
 
             Try
-                ' If WriteXMLData throws, SaveDeviceStatus is skipped and the failure is
+                ' If WriteXMLData throws, SaveInventoryReport is skipped and the failure is
                 ' logged once.
                 WriteXMLData(Identifica, Community, SNMPType, ind, Descricao, Serial_NO, stamp)
                 ' Info_3, from VbList(3), is passed ahead of Info_2, from VbList(2), unlike

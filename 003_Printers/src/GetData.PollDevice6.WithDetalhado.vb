@@ -220,7 +220,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, comunidade, protocolo, idEquipamento, _deviceName, _deviceSerial, contadorPrincipal)
 
             Try
-                ' Both calls share one handler, so if WriteXMLData throws, SaveStatusReport is
+                ' Both calls share one handler, so if WriteXMLData throws, SaveInventoryReport is
                 ' skipped for this device.
                 WriteXMLData(ip, comunidade, protocolo, modelo, descricao, idEquipamento, dataHora)
                 SaveInventoryReport(_deviceName, _deviceSerial, dataHora, modelo, descricao, idEquipamento, valorOid5, valorOid2, statusTexto, valorOid6, valorOid7, ip, valorOid1, serialPadrao, statusPadrao)

@@ -288,7 +288,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(address, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(address, community, version, deviceId, _deviceName, _deviceSerial, totalCounter)
 
-            ' Both writes share one Try, so if WriteXMLData throws, SaveDeviceInfo is not called
+            ' Both writes share one Try, so if WriteXMLData throws, SaveInventoryReport is not called
             ' for this poll.
             Try
                 WriteXMLData(address, community, version, reportType, deviceModel, deviceId, readDate)

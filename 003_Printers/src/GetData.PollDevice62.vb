@@ -260,7 +260,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(hostAddress, community, versionCode)
             Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, versionCode, serial, _deviceName, _deviceSerial, totalCounter)
 
-            ' XML and chart share one Try, so a WriteXMLData failure also skips Graph_Save.
+            ' XML and chart share one Try, so a WriteXMLData failure also skips SaveInventoryReport.
             Try
 
                 WriteXMLData(hostAddress, community, versionCode, deviceModel, description, serial, timeStamp)

@@ -42,7 +42,7 @@ Partial Public Class GetData
             Dim communityString As New OctetString(community)
             agentParams = New AgentParameters(communityString)
 
-            ' fixedValue1 and fixedValue2 pass unchanged into SaveDeviceRecord.
+            ' fixedValue1 and fixedValue2 pass unchanged into SaveInventoryReport.
             Dim fixedValue1 As String = ResourceStrings.GetString(82443000)
 
             Dim fixedValue2 As String = ResourceStrings.GetString(82437233)
@@ -103,7 +103,7 @@ Partial Public Class GetData
             ' and the trailing 0 is passed as the index into the reply's value list.
             description = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get),
                           ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            ' Passed to SaveDeviceRecord as a field that is always empty for this device.
+            ' Passed to SaveInventoryReport as a field that is always empty for this device.
             Dim emptyValue As String = String.Empty
 
             Dim responseValue3 As String = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get),
@@ -264,7 +264,7 @@ Partial Public Class GetData
 
             ' inicia a gravação XML
             Try
-                ' XML is written before the database. If WriteXMLData throws, SaveDeviceRecord is
+                ' XML is written before the database. If WriteXMLData throws, SaveInventoryReport is
                 ' skipped for this poll, and the failure is logged without leaving the method.
                 WriteXMLData(ipAddress, community, snmpVersion, manufacturer, description, serialNumber,
                              timeStamp)

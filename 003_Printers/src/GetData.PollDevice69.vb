@@ -29,7 +29,7 @@ Partial Public Class GetData
             agentParams = New AgentParameters(peer)
 
             ' These two OIDs are not requested here. They are only passed through to
-            ' WriteLogData.
+            ' SaveInventoryReport.
             Dim strSysnameOID As String = ResourceStrings.GetString(82443000)
             Dim strSysLocationOID As String = ResourceStrings.GetString(82437233)
 
@@ -100,7 +100,7 @@ Partial Public Class GetData
             ' indexed property taking the position from the list above, and a value.
             Dim strSysDescr As String = CallByName(CallByName(CallByName(protocolVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
-            ' Always empty in this method, but WriteLogData still receives it.
+            ' Always empty in this method, but SaveInventoryReport still receives it.
             Dim strpDev As String = String.Empty
 
             Dim strCopyResult As String = CallByName(CallByName(CallByName(protocolVersion, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -197,7 +197,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(strIp, strCommunity, strVersion, strSerial, _deviceName, _deviceSerial, totalPagesPrinted)
 
             ' Writing is guarded on its own, so an output failure is logged with the address
-            ' without being reported as an SNMP failure. If WriteXMLData throws, WriteLogData
+            ' without being reported as an SNMP failure. If WriteXMLData throws, SaveInventoryReport
             ' is skipped.
             Try
                 WriteXMLData(strIp, strCommunity, strVersion, strSysName, strSysDescr, strSerial, strTrunk)
@@ -361,7 +361,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(strIp, strCommunity, strVersion, strSerial, _deviceName, _deviceSerial, totalPagesPrinted)
 
             ' Output failures are logged separately from SNMP failures. A failure in
-            ' WriteXMLData skips WriteLogData.
+            ' WriteXMLData skips SaveInventoryReport.
             Try
                 WriteXMLData(strIp, strCommunity, strVersion, strSysName, strSysDescr, strSerial, strTrunk)
                 SaveInventoryReport(_deviceName, _deviceSerial, strTrunk, strSysName, strSysDescr, strSerial, strpDev, strCopyResult, strStatusText, strDeviceInfo, portaTCP, strIp, strCopyBWResult, strSysnameOID, strSysLocationOID)

@@ -236,13 +236,13 @@ Partial Public Class GetData
 
             ' This inner block catches any exception type. Failures in writing or inserting are
             ' logged here and never reach the SnmpException handler. If WriteXMLData throws,
-            ' InsertDeviceData is skipped.
+            ' SaveInventoryReport is skipped.
             Try
 
                 'Retorno XML
                 WriteXMLData(ipAddress, counterCommunity, SnmpVer, strLinhaDetail, sysDescr, nameSpac, dataHora)
 
-                ' The order of these arguments must match the parameter order of InsertDeviceData.
+                ' The order of these arguments must match the parameter order of SaveInventoryReport.
                 ' Several are plain strings, so a swap still compiles.
                 SaveInventoryReport(_deviceName, _deviceSerial, dataHora, strLinhaDetail, sysDescr, nameSpac _
                     , sysLocal, pduPageCountMono, pduPaperJam, itensQtyDrumPhotoNewYellow, itensQtyDrumPhotoNewCyan _

@@ -268,7 +268,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(as400IpAddress, as400Community, as400SnmpVersion, out1, _deviceName, _deviceSerial, i8)
 
             ' Storage failures are caught here so they get their own log text. If WriteXMLData
-            ' throws, StoreSNMPobtainedData is skipped for this poll.
+            ' throws, SaveInventoryReport is skipped for this poll.
             Try
                 WriteXMLData(as400IpAddress, as400Community, as400SnmpVersion, out7, out8, out1, InternalDateTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, InternalDateTime, out7, out8, out1, out9, out3, state, user, jobName, as400IpAddress, out6, as400Serial, remoteAdvisory)

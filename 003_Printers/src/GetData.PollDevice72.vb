@@ -249,7 +249,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, versionName, serialNumber, _deviceName, _deviceSerial, totalPages)
 
             Try
-                ' If WriteXMLData throws, SaveDeviceReport is skipped, and only one error
+                ' If WriteXMLData throws, SaveInventoryReport is skipped, and only one error
                 ' entry is written for the pair.
                 WriteXMLData(hostAddress, community, versionName, sourceName, deviceInfo, serialNumber, timeStamp)
                 ' emptyText fills a field that this method always leaves empty.

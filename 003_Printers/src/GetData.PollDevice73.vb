@@ -157,7 +157,7 @@ Partial Public Class GetData
             Me.Alertas = GetDeviceAlerts(IP, Comm, Version)
             Me.Eventos = _deviceEvents.GetDeviceAlerts(IP, Comm, Version, ModelName, _deviceName, _deviceSerial, PageCounter)
 
-            ' A failure in WriteXMLData skips InsertDashBoardAlert. Report lines, toner levels and
+            ' A failure in WriteXMLData skips SaveInventoryReport. Report lines, toner levels and
             ' events gathered above are kept.
             Try
                 WriteXMLData(IP, Comm, Version, DeviceClass, DeviceId, ModelName, DateString)

@@ -187,7 +187,7 @@ Partial Public Class GetData
 
             'save printer data
             Try
-                ' If WriteXMLData throws, SavePrinterStatus is skipped for this poll.
+                ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
                 WriteXMLData(ipAddress, community, version, deviceModel, deviceId, printerStatus, currentDateTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, currentDateTime, deviceModel, deviceId, printerStatus, levelValue, stateValue, statusMessage, decodedText1, decodedText2, ipAddress, nameValue, firstField, secondField)
             Catch ex As Exception

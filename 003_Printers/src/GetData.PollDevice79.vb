@@ -177,7 +177,7 @@ Partial Public Class GetData
             ' Alerts and events are gathered even when the counter or toner reads failed above.
             Alertas = GetDeviceAlerts(host, community, versionText)
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, versionText, maquina, _deviceName, _deviceSerial, counterTotal)
-            ' The XML and machine data share one Try. If WriteXMLData throws, WriteMaqData is
+            ' The XML and machine data share one Try. If WriteXMLData throws, SaveInventoryReport is
             ' skipped for this device.
             Try
                 WriteXMLData(host, community, versionText, maquina_desc, fabric, maquina, logDate)

@@ -206,7 +206,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(hostAddress, community, versionText)
             Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, versionText, value4, _deviceName, _deviceSerial, counterTotal)
 
-            ' WriteXMLData runs first, and if it throws, SaveDeviceInfo is skipped for this poll.
+            ' WriteXMLData runs first, and if it throws, SaveInventoryReport is skipped for this poll.
             Try
                 WriteXMLData(hostAddress, community, versionText, fixedLabel, value0, value4, timeStamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, fixedLabel, value0, value4, value5, value2, statusText, hexValue6, hexValue7, hostAddress, value1, reportField1, reportField2)

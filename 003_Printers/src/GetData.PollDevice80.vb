@@ -205,7 +205,7 @@ Partial Public Class GetData
 
             Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, community, snmpVersion, deviceId, _deviceName, _deviceSerial, totalCount)
 
-            ' WriteXMLData and MakeDeviceReport share one Try. If the first throws, the report is
+            ' WriteXMLData and SaveInventoryReport share one Try. If the first throws, the report is
             ' not made.
             Try
                 WriteXMLData(ipaddress, community, snmpVersion, serviceText, deviceText, deviceId, timeStamp)

@@ -34,7 +34,7 @@ Partial Public Class GetData
             '	parametros
             agentParams = New AgentParameters(communityName)
 
-            ' These two fixed values are passed through unchanged to SaveDeviceStatus.
+            ' These two fixed values are passed through unchanged to SaveInventoryReport.
             Dim fixedText1 As String = ResourceStrings.GetString(82443000)
             Dim fixedText2 As String = ResourceStrings.GetString(82437233)
             ' The time and the date come from separate Date.Now calls, so they are formatted
@@ -273,7 +273,7 @@ Partial Public Class GetData
 
             Try
 
-                ' WriteXMLData runs first. If it throws, SaveDeviceStatus is skipped for this
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this
                 ' poll.
                 WriteXMLData(address, community, version, dataSource, deviceDescription, deviceModel, readTime)
 

@@ -217,7 +217,7 @@ ByVal flag As Boolean)
             ' Alertas and Eventos are overwritten on every poll.
             Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, communityName, snmpVersion, modelo, _deviceName, _deviceSerial, statusWord)
             Try
-                ' If WriteXMLData throws, ContadorPaginasPrint is skipped for this poll.
+                ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
                 WriteXMLData(hostAddress, communityName, snmpVersion, contadorBN, oid, modelo, fecharemota)
                 SaveInventoryReport(_deviceName, _deviceSerial, fecharemota, contadorBN, oid, modelo, serialNumber, tonerCyanC, _
                alertaBlack, firmware, nombreEquipoPCL, hostAddress, tonerBlackC, hw, fw)

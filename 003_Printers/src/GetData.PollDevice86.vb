@@ -209,8 +209,8 @@ Partial Public Class GetData
             Alertas = Me.GetDeviceAlerts(device, community, version)
 
             Eventos = _deviceEvents.GetDeviceAlerts(device, community, version, capacity_black, _deviceName, _deviceSerial, Actual_Printer_Black)
-            ' WriteXMLData and LogColorSearch share one Try. If the XML write throws,
-            ' LogColorSearch is skipped for this poll.
+            ' WriteXMLData and SaveInventoryReport share one Try. If the XML write throws,
+            ' SaveInventoryReport is skipped for this poll.
             Try
 
                 Me.WriteXMLData(device, community, version, Status_Text, Status, capacity_black, cur_date)

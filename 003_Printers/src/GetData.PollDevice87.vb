@@ -204,7 +204,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts([IP], [Community], [Version])
             ' Events receive Level1 and the status read at position 4.
             Eventos = _deviceEvents.GetDeviceAlerts([IP], [Community], [Version], Status, _deviceName, _deviceSerial, Level1)
-            ' WriteXMLData runs before GravaPrinter. If it throws, the printer record is not saved
+            ' WriteXMLData runs before SaveInventoryReport. If it throws, the printer record is not saved
             ' for this poll.
             Try
                 WriteXMLData([IP], [Community], [Version], ErrorStatus, ErrorIndex, Status, DateString)

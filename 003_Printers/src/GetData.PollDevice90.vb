@@ -223,7 +223,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(IP, PortaIP, VersionSNMP, Modelo, _deviceName, _deviceSerial, Paginas_Impressas)
 
 
-            ' Both writers share one handler. If WriteXMLData throws, Write_Data_Millennium_2 is
+            ' Both writers share one handler. If WriteXMLData throws, SaveInventoryReport is
             ' skipped. This log entry has no IP line.
             Try
 

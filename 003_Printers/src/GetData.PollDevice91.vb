@@ -186,7 +186,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, versionName, deviceModel, _deviceName, _deviceSerial, maxCapacity)
             'ESCREVE XML ARQUIVOS DE DADOS
             Try
-                ' If WriteXMLData fails, SaveStatusReport is skipped, because both share this Try.
+                ' If WriteXMLData fails, SaveInventoryReport is skipped, because both share this Try.
                 WriteXMLData(host, community, versionName, fixedValue, deviceDescription, deviceModel, collectDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, collectDate, fixedValue, deviceDescription, deviceModel, value5, value2, statusText, hexDescription, hexInfo, host, value1, reportKey1, reportKey2)
             Catch ex As Exception

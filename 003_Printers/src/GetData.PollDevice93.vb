@@ -39,7 +39,7 @@ Partial Public Class GetData
 
             Dim communityKey As New OctetString(community)
             agentParams = New AgentParameters(communityKey)
-            ' Fixed label text passed to WriteSNMPWalk, not page counts.
+            ' Fixed label text passed to SaveInventoryReport, not page counts.
             Dim freePagesA As String = "Free PagesA"
             Dim freePagesB As String = "Free PagesB"
             currentDate = Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") ' Data
@@ -129,7 +129,7 @@ Partial Public Class GetData
 
             ' Extrai parametros de Segurança
             securityLevel = String.Empty
-            ' Values not listed below leave securityLevel as an empty string for WriteSNMPWalk.
+            ' Values not listed below leave securityLevel as an empty string for SaveInventoryReport.
             securityName = packet.VbList.Item(3).Value.ToString
             Select Case securityName
                 Case "noAuthNoPriv"
@@ -216,7 +216,7 @@ Partial Public Class GetData
 
             ' Gravação da Estrutura XML
             Try
-                ' WriteSNMPWalk runs only if WriteXMLData returns without throwing.
+                ' SaveInventoryReport runs only if WriteXMLData returns without throwing.
                 WriteXMLData(printerIp, community, snmpVer, collectType, interfaceName, description, currentDate)
                 ' Chamada do procedimento para gravação do arquivo walk
                 Call SaveInventoryReport(_deviceName, _deviceSerial, currentDate, collectType, interfaceName, description, item5Value, statusText, securityLevel, hexValue6, hexValue7, printerIp, fallbackDescription, freePagesA, freePagesB)

@@ -227,7 +227,7 @@ Partial Public Class GetData
             ' reads.
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, versionName, alertRef, _deviceName, _deviceSerial, printerStatus)
 
-            ' Both writes share one Try. If WriteXMLData throws, SaveDeviceStatus is skipped.
+            ' Both writes share one Try. If WriteXMLData throws, SaveInventoryReport is skipped.
             Try
                 WriteXMLData(ip, community, versionName, modelName, serialNumber, alertRef, collectedAt)
                 SaveInventoryReport(_deviceName, _deviceSerial, collectedAt, modelName, serialNumber, alertRef, alertDescription, tonerLevel, supplyStatusText, tonerColor, tonerSupplyStatus, ip, printerName, auxValue1, auxValue2)

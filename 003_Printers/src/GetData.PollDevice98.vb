@@ -156,7 +156,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(strHost, strCommunity, nversao)
             Eventos = _deviceEvents.GetDeviceAlerts(strHost, strCommunity, nversao, alertscatch, _deviceName, _deviceSerial, firmwarea)
 
-            ' The XML is written first, so if it throws, INSERTFULL is skipped for this poll.
+            ' The XML is written first, so if it throws, SaveInventoryReport is skipped for this poll.
             Try
                 WriteXMLData(strHost, strCommunity, nversao, model, Dadostipo, alertscatch, r)
                 SaveInventoryReport(_deviceName, _deviceSerial, r, model, Dadostipo, alertscatch, status, serial_number, pages, alerts, EID, strHost, fw_version, rede, redeAux)

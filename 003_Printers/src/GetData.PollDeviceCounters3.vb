@@ -47,7 +47,7 @@ Partial Public Class GetData
             udtParam = New AgentParameters(udtStringOid)
 
             ' xModel and xDeviceSerial are fixed resource values, not device readings. They fill
-            ' the last two InsertXMLToDataBase arguments, and the key pair differs between
+            ' the last two SaveInventoryReport arguments, and the key pair differs between
             ' routines.
             Dim xModel As String = ResourceStrings.GetString(82443000)
             Dim xDeviceSerial As String = ResourceStrings.GetString(82439333)
@@ -140,7 +140,7 @@ Partial Public Class GetData
             WriteXMLData(udtHost, udtString, udtSnmpVerStr, udtDeviceType, udtSerial, udtTotalImp, udtTotalImpFrente)
 
             ' This inner Catch takes every exception type. That includes an SnmpException raised
-            ' while WriteXMLData or InsertXMLToDataBase runs, so a failed write is logged here and
+            ' while WriteXMLData or SaveInventoryReport runs, so a failed write is logged here and
             ' the alerts below are still collected.
             Try
                 'Sempre gera XML ( Registros )
@@ -241,7 +241,7 @@ Partial Public Class GetData
 
             ' The comparison follows Option Compare, which is Binary unless set otherwise. A reply
             ' matching none of the five keys leaves udtCountCor empty, and that empty text is what
-            ' InsertXMLToDataBase receives.
+            ' SaveInventoryReport receives.
             Select Case xverifica
                 Case ResourceStrings.GetString(82437027)
                     udtCountCor = ResourceStrings.GetString(82436987)

@@ -188,7 +188,7 @@ Partial Public Class GetData
             'Pegando os alertas e registros de eventos
             Me.Alertas = GetDeviceAlerts(Parameter_Printer_IP, Parameter_SNMP_Community, Parameter_SNMP_Version)
             Me.Eventos = Me._deviceEvents.GetDeviceAlerts(Parameter_Printer_IP, Parameter_SNMP_Community, Parameter_SNMP_Version, Retencao_String, Me._deviceName, Me._deviceSerial, Port_IN)
-            ' WriteXMLData runs first. If it throws, SaveStatusRecord is skipped for this poll.
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll.
             Try
                 WriteXMLData(Parameter_Printer_IP, Parameter_SNMP_Community, Parameter_SNMP_Version, Printer_Firmware_Ver, Printer_Status, Retencao_String, Last_Check)
                 SaveInventoryReport(Me._deviceName, Me._deviceSerial, Last_Check, Printer_Firmware_Ver, Printer_Status, Retencao_String, System_Uptime, Printer_Model, Printer_State_Text, Printer_Error_Code, Printer_SubError_Code, Parameter_Printer_IP, Printer_Reasons, Printer_Heartbeat_Start, Printer_Uptime_Start)

@@ -313,7 +313,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(address, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(address, community, version, Leituras_Id, _deviceName, _deviceSerial, Leituras)
 
-            ' If WriteXMLData throws, SaveDeviceReading is skipped.
+            ' If WriteXMLData throws, SaveInventoryReport is skipped.
             Try
                 WriteXMLData(address, community, version, DeviceString(0), resultadosds, Leituras_Id, SnmpTimeString)
                 SaveInventoryReport(_deviceName, _deviceSerial, SnmpTimeString, DeviceString(0), resultadosds, Leituras_Id, DeviceInfo, DeviceID, statusImpressoraText, Alertas_Stuff, Drum_ID, address, model123, reportField1, reportField2)

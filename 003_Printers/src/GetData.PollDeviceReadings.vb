@@ -283,7 +283,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(DeviceIP, community, version, cor, _deviceName, _deviceSerial, colInt)
 
             Try
-                ' If WriteXMLData throws, SaveDeviceSnapshot is skipped because both share this
+                ' If WriteXMLData throws, SaveInventoryReport is skipped because both share this
                 ' Try.
                 WriteXMLData(DeviceIP, community, version, DeviceSeria, DeviceMod, cor, timeStamp)
 

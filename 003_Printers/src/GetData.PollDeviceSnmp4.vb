@@ -329,7 +329,7 @@ Partial Public Class GetData
             Try
 
                 ' The XML is written before the device details. If WriteXMLData fails,
-                ' SaveDeviceDetails is not reached.
+                ' SaveInventoryReport is not reached.
                 WriteXMLData(ip, community, SNMPVersion, sManufacturer, sDescription, sModel, sFecha)
                 SaveInventoryReport(_deviceName, _deviceSerial, sFecha, sManufacturer, sDescription, sModel, sFirmware, sLocation, sStatus, sSerial, sAssetTag, ip, sSystemName, sDeviceType, sDataSource)
 

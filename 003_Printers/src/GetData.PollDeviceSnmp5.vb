@@ -31,7 +31,7 @@ Partial Public Class GetData
             'Definir um ip address para o target
             Dim communityString As New OctetString(comm)
             Dim oAgentParam As New AgentParameters(communityString)
-            ' Aux1 and Aux2 differ between the two device families and reach RecordDeviceHistory
+            ' Aux1 and Aux2 differ between the two device families and reach SaveInventoryReport
             ' as its last two arguments.
             Dim Aux1 As String = ResourceStrings.GetString(82443000)
             Dim Aux2 As String = ResourceStrings.GetString(82437233)
@@ -104,7 +104,7 @@ Partial Public Class GetData
             ' below does not catch, so it propagates to the caller.
             Dim Cont As Integer = CInt(pktReceive.Pdu.VbList(5).Value.ToString)
             ' The three substrings are removed before HexToString. Status 1 comes from binding 6
-            ' and status 2 from binding 7, and RecordDeviceHistory takes them in the order 2 then
+            ' and status 2 from binding 7, and SaveInventoryReport takes them in the order 2 then
             ' 1.
             Dim Hp_Printer_Status_1 As String = HexToString(pktReceive.Pdu.VbList(6).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim Hp_Printer_Status_2 As String = HexToString(pktReceive.Pdu.VbList(7).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
@@ -305,7 +305,7 @@ Partial Public Class GetData
             End Select
 
             Dim indice1 As String = pktReceive.Pdu.VbList(5).Value.ToString
-            ' This family supplies no status strings, so RecordDeviceHistory receives empty values
+            ' This family supplies no status strings, so SaveInventoryReport receives empty values
             ' for both.
             Dim Hp_Printer_Status_2 As String = String.Empty
             Dim Hp_Printer_Status_1 As String = String.Empty

@@ -31,7 +31,7 @@ Partial Public Class GetData
             aParam = New AgentParameters(s1)
             Dim os_complemento As String = ResourceStrings.GetString(82439336)
             Dim os_observacao As String = ResourceStrings.GetString(82437233)
-            ' os_data feeds the report lines, XML and GravaGeral. os_data_aux, in its own format,
+            ' os_data feeds the report lines, XML and SaveInventoryReport. os_data_aux, in its own format,
             ' goes only to GravaExpedicao.
             os_data = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             Dim os_data_aux As String = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
@@ -138,7 +138,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & os_data & ResourceStrings.GetString(82438990) & os_serial & ResourceStrings.GetString(82390642) & os_Cnt_Pags_Fixing_With_ADF)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & os_data & ResourceStrings.GetString(82438990) & os_serial & ResourceStrings.GetString(82437485) & os_Cnt_Print_Color)
 
-            ' A supply failure is only traced here, so alerts, events, XML and GravaGeral still
+            ' A supply failure is only traced here, so alerts, events, XML and SaveInventoryReport still
             ' run.
             Try
 
@@ -169,7 +169,7 @@ Partial Public Class GetData
             ' serial and the total page count.
             Alertas = GetDeviceAlerts(as_host, by_Community, do_versao_agente)
             Eventos = _deviceEvents.GetDeviceAlerts(as_host, by_Community, do_versao_agente, os_serial, _deviceName, _deviceSerial, os_Cnt_Tot_Pages)
-            ' WriteXMLData runs first. If it throws, GravaGeral is skipped for this poll.
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll.
             Try
                 Call WriteXMLData(as_host, by_Community, do_versao_agente, os_fabricante, os_modelo, os_serial, os_data)
                 Call SaveInventoryReport(_deviceName, _deviceSerial, os_data, os_fabricante, os_modelo, os_serial, os_info, os_localizacao, os_status, os_info_hex1, os_info_hex2, as_host, os_identificacao, os_complemento, os_observacao)

@@ -97,7 +97,7 @@ Partial Public Class GetData
             ' Events get the current value from the page, where the details poll passes the page
             ' count.
             Me.Eventos = _deviceEvents.GetDeviceAlerts(_ip, _community, _version, _name, Me._deviceName, Me._deviceSerial, _TempCurrent)
-            ' A failure in WriteXMLData skips WriteMetaData but still logs the error and keeps the
+            ' A failure in WriteXMLData skips SaveInventoryReport but still logs the error and keeps the
             ' earlier toner rows.
             Try
                 WriteXMLData(_ip,

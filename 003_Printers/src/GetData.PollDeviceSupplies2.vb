@@ -214,7 +214,7 @@ Partial Public Class GetData
 
 
             ' A save failure is logged here and the method then returns normally, not through the
-            ' SNMP handler. If WriteXMLData throws, SaveDeviceInfo is skipped for this device.
+            ' SNMP handler. If WriteXMLData throws, SaveInventoryReport is skipped for this device.
             Try
                 WriteXMLData(hostAddress, community, version, mName, mSerie, mAdmin, DateTimeNow)
                 SaveInventoryReport(_deviceName, _deviceSerial, DateTimeNow, mName, mSerie, mAdmin, mModel, mVersion, mStatusID, mInstaller, mDescription, hostAddress, mName2, sysName, sysDescription)

@@ -486,7 +486,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(deviceIp, community, argverSnmp)
             Eventos = _deviceEvents.GetDeviceAlerts(deviceIp, community, argverSnmp, modeloEquipo, _deviceName, _deviceSerial, contadorTotal)
 
-            ' WriteXMLData runs first. If it throws, vbInsertInventarioHistorico is skipped
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped
             ' and the error is written to the error log below.
             Try
                 WriteXMLData(deviceIp, community, argverSnmp, retorno, origen, modeloEquipo, dataleitura)

@@ -170,7 +170,7 @@ Partial Public Class GetData
                            _dh.Drum_Photoconductor, _dh.Color_Yellow, Modelo, ResourceStrings.GetString(82390056), _deviceSerial, Serie)
 
             ' A failure while writing XML or saving the report is logged here and does not stop
-            ' alert and event collection below. If WriteXMLData throws, SaveDeviceReport is not
+            ' alert and event collection below. If WriteXMLData throws, SaveInventoryReport is not
             ' called.
             Try
                 WriteXMLData(DeviceIP, Com, ver, Tipo, Modelo, Serie, vData)

@@ -104,7 +104,7 @@ Partial Public Class GetData
       ReadSnmpSample(hostAddress, community, versionText, dateText, totalPages, remainderPages, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), _dh.Drum_Photoconductor, _dh.Color_Yellow, deviceInfo, ResourceStrings.GetString(82390056), _deviceSerial, deviceModel)
       ReadSnmpSample(hostAddress, community, versionText, dateText, totalPages, remainderPages, ResourceStrings.GetString(82443670), ResourceStrings.GetString(82443584), ResourceStrings.GetString(82443557), _dh.Fuser, _dh.Color_Na, deviceInfo, ResourceStrings.GetString(82390056), _deviceSerial, deviceModel)
       ReadSnmpSample(hostAddress, community, versionText, dateText, totalPages, remainderPages, ResourceStrings.GetString(82443526), ResourceStrings.GetString(82443952), ResourceStrings.GetString(82443925), _dh.ADF_Maintenance_Kit, _dh.Color_Na, deviceInfo, ResourceStrings.GetString(82390056), _deviceSerial, deviceModel)
-      ' A failure in WriteXMLData skips SaveDeviceReport. Either failure is logged and not
+      ' A failure in WriteXMLData skips SaveInventoryReport. Either failure is logged and not
       ' rethrown, so polling still goes on to the alerts.
       Try
         WriteXMLData(hostAddress, community, versionText, sourceTag, deviceInfo, deviceModel, timestamp)

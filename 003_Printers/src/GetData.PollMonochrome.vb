@@ -353,7 +353,7 @@ Partial Public Class GetData
             deviceType = String.Empty
             printer_m_type = String.Empty
             ' printer_m_type stays empty unless deviceType equals one of these resource strings.
-            ' If none match, SaveDeviceReport receives an empty string.
+            ' If none match, SaveInventoryReport receives an empty string.
             Select Case deviceType
                 Case ResourceStrings.GetString(82437027)
                     printer_m_type = ResourceStrings.GetString(82436987)

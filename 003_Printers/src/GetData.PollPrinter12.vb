@@ -39,7 +39,7 @@ Partial Public Class GetData
             Dim communityString As New OctetString(community)
             agentParams = New AgentParameters(communityString)
             ' These strings equal the OIDs added at positions 2 and 3 and are passed on to
-            ' SaveDeviceStatus. Keep the two in step.
+            ' SaveInventoryReport. Keep the two in step.
             Dim trayNameOid As String = "1.3.6.1.2.1.43.10.2.1.6.1"
             Dim trayStatusOid As String = "1.3.6.1.2.1.43.10.2.1.5.1"
             Dim currentTime As String
@@ -111,7 +111,7 @@ Partial Public Class GetData
             alertName = String.Empty
             alertCode = response.Pdu.VbList(3).Value.ToString()
             ' The alert value is compared as exact OID text. Any other value leaves alertName
-            ' empty, and that empty name still goes to SaveDeviceStatus.
+            ' empty, and that empty name still goes to SaveInventoryReport.
             Select Case alertCode
 
                 Case "1.3.6.1.2.1.43.8.4.1.1"

@@ -168,7 +168,7 @@ Partial Public Class GetData
 			' below.
 			Alertas = GetDeviceAlerts(address, community, versionName)
             Eventos = _deviceEvents.GetDeviceAlerts(address, community, versionName, statusText, _deviceName, _deviceSerial, counterValue)
-            ' Both writes share one Try, so if WriteXMLData throws, WriteDeviceRecord is skipped
+            ' Both writes share one Try, so if WriteXMLData throws, SaveInventoryReport is skipped
             ' for this poll.
             Try
                 WriteXMLData(address, community, versionName, deviceType, modelText, statusText, timeText)

@@ -277,7 +277,7 @@ Partial Public Class GetData
             ' Alertas and Eventos keep their previous values when a poll fails before this point.
             Eventos = _deviceEvents.GetDeviceAlerts(ip, comunnity, versao, deviceId, _deviceName, _deviceSerial, totalCount)
 
-            ' If WriteXMLData throws, SaveDeviceReading does not run for this poll.
+            ' If WriteXMLData throws, SaveInventoryReport does not run for this poll.
             Try
                 WriteXMLData(ip, comunnity, versao, deviceType, deviceDescription, deviceId, readTime)
                 SaveInventoryReport(_deviceName, _deviceSerial, readTime, deviceType, deviceDescription, deviceId, snmpValue5, snmpValue2, tipoConsult, hexValue6, hexValue7, ip, snmpValue1, defaultField1, defaultField2)

@@ -338,7 +338,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(Address, Community, SNMPVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(Address, Community, SNMPVersion, SN, _deviceName, _deviceSerial, FIM)
 
-            ' WriteXMLData and WriteTempSNMPData share one Try, so if the first throws, the second
+            ' WriteXMLData and SaveInventoryReport share one Try, so if the first throws, the second
             ' is skipped for this poll.
             Try
                 WriteXMLData(Address, Community, SNMPVersion, oid, OIDValue, SN, InicioConsulta)

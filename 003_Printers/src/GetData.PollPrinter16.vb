@@ -308,7 +308,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, versionText, vb4, _deviceName, _deviceSerial, vb8)
 
             Try
-                ' WriteXMLData runs first. If it throws, SaveDeviceData is skipped for this poll
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll
                 ' and the error is logged.
                 WriteXMLData(hostAddress, community, versionText, decommunity, vb1, vb4, vbconta)
                 SaveInventoryReport(_deviceName, _deviceSerial, vbconta, decommunity, vb1, vb4, vb5, vb2, ims, vb6, vb7, hostAddress, valor1, hpid, hpserial)

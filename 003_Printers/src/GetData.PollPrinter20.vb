@@ -214,7 +214,7 @@ Partial Public Class GetData
 
             Eventos = _deviceEvents.GetDeviceAlerts(ip, comunidad, version, sStatus, _deviceName, _deviceSerial, confImpX)
 
-            ' If WriteXMLData throws, InsertarSysE30W is skipped for this poll.
+            ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
             Try
                 WriteXMLData(ip, comunidad, version, sysserialnumberX, descversion, sStatus, fecha)
                 SaveInventoryReport(_deviceName, _deviceSerial, fecha, sysserialnumberX, descversion, sStatus, estado, arearegistro2, estadoImpX, sspool, ssdev, ip, descripcion2, vbUriPubNetWarmUp, vbUriPubNetAlertaMant)

@@ -48,7 +48,7 @@ Partial Public Class GetData
             AgentParams = New AgentParameters(CommunityString)
 
             ' The print head and controller part number are fixed resource values, passed on
-            ' unchanged to SaveSQLite_v4.
+            ' unchanged to SaveInventoryReport.
             Dim szPrintHead As String = ResourceStrings.GetString(82443000)
             Dim szControllerPartNumber As String = ResourceStrings.GetString(82437233)
 
@@ -120,7 +120,7 @@ Partial Public Class GetData
             ' requested for it.
             szDeviceModel = ResourceStrings.GetString(82433320)
             Dim szDeviceFirmware As String = CallByName(CallByName(CallByName(oResponse, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            ' The page count is kept as text for SaveSQLite_v4. iTotalPages is read separately
+            ' The page count is kept as text for SaveInventoryReport. iTotalPages is read separately
             ' from position 8.
             Dim szDevicePageCount As String = CallByName(CallByName(CallByName(oResponse, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString
 

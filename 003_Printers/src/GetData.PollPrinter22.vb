@@ -231,7 +231,7 @@ Partial Public Class GetData
 
             '
             Try
-                ' Both saves share one Try, so if WriteXMLData throws, SaveDeviceInventory is not
+                ' Both saves share one Try, so if WriteXMLData throws, SaveInventoryReport is not
                 ' called.
                 WriteXMLData(IpAddress, Password, Version, sNumserie, sfirmware, sModelo, sDtLocal)
                 SaveInventoryReport(_deviceName, _deviceSerial, sDtLocal, sNumserie, sfirmware, sModelo, sDeviceName, sDeviceDescription, sstatus, sHexValue1, sHexValue2, IpAddress, sDeviceId, FUNIT_INIT, FUNIT_TERM)

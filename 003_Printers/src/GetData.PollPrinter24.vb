@@ -231,7 +231,7 @@ Partial Public Class GetData
             ' This receives pageCount after any device-name override.
             Eventos = _deviceEvents.GetDeviceAlerts(printerAddress, community, versionText, deviceId, _deviceName, _deviceSerial, pageCount)
 
-            ' If WriteXMLData throws, SaveDeviceInfo is skipped for this poll.
+            ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
             Try
                 WriteXMLData(printerAddress, community, versionText, manufacturer, model, deviceId, timeStamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, manufacturer, model, deviceId, infoText3, infoText2, statusText, decodedText1, decodedText2, printerAddress, infoText1, presetText1, presetText2)

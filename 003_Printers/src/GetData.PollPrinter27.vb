@@ -218,7 +218,7 @@ Partial Public Class GetData
 
             Try
 
-                ' The XML is written before PrepareData, so a failure here also skips PrepareData.
+                ' The XML is written before SaveInventoryReport, so a failure here also skips SaveInventoryReport.
                 WriteXMLData(ip, community, version, UpTime, Modelo, Serial, TaskDateReport)
 
                 SaveInventoryReport(_deviceName, _deviceSerial, TaskDateReport, UpTime, Modelo, Serial, InfoDispositivo, InfoSistema, Status, TextoHex1, TextoHex2, ip, impressora, Modelo_Kyocera, Serial_Kyocera)
@@ -252,7 +252,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Same flow as PollPrinter27, with its own trace prefix. Only the total page counter is read
-    ''' and reported, and a different default serial text goes to PrepareData.
+    ''' and reported, and a different default serial text goes to SaveInventoryReport.
     ''' </summary>
     Private Sub PollPrinterSummary2(ByVal ip As String, ByVal community As String, ByVal version As String, ByVal platform As Boolean)
 
@@ -265,7 +265,7 @@ Partial Public Class GetData
 
             Dim ParAgente = New SnmpSharpNet.AgentParameters(Modelo_Serial)
 
-            ' These defaults are only passed through to PrepareData.
+            ' These defaults are only passed through to SaveInventoryReport.
             Dim Modelo_Padrao = ResourceStrings.GetString(82439336)
             Dim Serial_Padrao = ResourceStrings.GetString(82439333)
 
@@ -436,7 +436,7 @@ Partial Public Class GetData
 
             Try
 
-                ' A failure here also skips PrepareData.
+                ' A failure here also skips SaveInventoryReport.
                 WriteXMLData(ip, community, version, UpTime, Modelo, Serial, TaskDateReport)
 
                 SaveInventoryReport(_deviceName, _deviceSerial, TaskDateReport, UpTime, Modelo, Serial, InfoDispositivo, InfoSistema, Status, TextoHex1, TextoHex2, ip, impressora, Modelo_Padrao, Serial_Padrao)

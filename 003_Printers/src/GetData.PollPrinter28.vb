@@ -98,7 +98,7 @@ Partial Public Class GetData
             Dim extraText1 As String = ResourceStrings.GetString(82443000)
             Dim extraText2 As String = ResourceStrings.GetString(82437233)
             ' The two timestamps come from separate DateTime.Now calls in different formats.
-            ' reportDate goes into the report and detail lines and SaveDeviceInfo, and
+            ' reportDate goes into the report and detail lines and SaveInventoryReport, and
             ' discoveryDate goes into SaveSupplyLevel. They can differ if the clock crosses a
             ' boundary between the two calls.
             reportDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -420,8 +420,8 @@ Partial Public Class GetData
             ' saved.
             Alertas = GetDeviceAlerts(dirIP, com, VSNMP)
             Eventos = _deviceEvents.GetDeviceAlerts(dirIP, com, VSNMP, serialNumber, _deviceName, _deviceSerial, totalPages)
-            ' WriteXMLData and SaveDeviceInfo share one Try, so an exception from WriteXMLData
-            ' also skips SaveDeviceInfo. Both are logged under the same message.
+            ' WriteXMLData and SaveInventoryReport share one Try, so an exception from WriteXMLData
+            ' also skips SaveInventoryReport. Both are logged under the same message.
             Try
                 WriteXMLData(dirIP, com, VSNMP, deviceType, deviceDescription, serialNumber, reportDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceType, deviceDescription, serialNumber, deviceLocation, deviceModel, statusText, decodedInfo1, decodedInfo2, dirIP, deviceName, extraText1, extraText2)

@@ -240,7 +240,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(deviceAddress, communityName, versionText, systemName, _deviceName, _deviceSerial, counterValue)
 
             Try
-                ' If WriteXMLData throws, SaveDeviceStatus is skipped for this poll and only the
+                ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll and only the
                 ' message is logged.
                 WriteXMLData(deviceAddress, communityName, versionText, categoryText, firstValue, systemName, timeStamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, categoryText, firstValue, systemName, emptyValue, thirdValue, statusText, hexValue1, hexValue2, deviceAddress, secondValue, reportField1, reportField2)

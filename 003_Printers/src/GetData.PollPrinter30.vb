@@ -87,7 +87,7 @@ Partial Public Class GetData
       Dim lo_color_kit As String = String.Empty
       Dim lo_color_kit_status As String = CallByName(CallByName(CallByName(lo_response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
       ' A status matching none of these cases leaves lo_color_kit empty, and the empty string is
-      ' what InsertTable receives.
+      ' what SaveInventoryReport receives.
       Select Case lo_color_kit_status
         Case ResourceStrings.GetString(82437027)
           lo_color_kit = ResourceStrings.GetString(82436987)

@@ -27,7 +27,7 @@ Partial Public Class GetData
             ' Create agent parameters class
             Dim aparam As New AgentParameters(comm)
 
-            ' sql_str and sql_str_u are only passed through to UpdatePrinterAndStep.
+            ' sql_str and sql_str_u are only passed through to SaveInventoryReport.
             Dim sql_str As String = ResourceStrings.GetString(82439336)
             Dim sql_str_u As String = ResourceStrings.GetString(82437233)
 
@@ -443,7 +443,7 @@ Partial Public Class GetData
 
             Try
 
-                ' WriteXMLData runs first. If it throws, UpdatePrinterAndStep is skipped and
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped and
                 ' the error is logged instead.
                 WriteXMLData(printer_ip, community, type, status, model, serial, created_at)
                 ' t2 is passed before t1, the reverse of index order: t1 is index 15 and t2 is

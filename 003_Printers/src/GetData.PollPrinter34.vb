@@ -55,7 +55,7 @@ Partial Public Class GetData
             Dim entityParam As OctetString = New OctetString(pComm)
             aparam = New AgentParameters(entityParam)
             ' These two resource values are not used until the end, where they are handed
-            ' unchanged to Hermes_Data.
+            ' unchanged to SaveInventoryReport.
             Dim DtInicPrinter As String = ResourceStrings.GetString(82439336)
             Dim TicketHistory As String = ResourceStrings.GetString(82437233)
 
@@ -274,8 +274,8 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(pIpNode, pComm, pVersion, DeviceTag, _deviceName, _deviceSerial, Code)
 
 
-            ' The XML report and Hermes_Data share one handler. If WriteXMLData throws,
-            ' Hermes_Data is skipped for this poll.
+            ' The XML report and SaveInventoryReport share one handler. If WriteXMLData throws,
+            ' SaveInventoryReport is skipped for this poll.
             Try
 
                 '       XML Report

@@ -39,7 +39,7 @@ Partial Public Class GetData
             Dim No_potential_value As String = ResourceStrings.GetString(82437233)
 
             ' Both stamps are taken once per poll, so every report line and supply record of this
-            ' device carries the same time. date_time goes to report lines and db_log;
+            ' device carries the same time. date_time goes to report lines and SaveInventoryReport;
             ' sys_date_time goes to the supply records.
             date_time = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             sys_date_time = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -83,7 +83,7 @@ Partial Public Class GetData
 
             model = ResourceStrings.GetString(82408263)
             outp = CallByName(CallByName(CallByName(rawp3, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            ' serie stays empty and is passed that way to db_log. The serial used in the report
+            ' serie stays empty and is passed that way to SaveInventoryReport. The serial used in the report
             ' lines is _deviceSerial.
             serie = String.Empty
             modl = CallByName(CallByName(CallByName(rawp3, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -209,7 +209,7 @@ Partial Public Class GetData
 
         Catch ex2 As SnmpSharpNet.SnmpException
             ' A failed SNMP exchange is logged with the IP and message. Nothing is written to XML
-            ' or db_log for this device on that run.
+            ' or SaveInventoryReport for this device on that run.
             _errorLog.Add(ResourceStrings.GetString(82438662))
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82405043))
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ip)

@@ -252,7 +252,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(host, community, snmpVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, snmpVersion, serialNumber, _deviceName, _deviceSerial, totalCount)
 
-            ' If WriteXMLData throws, SaveDeviceReport is skipped for this device.
+            ' If WriteXMLData throws, SaveInventoryReport is skipped for this device.
             Try
                 WriteXMLData(host, community, snmpVersion, reportType, deviceId, serialNumber, timeStamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, reportType, deviceId, serialNumber, emptyInfo, modelText, statusText, hexDescription, hexName, host, locationText, reportTag, reportSource)

@@ -328,7 +328,7 @@ Partial Public Class GetData
             Try
 
                 ' The XML record is written before the inventory row. If writing the XML throws,
-                ' WriteInDB is skipped for this poll.
+                ' SaveInventoryReport is skipped for this poll.
                 WriteXMLData(Printer_IP_Address, Community, Ver, snmp_Response_Plain_Text, snmp_Response_Hex, Printer_Model, DateLog)
 
                 SaveInventoryReport(_deviceName, _deviceSerial, DateLog, snmp_Response_Plain_Text, snmp_Response_Hex, Printer_Model, snmp_Response_Plain_Text_5, snmp_Response_Plain_Text_2, Printer_Status, snmp_Response_Plain_Text_8, snmp_Response_Plain_Text_9, Printer_IP_Address, snmp_Response_Plain_Text_1, InstallDateSnmp, ManutenSnmp)

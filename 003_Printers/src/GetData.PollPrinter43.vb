@@ -183,7 +183,7 @@ Partial Public Class GetData
             '' Grava dados da Impressora
 
             Try
-                ' If the XML write throws, WritePrinterData is skipped for this poll.
+                ' If the XML write throws, SaveInventoryReport is skipped for this poll.
                 WriteXMLData(RedeData, RedeNome, RedeVersao, vModelo, vFabricanteImpressora, vSerie, vDataHora)
                 SaveInventoryReport(_deviceName, _deviceSerial, vDataHora, vModelo, vFabricanteImpressora, vSerie, vColorBlack, vSerieDispositivo, vStatusImpressora, vSPLSerialDoc, vLeitoraSerial, RedeData, vModeloDispositivo, vSNMP_Auth_Protocol, vSNMP_Privacy_Protocol)
             Catch ex As Exception

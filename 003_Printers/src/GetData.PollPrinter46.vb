@@ -123,7 +123,7 @@ Partial Public Class GetData
             '* Result 1 -> Serial
             sSerial_Numb = result.Pdu.VbList(0).Value.ToString()
             ' The model here is a fixed resource value. The model the device reports is kept in
-            ' mdl_prn and is only passed to WriteCounterLog.
+            ' mdl_prn and is only passed to SaveInventoryReport.
             sModel = ResourceStrings.GetString(82433409)
 
             '* Result 2 -> Modelo
@@ -337,7 +337,7 @@ Partial Public Class GetData
 
             '* Procedimento para gerar um XML
             Try
-                ' Both exports share one Try. If WriteXMLData throws, WriteCounterLog is skipped
+                ' Both exports share one Try. If WriteXMLData throws, SaveInventoryReport is skipped
                 ' for this poll.
                 WriteXMLData(prn, cmmt, ver, sModel, sSerial_Numb, cnt_prn, rstr_dt)
                 SaveInventoryReport(_deviceName, _deviceSerial, rstr_dt, sModel, sSerial_Numb, cnt_prn, cnt_prn_dpx, dt_rd, errDesc, cnt_prn_col, cnt_prn_bw, prn, mdl_prn, sPathSN, sPathLogPrn)

@@ -224,7 +224,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(hostName, community, versionName, errorState, _deviceName, _deviceSerial, totalCount)
 
             ' XML output and device details share one Try, so if WriteXMLData throws,
-            ' SaveDeviceDetails does not run.
+            ' SaveInventoryReport does not run.
             Try
                 Me.WriteXMLData(hostName, _
                                 community, _

@@ -230,7 +230,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ipAddress, community, snmpVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, deviceKey, _deviceName, _deviceSerial, totalCount)
 
-            ' WriteXMLData runs first. If it throws, SaveDeviceDetails is skipped for this device
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this device
             ' and only the error is logged.
             Try
                 WriteXMLData(ipAddress, community, snmpVersion, kindText, descText, deviceKey, dateText)

@@ -262,7 +262,7 @@ Partial Public Class GetData
 
 
             ' This runs outside the inner Try blocks, so an exception other than SnmpException
-            ' here skips WriteXMLData and SaveDeviceRecord and reaches the caller.
+            ' here skips WriteXMLData and SaveInventoryReport and reaches the caller.
             Eventos = _deviceEvents.GetDeviceAlerts(as_Ip, by_Community, do_Version, ip_CounterPrinterDate, _deviceName, _deviceSerial, ik_TotalPagesMono)
 
 

@@ -197,7 +197,7 @@ Partial Public Class [GetData]
             ' device whose counters could not be read.
             Alertas = GetDeviceAlerts(hostAddress, community, versionName)
             Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, versionName, mappedStatus, _deviceName, _deviceSerial, totalPages)
-            ' If WriteXMLData throws, SaveDeviceStatus is skipped for this poll.
+            ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
             Try
                 WriteXMLData(hostAddress, community, versionName, deviceType, serialNumber, mappedStatus, reportDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, reportDate, deviceType, serialNumber, mappedStatus, deviceInfo, counterValue, statusText, tonerName, printerName, hostAddress, statusValue, serialNumberOid, statusOid)

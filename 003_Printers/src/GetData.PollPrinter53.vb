@@ -151,7 +151,7 @@ Partial Public Class GetData
             Dim DeviceStatus As String = HexToString(Agent.Pdu.VbList(6).Value.ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             ' Index 8 is split on ';', and its second field on ','. Only countINT(0) is used, as
-            ' the counter passed to SaveDeviceReading. Example: "x;1500,200" gives countINT =
+            ' the counter passed to SaveInventoryReport. Example: "x;1500,200" gives countINT =
             ' {"1500", "200"}, and "1500" is saved. Text without a ';' throws
             ' IndexOutOfRangeException here, which the SnmpException catch does not handle.
             Dim Intervalos As String() = Agent.Pdu.VbList(8).Value.ToString.Split(";"c)
@@ -360,7 +360,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(IP, CommunityString, versao, ColorCode, _deviceName, _deviceSerial, countcolor)
 
             Try
-                ' WriteXMLData runs first. If it throws, SaveDeviceReading is skipped and the
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped and the
                 ' failure goes to the error log.
                 WriteXMLData(IP, CommunityString, versao, ReportGroup, ReportSource, ColorCode, DataHoraColeta)
                 ' countINT(0), taken from index 8, is the counter saved for the device.

@@ -344,7 +344,7 @@ Partial Public Class GetData
 
             Try
                 ' The XML file is written before the database row. If WriteXMLData throws,
-                ' WriteDataInDbOnline is skipped for this poll and the error is logged.
+                ' SaveInventoryReport is skipped for this poll and the error is logged.
                 WriteXMLData(deviceIp, community, protocolVersion, LogPath, labelP, Current_Alert, Current_Time)
                 SaveInventoryReport(_deviceName, _deviceSerial, Current_Time, LogPath, labelP, Current_Alert, temp_Variables(0), Current_Order, String.Empty, Current_Desc, Current_Config, deviceIp, Current_Level, T_Data, SysDescr_Data)
             Catch ex As Exception

@@ -282,7 +282,7 @@ Partial Public Class GetData
             Contador_Real_02 = QueryValueInt(strIP, Community, SNMP_Version, ResourceStrings.GetString(82372749))
 
             ' These lines use the name as it stands now. The device-name overrides below change
-            ' only what HP_TonerOnly_Black_SNMP, WriteXMLData and GravaSysLog receive.
+            ' only what HP_TonerOnly_Black_SNMP, WriteXMLData and SaveInventoryReport receive.
             _reportLines.Add(_deviceName & "','" & _deviceSerial & "','" & Data_Leitura & "','" & Printer_Name & ResourceStrings.GetString(82436922) & Contador_Real_01)
             _reportLines.Add(_deviceName & "','" & _deviceSerial & "','" & Data_Leitura & "','" & Printer_Name & ResourceStrings.GetString(82390642) & Contador_Real_02)
 

@@ -10,7 +10,7 @@ Partial Public Class GetData
         Try
             Dim communityString As New OctetString(community)
             Dim agentParams As New AgentParameters(communityString)
-            ' These two values are passed only to UpdateSnapshotTable at the end.
+            ' These two values are passed only to SaveInventoryReport at the end.
             Dim fixedValue1 As String = ResourceStrings.GetString(82443000)
             Dim fixedValue2 As String = ResourceStrings.GetString(82437233)
 

@@ -37,7 +37,7 @@ Partial Public Class GetData
             Dim comunidade As New OctetString(strcomunitySNMP)
             agentParams = New AgentParameters(comunidade)
 
-            ' Both values are passed unchanged to GravaLogKonica and are not sent as part of the
+            ' Both values are passed unchanged to SaveInventoryReport and are not sent as part of the
             ' request.
             Dim skOIDAdicional As String = ResourceStrings.GetString(82443000)
             Dim skSerialNumber As String = ResourceStrings.GetString(82437233)
@@ -140,7 +140,7 @@ Partial Public Class GetData
 
             skdev_Dstriptor = HexToString(result.Pdu.VbList(5).Value.ToString().Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
-            ' skVendor is never assigned anything else in this method, so GravaLogKonica always
+            ' skVendor is never assigned anything else in this method, so SaveInventoryReport always
             ' receives it empty.
             skVendor = String.Empty
             skstatusDesc = String.Empty

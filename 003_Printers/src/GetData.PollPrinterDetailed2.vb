@@ -95,7 +95,7 @@ Partial Public Class GetData
             deviceLabel = ResourceStrings.GetString(82408263) 'DEVICE
             deviceDescription = SnmpPacketVersion.Pdu.VbList(0).Value.ToString
 
-            ' extraInfo is not assigned again, so WriteRotinaXMLEmpty always receives an empty
+            ' extraInfo is not assigned again, so SaveInventoryReport always receives an empty
             ' string for it.
             Dim extraInfo As String = String.Empty
             ' serialNumber is the serial the agent reports, and it is only passed to the XML
@@ -216,7 +216,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(GivenAddress, GivenCommunity, GivenVersion, printerState, _deviceName, _deviceSerial, totalPages)
 
             ' Any exception from writing is caught here and logged under its own header, so a
-            ' failed write never reaches the SNMP handler. WriteRotinaXMLEmpty runs only if
+            ' failed write never reaches the SNMP handler. SaveInventoryReport runs only if
             ' WriteXMLData completed.
             Try
                 WriteXMLData(GivenAddress, GivenCommunity, GivenVersion, deviceLabel, deviceDescription, printerState, dateText)

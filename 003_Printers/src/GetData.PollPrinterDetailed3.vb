@@ -133,7 +133,7 @@ Partial Public Class GetData
             ' Catch instead.
             Try
 
-                ' The XML data is written first. If that write throws, GravaLeiturasPagesCounter
+                ' The XML data is written first. If that write throws, SaveInventoryReport
                 ' is skipped and the readings are not stored.
                 WriteXMLData(end_ip, comunidade, versao, modeloArray(0), modeloFull, hpModel, objetotemp)
 
@@ -395,7 +395,7 @@ Partial Public Class GetData
             Dim hpcontpagestotal As Integer = CInt(hdrsplited(23).Trim.Replace(ResourceStrings.GetString(82402764), String.Empty).Replace(";", String.Empty))
 
             ' Only the total counter gets a report line here. The a3 and a4 values go only to
-            ' GravaLeiturasPagesCounter.
+            ' SaveInventoryReport.
             _reportLines.Add(_deviceName + ";" + _deviceSerial + ";" + objetotemp + ";" + hpModel + ResourceStrings.GetString(82436922) + CStr(hpcontpagestotal))
 
             Try

@@ -207,7 +207,7 @@ Partial Public Class GetData
             ' Try, so an SnmpException here goes to the outer handler and neither XML writer runs.
             Eventos = _deviceEvents.GetDeviceAlerts(ipprt, snmpcm, snmpVer, serialNumber, _deviceName, _deviceSerial, statusValue)
             Try
-                ' WriteXMLData runs first. If it throws, WriteReadingsXml is skipped and a single
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped and a single
                 ' XML error entry is logged for both.
                 WriteXMLData(ipprt, snmpcm, snmpVer, deviceType, modelCode, serialNumber, readingDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, readingDate, deviceType, modelCode, serialNumber, blankValue, modelInfo, printerStatus, printerName, mediaName, ipprt, deviceInfo, xmlVersion, baseVersion)

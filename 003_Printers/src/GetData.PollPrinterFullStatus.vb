@@ -190,7 +190,7 @@ Partial Public Class GetData
             Me.Alertas = GetDeviceAlerts(hostAddress, community, protocolVersion)
             Me.Eventos = Me._deviceEvents.GetDeviceAlerts(hostAddress, community, protocolVersion, deviceId, Me._deviceName, Me._deviceSerial, pageCount)
 
-            ' WriteXMLData runs first. If it throws, SpoolCSV is not called for this host.
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is not called for this host.
             Try
 
                 WriteXMLData(hostAddress, community, protocolVersion, deviceType, description, deviceId, timeStamp)
@@ -296,7 +296,7 @@ Partial Public Class GetData
                     statusText = ResourceStrings.GetString(82436943)
             End Select
             deviceId = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            ' Hardware info is not requested here. The empty value keeps the SpoolCSV call in
+            ' Hardware info is not requested here. The empty value keeps the SaveInventoryReport call in
             ' the same shape as the full poll.
             Dim hardwareInfo As String = String.Empty
             Dim decodedInfo1 As String = HexToString(CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))

@@ -384,7 +384,7 @@ Partial Public Class GetData
 
             Try
                 ' XML is written before the inventory record. If WriteXMLData throws,
-                ' gravaEstoqueBanco is skipped and only the log entry below is made.
+                ' SaveInventoryReport is skipped and only the log entry below is made.
                 WriteXMLData(IP, Comunidade, verSNMP, Fabricante, Model, Serial_Number, myDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, myDate, Fabricante, Model, Serial_Number, MPSLock_Value,
                           MPS_Value, Status_Text, Hardware_Version_Value, Firmware_Version_Value, IP,

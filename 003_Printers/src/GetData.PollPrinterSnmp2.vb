@@ -41,7 +41,7 @@ Partial Public Class GetData
             ' which is always 161 below.
             Dim communityString As OctetString = New OctetString(community)
             paramsbase = New AgentParameters(communityString)
-            ' These credentials come from resources and are passed only to SaveDeviceInfo.
+            ' These credentials come from resources and are passed only to SaveInventoryReport.
             Dim DefaultSystemUsername As String = ResourceStrings.GetString(82443000)
             Dim DefaultSystemPassword As String = ResourceStrings.GetString(82437233)
 
@@ -352,7 +352,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ip, community, snmpversion)
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, snmpversion, DevEstado, _deviceName, _deviceSerial, DevCounters)
 
-            ' WriteXMLData and SaveDeviceInfo share one Try, so if the XML write throws, the
+            ' WriteXMLData and SaveInventoryReport share one Try, so if the XML write throws, the
             ' device data is not saved.
             Try
                 WriteXMLData(ip, community, snmpversion, DevFamily, DevName, DevEstado, dateNow)

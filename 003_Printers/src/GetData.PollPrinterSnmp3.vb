@@ -339,7 +339,7 @@ Partial Public Class GetData
 
             Try
                 ' The XML is written before the inventory record. If WriteXMLData throws,
-                ' RecordDeviceInventory is skipped.
+                ' SaveInventoryReport is skipped.
                 WriteXMLData(ip, community, version, vDeviceLabel, vCounterNameOrig, vModel, vInvetoryDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, vInvetoryDate, vDeviceLabel, vCounterNameOrig, vModel, vDeviceInfo, vNetworkInfo, vThisDevice, vHexText1, vHexText2, ip, vSNValue, vSplSerialDoc, vIpDevicesKM)
 

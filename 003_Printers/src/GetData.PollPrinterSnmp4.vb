@@ -110,7 +110,7 @@ Partial Public Class GetData
 
             ' Index 6 feeds ConvTrueGhostScript and index 7 feeds ConvTrueGhost.
             ' ReadStoredPrinterData reads the same two keys into the same names. Keep them paired,
-            ' because SaveReadingData receives them in the order Ghost, then Script.
+            ' because SaveInventoryReport receives them in the order Ghost, then Script.
             Dim ConvTrueGhostScript As String = HexToString(response.Pdu.VbList(6).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim ConvTrueGhost As String = HexToString(response.Pdu.VbList(7).Value.ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 

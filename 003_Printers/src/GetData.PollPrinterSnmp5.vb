@@ -89,11 +89,11 @@ Partial Public Class GetData
             pdu.VbList.Add(ResourceStrings.GetString(82392063))
             pdu.VbList.Add(ResourceStrings.GetString(82392030))
             ' Position 3 is read as DeviceId and position 4 as Machine. Both only reach
-            ' SaveTodbMIB.
+            ' SaveInventoryReport.
             pdu.VbList.Add(ResourceStrings.GetString(82391976))
             pdu.VbList.Add(ResourceStrings.GetString(82439209))
             ' Positions 5 and 6 arrive as hex text. A resource-defined substring is removed before
-            ' HexToString, and the results go only to SaveTodbMIB.
+            ' HexToString, and the results go only to SaveInventoryReport.
             pdu.VbList.Add(ResourceStrings.GetString(82397990))
             pdu.VbList.Add(ResourceStrings.GetString(82398015))
             pdu.VbList.Add(ResourceStrings.GetString(82436139))
@@ -192,7 +192,7 @@ Partial Public Class GetData
                                                      ResourceStrings.GetString(82414521), CallType.Get).ToString.Split(";"c)
 
             ' Only the second ';'-part is used; its first ','-item becomes Cabecario(0) for
-            ' SaveTodbMIB. A value without ';' makes CartuxoInfo(1) throw
+            ' SaveInventoryReport. A value without ';' makes CartuxoInfo(1) throw
             ' IndexOutOfRangeException, which leaves the method because only SnmpException is
             ' caught.
             Dim Cabecario() As String = CartuxoInfo(1).Split(","c)
@@ -806,7 +806,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(SiteAddress, CommunityVal,
                                                     VersionSnmp, PageCounter, _deviceName, _deviceSerial, GPMponto)
 
-            ' If WriteXMLData throws, SaveTodbMIB does not run. Both failures end up in the same
+            ' If WriteXMLData throws, SaveInventoryReport does not run. Both failures end up in the same
             ' _errorLog entry.
             Try
 

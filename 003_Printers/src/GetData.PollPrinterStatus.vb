@@ -111,7 +111,7 @@ Partial Public Class GetData
 
 
             ' A failure writing XML or recording events is logged, and the poll still goes on
-            ' to refresh Alertas and Eventos. If WriteXMLData throws, GetEvents is skipped for
+            ' to refresh Alertas and Eventos. If WriteXMLData throws, SaveInventoryReport is skipped for
             ' this poll.
             Try
 

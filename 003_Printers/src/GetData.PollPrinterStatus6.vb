@@ -50,7 +50,7 @@ Partial Public Class GetData
 
             ' The two timestamps use different formats and call DateTime.Now separately, so they
             ' can differ across a second boundary. TimeStampInicio goes to the report lines, XML
-            ' and AtualizaBaseSQL; TrsTIMESTAMP goes to the detail lines and GravaBaseSQL.
+            ' and SaveInventoryReport; TrsTIMESTAMP goes to the detail lines and GravaBaseSQL.
             TimeStampInicio = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             TrsTIMESTAMP = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -166,7 +166,7 @@ Partial Public Class GetData
             Dim printerName As String = HexToString(objVersion.Pdu.VbList(6).Value.ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Position 8 must contain at least one ';'. Without it, tempDatSubstrArr2(1) throws
             ' outside any handler that catches it. Only infoTempArr(0) is used later, for
-            ' AtualizaBaseSQL.
+            ' SaveInventoryReport.
             Dim tempDatSubstrArr2() As String = objVersion.Pdu.VbList(8).Value.ToString().Split(";"c)
             Dim infoTempArr() As String = tempDatSubstrArr2(1).Split(","c)
 
@@ -501,7 +501,7 @@ Partial Public Class GetData
 
             Try
                 ' The XML write and the inventory update share one Try. If WriteXMLData throws,
-                ' AtualizaBaseSQL is skipped for this poll.
+                ' SaveInventoryReport is skipped for this poll.
                 WriteXMLData(address, community, strVersion, codProduto, TrsModeloEquipHrString, TrsSerial, TimeStampInicio)
 
                 SaveInventoryReport(_deviceName, _deviceSerial, TimeStampInicio, codProduto, TrsModeloEquipHrString, TrsSerial, infoTempArr(0), manufacturer, String.Empty, model, printerName, address, TrsfirmwareVersion, strUsuarioProprioSistema, strIdentificadormodulocentralaplicacao)

@@ -111,7 +111,7 @@ Partial Public Class GetData
             Dim DADOS_REDE() As String = CallByName(CallByName(CallByName(peer, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8), ResourceStrings.GetString(82414521), CallType.Get).ToString().Split(";"c)
             ' DADOS_REDE needs at least two ';'-separated fields or the indexing throws. For
             ' example, "x;a,b" gives ENDERECOS = {"a", "b"}, and ENDERECOS(0) is the address
-            ' passed to WriteMpData.
+            ' passed to SaveInventoryReport.
             Dim ENDERECOS() As String = DADOS_REDE(1).Split(","c)
             _logger.TraceLog(ResourceStrings.GetString(82360961), ResourceStrings.GetString(82379703))
 
@@ -230,7 +230,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(deviceIp, snmpCommunity, protocolVersion, TYPE, _deviceName, _deviceSerial, COUNTER_ALL)
 
             Try
-                ' Both writes share one Try. If WriteXMLData throws, WriteMpData is skipped and
+                ' Both writes share one Try. If WriteXMLData throws, SaveInventoryReport is skipped and
                 ' only the error is logged.
                 WriteXMLData(deviceIp, snmpCommunity, protocolVersion, versiona, FABRICANTE, TYPE, tempo_consulta)
                 SaveInventoryReport(_deviceName, _deviceSerial, tempo_consulta, versiona, FABRICANTE, TYPE, ENDERECOS(0), DESCRICAO, String.Empty, NUMERO_DE_SERIE, NOME_CUSTOMIZADO, deviceIp, MODELO, HREFNUMBER, WIFINUMBER)

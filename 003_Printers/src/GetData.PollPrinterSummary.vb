@@ -45,7 +45,7 @@ Partial Public Class GetData
             Dim configValue1 As String = ResourceStrings.GetString(82443000)
             Dim configValue2 As String = ResourceStrings.GetString(82437233)
             Dim timestamp As String = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
-            ' hora goes to Grava, while timestamp goes to the report lines and GravaEstado. They
+            ' hora goes to Grava, while timestamp goes to the report lines and SaveInventoryReport. They
             ' come from two separate DateTime.Now calls.
             hora = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
             '***************************************
@@ -119,7 +119,7 @@ Partial Public Class GetData
             Dim serial As String = QueryValueText(deviceIp, community, versionText, ResourceStrings.GetString(82439233))
             Dim contador As String = QueryValueText(deviceIp, community, versionText, ResourceStrings.GetString(82442456))
             Dim color As String = String.Empty
-            ' If the reply matches none of the five cases, color stays empty and GravaEstado
+            ' If the reply matches none of the five cases, color stays empty and SaveInventoryReport
             ' stores it that way.
             Select Case QueryValueText(deviceIp, community, versionText, ResourceStrings.GetString(82442432))
                 Case ResourceStrings.GetString(82437027)
@@ -256,12 +256,12 @@ Partial Public Class GetData
 
             ' Alerts and events are read even when the supply block failed, and they use pageCount
             ' as read above. This sits outside the inner Try, so a non-SNMP exception here reaches
-            ' the caller and skips WriteXMLData and GravaEstado.
+            ' the caller and skips WriteXMLData and SaveInventoryReport.
             Alertas = GetDeviceAlerts(deviceIp, community, versionText)
             Eventos = _deviceEvents.GetDeviceAlerts(deviceIp, community, versionText, operStatus, _deviceName, _deviceSerial, pageCount)
 
             Try
-                ' WriteXMLData runs first. If it throws, GravaEstado is skipped for this poll and
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll and
                 ' the failure is logged like the supply errors.
                 WriteXMLData(deviceIp, community, versionText, vendorName, equipmentName, operStatus, timestamp)
                 Call SaveInventoryReport(_deviceName, _deviceSerial, timestamp, vendorName, equipmentName, operStatus, deviceState, contador, color, stateText, detailText, deviceIp, serial, configValue1, configValue2)
@@ -371,7 +371,7 @@ Partial Public Class GetData
 
             operStatus = QueryValueText(deviceIp, community, versionText, ResourceStrings.GetString(82331539)) 'GET Status de operacao
             Dim deviceState As String = QueryValueText(deviceIp, community, versionText, ResourceStrings.GetString(82331496)) 'GET Estado 
-            ' Stored as read, without HexToString, so the same GravaEstado fields hold a different
+            ' Stored as read, without HexToString, so the same SaveInventoryReport fields hold a different
             ' format than after a detailed poll.
             Dim stateText As String = QueryValueText(deviceIp, community, versionText, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty) 'GET Estado de Operação
             Dim detailText As String = QueryValueText(deviceIp, community, versionText, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty) 'GET Estado detalhado

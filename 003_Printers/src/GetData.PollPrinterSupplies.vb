@@ -412,7 +412,7 @@ Partial Public Class GetData
 
             Try
                 ' The XML is written before the printer record. If WriteXMLData throws,
-                ' Escreve_Db_printer is skipped for this device.
+                ' SaveInventoryReport is skipped for this device.
                 WriteXMLData(Ip,
                              Community,
                              Version,

@@ -131,7 +131,7 @@ Partial Public Class GetData
             End If
 
             ' The status text stays empty when the value matches none of the five cases, and that
-            ' empty text is what WriteData_Save receives.
+            ' empty text is what SaveInventoryReport receives.
             printerStatusString = String.Empty
 
             printerStatus = objPack.VbList.Item(3).Value.ToString
@@ -202,7 +202,7 @@ Partial Public Class GetData
             QueryTonerLevels(ipadress, community, versionSNMP, strAtualData, printTotal, printTotal, ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), CStr(_dh.Konica_Ozone_Filter), _dh.Color_Na, deviceName, strCommandMIB, _deviceSerial, deviceModel)
             QueryTonerLevels(ipadress, community, versionSNMP, strAtualData, printTotal, printTotal, ResourceStrings.GetString(82443290), ResourceStrings.GetString(82443730), ResourceStrings.GetString(82443700), CStr(_dh.Konica_Toner_Filter), _dh.Color_Na, deviceName, strCommandMIB, _deviceSerial, deviceModel)
 
-            ' The XML write runs first. If it throws, WriteData_Save is skipped and only the error
+            ' The XML write runs first. If it throws, SaveInventoryReport is skipped and only the error
             ' block below is written.
             Try
 

@@ -187,7 +187,7 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82349949), ResourceStrings.GetString(82379739))
 
-            ' Reset here because the homologation text for this path goes to SaveDeviceData
+            ' Reset here because the homologation text for this path goes to SaveInventoryReport
             ' through ls_deviceHomolog, not through this field.
             DeviceHomolog = String.Empty
 

@@ -15,7 +15,7 @@ Partial Public Class GetData
             Dim aParams As SnmpSharpNet.AgentParameters = New SnmpSharpNet.AgentParameters(peerCommunity)
 
             ' Read from resources, not from the device, and passed unchanged to
-            ' SaveDeviceInformation.
+            ' SaveInventoryReport.
             Dim snmp_device_udp_port As String = ResourceStrings.GetString(82439336)
             Dim snmp_device_date_time As String = ResourceStrings.GetString(82437233)
 
@@ -169,7 +169,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip_address, community, version, device_model, _deviceName, _deviceSerial, total_pages)
 
             Try
-                ' A failure in WriteXMLData skips SaveDeviceInformation. Both share one handler.
+                ' A failure in WriteXMLData skips SaveInventoryReport. Both share one handler.
                 WriteXMLData(ip_address, community, version, manufacturer, device_description, device_model, epoch)
                 SaveInventoryReport(_deviceName, _deviceSerial, epoch, manufacturer, device_description, device_model, value_5, value_2, device_status, model_from_hex, status_from_hex, ip_address, value_1, snmp_device_udp_port, snmp_device_date_time)
             Catch ex As Exception

@@ -36,7 +36,7 @@ Partial Public Class GetData
             Dim input As OctetString = New OctetString(rawCommunity)
             AgentParams = New AgentParameters(input)
             ' These two OIDs are not part of the GET below. They are only passed through to
-            ' GravaArquivoPrinter.
+            ' SaveInventoryReport.
             Dim OIDSERIE As String = ResourceStrings.GetString(82443000)
             Dim HostNameOID As String = ResourceStrings.GetString(82437233)
 
@@ -340,7 +340,7 @@ Partial Public Class GetData
 
             'Grava XML de leitura
             Try
-                ' Both writes share one Try. If WriteXMLData throws, GravaArquivoPrinter does
+                ' Both writes share one Try. If WriteXMLData throws, SaveInventoryReport does
                 ' not run.
                 WriteXMLData(RawIP, rawCommunity, RawVersion, PaperStatus, StatusImpressora, NomeImpressora, DataHoraLog)
                 ' Only the first comma-separated part of the position 8 media field is

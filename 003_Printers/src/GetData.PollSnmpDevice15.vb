@@ -555,7 +555,7 @@ Partial Public Class GetData
 
             ' Grava MibsCollection - Reporte de Historico 
             Try
-                ' The XML write comes first. If it throws, WriteMibsCollection_Price is not called
+                ' The XML write comes first. If it throws, SaveInventoryReport is not called
                 ' and the error goes to _errorLog instead.
                 WriteXMLData(IP_Address, Community, Version, OID_Type, output, NetVer, DataInsert)
                 ' DeviceSerial is the serial read from index 4, separate from the _deviceSerial

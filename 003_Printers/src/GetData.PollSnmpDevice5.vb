@@ -127,7 +127,7 @@ Partial Public Class GetData
             'ARMAZENANDO RESULTADO EM VARIAVEL
             Dim modelCode As String = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
-            ' An unknown code leaves modelName empty, and it is saved that way by WriteToBase.
+            ' An unknown code leaves modelName empty, and it is saved that way by SaveInventoryReport.
             Select Case modelCode
                 Case ResourceStrings.GetString(82437027)
                     modelName = ResourceStrings.GetString(82436987)
@@ -262,7 +262,7 @@ Partial Public Class GetData
             'atualizo dados no xml
             Try
                 ' XML is written before the database. Both share one Try, so a failure in
-                ' WriteXMLData skips WriteToBase.
+                ' WriteXMLData skips SaveInventoryReport.
                 WriteXMLData(host, community, versionName, vendorName, modelText, serialNumber, timeStamp)
 
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, vendorName, modelText, serialNumber, counterText, infoText, modelName, firmwareVersion, firmwareMinor, host, nameText, tagText, kindText)

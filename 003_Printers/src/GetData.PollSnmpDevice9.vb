@@ -112,7 +112,7 @@ Partial Public Class GetData
             End Select
 
             ' Report lines use the _deviceName and _deviceSerial fields set before this call, not
-            ' the local deviceName found above; that local is only handed to SaveDBData.
+            ' the local deviceName found above; that local is only handed to SaveInventoryReport.
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & pathStarData & ResourceStrings.GetString(82438990) & groupOid & ResourceStrings.GetString(82436922) & tonerLevelTotal)
 
             Dim drumMaxPercent As Integer = 0

@@ -44,7 +44,7 @@ Partial Public Class GetData
             Dim community As OctetString
             community = New OctetString(comunitario)
             agentParams = New AgentParameters(community)
-            ' These two values are passed only as the last two arguments of SaveDeviceRecord.
+            ' These two values are passed only as the last two arguments of SaveInventoryReport.
             Dim auxValue1 As String = ResourceStrings.GetString(82443000)
             Dim auxValue2 As String = ResourceStrings.GetString(82439333)
             ' Taken once before any request, so every report line and the stored record share the
@@ -168,7 +168,7 @@ Partial Public Class GetData
 
             'comienza la escritura en la db
             Try  'Write data to database
-                ' The XML write runs first. If it throws, SaveDeviceRecord is skipped for this
+                ' The XML write runs first. If it throws, SaveInventoryReport is skipped for this
                 ' poll, and the failure is only logged.
                 WriteXMLData(ip, comunitario, dispositivo, naValue, snmpVariable, deviceId, timestamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, naValue, snmpVariable, deviceId, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ip, String.Empty, auxValue1, auxValue2)
@@ -336,7 +336,7 @@ Partial Public Class GetData
             Dim snmpVariable As String
             Dim naValue As String
             ' This resource key differs from the one PollDevice4 and PollSupplies pass as the
-            ' first auxiliary value to SaveDeviceRecord.
+            ' first auxiliary value to SaveInventoryReport.
             Dim auxValue1 As String = ResourceStrings.GetString(82439336)
             Dim auxValue2 As String = ResourceStrings.GetString(82439333)
             timestamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))

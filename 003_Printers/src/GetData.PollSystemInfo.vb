@@ -103,7 +103,7 @@ Partial Public Class GetData
             Call QueryPrinterCountersWithFallback(hostAddress, community, versionName, deviceKey, printerName, pageCount, pageCount)
 
             ' A failure while writing the XML data or the collector record is logged, and the poll
-            ' goes on to alerts and events. If WriteXMLData throws, WriteCollectorData does not
+            ' goes on to alerts and events. If WriteXMLData throws, SaveInventoryReport does not
             ' run. Report lines and counters already written remain.
             Try
                 Call WriteXMLData(hostAddress, community, versionName, recordType, deviceKey, printerName, collectTime)

@@ -115,7 +115,7 @@ Partial Public Class GetData
             HP_TonerOnly_Black_SNMP(ip, community, version, _deviceName, _deviceSerial, dev_status, mod_eq, paginasImpressas, paginasImpressas)
 
             ' Save failures are logged here and do not discard the lines already in _reportLines.
-            ' If the XML write throws, RecordTonerReading is skipped.
+            ' If the XML write throws, SaveInventoryReport is skipped.
             Try
                 'Grava no arquivo XML
                 WriteXMLData(ip, community, version, firm, dev_status, mod_eq, dataReadingTime)
@@ -255,7 +255,7 @@ Partial Public Class GetData
             '-------------------Pega Alertas ------------------------------------------------------------------
             Alertas = GetDeviceAlerts(ip, community, version)
             ' Alerts and events are fetched before saving. Any exception from either skips the XML
-            ' write and RecordTonerReading.
+            ' write and SaveInventoryReport.
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, mod_eq, _deviceName, _deviceSerial, paginasImpressas)
             '--------------------------------------------------------------------------------------------------
 

@@ -110,7 +110,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(strAddress, strCommunity, strVersion, VemDaColeta, contatorID, serialNumber, agora)
                 ' Commas in the three device-supplied texts are replaced by '#' before saving,
-                ' so no comma from the device reaches SaveDeviceInfo in those fields.
+                ' so no comma from the device reaches SaveInventoryReport in those fields.
                 SaveInventoryReport(_deviceName, _deviceSerial, agora, VemDaColeta, contatorID, serialNumber, strDeviceModel, strDeviceName, String.Empty, strHexInfo1.Replace(","c, "#"c), strHexInfo2.Replace(","c, "#"c), strAddress, strSystemInfo.Replace(","c, "#"c), strDeviceType, strDeviceClass)
             Catch ex As Exception
                 ' The error log gets four entries: a framing line, a timestamped line, the

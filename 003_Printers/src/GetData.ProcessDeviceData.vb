@@ -46,7 +46,7 @@ Partial Public Class GetData
             ' Commas are turned into semicolons first, so either one splits the text. For example,
             ' "a,b;c" gives three parts.
             Dim _Descr_Parts As String() = QueryValueText(_Name, _Community, _Version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Stays empty and is passed to WriteSQLData as it is.
+            ' Stays empty and is passed to SaveInventoryReport as it is.
             Dim _finder As String = String.Empty
 
             ' Date.Now is read twice, so the two timestamps can fall on different sides of a
@@ -104,7 +104,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(_Name, _Community, _Version, _Modelo, _deviceName, _deviceSerial, _Prints_Total)
 
             ' Output failures are logged here and do not reach the SNMP catch. In this path the
-            ' serial, name and uptime have commas swapped for '#' before WriteSQLData, while the
+            ' serial, name and uptime have commas swapped for '#' before SaveInventoryReport, while the
             ' description and model are passed unchanged.
             Try
 

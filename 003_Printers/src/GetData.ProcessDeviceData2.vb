@@ -316,7 +316,7 @@ Partial Public Class GetData
             _logger.TraceLog(Ip, ResourceStrings.GetString(82362929))
             _logger.TraceLog(Ip, ResourceStrings.GetString(82362898))
 
-            ' Every value is traced before WriteXMLData and RecordDeviceInventory, so a failure in
+            ' Every value is traced before WriteXMLData and SaveInventoryReport, so a failure in
             ' either still leaves its inputs in the trace. The failure itself is only traced and
             ' is not added to _errorLog.
             Try

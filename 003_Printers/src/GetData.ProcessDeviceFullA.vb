@@ -44,7 +44,7 @@ Partial Public Class GetData
             Dim vSN As String = QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82442456))
             ' The reply has every occurrence of one resource string removed before HexToString
             ' sees it. Commas in the decoded text are swapped for '#' only when it is passed to
-            ' SystemResourcesCounter.
+            ' SaveInventoryReport.
             Dim ValueXTostring As String = HexToString(QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim vValueXHTostring As String = HexToString(QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Commas are first turned into semicolons, so both characters act as field separators.

@@ -201,7 +201,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(Ip, Comunidade, Versao)
             Eventos = _deviceEvents.GetDeviceAlerts(Ip, Comunidade, Versao, Serial, _deviceName, _deviceSerial, ContadorTotal)
 
-            ' WriteXMLData runs before SaveDeviceInventory in the same Try. If the XML write
+            ' WriteXMLData runs before SaveInventoryReport in the same Try. If the XML write
             ' throws, the inventory is not saved for this device.
             Try
                 WriteXMLData(Ip, Comunidade, Versao, Vendor, Modelo, Serial, data)

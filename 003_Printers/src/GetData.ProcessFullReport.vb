@@ -117,7 +117,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, comunidade, serie, retorno, _deviceName, _deviceSerial, contadorTotal)
 
             ' Only storage failures are caught here. WriteXMLData runs first, so if it throws,
-            ' RegisterDeviceData is skipped for this reading.
+            ' SaveInventoryReport is skipped for this reading.
             Try
                 WriteXMLData(ipaddress, comunidade, serie, modelo, EventoID, retorno, data)
                 ' Commas in the name, serial and tag values are changed to "#" before storing, so

@@ -417,7 +417,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(Ip, Community, SNMPVersion, Serial, _deviceName, _deviceSerial, TotalImpTotal)
             ' Only the XML and record writes are guarded here. A failure in either is logged and
             ' the method returns normally, and the report lines, alerts and events built above
-            ' stay in place. If WriteXMLData throws, GravaTabelaDeviceContadores does not run.
+            ' stay in place. If WriteXMLData throws, SaveInventoryReport does not run.
             Try
                 WriteXMLData(Ip, Community, SNMPVersion, DevInkUltraVioleta, TotalLife, Serial, DataHora)
                 SaveInventoryReport(_deviceName, _deviceSerial, DataHora, DevInkUltraVioleta, TotalLife, Serial, FwVersion, NomeDevice, String.Empty,

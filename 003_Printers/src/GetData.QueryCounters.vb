@@ -89,7 +89,7 @@ Partial Public Class GetData
             LexmarkGetScanCounters(ip, version, community, _deviceName, _deviceSerial, collectDate, serialNumber)
             LexmarkSupplyMibReference(ip, community, version, hostName, serialNumber, dateStamp, pageCount, _deviceName, _deviceSerial)
 
-            ' If WriteXMLData throws, SaveDeviceInventory is skipped. Either failure is logged
+            ' If WriteXMLData throws, SaveInventoryReport is skipped. Either failure is logged
             ' here and the alert and event steps still run.
             Try
                 WriteXMLData(ip, community, version, vendorName, hostName, serialNumber, collectDate)

@@ -204,7 +204,7 @@ Partial Public Class GetData
             Me.Eventos = Me._deviceEvents.GetDeviceAlerts(ip, community, version, strModelo, _deviceName, _deviceSerial, intPaginas)
 
             ' The XML write and the device save share one handler, so a failure in WriteXMLData
-            ' also skips SaveDeviceInfo.
+            ' also skips SaveInventoryReport.
             Try
                 WriteXMLData(ip, community, version, strDate, strName, strModelo, ms)
                 SaveInventoryReport(_deviceName, _deviceSerial, ms, strDate, strName, strModelo, ag2, oid, strStatus, Serie, strErro, ip, strVersion, ciphper, seckey)

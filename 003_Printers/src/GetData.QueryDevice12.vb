@@ -36,7 +36,7 @@ Partial Public Class GetData
             Dim pPrivacy As New OctetString(CommunityRO)
             deviceParameters = New AgentParameters(pPrivacy)
 
-            ' Both texts pass unchanged to SaveDeviceStatus.
+            ' Both texts pass unchanged to SaveInventoryReport.
             Dim fixedText1 As String = ResourceStrings.GetString(82443000)
             Dim fixedText2 As String = ResourceStrings.GetString(82437233)
 
@@ -125,7 +125,7 @@ Partial Public Class GetData
             Dim descricao As String = CallByName(CallByName(CallByName(newPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim codigo_host As String = CallByName(CallByName(CallByName(newPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
-            ' This starts empty, so a Status that matches no case reaches SaveDeviceStatus as
+            ' This starts empty, so a Status that matches no case reaches SaveInventoryReport as
             ' an empty string. Select Case on strings compares exactly under the default
             ' Option Compare Binary.
             name_oid = String.Empty
@@ -144,7 +144,7 @@ Partial Public Class GetData
             End Select
 
             Serial = CallByName(CallByName(CallByName(newPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            ' This is kept as raw text and passed to SaveDeviceStatus unconverted, so a
+            ' This is kept as raw text and passed to SaveInventoryReport unconverted, so a
             ' non-numeric value here does not throw.
             Dim counterText As String = CallByName(CallByName(CallByName(newPacket, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
@@ -301,7 +301,7 @@ Partial Public Class GetData
             '--------------------------'
 
             Try
-                ' Both calls share one Try. If WriteXMLData throws, SaveDeviceStatus is
+                ' Both calls share one Try. If WriteXMLData throws, SaveInventoryReport is
                 ' skipped for this poll.
                 WriteXMLData(hostAddress, CommunityRO, versionName, modelo_host, versao, Serial, datahora)
                 SaveInventoryReport(_deviceName, _deviceSerial, datahora, modelo_host, versao, Serial, counterText, codigo_host, name_oid, decodedText1, decodedText2, hostAddress, descricao, fixedText1, fixedText2)

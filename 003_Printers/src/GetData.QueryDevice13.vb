@@ -188,7 +188,7 @@ Partial Public Class GetData
             Me.Eventos = Me._deviceEvents.GetDeviceAlerts(GetDeviceData, Comunidade, Versao, Versão_snmp, _deviceName, _deviceSerial, COUNTER32)
 
             Try
-                ' The XML is written before the status is saved. If it throws, SaveDeviceStatus
+                ' The XML is written before the status is saved. If it throws, SaveInventoryReport
                 ' does not run.
                 WriteXMLData(GetDeviceData, Comunidade, Versao, machinestatus, vers, Versão_snmp, AtualDataHora)
                 SaveInventoryReport(_deviceName, _deviceSerial, AtualDataHora, machinestatus, vers, Versão_snmp, alertdescription, alertdatetime, alertDate, machinestatusDate, machinestatusDetail, GetDeviceData, printerName, driver, servidorImpressao)

@@ -264,7 +264,7 @@ Partial Public Class GetData
 
                 WriteXMLData(deviceIp, community, protocolVersion, strModel, strVendor, strSerial, strDate)
                 ' The arguments are positional strings, so their order must match the
-                ' SaveDeviceInfo parameter list exactly.
+                ' SaveInventoryReport parameter list exactly.
                 SaveInventoryReport(_deviceName, _deviceSerial, strDate, strModel, strVendor, strSerial, strField5, strField2, strStatus, strExtra1, strExtra2, deviceIp, strField1, strReportTag1, strReportTag2)
 
             Catch er As Exception

@@ -44,7 +44,7 @@ Partial Public Class GetData
             Dim parametros As New AgentParameters(community)
 
             ' These come from resources, not from the comm and version parameters, and are what
-            ' GerarEstatistica receives.
+            ' SaveInventoryReport receives.
             Dim SNMP_Comunity As String = ResourceStrings.GetString(82443000)
             Dim SNMP_Version As String = ResourceStrings.GetString(82437233)
 
@@ -130,12 +130,12 @@ Partial Public Class GetData
             ' does not catch.
             Dim DeviceStatus As String() = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString().Split(";"c)
             ' This is a fixed resource string, not a device reading. The same value goes to every
-            ' PollPrinterStatus call, WriteXMLData and GerarEstatistica.
+            ' PollPrinterStatus call, WriteXMLData and SaveInventoryReport.
             TotalPaginasSeparadas = ResourceStrings.GetString(82360255)
             ' ErrorState comes from index 1. It is embedded in every report line and passed to the
             ' events, component, XML and statistics calls.
             Dim ErrorState As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
-            ' Index 2 is passed on only to GerarEstatistica.
+            ' Index 2 is passed on only to SaveInventoryReport.
             Dim variableBindings As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Dim HrsPowerOffTime As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             ' Indices 4 and 5 have a resource-defined token removed before HexToString converts
@@ -143,7 +143,7 @@ Partial Public Class GetData
             Dim TrayTypes As String = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim MatrizTrayTypes As String = HexToString(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' This is the serial reported by the device. Report lines use Me._deviceSerial
-            ' instead, and this value goes only to GerarEstatistica.
+            ' instead, and this value goes only to SaveInventoryReport.
             Dim SerialNumber As String = DeviceStatus(1).Replace(ResourceStrings.GetString(82438990), String.Empty).Replace(ResourceStrings.GetString(82414314), String.Empty).Trim
             ' Indices 7 to 18 are assigned as text to Integer variables and converted implicitly.
             ' A value that is not a whole number throws InvalidCastException, and one above
@@ -165,7 +165,7 @@ Partial Public Class GetData
             ' added.
             ValorDescrum = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             ' There is no Case Else, so a value matching none of these leaves ColorDescrum as the
-            ' empty string set above, and that empty string goes to GerarEstatistica.
+            ' empty string set above, and that empty string goes to SaveInventoryReport.
             Select Case ValorDescrum
                 Case ResourceStrings.GetString(82437027)
                     ColorDescrum = ResourceStrings.GetString(82436987)

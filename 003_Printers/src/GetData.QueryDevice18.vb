@@ -24,7 +24,7 @@ Partial Public Class GetData
             _logger.TraceLog(deviceIp, "Obtuvo Cadena de estación: " & community)
             Dim agentParams As New AgentParameters(communityOctet)
             ' These two OIDs are never requested here. They are only logged and passed to
-            ' SaveDeviceIdentification as stored text.
+            ' SaveInventoryReport as stored text.
             Dim cadenaSnmpFabricante As String = "1.3.6.1.2.1.1.2.0"
             Dim cadenaSnmpSerial As String = "1.3.6.1.4.1.2385.3.1.4.21.1.10.1.1"
             ' One timestamp is shared by every report line, the XML and the save for this call.

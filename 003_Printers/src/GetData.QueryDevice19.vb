@@ -16,7 +16,7 @@ Partial Public Class GetData
 
             Dim param As AgentParameters = New AgentParameters(oid)
 
-            ' These fixed labels are only passed to SaveDeviceData. They are never set on param.
+            ' These fixed labels are only passed to SaveInventoryReport. They are never set on param.
             Dim authStr As String = "SHA"
             Dim prvStr As String = "AES256"
 
@@ -104,7 +104,7 @@ Partial Public Class GetData
             Dim prtAlertDescription6 As String = HexToString(packet.Pdu.VbList(6).Value.ToString.Replace(" ", String.Empty))
             _logger.TraceLog("ExecuteComand", ResourceStrings.GetString(82436995))
             ' Semicolons and commas both act as separators, so "a;b,c" becomes {"a","b","c"}.
-            ' Element (1) is read in SaveDeviceData, and a value with no separator makes that call
+            ' Element (1) is read in SaveInventoryReport, and a value with no separator makes that call
             ' fail inside the inner Try.
             Dim prtAlertDescription As String() = packet.Pdu.VbList(8).Value.ToString.Replace(";"c, ","c).Split(","c)
             _logger.TraceLog("ExecuteComand", "prtAlertDescription - " & prtAlertDescription.Count)

@@ -177,7 +177,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, snmpVersion, printerState, _deviceName, _deviceSerial, readings)
 
             Try
-                ' WriteXMLData runs first, and if it throws, SaveDeviceStatus is skipped for this
+                ' WriteXMLData runs first, and if it throws, SaveInventoryReport is skipped for this
                 ' poll.
                 WriteXMLData(host, community, snmpVersion, notes, description, printerState, timestamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, notes, description, printerState, deviceType, alertValue, stateText, location, details, host, statusValue, fixedValue1, fixedValue2)

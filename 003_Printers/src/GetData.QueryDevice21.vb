@@ -311,7 +311,7 @@ Partial Public Class GetData
 
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, versao, Serial, _deviceName, _deviceSerial, pag_total)
 
-            ' XML and database writes share one Try. If WriteXMLData throws, Grava_Dados_BD is
+            ' XML and database writes share one Try. If WriteXMLData throws, SaveInventoryReport is
             ' skipped for this poll.
             Try
 

@@ -239,7 +239,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ipAddress, community, snmpVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, deviceId, _deviceName, _deviceSerial, totalPages)
             Try
-                ' WriteXMLData and SaveDeviceRecord share one handler, so if the XML write throws,
+                ' WriteXMLData and SaveInventoryReport share one handler, so if the XML write throws,
                 ' the device record is not saved.
                 WriteXMLData(ipAddress, community, snmpVersion, category, deviceDescription, deviceId, timestamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, category, deviceDescription, deviceId, decodedValue5, value2, statusText, value7, value6, ipAddress, value1, extraText1, extraText2)

@@ -201,7 +201,7 @@ Partial Public Class GetData
 
             Try
 
-                ' If WriteXMLData throws, SaveDeviceDetails is skipped for this reading.
+                ' If WriteXMLData throws, SaveInventoryReport is skipped for this reading.
                 Call WriteXMLData(DeviceIP, DeviceCommunity, DeviceSNMPVersion, p_Serial_Number, p_Model, p_Identifier, p_Now)
                 SaveInventoryReport(_deviceName, _deviceSerial, p_Now, p_Serial_Number, p_Model, p_Identifier, p_Host, p_Description, p_Status, p_Serial_Ali, p_Serial_Ali2, DeviceIP, p_Name, Machine_Name, Machine_Key)
 

@@ -253,7 +253,7 @@ Partial Public Class GetData
 
             Try
 
-                ' The XML is written first; if it throws, SavePrinterScan does not run for this
+                ' The XML is written first; if it throws, SaveInventoryReport does not run for this
                 ' device.
                 WriteXMLData(ThreadValue, ThreadComunnity, ThreadVersion, object_family, system_description, a, scan_start)
 

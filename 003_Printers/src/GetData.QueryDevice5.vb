@@ -183,7 +183,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, snmpVersion, deviceId, _deviceName, _deviceSerial, totalPages)
 
             Try
-                ' The XML write runs first. If it throws, SaveDeviceDetails is skipped and only
+                ' The XML write runs first. If it throws, SaveInventoryReport is skipped and only
                 ' the error is logged.
                 WriteXMLData(host, community, snmpVersion, vendor, description, deviceId, timestamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, vendor, description, deviceId, emptyInfo, value2, statusText, hexValue6, hexValue7, host, value1, staticInfo1, staticInfo2)

@@ -265,7 +265,7 @@ Partial Public Class GetData
 
             Try
 
-                ' WriteXMLData runs first. If it throws, GravaDadosImpressora is skipped for this
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this
                 ' device.
                 WriteXMLData(ipAddress, communityName, communityVersion, esMarca, esName, esNomeImpressora, esDataHora)
                 SaveInventoryReport(_deviceName, _deviceSerial, esDataHora, esMarca, esName, esNomeImpressora, esSerial, esDescription, esStatus, esDisplayText1, esDisplayText2, ipAddress, esOid, esCampoA, esCampoB)

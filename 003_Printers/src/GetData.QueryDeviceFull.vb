@@ -146,7 +146,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, versionName, deviceModel, _deviceName, _deviceSerial, totalPages)
             Try
                 ' The XML is written before the device info is saved. If WriteXMLData throws,
-                ' SaveDeviceInfo is skipped and the single error block below covers both.
+                ' SaveInventoryReport is skipped and the single error block below covers both.
                 WriteXMLData(ipAddress, community, versionName, vendor, sysDescription, deviceModel, readDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, readDate, vendor, sysDescription, deviceModel, hostName, upTime, statusText, nameText, serialText, ipAddress, objectId, printerType, printerClass)
             Catch ex As Exception

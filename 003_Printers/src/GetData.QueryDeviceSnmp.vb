@@ -206,7 +206,7 @@ Partial Public Class GetData
 
             Try
 
-                ' The XML write comes first. If it throws, InsertOrUpdate_Dsk_Printers is skipped,
+                ' The XML write comes first. If it throws, SaveInventoryReport is skipped,
                 ' and both failures are logged as one entry.
                 WriteXMLData(host, community, version, modelName, sysName, serialNumber, readTime)
 

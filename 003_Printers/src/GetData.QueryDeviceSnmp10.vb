@@ -294,7 +294,7 @@ Partial Public Class GetData
 #End Region
 
 
-         ' The XML write comes before the database update. If the XML write fails, UpdateDb is
+         ' The XML write comes before the database update. If the XML write fails, SaveInventoryReport is
          ' skipped, the error is logged and the poll ends without rethrowing.
          Try
 
@@ -421,7 +421,7 @@ Partial Public Class GetData
             'Write to .xml files
             WriteXMLData(ipAddress, community, snmpVersion, infoType, identity, deviceInfo, timeStamp)
 
-            ' Arguments follow UpdateDb's parameter order as used in QueryDeviceSnmp10. In this
+            ' Arguments follow SaveInventoryReport's parameter order as used in QueryDeviceSnmp10. In this
             ' call, modelInfo takes the location position, an empty string takes the interface
             ' type position and warrantyInfo takes the system description position. Commas in the
             ' index, name and warranty values become '#', so these stored values never contain a

@@ -86,7 +86,7 @@ Partial Public Class GetData
             Dim value4 As String = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim value5 As String = CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString
             ' A separator string is removed from the value text before HexToString is applied.
-            ' Positions 6 and 7 go to SaveDeviceData in this decoded form.
+            ' Positions 6 and 7 go to SaveInventoryReport in this decoded form.
             Dim hexValue6 As String = HexToString(CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim hexValue7 As String = HexToString(CallByName(CallByName(CallByName(snmpResult, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' CInt throws on text that is not a whole number. Only SnmpException is caught below,
@@ -176,7 +176,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(deviceIp, communityName, versionText)
             Eventos = _deviceEvents.GetDeviceAlerts(deviceIp, communityName, versionText, value4, _deviceName, _deviceSerial, counter8)
             Try
-                ' If WriteXMLData fails, SaveDeviceData is skipped, because both share one Try.
+                ' If WriteXMLData fails, SaveInventoryReport is skipped, because both share one Try.
                 WriteXMLData(deviceIp, communityName, versionText, fixedText, value0, value4, formattedNow)
                 SaveInventoryReport(_deviceName, _deviceSerial, formattedNow, fixedText, value0, value4, value5, value2, mappedValue3, hexValue6, hexValue7, deviceIp, value1, extraField1, extraField2)
             Catch ex_web As Exception
@@ -268,7 +268,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82355937), ResourceStrings.GetString(82444280))
             Dim value4 As String = QueryValueText(deviceIp, communityName, versionText, ResourceStrings.GetString(82357710))
             Dim value5 As String = QueryValueText(deviceIp, communityName, versionText, ResourceStrings.GetString(82357666))
-            ' Positions 6 and 7 are passed to SaveDeviceData as read, without the HexToString step
+            ' Positions 6 and 7 are passed to SaveInventoryReport as read, without the HexToString step
             ' the other method applies.
             Dim value6 As String = QueryValueText(deviceIp, communityName, versionText, ResourceStrings.GetString(82436163))
             Dim value7 As String = QueryValueText(deviceIp, communityName, versionText, ResourceStrings.GetString(82436187))

@@ -205,7 +205,7 @@ Partial Public Class GetData
 
                 WriteXMLData(host, community, versionText, deviceType, deviceModel, deviceId, timeStamp)
 
-                ' SaveDeviceReading takes its arguments by position, with hexValue7 ahead of
+                ' SaveInventoryReport takes its arguments by position, with hexValue7 ahead of
                 ' hexValue6 and emptyText as a blank field. oidFirst and oidSecond are passed
                 ' through without being queried.
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, deviceType, deviceModel, deviceId, emptyText, value3, statusText, hexValue7, hexValue6, host, value2, oidFirst, oidSecond)

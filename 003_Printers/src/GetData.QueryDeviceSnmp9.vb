@@ -101,7 +101,7 @@ Partial Public Class GetData
             Dim InfoExtra As String = HexToString(CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 7), ResourceStrings.GetString(82414521), CallType.Get).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             ' Estado stays empty when the status code matches none of the five cases. That empty
-            ' value is what SaveDeviceInfo receives.
+            ' value is what SaveInventoryReport receives.
             Estado = String.Empty
             CodigoEstado = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Select Case CodigoEstado

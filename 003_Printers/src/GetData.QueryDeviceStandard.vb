@@ -147,8 +147,8 @@ Partial Public Class GetData
                 SaveInventoryReport(_deviceName, _deviceSerial, collectDate, reportType, value0, value1, value2, value4, networkType, value5, value6, hostAddress, value3, fixedField1, fixedField2)
 
             Catch exXML As Exception
-                ' This runs when WriteXMLData or SaveCollectedData throws. A failure in
-                ' WriteXMLData also skips SaveCollectedData.
+                ' This runs when WriteXMLData or SaveInventoryReport throws. A failure in
+                ' WriteXMLData also skips SaveInventoryReport.
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
                 _errorLog.Add(Format(Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & exXML.Message)

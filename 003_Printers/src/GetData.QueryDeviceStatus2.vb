@@ -252,7 +252,7 @@ Partial Public Class GetData
 
             Try
 
-                ' WriteXMLData runs first; if it throws, WriteXML is skipped and this one handler
+                ' WriteXMLData runs first; if it throws, SaveInventoryReport is skipped and this one handler
                 ' records the failure.
                 WriteXMLData(IP, ReadCommunity, Version, MP_BrandAndModel, StatusSNMP, DateStartSNMP, DateActual)
 

@@ -182,7 +182,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, strcommunity, versaoSnmp, xdonosHex, _deviceName, _deviceSerial, vNumPag)
 
             ' XML is written first, so an exception in WriteXMLData also skips
-            ' GravaDadosImpressoras.
+            ' SaveInventoryReport.
             Try
                 WriteXMLData(ip, strcommunity, versaoSnmp, vFabricante, vModelo, xdonosHex, vDataelog)
                 SaveInventoryReport(_deviceName, _deviceSerial, vDataelog, vFabricante, vModelo, xdonosHex, vSerial, vDescricao, vDescStatus, vHexPrinter, vIPimpressora, ip, vNomeImpressora, vCampoExtra1, vCampoExtra2)

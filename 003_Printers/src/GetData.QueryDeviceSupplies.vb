@@ -22,7 +22,7 @@ Partial Public Class GetData
             Dim oParam As New AgentParameters(oCommunity)
 
             ' behavior and Orientation are fixed resource strings, not device readings. They
-            ' are only passed through to WriteData.
+            ' are only passed through to SaveInventoryReport.
             Dim behavior As String = ResourceStrings.GetString(82443000)
             Dim Orientation As String = ResourceStrings.GetString(82437233)
             ' The lines are stamped with str_datetime, while AddSupplies gets snmpdatetime.
@@ -209,7 +209,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, ManufacturerOID, _deviceName, _deviceSerial, pagesprinted)
 
             Try
-                ' WriteXMLData runs first, so if it throws, WriteData is skipped for this
+                ' WriteXMLData runs first, so if it throws, SaveInventoryReport is skipped for this
                 ' poll.
                 WriteXMLData(ip, community, version, behavior_value, host_name, ManufacturerOID, str_datetime)
                 SaveInventoryReport(_deviceName, _deviceSerial, str_datetime, behavior_value, host_name, ManufacturerOID, serialnumber, serialnumber_value, Orientation_value, BlackCurCartridge, ColorCurCartridge, ip, Date_Value, behavior, Orientation)
@@ -248,7 +248,7 @@ Partial Public Class GetData
             Dim oParam As New AgentParameters(oCommunity)
 
             ' behavior and Orientation are fixed resource strings, only passed through to
-            ' WriteData.
+            ' SaveInventoryReport.
             Dim behavior As String = ResourceStrings.GetString(82443000)
             Dim Orientation As String = ResourceStrings.GetString(82437233)
             Dim str_datetime As String = Format(Date.Now, ResourceStrings.GetString(82439080))
@@ -427,7 +427,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, version, ManufacturerOID, _deviceName, _deviceSerial, pagesprinted)
 
             Try
-                ' If WriteXMLData throws, WriteData is skipped for this poll.
+                ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
                 WriteXMLData(ip, community, version, behavior_value, host_name, ManufacturerOID, str_datetime)
                 SaveInventoryReport(_deviceName, _deviceSerial, str_datetime, behavior_value, host_name, ManufacturerOID, serialnumber, serialnumber_value, Orientation_value, BlackCurCartridge, ColorCurCartridge, ip, Date_Value, behavior, Orientation)
             Catch ex As Exception

@@ -38,7 +38,7 @@ Partial Public Class GetData
             ' request.
             Dim Community As New OctetString(CommunityRead)
             Param = New AgentParameters(Community)
-            ' LeadingZero and IPVersion are only passed on to SaveDeviceInventory at the end.
+            ' LeadingZero and IPVersion are only passed on to SaveInventoryReport at the end.
             Dim LeadingZero As String = ResourceStrings.GetString(82443000)
             Dim IPVersion As String = ResourceStrings.GetString(82437233)
             ' CurrentDate and ProcessDate come from two separate Date.Now reads. A run that
@@ -164,7 +164,7 @@ Partial Public Class GetData
             Dim MediaDescription As String = HexToString(CallByName(CallByName(Resposta, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6).Value.ToString().Replace(" ", String.Empty))
             ' The split on ";" must yield at least two parts, or AuxiliaryScanner(1) throws.
             ' Only the first comma-separated part of the second field is used, in
-            ' SaveDeviceInventory. Split always returns at least one element, so index 0
+            ' SaveInventoryReport. Split always returns at least one element, so index 0
             ' exists even without a comma.
             Dim AuxiliaryScanner() As String = CallByName(CallByName(Resposta, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 8).Value.ToString().Split(";"c)
             Dim AuxiliarJCstatusJobID() As String = AuxiliaryScanner(1).Split(","c)
@@ -469,7 +469,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(Address, CommunityRead, Versao, DeviceDescription, _deviceName, _deviceSerial, TotalCounter)
 
             Try
-                ' WriteXMLData runs before SaveDeviceInventory in one Try, so a failure in the
+                ' WriteXMLData runs before SaveInventoryReport in one Try, so a failure in the
                 ' XML step also skips the inventory save. Both failures are logged under the
                 ' same heading.
                 Call WriteXMLData(Address, CommunityRead, Versao, SourceName, InfoSerialNumber, DeviceDescription, CurrentDate)

@@ -194,7 +194,7 @@ Partial Public Class GetData
 
             Try
 
-                ' If WriteXMLData throws, SetSnmpDataToHistory is skipped and only one error block
+                ' If WriteXMLData throws, SaveInventoryReport is skipped and only one error block
                 ' is logged.
                 WriteXMLData(ip, com, ver, oid_sys_serial, sysdescr, serial_doc, dt)
 

@@ -26,7 +26,7 @@ Partial Public Class GetData
             Dim AgenteParam As SnmpSharpNet.AgentParameters = New AgentParameters(OctetComm)
             Dim Texto_Padrao_1 As String = ResourceStrings.GetString(82443000)
             Dim Texto_Padrao_2 As String = ResourceStrings.GetString(82437233)
-            ' The slash format goes into the report lines and SaveDeviceStatus, and the dash
+            ' The slash format goes into the report lines and SaveInventoryReport, and the dash
             ' format goes to RecordTonerLevel. Each reads Date.Now separately, so the two can
             ' differ by a second.
             Hora_PC_Imp = Format(Date.Now, "yyyy/MM/dd HH:mm:ss")
@@ -224,7 +224,7 @@ Partial Public Class GetData
 
 
             Try
-                ' If WriteXMLData throws, SaveDeviceStatus is skipped for this poll.
+                ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
                 WriteXMLData(ip, Community, SnmpVersion, model, Est_Disp, Serial, Hora_PC_Imp)
 
                 SaveInventoryReport(_deviceName, _deviceSerial, Hora_PC_Imp, model, Est_Disp, Serial, Info_Log, Descricao, Status_Desc, OID_Status_1_Text, OID_Status_2_Text, ip, Status_Online, Texto_Padrao_1, Texto_Padrao_2)

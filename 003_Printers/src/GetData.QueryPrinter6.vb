@@ -320,7 +320,7 @@ Partial Public Class GetData
 
             Try
 
-                ' WriteXMLData runs first. If it throws, ImportDeviceDataA is skipped and only the
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped and only the
                 ' error is logged.
                 WriteXMLData(xIP, xComunidade, xVersaoSNMP, xName, xProduct, xSerial, strData)
                 ' Importa configurações do equipamento

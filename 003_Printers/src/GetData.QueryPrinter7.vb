@@ -245,7 +245,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(strHostIp, ComponentSN, strStatus, StrHrStatus, _deviceName, _deviceSerial, TotalCount)
 
             Try
-                ' WriteXMLData runs first. If it throws, UpdateDeviceNew is skipped for this poll.
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll.
                 WriteXMLData(strHostIp, ComponentSN, strStatus, ComponentType, DeviceDescription, StrHrStatus, NowDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, NowDate, ComponentType, DeviceDescription, StrHrStatus, ExtraInfo, UserContact, StatusText, DecodedInfo1, DecodedInfo2, strHostIp, ComponentOID, v2, v1)
             Catch ex As Exception

@@ -199,7 +199,7 @@ Partial Public Class GetData
             ' only an SnmpException from them is caught, by the outer handler.
             Alertas = GetDeviceAlerts(host, community, versionText)
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, versionText, modelName, _deviceName, _deviceSerial, pageCount)
-            ' WriteXMLData runs first. If it throws, SaveDeviceStatus is skipped for this
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this
             ' poll.
             Try
                 WriteXMLData(host, community, versionText, pr_serial_number_value, hostName, modelName, timeStamp)

@@ -298,7 +298,7 @@ Partial Public Class GetData
 
       Try
 
-        ' Both writes share one Try, so a failure in WriteXMLData skips WriteTonersXml.
+        ' Both writes share one Try, so a failure in WriteXMLData skips SaveInventoryReport.
         WriteXMLData(ipAddress, community, versionText, profileName, printerName, description, timeStamp)
         SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, profileName, printerName, description, printerSerial, deviceNumber, deviceType, hexInfo2, hexInfo1, ipAddress, serialNumber, extraValue1, extraValue2)
 

@@ -27,7 +27,7 @@ Partial Public Class GetData
 
             AgentParam = New AgentParameters(octets)
 
-            ' These two fixed resource values are passed unchanged to WriteDatatoDB.
+            ' These two fixed resource values are passed unchanged to SaveInventoryReport.
             Dim totalcol As String = ResourceStrings.GetString(82439336)
             Dim totalpret As String = ResourceStrings.GetString(82439333)
             data = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -168,7 +168,7 @@ Partial Public Class GetData
                              ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309),
                              _dh.Toner, _dh.Color_Black, deviceName, modelName, _deviceSerial, pagina)
 
-            ' XML is written before the database. If WriteXMLData throws, WriteDatatoDB is skipped
+            ' XML is written before the database. If WriteXMLData throws, SaveInventoryReport is skipped
             ' for this device. Any exception type is caught here, logged and flushed, and the
             ' method then returns normally.
             Try

@@ -115,7 +115,7 @@ Partial Public Class GetData
             _logger.TraceLog(agentHost, ResourceStrings.GetString(82345870))
             _logger.TraceLog(agentHost, ResourceStrings.GetString(82345847))
             _logger.TraceLog(agentHost, ResourceStrings.GetString(82345811))
-            ' If WriteXMLData throws, RecordCounterReading is not reached, and neither is stored.
+            ' If WriteXMLData throws, SaveInventoryReport is not reached, and neither is stored.
             Try
                 WriteXMLData(agentHost, community, versionName, readingType, firstValue, counterValue, timestamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, readingType, firstValue, counterValue, emptyValue, thirdValue, statusText, decodedText1, decodedText2, agentHost, secondValue, defaultValue1, defaultValue2)

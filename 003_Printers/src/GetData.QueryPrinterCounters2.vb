@@ -235,7 +235,7 @@ Partial Public Class GetData
             '-----------------------------------------------------------------
             Try
 
-                ' WriteXMLData runs first; if it throws, WriteParticulares is skipped. Either
+                ' WriteXMLData runs first; if it throws, SaveInventoryReport is skipped. Either
                 ' failure is logged and the method returns, but the report lines, Alertas and
                 ' Eventos set above stay as they are.
                 WriteXMLData(host, community, version, deviceType, modelName, deviceId, readDate)

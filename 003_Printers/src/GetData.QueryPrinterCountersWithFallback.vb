@@ -251,7 +251,7 @@ Partial Public Class GetData
             Me.WriteXMLData(ipaddress, community, version, description, model, totalCount, copyCount)
 
             ' A failure here is logged, but alert and event collection still run. If WriteXMLData
-            ' throws, SaveStatusRecord is skipped.
+            ' throws, SaveInventoryReport is skipped.
             Try
                 Me.WriteXMLData(ipaddress, community, version, statusCode, description, model, timestamp)
                 Me.SaveInventoryReport(Me._deviceName, Me._deviceSerial, timestamp, statusCode, description, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, ipaddress, String.Empty, reportKey, reportGroup)

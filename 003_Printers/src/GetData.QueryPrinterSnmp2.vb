@@ -160,7 +160,7 @@ Partial Public Class GetData
                 GravaLogError()
             End Try
 
-            ' The XML is written first, so a failure there also skips SaveDeviceRecord.
+            ' The XML is written first, so a failure there also skips SaveInventoryReport.
             Try
                 WriteXMLData(printerIP, strCommunity, strVersion, defaultText, printerModel, nextCheck, timeStamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, defaultText, printerModel, nextCheck, SerialNumber_VS2, AssetTag_VS2, String.Empty, String.Empty, String.Empty, printerIP, card, serialNumber, assetTag)

@@ -39,12 +39,12 @@ Partial Public Class GetData
             Dim octPrivacy As OctetString = New OctetString(community)
             parameters = New AgentParameters(octPrivacy)
 
-            ' Both fields are only passed through to SavePrinterInfo at the end.
+            ' Both fields are only passed through to SaveInventoryReport at the end.
             Dim reportField1 As String = ResourceStrings.GetString(82443000)
             Dim reportField2 As String = ResourceStrings.GetString(82437233)
 
             ' There are two timestamps. date_data goes into the report lines, the detail lines and
-            ' SavePrinterInfo. timesql_data is only handed to SaveSupplyLevel.
+            ' SaveInventoryReport. timesql_data is only handed to SaveSupplyLevel.
             date_data = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             timesql_data = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -151,7 +151,7 @@ Partial Public Class GetData
             deviceDescription = packet.Pdu.VbList(4).Value.ToString
             Dim statusValue As String = packet.Pdu.VbList(5).Value.ToString
             ' A resource string is removed from the raw value before HexToString is applied. Both
-            ' hex fields go only to SavePrinterInfo.
+            ' hex fields go only to SaveInventoryReport.
             Dim firstHexText As String = HexToString(packet.Pdu.VbList(6).Value.ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim secondHexText As String = HexToString(packet.Pdu.VbList(7).Value.ToString.Replace(ResourceStrings.GetString(82412121), String.Empty))
 
@@ -367,7 +367,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ipaddress, community, snmpVersionName)
             Eventos = _deviceEvents.GetDeviceAlerts(ipaddress, community, snmpVersionName, deviceDescription, _deviceName, _deviceSerial, totalPages)
 
-            ' WriteXMLData runs first. If it throws, SavePrinterInfo is skipped for this poll and
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll and
             ' the failure is logged below.
             Try
                 WriteXMLData(ipaddress, community, snmpVersionName, sourceTag, serialNumber, deviceDescription, date_data)

@@ -100,7 +100,7 @@ Partial Public Class GetData
             statusCode = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
             ' A code that matches no case leaves statusText empty, and it is passed on empty to
-            ' SaveStatusReport.
+            ' SaveInventoryReport.
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)
@@ -320,7 +320,7 @@ Partial Public Class GetData
 
             Try
                 ' The XML is written before the status report. If WriteXMLData throws,
-                ' SaveStatusReport is skipped and the failure is logged.
+                ' SaveInventoryReport is skipped and the failure is logged.
                 WriteXMLData(host, community, versionText, tagText, value0, deviceId, timeStamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timeStamp, tagText, value0, deviceId, value5, value2, statusText, hexText6, hexText7, host, value1, infoText1, infoText2)
             Catch ex As Exception

@@ -236,7 +236,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, protocol, model, _deviceName, _deviceSerial, capacityBlack)
 
             Try
-                ' WriteXMLData runs first, so if it throws, SaveDeviceInfo is skipped for this
+                ' WriteXMLData runs first, so if it throws, SaveInventoryReport is skipped for this
                 ' printer.
                 WriteXMLData(host, community, protocol, location, printerName, model, dateText)
                 SaveInventoryReport(_deviceName, _deviceSerial, dateText, location, printerName, model, serialNumber, contactText, statusText, decodedValue1, decodedValue2, host, descriptionText, extraText1, extraText2)

@@ -244,7 +244,7 @@ Partial Public Class GetData
 
       Try
 
-        ' If WriteXMLData throws, SaveDeviceStatus is skipped for this poll.
+        ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
         WriteXMLData(hostAddress, community, versionText, profileName, infoText, deviceId, timestamp)
         SaveInventoryReport(_deviceName, _deviceSerial, timestamp, profileName, infoText, deviceId, extraText, locationText, statusText, hexText1, hexText2, hostAddress, nameText, fixedValue1, fixedValue2)
 

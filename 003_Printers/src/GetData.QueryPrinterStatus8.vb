@@ -193,7 +193,7 @@ Partial Public Class GetData
             ' caller.
             Alertas = GetDeviceAlerts(hostAddress, community, versionText)
             Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, versionText, Unit_SN, _deviceName, _deviceSerial, solicitation_Page_Count_Begin)
-            ' Both calls share one handler, so if WriteXMLData throws, SaveDeviceInfo is not
+            ' Both calls share one handler, so if WriteXMLData throws, SaveInventoryReport is not
             ' called.
             Try
                 WriteXMLData(hostAddress, community, versionText, Network_Name, Model_Name, Unit_SN, Data_Atual)

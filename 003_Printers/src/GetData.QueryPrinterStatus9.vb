@@ -11,7 +11,7 @@ Partial Public Class GetData
             Dim communityString As New SnmpSharpNet.OctetString(community)
             Dim agentParams As New SnmpSharpNet.AgentParameters(communityString)
             ' These two OIDs are not part of the GET below. They are only passed on to
-            ' InsertPrinterData.
+            ' SaveInventoryReport.
             Dim firstOid As String = ResourceStrings.GetString(82443000)
             Dim secondOid As String = ResourceStrings.GetString(82437233)
             Dim logTime As String 'Date Time
@@ -79,7 +79,7 @@ Partial Public Class GetData
             ' list. Index 0 is the first OID added above, index 3 the fourth, and so on. The reads
             ' are not in index order, so check the index rather than the line order.
             Dim firstValue As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            ' This is always empty. It fills a fixed argument position of InsertPrinterData.
+            ' This is always empty. It fills a fixed argument position of SaveInventoryReport.
             Dim emptyValue As String = String.Empty
             Dim fourthValue As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 3), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim thirdValue As String = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -197,7 +197,7 @@ Partial Public Class GetData
 
             Catch writeEx As Exception
                 ' A failure here is logged without losing the SNMP results already gathered. If
-                ' WriteXMLData throws, InsertPrinterData is skipped for this poll. Unlike the
+                ' WriteXMLData throws, SaveInventoryReport is skipped for this poll. Unlike the
                 ' outer handler, this catches any exception type.
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 ' Each log line takes its own Date.Now, so stamps within one block can differ

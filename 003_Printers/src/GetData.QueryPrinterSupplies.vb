@@ -54,7 +54,7 @@ Partial Public Class GetData
 
             ' Two timestamps in different formats are taken once, so every line of this reading
             ' shares them. dt_readdata goes into the report lines, detail lines, WriteXMLData and
-            ' WriteData. result goes only to SaveSupplyLevel.
+            ' SaveInventoryReport. result goes only to SaveSupplyLevel.
             dt_readdata = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             result = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -133,7 +133,7 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82339194) + deviceaddress, read_result)
 
-            ' Starts empty, so when dt_data matches none of the cases below, WriteData receives an
+            ' Starts empty, so when dt_data matches none of the cases below, SaveInventoryReport receives an
             ' empty string.
             xml_str_oper = String.Empty
 
@@ -484,7 +484,7 @@ Partial Public Class GetData
             ' reaching the outer Catch, which only handles SnmpException.
             Try
 
-                ' WriteXMLData runs before WriteData, so an exception in it also skips WriteData.
+                ' WriteXMLData runs before SaveInventoryReport, so an exception in it also skips SaveInventoryReport.
                 WriteXMLData(deviceaddress, com, snmp, versao, data, errback, dt_readdata)
 
                 SaveInventoryReport(_deviceName, _deviceSerial, dt_readdata, versao, data, errback, value_text, read_result, xml_str_oper, oid_Count_Black, oid_Count_Color_Total, deviceaddress, str_oper, XMLModelo, XMLSerial)

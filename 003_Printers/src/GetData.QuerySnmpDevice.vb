@@ -45,7 +45,7 @@ Partial Public Class GetData
             Dim SnmpUser As OctetString = New OctetString(Prt_Community)
             tmpAgent = New AgentParameters(SnmpUser)
 
-            ' These two fixed values are only passed through to GrPrt_Status at the end.
+            ' These two fixed values are only passed through to SaveInventoryReport at the end.
             Dim Prt_Extra1 As String = ResourceStrings.GetString(82443000)
             Dim Prt_Extra2 As String = ResourceStrings.GetString(82437233)
 
@@ -366,7 +366,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(Prt_Address, Prt_Community, Prt_Version, Prt_Name, _deviceName, _deviceSerial, TotalPrints)
 
             Try
-                ' GrPrt_Status runs only if WriteXMLData returns normally, since both share this
+                ' SaveInventoryReport runs only if WriteXMLData returns normally, since both share this
                 ' Try.
                 WriteXMLData(Prt_Address, Prt_Community, Prt_Version, Prt_Model, Prt_Serial, Prt_Name, DatNow)
                 SaveInventoryReport(_deviceName, _deviceSerial, DatNow, Prt_Model, Prt_Serial, Prt_Name, Prt_Info5, Prt_Info2, Prt_Status_Desc, Prt_Hex6, Prt_Hex7, Prt_Address, Prt_Info1, Prt_Extra1, Prt_Extra2)

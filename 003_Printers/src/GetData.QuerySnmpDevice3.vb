@@ -321,7 +321,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, versao, StatusAtual, _deviceName, _deviceSerial, nbkTotalPrinted_Na)
 
             Try
-                ' WriteXMLData runs first. If it throws, Write_DataFirebird is skipped for this
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this
                 ' poll.
                 WriteXMLData(ip, community, versao, Device_Xml, Name, StatusAtual, DeviceDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, DeviceDate, Device_Xml, Name, StatusAtual, Desc, Serial, DeviceHostip_Na, DeviceHostname_Na, DeviceModel_Na, ip, DeviceLabel, Printer_Model_Old, Printer_Model_New)

@@ -100,7 +100,7 @@ Partial Public Class GetData
             ' This value comes from resources and is not read from the device. It is passed
             ' unchanged to the database and XML writers.
             Dim TypeOID As String = ResourceStrings.GetString(82433320)
-            ' Index 1 keeps the raw serial for GrupoRecord. The serial written into every report
+            ' Index 1 keeps the raw serial for SaveInventoryReport. The serial written into every report
             ' line comes from index 4.
             Dim NumeroSerialBruto As String = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim DescricaoImpressora As String = CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString
@@ -372,7 +372,7 @@ Partial Public Class GetData
             'Escreve as informações no Arquivo XML e no Banco de dados
             Try
 
-                ' The XML write runs first. If it throws, GrupoRecord is skipped and only the
+                ' The XML write runs first. If it throws, SaveInventoryReport is skipped and only the
                 ' error block is logged.
                 Call WriteXMLData(ip, Community, SnmpVersion, TypeOID, IdentificacaoOID, NumeroSerial, dataLeituraStr)
 

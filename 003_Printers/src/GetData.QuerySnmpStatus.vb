@@ -179,7 +179,7 @@ Partial Public Class GetData
             Alertas = Me.GetDeviceAlerts(address, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(address, community, version, deviceId, _deviceName, _deviceSerial, count1)
             ' XML writing and status saving share one Try. If WriteXMLData throws,
-            ' SaveDeviceStatus is not reached for this poll.
+            ' SaveInventoryReport is not reached for this poll.
             Try
                 Me.WriteXMLData(address, community, version, kind, value0, deviceId, readDate)
                 SaveInventoryReport(Me._deviceName, Me._deviceSerial, readDate, kind, value0, deviceId, value5, value2, statusText, hexText6, hexText7, address, value1, extraField1, extraField2)

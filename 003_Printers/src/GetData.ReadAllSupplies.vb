@@ -75,7 +75,7 @@ Partial Public Class GetData
             Status = String.Empty
 
             ' Status stays String.Empty when Status_D matches none of the four compared values,
-            ' and that empty string is what WriteData receives. The one value tested by the outer
+            ' and that empty string is what SaveInventoryReport receives. The one value tested by the outer
             ' If gets its own text in the Else branch.
             If Status_D <> ResourceStrings.GetString(82437027) Then
                 If Status_D = ResourceStrings.GetString(82437019) Then
@@ -222,7 +222,7 @@ Partial Public Class GetData
 
         Catch excp As SnmpSharpNet.SnmpException
             ' Any SnmpException from the queries above lands here. A failure before the writers
-            ' means WriteXMLData and WriteData are not called for this pass, while _reportLines
+            ' means WriteXMLData and SaveInventoryReport are not called for this pass, while _reportLines
             ' keeps the lines added before the failure.
             _errorLog.Add(ResourceStrings.GetString(82438662))
             _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) + ResourceStrings.GetString(82390052))
@@ -265,7 +265,7 @@ Partial Public Class GetData
             Dim Modell_Col_Mono As String = Me.QueryValueText(iAddress, comunidade, pVersao, ResourceStrings.GetString(82390491))
             Dim Color_Version As String = Me.QueryValueText(iAddress, comunidade, pVersao, ResourceStrings.GetString(82394469))
             ' Cor_Existe here is read with the key the other readers use for status_E and is
-            ' passed in that same WriteData slot. Color_Version fills the slot the other readers
+            ' passed in that same SaveInventoryReport slot. Color_Version fills the slot the other readers
             ' give Cor_Existe.
             Dim Cor_Existe As String = Me.QueryValueText(iAddress, comunidade, pVersao, ResourceStrings.GetString(82442456))
             Agent_Status = Me.QueryValueText(iAddress, comunidade, pVersao, ResourceStrings.GetString(82442432))

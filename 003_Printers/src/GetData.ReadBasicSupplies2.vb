@@ -91,11 +91,11 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(snmpVersion, host, community, deviceId, _deviceName, _deviceSerial, totalCount)
             ' This handler logs a failure of the XML snapshot or the inventory insert and then
             ' returns normally, so the report lines, Alertas and Eventos already set are kept. If
-            ' WriteXMLData throws, InsertDevices is not called.
+            ' WriteXMLData throws, SaveInventoryReport is not called.
             Try
                 WriteXMLData(snmpVersion, host, community, brand, sourceName, deviceId, actualDateTime)
                 ' Commas in the device info, memory and total replies become '#', so none of these
-                ' three values passes a comma to InsertDevices. An empty string fills the ninth
+                ' three values passes a comma to SaveInventoryReport. An empty string fills the ninth
                 ' argument.
                 SaveInventoryReport(_deviceName, _deviceSerial, actualDateTime, brand, sourceName, deviceId, firmware, model, String.Empty, infoDevice.Replace(","c, "#"c), memory.Replace(","c, "#"c), snmpVersion, total.Replace(","c, "#"c), serialLabel, brandSnmp)
             Catch ex2 As Exception
@@ -177,7 +177,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(snmpVersion, host, community, deviceId, _deviceName, _deviceSerial, totalCount)
             ' No handler wraps these two calls, so any exception they raise that is not an
             ' SnmpException leaves this method. An exception from WriteXMLData also skips
-            ' InsertDevices.
+            ' SaveInventoryReport.
             WriteXMLData(snmpVersion, host, community, brand, sourceName, deviceId, actualDateTime)
             SaveInventoryReport(_deviceName, _deviceSerial, actualDateTime, brand, sourceName, deviceId, firmware, model, String.Empty, infoDevice.Replace(","c, "#"c), memory.Replace(","c, "#"c), snmpVersion, total.Replace(","c, "#"c), serialLabel, brandSnmp)
         Catch ex3 As SnmpException

@@ -36,7 +36,7 @@ Partial Public Class GetData
             Dim paresAux As New OctetString(community)
             Dim agentparam As New AgentParameters(paresAux)
 
-            ' Record format and XML file name are passed on unchanged to WriteTable.
+            ' Record format and XML file name are passed on unchanged to SaveInventoryReport.
             Dim formato_registro As String = ResourceStrings.GetString(82443000)
             Dim nome_arquivo_xml As String = ResourceStrings.GetString(82437233)
 
@@ -143,7 +143,7 @@ Partial Public Class GetData
             modelo = QueryValueText(ip, community, snmp_v, ResourceStrings.GetString(82331496))
 
             ' The separator is removed from the returned text before HexToString converts it. The
-            ' result is kept as text for WriteTable.
+            ' result is kept as text for SaveInventoryReport.
             contador_total_paginas = HexToString(QueryValueText(ip, community, snmp_v, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             tempo_Processamento_str = HexToString(QueryValueText(ip, community, snmp_v, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
@@ -275,7 +275,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, snmp_v, Val_Serie_Impresora, _deviceName, _deviceSerial, Cont_ID)
 
             Try
-                ' The XML is written before the table. If WriteXMLData throws, WriteTable is
+                ' The XML is written before the table. If WriteXMLData throws, SaveInventoryReport is
                 ' skipped and only the error is logged.
                 WriteXMLData(ip, community, snmp_v, descr, Serie_Imp, Val_Serie_Impresora, data_registro)
                 SaveInventoryReport(_deviceName, _deviceSerial, data_registro, descr, Serie_Imp, Val_Serie_Impresora, modelo, Name_Printer, Alert_INFO, contador_total_paginas, tempo_Processamento_str, ip, status_printer, formato_registro, nome_arquivo_xml)
@@ -585,7 +585,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, community, snmp_v, Val_Serie_Impresora, _deviceName, _deviceSerial, Cont_ID)
 
             Try
-                ' The XML is written before the table. If WriteXMLData throws, WriteTable is
+                ' The XML is written before the table. If WriteXMLData throws, SaveInventoryReport is
                 ' skipped.
                 WriteXMLData(ip, community, snmp_v, descr, Serie_Imp, Val_Serie_Impresora, data_registro)
 

@@ -258,7 +258,7 @@ Partial Public Class GetData
             Dim DevModel As String = QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82439233))
             Dim DevSerialNum As String = QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82442456))
             ' Only the 82412121 resource is stripped before decoding here. Commas are handled
-            ' later, when the values are passed to WriteStatus.
+            ' later, when the values are passed to SaveInventoryReport.
             Dim DevDescription As String = HexToString(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim DevInfo As String = HexToString(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Commas become semicolons so both act as separators, e.g. "Floor 2,Room 5" splits

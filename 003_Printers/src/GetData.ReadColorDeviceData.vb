@@ -18,7 +18,7 @@ Partial Public Class GetData
             Dim agentParams As AgentParameters = New AgentParameters(communityString)
 
             ' reportFieldA and reportFieldB are used only as the last two arguments to
-            ' SaveDeviceSummary.
+            ' SaveInventoryReport.
             Dim reportFieldA As String = ResourceStrings.GetString(82443000)
 
             Dim reportFieldB As String = ResourceStrings.GetString(82437233)
@@ -39,7 +39,7 @@ Partial Public Class GetData
 
             '' - --------------------------------------------------------------------------------- Model // Series
             Dim model As String = QueryValueText(host, community, agentSettings, ResourceStrings.GetString(82387172))
-            ' The series value is passed only to SaveDeviceSummary and never appears in the report
+            ' The series value is passed only to SaveInventoryReport and never appears in the report
             ' lines.
             Dim series As String = QueryValueText(host, community, agentSettings, ResourceStrings.GetString(82390491))
             '' - ---------------------------------------------------------------------------------
@@ -55,7 +55,7 @@ Partial Public Class GetData
             '' - --------------------------------------------------------------------------------- Orientation
             Dim orientationCode As String = QueryValueText(host, community, agentSettings, ResourceStrings.GetString(82442432))
             ' Stays empty when the device's code matches none of the five cases, including when
-            ' the query returns nothing. The empty value is passed on to SaveDeviceSummary
+            ' the query returns nothing. The empty value is passed on to SaveInventoryReport
             ' unchanged.
             Dim orientation As String = String.Empty
             ' String comparison is used, and the first matching case wins. The code must match a
@@ -253,14 +253,14 @@ Partial Public Class GetData
             ' This inner Try catches every exception type, so a write or save failure is logged
             ' and does not stop the alerts and events steps below.
             Try
-                ' WriteXMLData runs first. If it throws, SaveDeviceSummary is skipped for this
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this
                 ' poll, but the readings above have already been taken.
                 WriteXMLData(host, community, agentSettings, dataSource, category, model, reportDate)
                 ' This is the only place the serial number queried from the device is used. The
                 ' report lines and supply samples use the _deviceSerial field instead, so the two
                 ' can differ without any check. The two empty strings and the two resource fields
                 ' fill fixed positions in the argument list, and their order must match the
-                ' SaveDeviceSummary parameters.
+                ' SaveInventoryReport parameters.
                 SaveInventoryReport(_deviceName, _deviceSerial, reportDate, dataSource, category, model, series, pagesPerMinute, orientation, String.Empty, String.Empty, host, serialNumber, reportFieldA, reportFieldB)
             Catch ex As Exception
                 ' Each log entry block is framed by the same separator line before and after, and

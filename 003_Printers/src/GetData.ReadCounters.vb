@@ -79,7 +79,7 @@ Partial Public Class GetData
             statusText = String.Empty
             statusCode = result.Pdu.VbList(3).Value.ToString()
             ' A code matching none of the cases leaves statusText empty, and it is still
-            ' passed on to SaveStatusReport.
+            ' passed on to SaveInventoryReport.
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)
@@ -399,7 +399,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(address, community, version, descriptionWords(0), result.Pdu.VbList(0).Value.ToString(), result.Pdu.VbList(1).Value.ToString(), dateNow)
                 ' The arguments are positional, so each VbList index has to line up with the
-                ' parameter order of SaveStatusReport.
+                ' parameter order of SaveInventoryReport.
                 SaveInventoryReport(_deviceName, _deviceSerial, dateNow, descriptionWords(0), result.Pdu.VbList(0).Value.ToString(), result.Pdu.VbList(1).Value.ToString(), result.Pdu.VbList(2).Value.ToString(), result.Pdu.VbList(4).Value.ToString(), String.Empty, String.Empty, String.Empty, address, result.Pdu.VbList(3).Value.ToString(), extraValue1, extraValue2)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

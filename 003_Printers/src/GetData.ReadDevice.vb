@@ -108,12 +108,12 @@ Partial Public Class GetData
             agentParams = New SnmpSharpNet.AgentParameters(communityString)
 
             ' Latitude and longitude are fixed resource values, not device readings. They are
-            ' passed only to SaveDeviceInfo.
+            ' passed only to SaveInventoryReport.
             Dim latitude As String = ResourceStrings.GetString(82443000)
             Dim longitude As String = ResourceStrings.GetString(82437233)
 
             ' Now is read twice, so dateText and timeStamp can fall on different ticks. dateText
-            ' goes into the report lines and SaveDeviceInfo; timeStamp goes into SaveSupplyLevel.
+            ' goes into the report lines and SaveInventoryReport; timeStamp goes into SaveSupplyLevel.
             dateText = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             timeStamp = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -479,7 +479,7 @@ Partial Public Class GetData
             ' and identity reads.
             Eventos = _deviceEvents.GetDeviceAlerts(deviceIp, community, versionName, serialText, _deviceName, _deviceSerial, totalCount)
 
-            ' WriteXMLData runs first. If it throws, SaveDeviceInfo is skipped and the failure is
+            ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped and the failure is
             ' logged as one block.
             Try
 

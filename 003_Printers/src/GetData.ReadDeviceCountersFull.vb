@@ -117,7 +117,7 @@ Partial Public Class GetData
             Try
 
                 ' The XML is written before the inventory record. If WriteXMLData throws,
-                ' RecordDeviceInventory is skipped.
+                ' SaveInventoryReport is skipped.
                 WriteXMLData(address, strCommunity, ActualPath, TypeDocument, customerName, toTable, theDay)
                 ' Commas in the device-supplied name, hPdl and obj are replaced with '#', so the
                 ' recorded values carry no commas. One slot is passed as String.Empty.
@@ -328,7 +328,7 @@ Partial Public Class GetData
 
             Try
 
-                ' If WriteXMLData throws, RecordDeviceInventory is skipped and the failure is
+                ' If WriteXMLData throws, SaveInventoryReport is skipped and the failure is
                 ' logged below.
                 WriteXMLData(address, strCommunity, ActualPath, TypeDocument, customerName, toTable, theDay)
                 SaveInventoryReport(_deviceName, _deviceSerial, theDay, TypeDocument, customerName, toTable, dirIP, para, String.Empty, hPdl.Replace(","c, "#"c), obj.Replace(","c, "#"c), address, name.Replace(","c, "#"c), paper, button)

@@ -104,7 +104,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTimeLastRead & ResourceStrings.GetString(82438990) & TAG_ASSET & ResourceStrings.GetString(82436922) & PrintTOT)
 
             ' A failure while writing XML or saving is logged and swallowed, so the reading
-            ' still counts as done. If WriteXMLData throws, SaveDeviceInfo is skipped.
+            ' still counts as done. If WriteXMLData throws, SaveInventoryReport is skipped.
             Try
                 'grava XML
                 WriteXMLData(IP, COMUNIDADE, VERSAO_SNMP, MANUFACTURER, SystemDescr, TAG_ASSET, DateTimeLastRead)

@@ -34,7 +34,7 @@ Partial Public Class GetData
             Dim monoCount As Integer
             Dim dateText, hostname, location, contact, memory, firmware As String
             Dim colorCount As Integer
-            ' These two values go only to WriteDeviceData.
+            ' These two values go only to SaveInventoryReport.
             Dim reportField1 As String = ResourceStrings.GetString(82443000)
             Dim reportField2 As String = ResourceStrings.GetString(82439333)
 
@@ -179,7 +179,7 @@ Partial Public Class GetData
 
             Try
                 ' The XML is written before the device data. If WriteXMLData throws,
-                ' WriteDeviceData does not run.
+                ' SaveInventoryReport does not run.
                 WriteXMLData(ipAddress, community, version, brand, model, serial, now_)
                 SaveInventoryReport(_deviceName, _deviceSerial, now_, brand, model, serial, contact, location, printerStatus, memory, firmware, ipAddress, hostname, reportField1, reportField2)
 

@@ -4,7 +4,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Reads one device over SNMP in a single pass, in this order: identity text, page counters,
-    ''' report lines, supply records, alerts, XML snapshot, saved record. SaveDeviceInfo runs last,
+    ''' report lines, supply records, alerts, XML snapshot, saved record. SaveInventoryReport runs last,
     ''' so an SnmpException raised at any earlier step means nothing is saved for this pass.
     ''' </summary>
     Private Sub ReadFullDeviceReport(ByVal ipAddress As String, ByVal community As String, ByVal snmpVersion As String, ByVal enabled As Boolean)
@@ -65,7 +65,7 @@ Partial Public Class GetData
             dateStamp = Format(Date.Now, ResourceStrings.GetString(82439080))
             recordDate = Format(Date.Now, ResourceStrings.GetString(82413824))
             ' Both values are resource strings passed unchanged as the last two arguments of
-            ' SaveDeviceInfo.
+            ' SaveInventoryReport.
             Dim extraValue1 As String = ResourceStrings.GetString(82439336)
             Dim extraValue2 As String = ResourceStrings.GetString(82437233)
 

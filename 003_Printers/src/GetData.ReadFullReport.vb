@@ -123,7 +123,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(as400, Campo, deviceId, deviceCode, _deviceName, _deviceSerial, totalCount)
 
             ' Failures in the XML write or the save are logged and swallowed here, so the caller
-            ' is not told. If WriteXMLData fails, SaveDeviceReport is not called.
+            ' is not told. If WriteXMLData fails, SaveInventoryReport is not called.
             Try
                 WriteXMLData(as400, Campo, deviceId, moduleText, methodName, deviceCode, timestamp)
                 ' Commas in the two hex values and the description become '#' before saving.
@@ -360,7 +360,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(as400, Campo, deviceId, deviceCode, _deviceName, _deviceSerial, totalCount)
 
             ' As in ReadFullReport, save failures are logged and swallowed here. A failed XML
-            ' write skips SaveDeviceReport.
+            ' write skips SaveInventoryReport.
             Try
                 WriteXMLData(as400, Campo, deviceId, moduleText, methodName, deviceCode, timestamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, moduleText, methodName, deviceCode, secondPart, firmwareText, String.Empty, firstHexValue.Replace(","c, "#"c), secondHexValue.Replace(","c, "#"c), as400, descriptionText.Replace(","c, "#"c), extraText1, extraText2)

@@ -102,11 +102,11 @@ Partial Public Class GetData
       ReadSnmpSampleDirect(ip, community, port, data, totalPages, totalPages, ResourceStrings.GetString(82442826), ResourceStrings.GetString(82442754), ResourceStrings.GetString(82443236), _dh.Waste_Toner, _dh.Color_Na, modelText, ResourceStrings.GetString(82390056), _deviceSerial, modelName)
 
       ' Record writing has its own handler, so a failure here is logged and the alert reads below
-      ' still run. If WriteXMLData throws, SaveDeviceInventory is skipped for this poll.
+      ' still run. If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
       Try
         WriteXMLData(ip, community, port, reportKind, modelText, modelName, strTimeDate)
         ' The two String.Empty arguments are left blank by all three Read methods. Argument order
-        ' must match SaveDeviceInventory's parameters, since all of them are strings and a swap
+        ' must match SaveInventoryReport's parameters, since all of them are strings and a swap
         ' would still compile.
         SaveInventoryReport(_deviceName, _deviceSerial, strTimeDate, reportKind, modelText, modelName, firstInfo, secondInfo, statusText, String.Empty, String.Empty, ip, thirdInfo, fixedText1, fixedText2)
       Catch ex As Exception
@@ -240,7 +240,7 @@ Partial Public Class GetData
       data = Format(DateTime.Now, ResourceStrings.GetString(82413824))
       _reportLines.Clear()
       ' This is the one value that differs from ReadFullStatus. It goes to every supply read, to
-      ' WriteXMLData and to SaveDeviceInventory.
+      ' WriteXMLData and to SaveInventoryReport.
       modelText = ResourceStrings.GetString(82393705)
 
       modelName = QueryValueText(ip, community, port, ResourceStrings.GetString(82387172))

@@ -97,7 +97,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82361443), ResourceStrings.GetString(82379655))
 
             ' Each call takes three resource keys, a supply type and a colour from _dh. The same X
-            ' and bError go to every poll and then on to WriteXMLData and AtualizaDevices.
+            ' and bError go to every poll and then on to WriteXMLData and SaveInventoryReport.
             PollPrinterStatus(ipaddress, community, sAssetID, cPgsA4, X1, X3, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, bError, X, _deviceSerial, strDeviceModel)
             PollPrinterStatus(ipaddress, community, sAssetID, cPgsA4, X1, X3, ResourceStrings.GetString(82442279), ResourceStrings.GetString(82442745), ResourceStrings.GetString(82442715), _dh.Toner, _dh.Color_Yellow, bError, X, _deviceSerial, strDeviceModel)
             PollPrinterStatus(ipaddress, community, sAssetID, cPgsA4, X1, X3, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Toner, _dh.Color_Magenta, bError, X, _deviceSerial, strDeviceModel)
@@ -264,7 +264,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Minimal variant. It reads one counter, writes one line and polls only black toner.
-    ''' WriteXMLData and AtualizaDevices sit outside any inner Try here, so their failures reach the
+    ''' WriteXMLData and SaveInventoryReport sit outside any inner Try here, so their failures reach the
     ''' caller instead of _errorLog, unless the failure is an SnmpException.
     ''' </summary>
     Private Sub ReadBasicCounters(ByVal ipaddress As String, ByVal community As String, ByVal sAssetID As String, ByVal bBufferEmpty As Boolean)

@@ -486,7 +486,7 @@ Partial Public Class GetData
 
                 ' The arguments are positional and not in numbered order: reportValue3 comes
                 ' before manufacturer, and reportValue2 comes after ipAddress. Keep them aligned
-                ' with the parameter order of SaveCountersReport.
+                ' with the parameter order of SaveInventoryReport.
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, nameKey, modelText, deviceId, reportValue1, reportValue3, manufacturer, reportValue4, reportValue5, ipAddress, reportValue2, colorKey, totalKey)
 
             Catch ex As Exception

@@ -91,7 +91,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ipAddress, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, bModelo, _deviceName, _deviceSerial, iTotal)
 
-            ' WriteXMLData runs first, so if it throws, new_GravaLogVetores never runs and the
+            ' WriteXMLData runs first, so if it throws, SaveInventoryReport never runs and the
             ' record is not stored. Neither call is wrapped here, and only an SnmpException from
             ' them would be caught below.
             WriteXMLData(ipAddress, community, version, sDeviceType, sHomolog, bModelo, sDataLeitura)
@@ -270,7 +270,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ipAddress, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, bModelo, _deviceName, _deviceSerial, iTotal)
 
-            ' A failure in WriteXMLData skips new_GravaLogVetores. Neither call is wrapped, and
+            ' A failure in WriteXMLData skips SaveInventoryReport. Neither call is wrapped, and
             ' any exception except SnmpException passes to the caller.
             WriteXMLData(ipAddress, community, version, sDeviceType, sHomolog, bModelo, sDataLeitura)
 

@@ -107,7 +107,7 @@ Partial Public Class GetData
                 'WRITE XML FILE
                 WriteXMLData(Ip, Community, Version, ManagementVersion, ModelName, DeviceInfo, DateTime_Now)
 
-                ' Write_CSV_File takes its fields by position. This call leaves empty the slots
+                ' SaveInventoryReport takes its fields by position. This call leaves empty the slots
                 ' that ReadDeviceStatus fills with its extra text values and status text.
                 SaveInventoryReport(_deviceName, _deviceSerial, DateTime_Now, ManagementVersion, ModelName, DeviceInfo, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Ip, String.Empty, CsvTag1, CsvTag2)
 

@@ -98,7 +98,7 @@ Partial Public Class GetData
 
             ' Saving has its own handler, so a storage failure is logged without discarding the
             ' alerts and events already gathered above. WriteXMLData runs first; if it throws,
-            ' SaveSNMPDevice is skipped.
+            ' SaveInventoryReport is skipped.
             Try
                 WriteXMLData(ip, device_id, customer_id, device_type, manufacturer, sn, dt_now)
                 ' Commas in site, floor and product name are changed to '#' before saving.

@@ -19,7 +19,7 @@ Partial Public Class GetData
             Dim strPrinter_Small, strPart_Small, strType_placeholder, strColor, strBrand, strModel, strDeviceType, dtmToday, strType As String
             Dim intMonoCount As Integer
             ' Version and platform are fixed resource text, not device queries. They are used only
-            ' by WriteTXTData.
+            ' by SaveInventoryReport.
             Dim strVersion As String = ResourceStrings.GetString(82443000)
             Dim strPlatform As String = ResourceStrings.GetString(82437233)
             ' Both time stamps are taken once, before any query, so every line and record from one
@@ -40,7 +40,7 @@ Partial Public Class GetData
             Dim strPart_no As String = QueryValueText(strIP, strCommunity, strPrinterMib, ResourceStrings.GetString(82347510))
             Dim strFirmware As String = QueryValueText(strIP, strCommunity, strPrinterMib, ResourceStrings.GetString(82442456))
             ' This stays empty when the queried type matches none of the five cases below, and
-            ' that empty value is what WriteTXTData receives.
+            ' that empty value is what SaveInventoryReport receives.
             strDeviceType = String.Empty
             strType = QueryValueText(strIP, strCommunity, strPrinterMib, ResourceStrings.GetString(82442432))
             Select Case strType
@@ -57,7 +57,7 @@ Partial Public Class GetData
             End Select
             'Serial Number
             strSerial_no = QueryValueText(strIP, strCommunity, strPrinterMib, ResourceStrings.GetString(82357710))
-            ' Description, location and contact are used only by WriteTXTData.
+            ' Description, location and contact are used only by SaveInventoryReport.
             Dim strDescription As String = QueryValueText(strIP, strCommunity, strPrinterMib, ResourceStrings.GetString(82357666))
             Dim strLocation As String = QueryValueText(strIP, strCommunity, strPrinterMib, ResourceStrings.GetString(82436163))
             Dim strContact As String = QueryValueText(strIP, strCommunity, strPrinterMib, ResourceStrings.GetString(82436187))
@@ -170,7 +170,7 @@ Partial Public Class GetData
             ' The alert and event reads above sit outside both inner handlers. An SnmpException
             ' from either one goes to the outer catch and skips both writes below.
             Try
-                ' If WriteXMLData throws, WriteTXTData is not called, and both cases are logged
+                ' If WriteXMLData throws, SaveInventoryReport is not called, and both cases are logged
                 ' under the same write-error entry. Supply readings saved above are kept.
                 WriteXMLData(strIP, strCommunity, strPrinterMib, strModel, strBrand, strSerial_no, strDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, strDate, strModel, strBrand, strSerial_no, strDescription, strFirmware, strDeviceType, strLocation, strContact, strIP, strPart_no, strVersion, strPlatform)
@@ -331,7 +331,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(strIP, strCommunity, strPrinterMib, strSerial_no, _deviceName, _deviceSerial, intMonoCount)
 
             ' An SnmpException from the alert or event read above skips both writes. A failure in
-            ' WriteXMLData also skips WriteTXTData.
+            ' WriteXMLData also skips SaveInventoryReport.
             Try
                 WriteXMLData(strIP, strCommunity, strPrinterMib, strModel, strBrand, strSerial_no, strDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, strDate, strModel, strBrand, strSerial_no, strDescription, strFirmware, strDeviceType, strLocation, strContact, strIP, strPart_no, strVersion, strPlatform)

@@ -244,7 +244,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(hostAddress, community, version)
             Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, version, serialNumber, _deviceName, _deviceSerial, blackCounter)
             ' The XML write and the report save share one handler. If WriteXMLData throws,
-            ' SaveDeviceReport is skipped for this poll.
+            ' SaveInventoryReport is skipped for this poll.
             Try
                 WriteXMLData(hostAddress, community, version, fixedText, value0, serialNumber, readDate)
                 ' The two tag texts read at the start are passed only here, together with the

@@ -135,7 +135,7 @@ Partial Public Class GetData
             'Begin call XML file for Models
             Try
 
-                ' The XML is written before sending. If writing throws, sendDataTI is skipped and
+                ' The XML is written before sending. If writing throws, SaveInventoryReport is skipped and
                 ' the exception is logged below. Any exception type is caught here, including an
                 ' SnmpException raised by either call, so the outer handler never sees failures
                 ' from this block.
@@ -250,8 +250,8 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(Report, IP, Community, SerialNumber, _deviceName, _deviceSerial, TotalCounter)
 
             ' There is no inner Try in this method. A non-SNMP exception from WriteXMLData or
-            ' sendDataTI goes to the caller instead of the error log. If WriteXMLData throws,
-            ' sendDataTI is not called.
+            ' SaveInventoryReport goes to the caller instead of the error log. If WriteXMLData throws,
+            ' SaveInventoryReport is not called.
             WriteXMLData(Report, IP, Community, Manufacturer, ModelName, SerialNumber, StatusDate)
 
             ' The same three texts have their commas replaced with '#'. TotalPages and
@@ -368,7 +368,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(Report, IP, Community, SerialNumber, _deviceName, _deviceSerial, TotalCounter)
 
             ' There is no inner Try here, so a non-SNMP failure while writing or sending reaches
-            ' the caller. A failure in WriteXMLData skips sendDataTI.
+            ' the caller. A failure in WriteXMLData skips SaveInventoryReport.
             WriteXMLData(Report, IP, Community, Manufacturer, ModelName, SerialNumber, StatusDate)
 
             Call SaveInventoryReport(

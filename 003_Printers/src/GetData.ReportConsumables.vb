@@ -53,7 +53,7 @@ Partial Public Class GetData
             ReadSnmpSampleRounded(IP, CommunityString, TrapsCommunityString, realTimeResolution, totalCount, totalCount, ResourceStrings.GetString(82437954), ResourceStrings.GetString(82437924), ResourceStrings.GetString(82437894), _dh.Drum_Photoconductor, _dh.Color_Black, brand, ResourceStrings.GetString(82390056), _deviceSerial, model)
             ReadSnmpSampleRounded(IP, CommunityString, TrapsCommunityString, realTimeResolution, totalCount, totalCount, ResourceStrings.GetString(82442932), ResourceStrings.GetString(82442902), ResourceStrings.GetString(82442856), _dh.Fuser, _dh.Color_Na, brand, ResourceStrings.GetString(82390056), _deviceSerial, model)
             ' The XML write and the device update share one Try. If WriteXMLData throws,
-            ' update_device is skipped and the failure is logged, and the method still goes on to
+            ' SaveInventoryReport is skipped and the failure is logged, and the method still goes on to
             ' collect alerts.
             Try
                 WriteXMLData(IP, CommunityString, TrapsCommunityString, status, brand, model, currentDateTime)

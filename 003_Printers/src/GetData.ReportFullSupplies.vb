@@ -130,7 +130,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, serialNumber, _deviceName, _deviceSerial, printTotal)
 
             ' Only the XML write and the save are guarded. An exception of any type from either is
-            ' written to the error log instead of ending the run. GravaDados is skipped when
+            ' written to the error log instead of ending the run. SaveInventoryReport is skipped when
             ' WriteXMLData throws.
             Try
                 WriteXMLData(ipAddress, community, version, defaultAccess, modelName, serialNumber, dtProcesso)

@@ -111,8 +111,8 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(sDeviceIP, sCommunity, sDeviceUnique, Identificador, _deviceName, _deviceSerial, CounterBlack)
 
             ' Storage failures are handled apart from SNMP failures. An exception from
-            ' WriteXMLData or GravaDadosDispositivo is written to _errorLog and flushed by
-            ' GravaLogError, and the report lines built above are kept. GravaDadosDispositivo runs
+            ' WriteXMLData or SaveInventoryReport is written to _errorLog and flushed by
+            ' GravaLogError, and the report lines built above are kept. SaveInventoryReport runs
             ' only if WriteXMLData returned without throwing.
             Try
                 WriteXMLData(sDeviceIP, sCommunity, sDeviceUnique, Marca, Modelo, Identificador, DataVerificacao)

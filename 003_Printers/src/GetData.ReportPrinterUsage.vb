@@ -150,7 +150,7 @@ Partial Public Class GetData
 
             ' This handler catches any exception from the XML write or the save, so a storage
             ' failure is logged and the method still returns normally. If WriteXMLData throws,
-            ' SaveTodb is skipped.
+            ' SaveInventoryReport is skipped.
             Try
 
                 WriteXMLData(Ip, community, oid, DataVerify, TypeData, Ip_Range, time_getdata)

@@ -146,7 +146,7 @@ Partial Public Class GetData
             '** Write Data
             Try
 
-                ' Both writes share one Try. If WriteXMLData throws, SaveDeviceReport is skipped
+                ' Both writes share one Try. If WriteXMLData throws, SaveInventoryReport is skipped
                 ' for this poll and only the error block is logged.
                 WriteXMLData(ip, community, version, groupCode, sourceCode, model, timestamp)
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, groupCode, sourceCode, model, emptyText, description, status, decodedValue1, decodedValue2, ip, extraInfo, reportOption1, reportOption2)

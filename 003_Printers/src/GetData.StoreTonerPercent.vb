@@ -57,7 +57,7 @@ Partial Public Class GetData
             Dim target As New UdpTarget(CType(New SnmpSharpNet.IpAddress(hostIp), System.Net.IPAddress), 161, 2000, 1)
             pkt = New Pdu(PduType.Get)
             ' The order of these Add calls fixes the VbList indexes read below: 0 is Color, 1 the
-            ' serial, 2 PrintName and 5 empCodigo, while 3 and 4 go to SavePrinterRecord.
+            ' serial, 2 PrintName and 5 empCodigo, while 3 and 4 go to SaveInventoryReport.
             ' Reordering them shifts every field.
             pkt.VbList.Add(ResourceStrings.GetString(82412720))
             pkt.VbList.Add(ResourceStrings.GetString(82392063))
@@ -112,7 +112,7 @@ Partial Public Class GetData
             HP_TonerOnly_Black_SNMP(hostIp, comp_reading, snmp_type, _deviceName, _deviceSerial, Color, varList, empCodigo, empCodigo)
 
             Try
-                ' The export runs first. If it throws, SavePrinterRecord is skipped and only the
+                ' The export runs first. If it throws, SaveInventoryReport is skipped and only the
                 ' error log is written.
                 WriteXMLData(hostIp, comp_reading, snmp_type, printerType, result.VbList.Item(0).Value.ToString, varList, startTime)
 

@@ -56,7 +56,7 @@ Partial Public Class GetData
             printcopies3 = CInt(CallByName(CallByName(CallByName(PA3, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString())
             Dim TonerCod As String = ResourceStrings.GetString(82433432)
             _reportLines.Add(CStr(Me._deviceName) + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + dateprint3 + ResourceStrings.GetString(82438990) + PCopias3 + ResourceStrings.GetString(82436922) + CStr(printcopies3))
-            ' The counter is saved before the XML is written. If SaveCounterReading throws,
+            ' The counter is saved before the XML is written. If SaveInventoryReport throws,
             ' WriteXmlDataUSB does not run.
             SaveInventoryReport(Parceiro, Cliente, dateprint3, TonerCod, Timepr3Trated, PCopias3, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name + ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
             WriteXmlDataUSB(PCopias3, TonerCod, Timepr3Trated, dateprint3)

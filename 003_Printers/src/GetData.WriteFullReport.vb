@@ -51,7 +51,7 @@ Partial Public Class GetData
             Dim strStatus As String = String.Empty
             ' The device status code is mapped to a status text. If the code matches none of
             ' the five cases, strStatus stays empty, and that empty value is passed to
-            ' WriteBDData.
+            ' SaveInventoryReport.
             Select Case strStatusCode
                 Case ResourceStrings.GetString(82437027)
                     strStatus = ResourceStrings.GetString(82436987)
@@ -155,7 +155,7 @@ Partial Public Class GetData
 
             ' The XML and database writes share this inner Try so that a failure in either is
             ' logged without skipping the alert and event reads below. If WriteXMLData throws,
-            ' WriteBDData is not called for this poll.
+            ' SaveInventoryReport is not called for this poll.
             Try
 
                 WriteXMLData(ip_rede, descricao, comunidade, strBrand, strModel, strNumSerie, data_hora)

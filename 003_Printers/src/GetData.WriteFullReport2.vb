@@ -148,7 +148,7 @@ Partial Public Class GetData
 
             Try
 
-                ' WriteXMLData runs before InsertBanco, so if it throws, this reading is not
+                ' WriteXMLData runs before SaveInventoryReport, so if it throws, this reading is not
                 ' stored in the database. Any exception from either call is handled by the inner
                 ' catch, including an SnmpException, and the outer handler never sees it.
                 WriteXMLData(ip, comm, ver, local, txtlog, serial, dateTimeFormat)

@@ -40,7 +40,7 @@ Partial Public Class GetData
             QueryValueText(ipAddr, pComm, pVersion, ResourceStrings.GetString(82436163))
             statusText = String.Empty
             ' A status code that matches none of these cases leaves statusText empty, and the
-            ' empty string is what SaveDeviceReport receives.
+            ' empty string is what SaveInventoryReport receives.
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)

@@ -81,7 +81,7 @@ Private Sub PollPrinter45(ByVal IPprinter As String, ByVal PrintComunity As Stri
         End Try
 
         DateTimePrinter = Result_SNMP.Pdu.VbList(0).Value.ToString
-        ' The serial passed on to AddSupplyRecord, WriteXMLData and WriteMPSData comes from a
+        ' The serial passed on to AddSupplyRecord, WriteXMLData and SaveInventoryReport comes from a
         ' resource string, not from the device reply.
         SerialNumberPrinter = ResourceStrings.GetString(82433409)
         Dim NameDevice As String = Result_SNMP.Pdu.VbList(1).Value.ToString
@@ -203,7 +203,7 @@ Private Sub PollPrinter45(ByVal IPprinter As String, ByVal PrintComunity As Stri
                                                    _deviceSerial,
                                                    BlackCapacity)
 
-        ' If WriteXMLData throws, WriteMPSData is skipped for this poll.
+        ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
         Try
             WriteXMLData(IPprinter,
                          PrintComunity,

@@ -77,7 +77,7 @@ Partial Public Class GetData
             End Try
 
             ' popDeviceSerial comes from the device, but the report lines and consumable polls use
-            ' the _deviceSerial field. popDeviceSerial reaches only GravaBanco.
+            ' the _deviceSerial field. popDeviceSerial reaches only SaveInventoryReport.
             Dim popDeviceModel As String = result.Pdu.VbList(0).Value.ToString(),
                 popManufacturer As String = ResourceStrings.GetString(82408263),
                 popDeviceSerial As String = result.Pdu.VbList(1).Value.ToString(),
@@ -103,7 +103,7 @@ Partial Public Class GetData
             value = result.Pdu.VbList(5).Value.ToString()
 
 
-            ' model, serial and percent are not assigned again in this method, so GravaBanco
+            ' model, serial and percent are not assigned again in this method, so SaveInventoryReport
             ' always receives empty strings for them from here.
             model = String.Empty : serial = String.Empty : percent = String.Empty
 
@@ -161,7 +161,7 @@ Partial Public Class GetData
                      ResourceStrings.GetString(82443438), ResourceStrings.GetString(82443366), ResourceStrings.GetString(82443320), _dh.Paper_Dust, _dh.Color_Na, popDeviceModel, popManufacturer, _deviceSerial, value, True)
 
 
-            ' The XML write runs first. If it throws, GravaBanco is skipped for this device. The
+            ' The XML write runs first. If it throws, SaveInventoryReport is skipped for this device. The
             ' error is logged and swallowed, so the method still returns normally with
             ' _reportLines filled.
             Try
@@ -373,11 +373,11 @@ Partial Public Class GetData
             Alertas = Me.GetDeviceAlerts(ip, comunit, ver)
             Eventos = _deviceEvents.GetDeviceAlerts(ip, comunit, ver, value, _deviceName, _deviceSerial, iCountPrintTotal)
 
-            ' The XML write runs first. If it throws, GravaBanco is skipped. The failure is logged
+            ' The XML write runs first. If it throws, SaveInventoryReport is skipped. The failure is logged
             ' with the ip and the method returns normally.
             Try
                 WriteXMLData(ip, comunit, ver, popManufacturer, popDeviceModel, value, dt)
-                ' GravaBanco is positional and this call fills its slots with different data than
+                ' SaveInventoryReport is positional and this call fills its slots with different data than
                 ' the call in PollConsumableLevels. Check its parameter list before reordering
                 ' either call.
                 SaveInventoryReport(_deviceName, _deviceSerial, dt, popManufacturer, popDeviceModel, value, popDeviceSerial, popFirmVer, icpModel, iDeveloper, iDrum, ip, iToner, sNome, sIP)

@@ -35,7 +35,7 @@ Partial Public Class GetData
 
             Dim totalCount As Integer
 
-            ' Both fixed values are used only by SaveDeviceData at the end.
+            ' Both fixed values are used only by SaveInventoryReport at the end.
             Dim fixedValue1 As String = ResourceStrings.GetString(82443000)
             Dim fixedValue2 As String = ResourceStrings.GetString(82437233)
             ' The timestamp is taken once, so every report and detail line of this reading carries
@@ -180,7 +180,7 @@ Partial Public Class GetData
 #Region "Opções de gravação XML"
             Try
 
-                ' XML is written first. If it throws, SaveDeviceData is skipped and only the error
+                ' XML is written first. If it throws, SaveInventoryReport is skipped and only the error
                 ' block is logged.
                 WriteXMLData(ipAddress, community, snmpVersion, manufacturer, model, serialNumber, readDate)
 
@@ -349,7 +349,7 @@ Partial Public Class GetData
 #Region "Opções de gravação XML"
             Try
 
-                ' If WriteXMLData throws, SaveDeviceData is skipped.
+                ' If WriteXMLData throws, SaveInventoryReport is skipped.
                 WriteXMLData(ipAddress, community, snmpVersion, manufacturer, model, serialNumber, readDate)
 
                 SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, model, serialNumber, macAddress, sysName, stateText, hostName, firmware, ipAddress, sysDescription, fixedValue1, fixedValue2)

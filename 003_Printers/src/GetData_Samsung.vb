@@ -183,7 +183,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(strIp, readcommunity, version, impressao, _deviceName, _deviceSerial, inicio)
 
             Try
-                ' If WriteXMLData throws, AtualizaEstados is skipped for this poll.
+                ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll.
                 WriteXMLData(strIp, readcommunity, version, reading, oidInicio, impressao, datestr)
                 SaveInventoryReport(_deviceName, _deviceSerial, datestr, reading, oidInicio, impressao, oidFinal, comando, status, hexInfo2, hexInfo1, strIp, OidStatus, resultado, NomeHost)
             Catch ex As Exception

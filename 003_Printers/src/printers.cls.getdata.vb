@@ -66,7 +66,7 @@ Partial Public Class GetData
             'Populating datatable XML
             Try
                 ' This inner Try keeps a failed XML write or inventory store from stopping the
-                ' collection of alerts and events. If WriteXMLData throws, StoreInventoryRecord is
+                ' collection of alerts and events. If WriteXMLData throws, SaveInventoryReport is
                 ' skipped for this poll.
                 WriteXMLData(host, community, snmpVersion, category, manufacturer, model, dateText)
                 SaveInventoryReport(_deviceName, _deviceSerial, dateText, category, manufacturer, model, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, host, String.Empty, collectorName, profileName)
