@@ -333,7 +333,7 @@ Partial Public Class GetData
             Catch ex As Exception
                 'So cai dentro da exceção se alguma variavel retornar OIDnosuch (no such instance) Não cai por Timeout
                 _errorLog.Add(ResourceStrings.GetString(82438662))
-                ' Reaching here skips the detail line and AddAdditionalInfoPrinter. Alerts, events
+                ' Reaching here skips the detail line and SaveSupplyLevel. Alerts, events
                 ' and the XML are still gathered afterwards.
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82333264))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)

@@ -135,13 +135,13 @@ Partial Public Class GetData
                 ' line still carries those columns. Black takes _dh.Toner and _dh.Color_Black.
                 Dim TonerPreto As String = _dh.Toner
                 ' CInt throws on a reading that is not numeric. In that case neither the detail
-                ' line nor GravaToner runs, and the catch below records the failure.
+                ' line nor SaveSupplyLevel runs, and the catch below records the failure.
                 NivelToner = CInt(QueryValueText(Endereco_IP, Comunidade, Versao_Snmp, ResourceStrings.GetString(82346378)))
                 Dim CorImpressora As String = _dh.Color_Black
 
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateNow & ResourceStrings.GetString(82438990) & Identificacao & ResourceStrings.GetString(82438990) & Num_Paginas_impressas & ResourceStrings.GetString(82438990) & DescricaoToner & ResourceStrings.GetString(82438990) & TonerMagenta & ResourceStrings.GetString(82438990) & TonerAmarelo & ResourceStrings.GetString(82438990) & TonerPreto & ResourceStrings.GetString(82438990) & NivelToner & ResourceStrings.GetString(82438990) & CorImpressora)
 
-                ' GravaToner gets the same page count and level that were written to the detail
+                ' SaveSupplyLevel gets the same page count and level that were written to the detail
                 ' line just above.
                 SaveSupplyLevel(_deviceName, _deviceSerial, NumSerie_XML, Model, Marca, Identificacao, _dh.Toner, _dh.Color_Black, DescricaoToner, Num_Paginas_impressas, CStr(_dh.Spl_Serial_Doc), NivelToner)
 

@@ -204,7 +204,7 @@ Partial Public Class GetData
                     ' Detail line layout: device name, sector, readTime, description, counter,
                     ' part, info, serial, supply name, level, color. The counter column is
                     ' whichever report value the block passes, and the same value goes to
-                    ' WriteXMLToner.
+                    ' SaveSupplyLevel.
                     _detailLines.Add(_deviceName & vbTab & sector & vbTab & readTime & vbTab & supplyDescription & vbTab & CStr(blackToner) & vbTab & supplyPart & vbTab & supplyInfo & vbTab & supplySerial & vbTab & supplyName & vbTab & CStr(supplyLevel) & vbTab & supplyColor)
                     SaveSupplyLevel(_deviceName, sector, readTime, sourceName, supplyType, supplyDescription, supplyName, supplyColor, supplyPart, blackToner, supplyInfo, supplyLevel)
                 Catch ex As Exception

@@ -102,8 +102,8 @@ Partial Public Class GetData
                 ' Perc1 and Perc2 stay empty so the detail line keeps the same field layout as
                 ' the other supply lines.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + CounterDate + ResourceStrings.GetString(82438990) + ID_Supplier + ResourceStrings.GetString(82438990) + CStr(totPages) + ResourceStrings.GetString(82438990) + Descr + ResourceStrings.GetString(82438990) + Perc1 + ResourceStrings.GetString(82438990) + Perc2 + ResourceStrings.GetString(82438990) + Level + ResourceStrings.GetString(82438990) + CStr(CurrentToner) + ResourceStrings.GetString(82438990) + SensorColor)
-                ' The detail line is added before UpdateSamples runs, so it stays in
-                ' _detailLines even if UpdateSamples throws.
+                ' The detail line is added before SaveSupplyLevel runs, so it stays in
+                ' _detailLines even if SaveSupplyLevel throws.
                 SaveSupplyLevel(_deviceName, _deviceSerial, TimeStamp, ID_Device, n_puter, ID_Supplier, Level, SensorColor, Descr, totPages, Perc1, CurrentToner)
 
             Catch

@@ -24,7 +24,7 @@ Partial Public Class GetData
 
             ' is_DateAdd and ls_LastCheck come from two separate reads of DateTime.Now with
             ' different formats, so they can differ slightly. is_DateAdd goes into every line and
-            ' into SaveInventoryReport; ls_LastCheck goes only into GetDataToFile.
+            ' into SaveInventoryReport; ls_LastCheck goes only into SaveSupplyLevel.
             Dim is_DateAdd As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             ls_LastCheck = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -112,7 +112,7 @@ Partial Public Class GetData
 
 
             ' iipart is the total counter. It goes into the first report line, every detail line,
-            ' GetDataToFile and the event collection.
+            ' SaveSupplyLevel and the event collection.
             iipart = QueryValueInt(as_PrinterHost, as_Community, as_SnmpVersion, ResourceStrings.GetString(82439498))
 
             ' Each of the four partial counters gets its own report line below.
@@ -171,7 +171,7 @@ Partial Public Class GetData
                 ' color.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + is_DateAdd + ResourceStrings.GetString(82438990) + ls_SerialNumber + ResourceStrings.GetString(82438990) & iipart & ResourceStrings.GetString(82438990) + ls_TipoInfo + ResourceStrings.GetString(82438990) + ls_srSerialDev + ResourceStrings.GetString(82438990) + ResourceStrings.GetString(82392178) + ResourceStrings.GetString(82438990) + is_MyDescription + ResourceStrings.GetString(82438990) & il_TonerLevel & ResourceStrings.GetString(82438990) + ls_ColorInfo)
                 ' Runs only after the level parsed and the detail line was added. A supply whose
-                ' level throws gets neither a detail line nor a GetDataToFile call.
+                ' level throws gets neither a detail line nor a SaveSupplyLevel call.
                 SaveSupplyLevel(_deviceName, _deviceSerial, ls_LastCheck, ls_Manufactor, ls_MyInfoPercent, ls_SerialNumber, is_MyDescription, ls_ColorInfo, ls_TipoInfo, iipart, ls_srSerialDev, il_TonerLevel)
 
                 'Drum_Photoconductor

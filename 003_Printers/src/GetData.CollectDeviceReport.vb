@@ -19,7 +19,7 @@ Partial Public Class GetData
             Dim mnumpaginas As Integer
 
             ' mdt stamps the report lines, the XML data and the SaveInventoryReport row. mds stamps
-            ' the detail lines and each PrinteVarsToDB4A row.
+            ' the detail lines and each SaveSupplyLevel row.
             mdt = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim mds As String
             mds = Format(DateTime.Now, ResourceStrings.GetString(82413824))

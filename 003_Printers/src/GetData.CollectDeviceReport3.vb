@@ -43,7 +43,7 @@ Partial Public Class GetData
             ' of one poll share it. The error log lines call Format(DateTime.Now) again and may
             ' show a later time.
             tmpNow = Format(DateTime.Now, ResourceStrings.GetString(82439080))
-            ' A day-level date kept apart from tmpNow. Only InsertLogLine receives it.
+            ' A day-level date kept apart from tmpNow. Only SaveSupplyLevel receives it.
             deviceDay = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
             ' Both lists are cleared before any query. A failed SNMP read therefore never leaves
@@ -143,7 +143,7 @@ Partial Public Class GetData
                 ' The black row carries log1_pag_mono in its counter position. The other four rows
                 ' carry log1_utl_mono.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & tmpNow & ResourceStrings.GetString(82438990) & deviceSerial & ResourceStrings.GetString(82438990) & log1_pag_mono & ResourceStrings.GetString(82438990) & log_param_serial & ResourceStrings.GetString(82438990) & log_param_bin & ResourceStrings.GetString(82438990) & log_param_name & ResourceStrings.GetString(82438990) & log_param_type & ResourceStrings.GetString(82438990) & log_param_level & ResourceStrings.GetString(82438990) & log_param_color)
-                ' The argument order here must match InsertLogLine's signature: stored name and
+                ' The argument order here must match SaveSupplyLevel's signature: stored name and
                 ' serial, day, cost, type, queried serial, supply type, colour, supply serial,
                 ' counter, Spl_Serial_Doc as text, then level.
                 SaveSupplyLevel(_deviceName, _deviceSerial, deviceDay, deviceCostPrinter, deviceType, deviceSerial, _dh.Toner, _dh.Color_Black, log_param_serial, log1_pag_mono, CStr(_dh.Spl_Serial_Doc), log_param_level)

@@ -127,7 +127,7 @@ Partial Public Class GetData
                 ' so this supply gets no detail line and no saved reading.
                 imageUnitPercent = CInt(remaining / totalCapacity * 100)
                 _detailLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & fileStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & description & ResourceStrings.GetString(82438990) & life & ResourceStrings.GetString(82438990) & lifeRemain & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & imageUnitPercent & ResourceStrings.GetString(82438990) & supplyColor)
-                ' The detail line is added before the reading is saved. If SaveSupplyReading
+                ' The detail line is added before the reading is saved. If SaveSupplyLevel
                 ' throws, the detail line is kept even though the save failed.
                 SaveSupplyLevel(Me._deviceName, Me._deviceSerial, fileStamp, serialNumber, firmware, location, supplyType, supplyColor, description, totalCounter, life, imageUnitPercent)
             Catch ex As Exception

@@ -53,7 +53,7 @@ Partial Public Class GetData
 
             deviceModel = QueryValueText(printerHost, community, snmpVersion, ResourceStrings.GetString(82386066))
             ' This value is a fixed resource string, not something read from the device. It is
-            ' passed through unchanged to RecordSupplyReading, WriteXMLData and
+            ' passed through unchanged to SaveSupplyLevel, WriteXMLData and
             ' SaveInventoryReport.
             Dim HomologacaoPath = ResourceStrings.GetString(82433409)
 

@@ -42,7 +42,7 @@ Partial Public Class GetData
             ' timestamp. The error entries read Now again for each line.
             strDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             ' This is a second format of the same moment, used as the printer name passed to
-            ' InsertSuppliesFull.
+            ' SaveSupplyLevel.
             strSupply_Printer_Name = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
             ' The lists are cleared first so they hold only this device's lines. Callers must read
@@ -212,7 +212,7 @@ Partial Public Class GetData
                 strSupply_ColorValue = _dh.Waste_Toner
 
                 ' Waste toner has no max query. The raw level goes into the percent field of the
-                ' detail line and of InsertSuppliesFull.
+                ' detail line and of SaveSupplyLevel.
                 Dim intWaste_Level As Integer
                 intWaste_Level = QueryValueInt(strIp, strCommunity, strCommunity_Send_Trap, ResourceStrings.GetString(82443236))
 

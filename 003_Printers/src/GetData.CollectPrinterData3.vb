@@ -172,7 +172,7 @@ Partial Public Class GetData
                 ' log date, serial, page total, supply serial, model, extra, type, percent and
                 ' color. Model and extra are always empty.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data_log & ResourceStrings.GetString(82438990) & sSerial & ResourceStrings.GetString(82438990) & CStr(iPagTotal) & ResourceStrings.GetString(82438990) & tcncr_sn & ResourceStrings.GetString(82438990) & tcncr_model & ResourceStrings.GetString(82438990) & tcncr_extra & ResourceStrings.GetString(82438990) & tcncr_toner & ResourceStrings.GetString(82438990) & tcncr_perc & ResourceStrings.GetString(82438990) & tcncr_color)
-                ' The detail line is added before the reading is saved. If SaveSupplyReading
+                ' The detail line is added before the reading is saved. If SaveSupplyLevel
                 ' throws, the line stays in _detailLines even though no reading was recorded.
                 SaveSupplyLevel(_deviceName, _deviceSerial, data_coleta, sModelo, sMarca, sSerial, tcncr_toner, tcncr_color, tcncr_sn, iPagTotal, tcncr_model, tcncr_perc)
             Catch ex As Exception

@@ -303,7 +303,7 @@ Partial Public Class GetData
                 ' detail line carries the device total.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & tonerDescription & ResourceStrings.GetString(82438990) & _
                                tonerExtra & ResourceStrings.GetString(82438990) & tonerNote & ResourceStrings.GetString(82438990) & tonerName & ResourceStrings.GetString(82438990) & tonerStatus & ResourceStrings.GetString(82438990) & tonerColor)
-                ' If SaveSupplyStatus throws, the detail line above has already been added and
+                ' If SaveSupplyLevel throws, the detail line above has already been added and
                 ' stays in the list. The empty Catch lets the drum block run either way, and an
                 ' error in the toner reads skips only the toner line.
                 SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, sourceName, reportType, modelName, tonerName, tonerColor, tonerDescription, totalCount, tonerExtra, tonerStatus)
@@ -416,7 +416,7 @@ Partial Public Class GetData
             If _deviceName.Equals(ResourceStrings.GetString(82368035)) Then
                 totalCount = totalCount - 2
             End If
-            ' The adjusted total also flows into both detail lines, SaveSupplyStatus and the
+            ' The adjusted total also flows into both detail lines, SaveSupplyLevel and the
             ' events query below.
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & reportDate & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82436922) & totalCount)
             Try

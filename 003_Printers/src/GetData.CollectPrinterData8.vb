@@ -203,7 +203,7 @@ Partial Public Class GetData
                     Supply_Color = _dh.Color_Na
                     Supply_Name = _dh.Belt
                     ' The detail line field order must match the parameter order of
-                    ' RegisterSupplyLevel below: name, serial, time, model, pages, description,
+                    ' SaveSupplyLevel below: name, serial, time, model, pages, description,
                     ' extra, type, name, level, color.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateHourCollect & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & Pagecountimpressa & ResourceStrings.GetString(82438990) & Supply_Description & ResourceStrings.GetString(82438990) & Supply_Extra & ResourceStrings.GetString(82438990) & Supply_Type & ResourceStrings.GetString(82438990) & Supply_Name & ResourceStrings.GetString(82438990) & Supply_Level & ResourceStrings.GetString(82438990) & Supply_Color)
                     SaveSupplyLevel(_deviceName, _deviceSerial, DateHourCollect, Nome_Equipamento, NameConsumer, model, Supply_Name, Supply_Color, Supply_Description, Pagecountimpressa, Supply_Counter, Supply_Extra, Supply_Level)

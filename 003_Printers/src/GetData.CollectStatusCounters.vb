@@ -19,7 +19,7 @@ Partial Public Class GetData
     ''' </summary>
     Private Sub CollectStatusCounters(ByVal ip As String, ByVal community As String, ByVal modelo As String, ByVal ignoraEventos As Boolean)
 
-        ' Never assigned, so every Grava_Historico call below passes 0 for this argument.
+        ' Never assigned, so every SaveSupplyLevel call below passes 0 for this argument.
         Dim valor_padrao As Integer
 
         Try

@@ -40,7 +40,7 @@ Partial Public Class GetData
             Dim ls_device_reference As String = ResourceStrings.GetString(82439333)
 
             ' Two timestamps are kept: the date-only one goes into report rows and device status,
-            ' the one with time into detail rows and RecordSupplyLevel.
+            ' the one with time into detail rows and SaveSupplyLevel.
             ldt_date_update = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             ldt_date_update_with_time = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -78,7 +78,7 @@ Partial Public Class GetData
                 Case ResourceStrings.GetString(82436995) : ls_status_traduzido = ResourceStrings.GetString(82436943)
             End Select
 
-            ' The same alerts column is passed to every RecordSupplyLevel call and to the status
+            ' The same alerts column is passed to every SaveSupplyLevel call and to the status
             ' write.
             ls_device_alerts_column = ResourceStrings.GetString(82439669)
 

@@ -6,7 +6,7 @@ Imports TorneRo.Resources.Library
 Partial Public Class GetData
     ''' <summary>
     ''' Reads six supplies (cyan, magenta, yellow and black toner, belt, fuser) from the printer in
-    ''' a single SNMP Get. Each supply that parses becomes one report line and one AddSupplyRecord
+    ''' a single SNMP Get. Each supply that parses becomes one report line and one SaveSupplyLevel
     ''' call. A supply that fails is logged and skipped, and the others still run.
     ''' </summary>
     Private Sub CollectSupplyLevels(ByVal ipText As String, _
@@ -115,7 +115,7 @@ Partial Public Class GetData
                 ' Field order is device, serial, timestamp, location, page counter, name, part,
                 ' extra (always empty), type, percent, color. Keep it identical in all six blocks.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & location & ResourceStrings.GetString(82438990) & colorCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & extraText & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & percentLeft & ResourceStrings.GetString(82438990) & supplyColor)
-                ' The same values go to AddSupplyRecord together with model and sourceTag, but in
+                ' The same values go to SaveSupplyLevel together with model and sourceTag, but in
                 ' a different argument order than the report line.
                 SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, model, sourceTag, location, supplyType, supplyColor, supplyName, colorCounter, supplyPart, percentLeft)
             Catch ex As Exception

@@ -43,7 +43,7 @@ Partial Public Class GetData
 
             sCallerTraceLog = QueryValueText(sNetworkAddress, sCommunity, sSnmpVersion, ResourceStrings.GetString(82387537))
             j = 0
-            ' These zero defaults are what the report rows and GravaTbDeviceData receive when
+            ' These zero defaults are what the report rows and SaveSupplyLevel receive when
             ' no page line matches or none converts.
             sTonerLevelMax = 0
 

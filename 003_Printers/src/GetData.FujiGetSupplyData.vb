@@ -455,7 +455,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Records one supply reading twice: as a CSV line in _detailLines and through
-    ''' Implanta_InfoSuprimento. The two take their fields in different orders.
+    ''' SaveSupplyLevel. The two take their fields in different orders.
     ''' </summary>
     Public Sub Suprimentos_Fuji(ByVal update As String, _
                                 ByVal Modelo As String, _

@@ -124,7 +124,7 @@ Partial Public Class GetData
                 TonerPercent = CInt(respData.Pdu.VbList(4).Value.ToString) / CInt(respData.Pdu.VbList(3).Value.ToString) * 100
                 ' Eleven semicolon-separated fields. Black carries the mono counter.
                 _detailLines.Add(Revenda & ";" & Cliente & ";" & Data2 & ";" & DeviceSerial & ";" & VarCounterMono & ";" & TonerSerial & ";" & TonerPNExt & ";" & TonerPN & ";" & Cor & ";" & TonerPercent & ";" & TonerLevel)
-                ' The detail line is added before saving. If SaveTonerImpressora throws, the line
+                ' The detail line is added before saving. If SaveSupplyLevel throws, the line
                 ' stays in _detailLines, but the failure is logged as if it were a read error.
                 SaveSupplyLevel(Revenda, Cliente, Data2, Modelo, ModeloFiltrado, DeviceSerial_, Cor, TonerLevel, TonerSerial, VarCounterMono, TonerPNExt, TonerPercent)
 

@@ -131,7 +131,7 @@ Partial Public Class GetData
 
             Catch ex As Exception
                 ' BK and NA may still be empty here when the failure came before they were
-                ' set. If InfoLog failed, the row has already been added.
+                ' set. If SaveSupplyLevel failed, the row has already been added.
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82438937) & BK & ResourceStrings.GetString(82414465) & NA)
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ResourceStrings.GetString(82439418) & Modelo & ResourceStrings.GetString(82414465) & DeviceSerial)
                 _logger.TraceLog(ResourceStrings.GetString(82438982) & Modelo & ResourceStrings.GetString(82413855) & DeviceSerial, ex.Message)

@@ -21,7 +21,7 @@ Partial Public Class GetData
         TonerType = String.Empty
         Percent = 0
         ColorValueOID = String.Empty
-        ' This fixed literal is passed to RecordSupplyLevel for every cartridge row this method
+        ' This fixed literal is passed to SaveSupplyLevel for every cartridge row this method
         ' stores.
         OIDType = "OID_TYPE"
 

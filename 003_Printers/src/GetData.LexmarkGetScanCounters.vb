@@ -424,7 +424,7 @@ Partial Public Class GetData
                                     End If
                                 Else
                                     ' Negative readings are copied into the percentage unchanged,
-                                    ' so they reach both the detail row and LexmarkGetCounterData
+                                    ' so they reach both the detail row and SaveSupplyLevel
                                     ' as negative numbers.
                                     Perc = Disp
                                 End If

@@ -33,7 +33,7 @@ Partial Public Class GetData
             Dim routineName As String = ResourceStrings.GetString(82439336)
             Dim routineStatus As String = ResourceStrings.GetString(82437233)
 
-            ' Date and time are taken once, so every report line, detail line and WsCartridge call
+            ' Date and time are taken once, so every report line, detail line and SaveSupplyLevel call
             ' from this run shares them. The error log entries take a fresh Date.Now instead.
             collectDate = Format(Date.Now, ResourceStrings.GetString(82439080))
             collectTime = Format(Date.Now, ResourceStrings.GetString(82413824))
@@ -112,12 +112,12 @@ Partial Public Class GetData
                 ' Level is current divided by maximum, times 100. VB "/" divides in floating
                 ' point, so 37 of 50 gives 74. CInt rounds half to even, so 1 of 8 (12.5) gives
                 ' 12. A maximum of zero gives Infinity or NaN and CInt throws. The empty Catch
-                ' then drops this supply, so it gets no detail line and no WsCartridge call.
+                ' then drops this supply, so it gets no detail line and no SaveSupplyLevel call.
                 drumLevel = CInt(QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442309)) / QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82442339)) * 100)
                 drumColor = _dh.Color_Black
 
                 ' Eleven fields joined by the same separator. The model field is always empty in
-                ' these blocks. The line is added before WsCartridge, so it stays in _detailLines
+                ' these blocks. The line is added before SaveSupplyLevel, so it stays in _detailLines
                 ' even if that call throws.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalPages & ResourceStrings.GetString(82438990) & drumName & ResourceStrings.GetString(82438990) & drumSerial & ResourceStrings.GetString(82438990) & drumModel & ResourceStrings.GetString(82438990) & drumType & ResourceStrings.GetString(82438990) & drumLevel & ResourceStrings.GetString(82438990) & drumColor)
 

@@ -473,7 +473,7 @@ Partial Public Class GetData
             supplyType = _dh.Ink_Cartridge
             supplyPart = String.Empty
             supplyLevel = CInt(CDbl(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 5), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 4), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
-            ' Unlike the black entry, the status field here and in SaveSupplyReading takes
+            ' Unlike the black entry, the status field here and in SaveSupplyLevel takes
             ' deviceEject. The magenta and yellow entries do the same.
             _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & devicetime & ResourceStrings.GetString(82438990) & deviceNetwork & ResourceStrings.GetString(82438990) & deviceEject & ResourceStrings.GetString(82438990) & supplyValue & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyPart & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
             SaveSupplyLevel(_deviceName, _deviceSerial, devicetime, deviceCommon, ResourceStrings.GetString(82390056), deviceNetwork, supplyType, supplyColor, supplyValue, deviceEject, supplyDescription, supplyLevel)

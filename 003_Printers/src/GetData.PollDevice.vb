@@ -275,7 +275,7 @@ Partial Public Class GetData
                 ' recorded.
                 valortoner = CInt(CInt(valueReturned.Pdu.VbList(2).Value.ToString) / CInt(valueReturned.Pdu.VbList(1).Value.ToString) * 100)
                 ' Eleven pipe-delimited fields in a fixed order. A value containing "|" would
-                ' shift every later field. This line is added before SaveCounterReading runs, so
+                ' shift every later field. This line is added before SaveSupplyLevel runs, so
                 ' it stays in _detailLines even if saving throws.
                 _detailLines.Add(_deviceName + "|" + strIPAddress + "|" + tipo + "|" + IDImpressora + "|" + CStr(contact1) + "|" + tempo + "|" + notestatus + "|" + status02 + "|" + strvalue + "|" + CStr(valortoner) + "|" + tipocont)
                 SaveSupplyLevel(_deviceName, strIPAddress, tipo, strmachine, modo, IDImpressora, strvalue, tipocont, tempo, contact1, notestatus, valortoner)

@@ -225,7 +225,7 @@ Partial Public Class GetData
                        + Complemento_C + ResourceStrings.GetString(82438990) + Descricao_C + ResourceStrings.GetString(82438990) + TonerName_C + ResourceStrings.GetString(82438990) _
                        + CStr(ConsumableColor_C) + ResourceStrings.GetString(82438990) + ConsumableHex_C)
 
-                ' The detail line is added before this call. If GravaDados throws, the line stays
+                ' The detail line is added before this call. If SaveSupplyLevel throws, the line stays
                 ' in the list but no reading is stored.
                 Call SaveSupplyLevel(_deviceName, _deviceSerial, DataAtual, NumeroSerie, Fabricante, Modelo, TonerName_C, ConsumableHex_C,
                                 NomeDoColor_C, Bandeja, Complemento_C, ConsumableColor_C)

@@ -27,7 +27,7 @@ Partial Public Class GetData
             'Monta DateTime
             Dim CoverDateTime As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             ' CoverDateTime goes into the report, detail and CSV lines, while EventDateTime is
-            ' only passed to WriteDevicePrint. Each comes from its own DateTime.Now call.
+            ' only passed to SaveSupplyLevel. Each comes from its own DateTime.Now call.
             Dim EventDateTime As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
             ' Limpa coleções para receber novos valores
@@ -172,7 +172,7 @@ Partial Public Class GetData
 
             End Try
 
-            ' A failure here skips both the detail line and WriteDevicePrint, but alerts, events
+            ' A failure here skips both the detail line and SaveSupplyLevel, but alerts, events
             ' and file writing below still run.
             Try
 

@@ -40,7 +40,7 @@ Partial Public Class GetData
 
             ' The two timestamps come from separate Date.Now calls with different formats.
             ' DataHoraSNMP goes into the report, detail and XML output; DataHoraLeitura goes only
-            ' to GravaSuprimento.
+            ' to SaveSupplyLevel.
             DataHoraSNMP = Format(Date.Now, ResourceStrings.GetString(82439080))
             DataHoraLeitura = Format(Date.Now, ResourceStrings.GetString(82413824))
 
@@ -183,7 +183,7 @@ Partial Public Class GetData
                 ' and stops the rest of the supply block. Alerts, events and XML still run
                 ' afterwards.
                 arr_suprimento = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString.Split(","c)
-                ' The supply code is always empty in the detail lines and in GravaSuprimento.
+                ' The supply code is always empty in the detail lines and in SaveSupplyLevel.
                 codigo_suprimento = String.Empty
                 ' Element 1 needs at least one ',' in the descriptor; otherwise the index is out
                 ' of range and the supply catch takes it.
@@ -214,7 +214,7 @@ Partial Public Class GetData
                 descricao_suprimento = arr_suprimento(1).Replace(ResourceStrings.GetString(82362445), String.Empty).Trim
                 tipo_suprimento = _dh.Drum_Photoconductor
                 ' The drum uses the same formula with index 17 over index 16. An error here comes
-                ' after the toner line and its GravaSuprimento call, so the toner reading is kept
+                ' after the toner line and its SaveSupplyLevel call, so the toner reading is kept
                 ' and only the drum is lost.
                 percentual_suprimento = CInt(CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
                 cor_suprimento = _dh.Color_Black

@@ -155,7 +155,7 @@ Partial Public Class GetData
                 Dim category As String = ResourceStrings.GetString(82364652)
 
                 ' Each supply has its own Try. A missing value, non-numeric text or zero maximum
-                ' skips only that supply's detail line and AtualizaDados call, logs three trace
+                ' skips only that supply's detail line and SaveSupplyLevel call, logs three trace
                 ' lines, and the next supply still runs.
                 Try
                     ' Commas in the text become spaces, then ";" splits the name from the extra

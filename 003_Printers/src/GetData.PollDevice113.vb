@@ -122,7 +122,7 @@ Partial Public Class GetData
                 Dim TonerNivel() As String = CallByName(Web_Request(ResourceStrings.GetString(82381403) & ipAddress & ResourceStrings.GetString(82374073), ResourceStrings.GetString(82373981)), ResourceStrings.GetString(82356832), CallType.Get, ControlChars.Cr)
                 Dim Outros() As String = CallByName(Web_Request(ResourceStrings.GetString(82381403) & ipAddress & ResourceStrings.GetString(82374073), ResourceStrings.GetString(82374046)), ResourceStrings.GetString(82356832), CallType.Get, ControlChars.Cr)
 
-                ' Added before SaveData, so the detail line stays even when SaveData fails.
+                ' Added before SaveSupplyLevel, so the detail line stays even when SaveSupplyLevel fails.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & enderecoMAC & ResourceStrings.GetString(82438990) & Supplie & ResourceStrings.GetString(82438990) & printerName_2(1) & ResourceStrings.GetString(82438990) & Contadores(1) & ResourceStrings.GetString(82438990) & Impresso(1) & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & TonerNivel(1) & ResourceStrings.GetString(82438990) & _dh.Color_Black)
                 ' CInt(TonerNivel(1)) needs a numeric second line on that page, or the save is
                 ' skipped and logged.

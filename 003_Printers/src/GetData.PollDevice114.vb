@@ -38,7 +38,7 @@ Partial Public Class GetData
             Dim CurrentCommunity As String = "public"
             Dim CurrentCommunityV3 As String = "privwrite"
             ' dt_coleta stamps the report lines; dt_log holds only the date and goes to
-            ' grava_contador.
+            ' SaveSupplyLevel.
             Dim dt_coleta As String = Format(Date.Now, "dd/MM/yyyy HH:mm:ss")
             Dim dt_log As String = Format(Date.Now, "yyyy-MM-dd")
             ' Report and detail lines are reset on every poll, while _errorLog keeps growing

@@ -44,7 +44,7 @@ Partial Public Class GetData
             Dim strSetDados As String = ResourceStrings.GetString(82443000)
             Dim strGetDados As String = ResourceStrings.GetString(82437233)
             ' The two formats come from separate Now calls. Report, XML and history use the first,
-            ' and WriteSPLData uses the second.
+            ' and SaveSupplyLevel uses the second.
             strlastrefresh = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             strLastRefreshSPL = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             ' The lists are shared fields. Clearing them keeps lines from an earlier poll out of

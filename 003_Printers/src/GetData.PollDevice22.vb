@@ -25,7 +25,7 @@ Partial Public Class GetData
             ' This is passed unchanged to SaveInventoryReport.
             targetVersion = ".1.3.6.1.2.1."
             ' ActualTime follows the current culture's general format and is used in the text
-            ' lines. Date_Time is always 14 digits, day first, and goes to InsertData.
+            ' lines. Date_Time is always 14 digits, day first, and goes to SaveSupplyLevel.
             ActualTime = Format(Date.Now, "g")
             Date_Time = Format(Date.Now, "ddMMyyyyHHmmss")
             ' The counter and detail lists are emptied on each poll so that lines from an earlier
@@ -132,7 +132,7 @@ Partial Public Class GetData
 
             'Array de Tonners
             Try
-                ' A failure in any colour stops the remaining colours. Detail lines and InsertData
+                ' A failure in any colour stops the remaining colours. Detail lines and SaveSupplyLevel
                 ' rows already written for earlier colours stay, and the poll still goes on to
                 ' alerts and saving.
                 iNum_pag = String.Empty

@@ -277,7 +277,7 @@ Partial Public Class GetData
                 'Grava o status do suprimento BK
                 SaveSupplyLevel(_deviceName, _deviceSerial, ds_Tmp_Date_Time, ds_Sysname, ds_Version_Check, ds_Num_Serie_Prn, _dh.Ink_Cartridge, _dh.Color_Black, ds_Tmp_Alt_Supply, in_Counter_Main_01, ds_Tmp_Serial_Doc, in_Ds_Tmp_Serial_Doc)
 
-                ' The colour supplies pass in_Counter_MainCl_01 to Alterar_Prn_Supply_Status,
+                ' The colour supplies pass in_Counter_MainCl_01 to SaveSupplyLevel,
                 ' while black and waste pass in_Counter_Main_01. The detail line always carries
                 ' the main counter.
                 ds_Tmp_Alt_Supply = ob_Packet.Pdu.VbList(13).Value.ToString().Replace(";", String.Empty)

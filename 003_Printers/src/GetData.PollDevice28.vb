@@ -262,7 +262,7 @@ Partial Public Class GetData
             End Try
 
             ' A failure in any supply stops the remaining supplies. Records already passed to
-            ' InsereDadosSuprimento stay as they are. Dr_Serial and Suprimento come from _dh and
+            ' SaveSupplyLevel stay as they are. Dr_Serial and Suprimento come from _dh and
             ' are the same for every row.
             Try
                 Dim Suprimentos As String = String.Empty

@@ -42,7 +42,7 @@ Partial Public Class GetData
             Dim Servico As String = ResourceStrings.GetString(82437233)
             ' Both stamps are taken once per poll, so every line and registration from this poll
             ' shares them. System_Date goes to the report, detail, XML and device records;
-            ' Status_Date goes only to RegistrySensorToMonitor.
+            ' Status_Date goes only to SaveSupplyLevel.
             System_Date = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             Status_Date = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -205,7 +205,7 @@ Partial Public Class GetData
                                     ResourceStrings.GetString(82442339))) * 100) 'Percentual 
 
                 ' The detail line always carries the total Impressões, but the counter passed to
-                ' RegistrySensorToMonitor varies. Black toner, black drum, belt and fuser pass the
+                ' SaveSupplyLevel varies. Black toner, black drum, belt and fuser pass the
                 ' total; the cyan, magenta and yellow toner and drum blocks pass Impressões_Cor.
                 name_LAST_Color = _dh.Color_Black
 

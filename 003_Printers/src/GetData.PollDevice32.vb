@@ -127,7 +127,7 @@ Partial Public Class GetData
                 ' black drum, belt and fuser, and colorCount for the cyan, magenta and yellow
                 ' rows.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readingTime + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) & total & ResourceStrings.GetString(82438990) + herr + ResourceStrings.GetString(82438990) + hser + ResourceStrings.GetString(82438990) + htip + ResourceStrings.GetString(82438990) + hcor + ResourceStrings.GetString(82438990) & hniv & ResourceStrings.GetString(82438990) + hcorh)
-                ' The detail line is added before this call. If AcessoAprendizagem throws, the
+                ' The detail line is added before this call. If SaveSupplyLevel throws, the
                 ' line stays in _detailLines. htip goes into the detail line but is not passed
                 ' here.
                 SaveSupplyLevel(_deviceName, _deviceSerial, readingTime, firstValue, sourceName, model, hcor, hcorh, herr, total, hser, hniv)

@@ -198,7 +198,7 @@ Partial Public Class GetData
                 ' a Double, and CInt rounds half to even. For example, 3456 / 8000 * 100 = 43.2
                 ' becomes 43, and 1 / 8 * 100 = 12.5 becomes 12. If the second query returns 0,
                 ' the result is infinite or NaN and CInt throws. The Catch below then logs it, and
-                ' neither a detail line nor a GravaToner call is made for the toner.
+                ' neither a detail line nor a SaveSupplyLevel call is made for the toner.
                 toner_nivel = CInt(QueryValueInt(host, community, version, ResourceStrings.GetString(82442309)) / QueryValueInt(host, community, version, ResourceStrings.GetString(82442339)) * 100)
                 toner_describle_color = _dh.Color_Black
                 toner_manufactdate = String.Empty
@@ -207,7 +207,7 @@ Partial Public Class GetData
                 ' fields of the detail line are blank.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & data & ResourceStrings.GetString(82438990) & impressora_id_semantico & ResourceStrings.GetString(82438990) & CStr(totalpages) & ResourceStrings.GetString(82438990) & toner_trademark & ResourceStrings.GetString(82438990) & toner_serial & ResourceStrings.GetString(82438990) & toner_manufactdate & ResourceStrings.GetString(82438990) & toner_modelo & ResourceStrings.GetString(82438990) & CStr(toner_nivel) & ResourceStrings.GetString(82438990) & toner_describle_color)
 
-                ' GravaToner stores both toner and drum records. Only the supply fields differ
+                ' SaveSupplyLevel stores both toner and drum records. Only the supply fields differ
                 ' between the two calls.
                 SaveSupplyLevel(_deviceName, _deviceSerial, data_hr, modelo, tipo_versao_snmp,
                 impressora_id_semantico, toner_modelo, toner_describle_color,

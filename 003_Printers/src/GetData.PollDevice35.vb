@@ -193,7 +193,7 @@ Partial Public Class GetData
                 tonerLevel = CInt(QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82442309)) / QueryValueInt(ipaddress, community, snmpVersion, ResourceStrings.GetString(82442339)) * 100)
                 tonerColor = _dh.Color_Black
                 tonerDescription = String.Empty
-                ' The detail line is added before SaveSupplyReading. If the save throws, the line
+                ' The detail line is added before SaveSupplyLevel. If the save throws, the line
                 ' stays in the list and only a trace is written.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + contadorTotal + ResourceStrings.GetString(82438990) + printerModel + ResourceStrings.GetString(82438990) + contadorTotalValue.ToString() + ResourceStrings.GetString(82438990) + tonerSerial + ResourceStrings.GetString(82438990) + tonerPartNumber + ResourceStrings.GetString(82438990) + tonerDescription + ResourceStrings.GetString(82438990) + tonerName + ResourceStrings.GetString(82438990) + tonerLevel.ToString() + ResourceStrings.GetString(82438990) + tonerColor)
                 SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, description, deviceType, printerModel, tonerName, tonerColor, tonerSerial, contadorTotalValue, tonerPartNumber, tonerLevel)

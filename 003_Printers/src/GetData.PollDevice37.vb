@@ -155,7 +155,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Reads one supply's value and level, adds one detail line and saves it through
-    ''' SaveSupplyDetail.
+    ''' SaveSupplyLevel.
     ''' </summary>
     Private Sub RecordDeviceDetail(ByVal ip As String, ByVal community As String, ByVal SNMPVersion As String, ByVal description As String, ByVal blackValue As Integer, ByVal colorValue As Integer, ByVal valueOid As String, ByVal unusedOid As String, ByVal levelOid As String, ByVal supplyType As String, ByVal colorName As String, ByVal deviceId As String, ByVal location As String, ByVal dateTimeC As String, ByVal supplyName As String)
         Try

@@ -205,7 +205,7 @@ Partial Public Class GetData
             Dim oidValue6 As String = CallByName(CallByName(CallByName(return1, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 6), ResourceStrings.GetString(82414521), CallType.Get).ToString
 
             ' The counters are reset to 0 before the web reads. If those reads fail, 0 is what
-            ' RecordSupplyLevel, the detail lines and the event query receive. If only the second
+            ' SaveSupplyLevel, the detail lines and the event query receive. If only the second
             ' read fails, firstCounter keeps its value but totalCounter stays 0.
             totalCounter = 0
 

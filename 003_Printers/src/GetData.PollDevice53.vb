@@ -79,7 +79,7 @@ Partial Public Class GetData
             End Try
 
 
-            ' This fixed text fills the same argument slot in WriteSupplies, WriteXMLData and
+            ' This fixed text fills the same argument slot in SaveSupplyLevel, WriteXMLData and
             ' SaveInventoryReport.
             Dim unknownText As String = ResourceStrings.GetString(82402837)
 

@@ -198,7 +198,7 @@ Partial Public Class GetData
                 Try
                     ' The text is expected as description, then '@', then model. Without an '@',
                     ' strToner(1) throws. The Catch then keeps the whole text as the description
-                    ' with an empty model, and no toner call to Parsing_Pigments_PrinterV2 is
+                    ' with an empty model, and no toner call to SaveSupplyLevel is
                     ' made.
                     strToner = CallByName(CallByName(CallByName(objresponse, x.GetString(82414544), CallType.Get), x.GetString(82414538), CallType.Get, 6), x.GetString(82414521), CallType.Get).ToString.Replace(x.GetString(82402819), x.GetString(82403324)).Split("@"c)
                     TonerDescription = strToner(0).Trim
@@ -206,7 +206,7 @@ Partial Public Class GetData
                     ' Example: toner 3000 and cntToner 12000 give 0.25 * 100 = 25. Assigning the
                     ' Double to an Integer rounds to nearest with halves to even, so 2 of 3 gives
                     ' 67. A cntToner of 0 gives Infinity or NaN, and the conversion throws
-                    ' OverflowException. The Catch below then skips Parsing_Pigments_PrinterV2 and
+                    ' OverflowException. The Catch below then skips SaveSupplyLevel and
                     ' the detail line records 0.
                     xDaysTonerCodeMax = (CType(toner / cntToner, Double)) * 100
                     SaveSupplyLevel(_deviceName, _deviceSerial, dateLastMeasurement, AlertSituation, DisplayString, DeviceString, _dh.Toner, _dh.Color_Black, TonerDescription, TransportType, TonerModel, xDaysTonerCodeMax)

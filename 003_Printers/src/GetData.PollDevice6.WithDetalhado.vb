@@ -46,7 +46,7 @@ Partial Public Class GetData
             Dim serialPadrao As String = ResourceStrings.GetString(82439336)
             Dim statusPadrao As String = ResourceStrings.GetString(82437233)
             ' Two timestamps in different formats: dataHora goes into the report, detail and
-            ' status lines, and dataHoraColeta only into SaveTonerLevel.
+            ' status lines, and dataHoraColeta only into SaveSupplyLevel.
             dataHora = Format(Date.Now, ResourceStrings.GetString(82439080))
             Dim dataHoraColeta As String = Format(Date.Now, ResourceStrings.GetString(82413824))
 

@@ -221,7 +221,7 @@ Partial Public Class GetData
                 ' skips both belt and fuser.
                 levelPercent = CInt(CInt(response.Pdu.VbList(10).Value.ToString()) / CInt(response.Pdu.VbList(9).Value.ToString()) * 100)
                 ' A current value of zero or less is stored as 1, so the remaining value passed to
-                ' Graph_SaveTone is never below 1.
+                ' SaveSupplyLevel is never below 1.
                 If CInt(response.Pdu.VbList(10).Value.ToString()) > 0 Then
                     remaining = CInt(response.Pdu.VbList(10).Value.ToString())
                 Else

@@ -156,7 +156,7 @@ Partial Public Class GetData
                 GravaLogError()
             End Try
 
-            ' The detail line is added only after SaveSupplyReading returns. A failure here skips
+            ' The detail line is added only after SaveSupplyLevel returns. A failure here skips
             ' both.
             Try
                 supplyValue = snmpPacket.Pdu.VbList(9).Value.ToString

@@ -171,7 +171,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & cur_date & ResourceStrings.GetString(82438990) & capacity_black & ResourceStrings.GetString(82347696) & Actual_Printer_Color)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & cur_date & ResourceStrings.GetString(82438990) & capacity_black & ResourceStrings.GetString(82390642) & Percent_Printer_Black)
 
-            ' A failure from here to LogColorBlack is written to the error log. Alerts, events and
+            ' A failure from here to SaveSupplyLevel is written to the error log. Alerts, events and
             ' XML are still gathered afterwards.
             Try
 

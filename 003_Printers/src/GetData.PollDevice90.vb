@@ -50,7 +50,7 @@ Partial Public Class GetData
             Dim Info_Fixa_2 As String = ResourceStrings.GetString(82437233)
 
             ' These are two separate reads of the clock, so they can fall on different seconds.
-            ' The digit-only form goes only to ADC_Filial.
+            ' The digit-only form goes only to SaveSupplyLevel.
             Data_Hora = Format(Date.Now, "dd/MM/yyyy HH:mm:ss")
             Data_Hora_Hex = Format(Date.Now, "yyyyMMddHHmmss")
 
@@ -192,7 +192,7 @@ Partial Public Class GetData
 
                 Dim Toner_Tipo As String = String.Empty
                 Dim Toner As String = _dh.Toner
-                ' If this conversion fails, neither the detail line nor ADC_Filial is written.
+                ' If this conversion fails, neither the detail line nor SaveSupplyLevel is written.
                 Dim Toner_Percent As Integer = CInt(CallByName(CallByName(CallByName(Resposta, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString)
                 ''Cor do Toner
                 Dim Toner_Color As String = _dh.Color_Black
@@ -201,7 +201,7 @@ Partial Public Class GetData
                 & Paginas_Impressas & ResourceStrings.GetString(82438990) & Printer_Alias & ResourceStrings.GetString(82438990) & Printer_Trade_Mark & ResourceStrings.GetString(82438990) & Toner_Tipo _
                 & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & Toner_Percent & ResourceStrings.GetString(82438990) & Toner_Color)
 
-                ' Both the detail line and ADC_Filial use the same field values. A failure in
+                ' Both the detail line and SaveSupplyLevel use the same field values. A failure in
                 ' either one is logged under one message.
                 SaveSupplyLevel(_deviceName, _deviceSerial, Data_Hora_Hex, SNMPv, SysDateTime, Modelo, Toner, Toner_Color, Printer_Alias, _
                  Paginas_Impressas, Printer_Trade_Mark, Toner_Percent)

@@ -16,7 +16,7 @@ Partial Public Class GetData
             Dim collectDate As String 'data coleta
             Dim detectDate As String 'data deteccao
             ' Both timestamps come from separate calls to Now. collectDate goes into the report,
-            ' detail and data-file lines, and detectDate goes only to AddSupplyDetail.
+            ' detail and data-file lines, and detectDate goes only to SaveSupplyLevel.
             collectDate = Format$(System.DateTime.Now, ResourceStrings.GetString(82439080))
             detectDate = Format$(System.DateTime.Now, ResourceStrings.GetString(82413824))
             ' The report and detail lists are emptied at the start of each poll. _errorLog is not

@@ -43,7 +43,7 @@ Partial Public Class GetData
             Dim freePagesA As String = "Free PagesA"
             Dim freePagesB As String = "Free PagesB"
             currentDate = Format(System.DateTime.Now, "dd/MM/yyyy HH:mm:ss") ' Data
-            ' Compact 14-digit form with no separators, passed to GravaSaidas; currentDate above
+            ' Compact 14-digit form with no separators, passed to SaveSupplyLevel; currentDate above
             ' is the form used inside report and detail lines.
             Dim timeStamp As String = Format(System.DateTime.Now, "yyyyMMddHHmmss") ' Data e Hora
             ' Cleared even when the request later fails, so after an SnmpException both lists stay
@@ -184,7 +184,7 @@ Partial Public Class GetData
 
             ' Busca Valores da class que comtem informações do Sistema
             Try
-                ' Items 9 and 10 are read inside this Try, so a bad value here skips GravaSaidas
+                ' Items 9 and 10 are read inside this Try, so a bad value here skips SaveSupplyLevel
                 ' and the detail line but not alerts, events or XML.
                 item9Value = packet.VbList.Item(9).Value.ToString
                 serialDoc = CStr(_dh.Spl_Serial_Doc)

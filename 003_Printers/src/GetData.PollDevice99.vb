@@ -29,7 +29,7 @@ Partial Public Class GetData
             Dim sLimite As String = ResourceStrings.GetString(82437233)
 
             ' Two stamps in two formats are taken from separate Date.Now reads. bDtColeta goes
-            ' into the report, detail and inventory lines, and bNow goes only to SaveSupplyRecord.
+            ' into the report, detail and inventory lines, and bNow goes only to SaveSupplyLevel.
             bDtColeta = Format(Date.Now, ResourceStrings.GetString(82439080))
             bNow = Format(Date.Now, ResourceStrings.GetString(82413824))
 

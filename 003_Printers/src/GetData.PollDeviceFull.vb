@@ -174,7 +174,7 @@ Partial Public Class GetData
                 Dim Toner_Cyan_ As Integer = SNMP_Version.Pdu.VbList(12).Value.ToString
                 Dim Toner_Cyan_S As String = _dh.Color_Black
                 ' A level of 0 is stored as 1. For example, a reading of 0 is passed to
-                ' RecordSupplyStatus and written to the detail line as 1.
+                ' SaveSupplyLevel and written to the detail line as 1.
                 If Toner_Cyan_.Equals(0) Then
                     Toner_Cyan_ = 1
                 End If

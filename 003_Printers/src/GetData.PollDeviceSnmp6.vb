@@ -32,7 +32,7 @@ Partial Public Class GetData
             Dim os_complemento As String = ResourceStrings.GetString(82439336)
             Dim os_observacao As String = ResourceStrings.GetString(82437233)
             ' os_data feeds the report lines, XML and SaveInventoryReport. os_data_aux, in its own format,
-            ' goes only to GravaExpedicao.
+            ' goes only to SaveSupplyLevel.
             os_data = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             Dim os_data_aux As String = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -151,11 +151,11 @@ Partial Public Class GetData
                 ' The level is a percentage of the value at index 13 over the value at index 12.
                 ' For example, 1500 / 6000 * 100 gives 25. "/" divides as Double and CInt rounds
                 ' half to even. A zero at index 12 gives Infinity or NaN, CInt then throws, and
-                ' the inner Catch skips both GravaExpedicao and the detail line.
+                ' the inner Catch skips both SaveSupplyLevel and the detail line.
                 so_nivel = CInt(CInt(io_resultado.Pdu.VbList(13).Value.ToString) / CInt(io_resultado.Pdu.VbList(12).Value.ToString) * 100)
                 Dim so_status As String = _dh.Color_Black
 
-                ' GravaExpedicao runs before the detail line is built. If it throws, no detail
+                ' SaveSupplyLevel runs before the detail line is built. If it throws, no detail
                 ' line is added for this device.
                 Call SaveSupplyLevel(_deviceName, _deviceSerial, os_data_aux, os_modelo, os_fabricante, os_serial, _dh.Toner, _dh.Color_Black, os_Tipo_Tinta, os_Cnt_Tot_Pages, CStr(_dh.Spl_Serial_Doc), so_nivel)
 

@@ -222,7 +222,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82360744), ResourceStrings.GetString(82379655))
 
             ' Each supply has its own Try, so a missing or malformed entry drops only that
-            ' supply's detail line and vbInsertSuprimentos call, and the next supply still
+            ' supply's detail line and SaveSupplyLevel call, and the next supply still
             ' runs. The local variables are shared by all blocks and set again in each one.
             Try
                 Dim suprimentoDescricao As String
@@ -268,7 +268,7 @@ Partial Public Class GetData
                     ' no insert. The result is not clamped to 0..100, so a negative dividend
                     ' gives a negative percentage.
                     capacidade = CInt(CInt(CallByName(CallByName(CallByName(xmlResultado, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 21), ResourceStrings.GetString(82414521), CallType.Get).ToString) / CInt(CallByName(CallByName(CallByName(xmlResultado, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
-                    ' Within each block, the detail line and vbInsertSuprimentos pass the same
+                    ' Within each block, the detail line and SaveSupplyLevel pass the same
                     ' counter. Black toner uses contadorTotal, and the blocks below each
                     ' choose contadorTotal or contadorColor, so change both calls together.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & serialDispositivo & ResourceStrings.GetString(82438990) & dataleituraDetalhe & ResourceStrings.GetString(82438990) & equipModel & ResourceStrings.GetString(82438990) & contadorTotal & ResourceStrings.GetString(82438990) & suprimentoDescricao & ResourceStrings.GetString(82438990) & CRUMSERIAL & ResourceStrings.GetString(82438990) & ObservacoesCRUM & ResourceStrings.GetString(82438990) & TipoInsumo & ResourceStrings.GetString(82438990) & capacidade & ResourceStrings.GetString(82438990) & Cor)

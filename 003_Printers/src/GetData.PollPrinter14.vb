@@ -152,7 +152,7 @@ Partial Public Class GetData
             'string
             Dim cyanDescription As String
             ' Each supply has its own Try with an empty Catch. A failure, including one in
-            ' StoreSupplyLevel, silently skips that supply's detail line and storage, and the next
+            ' SaveSupplyLevel, silently skips that supply's detail line and storage, and the next
             ' supplies still run.
             Try
                 cyanDescription = QueryValueText(ip, comunnity, versao, ResourceStrings.GetString(82442369))

@@ -34,7 +34,7 @@ Partial Public Class GetData
             Dim HostName As String = ResourceStrings.GetString(82437233)
             ' InicioConsulta is formatted once and reused in every report and detail line, so all
             ' lines of one poll carry the same start time. DT is formatted separately and goes
-            ' only to NivelToner.
+            ' only to SaveSupplyLevel.
             InicioConsulta = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             DT = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             ' Both lists start empty on each call, so this poll's lines are the only ones in them
@@ -110,7 +110,7 @@ Partial Public Class GetData
             ' removing or reordering an Add shifts every index used later in this method.
             OIDValue = CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             ' oid is a fixed resource text, not read from the response. It is passed together with
-            ' OIDValue, the value at position 0, to NivelToner and both writers.
+            ' OIDValue, the value at position 0, to SaveSupplyLevel and both writers.
             oid = ResourceStrings.GetString(82326873)
             Dim RESP As String = CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString()
             Dim Model As String = CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -264,7 +264,7 @@ Partial Public Class GetData
             ' The four supplies share one pattern, each with its own triple of response positions
             ' in the order alert, maximum, current: cyan 15 to 17, magenta 18 to 20, yellow 21 to
             ' 23, black 24 to 26. The first failure stops the remaining supplies. Detail lines and
-            ' NivelToner calls already made for earlier supplies stay in place.
+            ' SaveSupplyLevel calls already made for earlier supplies stay in place.
             Try
                 Dim CurrentLevel, MaxLevel As Integer
                 Alert = CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString()
@@ -287,7 +287,7 @@ Partial Public Class GetData
                 ' joined by the same separator text. Anything splitting these lines depends on
                 ' this field order.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & InicioConsulta & ResourceStrings.GetString(82438990) & SN & ResourceStrings.GetString(82438990) & FIM & ResourceStrings.GetString(82438990) & Alert & ResourceStrings.GetString(82438990) & SerialDoc & ResourceStrings.GetString(82438990) & SupplyType & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & TonerColor)
-                ' The colour supplies pass ContCor as the counter argument to NivelToner.
+                ' The colour supplies pass ContCor as the counter argument to SaveSupplyLevel.
                 SaveSupplyLevel(_deviceName, _deviceSerial, DT, OIDValue, oid, SN, Toner, TonerColor, Alert, ContCor, SerialDoc, TonerLevel)
                 Alert = CallByName(CallByName(CallByName(Pdu, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 SerialDoc = CStr(_dh.Spl_Serial_Doc)

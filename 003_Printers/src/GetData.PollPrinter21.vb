@@ -53,7 +53,7 @@ Partial Public Class GetData
             Dim szControllerPartNumber As String = ResourceStrings.GetString(82437233)
 
             ' szSysDate goes into the report and detail lines, the XML and SQLite. szSysTime is
-            ' used only by SaveSupplyData.
+            ' used only by SaveSupplyLevel.
             szSysDate = Format(Date.Now, ResourceStrings.GetString(82439080))
             szSysTime = Format(Date.Now, ResourceStrings.GetString(82413824))
 

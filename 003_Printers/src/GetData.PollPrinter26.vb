@@ -188,7 +188,7 @@ Partial Public Class GetData
                 ' always empty at this point.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & counter1 & ResourceStrings.GetString(82438990) & Black & ResourceStrings.GetString(82438990) & tonerInfo & ResourceStrings.GetString(82438990) & tonerComment & ResourceStrings.GetString(82438990) & Toner & ResourceStrings.GetString(82438990) & tonerPercent & ResourceStrings.GetString(82438990) & tonerColor)
 
-                ' If DoTransaction throws, the detail line above has already been added, so a
+                ' If SaveSupplyLevel throws, the detail line above has already been added, so a
                 ' detail line can exist without its transaction.
                 SaveSupplyLevel(_deviceName, _deviceSerial, transactionDate, description, model, deviceId, Toner, tonerColor, Black, counter1, tonerInfo, tonerPercent)
 

@@ -160,7 +160,7 @@ Partial Public Class GetData
                 Toner_Status = QueryValueText(ip, community, version, ResourceStrings.GetString(82442369))
                 ' The `/` operator divides as Double, so the level is not truncated first: 3500 /
                 ' 7000 * 100 = 50. A maximum of zero gives Infinity or NaN, CInt throws, and the
-                ' catch below skips this supply's detail line and SetSupplies. A negative reading
+                ' catch below skips this supply's detail line and SaveSupplyLevel. A negative reading
                 ' gives a negative percentage.
                 Toner_Restante = CInt(QueryValueInt(ip, community, version, ResourceStrings.GetString(82442309)) / QueryValueInt(ip, community, version, ResourceStrings.GetString(82442339)) * 100)
 

@@ -12,7 +12,7 @@ Partial Public Class GetData
       Dim lo_equip_name As String = ResourceStrings.GetString(82439333)
       Dim lo_sysdate As String = Format(Date.Now, ResourceStrings.GetString(82439080))
 
-      ' This id is taken once and shared by both GetSupplies calls, so the toner and fuser
+      ' This id is taken once and shared by both SaveSupplyLevel calls, so the toner and fuser
       ' readings of one poll carry the same id.
       Dim as_id As String = Format(Date.Now, ResourceStrings.GetString(82413824))
 

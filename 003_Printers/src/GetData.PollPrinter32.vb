@@ -36,7 +36,7 @@ Partial Public Class GetData
             ' Both stamps are taken once per poll and shared by every line and record written
             ' below. They come from two separate Date.Now calls, so at a time boundary they
             ' can reflect different instants. created_at goes into report lines, detail lines
-            ' and the update, while date_step goes only into insert_default.
+            ' and the update, while date_step goes only into SaveSupplyLevel.
             created_at = Format(Date.Now(), ResourceStrings.GetString(82439080))
             date_step = Format(Date.Now(), ResourceStrings.GetString(82413824))
             ' Lines left from an earlier call are discarded before this poll adds its own.
@@ -106,7 +106,7 @@ Partial Public Class GetData
             Finally
                 target.Close()
             End Try
-            ' status is never reassigned below. Every insert_default call, the XML write and
+            ' status is never reassigned below. Every SaveSupplyLevel call, the XML write and
             ' the printer update all get this same value.
             Dim status As String = ResourceStrings.GetString(82402837)
 
@@ -419,7 +419,7 @@ Partial Public Class GetData
                     End Try
 
                     ' The color field is left empty, matching the empty color passed to
-                    ' insert_default.
+                    ' SaveSupplyLevel.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & created_at & ResourceStrings.GetString(82438990) & serial & ResourceStrings.GetString(82438990) & total_usage & ResourceStrings.GetString(82438990) & toner_color_usage_remain_fuser & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82438990) & ResourceStrings.GetString(82406857) & taxa_fuser & ResourceStrings.GetString(82438990))
 
                     SaveSupplyLevel(_deviceName, _deviceSerial, date_step, model, status, serial, _dh.Fuser, _dh.Color_Na, toner_color_usage_remain_fuser, total_usage, String.Empty, taxa_fuser)

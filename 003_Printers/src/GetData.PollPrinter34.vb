@@ -61,7 +61,7 @@ Partial Public Class GetData
 
 
             ' Two timestamps in different formats. CurrentDate goes into the report, detail lines
-            ' and XML, and HermesDate goes into SaveSupplyData. Each reads the clock on its own,
+            ' and XML, and HermesDate goes into SaveSupplyLevel. Each reads the clock on its own,
             ' so they can differ slightly.
             CurrentDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             HermesDate = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -227,7 +227,7 @@ Partial Public Class GetData
 
                 ' SupplyNote is always empty at this point, so that field of the line is blank.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & CurrentDate & ResourceStrings.GetString(82438990) & DeviceTag & ResourceStrings.GetString(82438990) & CStr(Code) & ResourceStrings.GetString(82438990) & SupplyName & ResourceStrings.GetString(82438990) & SupplySerial & ResourceStrings.GetString(82438990) & SupplyNote & ResourceStrings.GetString(82438990) & _dh.Toner & ResourceStrings.GetString(82438990) & CStr(Percent) & ResourceStrings.GetString(82438990) & _dh.Color_Black)
-                ' Each supply is both added to _detailLines and saved through SaveSupplyData, with
+                ' Each supply is both added to _detailLines and saved through SaveSupplyLevel, with
                 ' the supply type and colour taken from _dh.
                 SaveSupplyLevel(_deviceName, _deviceSerial, HermesDate, FwLine1, DeviceDescription, DeviceTag, _dh.Toner, _dh.Color_Black, SupplyName, Code, SupplySerial, Percent)
 

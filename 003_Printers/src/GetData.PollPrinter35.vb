@@ -151,7 +151,7 @@ Partial Public Class GetData
                     supplyColor = _dh.Color_Na
                     supplyName = _dh.Belt
                     ' The detail line is added before the reading is saved, so a failure in
-                    ' SaveSupplyReading still leaves this supply's line in the list.
+                    ' SaveSupplyLevel still leaves this supply's line in the list.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & hostName & ResourceStrings.GetString(82438990) & CStr(totalCount) & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(supplyPercent) & ResourceStrings.GetString(82438990) & supplyColor)
                     SaveSupplyLevel(_deviceName, _deviceSerial, readTime, model, deviceType, hostName, supplyName, supplyColor, supplyDescription, totalCount, supplyCounter, supplyCode, supplyPercent)
                 Catch ex As Exception : _logger.SPL_Error(hostName, ResourceStrings.GetString(82411351) & ex.Message) : End Try

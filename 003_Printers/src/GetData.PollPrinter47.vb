@@ -26,7 +26,7 @@ Partial Public Class GetData
             Dim upTimeOid As String = "1.3.6.1.2.1.1.3.0" 'sysUpTime.0
             Dim statusOid As String = "1.3.6.1.4.1.1347.42.3.1.1.2.1.1.$"
             ' timeStamp uses a fixed format for report lines and XML, while requestTime uses the
-            ' resource format and goes only to SaveTonerLevels; each takes its own Date.Now.
+            ' resource format and goes only to SaveSupplyLevel; each takes its own Date.Now.
             timeStamp = Format(Date.Now, "MM/dd/yyyy HH:mm:ss")
             Dim requestTime As String = Format(Date.Now, ResourceStrings.GetString(82413824))
             ' The lists are emptied so they hold only this poll's lines; they must already be
@@ -178,7 +178,7 @@ Partial Public Class GetData
                 Dim extraInfo2 As String = String.Empty
                 tonerName = _dh.Toner
                 ' A non-numeric capacity throws here, before the detail line is added and before
-                ' SaveTonerLevels, while supplyLevel is kept as raw text.
+                ' SaveSupplyLevel, while supplyLevel is kept as raw text.
                 maxCapacity = CInt(response.Pdu.VbList(16).Value.ToString)
                 colorName = _dh.Color_Black
 

@@ -226,7 +226,7 @@ Partial Public Class GetData
                     ' The fields are device name, serial, collection date, model, page counter,
                     ' description, capacity, supply model (empty), type, percent and colour. Black
                     ' toner and black drum pass countcolor as the counter, and the other colours
-                    ' pass countduplex. The SaveSupplyReading call below passes that same counter.
+                    ' pass countduplex. The SaveSupplyLevel call below passes that same counter.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & DeviceSN & ResourceStrings.GetString(82438990) & DataColeta & ResourceStrings.GetString(82438990) & report_model & ResourceStrings.GetString(82438990) & countcolor & ResourceStrings.GetString(82438990) & report_oid_description & ResourceStrings.GetString(82438990) & report_supply_capacity & ResourceStrings.GetString(82438990) & report_supply_model & ResourceStrings.GetString(82438990) & report_supply_type & ResourceStrings.GetString(82438990) & report_supply_percent & ResourceStrings.GetString(82438990) & report_supply_color)
                     ' The detail line is added before the save. A failing save therefore still
                     ' leaves the line in _detailLines while the catch logs the error.

@@ -16,7 +16,7 @@ Partial Public Class GetData
 
             ' Both timestamps come from separate DateTime.Now reads in different formats.
             ' collectTime goes into the report lines, detail lines, XML and snapshot, and readTime
-            ' only into SaveConsumableData.
+            ' only into SaveSupplyLevel.
             Dim collectTime As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim readTime As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 

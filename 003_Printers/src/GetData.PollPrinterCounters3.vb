@@ -125,7 +125,7 @@ Partial Public Class GetData
             End Try
 
             ' The manufacturer comes from a resource string and is not read from the device. All
-            ' shown code passes it unchanged to GetInfoLog and the inventory writers.
+            ' shown code passes it unchanged to SaveSupplyLevel and the inventory writers.
             skFabricante = ResourceStrings.GetString(82349226)
             skModelo = result.Pdu.VbList(0).Value.ToString()
             skNumeroSerie = result.Pdu.VbList(1).Value.ToString()
@@ -241,7 +241,7 @@ Partial Public Class GetData
                 ' two empty fields, consumable type, level and color, joined with the separator
                 ' from resource 82438990. Every consumable below repeats this exact layout.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & skHora & ResourceStrings.GetString(82438990) & skNumeroSerie & ResourceStrings.GetString(82438990) & CStr(skTotal) & ResourceStrings.GetString(82438990) & skRestante & ResourceStrings.GetString(82438990) & skTNTierst1 & ResourceStrings.GetString(82438990) & skrestante_Toner & ResourceStrings.GetString(82438990) & sd_Umsatz & ResourceStrings.GetString(82438990) & CStr(calc_lvl) & ResourceStrings.GetString(82438990) & skcor_Tnt)
-                ' GetInfoLog gets the date string skDataL, while the detail line uses the time
+                ' SaveSupplyLevel gets the date string skDataL, while the detail line uses the time
                 ' string skHora.
                 SaveSupplyLevel(_deviceName, _deviceSerial, skDataL, skModelo, skFabricante, skNumeroSerie, sd_Umsatz, skcor_Tnt, skRestante, intlvl, skTNTierst1, calc_lvl)
 

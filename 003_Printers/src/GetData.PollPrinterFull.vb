@@ -54,7 +54,7 @@ Partial Public Class GetData
             Dim xmlVersion As String = "MDyV03000"
             Dim baseVersion As String = "MDyV01000"
             ' readingDate (dd/MM/yyyy HH:mm) goes into the text lines and both XML writers.
-            ' readingDay (yyyy-MM-dd) goes only to WriteTonerReading.
+            ' readingDay (yyyy-MM-dd) goes only to SaveSupplyLevel.
             readingDate = Format(Date.Now, "dd/MM/yyyy HH:mm")
             readingDay = Format(Date.Now, "yyyy-MM-dd")
             ' The report and detail lists are shared fields, so they are emptied before any query.
@@ -118,7 +118,7 @@ Partial Public Class GetData
                 cyanLevel = QueryValueInt(ipprt, snmpcm, snmpVer, "43.11.1.1.8.1.4")
                 cyanColor = _dh.Color_Cyan
                 ' A level of -3 is replaced by 1 before it is written. Every other value,
-                ' including other negatives, goes to the detail line and to WriteTonerReading
+                ' including other negatives, goes to the detail line and to SaveSupplyLevel
                 ' unchanged.
                 Dim isUnknown As Boolean = cyanLevel.Equals(-3)
                 If isUnknown Then

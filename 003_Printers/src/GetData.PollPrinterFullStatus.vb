@@ -42,7 +42,7 @@ Partial Public Class GetData
             Dim reportGroup As String = ResourceStrings.GetString(82437233)
 
             ' timeStamp is used in report lines and exports, while fileStamp uses a second
-            ' format and goes only to SetCounter. They come from two separate reads of the
+            ' format and goes only to SaveSupplyLevel. They come from two separate reads of the
             ' clock.
             timeStamp = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             Dim fileStamp As String = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
@@ -148,7 +148,7 @@ Partial Public Class GetData
             _reportLines.Add(Me._deviceName & ResourceStrings.GetString(82438990) & Me._deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82436922) & CStr(pageCount))
 
             ' Supply readings are isolated here. If any of them fails, the detail line and
-            ' SetCounter are skipped and the error is logged, but alerts and exports still
+            ' SaveSupplyLevel are skipped and the error is logged, but alerts and exports still
             ' run.
             Try
 
@@ -227,7 +227,7 @@ Partial Public Class GetData
     '/////////////////////////////////////////////////////////////////////////////////////////////////////////////////
     Private Sub PollPrinterBasicStatus(ByVal hostAddress As String, ByVal community As String, ByVal protocolVersion As String)
         ' Same flow as PollPrinterFullStatus without the supply step, so there is no detail
-        ' line and no SetCounter call. reportKind also differs, while reportGroup and
+        ' line and no SaveSupplyLevel call. reportKind also differs, while reportGroup and
         ' deviceType are the same.
         Try
             Dim snmpResult As Object

@@ -304,7 +304,7 @@ Partial Public Class GetData
                     ' level percent and colour. The counter differs by part: index 9 for black
                     ' toner, black and cyan drums, waste toner, belt cleaner and second bias roll;
                     ' index 11 for the other toners, magenta and yellow drums and fuser.
-                    ' WriteConsumableData gets the same counter, so change both together.
+                    ' SaveSupplyLevel gets the same counter, so change both together.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & ip_Data & ResourceStrings.GetString(82438990) & DataConsumo & ResourceStrings.GetString(82438990) & ip_NetVer & ResourceStrings.GetString(82438990) & Toner_CapacityUnits & ResourceStrings.GetString(82438990) & ip_TonerEstoque & ResourceStrings.GetString(82438990) & ipTonerMarker & ResourceStrings.GetString(82438990) & ip_Descr & ResourceStrings.GetString(82438990) & ipSerialNumber & ResourceStrings.GetString(82438990) & TonerLevel & ResourceStrings.GetString(82438990) & ip_DeviceName)
                     SaveSupplyLevel(_deviceName, ip_Data, DataConsumo, output, ip_OidType, ip_NetVer, ipSerialNumber, ip_DeviceName, ip_TonerEstoque, Toner_CapacityUnits, ipTonerMarker, TonerLevel)
                 Catch ex As Exception
