@@ -69,7 +69,7 @@ Partial Public Class GetData
 
             request = New Pdu(PduType.Get)
 
-            ' VbCol indexes the response in the order the OIDs are added: 0 model, 1–2 info, 3
+            ' VbList indexes the response in the order the OIDs are added: 0 model, 1–2 info, 3
             ' status, 4 device id, 5–6 hex text, 7 info, 8–10 toner, 11–13 drum, 14–18 counters.
             ' Inserting or reordering an Add shifts every index read below.
             request.VbList.Add(ResourceStrings.GetString(82412720))
