@@ -47,7 +47,7 @@ Partial Public Class GetData
 
             'Propiedades de Data
             dateNow = Format(Date.Now, "dd/MM/yyyy HH:mm:ss")
-            ' dayDate uses a resource format and goes only to SaveSupplyReading. dateNow goes to
+            ' dayDate uses a resource format and goes only to SaveSupplyLevel. dateNow goes to
             ' the report, detail, XML and device calls.
             dayDate = Format(Date.Now, ResourceStrings.GetString(82413824))
 
@@ -334,7 +334,7 @@ Partial Public Class GetData
                 tonerPercent = CInt(CInt(result.Pdu.VbList(26).Value.ToString) / CInt(result.Pdu.VbList(25).Value.ToString) * 100)
                 tonerColor = _dh.Color_Black
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateNow & ResourceStrings.GetString(82438990) & DevEstado & ResourceStrings.GetString(82438990) & CStr(DevCounters) & ResourceStrings.GetString(82438990) & tonerDescription & ResourceStrings.GetString(82438990) & tonerSerial & ResourceStrings.GetString(82438990) & tonerModel & ResourceStrings.GetString(82438990) & supplyType & ResourceStrings.GetString(82438990) & CStr(tonerPercent) & ResourceStrings.GetString(82438990) & tonerColor)
-                ' Black passes DevCounters to SaveSupplyReading, while the three colour supplies
+                ' Black passes DevCounters to SaveSupplyLevel, while the three colour supplies
                 ' pass DevCountersCor.
                 SaveSupplyLevel(_deviceName, _deviceSerial, dayDate, DevName, DevFamily, DevEstado, supplyType, tonerColor, tonerDescription, DevCounters, tonerSerial, tonerPercent)
             Catch ex As Exception

@@ -17,7 +17,7 @@ Partial Public Class GetData
     ''' <summary>
     ''' Polls one printer with a single SNMP GET and reads every value back by its position in the
     ''' request list, so the order of the Add calls below is part of the contract. It clears and
-    ''' refills _reportLines and _detailLines, saves one row per supply through SaveToDbs, then
+    ''' refills _reportLines and _detailLines, saves one row per supply through SaveSupplyLevel, then
     ''' collects alerts and writes the XML and database records. _deviceName and _deviceSerial must
     ''' already hold this device's values; if they are Nothing, the &amp; operator turns them into
     ''' empty text in every line.
@@ -320,7 +320,7 @@ Partial Public Class GetData
                                                                   ResourceStrings.GetString(82414538), CallType.Get, 20),
                                                        ResourceStrings.GetString(82414521), CallType.Get).ToString) * 100)
 
-                    ' The line is added before SaveToDbs runs. If the save throws, this supply
+                    ' The line is added before SaveSupplyLevel runs. If the save throws, this supply
                     ' keeps its detail line even though the catch logs it as failed.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & PData & ResourceStrings.GetString(82438990) &
                                      OnlyTimeFormated & ResourceStrings.GetString(82438990) & POid & ResourceStrings.GetString(82438990) &

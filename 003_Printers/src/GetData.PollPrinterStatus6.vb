@@ -50,7 +50,7 @@ Partial Public Class GetData
 
             ' The two timestamps use different formats and call DateTime.Now separately, so they
             ' can differ across a second boundary. TimeStampInicio goes to the report lines, XML
-            ' and SaveInventoryReport; TrsTIMESTAMP goes to the detail lines and GravaBaseSQL.
+            ' and SaveInventoryReport; TrsTIMESTAMP goes to the detail lines and SaveSupplyLevel.
             TimeStampInicio = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             TrsTIMESTAMP = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -245,9 +245,9 @@ Partial Public Class GetData
                     ' Catch below handles that, and no row is written.
                     objResult = CInt(CInt(objVersion.Pdu.VbList(21).Value.ToString()) / CInt(objVersion.Pdu.VbList(20).Value.ToString()) * 100)
                     ' This row records TrsCount in the count column. Every later supply row
-                    ' records kitQtUse there and in GravaBaseSQL.
+                    ' records kitQtUse there and in SaveSupplyLevel.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & numSerie & ResourceStrings.GetString(82438990) & TrsTIMESTAMP & ResourceStrings.GetString(82438990) & TrsNumeroSerie & ResourceStrings.GetString(82438990) & TrsCount & ResourceStrings.GetString(82438990) & kitName & ResourceStrings.GetString(82438990) & kitKitKey & ResourceStrings.GetString(82438990) & kitColor & ResourceStrings.GetString(82438990) & kitSerial & ResourceStrings.GetString(82438990) & objResult & ResourceStrings.GetString(82438990) & kitColorDesc)
-                    ' The detail line is added before the database write. If GravaBaseSQL throws,
+                    ' The detail line is added before the database write. If SaveSupplyLevel throws,
                     ' the line stays in _detailLines with no matching row.
                     SaveSupplyLevel(_deviceName, numSerie, TrsTIMESTAMP, TrsModeloEquipHrString, TrsCodProd, TrsNumeroSerie, kitSerial, kitColorDesc, kitName, TrsCount, kitKitKey, objResult)
 

@@ -23,7 +23,7 @@ Partial Public Class GetData
             'Contem a data e hora da consulta de impressora para tratamento no banco
             Dim tempo_consulta As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             ' tempo_consulta goes to the report lines and the stored device data, and
-            ' tempo_leitura goes to the detail lines and GravaSuprimento. They come from separate
+            ' tempo_leitura goes to the detail lines and SaveSupplyLevel. They come from separate
             ' DateTime.Now calls, so they can differ.
             Dim tempo_leitura As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -164,11 +164,11 @@ Partial Public Class GetData
                     ' The level percentage is index 14 divided by index 13. VB's / divides as
                     ' Double, so 350 / 1000 * 100 gives 35. CInt rounds half to even, so 1 / 200 *
                     ' 100 = 0.5 gives 0. A zero divisor gives Infinity or NaN, CInt throws, and
-                    ' the catch below skips this supply's detail line and GravaSuprimento.
+                    ' the catch below skips this supply's detail line and SaveSupplyLevel.
                     indicevalor_black = CInt(CInt(CallByName(CallByName(CallByName(peer, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString()) / CInt(CallByName(CallByName(CallByName(peer, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString()) * 100)
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & Box_Black & ResourceStrings.GetString(82438990) & tempo_leitura & ResourceStrings.GetString(82438990) & Model & ResourceStrings.GetString(82438990) & CStr(COUNTER_ALL) & ResourceStrings.GetString(82438990) & TempParseformat_black & ResourceStrings.GetString(82438990) & parseformat_black & ResourceStrings.GetString(82438990) & Value_counter_black & ResourceStrings.GetString(82438990) & datasave_black & ResourceStrings.GetString(82438990) & CStr(indicevalor_black) & ResourceStrings.GetString(82438990) & parseformat_color)
                     ' The detail line is added first, so it stays in _detailLines even if
-                    ' GravaSuprimento throws.
+                    ' SaveSupplyLevel throws.
                     SaveSupplyLevel(_deviceName, Box_Black, tempo_leitura, FABRICANTE, versaonome, Model, datasave_black, parseformat_color, TempParseformat_black, COUNTER_ALL, parseformat_black, indicevalor_black)
                 Catch ex As Exception
                     _logger.TraceLog(ResourceStrings.GetString(82438982) & FABRICANTE & ResourceStrings.GetString(82413855) & Model, ResourceStrings.GetString(82438937) & TempParseformat_black & ResourceStrings.GetString(82414465) & parseformat_color)

@@ -13,7 +13,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Polls one printer with a single SNMP GET and rebuilds _reportLines and _detailLines from
-    ''' the reply. It then calls PresenteNaLista once per supply, collects alerts and events,
+    ''' the reply. It then calls SaveSupplyLevel once per supply, collects alerts and events,
     ''' and writes the reading files. Only SnmpException is caught at this level, so any other
     ''' exception raised outside the inner Try blocks escapes to the caller.
     ''' </summary>
@@ -42,7 +42,7 @@ Partial Public Class GetData
 
             ' Both timestamps are taken once, so every line from this poll carries the same
             ' time. DataHoraLog goes on report lines and files, and DataLog on detail lines
-            ' and PresenteNaLista.
+            ' and SaveSupplyLevel.
             DataHoraLog = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             DataLog = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -166,7 +166,7 @@ Partial Public Class GetData
                 DescricaoToner = String.Empty
                 TypeToner = String.Empty
                 DescricaoImpressora = String.Empty
-                ' nulo carries the percentage into both the detail line and PresenteNaLista.
+                ' nulo carries the percentage into both the detail line and SaveSupplyLevel.
                 nulo = 0
                 NumeroSerie = _deviceSerial
                 NomeEquipamento = NomeImpressora
@@ -201,7 +201,7 @@ Partial Public Class GetData
                     ' description, model, type, percentage, color. ModeloToner is always empty
                     ' here.
                     _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & NumeroSerie & ResourceStrings.GetString(82438990) & DataLog & ResourceStrings.GetString(82438990) & NomeEquipamento & ResourceStrings.GetString(82438990) & ContadorTotal & ResourceStrings.GetString(82438990) & MarcaToner & ResourceStrings.GetString(82438990) & DescricaoToner & ResourceStrings.GetString(82438990) & ModeloToner & ResourceStrings.GetString(82438990) & TypeToner & ResourceStrings.GetString(82438990) & nulo & ResourceStrings.GetString(82438990) & DescricaoImpressora)
-                    ' The detail line is added first. If PresenteNaLista throws, the line
+                    ' The detail line is added first. If SaveSupplyLevel throws, the line
                     ' stays in _detailLines while the catch logs the failure.
                     SaveSupplyLevel(_deviceName, NumeroSerie, DataLog, StatusImpressora, ToneroIDNome, NomeEquipamento, TypeToner, DescricaoImpressora, MarcaToner, ContadorTotal, DescricaoToner, nulo)
                 Catch ex As Exception

@@ -177,7 +177,7 @@ Partial Public Class GetData
                 SaveSupplyLevel(_deviceName, _deviceSerial, readingDate, deviceInfo, dataTag, printerName, tonerModel, color, toneroid, remainingCount, printerserial, level)
 
                 ' The toners are read in the order cyan, magenta, yellow, black. Each one adds
-                ' exactly one detail line and makes one SaveDevMarkerSupplies call.
+                ' exactly one detail line and makes one SaveSupplyLevel call.
                 toneroid = QueryValueText(host, community, snmpVer, "devColorToner2Serial")
                 printerserial = _dh.Spl_Serial_Doc
                 tonertype = "GARRIDOR CARTRIDGE TONER"

@@ -155,7 +155,7 @@ Partial Public Class GetData
 
                 InfoBaseFun05 = _dh.Color_Cyan
 
-                ' The line is added before SaveSupplyReading runs, so it stays in _detailLines
+                ' The line is added before SaveSupplyLevel runs, so it stays in _detailLines
                 ' even if saving this reading throws.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DataLog & ResourceStrings.GetString(82438990) & ID_impressora & ResourceStrings.GetString(82438990) & ContadorGeral & ResourceStrings.GetString(82438990) & InfoBaseFun01 & ResourceStrings.GetString(82438990) & InfoBaseFun02 & ResourceStrings.GetString(82438990) & InfoBaseFun03 & ResourceStrings.GetString(82438990) & InfoBaseFun04 & ResourceStrings.GetString(82438990) & PercentCyan & ResourceStrings.GetString(82438990) & InfoBaseFun05)
 

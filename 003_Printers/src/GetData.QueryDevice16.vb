@@ -46,7 +46,7 @@ Partial Public Class GetData
             Dim strReportTag2 As String = ResourceStrings.GetString(82437233)
 
             ' strDate goes into every report and detail line of this call, so all lines for one
-            ' poll share one timestamp. strText is only passed on to GetToner.
+            ' poll share one timestamp. strText is only passed on to SaveSupplyLevel.
             strDate = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             strText = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -155,7 +155,7 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDate & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82443894) & valueItem9)
 
                 ' valueColor is set only here. If an earlier line in this block throws, it keeps
-                ' its default of 0, and the cyan, magenta and yellow detail lines and GetToner
+                ' its default of 0, and the cyan, magenta and yellow detail lines and SaveSupplyLevel
                 ' calls receive 0.
                 valueColor = response.VbList.Item(10).Value.ToString
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDate & ResourceStrings.GetString(82438990) & strSerial & ResourceStrings.GetString(82443870) & valueColor)

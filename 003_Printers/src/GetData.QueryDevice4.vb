@@ -52,7 +52,7 @@ Partial Public Class GetData
             Dim extra_info_2 As String = ResourceStrings.GetString(82437233)
 
             ' scan_start, in the full format, stamps the text lines, while date_scan, in the short
-            ' format, goes to PrinterInfo_Insert. The two come from separate Date.Now reads.
+            ' format, goes to SaveSupplyLevel. The two come from separate Date.Now reads.
             scan_start = Format(Date.Now, cdDateFormat)
             date_scan = Format(Date.Now, cdDateShortFormat)
 

@@ -209,7 +209,7 @@ Partial Public Class GetData
 
                 ' Each color uses a pair of positions, toner then level: 15/16 black, 17/18 cyan,
                 ' 19/20 magenta, 21/22 yellow. If one color fails, the colors after it are
-                ' skipped. Colors already passed to GravaNivelToner stay stored.
+                ' skipped. Colors already passed to SaveSupplyLevel stay stored.
                 esToner = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString()
                 esSerialDoc = CStr(_dh.Spl_Serial_Doc)
                 esTipo = ResourceStrings.GetString(82392178)

@@ -24,7 +24,7 @@ Partial Public Class GetData
             Dim reportField2 As String = ResourceStrings.GetString(82437233)
 
             ' These are two formats of the current time. timeNow goes into report, detail and file
-            ' lines; timeStamp goes to AddTonerReading and ProcessCounters.
+            ' lines; timeStamp goes to SaveSupplyLevel and ProcessCounters.
             Dim timeNow = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             Dim timeStamp = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
 

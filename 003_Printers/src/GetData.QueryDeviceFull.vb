@@ -27,7 +27,7 @@ Partial Public Class GetData
             Dim printerClass As String = ResourceStrings.GetString(82437233)
             readDate = Format(Now, ResourceStrings.GetString(82439080))
             ' readDate and readTime are formatted from two separate reads of Now. readTime is used
-            ' only for SaveSupplyData, and every other record uses readDate.
+            ' only for SaveSupplyLevel, and every other record uses readDate.
             Dim readTime As String = Format(Now, ResourceStrings.GetString(82413824))
             ' Both lists are cleared on every call, so they only ever hold the lines for the
             ' device queried last.

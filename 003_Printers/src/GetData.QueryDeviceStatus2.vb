@@ -210,7 +210,7 @@ Partial Public Class GetData
                 PrinterColor_B = _dh.Color_Black
                 ValorMax_B = String.Empty
 
-                ' The detail line is added before WriteCSVData, so if the CSV write throws, the
+                ' The detail line is added before SaveSupplyLevel, so if the CSV write throws, the
                 ' line stays in _detailLines while the CSV row is missing.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateActual & ResourceStrings.GetString(82438990) & DateStartSNMP & ResourceStrings.GetString(82438990) & MP_Total & ResourceStrings.GetString(82438990) & LifeTimeSevicePack_B & ResourceStrings.GetString(82438990) & NameSevicePack_B & ResourceStrings.GetString(82438990) & ValorMax_B & ResourceStrings.GetString(82438990) & Type_B & ResourceStrings.GetString(82438990) & ValorAtual_B & ResourceStrings.GetString(82438990) & PrinterColor_B)
 

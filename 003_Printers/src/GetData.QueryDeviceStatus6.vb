@@ -150,7 +150,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & vDataelog & ResourceStrings.GetString(82438990) & xdonosHex & ResourceStrings.GetString(82437485) & vContadorTotal)
 
             ' Toner data is optional. Any failure reading indices 11 to 13 or writing the toner
-            ' record is logged and swallowed, and the counter lines above remain. GravaDadosToner
+            ' record is logged and swallowed, and the counter lines above remain. SaveSupplyLevel
             ' runs before the detail line is added, so if it throws, no detail line is produced.
             Try
                 vCartucho = osnmp.Pdu.VbList(11).Value.ToString

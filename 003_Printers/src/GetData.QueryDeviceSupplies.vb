@@ -25,7 +25,7 @@ Partial Public Class GetData
             ' are only passed through to SaveInventoryReport.
             Dim behavior As String = ResourceStrings.GetString(82443000)
             Dim Orientation As String = ResourceStrings.GetString(82437233)
-            ' The lines are stamped with str_datetime, while AddSupplies gets snmpdatetime.
+            ' The lines are stamped with str_datetime, while SaveSupplyLevel gets snmpdatetime.
             ' The two use different formats and are read from the clock separately, so they
             ' can differ by a tick.
             Dim str_datetime As String = Format(Date.Now, ResourceStrings.GetString(82439080))
@@ -169,7 +169,7 @@ Partial Public Class GetData
 
                 ' The cyan, magenta and yellow blocks repeat the black one with their own
                 ' OIDs. If one throws, the colours after it are skipped, but lines and
-                ' AddSupplies calls already made for earlier colours stay.
+                ' SaveSupplyLevel calls already made for earlier colours stay.
                 CurLevel = QueryValueText(ip, community, version, ResourceStrings.GetString(82442279)).Replace(ResourceStrings.GetString(82438990), String.Empty)
                 nivelcartucho = QueryValueInt(ip, community, version, ResourceStrings.GetString(82442715))
                 percent_Toner = _dh.Color_Cyan
@@ -235,7 +235,7 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' Does the same as QueryDeviceSupplies, and adds one more detail line and AddSupplies call
+    ''' Does the same as QueryDeviceSupplies, and adds one more detail line and SaveSupplyLevel call
     ''' for waste ink after the four colours. Only an SnmpException is caught at this level.
     ''' </summary>
     Private Sub QueryDeviceSuppliesWithWaste(ByVal ip As String, ByVal community As String, ByVal version As String, ByVal ssl As Boolean)

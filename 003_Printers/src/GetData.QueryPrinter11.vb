@@ -177,7 +177,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Reads one supply with a Get for description, maximum and level. It turns the level into a
-    ''' percentage and records a detail line plus SaveTonerLevel. The print id is chosen by colour:
+    ''' percentage and records a detail line plus SaveSupplyLevel. The print id is chosen by colour:
     ''' black, the alternate black and Color_Na use monoprintid, and everything else uses
     ''' coloprintid.
     ''' </summary>
@@ -230,7 +230,7 @@ Partial Public Class GetData
             Try
                 zTonerStr = CallByName(CallByName(CallByName(TNResponse, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
                 ' zLevelStr and zCapacity stay empty. They are written as empty fields so the
-                ' detail line and SaveTonerLevel keep their positions.
+                ' detail line and SaveSupplyLevel keep their positions.
                 Dim zLevelStr As String = String.Empty
                 zCapacity = String.Empty
                 zSupplyDesc = pSupplyDesc

@@ -27,7 +27,7 @@ Partial Public Class GetData
             Dim Texto_Padrao_1 As String = ResourceStrings.GetString(82443000)
             Dim Texto_Padrao_2 As String = ResourceStrings.GetString(82437233)
             ' The slash format goes into the report lines and SaveInventoryReport, and the dash
-            ' format goes to RecordTonerLevel. Each reads Date.Now separately, so the two can
+            ' format goes to SaveSupplyLevel. Each reads Date.Now separately, so the two can
             ' differ by a second.
             Hora_PC_Imp = Format(Date.Now, "yyyy/MM/dd HH:mm:ss")
             Dim Hora_PC As String = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
@@ -166,7 +166,7 @@ Partial Public Class GetData
             End Try
 
             ' A failure on one colour skips the colours after it. Colours before it are already in
-            ' _detailLines and passed to RecordTonerLevel.
+            ' _detailLines and passed to SaveSupplyLevel.
             Try
 
                 nome_toner = Result.Pdu.VbList(15).Value.ToString

@@ -21,7 +21,7 @@ Partial Public Class GetData
             Dim descrOid As String = "1.3.6.1.2.1.25.3.2.1.2"
             Dim nameOid As String = "1.3.6.1.2.1.25.3.2.1.3"
             ' One timestamp is taken for the whole poll, so every line written shares it. dateText
-            ' keeps only the day for WriteData.
+            ' keeps only the day for SaveSupplyLevel.
             Dim timeStamp As String = Format(System.DateTime.Now, "yyyy-MM-dd HH:mm:ss")
             Dim dateText As String = Format(System.DateTime.Now, "yyyy-MM-dd")
             ' Both lists are cleared on each poll, so they hold only this device's lines.
@@ -100,7 +100,7 @@ Partial Public Class GetData
             ' The format is name;serial;time;tonerMax|pageCount, with a pipe before the count.
             _reportLines.Add(_deviceName & ";" & _deviceSerial & ";" & timeStamp & ";" & tonerMax & "|" & pageCount)
 
-            ' A failure in this block skips WriteData. It
+            ' A failure in this block skips SaveSupplyLevel. It
             ' is logged, and the alerts, events and table writes below still run.
             Try
                 Dim alertValue As String = result.Pdu.VbList(11).Value.ToString

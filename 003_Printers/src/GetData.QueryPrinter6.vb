@@ -25,7 +25,7 @@ Partial Public Class GetData
             Dim strDeviceType As String = ResourceStrings.GetString(82439336)
             Dim strDeviceSubType As String = ResourceStrings.GetString(82437233)
             ' Two formats of the current time: strData goes into the report lines, detail line and
-            ' XML, and strDate goes to MontaInserts.
+            ' XML, and strDate goes to SaveSupplyLevel.
             Dim strData As String = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
             Dim strDate As String = Format(Date.Now, "yyyyMMddHHmm")
 
@@ -283,7 +283,7 @@ Partial Public Class GetData
                           & xToner & "," _
                           & xColor)
 
-                ' MontaInserts receives the compact strDate, while the detail line uses strData.
+                ' SaveSupplyLevel receives the compact strDate, while the detail line uses strData.
                 SaveSupplyLevel(_deviceName, _
                          _deviceSerial, _
                          strDate, _

@@ -15,7 +15,7 @@ Partial Public Class GetData
             Dim v2 As String = ResourceStrings.GetString(82443000)
             Dim v1 As String = ResourceStrings.GetString(82437233)
             ' Taken once so every report and detail line of this poll carries the same time. Error
-            ' log entries take a fresh Date.Now. DateFormat1 is used only for UpdatePaperId.
+            ' log entries take a fresh Date.Now. DateFormat1 is used only for SaveSupplyLevel.
             Dim NowDate As String = Format(Date.Now, ResourceStrings.GetString(82439080))
             Dim DateFormat1 As String
 
@@ -192,7 +192,7 @@ Partial Public Class GetData
 
                 ' Detail fields in order: name, serial, date, status, total count, paper id, paper
                 ' comment, ink type comment, ink type, level, color. Every color writes TotalCount
-                ' here, while UpdatePaperId gets ColorCount for cyan, magenta and yellow.
+                ' here, while SaveSupplyLevel gets ColorCount for cyan, magenta and yellow.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & NowDate & ResourceStrings.GetString(82438990) & StrHrStatus & ResourceStrings.GetString(82438990) & TotalCount & ResourceStrings.GetString(82438990) & PaperId & ResourceStrings.GetString(82438990) & paperComment & ResourceStrings.GetString(82438990) & inkTypeComment & ResourceStrings.GetString(82438990) & inkType & ResourceStrings.GetString(82438990) & inkColorNumber & ResourceStrings.GetString(82438990) & inkColor)
 
                 SaveSupplyLevel(_deviceName, _deviceSerial, DateFormat1, DeviceDescription, ComponentType, StrHrStatus, _dh.Ink_Cartridge, _dh.Color_Black, PaperId, TotalCount, paperComment, inkColorNumber)

@@ -88,7 +88,7 @@ Partial Public Class GetData
                 ' level, colour. Every reading builds its line the same way, so a change here must
                 ' be repeated in all six blocks.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & CStr(pageCount) & ResourceStrings.GetString(82438990) & supplyCode & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & remarks & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & CStr(level) & ResourceStrings.GetString(82438990) & colorName)
-                ' The line is added before the save. If SaveSupplyReading throws, the line stays
+                ' The line is added before the save. If SaveSupplyLevel throws, the line stays
                 ' in _detailLines even though the reading was not stored.
                 SaveSupplyLevel(_deviceName, _deviceSerial, timeStamp, deviceLabel, source, model, supplyName, colorName, supplyCode, pageCount, partNumber, level)
             Catch se As Exception

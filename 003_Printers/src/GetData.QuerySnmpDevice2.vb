@@ -87,7 +87,7 @@ Partial Public Class GetData
 
             field0 = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 0), ResourceStrings.GetString(82414521), CallType.Get).ToString
             ' This comes from resources, not from the reply; it is passed as the same argument to
-            ' AddSupplyInfo, WriteXMLData and SaveInventoryReport.
+            ' SaveSupplyLevel, WriteXMLData and SaveInventoryReport.
             keyText = ResourceStrings.GetString(82326873)
             Dim field1 As String = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 1), ResourceStrings.GetString(82414521), CallType.Get).ToString
             Dim field2 As String = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 2), ResourceStrings.GetString(82414521), CallType.Get).ToString

@@ -14,7 +14,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Queries one printer once over SNMP and turns six values of the reply into supply rows, each
-    ''' added to _detailLines and passed to SaveToDB. The call builds its own target and agent
+    ''' added to _detailLines and passed to SaveSupplyLevel. The call builds its own target and agent
     ''' settings, so nothing is kept between calls.
     ''' </summary>
     Private Sub QuerySupplies(ByVal ip As String, ByVal snmp As String, ByVal snmpver As String, _

@@ -41,7 +41,7 @@ Partial Public Class GetData
             Dim nome_arquivo_xml As String = ResourceStrings.GetString(82437233)
 
             ' Two timestamps in different formats. data_registro goes into report lines, detail
-            ' lines, XML and table, while Data_Leitura_log goes only to SaveCartridgeReading.
+            ' lines, XML and table, while Data_Leitura_log goes only to SaveSupplyLevel.
             data_registro = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Data_Leitura_log = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 

@@ -387,7 +387,7 @@ Partial Public Class GetData
                 ' volume, supply name, two fields that are always empty here, type, level and
                 ' colour. The empty fields still hold their places.
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + deviceSerial + ResourceStrings.GetString(82438990) + dateText + ResourceStrings.GetString(82438990) + serialNumber + ResourceStrings.GetString(82438990) + CStr(volume) + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82438990) + extraText + ResourceStrings.GetString(82438990) + emptyField + ResourceStrings.GetString(82438990) + typeText + ResourceStrings.GetString(82438990) + CStr(level) + ResourceStrings.GetString(82438990) + colorText)
-                ' The detail line is added before the record is saved. If InsertSupplyRecord
+                ' The detail line is added before the record is saved. If SaveSupplyLevel
                 ' throws, the line stays in _detailLines and the Catch below only logs.
                 SaveSupplyLevel(_deviceName, deviceSerial, dateText, routineName, defaultText, serialNumber, typeText, colorText, supplyName, volume, extraText, level)
             Catch ex As Exception

@@ -117,7 +117,7 @@ Partial Public Class GetData
                     ' of _detailLines rely on this order.
                     _detailLines.Add(_deviceName + sep + _deviceSerial + sep + currentDate + sep + s_SNMPid + sep & snmp_id_group & _
                            sep + n_seriano & sep & myvalue & sep & n_partijano & sep & supplyType & sep & bars & sep & n_cerno)
-                    ' The detail line is added first. If RaportXML throws, the line stays in
+                    ' The detail line is added first. If SaveSupplyLevel throws, the line stays in
                     ' _detailLines while the Catch still logs the reading as not supported.
                     SaveSupplyLevel(_deviceName, _deviceSerial, currentDate, s_SNMPname, getvalue, s_SNMPid, supplyType, n_cerno, n_seriano, snmp_id_group, myvalue, bars)
 

@@ -306,7 +306,7 @@ Partial Public Class GetData
                 'Force Cyan if Cyan = -3
                 If cyanLevel.Equals(-3) = True Then cyanLevel = 1
 
-                ' Detail lines carry totalCount even though the SaveSupplyReading call below
+                ' Detail lines carry totalCount even though the SaveSupplyLevel call below
                 ' receives combinedCount for this colour.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & cyanDescription & ResourceStrings.GetString(82438990) & cyanInfo & ResourceStrings.GetString(82438990) & cyanNote & ResourceStrings.GetString(82438990) & cyanType & ResourceStrings.GetString(82438990) & cyanLevel & ResourceStrings.GetString(82438990) & cyanColor)
 

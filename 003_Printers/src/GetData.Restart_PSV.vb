@@ -123,7 +123,7 @@ Partial Public Class GetData
 
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & Detalhe_Serial.Trim & ResourceStrings.GetString(82436922) & CStr(PageCount_Offset))
             ' Device details and the XML file are written before the toner readings are taken. A
-            ' failure in the toner part still leaves them recorded, and only SaveToDB2_3 is
+            ' failure in the toner part still leaves them recorded, and only SaveSupplyLevel is
             ' skipped.
             SaveInventoryReport(_deviceName, _deviceSerial, Data, DefaultComm, Modelo, Detalhe_Serial.Trim, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, My.Computer.Name & ResourceStrings.GetString(82553817), String.Empty, ResourceStrings.GetString(82439336), ResourceStrings.GetString(82439333))
             WriteXmlDataUSB(Detalhe_Serial.Trim, DefaultComm, Modelo, Data)

@@ -81,7 +81,7 @@ Private Sub PollPrinter45(ByVal IPprinter As String, ByVal PrintComunity As Stri
         End Try
 
         DateTimePrinter = Result_SNMP.Pdu.VbList(0).Value.ToString
-        ' The serial passed on to AddSupplyRecord, WriteXMLData and SaveInventoryReport comes from a
+        ' The serial passed on to SaveSupplyLevel, WriteXMLData and SaveInventoryReport comes from a
         ' resource string, not from the device reply.
         SerialNumberPrinter = ResourceStrings.GetString(82433409)
         Dim NameDevice As String = Result_SNMP.Pdu.VbList(1).Value.ToString
@@ -136,7 +136,7 @@ Private Sub PollPrinter45(ByVal IPprinter As String, ByVal PrintComunity As Stri
         _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DateTimeNow + ResourceStrings.GetString(82438990) + TypeDevice + ResourceStrings.GetString(82347720) + CStr(BlackCounterSerial))
         _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + DateTimeNow + ResourceStrings.GetString(82438990) + TypeDevice + ResourceStrings.GetString(82347696) + CStr(ColorCounterSerial))
         ' If any supply fails here, the remaining colours are skipped. Lines already added to
-        ' _detailLines and AddSupplyRecord calls already made stay in place. Alerts and file
+        ' _detailLines and SaveSupplyLevel calls already made stay in place. Alerts and file
         ' writes below still run.
         Try
 

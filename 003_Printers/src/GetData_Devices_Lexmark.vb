@@ -39,7 +39,7 @@ Partial Public Class GetData
             Dim fixedValue1 As String = ResourceStrings.GetString(82443000)
             Dim fixedValue2 As String = ResourceStrings.GetString(82437233)
             ' The timestamp is taken once, so every report and detail line of this reading carries
-            ' the same value. fileDate uses a second format and goes only to SaveSupplyData.
+            ' the same value. fileDate uses a second format and goes only to SaveSupplyLevel.
             ' Error-log entries take a fresh Date.Now instead.
             readDate = Format(Date.Now, ResourceStrings.GetString(82439080))
             fileDate = Format(Date.Now, ResourceStrings.GetString(82413824))
@@ -117,7 +117,7 @@ Partial Public Class GetData
                 ' supply name, part number, capacity, kind, level and colour. The black line
                 ' carries totalCount in the counter field.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & serialNumber & ResourceStrings.GetString(82438990) & totalCount & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & partNumber & ResourceStrings.GetString(82438990) & capacity & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                ' The same values go to SaveSupplyData, with fileDate in place of readDate.
+                ' The same values go to SaveSupplyLevel, with fileDate in place of readDate.
                 SaveSupplyLevel(_deviceName, _deviceSerial, fileDate, model, manufacturer, serialNumber, _dh.Toner, _dh.Color_Black, supplyName, totalCount, _dh.Spl_Serial_Doc, supplyLevel)
 
                 supplyName = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82351621))
