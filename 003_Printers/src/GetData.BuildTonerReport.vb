@@ -151,7 +151,7 @@ Partial Public Class GetData
 #Region " GetSnmpInfo "
 
     ''' <summary>
-    ''' Minimal poll: model and one total counter, then supply counters through ReadSupplyCounters.
+    ''' Minimal poll: model and one total counter, then supply counters through WriteXMLData.
     ''' The identity fields passed to SaveInventoryReport are left empty.
     ''' </summary>
     Private Sub BuildBasicReport(ByVal ip As String, ByVal community As String, ByVal version As String)

@@ -260,7 +260,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' A counters-only collector. It reads no status, description, location or contact, and it
-    ''' stores counts through StorePageCounts rather than per-supply readings.
+    ''' stores counts through WriteXMLData rather than per-supply readings.
     ''' </summary>
     Private Sub CollectPageCounts(host As String, community As String, snmpVersion As String)
         Try

@@ -110,7 +110,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82380222) & amareColor)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82380196) & OutrosSaturColor)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82437485) & magenBlack)
-            ' ManageTonerLevels receives the derived saturCino, so it sees the subtraction
+            ' WriteXMLData receives the derived saturCino, so it sees the subtraction
             ' result rather than a device value.
             WriteXMLData(deviceIp, community, versionText, objVBSub, objOID, saturColor, saturCino)
 

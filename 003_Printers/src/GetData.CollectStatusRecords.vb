@@ -349,7 +349,7 @@ Partial Public Class GetData
                 _deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strCreatedAt &
                 ResourceStrings.GetString(82438990) & strPrinterSerial & ResourceStrings.GetString(82437485) & intLastCounter)
 
-            ' MakeDeltaCSVData receives only the total and the first delta. The second and last
+            ' WriteXMLData receives only the total and the first delta. The second and last
             ' counters appear only in the report lines.
             WriteXMLData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
 

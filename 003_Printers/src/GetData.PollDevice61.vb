@@ -174,7 +174,7 @@ Partial Public Class GetData
                     'Call info de página
                     WriteXMLData(ip, community, versao, Contador_Paginas, Contador_Paginas2, modelo, swing)
 
-                    ' Sensors are read only after GetInfoCountPaper returns; an exception there
+                    ' Sensors are read only after WriteXMLData returns; an exception there
                     ' skips them and the toner total.
                     Dim batatas = CInt(PB_Sensor_V(1).Trim())
                     _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & SI_Data & ResourceStrings.GetString(82438990) & swing & ResourceStrings.GetString(82437538) & batatas)

@@ -162,7 +162,7 @@ Partial Public Class GetData
                 webResult2 = Web_Request(ResourceStrings.GetString(82381403) + hostAddress + ResourceStrings.GetString(82405877), ResourceStrings.GetString(82405230)).ToString().Split(New Char() {ControlChars.Cr})
                 webResult3 = Web_Request(ResourceStrings.GetString(82381403) + hostAddress + ResourceStrings.GetString(82405877), ResourceStrings.GetString(82404391)).ToString().Split(New Char() {ControlChars.Cr})
                 ' From here totalCounter holds the web total instead of the SNMP value already
-                ' written to the first report line. Supply lines, events and ProcessWebCounters
+                ' written to the first report line. Supply lines, events and WriteXMLData
                 ' use whichever value was current when this block stopped.
                 totalCounter = CInt(webResult3(1))
                 ' Colour is the sum of two web counters and mono is the remainder, e.g. total
@@ -195,7 +195,7 @@ Partial Public Class GetData
             End Try
 
             ' Zero colour, from a failed web block or from counters that read zero, skips
-            ' ProcessWebCounters and only logs.
+            ' WriteXMLData and only logs.
             If colorCounter > 0 Then
                 WriteXMLData(hostAddress, community, versionCode, colorCounter, totalCounter, description, serial)
             Else

@@ -111,7 +111,7 @@ Partial Public Class GetData
             udtTotalImpBranco = QueryValueInt(udtHost, udtString, udtSnmpVerStr, ResourceStrings.GetString(82388094))
             ' The front count is derived, not read: 1500 total and 200 blank give 1300. Nothing
             ' clamps the result, so a blank count above the total gives a negative number in the
-            ' report and in gravaDadosImpressoraMono.
+            ' report and in WriteXMLData.
             udtTotalImpFrente = udtTotalImp - udtTotalImpBranco
 
             udtTonerMaxPrt = QueryValueInt(udtHost, udtString, udtSnmpVerStr, ResourceStrings.GetString(82388052))

@@ -283,7 +283,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Builds its own request for the model instead of using QueryValueText, reads a different
-    ''' set of counter keys, and hands the totals to RecordPageCounters. It takes no supply
+    ''' set of counter keys, and hands the totals to WriteXMLData. It takes no supply
     ''' readings.
     ''' </summary>
     Private Sub ReadPrinterCounters(ByVal DeviceAddress As String, ByVal strComunidade As String, ByVal strVersao As String)
@@ -354,7 +354,7 @@ Partial Public Class GetData
             intTotal = QueryValueInt(DeviceAddress, strComunidade, strVersao, ResourceStrings.GetString(82387596))
             intParcial = QueryValueInt(DeviceAddress, strComunidade, strVersao, ResourceStrings.GetString(82388094))
             ' Worked example: a total of 8000 and a partial of 7400 give 600. This difference
-            ' is also passed to RecordPageCounters.
+            ' is also passed to WriteXMLData.
             intDiferenca = intTotal - intParcial
             intContadorA = QueryValueInt(DeviceAddress, strComunidade, strVersao, ResourceStrings.GetString(82388052))
             intContadorB = QueryValueInt(DeviceAddress, strComunidade, strVersao, ResourceStrings.GetString(82387831))
