@@ -138,7 +138,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(ip, comunnity, versao, VbSerial, _deviceName, _deviceSerial, counter)
 
             ' Storage failures are logged to _errorLog and end the poll normally. If
-            ' WriteXMLData throws, RecordDeviceData does not run.
+            ' WriteXMLData throws, SaveInventoryReport does not run.
             Try
 
                 WriteXMLData(ip, comunnity, versao, deviceType, VbModel, VbSerial, dataHora)

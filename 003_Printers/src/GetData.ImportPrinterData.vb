@@ -47,7 +47,7 @@ Partial Public Class GetData
             Dim tmpPrinterAssetTag As String
             Dim tmpPrinterSectorTag As String
             Dim tmpPrinterMonoCount As Integer
-            ' These two values are fixed resource texts handed to ADDPrinter. They are not read
+            ' These two values are fixed resource texts handed to SaveInventoryReport. They are not read
             ' from the device.
             Dim tmpPrinterColor As String = ResourceStrings.GetString(82443000)
             Dim tmpPrinterBW As String = ResourceStrings.GetString(82439333)
@@ -212,11 +212,11 @@ Partial Public Class GetData
 
             ' Alerts and events are gathered even when the consumable block failed. An
             ' SnmpException raised here goes to the outer handler and skips WriteXMLData and
-            ' ADDPrinter below.
+            ' SaveInventoryReport below.
             Eventos = _deviceEvents.GetDeviceAlerts(IP, Comunidade, snmpversion, tmpDeviceDescription, _deviceName, _deviceSerial, tmpPrinterPageCount)
 
             Try
-                ' WriteXMLData runs first, so if it throws, ADDPrinter is not called for this
+                ' WriteXMLData runs first, so if it throws, SaveInventoryReport is not called for this
                 ' reading. A failure in either one logs the same message, and unlike the other
                 ' handlers this entry carries no IP.
                 WriteXMLData(IP, Comunidade, snmpversion, tmpPrinterOID, tmpDeviceListDescription, tmpDeviceDescription, tmpDataHora)
@@ -427,7 +427,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(IP, Comunidade, snmpversion, tmpDeviceDescription, _deviceName, _deviceSerial, tmpPrinterPageCount)
 
             Try
-                ' As above, a failure in WriteXMLData means ADDPrinter is skipped, and the entry
+                ' As above, a failure in WriteXMLData means SaveInventoryReport is skipped, and the entry
                 ' is logged without the IP.
                 WriteXMLData(IP, Comunidade, snmpversion, tmpPrinterOID, tmpDeviceListDescription, tmpDeviceDescription, tmpDataHora)
                 SaveInventoryReport(_deviceName, _deviceSerial, tmpDataHora, tmpPrinterOID, tmpDeviceListDescription, tmpDeviceDescription, tmpPrinterModel, tmpPrinterSerial, tmpPrinterStatus, tmpPrinterAssetTag, tmpPrinterSectorTag, IP, tmpPrinterModelOID, tmpPrinterColor, tmpPrinterBW)
