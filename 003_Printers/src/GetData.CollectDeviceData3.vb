@@ -42,7 +42,7 @@ Partial Public Class GetData
             Dim Printer_location As String = QueryValueText(mib, target, community, ResourceStrings.GetString(82439279))
             Dim Printer_name As String = QueryValueText(mib, target, community, ResourceStrings.GetString(82439233))
             Dim short_date_time_record As String = QueryValueText(mib, target, community, ResourceStrings.GetString(82442456))
-            ' Both stay empty and reach dm as empty strings.
+            ' Both stay empty and reach SaveInventoryReport as empty strings.
             NumeroSerie = String.Empty
             ModeloImpressora = String.Empty
 
@@ -126,7 +126,7 @@ Partial Public Class GetData
             PollSnmpDevice(mib, target, community, Dat_Now, total_imp_A4_simplex, total_imp_A4_duplex, ResourceStrings.GetString(82436107), ResourceStrings.GetString(82436551),
                                                ResourceStrings.GetString(82436508), ResourceStrings.GetString(82436577), _dh.ADF_Kit, _dh.Color_Na, Date_Time_Record, modo_impressao2, _deviceSerial, group)
 
-            ' Failures in XML writing or in dm are logged here and do not stop the alert and event
+            ' Failures in XML writing or in SaveInventoryReport are logged here and do not stop the alert and event
             ' reads that follow.
             Try
                 WriteXMLData(mib, target, community, modo_impressao2, Date_Time_Record, group, Hor_Now)

@@ -186,7 +186,7 @@ Partial Public Class GetData
                 supplyLevel = CInt(result.Pdu.VbList(10).Value.ToString)
                 colorName = _dh.Color_Black
 
-                ' dl runs before the detail line is added. If dl throws, no detail line is
+                ' SaveSupplyLevel runs before the detail line is added. If SaveSupplyLevel throws, no detail line is
                 ' written.
                 Call SaveSupplyLevel(_deviceName, _deviceSerial, timeText, deviceInfo, deviceLabel, deviceId, tonerName, colorName, supplyValue, pageCount, serialDoc, supplyLevel)
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + dateText + ResourceStrings.GetString(82438990) + deviceId + ResourceStrings.GetString(82438990) + CStr(pageCount) + ResourceStrings.GetString(82438990) + supplyValue + ResourceStrings.GetString(82438990) + serialDoc + ResourceStrings.GetString(82438990) + emptyText + ResourceStrings.GetString(82438990) + tonerName + ResourceStrings.GetString(82438990) + CStr(supplyLevel) + ResourceStrings.GetString(82438990) + colorName)
@@ -206,7 +206,7 @@ Partial Public Class GetData
 
             Try
 
-                ' WriteXMLData runs first. If it throws, dm is skipped for this poll.
+                ' WriteXMLData runs first. If it throws, SaveInventoryReport is skipped for this poll.
                 Call WriteXMLData(hostAddress, community, versionName, deviceLabel, deviceInfo, deviceId, dateText)
                 Call SaveInventoryReport(_deviceName, _deviceSerial, dateText, deviceLabel, deviceInfo, deviceId, value5, value2, statusText, hexValue6, hexValue7, hostAddress, value1, fixedValue1, fixedValue2)
 

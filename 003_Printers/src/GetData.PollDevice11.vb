@@ -47,7 +47,7 @@ Partial Public Class GetData
 
             ' Datahora and DataMedicao format the clock in two different ways from two separate
             ' reads of DateTime.Now. Datahora goes into the report, detail and XML data, and
-            ' DataMedicao goes only to dl.
+            ' DataMedicao goes only to SaveSupplyLevel.
             Datahora = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             DataMedicao = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -136,7 +136,7 @@ Partial Public Class GetData
 
 
             ' A value that matches none of the cases leaves TonerKit as String.Empty, and that
-            ' empty string is what dm receives.
+            ' empty string is what SaveInventoryReport receives.
             Select Case oid.Pdu.VbList(3).Value.ToString
                 Case ResourceStrings.GetString(82437027)
                     TonerKit = ResourceStrings.GetString(82436987)
@@ -294,7 +294,7 @@ Partial Public Class GetData
             End If
 
             ' All four cartridges share one Try, so the first failure stops the remaining colours.
-            ' The detail lines and dl calls already made for earlier colours are kept.
+            ' The detail lines and SaveSupplyLevel calls already made for earlier colours are kept.
             Try
 
                 'Toner Cyan
@@ -364,7 +364,7 @@ Partial Public Class GetData
             ' succeeded.
             Eventos = _deviceEvents.GetDeviceAlerts(ipz, comunity, versao, NroSerie, _deviceName, _deviceSerial, Total_O)
 
-            ' The XML write and dm share one Try, so a failure in WriteXMLData also skips dm. The
+            ' The XML write and SaveInventoryReport share one Try, so a failure in WriteXMLData also skips SaveInventoryReport. The
             ' report lines already built are left in place.
             Try
 

@@ -29,7 +29,7 @@ Partial Public Class GetData
             _aparam = New AgentParameters(_octets)
             ' Variável de retorno da informação do equipamento
             Dim _AssetID As String = ResourceStrings.GetString(82443000)
-            ' The asset and serial IDs are fixed resource values passed straight to dm.
+            ' The asset and serial IDs are fixed resource values passed straight to SaveInventoryReport.
             Dim _SerialID As String = ResourceStrings.GetString(82437233)
             ' Data-Hora da coleta da informação da leitura
             Dim VarDataHora As String = Format(Date.Now, ResourceStrings.GetString(82439080))
@@ -183,7 +183,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(_Address, _Community, _Snmpversion)
             ' Events use the model, name, serial and current capacity read in this same poll.
             Eventos = _deviceEvents.GetDeviceAlerts(_Address, _Community, _Snmpversion, _Model, _deviceName, _deviceSerial, _TonerCurrentCapacityInt)
-            ' If WriteXMLData throws, dm is skipped for this poll and only the log entry remains.
+            ' If WriteXMLData throws, SaveInventoryReport is skipped for this poll and only the log entry remains.
             Try
                 ' Criação do Arquivo XML
                 WriteXMLData(_Address, _Community, _Snmpversion, _Marca, _SerialNumberPrinter, _Model, VarDataHora)

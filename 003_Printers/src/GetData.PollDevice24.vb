@@ -45,7 +45,7 @@ Partial Public Class GetData
             '###############################################################################################
             timestamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             ' timestamp goes into the text lines and the managed-document record, while dateText
-            ' is used only by the dl calls.
+            ' is used only by the SaveSupplyLevel calls.
             dateText = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             '###############################################################################################
             _reportLines.Clear()
@@ -111,7 +111,7 @@ Partial Public Class GetData
             statusText = String.Empty
             statusCode = QueryValueText(host, community, version, ResourceStrings.GetString(82442432))
             ' An unmatched or empty status code leaves statusText empty, and that empty value is
-            ' what dm receives.
+            ' what SaveInventoryReport receives.
             Select Case statusCode
                 Case ResourceStrings.GetString(82437027)
                     statusText = ResourceStrings.GetString(82436987)
@@ -127,7 +127,7 @@ Partial Public Class GetData
             '###########################################################################
             hostName = QueryValueText(host, community, version, ResourceStrings.GetString(82331539))
             Dim printerIp As String = QueryValueText(host, community, version, ResourceStrings.GetString(82331496))
-            ' The separator string is removed so the counter reaches dm as one unbroken value.
+            ' The separator string is removed so the counter reaches SaveInventoryReport as one unbroken value.
             Dim printCounter As String = QueryValueText(host, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty)
             Dim copyCounter As String = QueryValueText(host, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty)
             totalPages = QueryValueInt(host, community, version, ResourceStrings.GetString(82439498))
@@ -229,7 +229,7 @@ Partial Public Class GetData
             '#####################################################################################################
             'Gravando o XML de documentos gerenciados
             Try
-                ' Both writes share one handler, so a failure in WriteXMLData also skips dm.
+                ' Both writes share one handler, so a failure in WriteXMLData also skips SaveInventoryReport.
                 WriteXMLData(host, community, version, deviceType, deviceDescription, hostName, timestamp)
                 ' printCounter and copyCounter arrive here with their separators already removed.
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, deviceType, deviceDescription, hostName, printerIp, equipmentSerial, statusText, printCounter, copyCounter, host, printerId, stationVersion, macAddress)

@@ -199,7 +199,7 @@ Partial Public Class GetData
             ' Runs whether or not the supply block failed, because that handler does not rethrow.
             Alertas = GetDeviceAlerts(ipAddress, community, snmpVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, value4, _deviceName, _deviceSerial, counter8)
-            ' WriteXMLData and dm share one handler, so if saving throws, dm is not called.
+            ' WriteXMLData and SaveInventoryReport share one handler, so if saving throws, SaveInventoryReport is not called.
             Try
                 WriteXMLData(ipAddress, community, snmpVersion, sourceText, value0, value4, reportDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, reportDate, sourceText, value0, value4, emptyText, value2, statusText, hexValue6, hexValue7, ipAddress, value1, extraText1, extraText2)

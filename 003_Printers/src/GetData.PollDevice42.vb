@@ -8,7 +8,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Sends one SNMP Get to the printer and records report lines and per-supply detail lines. It
-    ''' then writes the XML sample, passes the values to dm, and fills Alertas and Eventos. Only
+    ''' then writes the XML sample, passes the values to SaveInventoryReport, and fills Alertas and Eventos. Only
     ''' SnmpException is logged here; other exceptions reach the caller.
     ''' </summary>
     Private Sub PollDevice42(ByVal hostIp As String, ByVal community As String, ByVal versionText As String, ByVal flag As Boolean)
@@ -26,12 +26,12 @@ Partial Public Class GetData
             Dim displayTime, versionKey As String
             Dim communityString As New OctetString(community)
             agentParams = New AgentParameters(communityString)
-            ' Both code lists are passed to dm unchanged.
+            ' Both code lists are passed to SaveInventoryReport unchanged.
             Dim codeList1 As String = "113,119,107,108"
             Dim codeList2 As String = "40,2,2,2,73,4,6,18,14,16"
 
-            ' timestamp feeds the report lines, detail lines, XML and dm. displayTime is used only
-            ' for dl.
+            ' timestamp feeds the report lines, detail lines, XML and SaveInventoryReport. displayTime is used only
+            ' for SaveSupplyLevel.
             timestamp = Format(Date.Now, "yyyy-MM-dd HH:mm")
             displayTime = Format(Date.Now, "dd/MM/yyyy HH:mm")
             ' Report lines are cleared at the start of each poll, so they hold only this sample.
@@ -107,7 +107,7 @@ Partial Public Class GetData
             Dim count11 As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 11), ResourceStrings.GetString(82414521), CallType.Get).ToString)
             Dim count12 As Integer = CInt(CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 12), ResourceStrings.GetString(82414521), CallType.Get).ToString)
             supplyData = CallByName(CallByName(CallByName(packet, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString
-            ' baseValue is always "0" here and is passed as-is to dl, the XML writer and dm.
+            ' baseValue is always "0" here and is passed as-is to SaveSupplyLevel, the XML writer and SaveInventoryReport.
             baseValue = "0"
             ' Report line layout is name;serial;timestamp;value1;label;count. For the last two
             ' counters, the label and separators come from resource strings.
@@ -163,7 +163,7 @@ Partial Public Class GetData
             Catch
             End Try
             Try
-                ' The XML write and dm share one handler, so a failure in the XML write means dm
+                ' The XML write and SaveInventoryReport share one handler, so a failure in the XML write means SaveInventoryReport
                 ' is never called. The error is appended to _errorLog and flushed by
                 ' GravaLogError.
                 WriteXMLData(hostIp, community, versionText, baseValue, value0, value1, timestamp)

@@ -170,7 +170,7 @@ Partial Public Class GetData
             SamsungDirectAccounting(name.Trim(), firstValue.Trim(), serial, ipAddress, connectionLabel)
             _logger.TraceLog(ResourceStrings.GetString(82406824), ResourceStrings.GetString(82407026))
             ' This starts as empty so that a mode matching none of the cases below still leaves a
-            ' defined value for dm.
+            ' defined value for SaveInventoryReport.
             colorMode = String.Empty
             Select Case CallByName(CallByName(CallByName(result, ResourceStrings.GetString(82414544), CallType.Get),
                 ResourceStrings.GetString(82414538), CallType.Get, 4),
@@ -225,7 +225,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82406824), ResourceStrings.GetString(82407283))
 
             ' A failure here is only logged. If the toner step succeeds and the fuser step fails,
-            ' the toner detail line and its dl record are already stored.
+            ' the toner detail line and its SaveSupplyLevel record are already stored.
             Try
                 ' The supply description must contain "@" after the replacement. Otherwise
                 ' tonerParts(1) throws and no toner or fuser data is stored.
@@ -272,7 +272,7 @@ Partial Public Class GetData
             ' above.
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, version, name, _deviceName, _deviceSerial, clicks)
             _logger.TraceLog(ResourceStrings.GetString(82406824), ResourceStrings.GetString(82407212))
-            ' WriteXMLData and dm share one handler, so dm is skipped when WriteXMLData throws.
+            ' WriteXMLData and SaveInventoryReport share one handler, so SaveInventoryReport is skipped when WriteXMLData throws.
             ' Either failure is only logged.
             Try
                 WriteXMLData(ipAddress, community, version, namePrinter, firstValue, name, timeStamp)

@@ -249,7 +249,7 @@ Partial Public Class GetData
 
             Try
 
-                ' Both run in one Try, so a failure in WriteXMLData also skips dm.
+                ' Both run in one Try, so a failure in WriteXMLData also skips SaveInventoryReport.
                 WriteXMLData(address, community, version, name, Endereco_MAC, contadorTotalPB, timestamp)
 
                 SaveInventoryReport(_deviceName, _deviceSerial, timestamp, name, Endereco_MAC, contadorTotalPB, addressInfo, snmpValue3, tpmKit, decodedValue7, decodedValue6, address, contadorTotalColor, reportField1, reportField2)

@@ -12,7 +12,7 @@ Partial Public Class GetData
 #Region "Private Functions"
     ''' <summary>
     ''' Reads eight values in one Get, then queries each counter and supply separately, appends the
-    ''' report lines, and passes the results to WriteXMLData and dm.
+    ''' report lines, and passes the results to WriteXMLData and SaveInventoryReport.
     ''' </summary>
     Private Sub PollDevice75(ByVal hostAddress As String, ByVal community As String, ByVal versionText As String, ByVal flag As Boolean)
         Try
@@ -44,14 +44,14 @@ Partial Public Class GetData
             Dim monoCount As Integer
             Dim extraCount As Integer
             Dim scannedCount As Integer
-            ' sourceSystem and sourceModule go unchanged as the last two arguments to dm.
+            ' sourceSystem and sourceModule go unchanged as the last two arguments to SaveInventoryReport.
             Dim sourceSystem As String = _
             "UHJpbnRlcnM="
             Dim sourceModule As String = _
             "cHJpbnRlcl9tb25pdG9yaW5n"
 
             ' Two renderings of the current time: timeStamp goes into the report lines, the XML
-            ' and dm; sqlDate goes only to the supply history calls.
+            ' and SaveInventoryReport; sqlDate goes only to the supply history calls.
             timeStamp = Format(DateTime.Now, "yyyy/MM/dd HH:mm:ss")
 
             sqlDate = Format(DateTime.Now, "yyyy-MM-dd HH:mm:ss")
@@ -112,7 +112,7 @@ Partial Public Class GetData
             ' and 7 the two messages. Adding, removing or reordering an OID shifts every read
             ' below.
             totalCounter = result.Pdu.VbList(0).Value.ToString
-            ' location is never filled in this method and reaches dm empty.
+            ' location is never filled in this method and reaches SaveInventoryReport empty.
             Dim location As String = String.Empty
             Dim model As String = result.Pdu.VbList(3).Value.ToString
             Dim serialNumber As String = result.Pdu.VbList(2).Value.ToString
@@ -128,7 +128,7 @@ Partial Public Class GetData
             statusText = String.Empty
             errorState = result.Pdu.VbList(4).Value.ToString
 
-            ' Codes outside 1 to 5 leave statusText empty, and it is passed to dm as is.
+            ' Codes outside 1 to 5 leave statusText empty, and it is passed to SaveInventoryReport as is.
             Select Case errorState
                 Case "1"
                     statusText = "other"
@@ -228,7 +228,7 @@ Partial Public Class GetData
 
             ' Grava os dados no XML
             Try
-                ' The XML is written before dm, so if WriteXMLData throws, dm is skipped for this
+                ' The XML is written before SaveInventoryReport, so if WriteXMLData throws, SaveInventoryReport is skipped for this
                 ' poll; a failure in either is logged under the same WriteXMLData heading.
                 WriteXMLData(hostAddress, community, versionText, oidAddress, totalCounter, descriptor, timeStamp)
 
@@ -261,7 +261,7 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Queries each value separately through QueryValueText, records four counter lines and toner
-    ''' histories only, then writes the XML and calls dm.
+    ''' histories only, then writes the XML and calls SaveInventoryReport.
     ''' </summary>
     Private Sub PollHomologDevice(ByVal hostAddress As String, ByVal community As String, ByVal versionText As String)
         Try
@@ -288,7 +288,7 @@ Partial Public Class GetData
             Dim serialNumber As String = QueryValueText(hostAddress, community, versionText, "oid_serialnumber")
             Dim model As String = QueryValueText(hostAddress, community, versionText, "oid_model")
             ' message1, message2 and serialNumber have commas turned into '#' before they reach
-            ' dm, and the status argument is sent empty.
+            ' SaveInventoryReport, and the status argument is sent empty.
             Dim message1 As String = HexToString(QueryValueText(hostAddress, community, versionText, ResourceStrings.GetString(82436163)).Replace(vbTab, String.Empty))
             Dim message2 As String = HexToString(QueryValueText(hostAddress, community, versionText, ResourceStrings.GetString(82436187)).Replace(vbTab, String.Empty))
 

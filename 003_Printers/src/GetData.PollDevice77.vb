@@ -43,7 +43,7 @@ Partial Public Class GetData
             Dim extraText1 As String = ResourceStrings.GetString(82439336)
             Dim extraText2 As String = ResourceStrings.GetString(82437233)
             timeStamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))
-            ' This date format differs from timeStamp and is used only for the dl call.
+            ' This date format differs from timeStamp and is used only for the SaveSupplyLevel call.
             Dim dateText As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             ' Both lists are cleared on every call, so they hold only this device's results. A
             ' caller must read them before polling the next device.
@@ -189,7 +189,7 @@ Partial Public Class GetData
             Try
 
                 ' Positions 9 and 10 hold the single supply reading. If either read fails, both
-                ' the detail line and dl are skipped, but alerts and the XML step still run.
+                ' the detail line and SaveSupplyLevel are skipped, but alerts and the XML step still run.
                 supplyValue = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 9), ResourceStrings.GetString(82414521), CallType.Get).ToString()
 
 
@@ -224,7 +224,7 @@ Partial Public Class GetData
 
             Try
 
-                ' WriteXMLData runs first, so if it throws, dm is not called and the shared
+                ' WriteXMLData runs first, so if it throws, SaveInventoryReport is not called and the shared
                 ' handler logs the error.
                 WriteXMLData(address, community, version, fixedText, firstValue, macAddress, timeStamp)
 

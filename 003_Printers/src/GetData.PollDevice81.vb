@@ -20,7 +20,7 @@ Partial Public Class GetData
 			Dim firstLabel As String = ResourceStrings.GetString(82443000)
 			Dim secondLabel As String = ResourceStrings.GetString(82439333)
 			' timeStamp goes into the report, detail and XML output. dateStamp is only passed
-			' to dl.
+			' to SaveSupplyLevel.
 			Dim timeStamp As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
 			Dim dateStamp As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 			' The lists are cleared at the start of each poll so that lines from a previous
@@ -176,7 +176,7 @@ Partial Public Class GetData
 			Alertas = GetDeviceAlerts(hostAddress, community, version)
 			Eventos = _deviceEvents.GetDeviceAlerts(hostAddress, community, version, model, _deviceName, _deviceSerial, pageCounter)
 
-			' WriteXMLData and dm share one handler. If WriteXMLData throws, dm is skipped for
+			' WriteXMLData and SaveInventoryReport share one handler. If WriteXMLData throws, SaveInventoryReport is skipped for
 			' this device.
 			Try
 				WriteXMLData(hostAddress, community, version, notAvailable, descriptionText, model, timeStamp)

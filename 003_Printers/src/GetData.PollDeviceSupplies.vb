@@ -192,7 +192,7 @@ Partial Public Class [GetData]
                 supplyDescription = String.Empty
                 ' The detail line carries totalCounter for every colour.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & captureDate & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82438990) & totalCounter & ResourceStrings.GetString(82438990) & supplyName & ResourceStrings.GetString(82438990) & serialDoc & ResourceStrings.GetString(82438990) & supplyDescription & ResourceStrings.GetString(82438990) & supplyKind & ResourceStrings.GetString(82438990) & supplyLevel & ResourceStrings.GetString(82438990) & supplyColor)
-                ' dl gets totalCounter for black. The three colour calls below pass colorCounter
+                ' SaveSupplyLevel gets totalCounter for black. The three colour calls below pass colorCounter
                 ' instead.
                 SaveSupplyLevel(_deviceName, _deviceSerial, registerDate, deviceDescription, modelText, deviceId, _dh.Ink_Cartridge, _dh.Color_Black, supplyName, totalCounter, serialDoc, supplyLevel)
 
@@ -238,7 +238,7 @@ Partial Public Class [GetData]
             Eventos = _deviceEvents.GetDeviceAlerts(deviceAddress, community, versionName, deviceId, _deviceName, _deviceSerial, totalCounter)
 
             Try
-                ' If the XML write throws, dm is skipped for this device.
+                ' If the XML write throws, SaveInventoryReport is skipped for this device.
                 WriteXMLData(deviceAddress, community, versionName, modelText, deviceDescription, deviceId, captureDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, captureDate, modelText, deviceDescription, deviceId, valueText5, valueText2, supplyType, hexText6, hexText7, deviceAddress, valueText1, clientCode, printerCode)
             Catch ex As Exception

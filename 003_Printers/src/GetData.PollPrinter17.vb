@@ -31,11 +31,11 @@ Partial Public Class GetData
             ' Define SNMP agent parameters class
             agentParams = New AgentParameters(communityString)
 
-            ' These two values are only passed on to dm.
+            ' These two values are only passed on to SaveInventoryReport.
             Dim modelPrefix As String = ResourceStrings.GetString(82439336)
             Dim oidPrefix As String = ResourceStrings.GetString(82437233)
-            ' The same moment in two formats: dateStamp goes into the report lines and dm, and
-            ' timestamp goes to dl.
+            ' The same moment in two formats: dateStamp goes into the report lines and SaveInventoryReport, and
+            ' timestamp goes to SaveSupplyLevel.
             dateStamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim timestamp As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 

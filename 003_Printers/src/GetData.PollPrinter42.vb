@@ -103,8 +103,8 @@ Partial Public Class GetData
 
             obj_descricao = packet.pdu.VbList(0).Value.ToString
 
-            ' The model is not read from the device. This fixed text is what dl, WriteXMLData and
-            ' dm receive.
+            ' The model is not read from the device. This fixed text is what SaveSupplyLevel, WriteXMLData and
+            ' SaveInventoryReport receive.
             obj_modelo = "Not Available"
             obj_endereco_ip = packet.pdu.VbList(1).Value.ToString
             obj_macadress = packet.pdu.VbList(2).Value.ToString
@@ -194,7 +194,7 @@ Partial Public Class GetData
 
             Try
 
-                ' WriteXMLData runs before dm, so if WriteXMLData throws, dm is skipped for this
+                ' WriteXMLData runs before SaveInventoryReport, so if WriteXMLData throws, SaveInventoryReport is skipped for this
                 ' poll.
                 WriteXMLData(ip, comunity, pversion, obj_modelo, obj_descricao, obj_numero_serie, data_atual)
                 SaveInventoryReport(_deviceName, _deviceSerial, data_atual, obj_modelo, obj_descricao, obj_numero_serie, obj_funcionalidade, obj_macadress, DescricaoPrioridade,

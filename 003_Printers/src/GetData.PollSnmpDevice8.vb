@@ -82,7 +82,7 @@ Partial Public Class GetData
             Finally
                 target.Close()
             End Try
-            ' This holds the same OID text as secondOid. Both are passed separately to dm.
+            ' This holds the same OID text as secondOid. Both are passed separately to SaveInventoryReport.
             Dim statusDescription As String = "1.3.6.1.4.1.18334.1.1.1.5.7.2.2.1.5.1.1.14.2.1.3"
             ' The VbList indexes follow the order of the Adds above (0 is ...14.1.1.11, 1 is .12,
             ' 3 is .15, 7 is .8), so reordering, inserting or removing an Add changes which value

@@ -5,7 +5,7 @@ Partial Public Class GetData
 #Region "HP Laser Jet XPTO"
 
     ''' <summary>
-    ''' Polls one printer in a single SNMP Get and writes report lines, one detail line and one dl
+    ''' Polls one printer in a single SNMP Get and writes report lines, one detail line and one SaveSupplyLevel
     ''' record per toner colour, then alerts, events and the saved data. Only SnmpException is
     ''' caught at this level; any other exception outside the inner Try blocks leaves the method.
     ''' </summary>
@@ -169,7 +169,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & timeStamp & vbTab & executableName & vbTab & "Memoria Livre: " & freeMemory)
             _reportLines.Add(_deviceName & vbTab & _deviceSerial & vbTab & timeStamp & vbTab & executableName & vbTab & "Descricao do Dispositivo: " & memorySize)
             ' A failure here, such as a missing entry or a non-numeric level in CInt, skips the
-            ' remaining colours. Colours already written stay in _detailLines and dl.
+            ' remaining colours. Colours already written stay in _detailLines and SaveSupplyLevel.
             Try
                 '' Toner Ciano
                 supplyValue = result.Pdu.VbList(12).Value.ToString

@@ -25,7 +25,7 @@ Partial Public Class GetData
             Dim communityName As New SnmpSharpNet.OctetString(community)
             Dim agentParams As New SnmpSharpNet.AgentParameters(communityName)
 
-            ' The same pair is passed to dm from both methods, so keep the two copies in sync.
+            ' The same pair is passed to SaveInventoryReport from both methods, so keep the two copies in sync.
             Dim primaryGuid As String = "{b28635e6-fdd2-40bd-b418-615ba27d8b89}"
             Dim secondaryGuid As String = "{b3b787ec-c006-4691-80a8-c8bdfff39426}"
             ' One timestamp is taken per poll so that every line written in this call carries the

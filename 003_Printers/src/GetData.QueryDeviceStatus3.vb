@@ -33,8 +33,8 @@ Partial Public Class GetData
             Dim tonerSerial, tonerText, tonerName, tonerColor, drumSerial, drumText, drumName, drumColor As String
             Dim extraValue1 As String = ResourceStrings.GetString(82439336)
             Dim extraValue2 As String = ResourceStrings.GetString(82437233)
-            ' Two formats of the same moment: dateText goes into the report lines and dm,
-            ' dateStamp into dl.
+            ' Two formats of the same moment: dateText goes into the report lines and SaveInventoryReport,
+            ' dateStamp into SaveSupplyLevel.
             dateText = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             dateStamp = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             ' Both lists are cleared per call, so they only hold this device's lines. The caller
@@ -220,8 +220,8 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82390642) & CStr(counter1))
 
             ' A failure in the toner block is swallowed, and the drum block and the rest still
-            ' run. The detail line is added before dl, so if dl throws, the line stays in the list
-            ' without its dl record.
+            ' run. The detail line is added before SaveSupplyLevel, so if SaveSupplyLevel throws, the line stays in the list
+            ' without its SaveSupplyLevel record.
             Try
                 tonerSerial = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82545762))
                 tonerText = String.Empty
@@ -235,7 +235,7 @@ Partial Public Class GetData
                     tonerLevel = 1
                 End If
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82438990) & CStr(totalCounter) & ResourceStrings.GetString(82438990) & tonerSerial & ResourceStrings.GetString(82438990) & tonerText & ResourceStrings.GetString(82438990) & tonerExtra & ResourceStrings.GetString(82438990) & tonerName & ResourceStrings.GetString(82438990) & CStr(tonerLevel) & ResourceStrings.GetString(82438990) & tonerColor)
-                ' dl takes its arguments in a different order from the detail line, with dateStamp
+                ' SaveSupplyLevel takes its arguments in a different order from the detail line, with dateStamp
                 ' rather than dateText.
                 SaveSupplyLevel(_deviceName, _deviceSerial, dateStamp, sourceName, sourceType, model, tonerName, tonerColor, tonerSerial, totalCounter, tonerText, tonerLevel)
             Catch ex As Exception
@@ -262,7 +262,7 @@ Partial Public Class GetData
             Alertas = GetDeviceAlerts(ipAddress, community, snmpVersion)
             Eventos = _deviceEvents.GetDeviceAlerts(ipAddress, community, snmpVersion, model, _deviceName, _deviceSerial, totalCounter)
 
-            ' WriteXMLData and dm share one Try, so if the XML write throws, dm is skipped and
+            ' WriteXMLData and SaveInventoryReport share one Try, so if the XML write throws, SaveInventoryReport is skipped and
             ' only the message is logged.
             Try
                 WriteXMLData(ipAddress, community, snmpVersion, sourceType, sourceName, model, dateText)

@@ -200,7 +200,7 @@ Partial Public Class GetData
 
             Try
 
-                ' Both calls share one Try, so if the XML write throws, dm is skipped.
+                ' Both calls share one Try, so if the XML write throws, SaveInventoryReport is skipped.
                 WriteXMLData(ipImpressora, comunidade, versao, value0Parts(0), value0, value4, dateTimeText)
                 SaveInventoryReport(_deviceName, _deviceSerial, dateTimeText, value0Parts(0), value0, value4, text5, value2, statusText, text7, text6, ipImpressora, value1, defaultText1, defaultText2)
             Catch ex As Exception

@@ -9,14 +9,14 @@ Partial Public Class GetData
 
         ' Queries one printer and produces thirteen readings: four toner, four drum, four
         ' developer and one waste toner. Each reading becomes one line in _detailLines and is
-        ' passed to dl.
+        ' passed to SaveSupplyLevel.
         _logger.TraceLog(Ip_printer, ResourceStrings.GetString(82345601))
 
         Dim Toner_Info As String
         Dim Toner_Level_Value As Integer
         Dim Snmp_Result As Object
         Dim Toner_Model, Toner_Description, Toner_Type, Toner_Color As String
-        ' Read once, so every reading from this query is passed to dl with the same value.
+        ' Read once, so every reading from this query is passed to SaveSupplyLevel with the same value.
         Dim Probe_Ip As String = ResourceStrings.GetString(82433345)
 
         Try
@@ -35,7 +35,7 @@ Partial Public Class GetData
             Query_Get_Info = New AgentParameters(Ip_Addr)
             ' Both formats are taken once, before the request, so all thirteen readings share one
             ' timestamp even if the query is slow. Date_Sys goes into the detail lines and
-            ' Date_info goes to dl.
+            ' Date_info goes to SaveSupplyLevel.
             Date_Sys = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Date_info = Format(DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -127,7 +127,7 @@ Partial Public Class GetData
                 Toner_Description = String.Empty
                 Toner_Type = _dh.Toner
                 ' CInt throws on text that is not numeric. That stops this reading and all later
-                ' ones, and the rows already added and passed to dl remain.
+                ' ones, and the rows already added and passed to SaveSupplyLevel remain.
                 Toner_Level_Value = CInt(CallByName(CallByName(CallByName(Snmp_Result, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 20), ResourceStrings.GetString(82414521), CallType.Get).ToString())
                 Toner_Color = _dh.Color_Cyan
                 ' Eleven fields are joined by ten copies of the same separator, in this order:
@@ -136,7 +136,7 @@ Partial Public Class GetData
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Date_Sys & ResourceStrings.GetString(82438990) & Printer_input & ResourceStrings.GetString(82438990) & Serial_Ordem & ResourceStrings.GetString(82438990) &
                                  Toner_Info & ResourceStrings.GetString(82438990) & Toner_Model & ResourceStrings.GetString(82438990) & Toner_Description & ResourceStrings.GetString(82438990) & Toner_Type & ResourceStrings.GetString(82438990) &
                                  Toner_Level_Value & ResourceStrings.GetString(82438990) & Toner_Color)
-                ' dl takes Date_info rather than Date_Sys, plus the input and probe addresses that
+                ' SaveSupplyLevel takes Date_info rather than Date_Sys, plus the input and probe addresses that
                 ' the detail line does not carry.
                 SaveSupplyLevel(_deviceName, _deviceSerial, Date_info, Ip_prt_input, Probe_Ip, Printer_input, _dh.Toner, _dh.Color_Cyan, Toner_Info, Serial_Versao, CStr(_dh.Spl_Serial_Doc), Toner_Level_Value)
 

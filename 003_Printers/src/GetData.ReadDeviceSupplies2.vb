@@ -9,7 +9,7 @@ Partial Public Class GetData
     ''' <summary>
     ''' Reads description, counters and supply entries in one Get, then queries each supply
     ''' separately. It fills _reportLines and _detailLines, sets Alertas and Eventos, and writes XML
-    ''' and dm. Only SnmpException is caught at this level.
+    ''' and SaveInventoryReport. Only SnmpException is caught at this level.
     ''' </summary>
     Private Sub ReadDeviceSupplies2(ByVal deviceIp As String, ByVal community As String, ByVal snmpVersion As String, ByVal _
         flag As Boolean)
@@ -105,8 +105,8 @@ Partial Public Class GetData
 
             Dim agentSysDescrValue As String = result.Pdu.VbList(0).Value.ToString
 
-            ' The uptime read from VbList(1) goes into input1. The uptime argument passed to dl,
-            ' WriteXMLData and dm is always "0".
+            ' The uptime read from VbList(1) goes into input1. The uptime argument passed to SaveSupplyLevel,
+            ' WriteXMLData and SaveInventoryReport is always "0".
             Dim agentUptimeValue As String = "0"
 
 
@@ -170,7 +170,7 @@ Partial Public Class GetData
 
 
             ' Each supply has its own Try with an empty Catch. A timeout, a bad conversion or a
-            ' zero maximum skips only that supply's detail line and dl call, and the later
+            ' zero maximum skips only that supply's detail line and SaveSupplyLevel call, and the later
             ' supplies still run.
             Try
 
@@ -211,7 +211,7 @@ Partial Public Class GetData
                 ' Spl_Max_Total, and the colour supplies carry Spl_Max_40.
                 _detailLines.Add(_deviceName & ";" & _deviceSerial & ";" & reportDate & ";" & value & ";" & Spl_Max_Total & ";" & tonerTotalInk & ";" & tonerSerialNumberDesc & ";" & tonerSlot & ";" & tonerDesc & ";" & tonerValue & ";" & tonerColor)
 
-                ' The detail line is added before dl runs, so if dl throws, the line stays in
+                ' The detail line is added before SaveSupplyLevel runs, so if SaveSupplyLevel throws, the line stays in
                 ' _detailLines even though the supply is skipped.
                 SaveSupplyLevel(_deviceName, _deviceSerial, reportDate, agentSysDescrValue, agentUptimeValue, value, tonerDesc, tonerColor, tonerTotalInk, Spl_Max_Total, tonerSerialNumberDesc, tonerValue)
 
@@ -547,14 +547,14 @@ Partial Public Class GetData
             End Try
 
             ' Alerts and events sit outside the inner Try blocks. A SnmpException here goes to the
-            ' outer Catch and skips WriteXMLData and dm, and any other exception leaves the
+            ' outer Catch and skips WriteXMLData and SaveInventoryReport, and any other exception leaves the
             ' method.
             Alertas = GetDeviceAlerts(deviceIp, community, snmpVersion)
 
             Eventos = _deviceEvents.GetDeviceAlerts(deviceIp, community, snmpVersion, value, _deviceName, _
                 _deviceSerial, Spl_Max_Total)
 
-            ' WriteXMLData runs before dm, so a failure while writing the XML also skips dm.
+            ' WriteXMLData runs before SaveInventoryReport, so a failure while writing the XML also skips SaveInventoryReport.
             ' Either failure is written to _errorLog and flushed by GravaLogError.
             Try
 

@@ -81,7 +81,7 @@ Partial Public Class GetData
             '//!< host name
             Dim hostName As String = HexToString(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' The same substring is removed before HexToString, as for hostName. Commas in the
-            ' result are swapped for '#' only when passed to dm.
+            ' result are swapped for '#' only when passed to SaveInventoryReport.
             Dim hostInfo As String = HexToString(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             '//!< ip
@@ -163,7 +163,7 @@ Partial Public Class GetData
 
             ' This inner Try covers only the XML and database writes. When either fails, the
             ' report lines, Alertas and Eventos already set are kept, and the failure is written
-            ' to _errorLog instead of being thrown. If WriteXMLData throws, dm is not called.
+            ' to _errorLog instead of being thrown. If WriteXMLData throws, SaveInventoryReport is not called.
             Try
                 ' //write xml file with device info
                 WriteXMLData(ipAddress, community, snmpVersion, sourceName, moduleName, model, timeStamp)

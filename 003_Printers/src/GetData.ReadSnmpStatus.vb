@@ -3,7 +3,7 @@ Partial Public Class GetData
     ''' <summary>
     ''' This is the full poll. One Get request reads identity and status, then separate counter
     ''' queries follow. It writes report lines, every colour of toner, drum and developer, four
-    ''' other supplies, both alert sources, the XML file and dm. Only SnmpException is caught at
+    ''' other supplies, both alert sources, the XML file and SaveInventoryReport. Only SnmpException is caught at
     ''' this level.
     ''' </summary>
     Private Sub ReadSnmpStatus(ByVal Address As String, ByVal communitystring As String, ByVal commversion As String, ByVal bPing As Boolean)
@@ -83,7 +83,7 @@ Partial Public Class GetData
             ' needs Option Strict Off, and a mistyped member fails only when executed.
             Dim IcaoV As String = CPacket.Pdu.VbList(0).Value.ToString()
 
-            ' Nothing in this method assigns ipAddress, so dm always receives an empty string
+            ' Nothing in this method assigns ipAddress, so SaveInventoryReport always receives an empty string
             ' in that slot.
             Dim ipAddress As String = String.Empty
 
@@ -105,7 +105,7 @@ Partial Public Class GetData
             Dim locationX As String = String.Empty
 
             ' If the device value matches none of the cases, locationX stays empty and is
-            ' passed to dm that way.
+            ' passed to SaveInventoryReport that way.
             Select Case CPacket.Pdu.VbList(4).Value.ToString()
 
                 Case ResourceStrings.GetString(82437027)
@@ -258,14 +258,14 @@ Partial Public Class GetData
 
             Eventos = _deviceEvents.GetDeviceAlerts(Address, communitystring, commversion, Local, _deviceName, _deviceSerial, TotalPaginas)
 
-            ' A failure in WriteXMLData or dm is logged here and does not propagate. The
+            ' A failure in WriteXMLData or SaveInventoryReport is logged here and does not propagate. The
             ' report lines and consumable calls above have already run by that point, so their
             ' output stands.
             Try
 
                 WriteXMLData(Address, communitystring, commversion, Icao1, IcaoV, Local, DataHoraData)
 
-                ' dm takes its arguments by position, and the two methods fill the same slots
+                ' SaveInventoryReport takes its arguments by position, and the two methods fill the same slots
                 ' differently. Here the 8th, 10th, 11th and 13th slots get FStateV,
                 ' DateTimeVrb, DateTimeVrboid and FIdV. ReadBasicSnmpStatus passes
                 ' DateTimeVrbe, uptime, status and DateTimeUP in those slots. ipAddress is
@@ -275,7 +275,7 @@ Partial Public Class GetData
             Catch dx As Exception
 
                 ' Each log block starts and ends with the same separator line. The header
-                ' string on the second line tells an XML or dm failure apart from an SNMP
+                ' string on the second line tells an XML or SaveInventoryReport failure apart from an SNMP
                 ' failure.
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

@@ -78,7 +78,7 @@ Partial Public Class GetData
             'TONER
             Try
                 ' Each supply has its own Try with an empty Catch. A failing query or division
-                ' skips only that supply's detail line and dl call; the other supplies, the alerts
+                ' skips only that supply's detail line and SaveSupplyLevel call; the other supplies, the alerts
                 ' and the XML still run.
                 tonerDescription = QueryValueText(host, community, deviceAddress, ResourceStrings.GetString(82442369))
                 tonerPart = String.Empty
@@ -90,10 +90,10 @@ Partial Public Class GetData
                 tonerLevel = CInt(QueryValueInt(host, community, deviceAddress, ResourceStrings.GetString(82442309)) / QueryValueInt(host, community, deviceAddress, ResourceStrings.GetString(82442339)) * 100)
                 tonerColor = _dh.Color_Black
 
-                ' The detail line is added before dl is called, so it stays in the list even when
-                ' dl throws.
+                ' The detail line is added before SaveSupplyLevel is called, so it stays in the list even when
+                ' SaveSupplyLevel throws.
                 _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & printerStatus & ResourceStrings.GetString(82438990) & pageCount & ResourceStrings.GetString(82438990) & tonerDescription & ResourceStrings.GetString(82438990) & tonerPart & ResourceStrings.GetString(82438990) & tonerExtra & ResourceStrings.GetString(82438990) & tonerType & ResourceStrings.GetString(82438990) & tonerLevel & ResourceStrings.GetString(82438990) & tonerColor)
-                ' dl gets readTime while the detail line carries readDate.
+                ' SaveSupplyLevel gets readTime while the detail line carries readDate.
                 SaveSupplyLevel(_deviceName, _deviceSerial, readTime, description, manufacturer, printerStatus, tonerType, tonerColor, tonerDescription, pageCount, tonerPart, tonerLevel)
             Catch ex As Exception
             End Try
@@ -132,7 +132,7 @@ Partial Public Class GetData
             Eventos = _deviceEvents.GetDeviceAlerts(host, community, deviceAddress, printerStatus, _deviceName, _deviceSerial, pageCount)
 
             Try
-                ' WriteXMLData and dm share one Try, so if WriteXMLData throws, dm is skipped and
+                ' WriteXMLData and SaveInventoryReport share one Try, so if WriteXMLData throws, SaveInventoryReport is skipped and
                 ' the failure goes to the error log.
                 WriteXMLData(host, community, deviceAddress, manufacturer, description, printerStatus, readDate)
                 SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, description, printerStatus, serialNumber, model, deviceState, decodedValue1, decodedValue2, host, location, extraInfo1, extraInfo2)
@@ -149,7 +149,7 @@ Partial Public Class GetData
 
         Catch snmpE As SnmpException
 
-            ' An SnmpException at this level ends the method, so no supply line, alert, XML or dm
+            ' An SnmpException at this level ends the method, so no supply line, alert, XML or SaveInventoryReport
             ' call runs after it. The host is logged along with the message.
             _errorLog.Add(ResourceStrings.GetString(82438662))
             _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82345675))
@@ -205,7 +205,7 @@ Partial Public Class GetData
 
             'DEFINE O STATUS DA IMPRESSORA
             printerStatus = QueryValueText(host, community, deviceAddress, ResourceStrings.GetString(82343882))
-            ' No serial number is queried here, so dm always gets an empty serial number from this
+            ' No serial number is queried here, so SaveInventoryReport always gets an empty serial number from this
             ' method.
             Dim serialNumber As String = String.Empty
             Dim decodedValue1 As String = HexToString(QueryValueText(host, community, deviceAddress, ResourceStrings.GetString(82436163)).ToString().Replace(ResourceStrings.GetString(82412121), String.Empty))
@@ -314,7 +314,7 @@ Partial Public Class GetData
             Dim decodedValue1 As String = String.Empty
             Dim decodedValue2 As String = String.Empty
 
-            ' The same adjusted page count goes into the report line, both detail lines, both dl
+            ' The same adjusted page count goes into the report line, both detail lines, both SaveSupplyLevel
             ' calls and the device events.
             pageCount = QueryValueInt(host, community, deviceAddress, ResourceStrings.GetString(82545064))
             ' Two is subtracted only when the device name equals this one configured string. If
@@ -372,7 +372,7 @@ Partial Public Class GetData
 
             Try
 
-                ' If WriteXMLData throws, dm is skipped and only a trace entry is written.
+                ' If WriteXMLData throws, SaveInventoryReport is skipped and only a trace entry is written.
                 WriteXMLData(host, community, deviceAddress, manufacturer, description, printerStatus, readDate)
 
                 SaveInventoryReport(_deviceName, _deviceSerial, readDate, manufacturer, description, printerStatus, serialNumber, model, deviceState, decodedValue1, decodedValue2, host, location, extraInfo1, extraInfo2)
