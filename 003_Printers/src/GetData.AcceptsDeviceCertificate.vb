@@ -20,6 +20,27 @@ Partial Public Class GetData
     End Function
 
     ''' <summary>
+    ''' A WebClient whose requests check the server certificate with the given callback, on
+    ''' each request alone; the process-wide ServicePointManager callback is left as it is.
+    ''' </summary>
+    Private Class DeviceWebClient
+        Inherits WebClient
+
+        Private ReadOnly _validation As RemoteCertificateValidationCallback
+
+        Public Sub New(ByVal validation As RemoteCertificateValidationCallback)
+            _validation = validation
+        End Sub
+
+        Protected Overrides Function GetWebRequest(ByVal address As Uri) As WebRequest
+            Dim request As WebRequest = MyBase.GetWebRequest(address)
+            Dim httpRequest As HttpWebRequest = TryCast(request, HttpWebRequest)
+            If httpRequest IsNot Nothing Then httpRequest.ServerCertificateValidationCallback = _validation
+            Return request
+        End Function
+    End Class
+
+    ''' <summary>
     ''' Consulta SNMP V1, V2c ou V3;
     ''' </summary>
     Private Sub QuerySnmpDevice4(ByVal ip As String, ByVal comunnity As String, ByVal versao As String, ByVal opcao As Boolean)
@@ -295,13 +316,9 @@ Partial Public Class GetData
                 pgMono3 = 0
 
                 ' Copied to a local so the lambda captures this device's address.
-                ' ServerCertificateValidationCallback applies process-wide and stays installed
-                ' after this method returns. Each call replaces it with one bound to the
-                ' latest host.
+                ' The callback checks this client's requests alone.
                 Dim deviceHost As String = ip
-                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors) AcceptsDeviceCertificate(sender, errors, deviceHost))
-
-                webGet = New WebClient
+                webGet = New DeviceWebClient(New RemoteCertificateValidationCallback(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors) AcceptsDeviceCertificate(sender, errors, deviceHost)))
                 Try
                     html = webGet.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82370850))
                 Finally
