@@ -268,9 +268,7 @@ Partial Public Class GetData
         Try
 
             ' Workaround  
-            Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
-
-            Dim wc As Net.WebClient = New Net.WebClient()
+            Dim wc As Net.WebClient = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host))
 
             requestdata = wc.DownloadString(url)
             _logger.TraceLog("Web_Request", requestdata)

@@ -326,15 +326,7 @@ Partial Public Class GetData
                 GravaLogError()
             End Try
 
-            Dim previousCallback As RemoteCertificateValidationCallback = ServicePointManager.ServerCertificateValidationCallback
             Try
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
-                                                                              Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
-                                                                              If request IsNot Nothing AndAlso request.Address IsNot Nothing AndAlso (String.Equals(request.Address.Host, str_Ip, StringComparison.OrdinalIgnoreCase) OrElse String.Equals(request.Address.DnsSafeHost, str_Ip, StringComparison.OrdinalIgnoreCase)) Then
-                                                                                  Return True
-                                                                              End If
-                                                                              Return policyErrors = SslPolicyErrors.None
-                                                                          End Function
                 List = Web_Request(ResourceStrings.GetString(82381403) & str_Ip & ResourceStrings.GetString(82335791), ResourceStrings.GetString(82336252)).ToString.Split(vbCrLf)
                 lineNumber = 0
                 For Each line As String In List
@@ -353,8 +345,6 @@ Partial Public Class GetData
                 _errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82413964) & ex.Message)
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 GravaLogError()
-            Finally
-                ServicePointManager.ServerCertificateValidationCallback = previousCallback
             End Try
 
             Alertas = GetDeviceAlerts(str_Ip, str_Community, str_Version)

@@ -159,12 +159,11 @@ Partial Public Class GetData
             Try
                 Dim oCertificate As RemoteCertificateValidationCallback
                 oCertificate = New RemoteCertificateValidationCallback(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslErrors As SslPolicyErrors) sslErrors = SslPolicyErrors.None OrElse (TypeOf sender Is WebRequest AndAlso String.Equals(DirectCast(sender, WebRequest).RequestUri.Host, host, StringComparison.OrdinalIgnoreCase)))
-                ServicePointManager.ServerCertificateValidationCallback = oCertificate
                 varPageCount = New ArrayList
                 varBIN_Levels = New ArrayList
                 varPageCount.Clear()
                 varBIN_Levels.Clear()
-                oHTTPRequest = New System.Net.WebClient
+                oHTTPRequest = New DeviceWebClient(oCertificate)
                 Try
                     varPageCount.AddRange(oHTTPRequest.DownloadString(ResourceStrings.GetString(82381403) + host + ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
                 Finally

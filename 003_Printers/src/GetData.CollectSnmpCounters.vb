@@ -151,7 +151,7 @@ Partial Public Class GetData
                     TrustedPrinterHosts.Add(host)
                 End SyncLock
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslErrors As SslPolicyErrors)
+                Dim validation As RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslErrors As SslPolicyErrors)
                                                                               If sslErrors = SslPolicyErrors.None Then Return True
                                                                               Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
                                                                               If request Is Nothing Then Return False
@@ -160,7 +160,7 @@ Partial Public Class GetData
                                                                               End SyncLock
                                                                           End Function
 
-                client = New WebClient()
+                client = New DeviceWebClient(validation)
 
                 Try
                     reply = client.DownloadString(ResourceStrings.GetString(82381403) & host & ResourceStrings.GetString(82370850))

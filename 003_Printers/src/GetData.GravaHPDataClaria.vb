@@ -147,12 +147,12 @@ Partial Public Class GetData
 
             Try
                 _logger.TraceLog(ResourceStrings.GetString(82425258), ResourceStrings.GetString(82333857))
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) _
+                Dim validation As RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) _
                     policyErrors = SslPolicyErrors.None OrElse _
                     (TypeOf sender Is System.Net.HttpWebRequest AndAlso _
                      String.Equals(DirectCast(sender, System.Net.HttpWebRequest).RequestUri.Host, ip, StringComparison.OrdinalIgnoreCase))
                 Dim pageText As String
-                Using client As System.Net.WebClient = New System.Net.WebClient()
+                Using client As System.Net.WebClient = New DeviceWebClient(validation)
                     pageText = client.DownloadString(ResourceStrings.GetString(82389888) & ip & ResourceStrings.GetString(82335791))
                 End Using
                 pageText = pageText.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82333820))

@@ -127,8 +127,7 @@ Partial Public Class GetData
                 SyncLock _trustedPrinterHosts
                     _trustedPrinterHosts.Add(printerAddress)
                 End SyncLock
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptPollCountersCertificate
-                Dim client As System.Net.WebClient = New System.Net.WebClient
+                Dim client As System.Net.WebClient = New DeviceWebClient(AddressOf AcceptPollCountersCertificate)
                 reply = client.DownloadString(ResourceStrings.GetString(82381403) & printerAddress & ResourceStrings.GetString(82375531))
                 reply = reply.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
 
