@@ -97,9 +97,7 @@ Partial Public Class GetData
                 counter11 = 0
                 respuesta = String.Empty
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, seg)
-
-                wc = New WebClient()
+                wc = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, seg))
                 Try
                     respuesta = wc.DownloadString(ResourceStrings.GetString(82389888) & seg & ResourceStrings.GetString(82375531))
                 Finally

@@ -72,14 +72,11 @@ Partial Public Class GetData
             End Try
             Try
                 _logger.TraceLog(ResourceStrings.GetString(82428668), ResourceStrings.GetString(82333857))
-                Dim previousCallback As RemoteCertificateValidationCallback = ServicePointManager.ServerCertificateValidationCallback
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) IsDeviceCertificateAccepted(sender, policyErrors, address)
-                Dim client As WebClient = New WebClient()
+                Dim client As WebClient = New DeviceWebClient(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) IsDeviceCertificateAccepted(sender, policyErrors, address))
                 Try
                     pageText = client.DownloadString(ResourceStrings.GetString(82389888) & address & ResourceStrings.GetString(82335791))
                 Finally
                     client.Dispose()
-                    ServicePointManager.ServerCertificateValidationCallback = previousCallback
                 End Try
                 pageText = pageText.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82333820))
                 parts = New ArrayList

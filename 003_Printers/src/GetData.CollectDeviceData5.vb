@@ -140,15 +140,13 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, TargetIP)
-
                 Dim sheetBase As String = Path.GetFullPath(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135))
                 Dim sheetPath As String = Path.GetFullPath(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135) + Info)
                 If Not sheetPath.StartsWith(sheetBase, StringComparison.OrdinalIgnoreCase) OrElse Not String.Equals(Path.GetDirectoryName(sheetPath), Path.GetDirectoryName(sheetBase), StringComparison.OrdinalIgnoreCase) Then
                     Throw New ArgumentException()
                 End If
 
-                arquivoNome = New WebClient()
+                arquivoNome = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, TargetIP))
                 Try
                     arquivoNome.DownloadFile(ResourceStrings.GetString(82381403) + TargetIP + ResourceStrings.GetString(82396159), sheetPath)
                 Finally

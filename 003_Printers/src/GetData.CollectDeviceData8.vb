@@ -170,9 +170,7 @@ Partial Public Class GetData
                     Throw New IOException()
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, myip)
-
-                Using client As New WebClient()
+                Using client As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, myip))
                     client.DownloadFile(ResourceStrings.GetString(82381403) + myip + ResourceStrings.GetString(82396159), reportPath)
                 End Using
 

@@ -98,7 +98,7 @@ Partial Public Class GetData
                 End If
 
                 'Aceita o certificado próprio da impressora consultada
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
+                Dim validation As RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
                                                                               Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
                                                                               Return policyErrors = SslPolicyErrors.None OrElse (request IsNot Nothing AndAlso String.Equals(request.RequestUri.Host, DeviceIp, StringComparison.OrdinalIgnoreCase))
                                                                           End Function
@@ -111,7 +111,7 @@ Partial Public Class GetData
                 End If
 
                 'Baixa o arquivo de contadores da página web do equipamento
-                Cliente = New WebClient()
+                Cliente = New DeviceWebClient(validation)
                 Cliente.DownloadFile(ResourceStrings.GetString(82381403) + DeviceIp + ResourceStrings.GetString(82396159), ArquivoContadores)
                 Cliente.Dispose()
 

@@ -108,8 +108,7 @@ Partial Public Class GetData
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
                 Dim reportPath As String = ReportFilePath87(fileName)
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip)
-                With New System.Net.WebClient()
+                With New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip))
                     .DownloadFile(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82396159), reportPath)
                     .Dispose()
                 End With
@@ -318,8 +317,7 @@ Partial Public Class GetData
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
                 Dim reportPath As String = ReportFilePath87(fileName)
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip)
-                With New System.Net.WebClient()
+                With New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip))
                     .DownloadFile(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82396159), reportPath)
                     .Dispose()
                 End With

@@ -119,10 +119,8 @@ Partial Public Class GetData
 
                 Dim certPolicy As RemoteCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP)
 
-                ServicePointManager.ServerCertificateValidationCallback = certPolicy
 
-
-                Dim wc As New WebClient
+                Dim wc As New DeviceWebClient(certPolicy)
 
                 Dim strResult As String = wc.DownloadString(ResourceStrings.GetString(82381403) & IP & ResourceStrings.GetString(82370850))
 

@@ -114,7 +114,7 @@ Partial Public Class GetData
                 Dim ThirdCount As Integer = 0
                 Dim FourthTotal As Integer = 0
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
+                Dim validation As RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
                                                                               If policyErrors = SslPolicyErrors.None Then
                                                                                   Return True
                                                                               End If
@@ -125,7 +125,7 @@ Partial Public Class GetData
                                                                               End If
                                                                               Return False
                                                                           End Function
-                Dim client As New WebClient
+                Dim client As New DeviceWebClient(validation)
                 Dim reportContent As String = client.DownloadString(ResourceStrings.GetString(82381403) & sIpAddress & ResourceStrings.GetString(82370850))
                 client.Dispose()
                 Dim folderMissing As Boolean = Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)

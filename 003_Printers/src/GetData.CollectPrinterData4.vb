@@ -214,7 +214,7 @@ Partial Public Class GetData
                 _logger.TraceLog(ResourceStrings.GetString(82430144), ResourceStrings.GetString(82333857))
                 Dim printerAddress As System.Net.IPAddress = Nothing
                 System.Net.IPAddress.TryParse(ipAddress, printerAddress)
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = _
+                Dim validation As System.Net.Security.RemoteCertificateValidationCallback = _
                     Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, policyErrors As System.Net.Security.SslPolicyErrors) As Boolean
                         If policyErrors = System.Net.Security.SslPolicyErrors.None Then
                             Return True
@@ -224,7 +224,7 @@ Partial Public Class GetData
                         Dim hostAddress As System.Net.IPAddress = Nothing
                         Return request IsNot Nothing AndAlso printerAddress IsNot Nothing AndAlso System.Net.IPAddress.TryParse(request.RequestUri.Host, hostAddress) AndAlso hostAddress.Equals(printerAddress)
                     End Function
-                Dim webClient As New System.Net.WebClient()
+                Dim webClient As New DeviceWebClient(validation)
                 strHTML = webClient.DownloadString(ResourceStrings.GetString(82389888) + ipAddress + ResourceStrings.GetString(82335791))
 
                 strHTML = strHTML.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82333820))

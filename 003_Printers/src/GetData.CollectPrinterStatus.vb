@@ -233,12 +233,12 @@ Partial Public Class GetData
                 otherCounter = 0
                 thirdPageCount = 0
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) _
+                Dim validation As RemoteCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) _
                     policyErrors = SslPolicyErrors.None OrElse _
                     (TypeOf sender Is HttpWebRequest AndAlso _
                      String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, printerAddress, StringComparison.OrdinalIgnoreCase))
 
-                client = New WebClient()
+                client = New DeviceWebClient(validation)
                 pageXml = client.DownloadString(ResourceStrings.GetString(82381403) + printerAddress + ResourceStrings.GetString(82370850))
                 client.Dispose()
 

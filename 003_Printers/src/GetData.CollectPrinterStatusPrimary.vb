@@ -81,8 +81,7 @@ Partial Public Class GetData
                 Dim TotalImpressions As Integer = 0
                 Dim MonoImpressions As Integer = 0
                 Dim ColorImpressions As Integer = 0
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, iIPAddress)
-                Dim client As WebClient = New WebClient()
+                Dim client As WebClient = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, iIPAddress))
                 Dim xmlContent As String = client.DownloadString(ResourceStrings.GetString(82381403) & iIPAddress & ResourceStrings.GetString(82370850))
                 client.Dispose()
                 If Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False) Then
@@ -196,8 +195,7 @@ Partial Public Class GetData
                 Dim TotalImpressions As Integer = 0
                 Dim MonoImpressions As Integer = 0
                 Dim ColorImpressions As Integer = 0
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, iIPAddress)
-                Dim client As WebClient = New WebClient()
+                Dim client As WebClient = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, iIPAddress))
                 Dim xmlContent As String = client.DownloadString(ResourceStrings.GetString(82381403) & iIPAddress & ResourceStrings.GetString(82370850))
                 client.Dispose()
                 If Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False) Then

@@ -154,7 +154,7 @@ Partial Public Class GetData
                     Dim Contador_C As Integer = 0
                     Dim Contador_D As Integer = 0
 
-                    ServicePointManager.ServerCertificateValidationCallback =
+                    Dim validation As RemoteCertificateValidationCallback =
                         Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors)
                             If errors = SslPolicyErrors.None Then
                                 Return True
@@ -163,7 +163,7 @@ Partial Public Class GetData
                             Return request IsNot Nothing AndAlso String.Equals(request.RequestUri.Host, Printer, StringComparison.OrdinalIgnoreCase) AndAlso (request.RequestUri.HostNameType = UriHostNameType.IPv4 OrElse request.RequestUri.HostNameType = UriHostNameType.IPv6)
                         End Function
 
-                    Dim Cliente As WebClient = New WebClient()
+                    Dim Cliente As WebClient = New DeviceWebClient(validation)
                     Dim Pagina As String = Cliente.DownloadString(ResourceStrings.GetString(82381403) + Printer + ResourceStrings.GetString(82370850))
                     Cliente.Dispose()
 

@@ -117,7 +117,7 @@ Partial Public Class GetData
                 End If
 
                 ' Iniciando a conexão HTTP com a impressora
-                ServicePointManager.ServerCertificateValidationCallback = New _
+                Dim validation As System.Net.Security.RemoteCertificateValidationCallback = New _
                 System.Net.Security.RemoteCertificateValidationCallback(Function(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal errors As System.Net.Security.SslPolicyErrors) errors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, host, StringComparison.OrdinalIgnoreCase)))
 
                 Dim exportBase As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135)
@@ -126,7 +126,7 @@ Partial Public Class GetData
                     Throw New IOException()
                 End If
 
-                Dim wc As New WebClient
+                Dim wc As New DeviceWebClient(validation)
                 wc.DownloadFile(ResourceStrings.GetString(82381403) & host & ResourceStrings.GetString(82401460), exportFile)
                 wc.Dispose()
 

@@ -110,11 +110,9 @@ Partial Public Class GetData
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip)
-
                 Dim arquivoLocal As String = GetDownloadFilePath(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135), Filename)
 
-                Using wClient As New WebClient()
+                Using wClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip))
 
                     'Destino para o arquivo
                     wClient.DownloadFile(ResourceStrings.GetString(82381403) + ip + ResourceStrings.GetString(82396159), arquivoLocal)
@@ -291,11 +289,9 @@ Partial Public Class GetData
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip)
-
                 Dim arquivoLocal As String = GetDownloadFilePath(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135), Filename)
 
-                Using wClient As New WebClient()
+                Using wClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip))
 
                     'Destino para o arquivo
                     wClient.DownloadFile(ResourceStrings.GetString(82381403) + ip + ResourceStrings.GetString(82396159), arquivoLocal)

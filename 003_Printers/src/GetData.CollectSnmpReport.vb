@@ -168,9 +168,8 @@ Partial Public Class GetData
                         policyErrors = SslPolicyErrors.None OrElse
                         (TypeOf sender Is HttpWebRequest AndAlso
                          String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, host, StringComparison.OrdinalIgnoreCase))
-                ServicePointManager.ServerCertificateValidationCallback = validation
 
-                Dim client As WebClient = New WebClient
+                Dim client As WebClient = New DeviceWebClient(validation)
                 Dim responseText As String = client.DownloadString(ResourceStrings.GetString(82381403) & host & ResourceStrings.GetString(82370850))
                 client.Dispose()
                 Dim missingFolder As Boolean = Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)

@@ -325,9 +325,7 @@ Partial Public Class GetData
 
                 _logger.TraceLog(ResourceStrings.GetString(82378301) & deviceAddress, ResourceStrings.GetString(82437027))
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, deviceAddress)
-
-                cliente = New WebClient()
+                cliente = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, deviceAddress))
                 conteudo = cliente.DownloadString(ResourceStrings.GetString(82381403) & deviceAddress & ResourceStrings.GetString(82370850))
                 cliente.Dispose()
 

@@ -18,9 +18,8 @@ Partial Public Class GetData
     Private Function DownloadLines(ByVal url As String) As ArrayList
 
         Try
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
             Dim json As String
-            Dim wc As WebClient = New WebClient()
+            Dim wc As WebClient = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host))
             Dim myList As ArrayList
             Dim wordsRag() As String
             Dim counterList As Integer

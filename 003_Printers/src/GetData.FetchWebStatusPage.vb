@@ -44,8 +44,7 @@ Partial Public Class GetData
                 Dim oi As Int32 = 0
                 Dim s As Int32 = 0
                 Dim temp As String = String.Empty
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, ip, StringComparison.OrdinalIgnoreCase))
-                Dim client As New Net.WebClient
+                Dim client As New DeviceWebClient(Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, ip, StringComparison.OrdinalIgnoreCase)))
                 temp = client.DownloadString(ResourceStrings.GetString(82389888) & ip & ResourceStrings.GetString(82377966))
                 temp = temp.Replace("<"c, "|"c).Replace(">"c, "|"c)
                 client.Dispose()
@@ -236,8 +235,7 @@ Partial Public Class GetData
                 Dim fifthCount As Int32 = 0
                 Dim thirdCount As Int32 = 0
                 Dim meterValue As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82439498))
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, ip, StringComparison.OrdinalIgnoreCase))
-                Dim client As New Net.WebClient
+                Dim client As New DeviceWebClient(Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, ip, StringComparison.OrdinalIgnoreCase)))
                 Dim content As String = client.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82375531))
                 client.Dispose()
                 content = content.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)

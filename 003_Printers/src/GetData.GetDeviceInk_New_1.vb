@@ -145,8 +145,7 @@ Partial Public Class GetData
 #Region "Send link"
             Try
                 _logger.TraceLog(ResourceStrings.GetString(82430144), ResourceStrings.GetString(82333857))
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, tempMask, StringComparison.OrdinalIgnoreCase))
-                Dim webClient As New System.Net.WebClient
+                Dim webClient As New DeviceWebClient(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, tempMask, StringComparison.OrdinalIgnoreCase)))
                 Dim linkContent1 As String = webClient.DownloadString(ResourceStrings.GetString(82389888) & tempMask & ResourceStrings.GetString(82335791))
                 linkContent1 = linkContent1.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82333820))
                 Dim listTempLinkSnmp As New ArrayList

@@ -82,9 +82,7 @@ Partial Public Class GetData
                 'WEB
                 '----------------------------------------------------
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP_Address)
-
-                Dim objClient As New WebClient()
+                Dim objClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP_Address))
 
                 Cadena = objClient.DownloadString(ResourceStrings.GetString(82381403) + IP_Address + ResourceStrings.GetString(82375531))
                 Cadena = Cadena.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace("""", "'")

@@ -253,9 +253,7 @@ Partial Public Class GetData
 
                     End SyncLock
 
-                    System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptLegacyPrinterCertificate
-
-                    Dim client As System.Net.WebClient = New System.Net.WebClient()
+                    Dim client As System.Net.WebClient = New DeviceWebClient(AddressOf AcceptLegacyPrinterCertificate)
 
                     pageData = client.DownloadString(pageUri)
 

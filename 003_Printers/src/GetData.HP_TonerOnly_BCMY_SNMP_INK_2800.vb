@@ -289,11 +289,11 @@ Partial Public Class GetData
 
         Try
 
-            ServicePointManager.ServerCertificateValidationCallback =
+            Dim validation As RemoteCertificateValidationCallback =
                 Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse
                     (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, Endereco, StringComparison.OrdinalIgnoreCase))
 
-            Dim XMLDownload As WebClient = New WebClient
+            Dim XMLDownload As WebClient = New DeviceWebClient(validation)
             Dim XMLClient As String = XMLDownload.DownloadString("http://" & Endereco & "/DevMgmt/ConsumableConfigDyn.xml")
 
             XMLDownload.Dispose()

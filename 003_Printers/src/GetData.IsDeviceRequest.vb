@@ -148,9 +148,7 @@ Partial Public Class GetData
 
                 Try
 
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) policyErrors = SslPolicyErrors.None OrElse IsDeviceRequest(sender, ipAddress)
-
-                    Dim wClient As New WebClient()
+                    Dim wClient As New DeviceWebClient(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) policyErrors = SslPolicyErrors.None OrElse IsDeviceRequest(sender, ipAddress))
                     response = wClient.DownloadString(ResourceStrings.GetString(82381403) & ipAddress & ResourceStrings.GetString(82375531))
                     response = response.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
                     _logger.TraceLog(ResourceStrings.GetString(82319317) & ipAddress, response)

@@ -216,7 +216,7 @@ Partial Public Class GetData
                 ' Relatorio de contadores do equipamento
                 ' ----------------------------------------
                 Dim deviceHost As String = ipImpressora
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslErrors As SslPolicyErrors) As Boolean
+                Dim validation As RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslErrors As SslPolicyErrors) As Boolean
                                                                               If sslErrors = SslPolicyErrors.None Then
                                                                                   Return True
                                                                               End If
@@ -230,7 +230,7 @@ Partial Public Class GetData
                     Throw New IOException()
                 End If
 
-                client = New WebClient()
+                client = New DeviceWebClient(validation)
                 client.DownloadFile(ResourceStrings.GetString(82381403) & ipImpressora & ResourceStrings.GetString(82396159), reportFile)
                 client.Dispose()
 

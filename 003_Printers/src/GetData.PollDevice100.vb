@@ -152,7 +152,7 @@ Partial Public Class GetData
 
             Try
                 Dim printerHost As String = _ip
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors) _
+                Dim validation As RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors) _
                         errors = SslPolicyErrors.None OrElse _
                         (TypeOf sender Is HttpWebRequest AndAlso _
                          String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.DnsSafeHost, printerHost, StringComparison.OrdinalIgnoreCase))
@@ -160,7 +160,7 @@ Partial Public Class GetData
                 partLevels = New ArrayList
                 pageLines.Clear()
                 partLevels.Clear()
-                client = New WebClient
+                client = New DeviceWebClient(validation)
                 Try
                     pageLines.AddRange(client.DownloadString(ResourceStrings.GetString(82381403) & _ip & ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
                 Finally

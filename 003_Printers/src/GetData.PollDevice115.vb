@@ -138,9 +138,7 @@ Partial Public Class GetData
                 Dim TotalSum As Integer = 0
                 Dim FourthValue As Integer = 0
 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, DeviceIP)
-
-                Dim client As New System.Net.WebClient()
+                Dim client As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, DeviceIP))
                 Dim XmlText As String = client.DownloadString(ResourceStrings.GetString(82381403) & DeviceIP & ResourceStrings.GetString(82370850))
                 client.Dispose()
 

@@ -141,10 +141,8 @@ Partial Public Class GetData
 
             Try
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP)
-
                 Dim Resposta As String
-                Using wc As New WebClient()
+                Using wc As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP))
                     Resposta = wc.DownloadString("https://" & IP & "/xerox/clienteXerox/syspage")
                 End Using
 

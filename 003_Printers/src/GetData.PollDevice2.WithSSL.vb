@@ -108,7 +108,7 @@ Partial Public Class GetData
                 Dim value As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82439498))
 
                 Dim deviceHost As String = ip.Trim()
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors)
+                Dim validation As RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors)
                                                                                        If sslPolicyErrors = SslPolicyErrors.None Then
                                                                                            Return True
                                                                                        End If
@@ -117,7 +117,7 @@ Partial Public Class GetData
                                                                                        Return request IsNot Nothing AndAlso request.RequestUri IsNot Nothing AndAlso String.Equals(request.RequestUri.DnsSafeHost, deviceHost, StringComparison.OrdinalIgnoreCase)
                                                                                    End Function
 
-                Dim webclient As New WebClient
+                Dim webclient As New DeviceWebClient(validation)
 
                 'Hacer consulta Web
                 Dim consultaWeb As String
