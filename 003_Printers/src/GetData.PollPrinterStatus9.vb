@@ -101,8 +101,7 @@ Partial Public Class GetData
 
                 Dim printTotal As Integer = QueryValueInt(network, readcom, versionsnmp, ResourceStrings.GetString(82372749))
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, network, StringComparison.OrdinalIgnoreCase))
-                Dim client As WebClient = New WebClient()
+                Dim client As WebClient = New DeviceWebClient(Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, network, StringComparison.OrdinalIgnoreCase)))
                 Dim statusPage As String
                 Try
                     statusPage = client.DownloadString(ResourceStrings.GetString(82381403) & network & ResourceStrings.GetString(82370850))

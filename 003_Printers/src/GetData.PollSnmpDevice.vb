@@ -232,15 +232,9 @@ Partial Public Class GetData
 
     Public Function RequestDadosWeb(ByVal pstrURL As String) As String
         Try
-            Dim previousCallback As System.Net.Security.RemoteCertificateValidationCallback = ServicePointManager.ServerCertificateValidationCallback
-            ServicePointManager.ServerCertificateValidationCallback = Function() True
-            Dim client As New WebClient()
+            Dim client As New DeviceWebClient(Function() True)
             Dim strResult As String
-            Try
-                strResult = client.DownloadString(pstrURL)
-            Finally
-                ServicePointManager.ServerCertificateValidationCallback = previousCallback
-            End Try
+            strResult = client.DownloadString(pstrURL)
             Return strResult
         Catch ex As Exception
             Return String.Empty
