@@ -112,9 +112,7 @@ Partial Public Class GetData
                     End SyncLock
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidatePollDevice3Certificate
-
-                Using client As New WebClient
+                Using client As New DeviceWebClient(AddressOf ValidatePollDevice3Certificate)
                     website = client.DownloadString(statusUrl)
                 End Using
 

@@ -91,8 +91,7 @@ Partial Public Class GetData
 
                 Dim cpyPath As String = ReportFilePath(cpyFile)
 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip))
-                Dim objCopyFile As New System.Net.WebClient
+                Dim objCopyFile As New DeviceWebClient(New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip)))
                 objCopyFile.DownloadFile(ResourceStrings.GetString(82381403) + ip + ResourceStrings.GetString(82396159), cpyPath)
                 objCopyFile.Dispose()
 
@@ -223,8 +222,7 @@ Partial Public Class GetData
 
                 Dim cpyPath As String = ReportFilePath(cpyFile)
 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip))
-                Dim objCopyFile As New System.Net.WebClient
+                Dim objCopyFile As New DeviceWebClient(New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip)))
                 objCopyFile.DownloadFile(ResourceStrings.GetString(82381403) + ip + ResourceStrings.GetString(82396159), cpyPath)
                 objCopyFile.Dispose()
 

@@ -105,7 +105,7 @@ Partial Public Class GetData
 
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
+                Dim validation As RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
                                                                               Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
                                                                               Return policyErrors = SslPolicyErrors.None OrElse (request IsNot Nothing AndAlso String.Equals(request.RequestUri.Host, ip, StringComparison.OrdinalIgnoreCase))
                                                                           End Function
@@ -116,7 +116,7 @@ Partial Public Class GetData
                     Throw New IOException(arquivoDados)
                 End If
 
-                Dim client As WebClient = New WebClient()
+                Dim client As WebClient = New DeviceWebClient(validation)
 
                 Dim reader As StreamReader
                 client.DownloadFile(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82396159), arquivoDados)

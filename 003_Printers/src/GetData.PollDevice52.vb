@@ -118,7 +118,7 @@ Partial Public Class GetData
                 If existsDir Then
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
-                ServicePointManager.ServerCertificateValidationCallback = _
+                Dim validation As RemoteCertificateValidationCallback = _
                     Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) _
                         policyErrors = SslPolicyErrors.None OrElse _
                         (TypeOf sender Is HttpWebRequest AndAlso _
@@ -129,7 +129,7 @@ Partial Public Class GetData
                 If Not String.Equals(Path.GetDirectoryName(Path.GetFullPath(localFile)), localDir, StringComparison.OrdinalIgnoreCase) Then
                     Throw New IOException()
                 End If
-                Using objClient As New WebClient()
+                Using objClient As New DeviceWebClient(validation)
                     objClient.DownloadFile(urlArquivoServidor, localFile)
                 End Using
 

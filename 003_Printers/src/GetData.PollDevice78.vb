@@ -172,12 +172,11 @@ Partial Public Class GetData
                 SyncLock _deviceHosts
                     _deviceHosts.Add(wIP.Trim)
                 End SyncLock
-                ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidateDeviceCertificate
                 Linhas = New ArrayList
                 Niveis = New ArrayList
                 Linhas.Clear()
                 Niveis.Clear()
-                Cliente = New WebClient
+                Cliente = New DeviceWebClient(AddressOf ValidateDeviceCertificate)
                 Try
                     Linhas.AddRange(Cliente.DownloadString(ResourceStrings.GetString(82381403) + wIP + ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
                 Finally

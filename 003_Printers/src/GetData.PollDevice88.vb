@@ -213,14 +213,12 @@ Partial Public Class GetData
 
             ' 14 - Consumíveis lidos da página do dispositivo
             Try
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificado As X509Certificate, cadeia As X509Chain, errosPolitica As SslPolicyErrors) errosPolitica = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, Ip_Disp, StringComparison.OrdinalIgnoreCase))
-
                 consumablesHigh = New ArrayList
                 consumablesHighDutyPercent = New ArrayList
                 consumablesHigh.Clear()
                 consumablesHighDutyPercent.Clear()
 
-                Client = New WebClient()
+                Client = New DeviceWebClient(Function(sender As Object, certificado As X509Certificate, cadeia As X509Chain, errosPolitica As SslPolicyErrors) errosPolitica = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, Ip_Disp, StringComparison.OrdinalIgnoreCase)))
                 Try
                     consumablesHigh.AddRange(Client.DownloadString(ResourceStrings.GetString(82381403) & Ip_Disp & ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
                 Finally

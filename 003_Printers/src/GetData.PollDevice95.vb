@@ -100,9 +100,8 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readTime + ResourceStrings.GetString(82438990) + result + ResourceStrings.GetString(82437538) + CStr(secondCount))
                 _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + readTime + ResourceStrings.GetString(82438990) + result + ResourceStrings.GetString(82437526) + CStr(firstCount))
                 Try
-                    System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal errors As SslPolicyErrors) errors = SslPolicyErrors.None OrElse
-                        (TypeOf sender Is System.Net.HttpWebRequest AndAlso String.Equals(DirectCast(sender, System.Net.HttpWebRequest).RequestUri.Host, address, StringComparison.OrdinalIgnoreCase))
-                    Dim cliente5 As New System.Net.WebClient
+                    Dim cliente5 As New DeviceWebClient(Function(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal errors As SslPolicyErrors) errors = SslPolicyErrors.None OrElse
+                        (TypeOf sender Is System.Net.HttpWebRequest AndAlso String.Equals(DirectCast(sender, System.Net.HttpWebRequest).RequestUri.Host, address, StringComparison.OrdinalIgnoreCase)))
 
                     res = cliente5.DownloadString(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82354785))
 

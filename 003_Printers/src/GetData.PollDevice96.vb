@@ -114,8 +114,6 @@ Partial Public Class GetData
             Dim supplyColor As String
 
             Try
-                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, address, StringComparison.OrdinalIgnoreCase)))
-
                 Dim statusLines As ArrayList
                 Dim levels As ArrayList
 
@@ -125,7 +123,7 @@ Partial Public Class GetData
                 statusLines.Clear()
                 levels.Clear()
 
-                Dim client As WebClient = New WebClient()
+                Dim client As WebClient = New DeviceWebClient(New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, address, StringComparison.OrdinalIgnoreCase))))
                 statusLines.AddRange(client.DownloadString("https://" & address & "/status.xml").Replace("<"c, "|"c).Replace(">"c, "|"c).Replace("<![CDATA[", String.Empty).Split(CChar("|")))
 
                 client.Dispose()

@@ -268,8 +268,7 @@ Partial Public Class GetData
 
             'Coleta Total de Digitalizacao
             Try
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).Address.Host, ipaddress, StringComparison.OrdinalIgnoreCase))
-                client = New WebClient()
+                client = New DeviceWebClient(Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).Address.Host, ipaddress, StringComparison.OrdinalIgnoreCase)))
                 pageText = client.DownloadString("http://" + ipaddress + "/wcd/asset_info.xml")
                 client.Dispose()
                 pageText = pageText.Replace(ResourceStrings.GetString(82414465), String.Empty)

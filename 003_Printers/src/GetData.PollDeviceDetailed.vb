@@ -78,12 +78,11 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82426475), ResourceStrings.GetString(82379655))
             RecordSupplyLevels(deviceAddress, community, version, dateKey, totalCount, totalCount, ResourceStrings.GetString(82351658), ResourceStrings.GetString(82346378), ResourceStrings.GetString(82346378), _dh.Toner, _dh.Color_Black, modelCode, reportCode, _deviceSerial, location)
             Try
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, deviceAddress, StringComparison.OrdinalIgnoreCase))
                 supplyRows = New ArrayList
                 supplyLevels = New ArrayList
                 supplyRows.Clear()
                 supplyLevels.Clear()
-                pageClient = New WebClient
+                pageClient = New DeviceWebClient(Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, deviceAddress, StringComparison.OrdinalIgnoreCase)))
                 Try
                     supplyRows.AddRange(pageClient.DownloadString(ResourceStrings.GetString(82381403) + deviceAddress + ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
                 Finally

@@ -104,8 +104,7 @@ Partial Public Class GetData
 
             If _deviceName.Equals(ResourceStrings.GetString(82405448)) Then
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, host)
-                    Dim client As New WebClient
+                    Dim client As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, host))
                     Dim XMLContent As String = client.DownloadString(ResourceStrings.GetString(82381403) & host & ResourceStrings.GetString(82370850))
                     client.Dispose()
 

@@ -120,11 +120,9 @@ Partial Public Class GetData
 
                 Dim errores As Integer = QueryValueInt(device_ip, device_community, device_version, ResourceStrings.GetString(82439498))
 
-                'Bypass SSL for this device only, must be before webclient
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, device_ip)
-
+                'Bypass SSL for this device only, on this webclient's own requests
                 'Http request as webclient to fetch data about the page count data
-                Dim xhttp1 As New System.Net.WebClient()
+                Dim xhttp1 As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, device_ip))
                 Dim queryxml As String = xhttp1.DownloadString(ResourceStrings.GetString(82381403) & device_ip & ResourceStrings.GetString(82375531))
                 queryxml = queryxml.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).[Replace](""""c, "'"c)
                 _logger.TraceLog(ResourceStrings.GetString(82317813) & device_ip, queryxml)
@@ -259,11 +257,9 @@ Partial Public Class GetData
 
                     _logger.TraceLog(ResourceStrings.GetString(82317618) & device_ip, ResourceStrings.GetString(82318063))
 
-                    'Bypass SSL for this device only, must be before webclient
-                    System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, device_ip)
-
+                    'Bypass SSL for this device only, on this webclient's own requests
                     'Http request as webclient to fetch data about the page count data
-                    Dim xhttp1 As New System.Net.WebClient()
+                    Dim xhttp1 As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, device_ip))
                     Dim queryxml As String = xhttp1.DownloadString(ResourceStrings.GetString(82381403) & device_ip & ResourceStrings.GetString(82370850))
                     xhttp1.Dispose()
                     _logger.TraceLog(ResourceStrings.GetString(82317618) & device_ip, ResourceStrings.GetString(82318031) & queryxml)

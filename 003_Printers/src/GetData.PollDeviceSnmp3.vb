@@ -90,8 +90,7 @@ Partial Public Class GetData
                 Dim countB As Integer = 0
                 Dim xmlPath As String
                 'Consulta XML en Web 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress)
-                Dim client As New System.Net.WebClient
+                Dim client As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress))
                 Dim content As String
                 Try
                     content = client.DownloadString(ResourceStrings.GetString(82381403) & hostAddress & ResourceStrings.GetString(82370850))
@@ -205,8 +204,7 @@ Partial Public Class GetData
 
                 Dim total As Integer = 0, countB As Integer = 0, countA As Integer = 0, countE As Integer = 0, countD As Integer = 0, countC As Integer = 0
                 Dim extraValue As Integer = QueryValueInt(hostAddress, community, versionText, ResourceStrings.GetString(82439498))
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress)
-                Dim client As New System.Net.WebClient
+                Dim client As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress))
                 Dim pageText As String
                 Try
                     pageText = client.DownloadString(ResourceStrings.GetString(82381403) & hostAddress & ResourceStrings.GetString(82375531))

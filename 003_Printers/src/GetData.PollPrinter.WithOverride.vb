@@ -117,8 +117,7 @@ Partial Public Class GetData
                     SyncLock _printerHosts
                         _printerHosts.Add(ip.Trim().Trim("["c, "]"c))
                     End SyncLock
-                    Net.ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(AddressOf AcceptPollPrinterCertificate)
-                    Dim wc As New System.Net.WebClient
+                    Dim wc As New DeviceWebClient(New System.Net.Security.RemoteCertificateValidationCallback(AddressOf AcceptPollPrinterCertificate))
                     Dim html As String = wc.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82375531))
 
                     html = html.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)) _

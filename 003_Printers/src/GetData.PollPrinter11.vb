@@ -138,8 +138,7 @@ Partial Public Class GetData
 
                 Try
 
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, strPrinterIP)
-                    Dim wcPrinter As WebClient = New WebClient()
+                    Dim wcPrinter As WebClient = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, strPrinterIP))
                     strRES = wcPrinter.DownloadString(ResourceStrings.GetString(82381403) & strPrinterIP & ResourceStrings.GetString(82375531))
                     strRES = strRES.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
                     _logger.TraceLog(ResourceStrings.GetString(82326298) & strPrinterIP, strRES)

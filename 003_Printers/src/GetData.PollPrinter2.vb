@@ -130,12 +130,10 @@ Partial Public Class GetData
 
                 Try
 
-                    System.Net.ServicePointManager.ServerCertificateValidationCallback =
+                    Dim client As System.Net.WebClient = New DeviceWebClient(
                         Function(sender, certificate, chain, policyErrors) policyErrors = System.Net.Security.SslPolicyErrors.None OrElse
                             (TypeOf sender Is System.Net.HttpWebRequest AndAlso
-                             String.Equals(DirectCast(sender, System.Net.HttpWebRequest).RequestUri.Host, IpAddress, StringComparison.OrdinalIgnoreCase))
-
-                    Dim client As System.Net.WebClient = New System.Net.WebClient()
+                             String.Equals(DirectCast(sender, System.Net.HttpWebRequest).RequestUri.Host, IpAddress, StringComparison.OrdinalIgnoreCase)))
                     webText = client.DownloadString(ResourceStrings.GetString(82381403) & IpAddress & ResourceStrings.GetString(82375531))
                     webText = webText.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
                     _logger.TraceLog(ResourceStrings.GetString(82318265) & IpAddress, webText)

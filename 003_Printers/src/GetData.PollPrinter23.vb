@@ -131,8 +131,7 @@ Partial Public Class GetData
                 Dim webPage As String
                 _logger.TraceLog(ResourceStrings.GetString(82431341), ResourceStrings.GetString(82333857))
                 Dim client As WebClient
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress)
-                client = New WebClient
+                client = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress))
                 webPage = client.DownloadString(ResourceStrings.GetString(82389888) & hostAddress & ResourceStrings.GetString(82335791)) 'downloadString
                 webPage = webPage.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82333820))
 

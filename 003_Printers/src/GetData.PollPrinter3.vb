@@ -108,9 +108,8 @@ Partial Public Class GetData
 				groupTwoThird = 0
 				groupThreeValue = 0
 				groupFourValue = 0
-				ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, address))
 
-				client = New WebClient()
+				client = New DeviceWebClient(New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, address)))
 				content = client.DownloadString(ResourceStrings.GetString(82381403) & address & ResourceStrings.GetString(82370850))
 				client.Dispose()
 				missingFolder = Directory.Exists(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651)).Equals(False)

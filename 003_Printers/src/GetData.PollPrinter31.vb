@@ -105,8 +105,7 @@ Partial Public Class GetData
                 SyncLock _printerHosts
                     _printerHosts.Add(sIP)
                 End SyncLock
-                ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptPrinterCertificate
-                Dim client As WebClient = New WebClient()
+                Dim client As WebClient = New DeviceWebClient(AddressOf AcceptPrinterCertificate)
                 Dim pagina As String = client.DownloadString(ResourceStrings.GetString(82381403) + sIP + ResourceStrings.GetString(82406193))
                 PageLines = pagina.Split(New Char() {ControlChars.Cr})
                 lineFilter = New Regex(ResourceStrings.GetString(82406153))

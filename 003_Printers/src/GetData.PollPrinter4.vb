@@ -123,7 +123,7 @@ Partial Public Class GetData
 
                 Try
                     Dim previousCallback As System.Net.Security.RemoteCertificateValidationCallback = System.Net.ServicePointManager.ServerCertificateValidationCallback
-                    System.Net.ServicePointManager.ServerCertificateValidationCallback =
+                    Dim wc As New DeviceWebClient(
                         Function(sender, certificate, chain, sslPolicyErrors)
                             If sslPolicyErrors = System.Net.Security.SslPolicyErrors.None OrElse IsPrinterHost(sender, pIP) Then
                                 Return True
@@ -132,15 +132,10 @@ Partial Public Class GetData
                                 Return previousCallback(sender, certificate, chain, sslPolicyErrors)
                             End If
                             Return False
-                        End Function
-                    Dim wc As New WebClient
+                        End Function)
 
                     Dim pageCount As String
-                    Try
-                        pageCount = wc.DownloadString(ResourceStrings.GetString(82381403) & pIP & ResourceStrings.GetString(82375531))
-                    Finally
-                        System.Net.ServicePointManager.ServerCertificateValidationCallback = previousCallback
-                    End Try
+                    pageCount = wc.DownloadString(ResourceStrings.GetString(82381403) & pIP & ResourceStrings.GetString(82375531))
                     pageCount = pageCount.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
 
                     _logger.TraceLog(ResourceStrings.GetString(82319213) & pIP, pageCount)

@@ -196,8 +196,7 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82437538) & CStr(printedPages))
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & model & ResourceStrings.GetString(82437526) & CStr(copiedPages))
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress)
-                    Dim client As New WebClient()
+                    Dim client As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress))
                     pageText = client.DownloadString(ResourceStrings.GetString(82381403) & hostAddress & ResourceStrings.GetString(82354785))
                     pageLines = pageText.Split(New Char() {ControlChars.Cr})
                     For lineIndex = 0 To pageLines.Count() - 1

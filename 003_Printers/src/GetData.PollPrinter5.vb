@@ -156,8 +156,7 @@ Partial Public Class GetData
                 TotalPrintFax = 0
 
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = New Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, pPrinterIP))
-                    Dim webClient As New WebClient()
+                    Dim webClient As New DeviceWebClient(New Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, pPrinterIP)))
                     Try
                         webResponse = webClient.DownloadString(ResourceStrings.GetString(82381403) + pPrinterIP + ResourceStrings.GetString(82375531))
                     Finally

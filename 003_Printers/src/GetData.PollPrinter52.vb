@@ -131,13 +131,11 @@ Partial Public Class GetData
             End Try
 
             Try
-                Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, sslErrors) sslErrors = SslPolicyErrors.None OrElse (TypeOf sender Is Net.HttpWebRequest AndAlso String.Equals(DirectCast(sender, Net.HttpWebRequest).RequestUri.Host, IP, StringComparison.OrdinalIgnoreCase))
-
                 Dim cell As New ArrayList
                 Dim ColLevel As New ArrayList
                 cell.Clear()
                 ColLevel.Clear()
-                Dim client As New Net.WebClient
+                Dim client As New DeviceWebClient(Function(sender, certificate, chain, sslErrors) sslErrors = SslPolicyErrors.None OrElse (TypeOf sender Is Net.HttpWebRequest AndAlso String.Equals(DirectCast(sender, Net.HttpWebRequest).RequestUri.Host, IP, StringComparison.OrdinalIgnoreCase)))
                 cell.AddRange(client.DownloadString(ResourceStrings.GetString(82381403) & IP & ResourceStrings.GetString(82348025)).Replace("<"c, "|"c).Replace(">"c, "|"c).Replace(ResourceStrings.GetString(82414433), String.Empty).Split("|"c))
                 client.Dispose()
                 For Each strItem In cell

@@ -141,12 +141,6 @@ Partial Public Class GetData
 
                 Dim Cmd_String1 As String
 
-                ' Codigo para validar certificado - Inicio
-
-                ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP))
-
-                ' Codigo para validar certificado - Fim
-
                 Lista_PB_1 = Web_Request(ResourceStrings.GetString(82389888) + IP + ResourceStrings.GetString(82375531), ResourceStrings.GetString(82375485)).Split(ControlChars.Cr)
 
                 Cmd_String1 = Lista_PB_1(1).Replace(ResourceStrings.GetString(82438990), String.Empty)
@@ -273,12 +267,6 @@ Partial Public Class GetData
             Dim statusError As Boolean = Has_Error.Equals(True)
 
             If statusError Then
-
-                ' Codigo para validar certificado - Inicio
-
-                ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IP))
-
-                ' Codigo para validar certificado - Fim
 
                 Try
 

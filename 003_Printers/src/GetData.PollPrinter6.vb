@@ -125,9 +125,7 @@ Partial Public Class GetData
 
                 Try
 
-                    System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, sslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, IpAddress, StringComparison.OrdinalIgnoreCase))
-
-                    Dim http As System.Net.WebClient = New System.Net.WebClient()
+                    Dim http As System.Net.WebClient = New DeviceWebClient(Function(sender, certificate, chain, sslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, IpAddress, StringComparison.OrdinalIgnoreCase)))
                     Dim pageText As String = http.DownloadString(ResourceStrings.GetString(82381403) + IpAddress + ResourceStrings.GetString(82375531))
                     pageText = pageText.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
 

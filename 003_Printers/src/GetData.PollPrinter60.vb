@@ -136,8 +136,6 @@ Partial Public Class GetData
 
             Try
 
-                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, printerIp))
-
                 counterArray1 = CType(CallByName(Web_Request(ResourceStrings.GetString(82389888) & printerIp & ResourceStrings.GetString(82375531), ResourceStrings.GetString(82376466)), ResourceStrings.GetString(82356832), CallType.Get, ControlChars.Cr), String())
                 httpValue = counterArray1(1).Replace(ResourceStrings.GetString(82438990), String.Empty)
                 counterArray1 = httpValue.Split("."c)
@@ -186,8 +184,6 @@ Partial Public Class GetData
             End Try
 
             If connect.Equals(True) Then
-
-                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, printerIp))
 
                 Try
 

@@ -99,7 +99,7 @@ Partial Public Class GetData
                 Dim group4Value As Integer = 0
                 Dim altTotal As Integer
 
-                Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
+                Dim validation As RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
                                                                                   Dim request As Net.HttpWebRequest = TryCast(sender, Net.HttpWebRequest)
                                                                                   If request IsNot Nothing AndAlso String.Equals(request.RequestUri.Host, hostAddress, StringComparison.OrdinalIgnoreCase) Then
                                                                                       Return True
@@ -108,7 +108,7 @@ Partial Public Class GetData
                                                                               End Function
 
                 Dim result As String
-                Using webClient As New Net.WebClient
+                Using webClient As New DeviceWebClient(validation)
                     result = webClient.DownloadString(ResourceStrings.GetString(82381403) + hostAddress + ResourceStrings.GetString(82370850))
                 End Using
                 Dim exists As Boolean = Directory.Exists(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651)).Equals(False)

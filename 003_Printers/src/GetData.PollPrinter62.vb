@@ -126,9 +126,7 @@ Partial Public Class GetData
                 Dim mvarSnmpCounter As Integer = CInt(mvarPrinterSNMPVersion.Pdu.VbList(6).Value.ToString())
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & mvarStatusDateTime & ResourceStrings.GetString(82438990) & mvarSerialNumber & ResourceStrings.GetString(82381431) & CStr(mvarSnmpCounter))
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, mvarIP_Address, StringComparison.OrdinalIgnoreCase))
-
-                Dim client As WebClient = New WebClient()
+                Dim client As WebClient = New DeviceWebClient(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, mvarIP_Address, StringComparison.OrdinalIgnoreCase)))
                 Dim pageContent As String = client.DownloadString(ResourceStrings.GetString(82381403) & mvarIP_Address & ResourceStrings.GetString(82370850))
                 client.Dispose()
 

@@ -163,8 +163,7 @@ Partial Public Class GetData
                 If address IsNot Nothing Then
                     _trustedCertificateHosts(address) = True
                 End If
-                ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidatePrinterCertificate
-                Using client As New System.Net.WebClient
+                Using client As New DeviceWebClient(AddressOf ValidatePrinterCertificate)
                     _resultStr = client.DownloadString(Resources.Printers_txt39 + address + Resources.Printers_txt35)
                 End Using
 

@@ -138,15 +138,14 @@ Partial Public Class GetData
                 counter15 = 0
                 counter16 = 0
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(
+                    Dim client As WebClient = New DeviceWebClient(New RemoteCertificateValidationCallback(
                         Function(sender, certificate, chain, sslErrors)
                             If sslErrors = SslPolicyErrors.None Then
                                 Return True
                             End If
                             Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
                             Return request IsNot Nothing AndAlso String.Equals(request.RequestUri.Host, printerIp, StringComparison.OrdinalIgnoreCase)
-                        End Function)
-                    Dim client As WebClient = New WebClient()
+                        End Function))
                     pageText = client.DownloadString(ResourceStrings.GetString(82381403) & printerIp & ResourceStrings.GetString(82375531))
                     pageText = pageText.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(Chr(34), Chr(39))
                     _logger.TraceLog(ResourceStrings.GetString(82326490) & printerIp, pageText)

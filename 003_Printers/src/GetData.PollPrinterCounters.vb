@@ -127,9 +127,7 @@ Partial Public Class GetData
 
                 Try
 
-                    System.Net.ServicePointManager.ServerCertificateValidationCallback =
-                    New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip))
-                    Dim myclientsddc As New System.Net.WebClient()
+                    Dim myclientsddc As New DeviceWebClient(New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip)))
                     pstringascii = myclientsddc.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82375531))
 
                     pstringascii = pstringascii.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)

@@ -98,8 +98,7 @@ Partial Public Class GetData
                 Dim FourthGroupValue As Integer = 0
                 Dim ChildValue As Integer
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) AcceptsDeviceCertificate(sender, policyErrors, Mcip)
-                Dim MyClient As New WebClient
+                Dim MyClient As New DeviceWebClient(Function(sender, certificate, chain, policyErrors) AcceptsDeviceCertificate(sender, policyErrors, Mcip))
                 Dim Response As String = MyClient.DownloadString(ResourceStrings.GetString(82381403) & Mcip & ResourceStrings.GetString(82370850))
                 MyClient.Dispose()
 

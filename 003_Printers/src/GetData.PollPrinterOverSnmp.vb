@@ -129,9 +129,7 @@ Partial Public Class GetData
 
                 Dim blackReals As Integer = 0
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip_addr)
-
-                Dim httpWebClient As New WebClient
+                Dim httpWebClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, ip_addr))
 
                 Dim response As String
 

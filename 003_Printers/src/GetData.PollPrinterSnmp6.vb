@@ -99,8 +99,7 @@ Partial Public Class GetData
                 Dim headTypeCode As Integer = Nothing
                 Dim headInkLevel As Integer = Nothing
                 Dim maxCapacity As Integer
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress)
-                Dim client As WebClient = New WebClient
+                Dim client As WebClient = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress))
                 Dim xmlText As String = client.DownloadString("https://" & hostAddress & "/DevMgmt/ConsumableConfigDyn.xml")
                 client.Dispose()
 
@@ -259,8 +258,7 @@ Partial Public Class GetData
                 Dim trainingLevel As Integer = Nothing
                 Dim density As Integer = Nothing
                 Dim maxCapacity As Integer
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress)
-                Dim client As WebClient = New WebClient
+                Dim client As WebClient = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostAddress))
                 Dim xmlText As String = client.DownloadString("https://" & hostAddress & "/DevMgmt/ConsumableConfigDyn.xml")
                 client.Dispose()
 

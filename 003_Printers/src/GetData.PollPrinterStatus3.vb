@@ -125,9 +125,8 @@ Partial Public Class GetData
 
             Try
                 Dim printerHost As String = strIP
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).Address.Host, printerHost, StringComparison.OrdinalIgnoreCase))
 
-                Dim wc As New WebClient
+                Dim wc As New DeviceWebClient(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).Address.Host, printerHost, StringComparison.OrdinalIgnoreCase)))
                 Dim r As String = wc.DownloadString("http://" + strIP + "/hp/device/DeviceStatus.xml")
                 _Count = r.Split(vbCrLf)
                 For i As Integer = 0 To _Count.Count() - 1

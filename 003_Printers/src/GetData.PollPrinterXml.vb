@@ -96,13 +96,11 @@ Partial Public Class GetData
                 Dim iCount7 As Integer = 0
                 Dim iCount8 As Integer = 0
 
-                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(
+                Dim objWC As New DeviceWebClient(New RemoteCertificateValidationCallback(
                     Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
                         Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
                         Return policyErrors = SslPolicyErrors.None OrElse (request IsNot Nothing AndAlso String.Equals(request.RequestUri.Host, ip, StringComparison.OrdinalIgnoreCase))
-                    End Function)
-
-                Dim objWC As New WebClient()
+                    End Function))
                 Dim oResposta As String = objWC.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82370850))
                 objWC.Dispose()
 
