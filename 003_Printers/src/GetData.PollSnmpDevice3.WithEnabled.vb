@@ -118,9 +118,8 @@ Partial Public Class GetData
 
             Try
                 Dim pageUri As New Uri(ResourceStrings.GetString(82381403) & ipAddress & ResourceStrings.GetString(82370850))
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, pageUri.Host, StringComparison.OrdinalIgnoreCase))
                 Dim pageXml As String
-                Using webClient As New WebClient()
+                Using webClient As New DeviceWebClient(Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, pageUri.Host, StringComparison.OrdinalIgnoreCase)))
                     pageXml = webClient.DownloadString(pageUri)
                 End Using
 

@@ -141,7 +141,7 @@ Partial Public Class GetData
                 Dim reportUri As New Uri(ResourceStrings.GetString(82381403) & deviceIp & ResourceStrings.GetString(82396159))
                 Dim reportHost As String = reportUri.Host
 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = _
+                Dim reportValidation As System.Net.Security.RemoteCertificateValidationCallback = _
                     Function(sender As Object, _
                              certificate As System.Security.Cryptography.X509Certificates.X509Certificate, _
                              chain As System.Security.Cryptography.X509Certificates.X509Chain, _
@@ -152,7 +152,7 @@ Partial Public Class GetData
 
                 Dim reportFile As String = My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) & Path.GetFileName(serialNumber)
 
-                Using webClient As New WebClient
+                Using webClient As New DeviceWebClient(reportValidation)
 
                     webClient.DownloadFile(reportUri, reportFile)
 

@@ -106,9 +106,7 @@ Partial Public Class GetData
                 colorPages = 0
                 monoPages = 0
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslErrors As SslPolicyErrors) sslErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, ip, StringComparison.OrdinalIgnoreCase))
-
-                client = New WebClient
+                client = New DeviceWebClient(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslErrors As SslPolicyErrors) sslErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, ip, StringComparison.OrdinalIgnoreCase)))
                 Try
                     xmlString = client.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82370850))
                 Finally

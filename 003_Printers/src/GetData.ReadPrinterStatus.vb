@@ -97,8 +97,7 @@ Partial Public Class GetData
                 Dim thirdCounter As Integer = QueryValueInt(host, community, version, ResourceStrings.GetString(82372839))
                 Dim countersRead As Boolean = False
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, sslPolicyErrors) sslPolicyErrors = Global.System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, host, StringComparison.OrdinalIgnoreCase))
-                    Dim client As New WebClient
+                    Dim client As New DeviceWebClient(Function(sender, certificate, chain, sslPolicyErrors) sslPolicyErrors = Global.System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, host, StringComparison.OrdinalIgnoreCase)))
                     pageContent = client.DownloadString("https://" & host & "/include/mibselect.xgi?mode=Status&tarmode=prn_counter&mib=mibs-PrinterMIB")
                     pageContent = pageContent.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
 
