@@ -291,9 +291,7 @@ Partial Public Class GetData
                 contadorSoma = 0
                 contadorExtra2 = 0
 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, sIP)
-
-                webClient = New WebClient()
+                webClient = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, sIP))
                 Try
                     xmlResposta = webClient.DownloadString(ResourceStrings.GetString(82381403) & sIP & ResourceStrings.GetString(82370850))
                 Finally

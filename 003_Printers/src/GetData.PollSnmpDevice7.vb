@@ -121,11 +121,9 @@ Partial Public Class GetData
                 End If
 
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, _Address)
-
                 Dim _tablePath As String = ResolveTablePath(_alertType)
 
-                Dim myWebClient As New WebClient
+                Dim myWebClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, _Address))
 
                 ' Inicio do download das tabelas 
                 myWebClient.DownloadFile(

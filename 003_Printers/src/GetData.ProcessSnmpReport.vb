@@ -135,11 +135,9 @@ Partial Public Class GetData
                 ' empty Catch below swallows it, so the counters stay 0.
                 Dim XmlFile As String = GetXmlFilePath(SerialNumber)
 
-                ' This callback is process-wide. It applies to every later HTTPS request in
-                ' the process, not just this one, and accepts a certificate only when there
-                ' are no policy errors.
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None
-                Dim request As WebClient = New WebClient()
+                ' This callback checks this client's requests alone, and accepts a certificate
+                ' only when there are no policy errors.
+                Dim request As WebClient = New DeviceWebClient(Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None)
                 request.DownloadFile("http://" & NetworkAddress & "/DevMgmt/ProductUsageDyn.xml", XmlFile)
                 ' If DownloadFile throws, this Dispose is skipped and control goes straight to
                 ' the empty Catch.

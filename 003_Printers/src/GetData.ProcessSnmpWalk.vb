@@ -160,14 +160,12 @@ Partial Public Class GetData
                     System.IO.Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(CType(sender, HttpWebRequest).RequestUri.Host, deviceIp, StringComparison.OrdinalIgnoreCase))
-
                 Dim csvPrefix As String = My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135)
                 Dim csvFolder As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(csvPrefix + "_"))
                 Dim csvPath As String = System.IO.Path.GetFullPath(csvPrefix + supplyName)
 
                 If String.Equals(System.IO.Path.GetDirectoryName(csvPath), csvFolder, StringComparison.OrdinalIgnoreCase) Then
-                    Using client As New WebClient()
+                    Using client As New DeviceWebClient(Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(CType(sender, HttpWebRequest).RequestUri.Host, deviceIp, StringComparison.OrdinalIgnoreCase)))
                         client.DownloadFile(ResourceStrings.GetString(82381403) + deviceIp + ResourceStrings.GetString(82396159), csvPath)
                     End Using
 

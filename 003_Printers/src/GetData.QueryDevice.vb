@@ -95,9 +95,7 @@ Partial Public Class GetData
                 Dim memoryValue As Integer, malfunction0Value As Integer, malfunctionValue As Integer, sheetsValue As Integer, dpoValue As Integer, deviceNameValue As Integer
                 memoryValue = 0 : malfunction0Value = 0 : malfunctionValue = 0 : sheetsValue = 0 : dpoValue = 0 : deviceNameValue = 0
 
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, as_ip)
-
-                Dim webClient As New System.Net.WebClient
+                Dim webClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, as_ip))
                 Dim pageText As String = webClient.DownloadString(ResourceStrings.GetString(82389888) & as_ip & ResourceStrings.GetString(82405877)) _
                     .Replace(ResourceStrings.GetString(82401921), String.Empty).Replace(ResourceStrings.GetString(82411673), String.Empty).Replace(ResourceStrings.GetString(82438990), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty)
 

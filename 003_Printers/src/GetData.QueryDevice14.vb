@@ -92,8 +92,7 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82437538) & secondCounter)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82437526) & firstCounter)
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslErrors As System.Net.Security.SslPolicyErrors) sslErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(CType(sender, HttpWebRequest).RequestUri.Host, address.Trim(), StringComparison.OrdinalIgnoreCase))
-                    Dim client As WebClient = New WebClient()
+                    Dim client As WebClient = New DeviceWebClient(Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslErrors As System.Net.Security.SslPolicyErrors) sslErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(CType(sender, HttpWebRequest).RequestUri.Host, address.Trim(), StringComparison.OrdinalIgnoreCase)))
                     pageContent = client.DownloadString(ResourceStrings.GetString(82381403) & address & ResourceStrings.GetString(82354785))
                     lines = pageContent.Split(vbCr)
                     For lineIndex = 0 To lines.Count() - 1

@@ -127,7 +127,7 @@ Partial Public Class GetData
             Try
 
                 ' Trust the certificate of this device; validate all other hosts normally
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As System.Net.Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(CType(sender, HttpWebRequest).RequestUri.Host, _IP, StringComparison.OrdinalIgnoreCase))
+                Dim certCallback As System.Net.Security.RemoteCertificateValidationCallback = Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslPolicyErrors As System.Net.Security.SslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(CType(sender, HttpWebRequest).RequestUri.Host, _IP, StringComparison.OrdinalIgnoreCase))
 
                 Dim thresholdList As New ArrayList
                 Dim levelList As New ArrayList
@@ -135,7 +135,7 @@ Partial Public Class GetData
                 thresholdList.Clear()
                 levelList.Clear()
 
-                Dim wc As New WebClient
+                Dim wc As New DeviceWebClient(certCallback)
 
                 thresholdList.AddRange(wc.DownloadString("https://" & _IP & "/index.page").Replace("<"c, "|"c).Replace(">"c, "|"c).Replace("data", String.Empty).Split("|"c))
 

@@ -260,7 +260,7 @@ Partial Public Class GetData
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath & ResourceStrings.GetString(82395651))
                 End If
 
-                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(
+                Dim certCallback As RemoteCertificateValidationCallback = New RemoteCertificateValidationCallback(
                     Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
                         If policyErrors = SslPolicyErrors.None Then
                             Return True
@@ -275,7 +275,7 @@ Partial Public Class GetData
                     Exit Try
                 End If
 
-                oWebClient = New WebClient
+                oWebClient = New DeviceWebClient(certCallback)
                 oWebClient.DownloadFile(ResourceStrings.GetString(82381403) & DeviceAddress & ResourceStrings.GetString(82396159), ReportFilePath)
                 oWebClient.Dispose()
 

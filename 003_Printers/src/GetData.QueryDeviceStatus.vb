@@ -107,8 +107,7 @@ Partial Public Class GetData
                 Dim MonoPC_4_ImpDeducao As Integer = 0
 
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, deviceIPAddress)
-                    Dim webClient As New WebClient()
+                    Dim webClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, deviceIPAddress))
                     Dim pageContent As String = webClient.DownloadString(ResourceStrings.GetString(82381403) + deviceIPAddress + ResourceStrings.GetString(82375531))
                     pageContent = pageContent.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
                     _logger.TraceLog(ResourceStrings.GetString(82329149) + deviceIPAddress, pageContent)

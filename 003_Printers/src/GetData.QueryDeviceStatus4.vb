@@ -127,9 +127,8 @@ Partial Public Class GetData
                 If Directory.Exists(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651)).Equals(False) Then
                     Directory.CreateDirectory(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651))
                 End If
-                ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, policyErrors) policyErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, address, StringComparison.OrdinalIgnoreCase)))
                 Dim reportFile As String = My.Application.Info.DirectoryPath + ResourceStrings.GetString(82396135) + String.Join("_", deviceId.Split(Path.GetInvalidFileNameChars()))
-                Using client As New WebClient()
+                Using client As New DeviceWebClient(New System.Net.Security.RemoteCertificateValidationCallback(Function(sender, certificate, chain, policyErrors) policyErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, address, StringComparison.OrdinalIgnoreCase))))
                     client.DownloadFile(ResourceStrings.GetString(82381403) + address + ResourceStrings.GetString(82396159), reportFile)
                 End Using
                 Dim lines As New ArrayList

@@ -102,7 +102,7 @@ Partial Public Class GetData
 
         Dim reportUri As New Uri(ResourceStrings.GetString(82381403) + IP + ResourceStrings.GetString(82396159))
 
-        ServicePointManager.ServerCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback( _
+        Dim certCallback As System.Net.Security.RemoteCertificateValidationCallback = New System.Net.Security.RemoteCertificateValidationCallback( _
         Function(ByVal se As Object, _
         ByVal cert As System.Security.Cryptography.X509Certificates.X509Certificate, _
         ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, _
@@ -111,7 +111,7 @@ Partial Public Class GetData
           (TypeOf se Is HttpWebRequest AndAlso _
            String.Equals(DirectCast(se, HttpWebRequest).RequestUri.Host, reportUri.Host, StringComparison.OrdinalIgnoreCase)))
 
-        Dim wc As New WebClient
+        Dim wc As New DeviceWebClient(certCallback)
 
         wc.DownloadFile(reportUri, My.Application.Info.DirectoryPath & ResourceStrings.GetString(82396135) + SerialNumber)
 

@@ -146,10 +146,8 @@ Partial Public Class GetData
                 group3Count = 0
                 group4Count = 0
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) IsDeviceCertificateAccepted(sender, ip, sslPolicyErrors)
-
                 'Obtendo a página de status do equipamento
-                client = New WebClient()
+                client = New DeviceWebClient(Function(sender As Object, certificate As X509Certificate, chain As X509Chain, sslPolicyErrors As SslPolicyErrors) IsDeviceCertificateAccepted(sender, ip, sslPolicyErrors))
                 pageContent = client.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82370850))
                 client.Dispose()
 

@@ -123,14 +123,14 @@ Partial Public Class GetData
                 Dim CopyScanPrintsComp As Integer = 0
 
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback =
+                    Dim certCallback As RemoteCertificateValidationCallback =
                         Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
                             If policyErrors = SslPolicyErrors.None Then Return True
                             Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
                             Return request IsNot Nothing AndAlso String.Equals(request.RequestUri.Host, ipAddress.Trim(), StringComparison.OrdinalIgnoreCase)
                         End Function
 
-                    Dim pageClient As New WebClient()
+                    Dim pageClient As New DeviceWebClient(certCallback)
                     Dim strHttpResult As String = pageClient.DownloadString(ResourceStrings.GetString(82381403) & ipAddress & ResourceStrings.GetString(82375531))
                     strHttpResult = strHttpResult.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
 

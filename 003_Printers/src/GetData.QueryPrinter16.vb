@@ -134,9 +134,8 @@ Partial Public Class GetData
 
                 Dim validationCallback As RemoteCertificateValidationCallback =
                     Function(sender As Object, certificate As X509Certificate, chain As X509Chain, errors As SslPolicyErrors) AcceptsDeviceCertificate(sender, errors, ip)
-                ServicePointManager.ServerCertificateValidationCallback = validationCallback
 
-                Dim webClient As WebClient = New System.Net.WebClient()
+                Dim webClient As WebClient = New DeviceWebClient(validationCallback)
 
                 Dim result = webClient.DownloadString("" + ip + "")
                 webClient.Dispose()

@@ -111,7 +111,7 @@ Partial Public Class GetData
                 Catch
                 End Try
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, sslPolicyErrors)
+                Dim certCallback As System.Net.Security.RemoteCertificateValidationCallback = Function(sender, certificate, chain, sslPolicyErrors)
                                                                               Dim request As HttpWebRequest = TryCast(sender, HttpWebRequest)
                                                                               If request IsNot Nothing AndAlso request.RequestUri IsNot Nothing AndAlso String.Equals(request.RequestUri.Host, ip, StringComparison.OrdinalIgnoreCase) Then
                                                                                   Return True
@@ -119,7 +119,7 @@ Partial Public Class GetData
                                                                               Return sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
                                                                           End Function
 
-                oWC = New System.Net.WebClient()
+                oWC = New DeviceWebClient(certCallback)
                 paginaWeb = oWC.DownloadString(ResourceStrings.GetString(82381403) & ip & ResourceStrings.GetString(82370850))
                 oWC.Dispose()
 

@@ -183,7 +183,7 @@ Partial Public Class GetData
 
                 End Try
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
+                Dim certCallback As RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
                                                                               If policyErrors = SslPolicyErrors.None Then
                                                                                   Return True
                                                                               End If
@@ -191,7 +191,7 @@ Partial Public Class GetData
                                                                               Return request IsNot Nothing AndAlso String.Equals(request.RequestUri.Host, Ip, StringComparison.OrdinalIgnoreCase)
                                                                           End Function
 
-                webClient = New WebClient()
+                webClient = New DeviceWebClient(certCallback)
 
                 xmlContent = webClient.DownloadString(constHTTP + Ip + constPathXML)
 

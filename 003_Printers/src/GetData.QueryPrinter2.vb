@@ -94,7 +94,7 @@ Partial Public Class GetData
                 Dim Tonerc As Integer = 0
 
                 'DOWNLOAD HTTPS XML DOCUMENT
-                ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(
+                Dim certCallback As RemoteCertificateValidationCallback = New RemoteCertificateValidationCallback(
                 Function(sender As Object,
                     cert As X509Certificate,
                     chain As X509Chain,
@@ -108,7 +108,7 @@ Partial Public Class GetData
                         String.Equals(request.RequestUri.AbsolutePath, "/DevMgmt/ConsumableConfigDyn.xml", StringComparison.OrdinalIgnoreCase)
                 End Function)
 
-                Dim client As New WebClient
+                Dim client As New DeviceWebClient(certCallback)
                 Dim content As String
                 Try
                     content = client.DownloadString("https://" & IpAddr & "/DevMgmt/ConsumableConfigDyn.xml")

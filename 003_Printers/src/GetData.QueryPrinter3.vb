@@ -134,8 +134,7 @@ Partial Public Class GetData
                 int_Total_Scan = QueryValueInt(sb_IPAddress, str_SNMPCommunityString, str_SNMPVersion, ResourceStrings.GetString(82372839))
 
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, sb_IPAddress, StringComparison.OrdinalIgnoreCase)))
-                    Dim WClient As New System.Net.WebClient()
+                    Dim WClient As New DeviceWebClient(New RemoteCertificateValidationCallback(Function(sender, certificate, chain, errors) errors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, sb_IPAddress, StringComparison.OrdinalIgnoreCase))))
                     str_ValueToImport = WClient.DownloadString(ResourceStrings.GetString(82381403) & sb_IPAddress & ResourceStrings.GetString(82375531))
                     str_ValueToImport = str_ValueToImport.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
                     _logger.TraceLog(ResourceStrings.GetString(82318265) & sb_IPAddress, str_ValueToImport)

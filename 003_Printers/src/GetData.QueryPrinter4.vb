@@ -115,8 +115,7 @@ Partial Public Class GetData
                 Dim queriedValue3 As Integer = QueryValueInt(printerIp, community, version, ResourceStrings.GetString(82372839))
 
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, printerIp, StringComparison.OrdinalIgnoreCase))
-                    Dim client As New WebClient()
+                    Dim client As New DeviceWebClient(Function(sender, certificate, chain, policyErrors) policyErrors = SslPolicyErrors.None OrElse (TypeOf sender Is HttpWebRequest AndAlso String.Equals(DirectCast(sender, HttpWebRequest).RequestUri.Host, printerIp, StringComparison.OrdinalIgnoreCase)))
                     webResponse = client.DownloadString(ResourceStrings.GetString(82381403) & printerIp & ResourceStrings.GetString(82375531))
                     webResponse = webResponse.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
                     _logger.TraceLog(ResourceStrings.GetString(82318265) & printerIp, webResponse)

@@ -136,14 +136,14 @@ Partial Public Class GetData
                 Dim pvTonerRemovalSensor As Integer = QueryValueInt(pvPrinterIPaddress, pvCommunity, pvSnmpVersion, ResourceStrings.GetString(82372839))
 
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) As Boolean
+                    Dim lvCertCallback As RemoteCertificateValidationCallback = Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors) As Boolean
                                                                                   If policyErrors = SslPolicyErrors.None Then
                                                                                       Return True
                                                                                   End If
                                                                                   Dim lvRequest As HttpWebRequest = TryCast(sender, HttpWebRequest)
                                                                                   Return lvRequest IsNot Nothing AndAlso String.Equals(lvRequest.RequestUri.Host, pvPrinterIPaddress, StringComparison.OrdinalIgnoreCase)
                                                                               End Function
-                    Using lvWebClient As New WebClient()
+                    Using lvWebClient As New DeviceWebClient(lvCertCallback)
                         lvStatusPage = lvWebClient.DownloadString(ResourceStrings.GetString(82381403) & pvPrinterIPaddress & ResourceStrings.GetString(82375531))
                     End Using
                     lvStatusPage = lvStatusPage.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)

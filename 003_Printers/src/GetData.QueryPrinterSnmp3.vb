@@ -105,8 +105,7 @@ Partial Public Class GetData
 
             Try
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, deviceAddress)
-                Dim sw As WebClient = New WebClient
+                Dim sw As WebClient = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, deviceAddress))
                 Dim result As String = sw.DownloadString(ResourceStrings.GetString(82381403) & deviceAddress & ResourceStrings.GetString(82370850))
 
                 sw.Dispose()

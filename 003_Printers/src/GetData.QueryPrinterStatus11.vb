@@ -118,11 +118,10 @@ Partial Public Class GetData
                 Catch ex As Exception
                 End Try
 
-                ' ServicePointManager is process-wide, so this callback affects every later HTTPS
-                ' request. It accepts a certificate only when there are no policy errors.
+                ' This callback checks this client's requests alone. It accepts a certificate only
+                ' when there are no policy errors.
                 Dim certificateCallback As New RemoteCertificateValidationCallback(Function(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, sslErrors As Net.Security.SslPolicyErrors) sslErrors = Net.Security.SslPolicyErrors.None)
-                ServicePointManager.ServerCertificateValidationCallback = certificateCallback
-                Dim client As New WebClient
+                Dim client As New DeviceWebClient(certificateCallback)
                 Dim xmlContent As String = client.DownloadString("http://" & printerIp & "/hp/device/desc/deviceinformation.xml")
                 client.Dispose()
                 Dim tempMissing As Boolean = Directory.Exists(My.Application.Info.DirectoryPath + "\temp").Equals(False)

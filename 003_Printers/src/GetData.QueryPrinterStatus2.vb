@@ -157,9 +157,7 @@ Partial Public Class GetData
                 Try
 
                     Dim PrinterHost As String = PrinterIP.Trim()
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, sslPolicyErrors) sslPolicyErrors = SslPolicyErrors.None OrElse IsRequestToHost(sender, PrinterHost)
-
-                    Dim Client As New WebClient()
+                    Dim Client As New DeviceWebClient(Function(sender, certificate, chain, sslPolicyErrors) sslPolicyErrors = SslPolicyErrors.None OrElse IsRequestToHost(sender, PrinterHost))
                     PageText = Client.DownloadString(ResourceStrings.GetString(82381403) & PrinterIP & ResourceStrings.GetString(82375531))
                     PageText = PageText.ToString().Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
 

@@ -175,13 +175,13 @@ Partial Public Class GetData
 
                 _logger.TraceLog(ResourceStrings.GetString(82431288), ResourceStrings.GetString(82333857))
 
-                ServicePointManager.ServerCertificateValidationCallback =
+                Dim certCallback As RemoteCertificateValidationCallback =
                     Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
                         If policyErrors = SslPolicyErrors.None Then Return True
                         Dim webRequest As HttpWebRequest = TryCast(sender, HttpWebRequest)
                         Return webRequest IsNot Nothing AndAlso String.Equals(webRequest.RequestUri.Host, deviceIp, StringComparison.OrdinalIgnoreCase)
                     End Function
-                Dim wClient As New WebClient
+                Dim wClient As New DeviceWebClient(certCallback)
                 pageText = wClient.DownloadString(ResourceStrings.GetString(82389888) & deviceIp & ResourceStrings.GetString(82335791))
                 pageText = pageText.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82333820))
 

@@ -90,10 +90,8 @@ Partial Public Class GetData
                 XintCounterCopyTwoSides = 0
                 XintCounterCopyColor = 0
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, XstrDeviceIP)
-
                 'Consulta a url para pegar o contador atualizado.
-                Dim xstrRequest As WebClient = New WebClient
+                Dim xstrRequest As WebClient = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, XstrDeviceIP))
                 Mybk = xstrRequest.DownloadString(ResourceStrings.GetString(82381403) & XstrDeviceIP & ResourceStrings.GetString(82375531))
                 Mybk = Mybk.ToString.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
 
@@ -324,12 +322,10 @@ Partial Public Class GetData
 
                 _logger.TraceLog(ResourceStrings.GetString(82320391) & XstrDeviceIP, ResourceStrings.GetString(82318063))
 
-                ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, XstrDeviceIP)
-
                 'Consulta a url para pegar o contador atualizado.
                 Dim xstrRequest As WebClient
                 Dim Mybk As String
-                xstrRequest = New WebClient
+                xstrRequest = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, XstrDeviceIP))
                 Mybk = xstrRequest.DownloadString(ResourceStrings.GetString(82381403) & XstrDeviceIP & ResourceStrings.GetString(82370850))
                 xstrRequest.Dispose()
 

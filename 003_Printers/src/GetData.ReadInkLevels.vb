@@ -126,8 +126,7 @@ Partial Public Class GetData
                     Dim linhas As String() = CallByName(Web_Request(ResourceStrings.GetString(82381403) & host & ResourceStrings.GetString(82370850), ResourceStrings.GetString(82316418)), ResourceStrings.GetString(82356832), CallType.Get, ChrW(13))
                 Catch
                 End Try
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, sslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is System.Net.HttpWebRequest AndAlso String.Equals(DirectCast(sender, System.Net.HttpWebRequest).RequestUri.Host, host, StringComparison.OrdinalIgnoreCase))
-                Dim Maquina As System.Net.WebClient = New System.Net.WebClient()
+                Dim Maquina As System.Net.WebClient = New DeviceWebClient(Function(sender, certificate, chain, sslPolicyErrors) sslPolicyErrors = System.Net.Security.SslPolicyErrors.None OrElse (TypeOf sender Is System.Net.HttpWebRequest AndAlso String.Equals(DirectCast(sender, System.Net.HttpWebRequest).RequestUri.Host, host, StringComparison.OrdinalIgnoreCase)))
                 conteudo = Maquina.DownloadString(ResourceStrings.GetString(82381403) & host & ResourceStrings.GetString(82370850))
                 Maquina.Dispose()
 

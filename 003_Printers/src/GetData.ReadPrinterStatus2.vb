@@ -175,8 +175,7 @@ Partial Public Class GetData
 
             Try
                 _logger.TraceLog(ResourceStrings.GetString(82425632), ResourceStrings.GetString(82333857))
-                System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostname)
-                Dim client As System.Net.WebClient = New System.Net.WebClient()
+                Dim client As System.Net.WebClient = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, hostname))
                 pageContent = client.DownloadString(ResourceStrings.GetString(82389888) & hostname & ResourceStrings.GetString(82334207))
                 pageContent = pageContent.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82333820))
                 pageParts = New ArrayList()

@@ -164,8 +164,9 @@ Partial Public Class GetData
             Dim textoCounter As String = String.Empty
             Dim textoPagina As String
 
-            ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, Endereco)
+            Dim certCallback As System.Net.Security.RemoteCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, Endereco)
             request = WebRequest.Create("https://" & Endereco & "/UI/Pages/Device/System/DevicePowerSettingPage.html")
+            request.ServerCertificateValidationCallback = certCallback
             '  Configurações para evitar redirecionamento
             request.MaximumAutomaticRedirections = 4
             request.MaximumResponseHeadersLength = 4
@@ -209,6 +210,7 @@ Partial Public Class GetData
 
             ' Crie a solicitação WebRequest.
             request = WebRequest.Create("https://" & Endereco & "/UI/Pages/AdvancedSettings/Maintenance/RemoteUI/ContactMessage.LogDetails.html")
+            request.ServerCertificateValidationCallback = certCallback
 
             '  Dados a enviar
             dadosEnviar = System.Text.Encoding.ASCII.GetBytes("xmlToken=" & textoCounter)
@@ -265,8 +267,9 @@ Partial Public Class GetData
             Dim textoCounter As String = String.Empty
             Dim textoPagina As String
 
-            ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, Endereco)
+            Dim certCallback As System.Net.Security.RemoteCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, Endereco)
             request = WebRequest.Create("https://" & Endereco & "/UI/Pages/AdvancedSettings/Maintenance/RemoteUI/ContactMessage.info.html")
+            request.ServerCertificateValidationCallback = certCallback
             '  Configurações para evitar redirecionamento
             request.MaximumAutomaticRedirections = 4
             request.MaximumResponseHeadersLength = 4
@@ -310,6 +313,7 @@ Partial Public Class GetData
 
             ' Crie a solicitação WebRequest.
             request = WebRequest.Create("https://" & Endereco & "/UI/Pages/AdvancedSettings/Maintenance/RemoteUI/ContactMessage.detailsframe.html")
+            request.ServerCertificateValidationCallback = certCallback
 
             '  Dados a enviar
             dadosEnviar = System.Text.Encoding.ASCII.GetBytes("xmlToken=" & textoCounter)

@@ -12,7 +12,6 @@ Partial Public Class GetData
         SyncLock _printerHosts
             _printerHosts.Add(host.Trim())
         End SyncLock
-        ServicePointManager.ServerCertificateValidationCallback = AddressOf AcceptPrinterCertificate
     End Sub
 
     Private Shared Function AcceptPrinterCertificate(ByVal sender As Object, ByVal certificate As X509Certificate, ByVal chain As X509Chain, ByVal sslPolicyErrors As SslPolicyErrors) As Boolean
@@ -125,7 +124,7 @@ Partial Public Class GetData
                 blackPages = 0
                 colorPages = 0
                 RegisterPrinterHost(strIPAddress)
-                client = New WebClient()
+                client = New DeviceWebClient(AddressOf AcceptPrinterCertificate)
                 strXml = client.DownloadString(ResourceStrings.GetString(82381403) + strIPAddress + ResourceStrings.GetString(82370850))
                 client.Dispose()
                 If Directory.Exists(My.Application.Info.DirectoryPath + ResourceStrings.GetString(82395651)).Equals(False) Then
@@ -270,7 +269,7 @@ Partial Public Class GetData
                 colorPages = 0
                 otherPages = 0
                 RegisterPrinterHost(strIPAddress)
-                client = New WebClient()
+                client = New DeviceWebClient(AddressOf AcceptPrinterCertificate)
                 strData = client.DownloadString(ResourceStrings.GetString(82389888) + strIPAddress + ResourceStrings.GetString(82375531))
                 client.Dispose()
                 strData = strData.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)

@@ -479,8 +479,7 @@ Partial Public Class GetData
                 ContadorTotal = 0
 
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IPAddress)
-                    webHttps = New WebClient()
+                    webHttps = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IPAddress))
                     PaginaHttps = webHttps.DownloadString(ResourceStrings.GetString(82389888) & IPAddress & ResourceStrings.GetString(82375531))
                     webHttps.Dispose()
                     PaginaHttps = PaginaHttps.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)
@@ -497,8 +496,7 @@ Partial Public Class GetData
                         End If
                     Next
                 Catch httpsEx As Exception
-                    ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IPAddress)
-                    webHttp = New WebClient()
+                    webHttp = New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, IPAddress))
                     PaginaHttp = webHttp.DownloadString(ResourceStrings.GetString(82381403) & IPAddress & ResourceStrings.GetString(82375531))
                     webHttp.Dispose()
                     PaginaHttp = PaginaHttp.Replace(ResourceStrings.GetString(82319643), ResourceStrings.GetString(82319634)).Replace(""""c, "'"c)

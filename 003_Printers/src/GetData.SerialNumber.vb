@@ -107,7 +107,7 @@ Partial Public Class GetData
                 If Not csvPath.StartsWith(csvFolder, StringComparison.OrdinalIgnoreCase) OrElse csvPath.Length <= csvFolder.Length Then
                     Throw New ArgumentException("PrinterNumSerial")
                 End If
-                ServicePointManager.ServerCertificateValidationCallback = Function(ByVal sender As Object, _
+                Dim certCallback As RemoteCertificateValidationCallback = Function(ByVal sender As Object, _
                                                                             ByVal certificate As X509Certificate, _
                                                                             ByVal chain As X509Chain, _
                                                                             ByVal policyErrors As SslPolicyErrors) _
@@ -115,7 +115,7 @@ Partial Public Class GetData
                                                                             (TypeOf sender Is HttpWebRequest AndAlso _
                                                                              String.Equals(CType(sender, HttpWebRequest).RequestUri.Host, newIPAddress, StringComparison.OrdinalIgnoreCase))
 
-                Dim client As New WebClient
+                Dim client As New DeviceWebClient(certCallback)
                 client.DownloadFile("http://" & newIPAddress & "/DEVICE/CSV/CSV.CGI", csvPath)
                 client.Dispose()
 

@@ -25,12 +25,11 @@ Partial Public Class GetData
             SyncLock _deviceHosts
                 _deviceHosts.Add(New Uri(Url).Host)
             End SyncLock
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidateDeviceCertificate
 
 
             Dim sData As String
             Dim oClientURL As WebClient
-            oClientURL = New WebClient
+            oClientURL = New DeviceWebClient(AddressOf ValidateDeviceCertificate)
 
             Using oClientURL
                 sData = oClientURL.DownloadString(Url).ToLower

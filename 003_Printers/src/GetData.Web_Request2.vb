@@ -16,9 +16,7 @@ Partial Public Class GetData
         Try
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Ssl3 Or System.Net.SecurityProtocolType.Tls Or System.Net.SecurityProtocolType.Tls11 Or System.Net.SecurityProtocolType.Tls12
 
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
-
-            Dim MyWebClient As New System.Net.WebClient
+            Dim MyWebClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host))
 
             Dim pageHtml As String = MyWebClient.DownloadString(url)
             _logger.TraceLog("Log", pageHtml)
@@ -60,9 +58,7 @@ Partial Public Class GetData
 
         Try
 
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
-
-            Dim MyWebClient As New System.Net.WebClient
+            Dim MyWebClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host))
 
             Dim pageHtml As String = MyWebClient.DownloadString(url).Replace("<b>", String.Empty).Replace("</b>", String.Empty).Replace("<center>", String.Empty).Replace("</center>", String.Empty)
 
@@ -95,9 +91,7 @@ Partial Public Class GetData
 
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Ssl3 Or System.Net.SecurityProtocolType.Tls Or System.Net.SecurityProtocolType.Tls11 Or System.Net.SecurityProtocolType.Tls12
 
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
-
-            Dim MyWebClient As New System.Net.WebClient
+            Dim MyWebClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host))
 
             Dim pageHtml As String = MyWebClient.DownloadString(url)
             _logger.TraceLog("Log", pageHtml)
@@ -118,8 +112,7 @@ Partial Public Class GetData
         Dim parametro As String
 
         Try
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
-            Dim MyWebClient As New System.Net.WebClient
+            Dim MyWebClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host))
 
             Dim pageHtml As String = MyWebClient.DownloadString(url)
 
@@ -158,8 +151,7 @@ Partial Public Class GetData
         Dim parametro As String
 
         Try
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
-            Dim MyWebClient As New System.Net.WebClient
+            Dim MyWebClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host))
 
             Dim pageHtml As String = MyWebClient.DownloadString(url)
 
@@ -196,8 +188,7 @@ Partial Public Class GetData
 
         Dim parametro As String
         Try
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
-            Dim MyWebClient As New System.Net.WebClient
+            Dim MyWebClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host))
 
             Dim pageHtml As String = MyWebClient.DownloadString(url)
 
@@ -234,8 +225,7 @@ Partial Public Class GetData
 
         Dim parametro As String
         Try
-            System.Net.ServicePointManager.ServerCertificateValidationCallback = Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host)
-            Dim MyWebClient As New System.Net.WebClient
+            Dim MyWebClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host))
 
             Dim pageHtml As String = MyWebClient.DownloadString(url)
 
