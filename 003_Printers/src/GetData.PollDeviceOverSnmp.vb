@@ -233,12 +233,6 @@ Partial Public Class GetData
             Dim mResponse As String
             If _deviceName.ToUpper().Equals(ResourceStrings.GetString(82396215)) Then
                 Try
-                    ServicePointManager.ServerCertificateValidationCallback =
-                        Function(sender As Object, certificate As X509Certificate, chain As X509Chain, policyErrors As SslPolicyErrors)
-                            If policyErrors = SslPolicyErrors.None Then Return True
-                            Dim mRequest As HttpWebRequest = TryCast(sender, HttpWebRequest)
-                            Return mRequest IsNot Nothing AndAlso String.Equals(mRequest.RequestUri.Host, IP, StringComparison.OrdinalIgnoreCase)
-                        End Function
                     Dim mClient As New WebClient()
                     mResponse = Web_Brother_3(ResourceStrings.GetString(82381403) & IP & ResourceStrings.GetString(82396196))
                     mPageCount = Convert.ToInt32(mResponse)

@@ -336,7 +336,7 @@ Partial Public Class GetData
 
         Try
 
-            Dim MyWebClient As New System.Net.WebClient
+            Dim MyWebClient As New DeviceWebClient(Function(sender, certificate, chain, errors) AcceptsDeviceCertificate(sender, errors, New Uri(url).Host))
             Dim pageHtml As String = MyWebClient.DownloadString(url)
 
             Dim m As Match = Regex.Match(pageHtml, "page-header"">(.*?)</h1>")
