@@ -183,7 +183,7 @@ Partial Public Class GetData
 
                 supplyName = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 13), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 level = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 14), ResourceStrings.GetString(82414521), CallType.Get).ToString())
-                colorName = _dh.Color_Magenta
+                colorName = _dh.Color_Cyan
                 extraInfo = String.Empty
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + dateText + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) + CStr(capacityBlack) + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82438990) + serialDoc + ResourceStrings.GetString(82438990) + extraInfo + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(level) + ResourceStrings.GetString(82438990) + colorName)
@@ -191,7 +191,7 @@ Partial Public Class GetData
 
                 supplyName = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 15), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 level = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 16), ResourceStrings.GetString(82414521), CallType.Get).ToString())
-                colorName = _dh.Color_Yellow
+                colorName = _dh.Color_Magenta
                 extraInfo = String.Empty
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + dateText + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) + CStr(capacityBlack) + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82438990) + serialDoc + ResourceStrings.GetString(82438990) + extraInfo + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(level) + ResourceStrings.GetString(82438990) + colorName)
@@ -199,7 +199,7 @@ Partial Public Class GetData
 
                 supplyName = CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 17), ResourceStrings.GetString(82414521), CallType.Get).ToString().Replace(ResourceStrings.GetString(82438990), String.Empty)
                 level = CInt(CallByName(CallByName(CallByName(response, ResourceStrings.GetString(82414544), CallType.Get), ResourceStrings.GetString(82414538), CallType.Get, 18), ResourceStrings.GetString(82414521), CallType.Get).ToString())
-                colorName = _dh.Color_Cyan
+                colorName = _dh.Color_Yellow
                 extraInfo = String.Empty
 
                 _detailLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + dateText + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82438990) + CStr(capacityBlack) + ResourceStrings.GetString(82438990) + supplyName + ResourceStrings.GetString(82438990) + serialDoc + ResourceStrings.GetString(82438990) + extraInfo + ResourceStrings.GetString(82438990) + supplyType + ResourceStrings.GetString(82438990) + CStr(level) + ResourceStrings.GetString(82438990) + colorName)
