@@ -81,12 +81,12 @@ Partial Public Class GetData
                 End If
 
             Catch ex As SnmpSharpNet.SnmpException
-                _logger.TraceLog("SNMP", String.Format("{0} - {1} -{2}", SnmpPerfil.DEVICE_ADDRESS, Comunidade, ex.Message))
+                _logger.TraceLog("SNMP", String.Format("{0} -{1}", SnmpPerfil.DEVICE_ADDRESS, ex.Message))
             End Try
 
 
             Try
-                _logger.TraceLog("SNMP", String.Format("Verificando a versão do DEVICE:{0} com o COMUNIDADE:{1}", SnmpPerfil.DEVICE_ADDRESS, Comunidade))
+                _logger.TraceLog("SNMP", String.Format("Verificando a versão do DEVICE:{0} com o COMUNIDADE", SnmpPerfil.DEVICE_ADDRESS))
                 Dim octetstring1 As New SnmpSharpNet.OctetString(Comunidade)
                 mypParam2 = New SnmpSharpNet.AgentParameters(octetstring1)
                 mypParam2.Version = SnmpSharpNet.SnmpVersion.Ver1   'set snmp version to 1
@@ -109,7 +109,7 @@ Partial Public Class GetData
                 End If
 
             Catch ex As SnmpSharpNet.SnmpException
-                _logger.TraceLog("SNMP", String.Format("{0} - {1} -{2}", SnmpPerfil.DEVICE_ADDRESS, Comunidade, ex.Message))
+                _logger.TraceLog("SNMP", String.Format("{0} -{1}", SnmpPerfil.DEVICE_ADDRESS, ex.Message))
             End Try
         Else
             Try

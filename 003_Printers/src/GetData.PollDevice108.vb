@@ -21,7 +21,7 @@ Partial Public Class GetData
             ' the version Select is replaced by the result of target.Request.
             Dim response As Object
             Dim param As New OctetString(communityRead)
-            _logger.TraceLog(iPAddress, ResourceStrings.GetString(82362783) + communityRead)
+            _logger.TraceLog(iPAddress, ResourceStrings.GetString(82362783))
             Dim agent As New AgentParameters(param)
             Dim year As String = ResourceStrings.GetString(82443000)
             Dim dias As String = ResourceStrings.GetString(82439333)
@@ -177,7 +177,7 @@ Partial Public Class GetData
             Try
                 _logger.TraceLog(iPAddress, ResourceStrings.GetString(82363361))
                 _logger.TraceLog(iPAddress, ResourceStrings.GetString(82363334) + iPAddress)
-                _logger.TraceLog(iPAddress, ResourceStrings.GetString(82362783) + communityRead)
+                _logger.TraceLog(iPAddress, ResourceStrings.GetString(82362783))
                 _logger.TraceLog(iPAddress, ResourceStrings.GetString(82354934) + installdate)
                 _logger.TraceLog(iPAddress, ResourceStrings.GetString(82396346) + consoleLoc)
                 _logger.TraceLog(iPAddress, ResourceStrings.GetString(82440068) + modelName)

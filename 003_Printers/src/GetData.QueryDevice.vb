@@ -7,7 +7,7 @@ Partial Public Class GetData
         _logger.TraceLog(ResourceStrings.GetString(82320512) & as_ip, ResourceStrings.GetString(82320493))
 
         Try
-            _logger.TraceLog(ResourceStrings.GetString(82320512) & as_ip, ResourceStrings.GetString(82320450) & co_comu & ResourceStrings.GetString(82414481) & co_ver)
+            _logger.TraceLog(ResourceStrings.GetString(82320512) & as_ip, ResourceStrings.GetString(82320450) & ResourceStrings.GetString(82414481) & co_ver)
 
             Dim communityString As New OctetString(co_comu)
             Dim agentParams As AgentParameters = New AgentParameters(communityString)

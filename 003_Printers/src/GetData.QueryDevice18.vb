@@ -21,7 +21,7 @@ Partial Public Class GetData
         Try
             Dim communityOctet As New OctetString(community)
             Dim result As Object
-            _logger.TraceLog(deviceIp, "Obtuvo Cadena de estación: " & community)
+            _logger.TraceLog(deviceIp, "Obtuvo Cadena de estación: ")
             Dim agentParams As New AgentParameters(communityOctet)
             ' These two OIDs are never requested here. They are only logged and passed to
             ' SaveInventoryReport as stored text.
@@ -174,7 +174,7 @@ Partial Public Class GetData
             Try
                 _logger.TraceLog(deviceIp, ResourceStrings.GetString(82363361))
                 _logger.TraceLog(deviceIp, ResourceStrings.GetString(82363334) & deviceIp)
-                _logger.TraceLog(deviceIp, "Obtuvo Cadena de estación: " & community)
+                _logger.TraceLog(deviceIp, "Obtuvo Cadena de estación: ")
                 _logger.TraceLog(deviceIp, ResourceStrings.GetString(82354934) & serialNumber)
                 _logger.TraceLog(deviceIp, "Nombre Host: " & hostName)
                 _logger.TraceLog(deviceIp, "Modelo del Dispositivo: " & nameDevice)

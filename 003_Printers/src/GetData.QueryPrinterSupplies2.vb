@@ -29,7 +29,7 @@ Partial Public Class GetData
             ' must match what the printer accepts.
             Dim Ip_Addr As New OctetString(Community)
 
-            _logger.TraceLog(Ip_printer, ResourceStrings.GetString(82345563) & Community)
+            _logger.TraceLog(Ip_printer, ResourceStrings.GetString(82345563))
 
             '/' Cria objeto para consultar oids com certa Community String           /'
             Query_Get_Info = New AgentParameters(Ip_Addr)

@@ -140,8 +140,18 @@ Public Class Part003Tests
         Assert.Equal("public", lido.PERFIL)
         Assert.Equal("161", lido.SNMP_PORT)
 
-        ' The stand-in's community "v1only" answers SNMPv1 requests only.
-        Assert.Equal(1, leitura.GetSnmpVersion(perfil, "v1only"))
+        ' The stand-in's community "v1only" answers SNMPv1 requests only. The v2c try times out, and
+        ' the trace of both tries names the device but not the community.
+        Dim trace = App & "\Log\SNMP_Trace.log"
+        File.Delete(trace)
+        File.WriteAllText(App & "\LogConfig.ini", "")
+        Try
+            Assert.Equal(1, leitura.GetSnmpVersion(perfil, "v1only"))
+            Assert.Contains("127.0.0.1", File.ReadAllText(trace))
+            Assert.DoesNotContain("v1only", File.ReadAllText(trace))
+        Finally
+            File.Delete(App & "\LogConfig.ini")
+        End Try
     End Sub
 
     <Fact>
