@@ -48,7 +48,7 @@ namespace AgentWeb
 					string idq = Query("id");
 					int id;
 
-					if (!string.IsNullOrEmpty(idq) && int.TryParse(idq, out id)) {
+					if (!string.IsNullOrEmpty(idq) && int.TryParse(idq, out id) && (IsUserAdmin(username) || IsUserJob(id, username))) {
 						WriteFlush("canceling job: " + id);
 						PrintFilesDb.CancelPrintFile(id);
 					}
@@ -76,6 +76,12 @@ namespace AgentWeb
 			foreach (var sa in spAdmins.Split(',')) if (string.Compare(sa, username, true) == 0) return true;
 
 			return false;
+		}
+
+		private bool IsUserJob(int id, string username)
+		{
+			pdb.DotSql.Select.Fld("Id").From.Tbl(PrintFilesDb.PrintFilesTable.name).Where.Fld("Id").EQ.Int(id).And.Fld("UserName").EQ.Val(username).GetReader();
+			return pdb.Read();
 		}
 
 		private void ShowPrintForm(string username)

@@ -256,6 +256,16 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
+    public void Cancel_OfAnotherUsersJob_LeavesIt()
+    {
+        var client = new Client(site);
+        client.Login("p001carol");
+        int id = site.Jobs["bob"];
+        Assert.DoesNotContain("canceling job: ", client.Get("default.aspx?action=cancel&id=" + id));
+        Assert.Equal("", Status(id));
+    }
+
+    [Fact]
     public void PrintForm_ListsThePrinters_PrintSendsTheJobsThroughTheService()
     {
         var client = new Client(site);
