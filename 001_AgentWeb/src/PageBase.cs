@@ -163,12 +163,12 @@ namespace AgentWeb
 		protected void CallIpcPrint(string username, string address)
 		{
 			try {
-				Write("<p>" + username + " printing to: " + address);
+				Write("<p>" + username + " printing to: " + HttpUtility.HtmlEncode(address));
 
 				string[] msg = new string[] { username, address };
 				IpcMessageResponse result = IpcSender.SendMessage(IpcName, "SecurePrintPrint", msg, null, TimeSpan.FromSeconds(60));
 				
-				Write("<p>Status: " + (result.Status != "OK" ? result.Status : "") + "<br>" + result.Message[0]);
+				Write("<p>Status: " + (result.Status != "OK" ? result.Status : "") + "<br>" + HttpUtility.HtmlEncode(result.Message[0]));
 			} catch (Exception ex) {
 				PSVCore.TraceUtil.LogError(ex);
 				wError(ex);

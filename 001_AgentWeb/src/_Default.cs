@@ -141,9 +141,9 @@ namespace AgentWeb
 			bool showAll = Query("fileStatus") == "all";
 
 			// files
-			Write("<b>" + username + "</b> Print Files");
-			Write(" <a data-role=button data-mini='true' data-inline='true' data-ajax='false'" + (!showAll ? " data-theme=b" : null) + " href=default.aspx?action=files&diruser=" + username + ">New</a>");
-			Write(" <a data-role=button data-mini='true' data-inline='true' data-ajax='false'" + (showAll ? " data-theme=b" : null) + " href=default.aspx?action=files&fileStatus=all&diruser=" + username + ">All</a>");
+			Write("<b>" + HttpUtility.HtmlEncode(username) + "</b> Print Files");
+			Write(" <a data-role=button data-mini='true' data-inline='true' data-ajax='false'" + (!showAll ? " data-theme=b" : null) + " href=default.aspx?action=files&diruser=" + HttpUtility.UrlEncode(username) + ">New</a>");
+			Write(" <a data-role=button data-mini='true' data-inline='true' data-ajax='false'" + (showAll ? " data-theme=b" : null) + " href=default.aspx?action=files&fileStatus=all&diruser=" + HttpUtility.UrlEncode(username) + ">All</a>");
 
 			pdb.DotSql.Select.All.From.Tbl(PrintFilesDb.PrintFilesTable.name).Where.Fld("UserName").EQ.Val(username).OrderBy.Fld("Received").Desc.GetReader();
 

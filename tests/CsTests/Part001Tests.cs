@@ -244,6 +244,16 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
     }
 
     [Fact]
+    public void JobList_OfAnAdminsOtherUser_ShowsTheNameEncoded()
+    {
+        var admin = new Client(site);
+        admin.Login("p001admin");
+        string page = admin.Get("default.aspx?action=files&diruser=p001+R%26D");
+        Assert.Contains("<b>p001 R&amp;D</b> Print Files", page);
+        Assert.Contains("href=default.aspx?action=files&diruser=p001+R%26D>New</a>", page);
+    }
+
+    [Fact]
     public void Cancel_TakesTheJobOffTheNewList()
     {
         var client = new Client(site);
@@ -276,6 +286,16 @@ public class Part001Tests : IClassFixture<Part001Tests.Site>
         Assert.Contains("p001carol printing to: 127.0.0.1", page);
         Assert.Contains("Status: <br>1 job(s) printed to 127.0.0.1", page);
         Assert.Equal("Printed", Status(site.Jobs["print"]));
+    }
+
+    [Fact]
+    public void Print_ShowsTheAddressEncoded()
+    {
+        var client = new Client(site);
+        client.Login("p001admin");
+        string page = client.Post("default.aspx", "username=p001admin", "address=Lobby A&B", "cmdPrint=Print");
+        Assert.Contains("p001admin printing to: Lobby A&amp;B", page);
+        Assert.Contains("Status: <br>0 job(s) printed to Lobby A&amp;B", page);
     }
 
     [Fact]
