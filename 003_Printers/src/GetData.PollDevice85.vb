@@ -201,13 +201,13 @@ Partial Public Class GetData
             Try
                 ' A failure while reading or converting any toner entry skips the remaining
                 ' colours, but the method still goes on to alerts and reports.
-                supplyDescription = packet.Pdu.VbList(18).Value.ToString
+                supplyDescription = packet.Pdu.VbList(17).Value.ToString
                 supplyPart = String.Empty
                 supplyExtra = String.Empty
                 supplyKind = _dh.Toner
                 ' Level is an Integer, so the text is converted implicitly. Non-numeric text
                 ' throws, and the Catch below logs it.
-                level = packet.Pdu.VbList(19).Value.ToString
+                level = packet.Pdu.VbList(21).Value.ToString
                 supplyColor = _dh.Color_Cyan
 
                 ' Only a positive level or exactly -100 produces output. A level of 0 or any
@@ -232,11 +232,11 @@ Partial Public Class GetData
 
                 ' TONERS
                 ' MAGENTA
-                supplyDescription = packet.Pdu.VbList(20).Value.ToString
+                supplyDescription = packet.Pdu.VbList(18).Value.ToString
                 supplyPart = String.Empty
                 supplyExtra = String.Empty
                 supplyKind = _dh.Toner
-                level = packet.Pdu.VbList(21).Value.ToString
+                level = packet.Pdu.VbList(22).Value.ToString
                 supplyColor = _dh.Color_Magenta
 
                 If level > 0 Then
@@ -254,7 +254,7 @@ Partial Public Class GetData
 
                 ' TONERS
                 ' YELLOW
-                supplyDescription = packet.Pdu.VbList(22).Value.ToString
+                supplyDescription = packet.Pdu.VbList(19).Value.ToString
                 supplyPart = String.Empty
                 supplyExtra = String.Empty
                 supplyKind = _dh.Toner
@@ -275,11 +275,11 @@ Partial Public Class GetData
 
                 ' TONERS
                 ' BLACK
-                supplyDescription = packet.Pdu.VbList(24).Value.ToString
+                supplyDescription = packet.Pdu.VbList(20).Value.ToString
                 supplyPart = String.Empty
                 supplyExtra = String.Empty
                 supplyKind = _dh.Toner
-                level = packet.Pdu.VbList(25).Value.ToString
+                level = packet.Pdu.VbList(24).Value.ToString
                 supplyColor = _dh.Color_Black
 
                 If level > 0 Then
