@@ -41,10 +41,10 @@ Partial Public Class GetData
             Dim HRS_OF As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim HRS_IND1 As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim DeviceModels() As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' DeviceModels must hold at least two fields. Commas and semicolons both split, so
-            ' "A,B;C" gives {"A","B","C"} and Device_Model2 is "B". With a single field this index
-            ' throws IndexOutOfRangeException, which the SnmpException handler does not catch.
-            Dim Device_Model2 As String = DeviceModels(1)
+            ' Device_Model2 is the second field. Commas and semicolons both split, so "A,B;C"
+            ' gives {"A","B","C"} and Device_Model2 is "B". A reply with a single field (no comma
+            ' or semicolon, or empty) gives an empty Device_Model2.
+            Dim Device_Model2 As String = If(DeviceModels.Length > 1, DeviceModels(1), String.Empty)
             ' The scan time and the syslog time come from two separate Date.Now reads. At a second
             ' boundary they can show different seconds.
             Data_e_Hora_do_Scaneamento = Format(Date.Now, ResourceStrings.GetString(82439080))
@@ -138,7 +138,7 @@ Partial Public Class GetData
             Dim HRS_OF As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim HRS_IND1 As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim DeviceModels() As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim Device_Model2 As String = DeviceModels(1)
+            Dim Device_Model2 As String = If(DeviceModels.Length > 1, DeviceModels(1), String.Empty)
             Data_e_Hora_do_Scaneamento = Format(Date.Now, ResourceStrings.GetString(82439080))
             Data_e_Hora_do_Syslog = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim EventCategory As String = ResourceStrings.GetString(82443000)
@@ -264,7 +264,7 @@ Partial Public Class GetData
             Dim HRS_OF As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim HRS_IND1 As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim DeviceModels() As String = QueryValueText(ip, comm, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim Device_Model2 As String = DeviceModels(1)
+            Dim Device_Model2 As String = If(DeviceModels.Length > 1, DeviceModels(1), String.Empty)
             Data_e_Hora_do_Scaneamento = Format(Date.Now, ResourceStrings.GetString(82439080))
             Data_e_Hora_do_Syslog = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim EventCategory As String = ResourceStrings.GetString(82443000)

@@ -30,9 +30,9 @@ Partial Public Class GetData
             ' Commas become semicolons before the split, so a reply separated by either character
             ' gives the same parts. For example, "a,b" and "a;b" both give {"a","b"}.
             Dim addressParts() As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Index 1 needs at least two parts in the reply. A reply with no separator throws
-            ' IndexOutOfRangeException, which the SnmpException handler does not catch.
-            Dim addressValue As String = addressParts(1)
+            ' addressValue is the second part. A reply with no separator gives one part, and
+            ' addressValue is then empty.
+            Dim addressValue As String = If(addressParts.Length > 1, addressParts(1), String.Empty)
             ' DateTime.Now is read twice. dateText keys the report lines, the XML data and the
             ' device record, while timestamp goes only to PollPrinterStatus. The two can straddle
             ' a clock tick.
@@ -98,9 +98,9 @@ Partial Public Class GetData
             Dim contactText As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim nameText As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim addressParts() As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Index 1 requires the address reply to contain a comma or semicolon. Without one,
-            ' IndexOutOfRangeException propagates past the SnmpException handler.
-            Dim addressValue As String = addressParts(1)
+            ' addressValue is the second part of the address reply. Without a comma or
+            ' semicolon it is empty.
+            Dim addressValue As String = If(addressParts.Length > 1, addressParts(1), String.Empty)
             Dim dateText As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim timestamp As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim statusCode As String = ResourceStrings.GetString(82439336)
@@ -143,9 +143,9 @@ Partial Public Class GetData
             Dim contactText As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim nameText As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim addressParts() As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Index 1 requires the address reply to contain a comma or semicolon. Without one,
-            ' IndexOutOfRangeException propagates past the SnmpException handler.
-            Dim addressValue As String = addressParts(1)
+            ' addressValue is the second part of the address reply. Without a comma or
+            ' semicolon it is empty.
+            Dim addressValue As String = If(addressParts.Length > 1, addressParts(1), String.Empty)
             Dim dateText As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim timestamp As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim statusCode As String = ResourceStrings.GetString(82439336)
@@ -188,9 +188,9 @@ Partial Public Class GetData
             Dim contactText As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim nameText As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim addressParts() As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Index 1 requires the address reply to contain a comma or semicolon. Without one,
-            ' IndexOutOfRangeException propagates past the SnmpException handler.
-            Dim addressValue As String = addressParts(1)
+            ' addressValue is the second part of the address reply. Without a comma or
+            ' semicolon it is empty.
+            Dim addressValue As String = If(addressParts.Length > 1, addressParts(1), String.Empty)
             Dim dateText As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim timestamp As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim statusCode As String = ResourceStrings.GetString(82439336)
@@ -239,9 +239,9 @@ Partial Public Class GetData
             Dim contactText As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim nameText As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim addressParts() As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Index 1 requires the address reply to contain a comma or semicolon. Without one,
-            ' IndexOutOfRangeException propagates past the SnmpException handler.
-            Dim addressValue As String = addressParts(1)
+            ' addressValue is the second part of the address reply. Without a comma or
+            ' semicolon it is empty.
+            Dim addressValue As String = If(addressParts.Length > 1, addressParts(1), String.Empty)
             Dim dateText As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim timestamp As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim statusCode As String = ResourceStrings.GetString(82439336)

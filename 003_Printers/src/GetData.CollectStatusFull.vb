@@ -37,9 +37,8 @@ Partial Public Class GetData
             Dim printerTray() As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' Commas become semicolons so either separator splits the reply. For example, "a,b;c"
             ' gives a, b and c, and Bandeja is b. A reply with no separator yields a one-element
-            ' array, and index 1 then throws IndexOutOfRangeException, which the SnmpException
-            ' handler does not catch.
-            Dim Bandeja As String = printerTray(1)
+            ' array, and Bandeja is then empty.
+            Dim Bandeja As String = If(printerTray.Length > 1, printerTray(1), String.Empty)
             ' hoje and dataatual come from two separate Date.Now reads in different formats. hoje
             ' stamps every report line, the file and the record, while dataatual goes only to
             ' PollPrinterStatus. Because the reads are separate, they can fall on either side of a
@@ -149,8 +148,8 @@ Partial Public Class GetData
             'Leitura de bandeja e extensoes do equipamento
             Dim printerTray() As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' The same separator rule applies here: without a comma or semicolon in the reply,
-            ' index 1 is out of range.
-            Dim Bandeja As String = printerTray(1)
+            ' Bandeja is empty.
+            Dim Bandeja As String = If(printerTray.Length > 1, printerTray(1), String.Empty)
             hoje = Format(Date.Now, ResourceStrings.GetString(82439080))
             dataatual = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim parametro1 As String = ResourceStrings.GetString(82439336)
@@ -225,9 +224,9 @@ Partial Public Class GetData
             Dim textoHex2 As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             'Leitura de bandeja e extensoes do equipamento
             Dim printerTray() As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' As in the other variants, Bandeja is the second field of the split reply and needs
-            ' at least one separator.
-            Dim Bandeja As String = printerTray(1)
+            ' As in the other variants, Bandeja is the second field of the split reply, or empty
+            ' without a separator.
+            Dim Bandeja As String = If(printerTray.Length > 1, printerTray(1), String.Empty)
             hoje = Format(Date.Now, ResourceStrings.GetString(82439080))
             dataatual = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim parametro1 As String = ResourceStrings.GetString(82443000)
@@ -327,8 +326,8 @@ Partial Public Class GetData
             Dim textoHex2 As String = HexToString(QueryValueText(ip, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             'Leitura de bandeja e extensoes do equipamento
             Dim printerTray() As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Bandeja is the second field, so the reply must hold at least one comma or semicolon.
-            Dim Bandeja As String = printerTray(1)
+            ' Bandeja is the second field, or empty when the reply holds no comma or semicolon.
+            Dim Bandeja As String = If(printerTray.Length > 1, printerTray(1), String.Empty)
             hoje = Format(Date.Now, ResourceStrings.GetString(82439080))
             dataatual = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim parametro1 As String = ResourceStrings.GetString(82439336)

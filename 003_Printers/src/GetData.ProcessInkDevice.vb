@@ -39,10 +39,10 @@ Partial Public Class GetData
             Dim HddSerial As String = HexToString(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Commas are turned into semicolons so a single Split treats both as separators, and
             ' element 1 is the second field. For example, "A;B,C" gives {"A","B","C"} and
-            ' FwVersion "B". A reply with neither separator yields one element, and reading
-            ' element 1 then throws IndexOutOfRangeException.
+            ' FwVersion "B". A reply with neither separator yields one element, and FwVersion
+            ' is then empty.
             Dim FwVersions() As String = QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim FwVersion As String = FwVersions(1)
+            Dim FwVersion As String = If(FwVersions.Length > 1, FwVersions(1), String.Empty)
 
             ' DataHora is formatted once and shared by every report line of this device, so all of
             ' them carry the same time. DataCod comes from a second DateTime.Now call and can fall
@@ -176,10 +176,10 @@ Partial Public Class GetData
             Dim NomeDevice As String = QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82442456))
             Dim EnderecoMac As String = HexToString(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim HddSerial As String = HexToString(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            ' This uses the same split as ProcessInkDevice, so element 1 must exist and the reply
-            ' needs at least one comma or semicolon.
+            ' This uses the same split as ProcessInkDevice, so FwVersion is empty when the reply
+            ' holds no comma or semicolon.
             Dim FwVersions() As String = QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim FwVersion As String = FwVersions(1)
+            Dim FwVersion As String = If(FwVersions.Length > 1, FwVersions(1), String.Empty)
 
             DataHora = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             DataCod = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -296,10 +296,10 @@ Partial Public Class GetData
             Dim NomeDevice As String = QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82442456))
             Dim EnderecoMac As String = HexToString(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim HddSerial As String = HexToString(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            ' This uses the same split as ProcessInkDevice, so element 1 must exist and the reply
-            ' needs at least one comma or semicolon.
+            ' This uses the same split as ProcessInkDevice, so FwVersion is empty when the reply
+            ' holds no comma or semicolon.
             Dim FwVersions() As String = QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim FwVersion As String = FwVersions(1)
+            Dim FwVersion As String = If(FwVersions.Length > 1, FwVersions(1), String.Empty)
 
             DataHora = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             DataCod = Format(DateTime.Now, ResourceStrings.GetString(82413824))

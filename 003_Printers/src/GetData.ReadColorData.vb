@@ -265,9 +265,8 @@ Partial Public Class GetData
             ' into "Floor 2" and "Room 5".
             Dim LocationParts As String() = QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' Only the second field is kept. A location without a comma or semicolon yields a
-            ' one-element array, and index 1 then throws IndexOutOfRangeException, which the
-            ' SnmpException handler does not catch.
-            Dim DevLocation As String = LocationParts(1)
+            ' one-element array, and DevLocation is then empty.
+            Dim DevLocation As String = If(LocationParts.Length > 1, LocationParts(1), String.Empty)
 
             dtCol = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Date_Processed = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -377,7 +376,7 @@ Partial Public Class GetData
             Dim DevDescription As String = HexToString(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim DevInfo As String = HexToString(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim LocationParts As String() = QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim DevLocation As String = LocationParts(1)
+            Dim DevLocation As String = If(LocationParts.Length > 1, LocationParts(1), String.Empty)
 
             dtCol = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Date_Processed = Format(DateTime.Now, ResourceStrings.GetString(82413824))

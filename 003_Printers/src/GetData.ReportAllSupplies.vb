@@ -38,9 +38,8 @@ Partial Public Class GetData
             Dim fxsAtivoMonitorado() As String = QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
             ' Commas and semicolons both act as separators, and the asset tag is the second field,
             ' so "A,B;C" gives "B". Text with no separator gives a one-element array and an
-            ' IndexOutOfRangeException. That exception leaves this method, because only
-            ' SnmpException is caught.
-            Dim sAssetTagEquipamento As String = fxsAtivoMonitorado(1)
+            ' empty asset tag.
+            Dim sAssetTagEquipamento As String = If(fxsAtivoMonitorado.Length > 1, fxsAtivoMonitorado(1), String.Empty)
             ' Taken once and reused, so every report line, WriteXMLData and ReadSnmpSampleDirect
             ' carry the same timestamp for this reading. Measure_Date comes from a second Date.Now
             ' call with its own format and goes only to PollPrinterStatus.
@@ -138,9 +137,9 @@ Partial Public Class GetData
             Dim ProtocoloTCPIP As String = HexToString(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim stNetIPAddress_Subnet As String = HexToString(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim fxsAtivoMonitorado() As String = QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            ' Same split rule as ReportAllSupplies: at least one comma or semicolon is required,
-            ' or IndexOutOfRangeException leaves the method.
-            Dim sAssetTagEquipamento As String = fxsAtivoMonitorado(1)
+            ' Same split rule as ReportAllSupplies: without a comma or semicolon the asset tag
+            ' is empty.
+            Dim sAssetTagEquipamento As String = If(fxsAtivoMonitorado.Length > 1, fxsAtivoMonitorado(1), String.Empty)
             Measure_DateTime = Format(Date.Now, ResourceStrings.GetString(82439080))
             Measure_Date = Format(Date.Now, ResourceStrings.GetString(82413824))
             ' This method takes the DNS value from a different resource entry than the other three
@@ -247,9 +246,9 @@ Partial Public Class GetData
             Dim ProtocoloTCPIP As String = HexToString(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim stNetIPAddress_Subnet As String = HexToString(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim fxsAtivoMonitorado() As String = QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            ' Same split rule as ReportAllSupplies: at least one comma or semicolon is required,
-            ' or IndexOutOfRangeException leaves the method.
-            Dim sAssetTagEquipamento As String = fxsAtivoMonitorado(1)
+            ' Same split rule as ReportAllSupplies: without a comma or semicolon the asset tag
+            ' is empty.
+            Dim sAssetTagEquipamento As String = If(fxsAtivoMonitorado.Length > 1, fxsAtivoMonitorado(1), String.Empty)
             Measure_DateTime = Format(Date.Now, ResourceStrings.GetString(82439080))
             Measure_Date = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim stNetIPAddress_DnsServer As String = ResourceStrings.GetString(82439336)
@@ -315,9 +314,9 @@ Partial Public Class GetData
             Dim ProtocoloTCPIP As String = HexToString(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim stNetIPAddress_Subnet As String = HexToString(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim fxsAtivoMonitorado() As String = QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            ' Same split rule as ReportAllSupplies: at least one comma or semicolon is required,
-            ' or IndexOutOfRangeException leaves the method.
-            Dim sAssetTagEquipamento As String = fxsAtivoMonitorado(1)
+            ' Same split rule as ReportAllSupplies: without a comma or semicolon the asset tag
+            ' is empty.
+            Dim sAssetTagEquipamento As String = If(fxsAtivoMonitorado.Length > 1, fxsAtivoMonitorado(1), String.Empty)
             Measure_DateTime = Format(Date.Now, ResourceStrings.GetString(82439080))
             Measure_Date = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim stNetIPAddress_DnsServer As String = ResourceStrings.GetString(82439336)

@@ -180,6 +180,19 @@ Public Class Part003Tests
     End Sub
 
     <Fact>
+    Public Sub CollectStatusFullSavesTheDeviceRecordWhenTheTrayReplyHoldsOneField()
+        Dim leitura As New GetData
+        ' Called as PollPrinter calls it for its model. Under the hidden-string stand-in the tray OID
+        ' can't be sent, so the tray reply is QueryValueText's "Error": one field, no comma or semicolon.
+        Dim coleta = GetType(GetData).GetMethod("CollectStatusFull", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        coleta.Invoke(leitura, {"127.0.0.1", "public", "VER.2", False})
+
+        ' The record is saved: group, reader, serial ("Error" too), and the tray field left empty.
+        Dim campos = Decifra(leitura.ArquivoInventario).Split(","c)
+        Assert.Equal({"_82364652", "_82361858", "Error", ""}, campos.Take(4).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub FileCryptoDecryptsWhatItEncrypted()
         Dim pasta = Path.Combine(Path.GetTempPath(), "p003crypto")
         Directory.CreateDirectory(pasta)
