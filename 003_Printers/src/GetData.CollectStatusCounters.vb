@@ -110,43 +110,55 @@ Partial Public Class GetData
             cor = _dh.Color_Cyan
             ' VB "/" on Integers yields a Double, so the ratio is not truncated before scaling.
             ' For example, 450 / 600 * 100 gives 75. CInt rounds halves to even, so 1 / 40 * 100 =
-            ' 2.5 becomes 2. A zero divisor gives Infinity or NaN and CInt throws
-            ' OverflowException. That is not an SnmpException, so it skips the remaining supplies,
-            ' alerts and saves, and nothing is logged here.
-            nivel_pc = CInt(QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442309)) / QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442339)) * 100)
-            ' Every detail line repeats the device prefix and toner_total, followed by the supply
-            ' fields in the same order.
-            _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
-            ' The history row is written before the next supply is queried, so rows for earlier
-            ' supplies remain if a later query throws.
-            SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            ' 2.5 becomes 2. A zero capacity (a supply the device lacks) gives Infinity or NaN and
+            ' CInt throws OverflowException. The empty Catch drops only that supply, as in the other
+            ' readers, so the remaining supplies, alerts and saves still run.
+            Try
+                nivel_pc = CInt(QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442309)) / QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442339)) * 100)
+                ' Every detail line repeats the device prefix and toner_total, followed by the supply
+                ' fields in the same order.
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
+                ' The history row is written before the next supply is queried, so rows for earlier
+                ' supplies remain if a later query throws.
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            Catch
+            End Try
 
             suprimento_desc = QueryValueText(ip, community, modelo, ResourceStrings.GetString(82442279))
             info_suprimento = String.Empty
             info_adicional = String.Empty
             tipo_suprimento = _dh.Toner
             cor = _dh.Color_Magenta
-            nivel_pc = CInt(QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442715)) / QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442745)) * 100)
-            _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
-            SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            Try
+                nivel_pc = CInt(QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442715)) / QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442745)) * 100)
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            Catch
+            End Try
 
             suprimento_desc = QueryValueText(ip, community, modelo, ResourceStrings.GetString(82437954))
             info_suprimento = String.Empty
             info_adicional = String.Empty
             tipo_suprimento = _dh.Toner
             cor = _dh.Color_Yellow
-            nivel_pc = CInt(QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82437894)) / QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82437924)) * 100)
-            _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
-            SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            Try
+                nivel_pc = CInt(QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82437894)) / QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82437924)) * 100)
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            Catch
+            End Try
 
             suprimento_desc = QueryValueText(ip, community, modelo, ResourceStrings.GetString(82442932))
             info_suprimento = String.Empty
             info_adicional = String.Empty
             tipo_suprimento = _dh.Toner
             cor = _dh.Color_Black
-            nivel_pc = CInt(QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442856)) / QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442902)) * 100)
-            _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
-            SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            Try
+                nivel_pc = CInt(QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442856)) / QueryValueInt(ip, community, modelo, ResourceStrings.GetString(82442902)) * 100)
+                _detailLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & ultima_coleta & ResourceStrings.GetString(82438990) & device_type & ResourceStrings.GetString(82438990) & toner_total & ResourceStrings.GetString(82438990) & suprimento_desc & ResourceStrings.GetString(82438990) & info_suprimento & ResourceStrings.GetString(82438990) & info_adicional & ResourceStrings.GetString(82438990) & tipo_suprimento & ResourceStrings.GetString(82438990) & nivel_pc & ResourceStrings.GetString(82438990) & cor)
+                SaveSupplyLevel(_deviceName, _deviceSerial, hora_coleta_formatada, host_name, nome, device_type, tipo_suprimento, cor, suprimento_desc, valor_padrao, info_suprimento, nivel_pc)
+            Catch
+            End Try
 
             suprimento_desc = QueryValueText(ip, community, modelo, ResourceStrings.GetString(82410169))
             info_suprimento = String.Empty

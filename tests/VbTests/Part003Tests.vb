@@ -207,4 +207,17 @@ Public Class Part003Tests
         Assert.Equal("linha 1" & vbCrLf & "linha 2", File.ReadAllText(volta))
     End Sub
 
+    <Fact>
+    Public Sub CollectStatusCountersGoesOnPastASupplyWithoutCapacity()
+        Dim leitura As New GetData
+        Dim coleta = GetType(GetData).GetMethod("CollectStatusCounters", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {GetType(String), GetType(String), GetType(String), GetType(Boolean)}, Nothing)
+
+        ' Under the hidden-string stand-in every level and capacity reads 0, as for a supply the
+        ' printer lacks: the four toners are skipped, the waste toner line and the alerts follow.
+        coleta.Invoke(leitura, New Object() {"127.0.0.1", "public", "V2", False})
+        Dim detalhe = CType(GetType(GetData).GetField("_detailLines", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(leitura), ArrayList)
+        Assert.Equal(1, detalhe.Count)
+        Assert.True(leitura.Eventos.Columns.Contains("Total"))
+    End Sub
+
 End Class
