@@ -58,7 +58,7 @@ Partial Public Class GetData
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.8.1.2")    'Valor maximo 6
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.1")    'Valor atual 7
             request.VbList.Add("1.3.6.1.2.1.43.11.1.1.9.1.2") ' valor atual 8
-            request.VbList.Add("1.3.6.1.2.1.2.2.1.10.1") 'Paginas impressas 9
+            request.VbList.Add("1.3.6.1.2.1.43.10.2.1.4.1.1") 'Paginas impressas 9
             request.VbList.Add("1.3.6.1.2.1.2.2.1.10.1") 'Paginas impressas 10
             request.VbList.Add("1.3.6.1.2.1.2.2.1.10.1") 'Paginas impressas 11
             request.VbList.Add("1.3.6.1.4.1.236.11.5.1.1.1.9.0") ' Alertas

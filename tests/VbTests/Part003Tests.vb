@@ -220,4 +220,15 @@ Public Class Part003Tests
         Assert.True(leitura.Eventos.Columns.Contains("Total"))
     End Sub
 
+    <Fact>
+    Public Sub QueryPrinter14ReportsThePrintersPageCount()
+        Dim leitura As New GetData
+        Dim consulta = GetType(GetData).GetMethod("QueryPrinter14", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+
+        consulta.Invoke(leitura, New Object() {"127.0.0.1", "public", "V2", False})
+        ' The report line ends with the toner's maximum and the page count (prtMarkerLifeCount).
+        Dim relatorio = CType(GetType(GetData).GetField("_reportLines", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(leitura), ArrayList)
+        Assert.EndsWith(";100|12345", CStr(relatorio.Cast(Of Object).Single()))
+    End Sub
+
 End Class
