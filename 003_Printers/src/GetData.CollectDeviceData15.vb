@@ -47,10 +47,9 @@ Partial Public Class GetData
             Dim sExtraInfo2 As String = ResourceStrings.GetString(82439333)
 
             _logger.TraceLog(ResourceStrings.GetString(82361522), ResourceStrings.GetString(82379703))
-            ' CInt throws InvalidCastException on non-numeric text, and that exception propagates
-            ' out of this method. CollectCounterData2 reads the same counter through QueryValueInt
-            ' instead.
-            iPagesCountTotal = CInt(QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82365557)))
+            ' Read through QueryValueInt, as in CollectCounterData2, so an empty or non-numeric
+            ' reply gives 0 instead of an exception that the SnmpException handler misses.
+            iPagesCountTotal = QueryValueInt(sIP, sCommunity, sVersion, ResourceStrings.GetString(82365557))
 
             _logger.TraceLog(ResourceStrings.GetString(82361522), ResourceStrings.GetString(82379679))
             sPrinterStatus = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82442432))
