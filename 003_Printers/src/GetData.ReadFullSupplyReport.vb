@@ -306,10 +306,9 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82361423), ResourceStrings.GetString(82379703))
 
-            ' Converted with CInt instead of QueryValueInt. Empty or non-numeric text throws
-            ' InvalidCastException, which is not caught here. Decimal text rounds half to even, so
-            ' "2.5" becomes 2 and "3.5" becomes 4.
-            X1 = CInt(QueryValueText(ipaddress, community, sAssetID, ResourceStrings.GetString(82365557)))
+            ' Read through QueryValueInt, as in the other three readers, so an empty or non-numeric
+            ' reply gives 0 instead of an exception that is not caught here.
+            X1 = QueryValueInt(ipaddress, community, sAssetID, ResourceStrings.GetString(82365557))
 
             _logger.TraceLog(ResourceStrings.GetString(82361423), ResourceStrings.GetString(82379679))
 
