@@ -91,7 +91,7 @@ Partial Public Class GetData
 
             Dim deviceInfo As String = ResourceStrings.GetString(82364652)
             Dim callerName As String = "ExecuteComand"
-            Dim sysDescr As String = packet.Pdu.VbList(1).Value.ToString
+            Dim sysDescr As String = packet.Pdu.VbList(0).Value.ToString
             _logger.TraceLog("ExecuteComand", ResourceStrings.GetString(82437027))
             Dim prtIdentificationOEM As String = packet.Pdu.VbList(3).Value.ToString
             _logger.TraceLog("ExecuteComand", ResourceStrings.GetString(82437019))
