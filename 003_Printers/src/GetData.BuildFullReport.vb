@@ -49,10 +49,9 @@ Partial Public Class GetData
 
             Dim models() As String = QueryValueText(modelo, snmpComm, printerIP, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' The model reply is split on both commas and semicolons, and the second field is
-            ' used. If the reply has no separator, Split gives one element and models(1) throws
-            ' IndexOutOfRangeException, which the SnmpException handler does not catch. For
-            ' example, "A;B,C" gives {"A", "B", "C"} and model is "B".
-            Dim model As String = models(1)
+            ' used. If the reply has no separator, Split gives one element and model is empty.
+            ' For example, "A;B,C" gives {"A", "B", "C"} and model is "B".
+            Dim model As String = If(models.Length > 1, models(1), String.Empty)
 
             ' popDateTime stamps the report lines, the XML and the stored record, so all three
             ' carry one time. strDateTime goes only to PollPrinterStatus. The two come from
@@ -215,7 +214,7 @@ Partial Public Class GetData
 
         Catch exSnmp As SnmpException
             ' Only SnmpException is caught here. Anything else thrown before the inner Try, such
-            ' as an IndexOutOfRangeException from models(1) or an OverflowException from a sum,
+            ' as an OverflowException from a sum,
             ' leaves the method. In either case _reportLines keeps the lines added before the
             ' failure, and Alertas and Eventos keep their values from the previous poll.
             _logger.TraceLog(ResourceStrings.GetString(82362093), ResourceStrings.GetString(82379631) & exSnmp.Message)
@@ -258,7 +257,7 @@ Partial Public Class GetData
             Dim description2 As String = HexToString(QueryValueText(modelo, snmpComm, printerIP, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             Dim models() As String = QueryValueText(modelo, snmpComm, printerIP, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim model As String = models(1)
+            Dim model As String = If(models.Length > 1, models(1), String.Empty)
 
             popDateTime = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             strDateTime = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -408,7 +407,7 @@ Partial Public Class GetData
             Dim description2 As String = HexToString(QueryValueText(modelo, snmpComm, printerIP, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             Dim models() As String = QueryValueText(modelo, snmpComm, printerIP, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim model As String = models(1)
+            Dim model As String = If(models.Length > 1, models(1), String.Empty)
 
             popDateTime = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             strDateTime = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -503,7 +502,7 @@ Partial Public Class GetData
             Dim description2 As String = HexToString(QueryValueText(modelo, snmpComm, printerIP, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             Dim models() As String = QueryValueText(modelo, snmpComm, printerIP, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim model As String = models(1)
+            Dim model As String = If(models.Length > 1, models(1), String.Empty)
 
             popDateTime = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             strDateTime = Format(DateTime.Now, ResourceStrings.GetString(82413824))

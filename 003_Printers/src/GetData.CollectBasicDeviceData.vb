@@ -4,8 +4,7 @@ Partial Public Class GetData
     ''' Collects a device that has one demand counter for its supplies, checking black toner,
     ''' drum, fuser and transfer roller. Every read goes to the same agent. An SnmpException
     ''' from any read ends the run with only a trace line, and every later step is skipped.
-    ''' Other exception types from the reads, such as index or cast errors, are not caught here
-    ''' and reach the caller.
+    ''' Other exception types are not caught here and reach the caller.
     ''' </summary>
     Private Sub CollectFullDeviceData(ByVal ipAddress As String, ByVal community As String, ByVal snmpVersion As String, ByVal force As Boolean)
 
@@ -42,10 +41,9 @@ Partial Public Class GetData
 
             ' Commas and semicolons both act as separators, and only element 1 is kept. For a
             ' reply "A,1234;B" the array is {"A","1234","B"} and the counter is "1234". A
-            ' reply with neither separator gives a one-element array. barras(1) then throws
-            ' IndexOutOfRangeException, which the SnmpException handler does not catch.
+            ' reply with neither separator gives a one-element array and an empty counter.
             Dim barras() As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            Dim l100_10_1_1_Contador_de_Completadas As String = barras(1)
+            Dim l100_10_1_1_Contador_de_Completadas As String = If(barras.Length > 1, barras(1), String.Empty)
 
             ' Each Format(Now, ...) reads the clock separately, so the two stamps can fall on
             ' different seconds. logTimeStamp goes into the report lines, the XML and the
@@ -174,8 +172,8 @@ Partial Public Class GetData
     ''' <summary>
     ''' Collects a colour device with eight counters and twelve supply checks: four toners, four
     ''' drums, fuser, waste toner, transfer belt, bias transfer roll and fan filter. Unlike the
-    ''' single-counter routine, no counter has a fallback read. The SNMP, index and write-error
-    ''' rules are the same as there.
+    ''' single-counter routine, no counter has a fallback read. The SNMP and write-error rules are
+    ''' the same as there.
     ''' </summary>
     Private Sub CollectColorDeviceData(ByVal ipAddress As String, ByVal community As String, ByVal snmpVersion As String, ByVal force As Boolean)
 
@@ -204,8 +202,8 @@ Partial Public Class GetData
 
             Dim barras() As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
             ' The same two-separator split as in the single-counter routine. A reply without a
-            ' comma or semicolon throws here, outside the SnmpException handler.
-            Dim l100_10_1_1_Contador_de_Completadas As String = barras(1)
+            ' comma or semicolon gives an empty counter here.
+            Dim l100_10_1_1_Contador_de_Completadas As String = If(barras.Length > 1, barras(1), String.Empty)
 
             Dim logTimeStamp As String = Format(Now, ResourceStrings.GetString(82439080))
             Dim timeStamp As String = Format(Now, ResourceStrings.GetString(82413824))
@@ -385,9 +383,8 @@ Partial Public Class GetData
             Dim l100_10_2_1_Numero_de_Serie As String = HexToString(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             Dim barras() As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            ' A reply with no comma or semicolon throws IndexOutOfRangeException here, which
-            ' the SnmpException handler does not catch.
-            Dim l100_10_1_1_Contador_de_Completadas As String = barras(1)
+            ' A reply with no comma or semicolon gives an empty counter here.
+            Dim l100_10_1_1_Contador_de_Completadas As String = If(barras.Length > 1, barras(1), String.Empty)
 
             Dim logTimeStamp As String = Format(Now, ResourceStrings.GetString(82439080))
             Dim timeStamp As String = Format(Now, ResourceStrings.GetString(82413824))
@@ -398,7 +395,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82359554), ResourceStrings.GetString(82379703))
 
             'Contador de Somente Mono
-            Dim demanda1 As Integer = CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365557)))
+            Dim demanda1 As Integer = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365557))
 
             '*********************************************************************
             '* Demanda do Equipamento                                            *
@@ -416,10 +413,8 @@ Partial Public Class GetData
             '************************************************************************************
             ' Toner Black
             _logger.TraceLog(ResourceStrings.GetString(82359554), ResourceStrings.GetString(82379655))
-            ' The single counter was read as text and converted with CInt. An empty or
-            ' non-numeric reply therefore raises InvalidCastException before this line, and
-            ' the SnmpException handler does not catch it. The counter is passed as both
-            ' counters to the toner check.
+            ' The single counter was read through QueryValueInt, so an empty or non-numeric
+            ' reply gives 0 here. The counter is passed as both counters to the toner check.
             PollPrinterStatus(ipAddress, community, snmpVersion, timeStamp, demanda1, demanda1, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, collectorName, sequenceType, Me._deviceSerial, contentID)
 
             '************************************************************************************
@@ -477,7 +472,7 @@ Partial Public Class GetData
             Dim l100_10_2_1_Numero_de_Serie As String = HexToString(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             Dim barras() As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            Dim l100_10_1_1_Contador_de_Completadas As String = barras(1)
+            Dim l100_10_1_1_Contador_de_Completadas As String = If(barras.Length > 1, barras(1), String.Empty)
 
             Dim logTimeStamp As String = Format(Now, ResourceStrings.GetString(82439080))
             Dim timeStamp As String = Format(Now, ResourceStrings.GetString(82413824))
@@ -488,7 +483,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82360042), ResourceStrings.GetString(82379703))
 
             'Contador de Somente Mono
-            Dim demandaCiclagemA0 As Integer = CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365557)))
+            Dim demandaCiclagemA0 As Integer = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365557))
             ' The cycle counters are converted from text with CInt. An empty or non-numeric
             ' reply throws InvalidCastException, which escapes the SnmpException handler.
             ' demanda1 to demanda3 below are read with QueryValueInt instead.
@@ -614,9 +609,8 @@ Partial Public Class GetData
             Dim l100_10_2_1_Numero_de_Serie As String = HexToString(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             Dim barras() As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            ' A reply with no comma or semicolon throws IndexOutOfRangeException here, outside
-            ' the SnmpException handler.
-            Dim l100_10_1_1_Contador_de_Completadas As String = barras(1)
+            ' A reply with no comma or semicolon gives an empty counter here.
+            Dim l100_10_1_1_Contador_de_Completadas As String = If(barras.Length > 1, barras(1), String.Empty)
 
             Dim logTimeStamp As String = Format(Now, ResourceStrings.GetString(82439080))
             Dim timeStamp As String = Format(Now, ResourceStrings.GetString(82413824))
@@ -627,7 +621,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82360022), ResourceStrings.GetString(82379703))
 
             'Contador de Somente Mono
-            Dim demanda1 As Integer = CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365557)))
+            Dim demanda1 As Integer = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365557))
 
             '*********************************************************************
             '* Demanda do Equipamento                                            *
@@ -645,9 +639,8 @@ Partial Public Class GetData
             '************************************************************************************
             ' Toner Black
             _logger.TraceLog(ResourceStrings.GetString(82360022), ResourceStrings.GetString(82379655))
-            ' The counter came from CInt on the text reply, so a non-numeric or empty reply
-            ' fails before this point with InvalidCastException. The same value is passed as
-            ' both counters to the toner check.
+            ' The counter came from QueryValueInt, so a non-numeric or empty reply gives 0
+            ' here. The same value is passed as both counters to the toner check.
             PollPrinterStatus(ipAddress, community, snmpVersion, timeStamp, demanda1, demanda1, ResourceStrings.GetString(82442369), ResourceStrings.GetString(82442339), ResourceStrings.GetString(82442309), _dh.Toner, _dh.Color_Black, collectorName, sequenceType, Me._deviceSerial, contentID)
 
             '************************************************************************************

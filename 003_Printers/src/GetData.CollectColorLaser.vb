@@ -14,8 +14,7 @@ Partial Public Class GetData
     ''' <summary>
     ''' Polls one colour laser printer: identity, firmware, page counters, toner, drum, fuser, waste
     ''' and transfer supplies, then alerts, then the XML report and stored record. Only an
-    ''' SnmpException is handled in the outer Try. A CInt conversion failure or a short firmware
-    ''' value reaches the caller.
+    ''' SnmpException is handled in the outer Try. A CInt conversion failure reaches the caller.
     ''' </summary>
     Private Sub CollectColorLaser(ByVal IP As String, ByVal PublicCommunity As String, ByVal Version As String, ByVal Device_Type As Boolean)
         Try
@@ -57,11 +56,10 @@ Partial Public Class GetData
             Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             ' Commas and semicolons are treated as the same separator. For "a,1.2;b" the parts are
-            ' "a", "1.2", "b" and SoftVersion is "1.2". The value needs at least one separator, or
-            ' Split(1) throws IndexOutOfRangeException, which the SnmpException handler does not
-            ' catch.
+            ' "a", "1.2", "b" and SoftVersion is "1.2". A value with no separator gives an empty
+            ' SoftVersion.
             Dim Split As String() = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim SoftVersion As String = Split(1)
+            Dim SoftVersion As String = If(Split.Length > 1, Split(1), String.Empty)
 
             ' ReportDate is computed once and reused in every report line and in the stored
             ' record, so all rows from one poll share one date even if the poll runs past a
@@ -74,10 +72,11 @@ Partial Public Class GetData
             '----------------------------------------------------------
             _logger.TraceLog(ResourceStrings.GetString(82360858), ResourceStrings.GetString(82379703))
 
-            ' CInt converts the text with Visual Basic rules and rounds fractions to even (2.5
+            ' Counter_Used reads 0 for an empty or non-numeric reply. The others use CInt, which
+            ' converts the text with Visual Basic rules and rounds fractions to even (2.5
             ' becomes 2). Text that does not convert raises InvalidCastException. That is not an
             ' SnmpException, so it skips the handler below and leaves the routine.
-            Counter_Used = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365557)))
+            Counter_Used = QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82365557))
             Pagecount1 = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365784)))
             Pagecount2 = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365748)))
             Pagecount1_Base = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82366053)))
@@ -224,10 +223,10 @@ Partial Public Class GetData
             Dim HexSerialNumber As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
-            ' Same rule as the colour routine: the value needs a comma or semicolon, or Split(1)
-            ' throws IndexOutOfRangeException.
+            ' Same rule as the colour routine: a value with no comma or semicolon gives an empty
+            ' SoftVersion.
             Dim Split As String() = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim SoftVersion As String = Split(1)
+            Dim SoftVersion As String = If(Split.Length > 1, Split(1), String.Empty)
 
             ReportDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             ReportTime = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -239,7 +238,7 @@ Partial Public Class GetData
 
             ' All five page counters go through CInt, so any non-numeric reading raises
             ' InvalidCastException past the SnmpException handler.
-            Counter_Used = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365557)))
+            Counter_Used = QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82365557))
             Dim Pagecount1 As Integer = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365784)))
             Pagecount2 = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365748)))
             Dim Pagecount3 As Integer = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82363507)))
@@ -293,8 +292,8 @@ Partial Public Class GetData
     End Sub
     ''' <summary>
     ''' Polls one mono printer: identity, four counter lines and a single black toner. ModelValue
-    ''' differs from the colour routines. Counter readings use CInt, so non-numeric text leaves the
-    ''' routine through InvalidCastException.
+    ''' differs from the colour routines. Counter readings after the total use CInt, so non-numeric
+    ''' text leaves the routine through InvalidCastException.
     ''' </summary>
     Private Sub CollectMonochrome(ByVal IP As String, ByVal PublicCommunity As String, ByVal Version As String, ByVal Device_Type As Boolean)
         Try
@@ -320,10 +319,9 @@ Partial Public Class GetData
             Dim HexSerialNumber As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
-            ' Needs a comma or semicolon in the value, or Split(1) throws
-            ' IndexOutOfRangeException.
+            ' A value with no comma or semicolon gives an empty SoftVersion.
             Dim Split As String() = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim SoftVersion As String = Split(1)
+            Dim SoftVersion As String = If(Split.Length > 1, Split(1), String.Empty)
 
             ReportDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim ReportTime As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -333,7 +331,7 @@ Partial Public Class GetData
             '----------------------------------------------------------
             _logger.TraceLog(ResourceStrings.GetString(82361314), ResourceStrings.GetString(82379703))
 
-            Counter_Used = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82365557)))
+            Counter_Used = QueryValueInt(IP, PublicCommunity, Version, ResourceStrings.GetString(82365557))
             ' These non-media and tray keys differ from the ones in CollectMonoWithDrum, so the
             ' two mono routines cannot be swapped for each other.
             Dim Total_Non_Media_Counters As Integer = CInt(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82362566)))
@@ -407,10 +405,9 @@ Partial Public Class GetData
             Dim HexSerialNumber As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim HexMac As String = HexToString(QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
-            ' Needs a comma or semicolon in the value, or Split(1) throws
-            ' IndexOutOfRangeException.
+            ' A value with no comma or semicolon gives an empty SoftVersion.
             Dim Split As String() = QueryValueText(IP, PublicCommunity, Version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim SoftVersion As String = Split(1)
+            Dim SoftVersion As String = If(Split.Length > 1, Split(1), String.Empty)
 
             ReportDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             ReportTime = Format(DateTime.Now, ResourceStrings.GetString(82413824))

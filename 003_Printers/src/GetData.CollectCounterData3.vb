@@ -49,11 +49,10 @@ Partial Public Class GetData
 
             'Coleta IdDevice da Impressora...
             Dim tmpCuting() As String = QueryValueText(ip, com, ver, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' The reply must hold at least one comma or semicolon, since commas are first turned
-            ' into semicolons and only index 1 is kept. For "a,b;c" the split gives a, b, c, and
-            ' the ID is b. A reply with no separator has no index 1 and throws
-            ' IndexOutOfRangeException. The SnmpException handler below does not catch that.
-            Dim tmpDeviceID As String = tmpCuting(1)
+            ' Commas are first turned into semicolons and only index 1 is kept. For "a,b;c" the
+            ' split gives a, b, c, and the ID is b. A reply with no separator has no index 1 and
+            ' gives an empty ID.
+            Dim tmpDeviceID As String = If(tmpCuting.Length > 1, tmpCuting(1), String.Empty)
 
             'Data e Hora para utilizar nos eventos...
             tmpTimestamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -159,9 +158,9 @@ Partial Public Class GetData
 
             'Coleta IdDevice da Impressora...
             Dim tmpCuting() As String = QueryValueText(ip, com, ver, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Same precondition as in CollectCounterData3: the ID reply needs a comma or
-            ' semicolon, or index 1 throws outside the SnmpException handler.
-            Dim tmpDeviceID As String = tmpCuting(1)
+            ' Same as in CollectCounterData3: an ID reply with no comma or semicolon gives an
+            ' empty ID.
+            Dim tmpDeviceID As String = If(tmpCuting.Length > 1, tmpCuting(1), String.Empty)
 
             'Data e Hora para utilizar nos eventos...
             tmpTimestamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -244,8 +243,8 @@ Partial Public Class GetData
 
             'Coleta IdDevice da Impressora...
             Dim tmpCuting() As String = QueryValueText(ip, com, ver, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Requires a comma or semicolon in the reply, as in the other variants.
-            Dim tmpDeviceID As String = tmpCuting(1)
+            ' A reply with no comma or semicolon gives an empty ID, as in the other variants.
+            Dim tmpDeviceID As String = If(tmpCuting.Length > 1, tmpCuting(1), String.Empty)
 
             'Data e Hora para utilizar nos eventos...
             tmpTimestamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -301,7 +300,7 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' Same flow as CollectCounterData3, but counters are read as text and converted with CInt. XML
+    ''' Same flow as CollectCounterData3, but counters after the total are converted with CInt. XML
     ''' and log writes are wrapped so that a save failure goes to the error log instead of the
     ''' caller.
     ''' </summary>
@@ -336,8 +335,8 @@ Partial Public Class GetData
 
             'Coleta IdDevice da Impressora...
             Dim tmpCuting() As String = QueryValueText(ip, com, ver, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Same index 1 precondition as the other variants.
-            Dim tmpDeviceID As String = tmpCuting(1)
+            ' Same index 1 rule as the other variants: no separator gives an empty ID.
+            Dim tmpDeviceID As String = If(tmpCuting.Length > 1, tmpCuting(1), String.Empty)
 
             'Data e Hora para utilizar nos eventos...
             tmpTimestamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -348,10 +347,9 @@ Partial Public Class GetData
             'Coleta Numero de Paginas Impressas...
             '################################################
             _logger.TraceLog(ResourceStrings.GetString(82359896), ResourceStrings.GetString(82379703))
-            ' CInt needs numeric text. "1500" gives 1500, but an empty or non-numeric reply throws
-            ' InvalidCastException, which the SnmpException handler does not catch. Fractional
-            ' text is rounded to even, so "2.5" becomes 2.
-            tmpTotalPrint = CInt(QueryValueText(ip, com, ver, ResourceStrings.GetString(82365557)))
+            ' QueryValueInt needs numeric text. "1500" gives 1500, and an empty or non-numeric
+            ' reply gives 0. Fractional text is rounded to even, so "2.5" becomes 2.
+            tmpTotalPrint = QueryValueInt(ip, com, ver, ResourceStrings.GetString(82365557))
             Dim tmpCounterA As Integer = CInt(QueryValueText(ip, com, ver, ResourceStrings.GetString(82368459)))
             Dim tmpCounterB As Integer = CInt(QueryValueText(ip, com, ver, ResourceStrings.GetString(82365965)))
             Dim tmpCounterC As Integer = CInt(QueryValueText(ip, com, ver, ResourceStrings.GetString(82366089)))
@@ -454,8 +452,8 @@ Partial Public Class GetData
 
             'Coleta IdDevice da Impressora...
             Dim tmpCuting() As String = QueryValueText(ip, com, ver, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Same precondition: the ID reply needs a comma or semicolon so that index 1 exists.
-            Dim tmpDeviceID As String = tmpCuting(1)
+            ' Same rule: an ID reply with no comma or semicolon gives an empty ID.
+            Dim tmpDeviceID As String = If(tmpCuting.Length > 1, tmpCuting(1), String.Empty)
 
             'Data e Hora para utilizar nos eventos...
             tmpTimestamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))

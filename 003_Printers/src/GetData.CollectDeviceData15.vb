@@ -38,9 +38,8 @@ Partial Public Class GetData
             Dim sFirmwareVersion As String = HexToString(QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim sValueParts As String() = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
             ' Commas and semicolons both act as separators, so index 1 is the second field. If the
-            ' reply has no separator, the array has one element and this throws
-            ' IndexOutOfRangeException, which the SnmpException handler does not catch.
-            Dim sValuePart As String = sValueParts(1)
+            ' reply has no separator, the array has one element and sValuePart is empty.
+            Dim sValuePart As String = If(sValueParts.Length > 1, sValueParts(1), String.Empty)
             sCurrDate = Format(Date.Now, ResourceStrings.GetString(82439080))
             Dim sCurrDateCom As String = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim sExtraInfo1 As String = ResourceStrings.GetString(82439336)
@@ -113,7 +112,7 @@ Partial Public Class GetData
             Dim sModel As String = HexToString(QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim sFirmwareVersion As String = HexToString(QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim sValueParts As String() = QueryValueText(sIP, sCommunity, sVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            Dim sValuePart As String = sValueParts(1)
+            Dim sValuePart As String = If(sValueParts.Length > 1, sValueParts(1), String.Empty)
             sCurrDate = Format(Date.Now, ResourceStrings.GetString(82439080))
             sCurrDateCom = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim sExtraInfo1 As String = ResourceStrings.GetString(82439336)

@@ -41,10 +41,8 @@ Partial Public Class GetData
             ' "c"}, and secondPart below is "b".
             Dim parts As String() = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
 
-            ' parts(1) needs at least two fields after the split. A reply with no comma or
-            ' semicolon leaves only parts(0). The IndexOutOfRangeException that follows is not an
-            ' SnmpException, so the routine stops before anything is saved or logged.
-            Dim secondPart As String = parts(1)
+            ' A reply with no comma or semicolon leaves only parts(0), and secondPart is empty.
+            Dim secondPart As String = If(parts.Length > 1, parts(1), String.Empty)
             ' timestamp goes into the report lines, the XML and the saved record. dateStamp uses
             ' its own format and goes only to PollPrinterStatus.
             timestamp = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
@@ -149,7 +147,7 @@ Partial Public Class GetData
             Dim decodedInfo2 As String = HexToString(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim parts As String() = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
 
-            Dim secondPart As String = parts(1)
+            Dim secondPart As String = If(parts.Length > 1, parts(1), String.Empty)
             timestamp = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             dateStamp = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -199,8 +197,8 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' Same flow as CollectFullStatus, except that the counters are converted from text with CInt
-    ''' and only toner and drum are polled.
+    ''' Same flow as CollectFullStatus, except that the counters after the total are converted from
+    ''' text with CInt and only toner and drum are polled.
     ''' </summary>
     Private Sub CollectStatusWithCounters(ByVal ipAddress As String, ByVal community As String, ByVal snmpVersion As String, ByVal flag As Boolean)
         Try
@@ -225,7 +223,7 @@ Partial Public Class GetData
             Dim decodedInfo2 As String = HexToString(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim parts As String() = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
 
-            Dim secondPart As String = parts(1)
+            Dim secondPart As String = If(parts.Length > 1, parts(1), String.Empty)
             timestamp = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             dateStamp = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
 
@@ -235,11 +233,12 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82362125), ResourceStrings.GetString(82379703))
 
-            ' These counters are read as text and converted with CInt, not QueryValueInt. An empty
-            ' or non-numeric reply throws InvalidCastException. The SnmpException handler below
+            ' totalCount reads 0 for an empty or non-numeric reply. The other counters are read as
+            ' text and converted with CInt, not QueryValueInt. An empty or non-numeric reply
+            ' throws InvalidCastException. The SnmpException handler below
             ' does not catch it, so it reaches the caller and nothing is saved. A fractional reply
             ' is rounded to even: "12.5" gives 12 and "13.5" gives 14.
-            totalCount = CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365557)))
+            totalCount = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365557))
             Dim counter1 As Integer = CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82366386)))
             Dim counter2 As Integer = CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365965)))
             Dim counter3 As Integer = CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82367183)))
@@ -317,7 +316,7 @@ Partial Public Class GetData
             Dim decodedInfo2 As String = HexToString(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim parts As String() = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
 
-            Dim secondPart As String = parts(1)
+            Dim secondPart As String = If(parts.Length > 1, parts(1), String.Empty)
             timestamp = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             dateStamp = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
 

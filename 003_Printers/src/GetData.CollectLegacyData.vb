@@ -52,10 +52,11 @@ Partial Public Class GetData
             Dim EventCategory As String = ResourceStrings.GetString(82443000)
             Dim EventSource As String = ResourceStrings.GetString(82439333)
             _logger.TraceLog(ResourceStrings.GetString(82361256), ResourceStrings.GetString(82379703))
-            ' CInt on the returned text throws InvalidCastException for empty or non-numeric text,
-            ' and OverflowException above Integer.MaxValue. Neither is an SnmpException, so either
+            ' TotalPrintCounter reads 0 for empty or non-numeric text. CInt on the other returned
+            ' texts throws InvalidCastException for empty or non-numeric text, and
+            ' OverflowException above Integer.MaxValue. Neither is an SnmpException, so either
             ' one leaves the method before any report line is added.
-            TotalPrintCounter = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365557)))
+            TotalPrintCounter = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365557))
             Dim TotalPrintCounter_color_box As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365784)))
             TotalPrintCounter_mono_box = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365748)))
             _logger.TraceLog(ResourceStrings.GetString(82361256), ResourceStrings.GetString(82379679))
@@ -234,8 +235,8 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' Reads the same counters as CollectExtendedData but converts the text with CInt, so a
-    ''' non-numeric reply throws instead of going through QueryValueInt. Only toner and drum
+    ''' Reads the same counters as CollectExtendedData but converts the text after the total with
+    ''' CInt, so a non-numeric reply throws instead of going through QueryValueInt. Only toner and drum
     ''' supplies are polled.
     ''' </summary>
     Private Sub CollectBasicData(ByVal ip As String, ByVal comm As String, ByVal version As String, ByVal pagina As Boolean)
@@ -273,7 +274,7 @@ Partial Public Class GetData
             ' Each CInt throws InvalidCastException on empty or non-numeric text and
             ' OverflowException beyond Integer range. The first such failure stops the poll before
             ' any report line is written.
-            TotalPrintCounter = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365557)))
+            TotalPrintCounter = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365557))
             TotalPrintCounter_color_box = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365784)))
             TotalPrintCounter_mono_box = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365748)))
             ColorSubCounter = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82366053)))

@@ -11,8 +11,8 @@ Partial Public Class GetData
 #End Region
 
     ''' <summary>
-    ''' Reads one device's counters and supply levels. Each counter is read as text and converted
-    ''' with CInt. An SnmpException stops the run and is only traced; any other exception goes to
+    ''' Reads one device's counters and supply levels. Each counter after the total is read as text
+    ''' and converted with CInt. An SnmpException stops the run and is only traced; any other exception goes to
     ''' the caller.
     ''' </summary>
     Private Sub CollectMonoSupplies2(ByVal IP As String, ByVal Community As String, ByVal versionSNMP As String, ByVal LeParm As Boolean)
@@ -45,10 +45,8 @@ Partial Public Class GetData
             ' Commas are turned into semicolons before splitting, so either one separates fields.
             ' For example, "a,b;c" gives {"a","b","c"} and the location is "b".
             Dim partes As String() = QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            ' The reply must contain at least one separator. With none, the array has one element
-            ' and this index throws IndexOutOfRangeException. That is not an SnmpException, so it
-            ' reaches the caller.
-            Dim localizacao As String = partes(1)
+            ' With no separator, the array has one element and the location is empty.
+            Dim localizacao As String = If(partes.Length > 1, partes(1), String.Empty)
 
             ' The two timestamps come from separate DateTime.Now calls. A run crossing midnight
             ' can give a date part that differs from the full timestamp.
@@ -58,9 +56,8 @@ Partial Public Class GetData
             Dim sufixo As String = ResourceStrings.GetString(82437233)
 
             _logger.TraceLog(ResourceStrings.GetString(82359514), ResourceStrings.GetString(82379703))
-            ' CInt throws InvalidCastException on non-numeric text and OverflowException above
-            ' Int32.MaxValue. Neither is caught here, so either leaves the method.
-            totalGeral = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82365557)))
+            ' QueryValueInt gives 0 for non-numeric text or a value above Int32.MaxValue.
+            totalGeral = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82365557))
             ' Each counter read is bracketed by its own trace line, so the trace shows which read
             ' failed.
             _logger.TraceLog(ResourceStrings.GetString(82359514), ResourceStrings.GetString(82368496))
@@ -154,7 +151,7 @@ Partial Public Class GetData
             Dim codigoErro As String = HexToString(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim textoAlertas As String = HexToString(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim partes As String() = QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            Dim localizacao As String = partes(1)
+            Dim localizacao As String = If(partes.Length > 1, partes(1), String.Empty)
 
             hojeComHora = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             hoje = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -162,7 +159,7 @@ Partial Public Class GetData
             Dim sufixo As String = ResourceStrings.GetString(82439333)
 
             _logger.TraceLog(ResourceStrings.GetString(82359495), ResourceStrings.GetString(82379703))
-            totalGeral = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82365557)))
+            totalGeral = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82365557))
             ' Unlike the single-colour methods, these reads have no trace line between them. The
             ' trace cannot show which of the three failed.
             Dim contadorB As Integer = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82365784)))
@@ -240,7 +237,7 @@ Partial Public Class GetData
             Dim codigoErro As String = HexToString(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim textoAlertas As String = HexToString(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim partes As String() = QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            Dim localizacao As String = partes(1)
+            Dim localizacao As String = If(partes.Length > 1, partes(1), String.Empty)
 
             hojeComHora = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             hoje = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -354,9 +351,8 @@ Partial Public Class GetData
             Dim codigoErro As String = HexToString(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim textoAlertas As String = HexToString(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim partes As String() = QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            ' Needs at least one ',' or ';' in the reply; otherwise IndexOutOfRangeException
-            ' reaches the caller.
-            Dim localizacao As String = partes(1)
+            ' With no ',' or ';' in the reply, the location is empty.
+            Dim localizacao As String = If(partes.Length > 1, partes(1), String.Empty)
 
             hojeComHora = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             hoje = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -364,7 +360,7 @@ Partial Public Class GetData
             Dim sufixo As String = ResourceStrings.GetString(82437233)
 
             _logger.TraceLog(ResourceStrings.GetString(82359434), ResourceStrings.GetString(82379703))
-            totalGeral = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82365557)))
+            totalGeral = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82365557))
             _logger.TraceLog(ResourceStrings.GetString(82359434), ResourceStrings.GetString(82368496))
             Dim contadorB As Integer = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82365965)))
             _logger.TraceLog(ResourceStrings.GetString(82359434), ResourceStrings.GetString(82368494))

@@ -37,10 +37,9 @@ Partial Public Class GetData
             ' Commas are turned into semicolons first so that either separator splits the value
             ' the same way. For example, "a,b;c" becomes {"a","b","c"}, and index 1 gives "b".
             Dim firmwareParts As String() = QueryValueText(ip, comm, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Index 1 needs at least one comma or semicolon in the firmware reply. With none, an
-            ' IndexOutOfRangeException is thrown. The SnmpException handler below does not catch
-            ' it, so it leaves this method.
-            Dim mydevicefirmware As String = firmwareParts(1)
+            ' A firmware reply with no comma or semicolon has no index 1, and mydevicefirmware is
+            ' empty.
+            Dim mydevicefirmware As String = If(firmwareParts.Length > 1, firmwareParts(1), String.Empty)
 
             ' currentDate and minDate each read DateTime.Now separately, in different formats. The
             ' first stamps the report lines and storage calls; minDate goes only to
@@ -52,9 +51,10 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82359854), ResourceStrings.GetString(82379703))
 
-            ' CInt throws InvalidCastException on a reply that is not a number. That is not an
-            ' SnmpException, so it also leaves this method.
-            Dim mypagecount As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365557)))
+            ' mypagecount reads 0 for a reply that is not a number. The CInt reads below throw
+            ' InvalidCastException on such a reply. That is not an SnmpException, so it leaves
+            ' this method.
+            Dim mypagecount As Integer = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365557))
             Dim mycopiescount As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82363674)))
             Dim myprintscount As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365965)))
             Dim myfaxscount As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82366089)))
@@ -146,7 +146,7 @@ Partial Public Class GetData
             Dim ModelHomolog As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim deviceDescription As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim firmwareParts As String() = QueryValueText(ip, comm, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim mydevicefirmware As String = firmwareParts(1)
+            Dim mydevicefirmware As String = If(firmwareParts.Length > 1, firmwareParts(1), String.Empty)
 
             Dim currentDate As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim minDate As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -155,7 +155,7 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82359819), ResourceStrings.GetString(82379703))
 
-            Dim mypagecount As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365557)))
+            Dim mypagecount As Integer = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365557))
             Dim myblackcount As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365784)))
             Dim mycolorcount As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365748)))
 
@@ -220,7 +220,7 @@ Partial Public Class GetData
             Dim ModelHomolog As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim deviceDescription As String = HexToString(QueryValueText(ip, comm, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim firmwareParts As String() = QueryValueText(ip, comm, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim mydevicefirmware As String = firmwareParts(1)
+            Dim mydevicefirmware As String = If(firmwareParts.Length > 1, firmwareParts(1), String.Empty)
 
             Dim currentDate As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim minDate As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
