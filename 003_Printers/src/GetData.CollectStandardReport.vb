@@ -46,10 +46,9 @@ Partial Public Class GetData
             ' Commas become semicolons, so either delimiter splits the reply. For example, "A;B,C"
             ' gives {"A","B","C"}, and PrinterModel is "B".
             Dim vetProductInfo As String() = QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' The reply needs at least two fields. A reply with no comma or semicolon gives a
-            ' one-element array and an IndexOutOfRangeException, which the SnmpException handler
-            ' does not catch. Because the split removes commas, PrinterModel never contains one.
-            Dim PrinterModel As String = vetProductInfo(1)
+            ' A reply with no comma or semicolon gives a one-element array, and PrinterModel is
+            ' then empty. Because the split removes commas, PrinterModel never contains one.
+            Dim PrinterModel As String = If(vetProductInfo.Length > 1, vetProductInfo(1), String.Empty)
 
             ' Time appears in the report lines, the XML and the stored record. dateNow uses a
             ' different format and goes only to PollPrinterStatus.
@@ -159,9 +158,9 @@ Partial Public Class GetData
             Dim Localizacao As String = HexToString(QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim Disponibilidade As String = HexToString(QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
-            ' Same split rule and two-field minimum as in CollectStandardReport.
+            ' Same split rule as in CollectStandardReport; without a separator PrinterModel is empty.
             Dim vetProductInfo As String() = QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim PrinterModel As String = vetProductInfo(1)
+            Dim PrinterModel As String = If(vetProductInfo.Length > 1, vetProductInfo(1), String.Empty)
 
             Time = Format(Date.Now, ResourceStrings.GetString(82439080))
             dateNow = Format(Date.Now, ResourceStrings.GetString(82413824))
@@ -264,9 +263,9 @@ Partial Public Class GetData
             Dim Localizacao As String = HexToString(QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim Disponibilidade As String = HexToString(QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
-            ' Same split rule and two-field minimum as in CollectStandardReport.
+            ' Same split rule as in CollectStandardReport; without a separator PrinterModel is empty.
             Dim vetProductInfo As String() = QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim PrinterModel As String = vetProductInfo(1)
+            Dim PrinterModel As String = If(vetProductInfo.Length > 1, vetProductInfo(1), String.Empty)
 
             Time = Format(Date.Now, ResourceStrings.GetString(82439080))
             dateNow = Format(Date.Now, ResourceStrings.GetString(82413824))
@@ -365,9 +364,9 @@ Partial Public Class GetData
             Dim Localizacao As String = HexToString(QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim Disponibilidade As String = HexToString(QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
-            ' Same split rule and two-field minimum as in CollectStandardReport.
+            ' Same split rule as in CollectStandardReport; without a separator PrinterModel is empty.
             Dim vetProductInfo As String() = QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim PrinterModel As String = vetProductInfo(1)
+            Dim PrinterModel As String = If(vetProductInfo.Length > 1, vetProductInfo(1), String.Empty)
 
             Time = Format(Date.Now, ResourceStrings.GetString(82439080))
             dateNow = Format(Date.Now, ResourceStrings.GetString(82413824))
@@ -434,9 +433,9 @@ Partial Public Class GetData
             Dim Localizacao As String = HexToString(QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim Disponibilidade As String = HexToString(QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
-            ' Same split rule and two-field minimum as in CollectStandardReport.
+            ' Same split rule as in CollectStandardReport; without a separator PrinterModel is empty.
             Dim vetProductInfo As String() = QueryValueText(toner, vet_IPs, vet_Counter, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim PrinterModel As String = vetProductInfo(1)
+            Dim PrinterModel As String = If(vetProductInfo.Length > 1, vetProductInfo(1), String.Empty)
 
             Time = Format(Date.Now, ResourceStrings.GetString(82439080))
             dateNow = Format(Date.Now, ResourceStrings.GetString(82413824))

@@ -53,10 +53,8 @@ Partial Public Class GetData
             ' Commas become semicolons so that either separator splits the value. For example,
             ' "a,b;c" gives {"a", "b", "c"} and idPart is "b".
             Dim idParts As String() = QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' The reply must contain at least two fields. If it doesn't, an
-            ' IndexOutOfRangeException leaves this method, because only SnmpException is
-            ' caught.
-            Dim idPart As String = idParts(1)
+            ' A reply with fewer than two fields leaves idPart empty.
+            Dim idPart As String = If(idParts.Length > 1, idParts(1), String.Empty)
 
             'Create DeviceStatus Time Variable
             Dim strDataPrinter As String = Format(Date.Now, ResourceStrings.GetString(82439080))
@@ -69,10 +67,9 @@ Partial Public Class GetData
             Dim siglaCliente As String = ResourceStrings.GetString(82437233)
 
             _logger.TraceLog(ResourceStrings.GetString(82359727), ResourceStrings.GetString(82379703))
-            ' CInt on the reply text throws InvalidCastException for non-numeric text and
-            ' OverflowException above Integer.MaxValue. Neither is caught here. Fractional
+            ' QueryValueInt gives 0 for empty, non-numeric or out-of-range text. Fractional
             ' text is rounded half to even, so "2.5" gives 2.
-            Dim totalPages As Integer = CInt(QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82365557)))
+            Dim totalPages As Integer = QueryValueInt(ipAddress, comunidade, versao, ResourceStrings.GetString(82365557))
             _logger.TraceLog(ResourceStrings.GetString(82359727), ResourceStrings.GetString(82368496))
             Dim counter1 As Integer = CInt(QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82365965)))
             _logger.TraceLog(ResourceStrings.GetString(82359727), ResourceStrings.GetString(82368494))
@@ -164,7 +161,7 @@ Partial Public Class GetData
             Dim valoriUp1 As String = HexToString(QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim valoriUp2 As String = HexToString(QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim idParts As String() = QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim idPart As String = idParts(1)
+            Dim idPart As String = If(idParts.Length > 1, idParts(1), String.Empty)
 
             'Create DeviceStatus Time Variable
             Dim strDataPrinter As String = Format(Date.Now, ResourceStrings.GetString(82439080))
@@ -177,7 +174,7 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82359691), ResourceStrings.GetString(82379703))
             ' These counters use QueryValueInt, not CInt on the reply text as the standard and
-            ' mixed reports do.
+            ' mixed reports do for all but the total.
             Dim totalPages As Integer = QueryValueInt(ipAddress, comunidade, versao, ResourceStrings.GetString(82365557))
             Dim counter1 As Integer = QueryValueInt(ipAddress, comunidade, versao, ResourceStrings.GetString(82367133))
             Dim counter2 As Integer = QueryValueInt(ipAddress, comunidade, versao, ResourceStrings.GetString(82365965))
@@ -247,7 +244,7 @@ Partial Public Class GetData
             Dim valoriUp1 As String = HexToString(QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim valoriUp2 As String = HexToString(QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim idParts As String() = QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim idPart As String = idParts(1)
+            Dim idPart As String = If(idParts.Length > 1, idParts(1), String.Empty)
 
             'Create DeviceStatus Time Variable
             Dim strDataPrinter As String = Format(Date.Now, ResourceStrings.GetString(82439080))
@@ -259,7 +256,7 @@ Partial Public Class GetData
             Dim siglaCliente As String = ResourceStrings.GetString(82437233)
 
             _logger.TraceLog(ResourceStrings.GetString(82359671), ResourceStrings.GetString(82379703))
-            Dim totalPages As Integer = CInt(QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82365557)))
+            Dim totalPages As Integer = QueryValueInt(ipAddress, comunidade, versao, ResourceStrings.GetString(82365557))
             _logger.TraceLog(ResourceStrings.GetString(82359671), ResourceStrings.GetString(82368496))
             Dim counter1 As Integer = CInt(QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82365965)))
             _logger.TraceLog(ResourceStrings.GetString(82359671), ResourceStrings.GetString(82368494))
@@ -347,7 +344,7 @@ Partial Public Class GetData
             Dim valoriUp1 As String = HexToString(QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim valoriUp2 As String = HexToString(QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim idParts As String() = QueryValueText(ipAddress, comunidade, versao, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim idPart As String = idParts(1)
+            Dim idPart As String = If(idParts.Length > 1, idParts(1), String.Empty)
 
             'Create DeviceStatus Time Variable
             Dim strDataPrinter As String = Format(Date.Now, ResourceStrings.GetString(82439080))

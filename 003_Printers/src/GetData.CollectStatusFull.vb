@@ -124,8 +124,8 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' This variant writes five counter lines and polls four supplies. Counters here are read as
-    ''' text and converted with CInt, whereas the other variants use QueryValueInt.
+    ''' This variant writes five counter lines and polls four supplies. Counters but the total are
+    ''' read as text and converted with CInt, whereas the other variants use QueryValueInt.
     ''' </summary>
     Private Sub CollectStatusBasic(ByVal ip As String, ByVal community As String, ByVal version As String, ByVal IsNetSnmp As Boolean)
         Try
@@ -156,7 +156,7 @@ Partial Public Class GetData
             Dim parametro2 As String = ResourceStrings.GetString(82437233)
             _logger.TraceLog(ResourceStrings.GetString(82362350), ResourceStrings.GetString(82379703))
             'Declaração das variaveis de leitura
-            contadorTotal = CInt(QueryValueText(ip, community, version, ResourceStrings.GetString(82365557)))
+            contadorTotal = QueryValueInt(ip, community, version, ResourceStrings.GetString(82365557))
             Dim contadorParcial1 As Integer = CInt(QueryValueText(ip, community, version, ResourceStrings.GetString(82363674)))
             Dim contadorParcial2 As Integer = CInt(QueryValueText(ip, community, version, ResourceStrings.GetString(82365965)))
             Dim contadorTotal2 As Integer = CInt(QueryValueText(ip, community, version, ResourceStrings.GetString(82366089)))

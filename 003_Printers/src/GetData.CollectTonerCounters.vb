@@ -43,11 +43,10 @@ Partial Public Class GetData
             Dim printerName As String = HexToString(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim printerDescription As String = HexToString(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Commas are turned into semicolons so either separator splits the same way. For
-            ' example, "A,B;C" becomes "A;B;C", giving {"A","B","C"} and version "B". The reply
-            ' must contain at least one separator because index 1 is read. Otherwise an
-            ' IndexOutOfRangeException is raised, and the SnmpException handler does not catch it.
+            ' example, "A,B;C" becomes "A;B;C", giving {"A","B","C"} and version "B". A reply
+            ' with no separator leaves version empty.
             Dim versionParts As String() = QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim version As String = versionParts(1)
+            Dim version As String = If(versionParts.Length > 1, versionParts(1), String.Empty)
             ' lastReadDate and collectDate come from two separate DateTime.Now reads in different
             ' formats. Across a clock tick they can differ slightly.
             lastReadDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -140,9 +139,9 @@ Partial Public Class GetData
             Dim printerName As String = HexToString(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim printerDescription As String = HexToString(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim versionParts As String() = QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Same precondition as the other Collect methods: the version reply must split into at
-            ' least two parts.
-            Dim version As String = versionParts(1)
+            ' As in the other Collect methods, version is empty when the reply does not split
+            ' into at least two parts.
+            Dim version As String = If(versionParts.Length > 1, versionParts(1), String.Empty)
             lastReadDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim collectDate As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim deviceKind As String = ResourceStrings.GetString(82439336)
@@ -220,7 +219,7 @@ Partial Public Class GetData
             Dim printerName As String = HexToString(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim printerDescription As String = HexToString(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim versionParts As String() = QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim version As String = versionParts(1)
+            Dim version As String = If(versionParts.Length > 1, versionParts(1), String.Empty)
             lastReadDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             collectDate = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             ' deviceKind uses a different resource key from CollectTonerCounters, while colorKind
@@ -333,17 +332,16 @@ Partial Public Class GetData
             Dim printerName As String = HexToString(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim printerDescription As String = HexToString(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim versionParts As String() = QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim version As String = versionParts(1)
+            Dim version As String = If(versionParts.Length > 1, versionParts(1), String.Empty)
             lastReadDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             collectDate = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim deviceKind As String = ResourceStrings.GetString(82443000)
             Dim colorKind As String = ResourceStrings.GetString(82437233)
 
             _logger.TraceLog(ResourceStrings.GetString(82361816), ResourceStrings.GetString(82379703))
-            ' CInt on the returned text raises InvalidCastException for empty or non-numeric text
-            ' and rounds decimal text to the nearest even value. Neither exception is an
-            ' SnmpException, so either one leaves the method before anything is saved.
-            totalPages = CInt(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82365557)))
+            ' QueryValueInt gives 0 for empty or non-numeric text and rounds decimal text to the
+            ' nearest even value.
+            totalPages = QueryValueInt(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82365557))
             Dim totalPagesBlack As Integer = CInt(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82365784)))
             totalPagesColor = CInt(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82365748)))
             Dim copyTotal As Integer = CInt(QueryValueText(IpAddress, comm, snmpVersion, ResourceStrings.GetString(82366089)))

@@ -51,9 +51,8 @@ Partial Public Class GetData
             Dim model As String = HexToString(QueryValueText(AppHost, AppUser, AppPass, "1.3.6.1.2.1.25.3.2.1.3.1").Replace(" ", String.Empty))
             Dim fimVersao As String() = QueryValueText(AppHost, AppUser, AppPass, "1.3.6.1.2.1.1.1.0").Replace(","c, ";"c).Split(";"c)
             ' The description is split on commas and semicolons and the second piece is taken as
-            ' the version. If the text has no separator, this throws IndexOutOfRangeException,
-            ' which the SnmpException handler below does not catch, so it reaches the caller.
-            Dim versao As String = fimVersao(1)
+            ' the version. If the text has no separator, the version is empty.
+            Dim versao As String = If(fimVersao.Length > 1, fimVersao(1), String.Empty)
             '
             Dim dtColl As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim ownerDevice As String = ResourceStrings.GetString(82443000)

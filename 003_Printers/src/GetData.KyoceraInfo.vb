@@ -68,12 +68,11 @@ Partial Public Class GetData
       ' second hex value below gets the same treatment.
       Dim nHexInfo1 As String = HexToString(QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
       Dim nHexInfo2 As String = HexToString(QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-      ' Commas become semicolons, so either one separates fields. The reply must hold at least one
-      ' separator. With none, Split returns a single element, and reading index 1 throws
-      ' IndexOutOfRangeException, which the outer handler does not catch.
+      ' Commas become semicolons, so either one separates fields. With no separator, Split
+      ' returns a single element, and nNetwork is then empty.
       Dim nNetworkParts As String() = QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
       ' Only the second field is kept. For example, "a,b;c" becomes "a;b;c" and yields "b".
-      Dim nNetwork As String = nNetworkParts(1)
+      Dim nNetwork As String = If(nNetworkParts.Length > 1, nNetworkParts(1), String.Empty)
 
       ' Date and time come from two separate calls to Now. A poll that crosses midnight can pair
       ' one day's date with the next instant's time. The same format key stamps the log entries in
@@ -287,10 +286,9 @@ Partial Public Class GetData
       Dim nModel As String = QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82442456))
       Dim nHexInfo1 As String = HexToString(QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
       Dim nHexInfo2 As String = HexToString(QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-      ' The reply must hold at least one comma or semicolon. Otherwise reading index 1 below
-      ' throws IndexOutOfRangeException, which the outer handler does not catch.
+      ' Without a comma or semicolon in the reply, nNetwork below is empty.
       Dim nNetworkParts As String() = QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-      Dim nNetwork As String = nNetworkParts(1)
+      Dim nNetwork As String = If(nNetworkParts.Length > 1, nNetworkParts(1), String.Empty)
 
       ' Date and time come from two separate calls to Now, with the same midnight edge as
       ' KyoceraInfo.
@@ -475,10 +473,9 @@ Partial Public Class GetData
       Dim nModel As String = QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82442456))
       Dim nHexInfo1 As String = HexToString(QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
       Dim nHexInfo2 As String = HexToString(QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
-      ' The reply must hold at least one comma or semicolon. Otherwise reading index 1 below
-      ' throws IndexOutOfRangeException, which the outer handler does not catch.
+      ' Without a comma or semicolon in the reply, nNetwork below is empty.
       Dim nNetworkParts As String() = QueryValueText(SnmpEntity, SnmpCommunity, SnmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-      Dim nNetwork As String = nNetworkParts(1)
+      Dim nNetwork As String = If(nNetworkParts.Length > 1, nNetworkParts(1), String.Empty)
 
       nDate = Format(Now, ResourceStrings.GetString(82439080))
       Dim nTime As String = Format(Now, ResourceStrings.GetString(82413824))

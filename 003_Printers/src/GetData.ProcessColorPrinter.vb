@@ -45,10 +45,9 @@ Partial Public Class GetData
             Dim strHexInfo2 As String = HexToString(QueryValueText(strAddress, strCommunity, strVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Commas are turned into semicolons so that either separator splits the reply. For
             ' example, "A,B;C" gives {"A","B","C"} and the model is "B". A reply with no
-            ' separator gives a single element, and modeloArray(1) then throws
-            ' IndexOutOfRangeException. The SnmpException handler below does not catch that.
+            ' separator gives a single element, and the model is then empty.
             Dim modeloArray() As String = QueryValueText(strAddress, strCommunity, strVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim strDeviceModel As String = modeloArray(1)
+            Dim strDeviceModel As String = If(modeloArray.Length > 1, modeloArray(1), String.Empty)
             ' agora and hora come from two separate reads of the clock, so they can disagree
             ' if it ticks between them. agora stamps the report lines and the saved record,
             ' and hora goes only to PollPrinterStatus.
@@ -154,7 +153,7 @@ Partial Public Class GetData
             Dim strHexInfo1 As String = HexToString(QueryValueText(strAddress, strCommunity, strVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim strHexInfo2 As String = HexToString(QueryValueText(strAddress, strCommunity, strVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim modeloArray() As String = QueryValueText(strAddress, strCommunity, strVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim strDeviceModel As String = modeloArray(1)
+            Dim strDeviceModel As String = If(modeloArray.Length > 1, modeloArray(1), String.Empty)
             agora = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             hora = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
             Dim strDeviceType As String = ResourceStrings.GetString(82439336)
@@ -215,7 +214,7 @@ Partial Public Class GetData
             Dim strHexInfo1 As String = HexToString(QueryValueText(strAddress, strCommunity, strVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim strHexInfo2 As String = HexToString(QueryValueText(strAddress, strCommunity, strVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim modeloArray() As String = QueryValueText(strAddress, strCommunity, strVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim strDeviceModel As String = modeloArray(1)
+            Dim strDeviceModel As String = If(modeloArray.Length > 1, modeloArray(1), String.Empty)
             agora = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             hora = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
             Dim strDeviceType As String = ResourceStrings.GetString(82443000)
@@ -300,7 +299,7 @@ Partial Public Class GetData
             Dim strHexInfo1 As String = HexToString(QueryValueText(strAddress, strCommunity, strVersion, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim strHexInfo2 As String = HexToString(QueryValueText(strAddress, strCommunity, strVersion, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim modeloArray() As String = QueryValueText(strAddress, strCommunity, strVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim strDeviceModel As String = modeloArray(1)
+            Dim strDeviceModel As String = If(modeloArray.Length > 1, modeloArray(1), String.Empty)
             agora = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             hora = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
             Dim strDeviceType As String = ResourceStrings.GetString(82439336)

@@ -50,10 +50,8 @@ Partial Public Class GetData
             ' Commas are first turned into semicolons, so both characters act as field separators.
             ' Example: "a,b;c" splits to {"a","b","c"}.
             Dim Updt = QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' The reply must yield at least two fields. With fewer, indexing throws an
-            ' IndexOutOfRangeException that the SnmpException handler does not catch, so it leaves
-            ' the method.
-            Dim vUpdt As String = Updt(1)
+            ' With fewer than two fields, vUpdt is empty.
+            Dim vUpdt As String = If(Updt.Length > 1, Updt(1), String.Empty)
             ' The two timestamps come from separate Date.Now reads. vTempo stamps the report
             ' lines, the XML data and the counter record. vTempor goes only to PollPrinterStatus.
             vTempo = Format(Date.Now, ResourceStrings.GetString(82439080))
@@ -192,7 +190,7 @@ Partial Public Class GetData
             Dim vValueXHTostring As String = HexToString(QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             Dim Updt = QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim vUpdt As String = Updt(1)
+            Dim vUpdt As String = If(Updt.Length > 1, Updt(1), String.Empty)
             vTempo = Format(Date.Now, ResourceStrings.GetString(82439080))
             vTempor = Format(Date.Now, ResourceStrings.GetString(82413824))
             ' The account code and name come from different resource strings than those in the
@@ -272,7 +270,7 @@ Partial Public Class GetData
             Dim ValueXTostring As String = HexToString(QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim vValueXHTostring As String = HexToString(QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim Updt = QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim vUpdt As String = Updt(1)
+            Dim vUpdt As String = If(Updt.Length > 1, Updt(1), String.Empty)
             vTempo = Format(Date.Now, ResourceStrings.GetString(82439080))
             vTempor = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim vAccountCode As String = ResourceStrings.GetString(82443000)
@@ -390,7 +388,7 @@ Partial Public Class GetData
             Dim ValueXTostring As String = HexToString(QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim vValueXHTostring As String = HexToString(QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim Updt = QueryValueText(Device, Notation, Community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim vUpdt As String = Updt(1)
+            Dim vUpdt As String = If(Updt.Length > 1, Updt(1), String.Empty)
             vTempo = Format(Date.Now, ResourceStrings.GetString(82439080))
             vTempor = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim vAccountCode As String = ResourceStrings.GetString(82443000)

@@ -39,10 +39,10 @@ Partial Public Class GetData
             Dim nsr_epson_ascii As String = HexToString(QueryValueText(ipaddress, comunidade, serie, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim tag_epson_ascii As String = HexToString(QueryValueText(ipaddress, comunidade, serie, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Commas and semicolons both act as field separators. For example "A,B;C" becomes
-            ' {"A","B","C"} and Modelo_SHORT is "B". A reply with no separator makes modelx(1)
-            ' throw IndexOutOfRangeException, which the SnmpException handler does not catch.
+            ' {"A","B","C"} and Modelo_SHORT is "B". A reply with no separator leaves
+            ' Modelo_SHORT empty.
             Dim modelx As String() = QueryValueText(ipaddress, comunidade, serie, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim Modelo_SHORT As String = modelx(1)
+            Dim Modelo_SHORT As String = If(modelx.Length > 1, modelx(1), String.Empty)
             ' data and dataex come from two separate Date.Now calls with different formats. data
             ' goes into report lines and storage, and dataex goes only to PollPrinterStatus.
             Dim data As String = Format(Date.Now, ResourceStrings.GetString(82439080))
@@ -168,7 +168,7 @@ Partial Public Class GetData
             Dim nsr_epson_ascii As String = HexToString(QueryValueText(ipaddress, comunidade, serie, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim tag_epson_ascii As String = HexToString(QueryValueText(ipaddress, comunidade, serie, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim modelx As String() = QueryValueText(ipaddress, comunidade, serie, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim Modelo_SHORT As String = modelx(1)
+            Dim Modelo_SHORT As String = If(modelx.Length > 1, modelx(1), String.Empty)
             Dim data As String = Format(Date.Now, ResourceStrings.GetString(82439080))
             Dim dataex As String = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim IP_ATRIBFIXO As String = ResourceStrings.GetString(82443000)
@@ -237,8 +237,8 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' Counter-focused report with a toner row and a drum row. It reads values as text and converts
-    ''' them with CInt instead of QueryValueInt.
+    ''' Counter-focused report with a toner row and a drum row. It reads values but the total as text
+    ''' and converts them with CInt instead of QueryValueInt.
     ''' </summary>
     Private Sub ProcessCounterReport(ByVal ipaddress As String, ByVal comunidade As String, ByVal serie As String, ByVal dohomolog As Boolean)
         Try
@@ -262,7 +262,7 @@ Partial Public Class GetData
             Dim nsr_epson_ascii As String = HexToString(QueryValueText(ipaddress, comunidade, serie, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim tag_epson_ascii As String = HexToString(QueryValueText(ipaddress, comunidade, serie, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim modelx As String() = QueryValueText(ipaddress, comunidade, serie, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim Modelo_SHORT As String = modelx(1)
+            Dim Modelo_SHORT As String = If(modelx.Length > 1, modelx(1), String.Empty)
             Dim data As String = Format(Date.Now, ResourceStrings.GetString(82439080))
             Dim dataex As String = Format(Date.Now, ResourceStrings.GetString(82413824))
             ' The IP and MAC attribute values come from different resource ids than in the other
@@ -272,10 +272,9 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82359351), ResourceStrings.GetString(82379703))
 
-            ' CInt throws InvalidCastException on empty or non-numeric text, and that is not
-            ' caught by the SnmpException handler. The trace after each read marks the last value
-            ' read successfully.
-            Dim contadorTotal As Integer = CInt(QueryValueText(ipaddress, comunidade, serie, ResourceStrings.GetString(82365557)))
+            ' QueryValueInt gives 0 on empty or non-numeric text. The trace after each read marks
+            ' the last value read successfully.
+            Dim contadorTotal As Integer = QueryValueInt(ipaddress, comunidade, serie, ResourceStrings.GetString(82365557))
             _logger.TraceLog(ResourceStrings.GetString(82359351), ResourceStrings.GetString(82368496))
             Dim contador5 As Integer = CInt(QueryValueText(ipaddress, comunidade, serie, ResourceStrings.GetString(82365965)))
             _logger.TraceLog(ResourceStrings.GetString(82359351), ResourceStrings.GetString(82368494))

@@ -53,10 +53,10 @@ Partial Public Class GetData
             Dim sHostNetbiosName As String = ResourceStrings.GetString(82439333)
             _logger.TraceLog(ResourceStrings.GetString(82360346), ResourceStrings.GetString(82379703))
             ' TotalImpTotal and TotalImpColor must be read before the supply polls and the event
-            ' call, which take them as arguments. CInt throws InvalidCastException on an empty or
-            ' non-numeric reply and OverflowException on a value outside Integer range. This
-            ' method does not catch either.
-            TotalImpTotal = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365557)))
+            ' call, which take them as arguments. TotalImpTotal reads 0 for an empty or non-numeric
+            ' reply. For the other counters CInt throws InvalidCastException on such a reply and
+            ' OverflowException on a value outside Integer range. This method does not catch either.
+            TotalImpTotal = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365557))
             Dim TotalImpMono As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365784)))
             TotalImpColor = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365748)))
             Dim TotalImpExtra1 As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368617)))
@@ -186,7 +186,7 @@ Partial Public Class GetData
             Dim sDeviceDescription As String = ResourceStrings.GetString(82443000)
             Dim sHostNetbiosName As String = ResourceStrings.GetString(82439333)
             _logger.TraceLog(ResourceStrings.GetString(82360327), ResourceStrings.GetString(82379703))
-            TotalImpTotal = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365557)))
+            TotalImpTotal = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365557))
             Dim TotalImpMono As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365784)))
             TotalImpColor = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365748)))
             Dim TotalImpExtra1 As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368617)))
