@@ -34,10 +34,9 @@ Partial Public Class GetData
             Dim memory As String = HexToString(QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim firmwareSplit() As String = QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' Commas were turned into semicolons above, so both act as separators and this takes
-            ' the second field: "A;B,C" yields "B". A reply with no separator has one element, so
-            ' indexing element 1 throws IndexOutOfRangeException. That is not an SnmpException, so
-            ' it leaves the method before any report line is written.
-            Dim firmware As String = firmwareSplit(1)
+            ' the second field: "A;B,C" yields "B". A reply with no separator has one element, and
+            ' firmware is then empty.
+            Dim firmware As String = If(firmwareSplit.Length > 1, firmwareSplit(1), String.Empty)
             ' actualDateTime and timeStamp come from two separate Date.Now reads, so they can
             ' differ by a few ticks. actualDateTime goes into report lines, the XML snapshot and
             ' the inventory row; timeStamp goes into each PollPrinterStatus call.
@@ -135,19 +134,19 @@ Partial Public Class GetData
             Dim infoDevice As String = HexToString(QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim memory As String = HexToString(QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim firmwareSplit() As String = QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' The reply must contain a comma or semicolon. Otherwise indexing element 1 throws
-            ' IndexOutOfRangeException, which no handler in this method catches.
-            Dim firmware As String = firmwareSplit(1)
+            ' Without a comma or semicolon in the reply, firmware is empty.
+            Dim firmware As String = If(firmwareSplit.Length > 1, firmwareSplit(1), String.Empty)
             actualDateTime = Format(Date.Now, ResourceStrings.GetString(82439080))
             timeStamp = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim serialLabel As String = ResourceStrings.GetString(82443000)
             Dim brandSnmp As String = ResourceStrings.GetString(82439333)
             _logger.TraceLog(ResourceStrings.GetString(82359021), ResourceStrings.GetString(82379703))
-            ' CInt converts the text reply. An empty or non-numeric reply throws
-            ' InvalidCastException, which the SnmpException handler below does not catch. A
-            ' fractional reply is rounded to even, so "12.5" becomes 12.
-            totalCount = CInt(QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82365557)))
-            ' The same CInt rules apply to this counter and to maxCapacity on the next line.
+            ' Read through QueryValueInt, as in the other readers, so an empty or non-numeric reply
+            ' gives 0. A fractional reply is rounded to even, so "12.5" becomes 12.
+            totalCount = QueryValueInt(snmpVersion, host, community, ResourceStrings.GetString(82365557))
+            ' CInt converts the text reply of this counter and of maxCapacity on the next line. An
+            ' empty or non-numeric reply throws InvalidCastException, which the SnmpException
+            ' handler below does not catch. A fractional reply is rounded to even.
             Dim usageCount As Integer = CInt(QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82365784)))
             maxCapacity = CInt(QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82365748)))
             _logger.TraceLog(ResourceStrings.GetString(82359021), ResourceStrings.GetString(82379679))
@@ -181,7 +180,7 @@ Partial Public Class GetData
             WriteXMLData(snmpVersion, host, community, brand, sourceName, deviceId, actualDateTime)
             SaveInventoryReport(_deviceName, _deviceSerial, actualDateTime, brand, sourceName, deviceId, firmware, model, String.Empty, infoDevice.Replace(","c, "#"c), memory.Replace(","c, "#"c), snmpVersion, total.Replace(","c, "#"c), serialLabel, brandSnmp)
         Catch ex3 As SnmpException
-            ' Only SnmpException is caught. A conversion or indexing failure above propagates to
+            ' Only SnmpException is caught. A conversion failure above propagates to
             ' the caller with the report buffers partly filled.
             _logger.TraceLog(ResourceStrings.GetString(82359021), ResourceStrings.GetString(82379631) & ex3.Message)
         End Try
@@ -208,9 +207,8 @@ Partial Public Class GetData
             Dim infoDevice As String = HexToString(QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim memory As String = HexToString(QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim firmwareSplit() As String = QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' The reply must contain a comma or semicolon. Otherwise indexing element 1 throws,
-            ' and that exception is not caught by either handler in this method.
-            Dim firmware As String = firmwareSplit(1)
+            ' Without a comma or semicolon in the reply, firmware is empty.
+            Dim firmware As String = If(firmwareSplit.Length > 1, firmwareSplit(1), String.Empty)
             actualDateTime = Format(Date.Now, ResourceStrings.GetString(82439080))
             timeStamp = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim serialLabel As String = ResourceStrings.GetString(82443000)
@@ -295,9 +293,8 @@ Partial Public Class GetData
             Dim infoDevice As String = HexToString(QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim memory As String = HexToString(QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim firmwareSplit() As String = QueryValueText(snmpVersion, host, community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' The reply must contain a comma or semicolon. Otherwise indexing element 1 throws,
-            ' and that exception is not caught by either handler in this method.
-            Dim firmware As String = firmwareSplit(1)
+            ' Without a comma or semicolon in the reply, firmware is empty.
+            Dim firmware As String = If(firmwareSplit.Length > 1, firmwareSplit(1), String.Empty)
             actualDateTime = Format(Date.Now, ResourceStrings.GetString(82439080))
             timeStamp = Format(Date.Now, ResourceStrings.GetString(82413824))
             Dim serialLabel As String = ResourceStrings.GetString(82443000)

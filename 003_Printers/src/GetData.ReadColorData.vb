@@ -277,7 +277,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82361579), ResourceStrings.GetString(82379703))
 
             '##################Contadores
-            Contador_Total = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82365557)))
+            Contador_Total = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82365557))
             Dim Contador_Print As Integer = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82366386)))
             Dim Contador_Copy As Integer = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82365965)))
             ' The two OIDs are the same pair summed in ReadColorData, e.g. 12,000 + 3,500 =
@@ -389,7 +389,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82361558), ResourceStrings.GetString(82379703))
 
             '##################Contadores
-            Contador_Total = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82365557)))
+            Contador_Total = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82365557))
             Dim Contador_Color As Integer = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82365784)))
             Contador_PB = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82365748)))
             ' Copy, print and sheet counters are reported, but only the total and PB counters are

@@ -48,9 +48,8 @@ Partial Public Class GetData
             ' Commas become semicolons so one Split handles either separator. A reply of "a,b;c"
             ' yields {"a","b","c"}.
             Dim v As String() = QueryValueText(address, strCommunity, ActualPath, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' The reply must contain at least two fields. With fewer, v(1) throws
-            ' IndexOutOfRangeException, and the SnmpException handler does not catch it.
-            Dim dirIP As String = v(1)
+            ' A reply with fewer than two fields gives an empty dirIP.
+            Dim dirIP As String = If(v.Length > 1, v(1), String.Empty)
             ' The error-log timestamps below use this same format resource.
             Dim theDay As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim theTime As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -166,9 +165,8 @@ Partial Public Class GetData
             Dim hPdl As String = HexToString(QueryValueText(address, strCommunity, ActualPath, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim obj As String = HexToString(QueryValueText(address, strCommunity, ActualPath, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim v As String() = QueryValueText(address, strCommunity, ActualPath, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' This also requires at least two fields in the reply, or v(1) throws outside the
-            ' SnmpException handler.
-            Dim dirIP As String = v(1)
+            ' Here too a reply with fewer than two fields gives an empty dirIP.
+            Dim dirIP As String = If(v.Length > 1, v(1), String.Empty)
             Dim theDay As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim theTime As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim paper As String = ResourceStrings.GetString(82443000)
@@ -274,9 +272,8 @@ Partial Public Class GetData
             Dim hPdl As String = HexToString(QueryValueText(address, strCommunity, ActualPath, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim obj As String = HexToString(QueryValueText(address, strCommunity, ActualPath, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim v As String() = QueryValueText(address, strCommunity, ActualPath, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' The reply must contain at least two fields, or v(1) throws outside the SnmpException
-            ' handler.
-            Dim dirIP As String = v(1)
+            ' A reply with fewer than two fields gives an empty dirIP.
+            Dim dirIP As String = If(v.Length > 1, v(1), String.Empty)
             Dim theDay As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Dim theTime As String = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim paper As String = ResourceStrings.GetString(82443000)

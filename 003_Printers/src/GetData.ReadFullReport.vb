@@ -15,8 +15,7 @@ Partial Public Class GetData
     ''' Reads the full counter set for one device and then saves it. This covers page totals, color
     ''' and mono counts, their extras and a summed count. It also polls toner and drum for four
     ''' colors plus four single consumables, and collects alerts and events. Only SnmpException is
-    ''' caught at this level. Any other exception, such as an index error at parts(1), goes to the
-    ''' caller.
+    ''' caught at this level. Any other exception goes to the caller.
     ''' </summary>
     Private Sub ReadFullReport(ByVal as400 As String, ByVal Campo As String, ByVal deviceId As String, ByVal Col As Boolean)
         Try
@@ -45,9 +44,8 @@ Partial Public Class GetData
             Dim secondHexValue As String = HexToString(QueryValueText(as400, Campo, deviceId, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Commas become semicolons so that both act as separators.
             Dim parts() As String = QueryValueText(as400, Campo, deviceId, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' The queried text needs at least one comma or semicolon. Otherwise parts(1) raises
-            ' IndexOutOfRangeException, which the SnmpException handler does not catch.
-            Dim secondPart As String = parts(1)
+            ' Without a comma or semicolon in the queried text, secondPart is empty.
+            Dim secondPart As String = If(parts.Length > 1, parts(1), String.Empty)
             ' timestamp goes into every report line, the XML and the saved report. dateStamp only
             ' goes to the consumable polls. Each reads the clock separately.
             timestamp = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
@@ -176,7 +174,7 @@ Partial Public Class GetData
             Dim firstHexValue As String = HexToString(QueryValueText(as400, Campo, deviceId, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim secondHexValue As String = HexToString(QueryValueText(as400, Campo, deviceId, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim parts() As String = QueryValueText(as400, Campo, deviceId, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim secondPart As String = parts(1)
+            Dim secondPart As String = If(parts.Length > 1, parts(1), String.Empty)
             timestamp = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             dateStamp = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
             Dim extraText1 As String = ResourceStrings.GetString(82439336)
@@ -257,7 +255,7 @@ Partial Public Class GetData
             Dim firstHexValue As String = HexToString(QueryValueText(as400, Campo, deviceId, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim secondHexValue As String = HexToString(QueryValueText(as400, Campo, deviceId, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim parts() As String = QueryValueText(as400, Campo, deviceId, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim secondPart As String = parts(1)
+            Dim secondPart As String = If(parts.Length > 1, parts(1), String.Empty)
             timestamp = Format(System.DateTime.Now, ResourceStrings.GetString(82439080))
             dateStamp = Format(System.DateTime.Now, ResourceStrings.GetString(82413824))
             Dim extraText1 As String = ResourceStrings.GetString(82443000)

@@ -12,8 +12,8 @@ Partial Public Class GetData
     ''' <summary>
     ''' Reads identity values and a fixed set of counters, writes eight counter lines, polls four
     ''' toner and four drum supplies, collects alerts, and then writes the XML and the device
-    ''' record. Only SnmpException is caught at this level, so exceptions from HexToString, array
-    ''' indexing or arithmetic leave the method.
+    ''' record. Only SnmpException is caught at this level, so exceptions from HexToString or
+    ''' arithmetic leave the method.
     ''' </summary>
     Private Sub ReadFullSupplyReport(ByVal ipaddress As String, ByVal community As String, ByVal sAssetID As String, ByVal bBufferEmpty As Boolean)
         Try
@@ -48,11 +48,10 @@ Partial Public Class GetData
             Dim sSerialNumber As String = HexToString(QueryValueText(ipaddress, community, sAssetID, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             ' Commas and semicolons both act as field separators. For example, "a,b;c" gives three
-            ' fields and devicename becomes "b". The value needs at least two fields; otherwise
-            ' the index throws IndexOutOfRangeException, which the SnmpException handler does not
-            ' catch.
+            ' fields and devicename becomes "b". A value with a single field gives an empty
+            ' devicename.
             Dim strNetworkConfig() As String = QueryValueText(ipaddress, community, sAssetID, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim devicename As String = strNetworkConfig(1)
+            Dim devicename As String = If(strNetworkConfig.Length > 1, strNetworkConfig(1), String.Empty)
 
 
             ' The timestamp is taken once, so every counter line, the XML and the device record
@@ -176,7 +175,7 @@ Partial Public Class GetData
             Dim sSerialNumber As String = HexToString(QueryValueText(ipaddress, community, sAssetID, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             Dim strNetworkConfig() As String = QueryValueText(ipaddress, community, sAssetID, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim devicename As String = strNetworkConfig(1)
+            Dim devicename As String = If(strNetworkConfig.Length > 1, strNetworkConfig(1), String.Empty)
 
 
             strDateTime = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -294,7 +293,7 @@ Partial Public Class GetData
             Dim sSerialNumber As String = HexToString(QueryValueText(ipaddress, community, sAssetID, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             Dim strNetworkConfig() As String = QueryValueText(ipaddress, community, sAssetID, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim devicename As String = strNetworkConfig(1)
+            Dim devicename As String = If(strNetworkConfig.Length > 1, strNetworkConfig(1), String.Empty)
 
 
             strDateTime = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -368,7 +367,7 @@ Partial Public Class GetData
             Dim sSerialNumber As String = HexToString(QueryValueText(ipaddress, community, sAssetID, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             Dim strNetworkConfig() As String = QueryValueText(ipaddress, community, sAssetID, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim devicename As String = strNetworkConfig(1)
+            Dim devicename As String = If(strNetworkConfig.Length > 1, strNetworkConfig(1), String.Empty)
 
 
             strDateTime = Format(DateTime.Now, ResourceStrings.GetString(82439080))

@@ -33,9 +33,8 @@ Partial Public Class GetData
             Dim DataHora() As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' Commas become semicolons before the split, so both count as separators. For "a,b;c"
             ' the split gives three parts, and the second, "b", is kept. If the reply has no
-            ' separator, DataHora(1) throws IndexOutOfRangeException. That is not an
-            ' SnmpException, so it is not handled in this method.
-            Dim dataHoraPart2 As String = DataHora(1)
+            ' separator, dataHoraPart2 is empty.
+            Dim dataHoraPart2 As String = If(DataHora.Length > 1, DataHora(1), String.Empty)
             ' sDataLeitura stamps the report lines, the XML data and the stored record. sDatatmp,
             ' in another format, goes only to PollPrinterStatus. Each reads DateTime.Now
             ' separately, so on a second boundary the two can differ.
@@ -102,7 +101,7 @@ Partial Public Class GetData
             ' is always empty.
             SaveInventoryReport(_deviceName, _deviceSerial, sDataLeitura, sDeviceType, sHomolog, bModelo, dataHoraPart2, sSystem, String.Empty, bChip.Replace(","c, "#"c), bData.Replace(","c, "#"c), ipAddress, bSerial.Replace(","c, "#"c), sExtra1, sExtra2)
         Catch ex As SnmpSharpNet.SnmpException
-            ' Only SnmpException is handled. Index, overflow and save exceptions reach the caller.
+            ' Only SnmpException is handled. Overflow and save exceptions reach the caller.
             ' Any report lines already added stay in _reportLines.
             _logger.TraceLog(ResourceStrings.GetString(82361972), ResourceStrings.GetString(82379631) & ex.Message)
         End Try
@@ -131,9 +130,8 @@ Partial Public Class GetData
             Dim bChip As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim bData As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim DataHora() As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' Same rule as the other readers: the reply must have a comma or semicolon. Otherwise
-            ' DataHora(1) throws an exception the SnmpException handler does not catch.
-            Dim dataHoraPart2 As String = DataHora(1)
+            ' Same rule as the other readers: without a comma or semicolon, dataHoraPart2 is empty.
+            Dim dataHoraPart2 As String = If(DataHora.Length > 1, DataHora(1), String.Empty)
             sDataLeitura = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             sDatatmp = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim sExtra1 As String = ResourceStrings.GetString(82443000)
@@ -237,9 +235,8 @@ Partial Public Class GetData
             Dim bChip As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim bData As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim DataHora() As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' The reply must have at least two fields split by comma or semicolon. With one field,
-            ' DataHora(1) throws outside the handled exception type.
-            Dim dataHoraPart2 As String = DataHora(1)
+            ' With one field (no comma or semicolon), dataHoraPart2 is empty.
+            Dim dataHoraPart2 As String = If(DataHora.Length > 1, DataHora(1), String.Empty)
             sDataLeitura = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             sDatatmp = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim sExtra1 As String = ResourceStrings.GetString(82439336)
@@ -303,9 +300,9 @@ Partial Public Class GetData
             Dim bChip As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim bData As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim DataHora() As String = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' DataHora(1) needs a second field after a comma or semicolon. Without one, the
-            ' IndexOutOfRangeException leaves this method unhandled.
-            Dim dataHoraPart2 As String = DataHora(1)
+            ' DataHora(1) is the second field after a comma or semicolon. Without one,
+            ' dataHoraPart2 is empty.
+            Dim dataHoraPart2 As String = If(DataHora.Length > 1, DataHora(1), String.Empty)
             sDataLeitura = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             sDatatmp = Format(DateTime.Now, ResourceStrings.GetString(82413824))
             Dim sExtra1 As String = ResourceStrings.GetString(82443000)

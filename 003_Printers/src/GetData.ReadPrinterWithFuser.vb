@@ -88,9 +88,8 @@ Partial Public Class GetData
             Dim addressParts() As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
             ' Commas are turned into semicolons first, so the reply splits the same way with
             ' either separator. For example, "a,b;c" becomes {"a","b","c"} and ipText is "b". A
-            ' reply with no separator yields one element, and index 1 then throws
-            ' IndexOutOfRangeException. The SnmpException handler does not catch that.
-            Dim ipText As String = addressParts(1)
+            ' reply with no separator yields one element, and ipText is then empty.
+            Dim ipText As String = If(addressParts.Length > 1, addressParts(1), String.Empty)
 
             '// format current date
             timeStamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -241,8 +240,8 @@ Partial Public Class GetData
             '//!< ip
             Dim addressParts() As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
             ' Same split as the other readers: ";" and "," both separate fields, and index 1 is
-            ' used. Fewer than two fields throws outside the SnmpException handler.
-            Dim ipText As String = addressParts(1)
+            ' used. Fewer than two fields give an empty ipText.
+            Dim ipText As String = If(addressParts.Length > 1, addressParts(1), String.Empty)
 
             '// format current date
             Dim timeStamp As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -390,9 +389,8 @@ Partial Public Class GetData
 
             '//!< ip
             Dim addressParts() As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            ' Index 1 of the reply split on ";" and ",". A single-field reply throws
-            ' IndexOutOfRangeException, which is not caught as SnmpException.
-            Dim ipText As String = addressParts(1)
+            ' Index 1 of the reply split on ";" and ",". A single-field reply gives an empty ipText.
+            Dim ipText As String = If(addressParts.Length > 1, addressParts(1), String.Empty)
 
             '// format current date
             Dim timeStamp As String = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -520,8 +518,8 @@ Partial Public Class GetData
 
             '//!< ip
             Dim addressParts() As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            ' Index 1 of the reply after "," is treated as ";". Needs at least two fields.
-            Dim ipText As String = addressParts(1)
+            ' Index 1 of the reply after "," is treated as ";". A single field gives an empty ipText.
+            Dim ipText As String = If(addressParts.Length > 1, addressParts(1), String.Empty)
 
             '// format current date
             timeStamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -668,9 +666,8 @@ Partial Public Class GetData
 
             '//!< ip
             Dim addressParts() As String = QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            ' Index 1 of the reply split on ";" and ",". A single field throws outside the
-            ' SnmpException handler.
-            Dim ipText As String = addressParts(1)
+            ' Index 1 of the reply split on ";" and ",". A single field gives an empty ipText.
+            Dim ipText As String = If(addressParts.Length > 1, addressParts(1), String.Empty)
 
             '// format current date
             timeStamp = Format(DateTime.Now, ResourceStrings.GetString(82439080))

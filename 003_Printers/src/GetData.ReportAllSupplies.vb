@@ -48,10 +48,12 @@ Partial Public Class GetData
             Dim stNetIPAddress_DnsServer As String = ResourceStrings.GetString(82439336)
             Dim stNetHostName As String = ResourceStrings.GetString(82437233)
             _logger.TraceLog(ResourceStrings.GetString(82361181), ResourceStrings.GetString(82379703))
-            ' CInt throws InvalidCastException on non-numeric text and OverflowException above
-            ' Int32.MaxValue. Neither is an SnmpException, so either one ends the call and reaches
-            ' the caller. Fractional text is rounded to the nearest even integer.
-            Counter_Commercial_Black = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557)))
+            ' The main counter is read through QueryValueInt, so non-numeric text gives 0. For the
+            ' other counters CInt throws InvalidCastException on non-numeric text and
+            ' OverflowException above Int32.MaxValue. Neither is an SnmpException, so either one
+            ' ends the call and reaches the caller. Fractional text is rounded to the nearest even
+            ' integer.
+            Counter_Commercial_Black = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557))
             Dim Counter_Commercial_ColorMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82363674)))
             Dim Counter_Commercial_MonochromeMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365965)))
             ' Two counters are summed in Integer arithmetic, for example 1200 + 350 = 1550. A sum
@@ -150,9 +152,10 @@ Partial Public Class GetData
             ' any line, poll or save uses ativoMonitorado, so all of them see the stripped value.
             ativoMonitorado = Regex.Replace(ativoMonitorado, ResourceStrings.GetString(82406660), String.Empty)
             _logger.TraceLog(ResourceStrings.GetString(82361144), ResourceStrings.GetString(82379703))
-            ' Same CInt rules as in ReportAllSupplies: non-numeric or out-of-range text throws
-            ' past the SnmpException handler.
-            Counter_Commercial_Black = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557)))
+            ' Same rules as in ReportAllSupplies: non-numeric text gives 0 for the main counter, and
+            ' for the CInt counters non-numeric or out-of-range text throws past the SnmpException
+            ' handler.
+            Counter_Commercial_Black = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557))
             _logger.TraceLog(ResourceStrings.GetString(82361144), ResourceStrings.GetString(82396216) & Counter_Commercial_Black)
             Counter_Commercial_MonochromeMode = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365784)))
             _logger.TraceLog(ResourceStrings.GetString(82361144), ResourceStrings.GetString(82366847) & Counter_Commercial_MonochromeMode)
@@ -254,7 +257,7 @@ Partial Public Class GetData
             Dim stNetIPAddress_DnsServer As String = ResourceStrings.GetString(82439336)
             Dim stNetHostName As String = ResourceStrings.GetString(82437233)
             _logger.TraceLog(ResourceStrings.GetString(82361122), ResourceStrings.GetString(82379703))
-            Counter_Commercial_Black = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557)))
+            Counter_Commercial_Black = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557))
             Dim Counter_Commercial_ColorMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82363674)))
             Dim Counter_Commercial_MonochromeMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365965)))
             Dim Counter_Other As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366053)))
@@ -322,7 +325,7 @@ Partial Public Class GetData
             Dim stNetIPAddress_DnsServer As String = ResourceStrings.GetString(82439336)
             Dim stNetHostName As String = ResourceStrings.GetString(82437233)
             _logger.TraceLog(ResourceStrings.GetString(82361102), ResourceStrings.GetString(82379703))
-            Counter_Commercial_Black = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557)))
+            Counter_Commercial_Black = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557))
             Dim Counter_Commercial_ColorMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82363674)))
             Dim Counter_Commercial_MonochromeMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365965)))
             Dim Counter_Other As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366089)))

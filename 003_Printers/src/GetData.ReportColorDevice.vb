@@ -48,11 +48,9 @@ Partial Public Class GetData
             Dim FuserText As String = HexToString(QueryValueText(Report, IP, Community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' The reply is split on both commas and semicolons, because commas become semicolons
             ' before the split. TotalPages takes the second field. If the reply has neither
-            ' separator, Fields has one element and Fields(1) throws IndexOutOfRangeException.
-            ' That is not an SnmpException, so the catch below does not handle it and it reaches
-            ' the caller.
+            ' separator, Fields has one element and TotalPages is empty.
             Dim Fields() As String = QueryValueText(Report, IP, Community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            Dim TotalPages As String = Fields(1)
+            Dim TotalPages As String = If(Fields.Length > 1, Fields(1), String.Empty)
 
             'base variables
             StatusDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -212,10 +210,9 @@ Partial Public Class GetData
             Dim BlackTonerText As String = HexToString(QueryValueText(Report, IP, Community, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim FuserText As String = HexToString(QueryValueText(Report, IP, Community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Commas are turned into semicolons so both act as separators, and TotalPages is the
-            ' second field. If the reply has no separator, Fields(1) throws
-            ' IndexOutOfRangeException, which the SnmpException handler does not catch.
+            ' second field. If the reply has no separator, TotalPages is empty.
             Dim Fields() As String = QueryValueText(Report, IP, Community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            Dim TotalPages As String = Fields(1)
+            Dim TotalPages As String = If(Fields.Length > 1, Fields(1), String.Empty)
 
             'base variables
             StatusDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -313,10 +310,9 @@ Partial Public Class GetData
             Dim BlackTonerText As String = HexToString(QueryValueText(Report, IP, Community, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim FuserText As String = HexToString(QueryValueText(Report, IP, Community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Commas and semicolons are both treated as separators, and the second field becomes
-            ' TotalPages. If there is only one field, indexing throws an exception that is not an
-            ' SnmpException, so it passes the handler below.
+            ' TotalPages. If there is only one field, TotalPages is empty.
             Dim Fields() As String = QueryValueText(Report, IP, Community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            Dim TotalPages As String = Fields(1)
+            Dim TotalPages As String = If(Fields.Length > 1, Fields(1), String.Empty)
 
             'base variables
             StatusDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -327,11 +323,12 @@ Partial Public Class GetData
 
             'getting counters
             _logger.TraceLog(ResourceStrings.GetString(82361636), ResourceStrings.GetString(82379703))
-            ' These counters are read as text and converted with CInt rather than QueryValueInt.
+            ' TotalCounter is read through QueryValueInt, so an empty or non-numeric reply gives 0.
+            ' The other counters are read as text and converted with CInt rather than QueryValueInt.
             ' An empty or non-numeric reply makes CInt throw InvalidCastException, and a value
             ' outside the Integer range throws OverflowException. Neither is an SnmpException, so
             ' either one leaves this method uncaught.
-            TotalCounter = CInt(QueryValueText(Report, IP, Community, ResourceStrings.GetString(82365557)))
+            TotalCounter = QueryValueInt(Report, IP, Community, ResourceStrings.GetString(82365557))
             Dim ColorCounter As Integer = CInt(QueryValueText(Report, IP, Community, ResourceStrings.GetString(82365784)))
             BlackCounter = CInt(QueryValueText(Report, IP, Community, ResourceStrings.GetString(82365748)))
             Dim ExtraCounter1 As Integer = CInt(QueryValueText(Report, IP, Community, ResourceStrings.GetString(82363507)))
@@ -427,10 +424,9 @@ Partial Public Class GetData
             Dim BlackTonerText As String = HexToString(QueryValueText(Report, IP, Community, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim FuserText As String = HexToString(QueryValueText(Report, IP, Community, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Both commas and semicolons split the reply, and TotalPages is the second field. A
-            ' reply with no separator makes Fields(1) throw, and the SnmpException handler does
-            ' not catch it.
+            ' reply with no separator leaves TotalPages empty.
             Dim Fields() As String = QueryValueText(Report, IP, Community, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(New Char() {";"c})
-            Dim TotalPages As String = Fields(1)
+            Dim TotalPages As String = If(Fields.Length > 1, Fields(1), String.Empty)
 
             'base variables
             StatusDate = Format(DateTime.Now, ResourceStrings.GetString(82439080))

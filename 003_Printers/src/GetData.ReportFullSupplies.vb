@@ -48,9 +48,8 @@ Partial Public Class GetData
             Dim fieldParts As String() = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' Commas become semicolons before the split, so either character separates fields. For
             ' "a,b;c" the parts are "a", "b" and "c", and fieldValue is "b". A value with neither
-            ' separator gives one part, and fieldParts(1) then throws IndexOutOfRangeException,
-            ' which the SnmpException handler below does not catch.
-            Dim fieldValue As String = fieldParts(1)
+            ' separator gives one part, and fieldValue is then empty.
+            Dim fieldValue As String = If(fieldParts.Length > 1, fieldParts(1), String.Empty)
 
             'Set Variables 
             dtProcesso = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -190,8 +189,8 @@ Partial Public Class GetData
             Dim decodedName As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim decodedText As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim fieldParts As String() = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            ' fieldParts(1) throws here too when the value has no comma or semicolon.
-            Dim fieldValue As String = fieldParts(1)
+            ' fieldValue is empty here too when the value has no comma or semicolon.
+            Dim fieldValue As String = If(fieldParts.Length > 1, fieldParts(1), String.Empty)
 
             'Set Variables 
             dtProcesso = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -289,7 +288,7 @@ Partial Public Class GetData
             Dim decodedName As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim decodedText As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim fieldParts As String() = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim fieldValue As String = fieldParts(1)
+            Dim fieldValue As String = If(fieldParts.Length > 1, fieldParts(1), String.Empty)
 
             'Set Variables 
             dtProcesso = Format(DateTime.Now, ResourceStrings.GetString(82439080))
@@ -373,7 +372,7 @@ Partial Public Class GetData
             Dim decodedName As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim decodedText As String = HexToString(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim fieldParts As String() = QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim fieldValue As String = fieldParts(1)
+            Dim fieldValue As String = If(fieldParts.Length > 1, fieldParts(1), String.Empty)
 
             'Set Variables 
             dtProcesso = Format(DateTime.Now, ResourceStrings.GetString(82439080))

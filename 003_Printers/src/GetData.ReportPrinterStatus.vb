@@ -47,10 +47,9 @@ Partial Public Class GetData
             Dim Contato As String = HexToString(QueryValueText(sDeviceIP, sCommunity, sDeviceUnique, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             ' Commas are turned into semicolons first, so the reply splits on either separator.
             ' Fornecedor is the second field. A reply with no separator leaves only texto(0), and
-            ' texto(1) then throws IndexOutOfRangeException, which the SnmpException handler below
-            ' does not catch.
+            ' Fornecedor is then empty.
             Dim texto() As String = QueryValueText(sDeviceIP, sCommunity, sDeviceUnique, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim Fornecedor As String = texto(1)
+            Dim Fornecedor As String = If(texto.Length > 1, texto(1), String.Empty)
 
             ' The date and time are taken once here. Every report line and stored record for this
             ' device carries the same date, even though queries keep running after this point.
@@ -167,7 +166,7 @@ Partial Public Class GetData
             Dim Localizacao As String = HexToString(QueryValueText(sDeviceIP, sCommunity, sDeviceUnique, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim Contato As String = HexToString(QueryValueText(sDeviceIP, sCommunity, sDeviceUnique, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim texto() As String = QueryValueText(sDeviceIP, sCommunity, sDeviceUnique, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim Fornecedor As String = texto(1)
+            Dim Fornecedor As String = If(texto.Length > 1, texto(1), String.Empty)
 
             DataVerificacao = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Horario = Format(DateTime.Now, ResourceStrings.GetString(82413824))
@@ -278,7 +277,7 @@ Partial Public Class GetData
             Dim Localizacao As String = HexToString(QueryValueText(sDeviceIP, sCommunity, sDeviceUnique, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim Contato As String = HexToString(QueryValueText(sDeviceIP, sCommunity, sDeviceUnique, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim texto() As String = QueryValueText(sDeviceIP, sCommunity, sDeviceUnique, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim Fornecedor As String = texto(1)
+            Dim Fornecedor As String = If(texto.Length > 1, texto(1), String.Empty)
 
             DataVerificacao = Format(DateTime.Now, ResourceStrings.GetString(82439080))
             Horario = Format(DateTime.Now, ResourceStrings.GetString(82413824))

@@ -48,10 +48,8 @@ Partial Public Class GetData
             Dim infoDevice() As String = QueryValueText(ip, comm, ver, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
             ' The reply is split on commas and semicolons alike, so "a,b;c" gives three parts and
             ' iDevice takes "b". A reply with no comma or semicolon gives a single part, and
-            ' reading element 1 then throws IndexOutOfRangeException. That is not an
-            ' SnmpException, so it leaves this method uncaught and nothing is written to XML or
-            ' the database.
-            Dim iDevice As String = infoDevice(1)
+            ' iDevice is then empty.
+            Dim iDevice As String = If(infoDevice.Length > 1, infoDevice(1), String.Empty)
 
             ' dateTimeFormat and dataHora come from two separate reads of Date.Now, so they can
             ' differ across a second or day boundary. dateTimeFormat goes to the report lines, the
@@ -207,7 +205,7 @@ Partial Public Class GetData
             Dim nome As String = HexToString(QueryValueText(ip, comm, ver, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim local2 As String = HexToString(QueryValueText(ip, comm, ver, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim infoDevice() As String = QueryValueText(ip, comm, ver, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim iDevice As String = infoDevice(1)
+            Dim iDevice As String = If(infoDevice.Length > 1, infoDevice(1), String.Empty)
 
             dateTimeFormat = Format(Date.Now, ResourceStrings.GetString(82439080))
             Dim dataHora As String = Format(Date.Now, ResourceStrings.GetString(82413824))
@@ -291,7 +289,7 @@ Partial Public Class GetData
             Dim nome As String = HexToString(QueryValueText(ip, comm, ver, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim local2 As String = HexToString(QueryValueText(ip, comm, ver, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim infoDevice() As String = QueryValueText(ip, comm, ver, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim iDevice As String = infoDevice(1)
+            Dim iDevice As String = If(infoDevice.Length > 1, infoDevice(1), String.Empty)
 
             dateTimeFormat = Format(Date.Now, ResourceStrings.GetString(82439080))
             dataHora = Format(Date.Now, ResourceStrings.GetString(82413824))
@@ -408,7 +406,7 @@ Partial Public Class GetData
             Dim nome As String = HexToString(QueryValueText(ip, comm, ver, ResourceStrings.GetString(82436163)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim local2 As String = HexToString(QueryValueText(ip, comm, ver, ResourceStrings.GetString(82436187)).Replace(ResourceStrings.GetString(82412121), String.Empty))
             Dim infoDevice() As String = QueryValueText(ip, comm, ver, ResourceStrings.GetString(82412659)).Replace(","c, ";"c).Split(";"c)
-            Dim iDevice As String = infoDevice(1)
+            Dim iDevice As String = If(infoDevice.Length > 1, infoDevice(1), String.Empty)
 
             dateTimeFormat = Format(Date.Now, ResourceStrings.GetString(82439080))
             dataHora = Format(Date.Now, ResourceStrings.GetString(82413824))
@@ -418,11 +416,12 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82359747), ResourceStrings.GetString(82379703))
 
-            ' These counters are read as text and converted with CInt, unlike the other reports,
-            ' which use QueryValueInt. Empty or non-numeric text throws InvalidCastException,
-            ' which the SnmpException handler does not catch. Each read is followed by its own
-            ' trace message, so the last message in the trace shows the last read that succeeded.
-            pagesPrinter = CInt(QueryValueText(ip, comm, ver, ResourceStrings.GetString(82365557)))
+            ' pagesPrinter is read through QueryValueInt, as in the other reports, so empty or
+            ' non-numeric text gives 0. The counters after it are read as text and converted with
+            ' CInt. Empty or non-numeric text throws InvalidCastException, which the SnmpException
+            ' handler does not catch. Each read is followed by its own trace message, so the last
+            ' message in the trace shows the last read that succeeded.
+            pagesPrinter = QueryValueInt(ip, comm, ver, ResourceStrings.GetString(82365557))
             _logger.TraceLog(ResourceStrings.GetString(82359747), ResourceStrings.GetString(82368496))
             Dim pagesPrinter8 As Integer = CInt(QueryValueText(ip, comm, ver, ResourceStrings.GetString(82365965)))
             _logger.TraceLog(ResourceStrings.GetString(82359747), ResourceStrings.GetString(82368494))
