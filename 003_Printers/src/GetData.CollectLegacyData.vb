@@ -52,13 +52,10 @@ Partial Public Class GetData
             Dim EventCategory As String = ResourceStrings.GetString(82443000)
             Dim EventSource As String = ResourceStrings.GetString(82439333)
             _logger.TraceLog(ResourceStrings.GetString(82361256), ResourceStrings.GetString(82379703))
-            ' TotalPrintCounter reads 0 for empty or non-numeric text. CInt on the other returned
-            ' texts throws InvalidCastException for empty or non-numeric text, and
-            ' OverflowException above Integer.MaxValue. Neither is an SnmpException, so either
-            ' one leaves the method before any report line is added.
+            ' Each of the three counters reads 0 for empty, non-numeric or out-of-range text.
             TotalPrintCounter = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365557))
-            Dim TotalPrintCounter_color_box As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365784)))
-            TotalPrintCounter_mono_box = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365748)))
+            Dim TotalPrintCounter_color_box As Integer = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365784))
+            TotalPrintCounter_mono_box = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365748))
             _logger.TraceLog(ResourceStrings.GetString(82361256), ResourceStrings.GetString(82379679))
             DeviceState = QueryValueText(ip, comm, version, ResourceStrings.GetString(82442432))
             Select Case DeviceState
@@ -235,9 +232,8 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' Reads the same counters as CollectExtendedData but converts the text after the total with
-    ''' CInt, so a non-numeric reply throws instead of going through QueryValueInt. Only toner and drum
-    ''' supplies are polled.
+    ''' Reads the same counters as CollectExtendedData, also through QueryValueInt. Only toner and
+    ''' drum supplies are polled.
     ''' </summary>
     Private Sub CollectBasicData(ByVal ip As String, ByVal comm As String, ByVal version As String, ByVal pagina As Boolean)
         Try
@@ -271,18 +267,15 @@ Partial Public Class GetData
             Dim EventCategory As String = ResourceStrings.GetString(82443000)
             Dim EventSource As String = ResourceStrings.GetString(82437233)
             _logger.TraceLog(ResourceStrings.GetString(82360800), ResourceStrings.GetString(82379703))
-            ' Each CInt throws InvalidCastException on empty or non-numeric text and
-            ' OverflowException beyond Integer range. The first such failure stops the poll before
-            ' any report line is written.
+            ' Each counter reads 0 for empty, non-numeric or out-of-range text.
             TotalPrintCounter = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365557))
-            TotalPrintCounter_color_box = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365784)))
-            TotalPrintCounter_mono_box = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82365748)))
-            ColorSubCounter = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82366053)))
-            MonoSubCounter = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82366001)))
-            TotalSubCounter = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82366089)))
+            TotalPrintCounter_color_box = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365784))
+            TotalPrintCounter_mono_box = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82365748))
+            ColorSubCounter = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82366053))
+            MonoSubCounter = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82366001))
+            TotalSubCounter = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82366089))
             ' Both values are converted before they are added, and the sum is overflow-checked.
-            ' Any one bad reply throws before ExtraCounterSum is set.
-            Dim ExtraCounterSum As Integer = CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82369499))) + CInt(QueryValueText(ip, comm, version, ResourceStrings.GetString(82369449)))
+            Dim ExtraCounterSum As Integer = QueryValueInt(ip, comm, version, ResourceStrings.GetString(82369499)) + QueryValueInt(ip, comm, version, ResourceStrings.GetString(82369449))
             _logger.TraceLog(ResourceStrings.GetString(82360800), ResourceStrings.GetString(82379679))
             DeviceState = QueryValueText(ip, comm, version, ResourceStrings.GetString(82442432))
             Select Case DeviceState

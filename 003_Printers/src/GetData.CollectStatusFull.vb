@@ -52,8 +52,7 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82361858), ResourceStrings.GetString(82379703))
             'Declaração das variaveis de leitura
             contadorTotal = QueryValueInt(ip, community, version, ResourceStrings.GetString(82365557))
-            ' In this variant a failed read is left to QueryValueInt, whereas CollectStatusBasic
-            ' converts the text itself.
+            ' As in the other variants, a failed read is left to QueryValueInt.
             Dim contadorPb As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82365784))
             contadorCor = QueryValueInt(ip, community, version, ResourceStrings.GetString(82365748))
             Dim contadorPb2 As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82366053))
@@ -124,8 +123,7 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' This variant writes five counter lines and polls four supplies. Counters but the total are
-    ''' read as text and converted with CInt, whereas the other variants use QueryValueInt.
+    ''' This variant writes five counter lines and polls four supplies.
     ''' </summary>
     Private Sub CollectStatusBasic(ByVal ip As String, ByVal community As String, ByVal version As String, ByVal IsNetSnmp As Boolean)
         Try
@@ -157,10 +155,10 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82362350), ResourceStrings.GetString(82379703))
             'Declaração das variaveis de leitura
             contadorTotal = QueryValueInt(ip, community, version, ResourceStrings.GetString(82365557))
-            Dim contadorParcial1 As Integer = CInt(QueryValueText(ip, community, version, ResourceStrings.GetString(82363674)))
-            Dim contadorParcial2 As Integer = CInt(QueryValueText(ip, community, version, ResourceStrings.GetString(82365965)))
-            Dim contadorTotal2 As Integer = CInt(QueryValueText(ip, community, version, ResourceStrings.GetString(82366089)))
-            Dim contadorSoma As Integer = CInt(QueryValueText(ip, community, version, ResourceStrings.GetString(82365696))) + CInt(QueryValueText(ip, community, version, ResourceStrings.GetString(82366175)))
+            Dim contadorParcial1 As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82363674))
+            Dim contadorParcial2 As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82365965))
+            Dim contadorTotal2 As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82366089))
+            Dim contadorSoma As Integer = QueryValueInt(ip, community, version, ResourceStrings.GetString(82365696)) + QueryValueInt(ip, community, version, ResourceStrings.GetString(82366175))
             'leitura do status do equipamento
             _logger.TraceLog(ResourceStrings.GetString(82362350), ResourceStrings.GetString(82379679))
             status = QueryValueText(ip, community, version, ResourceStrings.GetString(82442432))

@@ -260,7 +260,7 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' Queries each value separately through QueryValueText, records four counter lines and toner
+    ''' Queries each value separately, records four counter lines and toner
     ''' histories only, then writes the XML and calls SaveInventoryReport.
     ''' </summary>
     Private Sub PollHomologDevice(ByVal hostAddress As String, ByVal community As String, ByVal versionText As String)
@@ -307,11 +307,10 @@ Partial Public Class GetData
             _logger.TraceLog("GLib.SNMPThread.GetData", ResourceStrings.GetString(82379703))
             totalCount = 0
 
-            ' These CInt conversions throw on a non-numeric reply, and that exception is not the
-            ' SnmpException caught below.
-            Dim scannedCount As Integer = CInt(QueryValueText(hostAddress, community, versionText, ResourceStrings.GetString(82409273)))
-            printCount = CInt(QueryValueText(hostAddress, community, versionText, "oid_total"))
-            faxCount = CInt(QueryValueText(hostAddress, community, versionText, ResourceStrings.GetString(82409131)))
+            ' These counters read 0 for a non-numeric reply.
+            Dim scannedCount As Integer = QueryValueInt(hostAddress, community, versionText, ResourceStrings.GetString(82409273))
+            printCount = QueryValueInt(hostAddress, community, versionText, "oid_total")
+            faxCount = QueryValueInt(hostAddress, community, versionText, ResourceStrings.GetString(82409131))
             ' Calcula o total de Prints da impressora
             totalCount = printCount + faxCount
 

@@ -53,15 +53,14 @@ Partial Public Class GetData
             Dim sHostNetbiosName As String = ResourceStrings.GetString(82439333)
             _logger.TraceLog(ResourceStrings.GetString(82360346), ResourceStrings.GetString(82379703))
             ' TotalImpTotal and TotalImpColor must be read before the supply polls and the event
-            ' call, which take them as arguments. TotalImpTotal reads 0 for an empty or non-numeric
-            ' reply. For the other counters CInt throws InvalidCastException on such a reply and
-            ' OverflowException on a value outside Integer range. This method does not catch either.
+            ' call, which take them as arguments. Each counter reads 0 for an empty, non-numeric or
+            ' out-of-range reply.
             TotalImpTotal = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365557))
-            Dim TotalImpMono As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365784)))
-            TotalImpColor = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365748)))
-            Dim TotalImpExtra1 As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368617)))
-            Dim TotalImpExtra2 As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368581)))
-            Dim TotalImpExtra3 As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368529)))
+            Dim TotalImpMono As Integer = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365784))
+            TotalImpColor = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365748))
+            Dim TotalImpExtra1 As Integer = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368617))
+            Dim TotalImpExtra2 As Integer = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368581))
+            Dim TotalImpExtra3 As Integer = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368529))
 
             ' These zero defaults let the replacement lines below be written even when the guarded
             ' reads fail. A 0 in those lines can mean either a real zero or a failed read.
@@ -187,11 +186,11 @@ Partial Public Class GetData
             Dim sHostNetbiosName As String = ResourceStrings.GetString(82439333)
             _logger.TraceLog(ResourceStrings.GetString(82360327), ResourceStrings.GetString(82379703))
             TotalImpTotal = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365557))
-            Dim TotalImpMono As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365784)))
-            TotalImpColor = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365748)))
-            Dim TotalImpExtra1 As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368617)))
-            Dim TotalImpExtra2 As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368581)))
-            Dim TotalImpExtra3 As Integer = CInt(QueryValueText(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368529)))
+            Dim TotalImpMono As Integer = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365784))
+            TotalImpColor = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82365748))
+            Dim TotalImpExtra1 As Integer = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368617))
+            Dim TotalImpExtra2 As Integer = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368581))
+            Dim TotalImpExtra3 As Integer = QueryValueInt(Ip, Community, SNMPVersion, ResourceStrings.GetString(82368529))
 
             TotalReplaceTonerBlack = 0
             TotalReplaceTonerCyan = 0

@@ -229,7 +229,7 @@ Partial Public Class GetData
 
 
     ''' <summary>
-    ''' Reads a monochrome device with one QueryValueText call per value, so each value is its own
+    ''' Reads a monochrome device with one query per value, so each value is its own
     ''' round trip and no index mapping applies. The total and the two summed counter OIDs use the
     ''' same resource keys as ReadColorData.
     ''' </summary>
@@ -278,11 +278,11 @@ Partial Public Class GetData
 
             '##################Contadores
             Contador_Total = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82365557))
-            Dim Contador_Print As Integer = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82366386)))
-            Dim Contador_Copy As Integer = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82365965)))
+            Dim Contador_Print As Integer = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82366386))
+            Dim Contador_Copy As Integer = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82365965))
             ' The two OIDs are the same pair summed in ReadColorData, e.g. 12,000 + 3,500 =
             ' 15,500. A sum past 2,147,483,647 throws OverflowException.
-            Dim TotalContador As Integer = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82369499))) + CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82369449)))
+            Dim TotalContador As Integer = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82369499)) + QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82369449))
 
             _logger.TraceLog(ResourceStrings.GetString(82361579), ResourceStrings.GetString(82379679))
 
@@ -390,13 +390,13 @@ Partial Public Class GetData
 
             '##################Contadores
             Contador_Total = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82365557))
-            Dim Contador_Color As Integer = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82365784)))
-            Contador_PB = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82365748)))
+            Dim Contador_Color As Integer = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82365784))
+            Contador_PB = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82365748))
             ' Copy, print and sheet counters are reported, but only the total and PB counters are
             ' passed to PollPrinterStatus.
-            Dim Contador_Copy As Integer = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82363507)))
-            Dim Contador_Print As Integer = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82363895)))
-            Dim Contador_Sheets As Integer = CInt(QueryValueText(Address, Community, DeviceType, ResourceStrings.GetString(82369724)))
+            Dim Contador_Copy As Integer = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82363507))
+            Dim Contador_Print As Integer = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82363895))
+            Dim Contador_Sheets As Integer = QueryValueInt(Address, Community, DeviceType, ResourceStrings.GetString(82369724))
 
             _logger.TraceLog(ResourceStrings.GetString(82361558), ResourceStrings.GetString(82379679))
 

@@ -12,7 +12,7 @@ Partial Public Class GetData
     ''' <summary>
     ''' Reads one printer over SNMP and fills the report and toner lists, the public Alertas and
     ''' Eventos fields, and the error log. The outer handler catches only SnmpException, so other
-    ''' exceptions, such as a failed CInt, go to the caller.
+    ''' exceptions go to the caller.
     ''' </summary>
     Private Sub ReadDeviceReport(ipAddress As String, community As String, version As String, inUse As Boolean)
 
@@ -85,19 +85,18 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82354470), ResourceStrings.GetString(82354866))
 
             '' Contadores
-            pageCount = CInt(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82346648)))
+            pageCount = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82346648))
             _logger.TraceLog(ResourceStrings.GetString(82354470), ResourceStrings.GetString(82396216) + CStr(pageCount))
             ' Each counter row uses the same prefix: device name, device serial, now_ and printer
             ' serial. A per-counter separator string then comes before the value.
             _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + now_ + ResourceStrings.GetString(82438990) + serial + ResourceStrings.GetString(82436922) + CStr(pageCount))
 
-            ' The counter text goes through CInt. Empty or non-numeric text throws
-            ' InvalidCastException, which the outer handler does not catch.
-            colorCount = CInt(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82352847)))
+            ' The counter is read through QueryValueInt, so empty or non-numeric text gives 0.
+            colorCount = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82352847))
             _logger.TraceLog(ResourceStrings.GetString(82354470), ResourceStrings.GetString(82354854) + CStr(colorCount))
             _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + now_ + ResourceStrings.GetString(82438990) + serial + ResourceStrings.GetString(82443894) + CStr(colorCount))
 
-            monoCount = CInt(QueryValueText(ipAddress, community, version, ResourceStrings.GetString(82352558)))
+            monoCount = QueryValueInt(ipAddress, community, version, ResourceStrings.GetString(82352558))
             _logger.TraceLog(ResourceStrings.GetString(82354470), ResourceStrings.GetString(82354824) + CStr(monoCount))
             _reportLines.Add(_deviceName + ResourceStrings.GetString(82438990) + _deviceSerial + ResourceStrings.GetString(82438990) + now_ + ResourceStrings.GetString(82438990) + serial + ResourceStrings.GetString(82443870) + CStr(monoCount))
 

@@ -48,18 +48,15 @@ Partial Public Class GetData
             Dim stNetIPAddress_DnsServer As String = ResourceStrings.GetString(82439336)
             Dim stNetHostName As String = ResourceStrings.GetString(82437233)
             _logger.TraceLog(ResourceStrings.GetString(82361181), ResourceStrings.GetString(82379703))
-            ' The main counter is read through QueryValueInt, so non-numeric text gives 0. For the
-            ' other counters CInt throws InvalidCastException on non-numeric text and
-            ' OverflowException above Int32.MaxValue. Neither is an SnmpException, so either one
-            ' ends the call and reaches the caller. Fractional text is rounded to the nearest even
-            ' integer.
+            ' The counters are read through QueryValueInt, so non-numeric or out-of-range text
+            ' gives 0. Fractional text is rounded to the nearest even integer.
             Counter_Commercial_Black = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557))
-            Dim Counter_Commercial_ColorMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82363674)))
-            Dim Counter_Commercial_MonochromeMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365965)))
+            Dim Counter_Commercial_ColorMode As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82363674))
+            Dim Counter_Commercial_MonochromeMode As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365965))
             ' Two counters are summed in Integer arithmetic, for example 1200 + 350 = 1550. A sum
             ' past Int32.MaxValue raises OverflowException, since VB checks integer overflow
             ' unless the project turns that off.
-            Dim soma As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365696))) + CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366175)))
+            Dim soma As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365696)) + QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366175))
             _logger.TraceLog(ResourceStrings.GetString(82361181), ResourceStrings.GetString(82379679))
             sStatus = QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82442432))
 
@@ -152,23 +149,21 @@ Partial Public Class GetData
             ' any line, poll or save uses ativoMonitorado, so all of them see the stripped value.
             ativoMonitorado = Regex.Replace(ativoMonitorado, ResourceStrings.GetString(82406660), String.Empty)
             _logger.TraceLog(ResourceStrings.GetString(82361144), ResourceStrings.GetString(82379703))
-            ' Same rules as in ReportAllSupplies: non-numeric text gives 0 for the main counter, and
-            ' for the CInt counters non-numeric or out-of-range text throws past the SnmpException
-            ' handler.
+            ' Same rules as in ReportAllSupplies: non-numeric or out-of-range text gives 0.
             Counter_Commercial_Black = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557))
             _logger.TraceLog(ResourceStrings.GetString(82361144), ResourceStrings.GetString(82396216) & Counter_Commercial_Black)
-            Counter_Commercial_MonochromeMode = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365784)))
+            Counter_Commercial_MonochromeMode = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365784))
             _logger.TraceLog(ResourceStrings.GetString(82361144), ResourceStrings.GetString(82366847) & Counter_Commercial_MonochromeMode)
-            Counter_Commercial_ColorMode = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365748)))
+            Counter_Commercial_ColorMode = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365748))
             _logger.TraceLog(ResourceStrings.GetString(82361144), ResourceStrings.GetString(82366826) & Counter_Commercial_ColorMode)
-            Counter_Copy_MonochromeMode = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366053)))
+            Counter_Copy_MonochromeMode = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366053))
             _logger.TraceLog(ResourceStrings.GetString(82361144), ResourceStrings.GetString(82366808) & Counter_Copy_MonochromeMode)
-            Counter_Copy_ColorMode = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366001)))
+            Counter_Copy_ColorMode = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366001))
             _logger.TraceLog(ResourceStrings.GetString(82361144), ResourceStrings.GetString(82366792) & Counter_Copy_ColorMode)
-            Counter_Other = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366089)))
+            Counter_Other = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366089))
             _logger.TraceLog(ResourceStrings.GetString(82361144), ResourceStrings.GetString(82366779) & Counter_Other)
             ' Same Integer sum as in ReportAllSupplies, taken from two different query keys.
-            Dim soma As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82369499))) + CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82369449)))
+            Dim soma As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82369499)) + QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82369449))
             _logger.TraceLog(ResourceStrings.GetString(82361144), ResourceStrings.GetString(82379679))
             sStatus = QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82442432))
 
@@ -258,10 +253,10 @@ Partial Public Class GetData
             Dim stNetHostName As String = ResourceStrings.GetString(82437233)
             _logger.TraceLog(ResourceStrings.GetString(82361122), ResourceStrings.GetString(82379703))
             Counter_Commercial_Black = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557))
-            Dim Counter_Commercial_ColorMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82363674)))
-            Dim Counter_Commercial_MonochromeMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365965)))
-            Dim Counter_Other As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366053)))
-            Dim soma As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365696))) + CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366175)))
+            Dim Counter_Commercial_ColorMode As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82363674))
+            Dim Counter_Commercial_MonochromeMode As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365965))
+            Dim Counter_Other As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366053))
+            Dim soma As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365696)) + QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366175))
             _logger.TraceLog(ResourceStrings.GetString(82361122), ResourceStrings.GetString(82379679))
             sStatus = QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82442432))
 
@@ -326,10 +321,10 @@ Partial Public Class GetData
             Dim stNetHostName As String = ResourceStrings.GetString(82437233)
             _logger.TraceLog(ResourceStrings.GetString(82361102), ResourceStrings.GetString(82379703))
             Counter_Commercial_Black = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365557))
-            Dim Counter_Commercial_ColorMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82363674)))
-            Dim Counter_Commercial_MonochromeMode As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365965)))
-            Dim Counter_Other As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366089)))
-            Dim soma As Integer = CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365696))) + CInt(QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366175)))
+            Dim Counter_Commercial_ColorMode As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82363674))
+            Dim Counter_Commercial_MonochromeMode As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365965))
+            Dim Counter_Other As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366089))
+            Dim soma As Integer = QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82365696)) + QueryValueInt(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82366175))
             _logger.TraceLog(ResourceStrings.GetString(82361102), ResourceStrings.GetString(82379679))
             sStatus = QueryValueText(sIP, sCommunity, sSnmpVer, ResourceStrings.GetString(82442432))
 

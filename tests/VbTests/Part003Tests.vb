@@ -193,6 +193,20 @@ Public Class Part003Tests
     End Sub
 
     <Fact>
+    Public Sub CollectLegacyDataSavesTheDeviceRecordWhenTheColourCounterReplyIsNotNumeric()
+        Dim leitura As New GetData
+        ' Called as PollPrinter calls it. Under the hidden-string stand-in the colour and mono counter
+        ' OIDs can't be sent, so their replies are QueryValueText's "Error", as from a printer that
+        ' doesn't answer those counters.
+        Dim coleta = GetType(GetData).GetMethod("CollectLegacyData", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        coleta.Invoke(leitura, {"127.0.0.1", "public", "VER.2", False})
+
+        ' The counters read 0 and the record is saved: group, reader, model ("Error" too).
+        Dim campos = Decifra(leitura.ArquivoInventario).Split(","c)
+        Assert.Equal({"_82364652", "_82361256", "Error"}, campos.Take(3).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub FileCryptoDecryptsWhatItEncrypted()
         Dim pasta = Path.Combine(Path.GetTempPath(), "p003crypto")
         Directory.CreateDirectory(pasta)
