@@ -144,7 +144,7 @@ Partial Public Class GetData
 
                 ' Runs after the report lines are stored. If it throws, those lines stay added,
                 ' and the error goes to the same Catch.
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, DataAtuals, ResourceStrings.GetString(82390056), Modelo, Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Endereco, String.Empty, "1", ResourceStrings.GetString(82437233))
+                SaveInventoryReport(_deviceName, _deviceSerial, DataAtuals, ResourceStrings.GetString(82390056), Modelo, Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Endereco, String.Empty, "1", ResourceStrings.GetString(82437233))
 
                 WriteXmlDataCanonWeb(Serial, ResourceStrings.GetString(82390056), Modelo, DataAtuals, Endereco)
 
@@ -253,7 +253,7 @@ Partial Public Class GetData
                     System.IO.File.Delete(nomedoarquivo)
                 End Try
 
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, DataAtuals, ResourceStrings.GetString(82390056), Modelo, Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Endereco, String.Empty, "1", ResourceStrings.GetString(82437233))
+                SaveInventoryReport(_deviceName, _deviceSerial, DataAtuals, ResourceStrings.GetString(82390056), Modelo, Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Endereco, String.Empty, "1", ResourceStrings.GetString(82437233))
 
                 WriteXmlDataCanonWeb(Serial, ResourceStrings.GetString(82390056), Modelo, DataAtuals, Endereco)
 
@@ -357,7 +357,7 @@ Partial Public Class GetData
                     System.IO.File.Delete(nomedoarquivo)
                 End Try
 
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, DataAtuals, ResourceStrings.GetString(82390056), Modelo, Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Endereco, String.Empty, "1", ResourceStrings.GetString(82439333))
+                SaveInventoryReport(_deviceName, _deviceSerial, DataAtuals, ResourceStrings.GetString(82390056), Modelo, Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Endereco, String.Empty, "1", ResourceStrings.GetString(82439333))
 
                 WriteXmlDataCanonWeb(Serial, ResourceStrings.GetString(82390056), Modelo, DataAtuals, Endereco)
 
@@ -463,7 +463,7 @@ Partial Public Class GetData
                     System.IO.File.Delete(nomedoarquivo)
                 End Try
 
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, DataAtuals, ResourceStrings.GetString(82390056), Modelo, Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Endereco, String.Empty, "1", ResourceStrings.GetString(82437233))
+                SaveInventoryReport(_deviceName, _deviceSerial, DataAtuals, ResourceStrings.GetString(82390056), Modelo, Serial, String.Empty, String.Empty, String.Empty, String.Empty, String.Empty, Endereco, String.Empty, "1", ResourceStrings.GetString(82437233))
 
                 WriteXmlDataCanonWeb(Serial, ResourceStrings.GetString(82390056), Modelo, DataAtuals, Endereco)
 

@@ -207,7 +207,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(MyIpaddress, MyCommunity, MyVersion, printer_Serial, printerModel, printerStatus, PrinterDateTime)
 
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, PrinterDateTime, printer_Serial, printerModel, printerStatus, mac_ADDR, printerLocation, String.Empty, String.Empty, String.Empty, MyIpaddress, printerContact, printerType, printerFirmware)
+                SaveInventoryReport(_deviceName, _deviceSerial, PrinterDateTime, printer_Serial, printerModel, printerStatus, mac_ADDR, printerLocation, String.Empty, String.Empty, String.Empty, MyIpaddress, printerContact, printerType, printerFirmware)
             Catch ex22 As Exception
 
                 ' Error entries are framed by the same separator line before and after. Each entry
@@ -324,7 +324,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(MyIpaddress, MyCommunity, MyVersion, printer_Serial, printerModel, printerstatus, PrinterDateTime)
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, PrinterDateTime, printer_Serial, printerModel, printerstatus, mac_ADDR, printerLocation, String.Empty, String.Empty, String.Empty, MyIpaddress, printerContact, printerType, printerFirmware)
+                SaveInventoryReport(_deviceName, _deviceSerial, PrinterDateTime, printer_Serial, printerModel, printerstatus, mac_ADDR, printerLocation, String.Empty, String.Empty, String.Empty, MyIpaddress, printerContact, printerType, printerFirmware)
             Catch ex22 As Exception
 
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -99,8 +99,8 @@ Partial Public Class GetData
             Try
                 WriteXMLData(ip, comm, version, mydevicemac, mydevicename, mydeviceserial, currentDate)
                 ' Commas in the model, description and strAjuda text are replaced with '#', so
-                ' these fields reach ReadSnmpSampleDirect without commas.
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, currentDate, mydevicemac, mydevicename, mydeviceserial, mydevicefirmware, ModelName, String.Empty, ModelHomolog.Replace(","c, "#"c), deviceDescription.Replace(","c, "#"c), ip, strAjuda.Replace(","c, "#"c), deviceClass, deviceGroup)
+                ' these fields reach SaveInventoryReport without commas.
+                SaveInventoryReport(_deviceName, _deviceSerial, currentDate, mydevicemac, mydevicename, mydeviceserial, mydevicefirmware, ModelName, String.Empty, ModelHomolog.Replace(","c, "#"c), deviceDescription.Replace(","c, "#"c), ip, strAjuda.Replace(","c, "#"c), deviceClass, deviceGroup)
 
             Catch ex As Exception
                 ' Each failure adds four entries: a separator, two time-stamped lines (the second
@@ -187,7 +187,7 @@ Partial Public Class GetData
             ' These two storage calls have no inner handler here, unlike the other two collectors.
             ' Any exception from them other than SnmpException leaves this method.
             WriteXMLData(ip, comm, version, mydevicemac, mydevicename, mydeviceserial, currentDate)
-            ReadSnmpSampleDirect(_deviceName, _deviceSerial, currentDate, mydevicemac, mydevicename, mydeviceserial, mydevicefirmware, ModelName, String.Empty, ModelHomolog.Replace(","c, "#"c), deviceDescription.Replace(","c, "#"c), ip, strAjuda.Replace(","c, "#"c), deviceClass, deviceGroup)
+            SaveInventoryReport(_deviceName, _deviceSerial, currentDate, mydevicemac, mydevicename, mydeviceserial, mydevicefirmware, ModelName, String.Empty, ModelHomolog.Replace(","c, "#"c), deviceDescription.Replace(","c, "#"c), ip, strAjuda.Replace(","c, "#"c), deviceClass, deviceGroup)
 
         Catch Exception As SnmpException
             _logger.TraceLog(ResourceStrings.GetString(82359819), ResourceStrings.GetString(82379631) & Exception.Message)
@@ -287,7 +287,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(ip, comm, version, mydevicemac, mydevicename, mydeviceserial, currentDate)
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, currentDate, mydevicemac, mydevicename, mydeviceserial, mydevicefirmware, ModelName, String.Empty, ModelHomolog.Replace(","c, "#"c), deviceDescription.Replace(","c, "#"c), ip, strAjuda.Replace(","c, "#"c), deviceClass, deviceGroup)
+                SaveInventoryReport(_deviceName, _deviceSerial, currentDate, mydevicemac, mydevicename, mydeviceserial, mydevicefirmware, ModelName, String.Empty, ModelHomolog.Replace(","c, "#"c), deviceDescription.Replace(","c, "#"c), ip, strAjuda.Replace(","c, "#"c), deviceClass, deviceGroup)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -169,7 +169,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(ip, comunty, version, Name_Print, SNDevice, Filename, datahoraleitura)
 
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, datahoraleitura, Name_Print, SNDevice, Filename, Status, ModeloDevice, estado_aa_cons, SNSource, SNSourceName, ip, VersionDevice, tutorial_url, manual_url)
+                SaveInventoryReport(_deviceName, _deviceSerial, datahoraleitura, Name_Print, SNDevice, Filename, Status, ModeloDevice, estado_aa_cons, SNSource, SNSourceName, ip, VersionDevice, tutorial_url, manual_url)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -351,7 +351,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(ip, comunty, version, Name_Print, SNDevice, Filename, datahoraleitura)
 
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, datahoraleitura, Name_Print, SNDevice, Filename, Status, ModeloDevice, estado_aa_cons, SNSource, SNSourceName, ip, VersionDevice, tutorial_url, manual_url)
+                SaveInventoryReport(_deviceName, _deviceSerial, datahoraleitura, Name_Print, SNDevice, Filename, Status, ModeloDevice, estado_aa_cons, SNSource, SNSourceName, ip, VersionDevice, tutorial_url, manual_url)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -221,7 +221,7 @@ Partial Public Class GetData
         ' Commas in the two decoded hex values and in the description become "#" before storing,
         ' so no comma from that device text reaches the record. The model is passed without this
         ' replacement, and the ninth argument is always String.Empty here.
-        ReadSnmpSampleDirect(_deviceName, _deviceSerial, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
+        SaveInventoryReport(_deviceName, _deviceSerial, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
 
       Catch ex As Exception
         ' Each failure is logged as four entries. The first and last are the same separator
@@ -416,7 +416,7 @@ Partial Public Class GetData
         WriteXMLData(SnmpEntity, SnmpCommunity, SnmpVersion, nEntity, nDeviceType, nSerial, nDate)
         ' Commas in the decoded hex values and the description become "#" before storing. The
         ' model is passed unchanged.
-        ReadSnmpSampleDirect(_deviceName, _deviceSerial, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
+        SaveInventoryReport(_deviceName, _deviceSerial, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
 
       Catch ex As Exception
         _errorLog.Add(ResourceStrings.GetString(82438662))
@@ -524,7 +524,7 @@ Partial Public Class GetData
       ' No inner handler wraps these calls, so a storage failure other than SnmpException reaches
       ' the caller.
       WriteXMLData(SnmpEntity, SnmpCommunity, SnmpVersion, nEntity, nDeviceType, nSerial, nDate)
-      ReadSnmpSampleDirect(_deviceName, _deviceSerial, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
+      SaveInventoryReport(_deviceName, _deviceSerial, nDate, nEntity, nDeviceType, nSerial, nNetwork, nModel, String.Empty, nHexInfo1.Replace(","c, "#"c), nHexInfo2.Replace(","c, "#"c), SnmpEntity, nDescription.Replace(","c, "#"c), nData, nHora)
 
     Catch ex As SnmpSharpNet.SnmpException
       ' SNMP failures are only traced. Nothing is added to _errorLog.

@@ -211,7 +211,7 @@ Partial Public Class GetData
                 ' These run in a Try of their own, so a failure here is logged without touching
                 ' the alerts and events already stored.
                 Me.WriteXMLData(address, communityName, versionName, varSplit1(0), field0Text, field6Text, timestamp)
-                Me.ReadSnmpSampleDirect(_deviceName, _deviceSerial, timestamp, varSplit1(0), field0Text, field6Text, field7Text, field2Text, statusText, field4Hex, field5Hex, address, field1Text, extraValue1, extraValue2)
+                Me.SaveInventoryReport(_deviceName, _deviceSerial, timestamp, varSplit1(0), field0Text, field6Text, field7Text, field2Text, statusText, field4Hex, field5Hex, address, field1Text, extraValue1, extraValue2)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

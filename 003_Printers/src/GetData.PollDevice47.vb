@@ -188,7 +188,7 @@ Partial Public Class GetData
             Try
 
                 WriteXMLData(ip, Comunidade, Versao, porcSuprimentos, Preto, Ciano, Hora)
-                ReadSnmpSampleDirect(Me._deviceName, Me._deviceSerial, Hora, porcSuprimentos, Preto, Ciano, Magenta, Cartucho, TecAsse, TotalPrinterV2, SextoValor, ip, Amarelo, InfoExtra1, InfoExtra2)
+                SaveInventoryReport(Me._deviceName, Me._deviceSerial, Hora, porcSuprimentos, Preto, Ciano, Magenta, Cartucho, TecAsse, TotalPrinterV2, SextoValor, ip, Amarelo, InfoExtra1, InfoExtra2)
 
             Catch ex As Exception
 

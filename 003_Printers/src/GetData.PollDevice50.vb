@@ -132,10 +132,10 @@ Partial Public Class GetData
             Try
                 ' A failure writing the XML or recording the sample is logged here and polling
                 ' continues, so alerts and events are still collected. If WriteXMLData throws,
-                ' ReadSnmpSampleDirect is skipped.
+                ' SaveInventoryReport is skipped.
                 WriteXMLData(Ip, Comunidade, Versao, t1, TimeStamp, Serial, CurrentTime)
 
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, CurrentTime, t1, TimeStamp, Serial, NumOfColors, Maintenance2, ResponseTime, Maintenance4, Maintenance3, Ip, Maintenance1, PortName, Porcentagem)
+                SaveInventoryReport(_deviceName, _deviceSerial, CurrentTime, t1, TimeStamp, Serial, NumOfColors, Maintenance2, ResponseTime, Maintenance4, Maintenance3, Ip, Maintenance1, PortName, Porcentagem)
 
             Catch ex As Exception
                 ' Each error block is framed by the same marker line before and after, and
@@ -240,7 +240,7 @@ Partial Public Class GetData
 
             ' Commas in Maintenance1, 3 and 4 become '#' before recording. Maintenance2 is
             ' passed as read, and the response-time argument is empty.
-            Call ReadSnmpSampleDirect(_deviceName, _deviceSerial, CurrentTime, t1, TimeStamp, Serial, NumOfColors, Maintenance2, String.Empty, Maintenance4.Replace(","c, "#"c), Maintenance3.Replace(","c, "#"c), Ip, Maintenance1.Replace(","c, "#"c), PortName, Porcentagem)
+            Call SaveInventoryReport(_deviceName, _deviceSerial, CurrentTime, t1, TimeStamp, Serial, NumOfColors, Maintenance2, String.Empty, Maintenance4.Replace(","c, "#"c), Maintenance3.Replace(","c, "#"c), Ip, Maintenance1.Replace(","c, "#"c), PortName, Porcentagem)
 
         Catch ex As SnmpException
 

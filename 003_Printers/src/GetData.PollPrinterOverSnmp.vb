@@ -232,7 +232,7 @@ Partial Public Class GetData
             Try
                 WriteXMLData(ip_addr, snmpCommunity, versionSnmp, printer_brand, printer_desc, nomeimpressora, dataHour)
 
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, dataHour, printer_brand, printer_desc, nomeimpressora, nome_impressora_mac, consumable_cod, status_printer, String.Empty, String.Empty, ip_addr, consumable_serial, hp_page_1, hp_page_2)
+                SaveInventoryReport(_deviceName, _deviceSerial, dataHour, printer_brand, printer_desc, nomeimpressora, nome_impressora_mac, consumable_cod, status_printer, String.Empty, String.Empty, ip_addr, consumable_serial, hp_page_1, hp_page_2)
 
             Catch errWeb As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))

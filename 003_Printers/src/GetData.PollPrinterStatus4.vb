@@ -207,10 +207,10 @@ Partial Public Class GetData
 
             Eventos = _deviceEvents.GetDeviceAlerts(endereco, comunidade, versao, tempo, _deviceName, _deviceSerial, totalContador)
             ' Failures in these two calls are logged here and do not abort the poll. If
-            ' WriteXMLData throws, ReadSnmpSampleDirect is skipped.
+            ' WriteXMLData throws, SaveInventoryReport is skipped.
             Try
                 WriteXMLData(endereco, comunidade, versao, oidBase, operatorPdu, tempo, tempoLeitura)
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, tempoLeitura, oidBase, operatorPdu, tempo, serialnumber, serialnumber2, pagina3, Time, Toner_cor, endereco, valor2, Toner_Hex, tempo1_Hex)
+                SaveInventoryReport(_deviceName, _deviceSerial, tempoLeitura, oidBase, operatorPdu, tempo, serialnumber, serialnumber2, pagina3, Time, Toner_cor, endereco, valor2, Toner_Hex, tempo1_Hex)
             Catch ex As Exception
                 'Loga Erro de execução da rotina
                 _errorLog.Add(ResourceStrings.GetString(82438662))

@@ -202,7 +202,7 @@ Partial Public Class GetData
 
                 HP_Ink_OfficeJet_MCYK_XML(deviceIp, pollTime, printerName, printerSerial, totalCount, secondCount)
                 WriteXMLData(deviceIp, community, versionName, deviceType, printerName, printerSerial, pollDate)
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, pollDate, deviceType, printerName, printerSerial, printerInfo5, printerInfo2, statusText, String.Empty, String.Empty, deviceIp, printerInfo1, fixedValue1, fixedValue2)
+                SaveInventoryReport(_deviceName, _deviceSerial, pollDate, deviceType, printerName, printerSerial, printerInfo5, printerInfo2, statusText, String.Empty, String.Empty, deviceIp, printerInfo1, fixedValue1, fixedValue2)
             Catch readEx As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82326008) & deviceIp, ResourceStrings.GetString(82371497) & readEx.Message)
             End Try

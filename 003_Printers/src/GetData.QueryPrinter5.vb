@@ -267,7 +267,7 @@ Partial Public Class GetData
                 StoreTonerPercent(pvPrinterIPaddress, pvCommunity, pvSnmpVersion, pvCurColTime, pvBW, 0, ResourceStrings.GetString(82410370), ResourceStrings.GetString(82410343), ResourceStrings.GetString(82410296), String.Empty, _dh.Fuser, _dh.Color_Na, pvPrinterModel, ResourceStrings.GetString(82433432), _deviceSerial, pvTonerLifeBlack)
 
                 WriteXMLData(pvPrinterIPaddress, pvCommunity, pvSnmpVersion, pvPrinterPrefix, pvPrinterModel, pvTonerLifeBlack, pvCurColDate)
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, pvCurColDate, pvPrinterPrefix, pvPrinterModel, pvTonerLifeBlack, pvTonerLifeColor, pvPrinterLife, pvTargetBrand, String.Empty, String.Empty, pvPrinterIPaddress, pvSerialNumber, pvRoSerialNumber, pvRoPrinterModel)
+                SaveInventoryReport(_deviceName, _deviceSerial, pvCurColDate, pvPrinterPrefix, pvPrinterModel, pvTonerLifeBlack, pvTonerLifeColor, pvPrinterLife, pvTargetBrand, String.Empty, String.Empty, pvPrinterIPaddress, pvSerialNumber, pvRoSerialNumber, pvRoPrinterModel)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82318265) & pvPrinterIPaddress, ResourceStrings.GetString(82371497) & ex.Message)

@@ -125,7 +125,7 @@ Partial Public Class GetData
             ResultCode = String.Empty
 
             ' An unmatched value leaves ResultCode empty, and the empty string is passed on to
-            ' ReadSnmpSampleDirect.
+            ' SaveInventoryReport.
             ResultDateTime = ipResult.Pdu.VbList(3).Value.ToString
             Select Case ResultDateTime
                 Case ResourceStrings.GetString(82437027)
@@ -269,7 +269,7 @@ Partial Public Class GetData
                 HP_Ink_OfficeJet_MCYK_XML(fipIPAddress, fDatetimeexportxml, ResultTotalPrint, ResultDate, fprint_total_01A, fprint_total_01C)
                 WriteXMLData(fipIPAddress, fipCommunity, VersionFlag, ResultModel, ResultTotalPrint, ResultDate, fDatetimereceiveExport)
 
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, fDatetimereceiveExport, ResultModel, ResultTotalPrint, ResultDate, ResultTimeLim, ResultFirmware, ResultCode, String.Empty, String.Empty, fipIPAddress, ResultCodeTotalPrint, strOid, strKey)
+                SaveInventoryReport(_deviceName, _deviceSerial, fDatetimereceiveExport, ResultModel, ResultTotalPrint, ResultDate, ResultTimeLim, ResultFirmware, ResultCode, String.Empty, String.Empty, fipIPAddress, ResultCodeTotalPrint, strOid, strKey)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82314496) + fipIPAddress, ResourceStrings.GetString(82371497) + ex.Message)
@@ -414,7 +414,7 @@ Partial Public Class GetData
                 HP_Ink_OfficeJet_MCYK_XML(fipIPAddress, fDatetimeexportxml, ResultTotalPrint, ResultDate, fprint_total_01A, fprint_total_01C)
                 WriteXMLData(fipIPAddress, fipCommunity, VersionFlag, ResultModel, ResultTotalPrint, ResultDate, fDatetimereceiveExport)
 
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, fDatetimereceiveExport, ResultModel, ResultTotalPrint, ResultDate, ResultTimeLim, ResultFirmware, ResultCode, String.Empty, String.Empty, fipIPAddress, ResultCodeTotalPrint, strOid, strKey)
+                SaveInventoryReport(_deviceName, _deviceSerial, fDatetimereceiveExport, ResultModel, ResultTotalPrint, ResultDate, ResultTimeLim, ResultFirmware, ResultCode, String.Empty, String.Empty, fipIPAddress, ResultCodeTotalPrint, strOid, strKey)
 
             Catch ex As Exception
                 _logger.TraceLog(ResourceStrings.GetString(82314894) + fipIPAddress, ResourceStrings.GetString(82371497) + ex.Message)

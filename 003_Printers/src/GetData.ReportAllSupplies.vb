@@ -40,7 +40,7 @@ Partial Public Class GetData
             ' so "A,B;C" gives "B". Text with no separator gives a one-element array and an
             ' empty asset tag.
             Dim sAssetTagEquipamento As String = If(fxsAtivoMonitorado.Length > 1, fxsAtivoMonitorado(1), String.Empty)
-            ' Taken once and reused, so every report line, WriteXMLData and ReadSnmpSampleDirect
+            ' Taken once and reused, so every report line, WriteXMLData and SaveInventoryReport
             ' carry the same timestamp for this reading. Measure_Date comes from a second Date.Now
             ' call with its own format and goes only to PollPrinterStatus.
             Measure_DateTime = Format(Date.Now, ResourceStrings.GetString(82439080))
@@ -85,7 +85,7 @@ Partial Public Class GetData
 
             Try
                 ' This runs after report lines, alerts and events are set, so a failure here
-                ' leaves them in place. If WriteXMLData throws, ReadSnmpSampleDirect is skipped
+                ' leaves them in place. If WriteXMLData throws, SaveInventoryReport is skipped
                 ' for this reading. The handler catches every exception type, including
                 ' SnmpException, so save failures go to the error log, not the trace log.
                 WriteXMLData(sIP, sCommunity, sSnmpVer, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, Measure_DateTime)
@@ -93,7 +93,7 @@ Partial Public Class GetData
                 ' text become '#' before saving, so none of those values carries a comma into the
                 ' stored reading. The asset tag needs no replacement because the split above
                 ' already removed its commas and semicolons.
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, Measure_DateTime, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, sAssetTagEquipamento, sSerialNumberEquipamento, String.Empty, ProtocoloTCPIP.Replace(Chr(44), Chr(35)), stNetIPAddress_Subnet.Replace(Chr(44), Chr(35)), sIP, sModelo.Replace(Chr(44), Chr(35)), stNetIPAddress_DnsServer, stNetHostName)
+                SaveInventoryReport(_deviceName, _deviceSerial, Measure_DateTime, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, sAssetTagEquipamento, sSerialNumberEquipamento, String.Empty, ProtocoloTCPIP.Replace(Chr(44), Chr(35)), stNetIPAddress_Subnet.Replace(Chr(44), Chr(35)), sIP, sModelo.Replace(Chr(44), Chr(35)), stNetIPAddress_DnsServer, stNetHostName)
             Catch ex As Exception
                 ' Each failure adds four entries: a separator line, a timestamped fixed line, the
                 ' timestamped exception message, and the separator again. GravaLogError runs only
@@ -209,7 +209,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(sIP, sCommunity, sSnmpVer, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, Measure_DateTime)
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, Measure_DateTime, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, sAssetTagEquipamento, sSerialNumberEquipamento, String.Empty, ProtocoloTCPIP.Replace(Chr(44), Chr(35)), stNetIPAddress_Subnet.Replace(Chr(44), Chr(35)), sIP, sModelo.Replace(Chr(44), Chr(35)), stNetIPAddress_DnsServer, stNetHostName)
+                SaveInventoryReport(_deviceName, _deviceSerial, Measure_DateTime, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, sAssetTagEquipamento, sSerialNumberEquipamento, String.Empty, ProtocoloTCPIP.Replace(Chr(44), Chr(35)), stNetIPAddress_Subnet.Replace(Chr(44), Chr(35)), sIP, sModelo.Replace(Chr(44), Chr(35)), stNetIPAddress_DnsServer, stNetHostName)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -276,7 +276,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(sIP, sCommunity, sSnmpVer, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, Measure_DateTime)
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, Measure_DateTime, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, sAssetTagEquipamento, sSerialNumberEquipamento, String.Empty, ProtocoloTCPIP.Replace(Chr(44), Chr(35)), stNetIPAddress_Subnet.Replace(Chr(44), Chr(35)), sIP, sModelo.Replace(Chr(44), Chr(35)), stNetIPAddress_DnsServer, stNetHostName)
+                SaveInventoryReport(_deviceName, _deviceSerial, Measure_DateTime, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, sAssetTagEquipamento, sSerialNumberEquipamento, String.Empty, ProtocoloTCPIP.Replace(Chr(44), Chr(35)), stNetIPAddress_Subnet.Replace(Chr(44), Chr(35)), sIP, sModelo.Replace(Chr(44), Chr(35)), stNetIPAddress_DnsServer, stNetHostName)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))
@@ -345,7 +345,7 @@ Partial Public Class GetData
 
             Try
                 WriteXMLData(sIP, sCommunity, sSnmpVer, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, Measure_DateTime)
-                ReadSnmpSampleDirect(_deviceName, _deviceSerial, Measure_DateTime, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, sAssetTagEquipamento, sSerialNumberEquipamento, String.Empty, ProtocoloTCPIP.Replace(Chr(44), Chr(35)), stNetIPAddress_Subnet.Replace(Chr(44), Chr(35)), sIP, sModelo.Replace(Chr(44), Chr(35)), stNetIPAddress_DnsServer, stNetHostName)
+                SaveInventoryReport(_deviceName, _deviceSerial, Measure_DateTime, sMarcaEquipamento, sMarcaModelo, ativoMonitorado, sAssetTagEquipamento, sSerialNumberEquipamento, String.Empty, ProtocoloTCPIP.Replace(Chr(44), Chr(35)), stNetIPAddress_Subnet.Replace(Chr(44), Chr(35)), sIP, sModelo.Replace(Chr(44), Chr(35)), stNetIPAddress_DnsServer, stNetHostName)
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
                 _errorLog.Add(Format(Date.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82439651))

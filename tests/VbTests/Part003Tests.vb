@@ -207,6 +207,16 @@ Public Class Part003Tests
     End Sub
 
     <Fact>
+    Public Sub ReportAllSuppliesSavesTheDeviceRecord()
+        Dim leitura As New GetData
+        Dim coleta = GetType(GetData).GetMethod("ReportAllSupplies", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        coleta.Invoke(leitura, {"127.0.0.1", "public", "VER.2", False})
+
+        ' The reading ends with the device record (SaveInventoryReport): its nine fields.
+        Assert.Equal(9, Decifra(leitura.ArquivoInventario).Split(","c).Length)
+    End Sub
+
+    <Fact>
     Public Sub FileCryptoDecryptsWhatItEncrypted()
         Dim pasta = Path.Combine(Path.GetTempPath(), "p003crypto")
         Directory.CreateDirectory(pasta)
