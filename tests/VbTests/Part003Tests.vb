@@ -28,6 +28,18 @@ Public Class Part003Tests
         Return New Text.UnicodeEncoding().GetString(aes.CreateDecryptor().TransformFinalBlock(dados, 0, dados.Length))
     End Function
 
+    ' Runs a per-model reader as PollPrinter calls it (address, community, version, flag) against
+    ' the snmpd stand-in on 127.0.0.1, and returns the GetData it filled.
+    Private Shared Function LePor(ByVal leitor As String, ByVal versao As String) As GetData
+        Dim leitura As New GetData
+        GetType(GetData).GetMethod(leitor, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {GetType(String), GetType(String), GetType(String), GetType(Boolean)}, Nothing).Invoke(leitura, {"127.0.0.1", "public", versao, False})
+        Return leitura
+    End Function
+
+    Private Shared Function Linhas(ByVal leitura As GetData, ByVal lista As String) As ArrayList
+        Return CType(GetType(GetData).GetField(lista, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(leitura), ArrayList)
+    End Function
+
     <Fact>
     Public Sub StartReadReachesThePrinterAndLeavesPjaWhenNoModelIsRead()
         Dim leitura As New GetData
@@ -181,11 +193,9 @@ Public Class Part003Tests
 
     <Fact>
     Public Sub CollectStatusFullSavesTheDeviceRecordWhenTheTrayReplyHoldsOneField()
-        Dim leitura As New GetData
-        ' Called as PollPrinter calls it for its model. Under the hidden-string stand-in the tray OID
-        ' can't be sent, so the tray reply is QueryValueText's "Error": one field, no comma or semicolon.
-        Dim coleta = GetType(GetData).GetMethod("CollectStatusFull", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        coleta.Invoke(leitura, {"127.0.0.1", "public", "VER.2", False})
+        ' Under the hidden-string stand-in the tray OID can't be sent, so the tray reply is
+        ' QueryValueText's "Error": one field, no comma or semicolon.
+        Dim leitura = LePor("CollectStatusFull", "VER.2")
 
         ' The record is saved: group, reader, serial ("Error" too), and the tray field left empty.
         Dim campos = Decifra(leitura.ArquivoInventario).Split(","c)
@@ -194,12 +204,9 @@ Public Class Part003Tests
 
     <Fact>
     Public Sub CollectLegacyDataSavesTheDeviceRecordWhenTheColourCounterReplyIsNotNumeric()
-        Dim leitura As New GetData
-        ' Called as PollPrinter calls it. Under the hidden-string stand-in the colour and mono counter
-        ' OIDs can't be sent, so their replies are QueryValueText's "Error", as from a printer that
-        ' doesn't answer those counters.
-        Dim coleta = GetType(GetData).GetMethod("CollectLegacyData", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        coleta.Invoke(leitura, {"127.0.0.1", "public", "VER.2", False})
+        ' Under the hidden-string stand-in the colour and mono counter OIDs can't be sent, so their
+        ' replies are QueryValueText's "Error", as from a printer that doesn't answer those counters.
+        Dim leitura = LePor("CollectLegacyData", "VER.2")
 
         ' The counters read 0 and the record is saved: group, reader, model ("Error" too).
         Dim campos = Decifra(leitura.ArquivoInventario).Split(","c)
@@ -208,9 +215,7 @@ Public Class Part003Tests
 
     <Fact>
     Public Sub ReportAllSuppliesSavesTheDeviceRecord()
-        Dim leitura As New GetData
-        Dim coleta = GetType(GetData).GetMethod("ReportAllSupplies", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        coleta.Invoke(leitura, {"127.0.0.1", "public", "VER.2", False})
+        Dim leitura = LePor("ReportAllSupplies", "VER.2")
 
         ' The reading ends with the device record (SaveInventoryReport): its nine fields.
         Assert.Equal(9, Decifra(leitura.ArquivoInventario).Split(","c).Length)
@@ -233,26 +238,18 @@ Public Class Part003Tests
 
     <Fact>
     Public Sub CollectStatusCountersGoesOnPastASupplyWithoutCapacity()
-        Dim leitura As New GetData
-        Dim coleta = GetType(GetData).GetMethod("CollectStatusCounters", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {GetType(String), GetType(String), GetType(String), GetType(Boolean)}, Nothing)
-
         ' Under the hidden-string stand-in every level and capacity reads 0, as for a supply the
         ' printer lacks: the four toners are skipped, the waste toner line and the alerts follow.
-        coleta.Invoke(leitura, New Object() {"127.0.0.1", "public", "V2", False})
-        Dim detalhe = CType(GetType(GetData).GetField("_detailLines", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(leitura), ArrayList)
-        Assert.Equal(1, detalhe.Count)
+        Dim leitura = LePor("CollectStatusCounters", "V2")
+        Assert.Equal(1, Linhas(leitura, "_detailLines").Count)
         Assert.True(leitura.Eventos.Columns.Contains("Total"))
     End Sub
 
     <Fact>
     Public Sub QueryPrinter14ReportsThePrintersPageCount()
-        Dim leitura As New GetData
-        Dim consulta = GetType(GetData).GetMethod("QueryPrinter14", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-
-        consulta.Invoke(leitura, New Object() {"127.0.0.1", "public", "V2", False})
+        Dim leitura = LePor("QueryPrinter14", "V2")
         ' The report line ends with the toner's maximum and the page count (prtMarkerLifeCount).
-        Dim relatorio = CType(GetType(GetData).GetField("_reportLines", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(leitura), ArrayList)
-        Assert.EndsWith(";100|12345", CStr(relatorio.Cast(Of Object).Single()))
+        Assert.EndsWith(";100|12345", CStr(Linhas(leitura, "_reportLines").Cast(Of Object).Single()))
     End Sub
 
 End Class
