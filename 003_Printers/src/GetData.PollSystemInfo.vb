@@ -254,7 +254,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectTime & ResourceStrings.GetString(82438990) & printerName & ResourceStrings.GetString(82437485) & scanOrCopy)
 
             'Adiciona o ultimo contador na tabela de RCF
-            Call WriteXMLData(hostAddress, community, versionName, deviceKey, printerName, totalPages, nonPbPages)
+            Call QueryPrinterCountersWithFallback(hostAddress, community, versionName, deviceKey, printerName, totalPages, nonPbPages)
 
             Try
                 Call WriteXMLData(hostAddress, community, versionName, recordType, deviceKey, printerName, collectTime)
@@ -477,7 +477,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & collectTime & ResourceStrings.GetString(82438990) & printerName & ResourceStrings.GetString(82437485) & scanOrCopy)
 
             'Adiciona o ultimo contador na tabela de RCF
-            Call WriteXMLData(hostAddress, community, versionName, deviceKey, printerName, totalPages, monoPages)
+            Call QueryPrinterCountersWithFallback(hostAddress, community, versionName, deviceKey, printerName, totalPages, monoPages)
 
             Try
                 Call WriteXMLData(hostAddress, community, versionName, recordType, deviceKey, printerName, collectTime)
