@@ -343,8 +343,8 @@ Partial Public Class GetData
                             Catch ex As Exception
                                 Counter = 0
                             End Try
-                            _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & AlertLevel & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, AlertLevel, Counter)
+                            _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & Counter & "|" & UnitAlert & "|" & RedeAlert & "|" & AlertLevel & "|" & ColorAlert)
+                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, Counter, AlertLevel)
                         Catch ex As Exception
 
                         End Try
@@ -358,8 +358,8 @@ Partial Public Class GetData
                             Catch ex As Exception
                                 Counter = 0
                             End Try
-                            _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & AlertLevel & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, AlertLevel, Counter)
+                            _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & Counter & "|" & UnitAlert & "|" & RedeAlert & "|" & AlertLevel & "|" & ColorAlert)
+                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, Counter, AlertLevel)
                         Catch ex As Exception
 
                         End Try
@@ -373,8 +373,8 @@ Partial Public Class GetData
                             Catch ex As Exception
                                 Counter = 0
                             End Try
-                            _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & AlertLevel & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, AlertLevel, Counter)
+                            _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & Counter & "|" & UnitAlert & "|" & RedeAlert & "|" & AlertLevel & "|" & ColorAlert)
+                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, ColorCount, Counter, AlertLevel)
                         Catch ex As Exception
 
                         End Try
@@ -388,8 +388,8 @@ Partial Public Class GetData
                             Catch ex As Exception
                                 Counter = 0
                             End Try
-                            _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & AlertLevel & "|" & UnitAlert & "|" & RedeAlert & "|" & Counter & "|" & ColorAlert)
-                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, MonoCounter, AlertLevel, Counter)
+                            _detailLines.Add(_deviceName & "|" & _deviceSerial & "|" & SplUpdate & "|" & DeviceSerial & "|" & MonoCounter & "|" & Name1 & "|" & Counter & "|" & UnitAlert & "|" & RedeAlert & "|" & AlertLevel & "|" & ColorAlert)
+                            SaveSupplyLevel(_deviceName, _deviceSerial, SplUpdate, Modelo, "", DeviceSerial, RedeAlert, ColorAlert, Name1, MonoCounter, Counter, AlertLevel)
                         Catch ex As Exception
 
                         End Try

@@ -252,4 +252,37 @@ Public Class Part003Tests
         Assert.EndsWith(";100|12345", CStr(Linhas(leitura, "_reportLines").Cast(Of Object).Single()))
     End Sub
 
+    <Fact>
+    Public Sub InkXmlPageSavesThePercentFullAsTheCartridgeLevel()
+        ' The printer's consumables page, served on a free local port: one magenta cartridge, 40% full.
+        Dim livre As New TcpListener(IPAddress.Loopback, 0)
+        livre.Start()
+        Dim endereco = "127.0.0.1:" & CType(livre.LocalEndpoint, IPEndPoint).Port
+        livre.Stop()
+        Dim pagina As New HttpListener
+        pagina.Prefixes.Add("http://" & endereco & "/")
+        pagina.Start()
+        Task.Run(Sub()
+                     Dim pedido = pagina.GetContext()
+                     Dim corpo = Text.Encoding.UTF8.GetBytes("<ConsumableConfigDyn><consumable><consumableLabelCode>magenta</consumableLabelCode><percentFull>40</percentFull><serverFullCapacity>1500</serverFullCapacity></consumable></ConsumableConfigDyn>")
+                     pedido.Response.OutputStream.Write(corpo, 0, corpo.Length)
+                     pedido.Response.Close()
+                 End Sub)
+        Dim leitura As New GetData
+        GetType(GetData).GetField("_deviceName", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(leitura, "P003Tinta")
+        If Directory.Exists(App & "\UOSupplies") Then Array.ForEach(Directory.GetFiles(App & "\UOSupplies", "P003Tinta_*.txt"), AddressOf File.Delete)
+        Try
+            leitura.HP_Ink_OfficeJet_MCYK_XML_2(endereco, "2024-01", "modelo", "P003SN2", 100, 50)
+        Finally
+            pagina.Stop()
+        End Try
+
+        ' Name, capacity, (no unit), type, then the level: the percent left.
+        Dim campos = CStr(Linhas(leitura, "_detailLines").Cast(Of Object).Single()).Split("|"c)
+        Assert.Equal({"magenta", "1500", "", "40"}, {campos(5), campos(6), campos(7), campos(9)})
+        ' The saved supply line ends with description, counter, part number (capacity) and level.
+        Dim salvo = Decifra(File.ReadAllLines(Directory.GetFiles(App & "\UOSupplies", "P003Tinta_*.txt").Single()).Single())
+        Assert.EndsWith(",magenta,50,1500,40", salvo)
+    End Sub
+
 End Class
