@@ -58,12 +58,12 @@ Partial Public Class GetData
             Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.2.1")
             Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.2.1.1")
             Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.2.1.2")
-            Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.2.1.3")
-            Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.2.1.4")
             Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.3.1")
             Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.3.1.1")
             Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.3.1.2")
-            Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.3.1.3")
+            Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.4.1")
+            Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.4.1.1")
+            Result.VbList.Add("1.3.6.1.4.1.236.11.5.13.1.20.5.4.1.2")
 
 
             ' A request that gets no reply raises an exception, which skips all four cartridges
