@@ -253,7 +253,7 @@ Partial Public Class GetData
 
                 ' The last element of the split page is taken as the total.
                 total1 = totalsB(totalsB.Count - 1)
-                total2 = totalsA(totalsB.Count - 1)
+                total2 = totalsA(totalsA.Count - 1)
 
             Catch ex As Exception
                 _errorLog.Add(ResourceStrings.GetString(82438662))
