@@ -58,9 +58,8 @@ Partial Public Class GetData
             Dim total1 As String = String.Empty
             Dim total2 As String = String.Empty
             Dim labelText As String = QueryValueText(ip, community, version, ResourceStrings.GetString(82370789))
-            ' CInt here can fail in the same way. Only SnmpException is handled by this method's
-            ' outer Catch.
-            pageCount = CInt(QueryValueText(ip, community, version, ResourceStrings.GetString(82370678)))
+            ' The counter is read through QueryValueInt, so empty or non-numeric text gives 0.
+            pageCount = QueryValueInt(ip, community, version, ResourceStrings.GetString(82370678))
 
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & modelName & ResourceStrings.GetString(82436922) & pageCount)
 

@@ -214,6 +214,17 @@ Public Class Part003Tests
     End Sub
 
     <Fact>
+    Public Sub ImportDeviceStatusSavesTheDeviceRecordWhenThePageCounterReplyIsNotNumeric()
+        ' Under the hidden-string stand-in the page counter OID can't be sent, so its reply is
+        ' QueryValueText's "Error", as from a printer that doesn't answer it.
+        Dim leitura = LePor("ImportDeviceStatus", "VER.2")
+
+        ' The counter reads 0 and the record is saved.
+        Assert.EndsWith("0", CStr(Linhas(leitura, "_reportLines").Cast(Of Object).Single()))
+        Assert.Equal(9, Decifra(leitura.ArquivoInventario).Split(","c).Length)
+    End Sub
+
+    <Fact>
     Public Sub ReportAllSuppliesSavesTheDeviceRecord()
         Dim leitura = LePor("ReportAllSupplies", "VER.2")
 
