@@ -106,12 +106,12 @@ Partial Public Class GetData
             End Try
 
             'Identificação do Equipamento
-            modeloResult = packet.GetVbList.Item(0).ToString
+            modeloResult = packet.VbList.Item(0).ToString
             printerBrand = ResourceStrings.GetString(82433432)
-            machineType = packet.GetVbList.Item(1).ToString
-            scannerType = packet.GetVbList.Item(2).ToString
-            valorAtribuido = HexToString(packet.GetVbList.Item(4).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
-            hexInfo = HexToString(packet.GetVbList.Item(5).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            machineType = packet.VbList.Item(1).ToString
+            scannerType = packet.VbList.Item(2).ToString
+            valorAtribuido = HexToString(packet.VbList.Item(4).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
+            hexInfo = HexToString(packet.VbList.Item(5).ToString.Replace(ResourceStrings.GetString(82396542), String.Empty).Replace(ResourceStrings.GetString(82368270), String.Empty).Replace(ResourceStrings.GetString(82372857), String.Empty).Replace(ResourceStrings.GetString(82396521), String.Empty).Replace(ResourceStrings.GetString(82412121), String.Empty))
 
             _logger.TraceLog(Resources.Texts.TRACE_LOG_STARTING_COLLECTION & ip, modeloResult)
             _logger.TraceLog(Resources.Texts.TRACE_LOG_STARTING_COLLECTION & ip, printerBrand)
@@ -122,7 +122,7 @@ Partial Public Class GetData
 
             valor = String.Empty
 
-            Select Case packet.GetVbList.Item(3).ToString
+            Select Case packet.VbList.Item(3).ToString
                 Case ResourceStrings.GetString(82437027)
                     valor = ResourceStrings.GetString(82436987)
                 Case ResourceStrings.GetString(82437019)
