@@ -197,8 +197,7 @@ Partial Public Class GetData
     End Sub
 
     ''' <summary>
-    ''' Same flow as CollectFullStatus, except that the counters after the total are converted from
-    ''' text with CInt and only toner and drum are polled.
+    ''' Same flow as CollectFullStatus, except that only toner and drum are polled.
     ''' </summary>
     Private Sub CollectStatusWithCounters(ByVal ipAddress As String, ByVal community As String, ByVal snmpVersion As String, ByVal flag As Boolean)
         Try
@@ -233,20 +232,17 @@ Partial Public Class GetData
 
             _logger.TraceLog(ResourceStrings.GetString(82362125), ResourceStrings.GetString(82379703))
 
-            ' totalCount reads 0 for an empty or non-numeric reply. The other counters are read as
-            ' text and converted with CInt, not QueryValueInt. An empty or non-numeric reply
-            ' throws InvalidCastException. The SnmpException handler below
-            ' does not catch it, so it reaches the caller and nothing is saved. A fractional reply
+            ' Each counter reads 0 for an empty or non-numeric reply. A fractional reply
             ' is rounded to even: "12.5" gives 12 and "13.5" gives 14.
             totalCount = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365557))
-            Dim counter1 As Integer = CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82366386)))
-            Dim counter2 As Integer = CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365965)))
-            Dim counter3 As Integer = CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82367183)))
+            Dim counter1 As Integer = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82366386))
+            Dim counter2 As Integer = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82365965))
+            Dim counter3 As Integer = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82367183))
 
             ' Four readings are summed into one value, for example 100 + 250 + 40 + 10 = 400. With
             ' VB's default overflow checking, a sum above Integer.MaxValue throws
             ' OverflowException, and nothing here catches it.
-            Dim counter4 As Integer = CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82369499))) + CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82369449))) + CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82367763))) + CInt(QueryValueText(ipAddress, community, snmpVersion, ResourceStrings.GetString(82368225)))
+            Dim counter4 As Integer = QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82369499)) + QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82369449)) + QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82367763)) + QueryValueInt(ipAddress, community, snmpVersion, ResourceStrings.GetString(82368225))
 
             _logger.TraceLog(ResourceStrings.GetString(82362125), ResourceStrings.GetString(82379679))
 

@@ -11,9 +11,8 @@ Partial Public Class GetData
 #End Region
 
     ''' <summary>
-    ''' Reads one device's counters and supply levels. Each counter after the total is read as text
-    ''' and converted with CInt. An SnmpException stops the run and is only traced; any other exception goes to
-    ''' the caller.
+    ''' Reads one device's counters and supply levels. An SnmpException stops the run and is only
+    ''' traced; any other exception goes to the caller.
     ''' </summary>
     Private Sub CollectMonoSupplies2(ByVal IP As String, ByVal Community As String, ByVal versionSNMP As String, ByVal LeParm As Boolean)
         Try
@@ -61,16 +60,16 @@ Partial Public Class GetData
             ' Each counter read is bracketed by its own trace line, so the trace shows which read
             ' failed.
             _logger.TraceLog(ResourceStrings.GetString(82359514), ResourceStrings.GetString(82368496))
-            Dim contadorB As Integer = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82365965)))
+            Dim contadorB As Integer = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82365965))
             _logger.TraceLog(ResourceStrings.GetString(82359514), ResourceStrings.GetString(82368494))
-            Dim contadorC As Integer = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82366089)))
+            Dim contadorC As Integer = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82366089))
             _logger.TraceLog(ResourceStrings.GetString(82359514), ResourceStrings.GetString(82368479))
-            Dim contadorD As Integer = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82368459)))
+            Dim contadorD As Integer = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82368459))
             _logger.TraceLog(ResourceStrings.GetString(82359514), ResourceStrings.GetString(82368423))
             ' This counter is the sum of two device counters. With integer overflow checks on, a
             ' sum above Int32.MaxValue throws OverflowException; for example, 2,000,000,000 +
             ' 200,000,000 fails.
-            Dim contadorSoma As Integer = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82370045))) + CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82369992)))
+            Dim contadorSoma As Integer = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82370045)) + QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82369992))
             _logger.TraceLog(ResourceStrings.GetString(82359514), ResourceStrings.GetString(82368405))
 
             _logger.TraceLog(ResourceStrings.GetString(82359514), ResourceStrings.GetString(82379679))
@@ -162,8 +161,8 @@ Partial Public Class GetData
             totalGeral = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82365557))
             ' Unlike the single-colour methods, these reads have no trace line between them. The
             ' trace cannot show which of the three failed.
-            Dim contadorB As Integer = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82365784)))
-            contadorC = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82365748)))
+            Dim contadorB As Integer = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82365784))
+            contadorC = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82365748))
 
             _logger.TraceLog(ResourceStrings.GetString(82359495), ResourceStrings.GetString(82379679))
             statusEquipamento = QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82442432))
@@ -362,14 +361,14 @@ Partial Public Class GetData
             _logger.TraceLog(ResourceStrings.GetString(82359434), ResourceStrings.GetString(82379703))
             totalGeral = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82365557))
             _logger.TraceLog(ResourceStrings.GetString(82359434), ResourceStrings.GetString(82368496))
-            Dim contadorB As Integer = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82365965)))
+            Dim contadorB As Integer = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82365965))
             _logger.TraceLog(ResourceStrings.GetString(82359434), ResourceStrings.GetString(82368494))
-            Dim contadorC As Integer = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82366089)))
+            Dim contadorC As Integer = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82366089))
             _logger.TraceLog(ResourceStrings.GetString(82359434), ResourceStrings.GetString(82368479))
-            Dim contadorD As Integer = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82368459)))
+            Dim contadorD As Integer = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82368459))
             _logger.TraceLog(ResourceStrings.GetString(82359434), ResourceStrings.GetString(82368423))
             ' Sum of two counters, with the same overflow limit as the other Integer values.
-            Dim contadorSoma As Integer = CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82370045))) + CInt(QueryValueText(IP, Community, versionSNMP, ResourceStrings.GetString(82369992)))
+            Dim contadorSoma As Integer = QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82370045)) + QueryValueInt(IP, Community, versionSNMP, ResourceStrings.GetString(82369992))
             _logger.TraceLog(ResourceStrings.GetString(82359434), ResourceStrings.GetString(82368405))
 
             _logger.TraceLog(ResourceStrings.GetString(82359434), ResourceStrings.GetString(82379679))

@@ -15,8 +15,7 @@ Partial Public Class GetData
     Private Sub CollectStandardReport(ByVal toner As String, ByVal vet_IPs As String, ByVal vet_Counter As String, ByVal Picklist As Boolean)
         ' Collects the counters, supply levels, alerts and device record for one device, then
         ' writes XML and stores the record. Only SnmpException is caught at this level. Any other
-        ' exception raised before the inner Try, such as the one at the product-info split, leaves
-        ' the method.
+        ' exception raised before the inner Try leaves the method.
         Try
             _logger.TraceLog(ResourceStrings.GetString(82359232), ResourceStrings.GetString(82379739))
             DeviceHomolog = ResourceStrings.GetString(82437252)

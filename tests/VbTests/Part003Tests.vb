@@ -225,6 +225,17 @@ Public Class Part003Tests
     End Sub
 
     <Fact>
+    Public Sub CollectMonoSupplies2SavesTheDeviceRecordWhenACounterReplyIsNotNumeric()
+        ' Under the hidden-string stand-in the counter OIDs after the total can't be sent, so their
+        ' replies are QueryValueText's "Error", as from a printer that doesn't answer those counters.
+        Dim leitura = LePor("CollectMonoSupplies2", "VER.2")
+
+        ' The counters read 0 and the record is saved: group, reader, model ("Error" too).
+        Dim campos = Decifra(leitura.ArquivoInventario).Split(","c)
+        Assert.Equal({"_82364652", "_82359514", "Error"}, campos.Take(3).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub ReportAllSuppliesSavesTheDeviceRecord()
         Dim leitura = LePor("ReportAllSupplies", "VER.2")
 
