@@ -251,10 +251,9 @@ Partial Public Class GetData
                 ' webData5(1) must be numeric, or the supply level is not saved and code and
                 ' message stay empty.
                 SaveSupplyLevel(Me._deviceName, Me._deviceSerial, _data_hora, scode, ResourceStrings.GetString(82433432), _name, _dh.Toner, _dh.Color_Black, webData1(1), xpage, webData2(1), CInt(webData5(1)))
-                ' The code is the last line of webData8. The message is taken from webData7 at the
-                ' same position, so both responses must have the same number of lines.
+                ' The code is the last line of webData8, and the message the last line of webData7.
                 xcode = webData8(webData8.Count - 1)
-                xmessage = webData7(webData8.Count - 1)
+                xmessage = webData7(webData7.Count - 1)
             Catch ex As Exception
                 Me._errorLog.Add(ResourceStrings.GetString(82438662))
                 Me._errorLog.Add(Format(DateTime.Now, ResourceStrings.GetString(82439080)) & ResourceStrings.GetString(82372102))

@@ -352,7 +352,7 @@ Partial Public Class GetData
                 HP_Toner_LaserJet_XML(sIP, horaatual, valor_oid, modelo, total, totalColor)
 
                 dataultimaleituratotal = arraySupplyCommands(arraySupplyCommands.Count - 1)
-                dataultimaleituracolor = arrayInsertCommands(arraySupplyCommands.Count - 1)
+                dataultimaleituracolor = arrayInsertCommands(arrayInsertCommands.Count - 1)
 
             Catch ex As Exception
 
