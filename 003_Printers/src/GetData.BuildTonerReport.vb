@@ -151,8 +151,9 @@ Partial Public Class GetData
 #Region " GetSnmpInfo "
 
     ''' <summary>
-    ''' Minimal poll: model and one total counter, then supply counters through WriteXMLData.
-    ''' The identity fields passed to SaveInventoryReport are left empty.
+    ''' Minimal poll: model and one total counter, then the black toner through
+    ''' QueryPrinterCountersWithFallback. The identity fields passed to SaveInventoryReport are
+    ''' left empty.
     ''' </summary>
     Private Sub BuildBasicReport(ByVal ip As String, ByVal community As String, ByVal version As String)
 
@@ -183,7 +184,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & sttm & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82436922) & totalCount)
 
             ' totalCount is passed twice, as in the sample reads of the colour reports.
-            WriteXMLData(ip, community, version, deviceType, deviceModel, totalCount, totalCount)
+            QueryPrinterCountersWithFallback(ip, community, version, deviceType, deviceModel, totalCount, totalCount)
 
             ' Catches every exception, so a save failure is logged and the alert refresh still
             ' runs.

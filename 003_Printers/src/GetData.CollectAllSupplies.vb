@@ -260,7 +260,8 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' A counters-only collector. It reads no status, description, location or contact, and it
-    ''' stores counts through WriteXMLData rather than per-supply readings.
+    ''' reads only the black toner, through QueryPrinterCountersWithFallback, rather than
+    ''' per-supply readings.
     ''' </summary>
     Private Sub CollectPageCounts(host As String, community As String, snmpVersion As String)
         Try
@@ -291,7 +292,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timeStamp & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82395018) & CStr(colorCount))
             ' totalCount is passed in both count positions. colorCount appears only on the
             ' report line.
-            WriteXMLData(host, community, snmpVersion, modelName, deviceId, totalCount, totalCount)
+            QueryPrinterCountersWithFallback(host, community, snmpVersion, modelName, deviceId, totalCount, totalCount)
             Try
                 WriteXMLData(host, community, snmpVersion, dataSource, modelName, deviceId, timeStamp)
                 ' The description, contact, status and location fields are saved empty because

@@ -4,8 +4,8 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Reads one device's identification value and six counters, then builds eight report lines
-    ''' (nine for one named device). It then stores the totals, writes the XML and local reading,
-    ''' and collects alerts and events.
+    ''' (nine for one named device). It then stores the black toner level, writes the XML and local
+    ''' reading, and collects alerts and events.
     ''' </summary>
     Private Sub CollectFullDeviceData(ByVal host As String, ByVal community As String, ByVal versionText As String)
         Try
@@ -60,7 +60,7 @@ Partial Public Class GetData
                 target.Close()
             End Try
             ' modelCode is a fixed value per collector, not read from the device. It is passed to
-            ' the counter store and to both written readings.
+            ' the toner reading and to both written readings.
             modelCode = ResourceStrings.GetString(82388226)
             ' The late-bound chain reads the response item at index 1. Adding, removing or
             ' reordering the OIDs above changes which value becomes responseValue, and that value
@@ -69,7 +69,7 @@ Partial Public Class GetData
             totalPages = QueryValueInt(host, community, versionText, ResourceStrings.GetString(82387596))
             firstCounter = QueryValueInt(host, community, versionText, ResourceStrings.GetString(82388094))
             ' Example: a totalPages of 12000 and a firstCounter of 9500 give 2500. Nothing clamps
-            ' the result, so a first counter above the total is reported and stored as a negative
+            ' the result, so a first counter above the total is reported as a negative
             ' value.
             firstDiff = totalPages - firstCounter
             secondCounter = QueryValueInt(host, community, versionText, ResourceStrings.GetString(82388052))
@@ -94,9 +94,9 @@ Partial Public Class GetData
             ' they were queried.
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82390642) & extraCounterB)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82437485) & extraCounterA)
-            ' This call is outside the inner Try, so only an SnmpException from it is caught. Any
-            ' failure here skips the XML write, the local insert and the alerts.
-            WriteXMLData(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
+            ' This call is outside the inner Try, but it traces its own failures, so the XML write,
+            ' the local insert and the alerts still run.
+            QueryPrinterCountersWithFallback(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
             ' Write failures are logged here without stopping the method, so the alert and event
             ' calls below still run. Unlike the other two collectors, an SnmpException from those
             ' calls goes to the outer catch and is logged as an SNMP failure.
@@ -183,7 +183,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82443870) & firstDiff)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82380239) & secondCounter)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82437485) & extraCounter)
-            WriteXMLData(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
+            QueryPrinterCountersWithFallback(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
             ' This catch also covers the alert and event calls. A failed XML write or local insert
             ' skips them, and any exception they raise, SnmpException included, is logged by this
             ' inner block rather than the outer one.
@@ -267,7 +267,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82443870) & firstDiff)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82380239) & secondCounter)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & dateText & ResourceStrings.GetString(82438990) & responseValue & ResourceStrings.GetString(82437485) & extraCounter)
-            WriteXMLData(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
+            QueryPrinterCountersWithFallback(host, community, versionText, modelCode, responseValue, totalPages, firstDiff)
             ' This catch also covers the alert and event calls, so a failed write skips them and
             ' their exceptions, SnmpException included, are logged here rather than in the outer
             ' catch.

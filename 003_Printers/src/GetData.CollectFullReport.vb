@@ -228,7 +228,7 @@ Partial Public Class GetData
             ' both of its page-count arguments.
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateAndTime & ResourceStrings.GetString(82438990) & Modelo & ResourceStrings.GetString(82436922) & Total_Pages_Printer)
             'TONER
-            WriteXMLData(ipAddress, community, version, RetSerial, Modelo, Total_Pages_Printer, Total_Pages_Printer)
+            QueryPrinterCountersWithFallback(ipAddress, community, version, RetSerial, Modelo, Total_Pages_Printer, Total_Pages_Printer)
 
             ' As in CollectFullReport, a write failure is logged and alerts are still
             ' collected.

@@ -104,7 +104,7 @@ Partial Public Class GetData
     ''' <summary>
     ''' Collects the full counter set, choosing the SNMP version and packet type from versionText.
     ''' The three device names tested below get a shorter line set and a different value passed to
-    ''' WriteXMLData.
+    ''' QueryPrinterCountersWithFallback.
     ''' </summary>
     Private Sub CollectVersionedCounters(ByVal hostAddress As String, community As String, ByVal versionText As String)
         Try
@@ -169,8 +169,8 @@ Partial Public Class GetData
             secondCount1 = QueryValueInt(hostAddress, community, versionText, ResourceStrings.GetString(82388570))
             secondCount2 = QueryValueInt(hostAddress, community, versionText, ResourceStrings.GetString(82388530))
             Dim secondSum As Integer = secondCount1 + secondCount2
-            ' Default value for WriteXMLData: the second count of each pair, for example 300 +
-            ' 200 = 500. It is replaced for the three named devices below.
+            ' Default value for QueryPrinterCountersWithFallback: the second count of each pair, for
+            ' example 300 + 200 = 500. It is replaced for the three named devices below.
             combinedCount = firstCount2 + secondCount2
             sourceName = ResourceStrings.GetString(82390056)
             Dim extraCount As Integer = QueryValueInt(hostAddress, community, versionText, ResourceStrings.GetString(82387216))
@@ -204,8 +204,8 @@ Partial Public Class GetData
 
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82388912) & largeCount2)
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82388887) & smallCount2)
-                ' For these devices WriteXMLData receives the weighted second count instead of
-                ' firstCount2 + secondCount2.
+                ' For these devices QueryPrinterCountersWithFallback receives the weighted second count
+                ' instead of firstCount2 + secondCount2.
                 combinedCount = weightedCount2
             Else
 
@@ -236,9 +236,9 @@ Partial Public Class GetData
                 _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readTime & ResourceStrings.GetString(82438990) & deviceId & ResourceStrings.GetString(82380147) & secondCount2)
             End If
 
-            ' Runs before the save block. If it throws anything other than SnmpException, saving,
-            ' alerts and events are all skipped.
-            WriteXMLData(hostAddress, community, versionText, deviceType, deviceId, totalPages, combinedCount)
+            ' Runs before the save block. It traces its own failures, so saving, alerts and events
+            ' still run.
+            QueryPrinterCountersWithFallback(hostAddress, community, versionText, deviceType, deviceId, totalPages, combinedCount)
 
             Try
                 ' Same save-and-log pattern as the other collectors. A save failure is logged and

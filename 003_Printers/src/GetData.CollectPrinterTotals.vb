@@ -110,9 +110,9 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82380222) & amareColor)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82380196) & OutrosSaturColor)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82437485) & magenBlack)
-            ' WriteXMLData receives the derived saturCino, so it sees the subtraction
-            ' result rather than a device value.
-            WriteXMLData(deviceIp, community, versionText, objVBSub, objOID, saturColor, saturCino)
+            ' QueryPrinterCountersWithFallback receives the derived saturCino, so it sees the
+            ' subtraction result rather than a device value.
+            QueryPrinterCountersWithFallback(deviceIp, community, versionText, objVBSub, objOID, saturColor, saturCino)
 
             ' Write failures are caught here so that alerts and events are still refreshed
             ' afterwards. Any exception type is caught here, unlike the outer handler.
@@ -239,7 +239,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82380222) & amareColor)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82380196) & OutrosSaturColor)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & readDate & ResourceStrings.GetString(82438990) & objOID & ResourceStrings.GetString(82437485) & magenBlack)
-            WriteXMLData(deviceIp, community, versionText, objVBSub, objOID, saturColor, saturCino)
+            QueryPrinterCountersWithFallback(deviceIp, community, versionText, objVBSub, objOID, saturColor, saturCino)
 
             Try
                 WriteXMLData(deviceIp, community, versionText, objVBShutDown, objVBSub, objOID, readDate)

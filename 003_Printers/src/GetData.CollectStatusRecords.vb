@@ -56,7 +56,7 @@ Partial Public Class GetData
                 _deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strCreatedAt &
                 ResourceStrings.GetString(82438990) & strPrinterSerial & ResourceStrings.GetString(82436922) & intPrinterPage)
 
-            WriteXMLData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intPrinterPage, intPrinterPage)
+            QueryPrinterCountersWithFallback(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intPrinterPage, intPrinterPage)
 
 #Region "SENDING DATA"
 
@@ -349,9 +349,9 @@ Partial Public Class GetData
                 _deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strCreatedAt &
                 ResourceStrings.GetString(82438990) & strPrinterSerial & ResourceStrings.GetString(82437485) & intLastCounter)
 
-            ' WriteXMLData receives only the total and the first delta. The second and last
-            ' counters appear only in the report lines.
-            WriteXMLData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
+            ' QueryPrinterCountersWithFallback receives only the total and the first delta. The second
+            ' and last counters appear only in the report lines.
+            QueryPrinterCountersWithFallback(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
 
             Try
 
@@ -488,9 +488,9 @@ Partial Public Class GetData
                 _deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strCreatedAt &
                 ResourceStrings.GetString(82438990) & strPrinterSerial & ResourceStrings.GetString(82437485) & intLastCounter)
 
-            ' The CSV gets the total and the first delta. The third and fourth counters and their
-            ' delta appear only in the report lines.
-            WriteXMLData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
+            ' QueryPrinterCountersWithFallback gets the total and the first delta. The third and fourth
+            ' counters and their delta appear only in the report lines.
+            QueryPrinterCountersWithFallback(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
 
             Try
 
@@ -620,9 +620,9 @@ Partial Public Class GetData
                 _deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strCreatedAt &
                 ResourceStrings.GetString(82438990) & strPrinterSerial & ResourceStrings.GetString(82437485) & intLastCounter)
 
-            ' The CSV gets the total and the first delta. The third counter and its delta appear
-            ' only in the report lines.
-            WriteXMLData(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
+            ' QueryPrinterCountersWithFallback gets the total and the first delta. The third counter and
+            ' its delta appear only in the report lines.
+            QueryPrinterCountersWithFallback(strIP, strDevComm, strSNMP, strPrinterModel, strPrinterSerial, intTotalCounter, intCounterDelta)
 
             Try
 

@@ -111,7 +111,7 @@ Partial Public Class GetData
             udtTotalImpBranco = QueryValueInt(udtHost, udtString, udtSnmpVerStr, ResourceStrings.GetString(82388094))
             ' The front count is derived, not read: 1500 total and 200 blank give 1300. Nothing
             ' clamps the result, so a blank count above the total gives a negative number in the
-            ' report and in WriteXMLData.
+            ' report.
             udtTotalImpFrente = udtTotalImp - udtTotalImpBranco
 
             udtTonerMaxPrt = QueryValueInt(udtHost, udtString, udtSnmpVerStr, ResourceStrings.GetString(82388052))
@@ -137,7 +137,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & udtDate & ResourceStrings.GetString(82438990) & udtSerial & ResourceStrings.GetString(82380196) & udtTonerPctPrt)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & udtDate & ResourceStrings.GetString(82438990) & udtSerial & ResourceStrings.GetString(82437485) & udtTotalImpCopia)
 
-            WriteXMLData(udtHost, udtString, udtSnmpVerStr, udtDeviceType, udtSerial, udtTotalImp, udtTotalImpFrente)
+            QueryPrinterCountersWithFallback(udtHost, udtString, udtSnmpVerStr, udtDeviceType, udtSerial, udtTotalImp, udtTotalImpFrente)
 
             ' This inner Catch takes every exception type. That includes an SnmpException raised
             ' while WriteXMLData or SaveInventoryReport runs, so a failed write is logged here and

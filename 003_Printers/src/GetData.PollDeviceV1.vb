@@ -265,8 +265,8 @@ Partial Public Class GetData
   ''' <summary>
   ''' Polls with a different set of objects. The model comes from the reply to the first request,
   ''' and colorPages, colorPartialPages and their difference are reported for every device. Supplies
-  ''' are read by ProcessSupplyLevels instead of ReadSnmpSample. supplyTag takes the place that
-  ''' deviceInfo has in the other poll methods.
+  ''' are read by QueryPrinterCountersWithFallback instead of ReadSnmpSample. supplyTag takes the
+  ''' place that deviceInfo has in the other poll methods.
   ''' </summary>
   Private Sub PollDeviceV3(ByVal hostAddress As String, ByVal community As String, ByVal versionText As String)
     Try
@@ -288,7 +288,7 @@ Partial Public Class GetData
       Dim reportField1 As String = ResourceStrings.GetString(82443000)
       Dim reportField2 As String = ResourceStrings.GetString(82439333)
 
-      ' No dateText is taken here, because ProcessSupplyLevels has no date parameter.
+      ' No dateText is taken here, because QueryPrinterCountersWithFallback has no date parameter.
       timestamp = (Format(Date.Now, ResourceStrings.GetString(82439080)))
       _reportLines.Clear()
       versionKey = versionText.ToUpper.Trim
@@ -340,7 +340,7 @@ Partial Public Class GetData
       _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & timestamp & ResourceStrings.GetString(82438990) & deviceModel & ResourceStrings.GetString(82437485) & CStr(counter1))
       ' totalPages and remainderPages are passed here the same way the other methods pass them to
       ' ReadSnmpSample.
-      WriteXMLData(hostAddress, community, versionText, supplyTag, deviceModel, totalPages, remainderPages)
+      QueryPrinterCountersWithFallback(hostAddress, community, versionText, supplyTag, deviceModel, totalPages, remainderPages)
       Try
         ' supplyTag goes where deviceInfo goes in the other poll methods.
         WriteXMLData(hostAddress, community, versionText, sourceTag, supplyTag, deviceModel, timestamp)

@@ -107,7 +107,7 @@ Partial Public Class GetData
             _reportLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & _firmwareRevision & ResourceStrings.GetString(82443894) & int_bandeja1))
             _reportLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & _firmwareRevision & ResourceStrings.GetString(82443870) & int_bandeja2))
 
-            WriteXMLData(host, community, version, _classCode, _firmwareRevision, BinLevel, int_bandeja2)
+            QueryPrinterCountersWithFallback(host, community, version, _classCode, _firmwareRevision, BinLevel, int_bandeja2)
 
 
             ' A failure writing XML or recording events is logged, and the poll still goes on
@@ -347,7 +347,7 @@ Partial Public Class GetData
             _reportLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & _firmwareRevision & ResourceStrings.GetString(82387280) & counter4))
             _reportLines.Add((_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & Data & ResourceStrings.GetString(82438990) & _firmwareRevision & ResourceStrings.GetString(82387248) & counter5))
 
-            WriteXMLData(host, community, version, _classCode, _firmwareRevision, BinLevel, int_bandeja2)
+            QueryPrinterCountersWithFallback(host, community, version, _classCode, _firmwareRevision, BinLevel, int_bandeja2)
 
 
             Try

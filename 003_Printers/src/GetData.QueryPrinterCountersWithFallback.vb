@@ -177,7 +177,7 @@ Partial Public Class GetData
 
 
     ''' <summary>
-    ''' Polls identity and page counters, then writes three report lines and records the counters
+    ''' Polls identity and page counters, then writes three report lines and records the black toner
     ''' and status. It then collects alerts and events.
     ''' </summary>
     Private Sub CollectDeviceStatus(ByVal ipaddress As String, ByVal community As String, ByVal version As String)
@@ -246,9 +246,9 @@ Partial Public Class GetData
 
             Me._reportLines.Add(Me._deviceName + ResourceStrings.GetString(82438990) + Me._deviceSerial + ResourceStrings.GetString(82438990) + timestamp + ResourceStrings.GetString(82438990) + model + ResourceStrings.GetString(82443870) + CStr(copyCount))
 
-            ' This call is outside the inner Try. If it throws, status saving, alerts and events
-            ' are all skipped.
-            Me.WriteXMLData(ipaddress, community, version, description, model, totalCount, copyCount)
+            ' This call is outside the inner Try, but it traces its own failures, so status saving,
+            ' alerts and events still run.
+            Me.QueryPrinterCountersWithFallback(ipaddress, community, version, description, model, totalCount, copyCount)
 
             ' A failure here is logged, but alert and event collection still run. If WriteXMLData
             ' throws, SaveInventoryReport is skipped.

@@ -10,7 +10,7 @@ Partial Public Class GetData
     ''' <summary>
     ''' Sends one Get for two identifiers and takes the device info from the second binding of that
     ''' response. It then reads a total and a partial counter, reports all three values and saves
-    ''' the total with the difference.
+    ''' the total with the black toner level.
     ''' </summary>
     Private Sub ReadPageCounters(ByVal Ip As String, ByVal Community As String, ByVal Version As String)
 
@@ -96,11 +96,11 @@ Partial Public Class GetData
 
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTime_Now & ResourceStrings.GetString(82438990) & DeviceInfo & ResourceStrings.GetString(82443870) & CStr(countDifference))
 
-            ' Saving happens before the file writes, so the counters persist even if XML or CSV
+            ' Saving happens before the file writes, so the toner record persists even if XML or CSV
             ' output fails.
-            WriteXMLData(Ip, Community, Version, ModelName, DeviceInfo, countTotal, countDifference)
+            QueryPrinterCountersWithFallback(Ip, Community, Version, ModelName, DeviceInfo, countTotal, countDifference)
 
-            ' The counters are already saved before this block, so a failed XML or CSV write is
+            ' The toner record is already saved before this block, so a failed XML or CSV write is
             ' logged without undoing the save. The alert step below still runs if it fails.
             Try
 
@@ -355,9 +355,9 @@ Partial Public Class GetData
 
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & DateTime_Now & ResourceStrings.GetString(82438990) & DeviceInfo & ResourceStrings.GetString(82437485) & CStr(countQuaternary))
 
-            ' Only the first difference is saved. The secondary pair and its difference reach the
-            ' report lines only.
-            WriteXMLData(Ip, Community, Version, ModelName, DeviceInfo, countTotal, countDifference)
+            ' Only the total is saved, in the toner record. The differences and the secondary pair
+            ' reach the report lines only.
+            QueryPrinterCountersWithFallback(Ip, Community, Version, ModelName, DeviceInfo, countTotal, countDifference)
 
             ' Only the file writes are guarded here. The alert step below still runs if they fail.
             Try

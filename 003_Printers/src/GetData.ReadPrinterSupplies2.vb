@@ -283,8 +283,8 @@ Partial Public Class GetData
 
     ''' <summary>
     ''' Builds its own request for the model instead of using QueryValueText, reads a different
-    ''' set of counter keys, and hands the totals to WriteXMLData. It takes no supply
-    ''' readings.
+    ''' set of counter keys, and hands the totals to QueryPrinterCountersWithFallback. It takes no
+    ''' other supply readings.
     ''' </summary>
     Private Sub ReadPrinterCounters(ByVal DeviceAddress As String, ByVal strComunidade As String, ByVal strVersao As String)
         Try
@@ -354,7 +354,7 @@ Partial Public Class GetData
             intTotal = QueryValueInt(DeviceAddress, strComunidade, strVersao, ResourceStrings.GetString(82387596))
             intParcial = QueryValueInt(DeviceAddress, strComunidade, strVersao, ResourceStrings.GetString(82388094))
             ' Worked example: a total of 8000 and a partial of 7400 give 600. This difference
-            ' is also passed to WriteXMLData.
+            ' is also passed to QueryPrinterCountersWithFallback.
             intDiferenca = intTotal - intParcial
             intContadorA = QueryValueInt(DeviceAddress, strComunidade, strVersao, ResourceStrings.GetString(82388052))
             intContadorB = QueryValueInt(DeviceAddress, strComunidade, strVersao, ResourceStrings.GetString(82387831))
@@ -372,7 +372,7 @@ Partial Public Class GetData
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDataHora & ResourceStrings.GetString(82438990) & strModelo & ResourceStrings.GetString(82380196) & intDiferencaContador)
             _reportLines.Add(_deviceName & ResourceStrings.GetString(82438990) & _deviceSerial & ResourceStrings.GetString(82438990) & strDataHora & ResourceStrings.GetString(82438990) & strModelo & ResourceStrings.GetString(82437485) & intFinal)
 
-            WriteXMLData(DeviceAddress, strComunidade, strVersao, strTag, strModelo, intTotal, intDiferenca)
+            QueryPrinterCountersWithFallback(DeviceAddress, strComunidade, strVersao, strTag, strModelo, intTotal, intDiferenca)
 
             Try
                 WriteXMLData(DeviceAddress, strComunidade, strVersao, strUnidade, strTag, strModelo, strDataHora)
