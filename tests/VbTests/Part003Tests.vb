@@ -202,15 +202,17 @@ Public Class Part003Tests
         Assert.Equal({"_82364652", "_82361858", "Error", ""}, campos.Take(4).ToArray())
     End Sub
 
-    <Fact>
-    Public Sub CollectLegacyDataSavesTheDeviceRecordWhenTheColourCounterReplyIsNotNumeric()
-        ' Under the hidden-string stand-in the colour and mono counter OIDs can't be sent, so their
+    <Theory>
+    <InlineData("CollectLegacyData", "_82361256")>
+    <InlineData("CollectMonoSupplies2", "_82359514")>
+    Public Sub ReaderSavesTheDeviceRecordWhenACounterReplyIsNotNumeric(ByVal leitor As String, ByVal codigo As String)
+        ' Under the hidden-string stand-in the counter OIDs after the total can't be sent, so their
         ' replies are QueryValueText's "Error", as from a printer that doesn't answer those counters.
-        Dim leitura = LePor("CollectLegacyData", "VER.2")
+        Dim leitura = LePor(leitor, "VER.2")
 
         ' The counters read 0 and the record is saved: group, reader, model ("Error" too).
         Dim campos = Decifra(leitura.ArquivoInventario).Split(","c)
-        Assert.Equal({"_82364652", "_82361256", "Error"}, campos.Take(3).ToArray())
+        Assert.Equal({"_82364652", codigo, "Error"}, campos.Take(3).ToArray())
     End Sub
 
     <Fact>
@@ -222,17 +224,6 @@ Public Class Part003Tests
         ' The counter reads 0 and the record is saved.
         Assert.EndsWith("0", CStr(Linhas(leitura, "_reportLines").Cast(Of Object).Single()))
         Assert.Equal(9, Decifra(leitura.ArquivoInventario).Split(","c).Length)
-    End Sub
-
-    <Fact>
-    Public Sub CollectMonoSupplies2SavesTheDeviceRecordWhenACounterReplyIsNotNumeric()
-        ' Under the hidden-string stand-in the counter OIDs after the total can't be sent, so their
-        ' replies are QueryValueText's "Error", as from a printer that doesn't answer those counters.
-        Dim leitura = LePor("CollectMonoSupplies2", "VER.2")
-
-        ' The counters read 0 and the record is saved: group, reader, model ("Error" too).
-        Dim campos = Decifra(leitura.ArquivoInventario).Split(","c)
-        Assert.Equal({"_82364652", "_82359514", "Error"}, campos.Take(3).ToArray())
     End Sub
 
     <Fact>
